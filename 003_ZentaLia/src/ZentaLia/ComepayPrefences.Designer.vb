@@ -1,0 +1,282 @@
+Namespace ZentaLia
+<Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
+Partial Class ComepayPrefences
+    Inherits System.Windows.Forms.Form
+
+    'Form overrides dispose to clean up the component list.
+    <System.Diagnostics.DebuggerNonUserCode()> _
+    Protected Overrides Sub Dispose(ByVal disposing As Boolean)
+        Try
+            If disposing AndAlso components IsNot Nothing Then
+                components.Dispose()
+            End If
+        Finally
+            MyBase.Dispose(disposing)
+        End Try
+    End Sub
+
+    'Required by the Windows Form Designer
+    Private components As System.ComponentModel.IContainer
+
+    'NOTE: The following procedure is required by the Windows Form Designer
+    'It can be modified using the Windows Form Designer.  
+    'Do not modify it using the code editor.
+    <System.Diagnostics.DebuggerStepThrough()> _
+    Private Sub InitializeComponent()
+        components = New System.ComponentModel.Container()
+        Dim resources As System.ComponentModel.ComponentResourceManager = New System.ComponentModel.ComponentResourceManager(GetType(ComepayPrefences))
+        Me.GroupBox1 = New System.Windows.Forms.GroupBox()
+        Me.TextBox1 = New System.Windows.Forms.TextBox()
+        Me.ComepaySecretWord = New System.Windows.Forms.TextBox()
+        Me.Label1 = New System.Windows.Forms.Label()
+        Me.Button2 = New System.Windows.Forms.Button()
+        Me.Button1 = New System.Windows.Forms.Button()
+        Me.Label22 = New System.Windows.Forms.Label()
+        Me.OnlinePayComm = New System.Windows.Forms.TextBox()
+        Me.Label21 = New System.Windows.Forms.Label()
+        Me.ToolTip1 = New System.Windows.Forms.ToolTip(Me.components)
+        Me.UseIPFilter = New System.Windows.Forms.CheckBox()
+        Me.AllowIPGroup = New System.Windows.Forms.GroupBox()
+        Me.ToolStrip3 = New System.Windows.Forms.ToolStrip()
+        Me.ToolStripButton7 = New System.Windows.Forms.ToolStripButton()
+        Me.ToolStripButton8 = New System.Windows.Forms.ToolStripButton()
+        Me.ToolStripButton9 = New System.Windows.Forms.ToolStripButton()
+        Me.IPsList = New System.Windows.Forms.ListView()
+        Me.ColumnHeader9 = CType(New System.Windows.Forms.ColumnHeader(), System.Windows.Forms.ColumnHeader)
+        Me.IPsContext = New System.Windows.Forms.ContextMenuStrip(Me.components)
+        Me.ToolStripMenuItem6 = New System.Windows.Forms.ToolStripMenuItem()
+        Me.ToolStripMenuItem7 = New System.Windows.Forms.ToolStripMenuItem()
+        Me.ToolStripSeparator1 = New System.Windows.Forms.ToolStripSeparator()
+        Me.ToolStripMenuItem8 = New System.Windows.Forms.ToolStripMenuItem()
+        Me.GroupBox1.SuspendLayout()
+        Me.AllowIPGroup.SuspendLayout()
+        Me.ToolStrip3.SuspendLayout()
+        Me.IPsContext.SuspendLayout()
+        Me.SuspendLayout()
+        '
+        'GroupBox1
+        '
+        resources.ApplyResources(Me.GroupBox1, "GroupBox1")
+        Me.GroupBox1.Controls.Add(Me.TextBox1)
+        Me.GroupBox1.Name = "GroupBox1"
+        Me.GroupBox1.TabStop = False
+        Me.ToolTip1.SetToolTip(Me.GroupBox1, resources.GetString("GroupBox1.ToolTip"))
+        '
+        'TextBox1
+        '
+        resources.ApplyResources(Me.TextBox1, "TextBox1")
+        Me.TextBox1.BackColor = System.Drawing.SystemColors.ButtonFace
+        Me.TextBox1.BorderStyle = System.Windows.Forms.BorderStyle.None
+        Me.TextBox1.Name = "TextBox1"
+        Me.TextBox1.ReadOnly = True
+        Me.TextBox1.TabStop = False
+        Me.ToolTip1.SetToolTip(Me.TextBox1, resources.GetString("TextBox1.ToolTip"))
+        '
+        'ComepaySecretWord
+        '
+        resources.ApplyResources(Me.ComepaySecretWord, "ComepaySecretWord")
+        Me.ComepaySecretWord.BorderStyle = System.Windows.Forms.BorderStyle.FixedSingle
+        Me.ComepaySecretWord.Name = "ComepaySecretWord"
+        Me.ToolTip1.SetToolTip(Me.ComepaySecretWord, resources.GetString("ComepaySecretWord.ToolTip"))
+        '
+        'Label1
+        '
+        resources.ApplyResources(Me.Label1, "Label1")
+        Me.Label1.Name = "Label1"
+        Me.ToolTip1.SetToolTip(Me.Label1, resources.GetString("Label1.ToolTip"))
+        '
+        'Button2
+        '
+        resources.ApplyResources(Me.Button2, "Button2")
+        Me.Button2.Cursor = System.Windows.Forms.Cursors.Hand
+        Me.Button2.DialogResult = System.Windows.Forms.DialogResult.Cancel
+        Me.Button2.Name = "Button2"
+        Me.ToolTip1.SetToolTip(Me.Button2, resources.GetString("Button2.ToolTip"))
+        Me.Button2.UseVisualStyleBackColor = True
+        '
+        'Button1
+        '
+        resources.ApplyResources(Me.Button1, "Button1")
+        Me.Button1.Cursor = System.Windows.Forms.Cursors.Hand
+        Me.Button1.DialogResult = System.Windows.Forms.DialogResult.Cancel
+        Me.Button1.Name = "Button1"
+        Me.Button1.TabStop = False
+        Me.ToolTip1.SetToolTip(Me.Button1, resources.GetString("Button1.ToolTip"))
+        Me.Button1.UseVisualStyleBackColor = True
+        '
+        'Label22
+        '
+        resources.ApplyResources(Me.Label22, "Label22")
+        Me.Label22.Name = "Label22"
+        Me.ToolTip1.SetToolTip(Me.Label22, resources.GetString("Label22.ToolTip"))
+        '
+        'OnlinePayComm
+        '
+        resources.ApplyResources(Me.OnlinePayComm, "OnlinePayComm")
+        Me.OnlinePayComm.BorderStyle = System.Windows.Forms.BorderStyle.FixedSingle
+        Me.OnlinePayComm.Name = "OnlinePayComm"
+        Me.ToolTip1.SetToolTip(Me.OnlinePayComm, resources.GetString("OnlinePayComm.ToolTip"))
+        '
+        'Label21
+        '
+        resources.ApplyResources(Me.Label21, "Label21")
+        Me.Label21.Name = "Label21"
+        Me.ToolTip1.SetToolTip(Me.Label21, resources.GetString("Label21.ToolTip"))
+        '
+        'ToolTip1
+        '
+        Me.ToolTip1.AutoPopDelay = 25000
+        Me.ToolTip1.InitialDelay = 500
+        Me.ToolTip1.IsBalloon = True
+        Me.ToolTip1.ReshowDelay = 100
+        '
+        'UseIPFilter
+        '
+        resources.ApplyResources(Me.UseIPFilter, "UseIPFilter")
+        Me.UseIPFilter.Cursor = System.Windows.Forms.Cursors.Hand
+        Me.UseIPFilter.Name = "UseIPFilter"
+        Me.ToolTip1.SetToolTip(Me.UseIPFilter, resources.GetString("UseIPFilter.ToolTip"))
+        Me.UseIPFilter.UseVisualStyleBackColor = True
+        '
+        'AllowIPGroup
+        '
+        resources.ApplyResources(Me.AllowIPGroup, "AllowIPGroup")
+        Me.AllowIPGroup.Controls.Add(Me.ToolStrip3)
+        Me.AllowIPGroup.Controls.Add(Me.IPsList)
+        Me.AllowIPGroup.Name = "AllowIPGroup"
+        Me.AllowIPGroup.TabStop = False
+        Me.ToolTip1.SetToolTip(Me.AllowIPGroup, resources.GetString("AllowIPGroup.ToolTip"))
+        '
+        'ToolStrip3
+        '
+        resources.ApplyResources(Me.ToolStrip3, "ToolStrip3")
+        Me.ToolStrip3.GripStyle = System.Windows.Forms.ToolStripGripStyle.Hidden
+        Me.ToolStrip3.Items.AddRange(New System.Windows.Forms.ToolStripItem() {Me.ToolStripButton7, Me.ToolStripButton8, Me.ToolStripButton9})
+        Me.ToolStrip3.Name = "ToolStrip3"
+        Me.ToolTip1.SetToolTip(Me.ToolStrip3, resources.GetString("ToolStrip3.ToolTip"))
+        '
+        'ToolStripButton7
+        '
+        resources.ApplyResources(Me.ToolStripButton7, "ToolStripButton7")
+        Me.ToolStripButton7.DisplayStyle = System.Windows.Forms.ToolStripItemDisplayStyle.Image
+        Me.ToolStripButton7.Image = My.Resources.Resources.edit_add
+        Me.ToolStripButton7.Name = "ToolStripButton7"
+        '
+        'ToolStripButton8
+        '
+        resources.ApplyResources(Me.ToolStripButton8, "ToolStripButton8")
+        Me.ToolStripButton8.DisplayStyle = System.Windows.Forms.ToolStripItemDisplayStyle.Image
+        Me.ToolStripButton8.Image = My.Resources.Resources.edit_9
+        Me.ToolStripButton8.Name = "ToolStripButton8"
+        '
+        'ToolStripButton9
+        '
+        resources.ApplyResources(Me.ToolStripButton9, "ToolStripButton9")
+        Me.ToolStripButton9.DisplayStyle = System.Windows.Forms.ToolStripItemDisplayStyle.Image
+        Me.ToolStripButton9.Image = My.Resources.Resources.edit_remove
+        Me.ToolStripButton9.Name = "ToolStripButton9"
+        '
+        'IPsList
+        '
+        resources.ApplyResources(Me.IPsList, "IPsList")
+        Me.IPsList.Activation = System.Windows.Forms.ItemActivation.OneClick
+        Me.IPsList.AllowColumnReorder = True
+        Me.IPsList.Columns.AddRange(New System.Windows.Forms.ColumnHeader() {Me.ColumnHeader9})
+        Me.IPsList.ContextMenuStrip = Me.IPsContext
+        Me.IPsList.FullRowSelect = True
+        Me.IPsList.GridLines = True
+        Me.IPsList.HeaderStyle = System.Windows.Forms.ColumnHeaderStyle.Nonclickable
+        Me.IPsList.HideSelection = False
+        Me.IPsList.Name = "IPsList"
+        Me.IPsList.ShowItemToolTips = True
+        Me.ToolTip1.SetToolTip(Me.IPsList, resources.GetString("IPsList.ToolTip"))
+        Me.IPsList.UseCompatibleStateImageBehavior = False
+        Me.IPsList.View = System.Windows.Forms.View.Details
+        Me.IPsList.VirtualMode = True
+        '
+        'ColumnHeader9
+        '
+        resources.ApplyResources(Me.ColumnHeader9, "ColumnHeader9")
+        '
+        'IPsContext
+        '
+        resources.ApplyResources(Me.IPsContext, "IPsContext")
+        Me.IPsContext.Items.AddRange(New System.Windows.Forms.ToolStripItem() {Me.ToolStripMenuItem6, Me.ToolStripMenuItem7, Me.ToolStripSeparator1, Me.ToolStripMenuItem8})
+        Me.IPsContext.Name = "CardsContext"
+        Me.ToolTip1.SetToolTip(Me.IPsContext, resources.GetString("IPsContext.ToolTip"))
+        '
+        'ToolStripMenuItem6
+        '
+        resources.ApplyResources(Me.ToolStripMenuItem6, "ToolStripMenuItem6")
+        Me.ToolStripMenuItem6.Name = "ToolStripMenuItem6"
+        '
+        'ToolStripMenuItem7
+        '
+        resources.ApplyResources(Me.ToolStripMenuItem7, "ToolStripMenuItem7")
+        Me.ToolStripMenuItem7.Name = "ToolStripMenuItem7"
+        '
+        'ToolStripSeparator1
+        '
+        resources.ApplyResources(Me.ToolStripSeparator1, "ToolStripSeparator1")
+        Me.ToolStripSeparator1.Name = "ToolStripSeparator1"
+        '
+        'ToolStripMenuItem8
+        '
+        resources.ApplyResources(Me.ToolStripMenuItem8, "ToolStripMenuItem8")
+        Me.ToolStripMenuItem8.Name = "ToolStripMenuItem8"
+        '
+        'ComepayPrefences
+        '
+        Me.AcceptButton = Me.Button1
+        resources.ApplyResources(Me, "$this")
+        Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
+        Me.CancelButton = Me.Button2
+        Me.Controls.Add(Me.UseIPFilter)
+        Me.Controls.Add(Me.AllowIPGroup)
+        Me.Controls.Add(Me.Label22)
+        Me.Controls.Add(Me.OnlinePayComm)
+        Me.Controls.Add(Me.Label21)
+        Me.Controls.Add(Me.GroupBox1)
+        Me.Controls.Add(Me.ComepaySecretWord)
+        Me.Controls.Add(Me.Label1)
+        Me.Controls.Add(Me.Button2)
+        Me.Controls.Add(Me.Button1)
+        Me.FormBorderStyle = System.Windows.Forms.FormBorderStyle.FixedToolWindow
+        Me.Name = "ComepayPrefences"
+        Me.ToolTip1.SetToolTip(Me, resources.GetString("$this.ToolTip"))
+        Me.GroupBox1.ResumeLayout(False)
+        Me.GroupBox1.PerformLayout()
+        Me.AllowIPGroup.ResumeLayout(False)
+        Me.AllowIPGroup.PerformLayout()
+        Me.ToolStrip3.ResumeLayout(False)
+        Me.ToolStrip3.PerformLayout()
+        Me.IPsContext.ResumeLayout(False)
+        Me.ResumeLayout(False)
+        Me.PerformLayout()
+
+    End Sub
+    Friend WithEvents GroupBox1 As System.Windows.Forms.GroupBox
+    Friend WithEvents TextBox1 As System.Windows.Forms.TextBox
+    Friend WithEvents ComepaySecretWord As System.Windows.Forms.TextBox
+    Friend WithEvents Label1 As System.Windows.Forms.Label
+    Friend WithEvents Button2 As System.Windows.Forms.Button
+    Friend WithEvents Button1 As System.Windows.Forms.Button
+    Friend WithEvents Label22 As System.Windows.Forms.Label
+    Friend WithEvents OnlinePayComm As System.Windows.Forms.TextBox
+    Friend WithEvents Label21 As System.Windows.Forms.Label
+    Friend WithEvents ToolTip1 As System.Windows.Forms.ToolTip
+    Friend WithEvents UseIPFilter As System.Windows.Forms.CheckBox
+    Friend WithEvents AllowIPGroup As System.Windows.Forms.GroupBox
+    Friend WithEvents ToolStrip3 As System.Windows.Forms.ToolStrip
+    Friend WithEvents ToolStripButton7 As System.Windows.Forms.ToolStripButton
+    Friend WithEvents ToolStripButton8 As System.Windows.Forms.ToolStripButton
+    Friend WithEvents ToolStripButton9 As System.Windows.Forms.ToolStripButton
+    Public WithEvents IPsList As System.Windows.Forms.ListView
+    Friend WithEvents ColumnHeader9 As System.Windows.Forms.ColumnHeader
+    Friend WithEvents IPsContext As System.Windows.Forms.ContextMenuStrip
+    Friend WithEvents ToolStripMenuItem6 As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStripMenuItem7 As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStripSeparator1 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents ToolStripMenuItem8 As System.Windows.Forms.ToolStripMenuItem
+End Class
+End Namespace

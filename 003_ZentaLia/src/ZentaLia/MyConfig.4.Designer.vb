@@ -1,0 +1,8 @@
+Namespace ZentaLia
+Partial Class MyConfig
+    Inherits System.Windows.Forms.Form
+
+    Public WithEvents TiksList As System.Windows.Forms.ListView
+
+End Class
+End Namespace

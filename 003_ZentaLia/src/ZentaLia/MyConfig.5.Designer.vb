@@ -1,0 +1,6 @@
+Namespace ZentaLia
+Partial Class MyConfig
+    Inherits System.Windows.Forms.Form
+
+End Class
+End Namespace

@@ -1,0 +1,8 @@
+Namespace ZentaLia
+''' <summary>
+''' Empty type with no members.
+''' </summary>
+Class NoSleep
+
+End Class
+End Namespace

@@ -1,0 +1,304 @@
+Namespace ZentaLia
+<Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
+Partial Class Tinkoff_prefences
+    Inherits System.Windows.Forms.Form
+
+    'Форма переопределяет dispose для очистки списка компонентов.
+    <System.Diagnostics.DebuggerNonUserCode()> _
+    Protected Overrides Sub Dispose(ByVal disposing As Boolean)
+        Try
+            If disposing AndAlso components IsNot Nothing Then
+                components.Dispose()
+            End If
+        Finally
+            MyBase.Dispose(disposing)
+        End Try
+    End Sub
+
+    'Является обязательной для конструктора форм Windows Forms
+    Private components As System.ComponentModel.IContainer
+
+    'Примечание: следующая процедура является обязательной для конструктора форм Windows Forms
+    'Для ее изменения используйте конструктор форм Windows Form.  
+    'Не изменяйте ее в редакторе исходного кода.
+    <System.Diagnostics.DebuggerStepThrough()> _
+    Private Sub InitializeComponent()
+        Me.components = New System.ComponentModel.Container()
+        Dim resources As System.ComponentModel.ComponentResourceManager = New System.ComponentModel.ComponentResourceManager(GetType(Tinkoff_prefences))
+        Me.GroupBox1 = New System.Windows.Forms.GroupBox()
+        Me.TextBox1 = New System.Windows.Forms.TextBox()
+        Me.UseIPFilter = New System.Windows.Forms.CheckBox()
+        Me.AllowIPGroup = New System.Windows.Forms.GroupBox()
+        Me.ToolStrip3 = New System.Windows.Forms.ToolStrip()
+        Me.ToolStripButton7 = New System.Windows.Forms.ToolStripButton()
+        Me.ToolStripButton8 = New System.Windows.Forms.ToolStripButton()
+        Me.ToolStripButton9 = New System.Windows.Forms.ToolStripButton()
+        Me.IPsList = New System.Windows.Forms.ListView()
+        Me.ColumnHeader9 = CType(New System.Windows.Forms.ColumnHeader(), System.Windows.Forms.ColumnHeader)
+        Me.IPsContext = New System.Windows.Forms.ContextMenuStrip(Me.components)
+        Me.ToolStripMenuItem6 = New System.Windows.Forms.ToolStripMenuItem()
+        Me.ToolStripMenuItem7 = New System.Windows.Forms.ToolStripMenuItem()
+        Me.ToolStripSeparator1 = New System.Windows.Forms.ToolStripSeparator()
+        Me.ToolStripMenuItem8 = New System.Windows.Forms.ToolStripMenuItem()
+        Me.Tinkoff_TerminalID = New System.Windows.Forms.TextBox()
+        Me.Label3 = New System.Windows.Forms.Label()
+        Me.Label22 = New System.Windows.Forms.Label()
+        Me.OnlinePayComm = New System.Windows.Forms.TextBox()
+        Me.Label2 = New System.Windows.Forms.Label()
+        Me.Tinkoff_password = New System.Windows.Forms.TextBox()
+        Me.Label1 = New System.Windows.Forms.Label()
+        Me.Button2 = New System.Windows.Forms.Button()
+        Me.Button1 = New System.Windows.Forms.Button()
+        Me.Curr = New System.Windows.Forms.Label()
+        Me.MinPlat = New System.Windows.Forms.TextBox()
+        Me.Label4 = New System.Windows.Forms.Label()
+        Me.GroupBox1.SuspendLayout()
+        Me.AllowIPGroup.SuspendLayout()
+        Me.ToolStrip3.SuspendLayout()
+        Me.IPsContext.SuspendLayout()
+        Me.SuspendLayout()
+        '
+        'GroupBox1
+        '
+        Me.GroupBox1.Controls.Add(Me.TextBox1)
+        resources.ApplyResources(Me.GroupBox1, "GroupBox1")
+        Me.GroupBox1.Name = "GroupBox1"
+        Me.GroupBox1.TabStop = False
+        '
+        'TextBox1
+        '
+        resources.ApplyResources(Me.TextBox1, "TextBox1")
+        Me.TextBox1.BackColor = System.Drawing.SystemColors.ButtonFace
+        Me.TextBox1.BorderStyle = System.Windows.Forms.BorderStyle.None
+        Me.TextBox1.Name = "TextBox1"
+        Me.TextBox1.ReadOnly = True
+        Me.TextBox1.TabStop = False
+        '
+        'UseIPFilter
+        '
+        resources.ApplyResources(Me.UseIPFilter, "UseIPFilter")
+        Me.UseIPFilter.Cursor = System.Windows.Forms.Cursors.Hand
+        Me.UseIPFilter.Name = "UseIPFilter"
+        Me.UseIPFilter.UseVisualStyleBackColor = True
+        '
+        'AllowIPGroup
+        '
+        Me.AllowIPGroup.Controls.Add(Me.ToolStrip3)
+        Me.AllowIPGroup.Controls.Add(Me.IPsList)
+        resources.ApplyResources(Me.AllowIPGroup, "AllowIPGroup")
+        Me.AllowIPGroup.Name = "AllowIPGroup"
+        Me.AllowIPGroup.TabStop = False
+        '
+        'ToolStrip3
+        '
+        resources.ApplyResources(Me.ToolStrip3, "ToolStrip3")
+        Me.ToolStrip3.GripStyle = System.Windows.Forms.ToolStripGripStyle.Hidden
+        Me.ToolStrip3.Items.AddRange(New System.Windows.Forms.ToolStripItem() {Me.ToolStripButton7, Me.ToolStripButton8, Me.ToolStripButton9})
+        Me.ToolStrip3.Name = "ToolStrip3"
+        '
+        'ToolStripButton7
+        '
+        Me.ToolStripButton7.DisplayStyle = System.Windows.Forms.ToolStripItemDisplayStyle.Image
+        Me.ToolStripButton7.Image = My.Resources.Resources.edit_add
+        resources.ApplyResources(Me.ToolStripButton7, "ToolStripButton7")
+        Me.ToolStripButton7.Name = "ToolStripButton7"
+        '
+        'ToolStripButton8
+        '
+        Me.ToolStripButton8.DisplayStyle = System.Windows.Forms.ToolStripItemDisplayStyle.Image
+        resources.ApplyResources(Me.ToolStripButton8, "ToolStripButton8")
+        Me.ToolStripButton8.Image = My.Resources.Resources.edit_9
+        Me.ToolStripButton8.Name = "ToolStripButton8"
+        '
+        'ToolStripButton9
+        '
+        Me.ToolStripButton9.DisplayStyle = System.Windows.Forms.ToolStripItemDisplayStyle.Image
+        resources.ApplyResources(Me.ToolStripButton9, "ToolStripButton9")
+        Me.ToolStripButton9.Image = My.Resources.Resources.edit_remove
+        Me.ToolStripButton9.Name = "ToolStripButton9"
+        '
+        'IPsList
+        '
+        Me.IPsList.Activation = System.Windows.Forms.ItemActivation.OneClick
+        Me.IPsList.AllowColumnReorder = True
+        resources.ApplyResources(Me.IPsList, "IPsList")
+        Me.IPsList.Columns.AddRange(New System.Windows.Forms.ColumnHeader() {Me.ColumnHeader9})
+        Me.IPsList.ContextMenuStrip = Me.IPsContext
+        Me.IPsList.FullRowSelect = True
+        Me.IPsList.GridLines = True
+        Me.IPsList.HeaderStyle = System.Windows.Forms.ColumnHeaderStyle.Nonclickable
+        Me.IPsList.HideSelection = False
+        Me.IPsList.Name = "IPsList"
+        Me.IPsList.ShowItemToolTips = True
+        Me.IPsList.UseCompatibleStateImageBehavior = False
+        Me.IPsList.View = System.Windows.Forms.View.Details
+        Me.IPsList.VirtualMode = True
+        '
+        'ColumnHeader9
+        '
+        resources.ApplyResources(Me.ColumnHeader9, "ColumnHeader9")
+        '
+        'IPsContext
+        '
+        Me.IPsContext.Items.AddRange(New System.Windows.Forms.ToolStripItem() {Me.ToolStripMenuItem6, Me.ToolStripMenuItem7, Me.ToolStripSeparator1, Me.ToolStripMenuItem8})
+        Me.IPsContext.Name = "CardsContext"
+        resources.ApplyResources(Me.IPsContext, "IPsContext")
+        '
+        'ToolStripMenuItem6
+        '
+        resources.ApplyResources(Me.ToolStripMenuItem6, "ToolStripMenuItem6")
+        Me.ToolStripMenuItem6.Name = "ToolStripMenuItem6"
+        '
+        'ToolStripMenuItem7
+        '
+        resources.ApplyResources(Me.ToolStripMenuItem7, "ToolStripMenuItem7")
+        Me.ToolStripMenuItem7.Name = "ToolStripMenuItem7"
+        '
+        'ToolStripSeparator1
+        '
+        Me.ToolStripSeparator1.Name = "ToolStripSeparator1"
+        resources.ApplyResources(Me.ToolStripSeparator1, "ToolStripSeparator1")
+        '
+        'ToolStripMenuItem8
+        '
+        resources.ApplyResources(Me.ToolStripMenuItem8, "ToolStripMenuItem8")
+        Me.ToolStripMenuItem8.Name = "ToolStripMenuItem8"
+        '
+        'Tinkoff_TerminalID
+        '
+        Me.Tinkoff_TerminalID.BorderStyle = System.Windows.Forms.BorderStyle.FixedSingle
+        resources.ApplyResources(Me.Tinkoff_TerminalID, "Tinkoff_TerminalID")
+        Me.Tinkoff_TerminalID.Name = "Tinkoff_TerminalID"
+        '
+        'Label3
+        '
+        resources.ApplyResources(Me.Label3, "Label3")
+        Me.Label3.Name = "Label3"
+        '
+        'Label22
+        '
+        resources.ApplyResources(Me.Label22, "Label22")
+        Me.Label22.Name = "Label22"
+        '
+        'OnlinePayComm
+        '
+        Me.OnlinePayComm.BorderStyle = System.Windows.Forms.BorderStyle.FixedSingle
+        resources.ApplyResources(Me.OnlinePayComm, "OnlinePayComm")
+        Me.OnlinePayComm.Name = "OnlinePayComm"
+        '
+        'Label2
+        '
+        resources.ApplyResources(Me.Label2, "Label2")
+        Me.Label2.Name = "Label2"
+        '
+        'Tinkoff_password
+        '
+        Me.Tinkoff_password.BorderStyle = System.Windows.Forms.BorderStyle.FixedSingle
+        resources.ApplyResources(Me.Tinkoff_password, "Tinkoff_password")
+        Me.Tinkoff_password.Name = "Tinkoff_password"
+        '
+        'Label1
+        '
+        resources.ApplyResources(Me.Label1, "Label1")
+        Me.Label1.Name = "Label1"
+        '
+        'Button2
+        '
+        resources.ApplyResources(Me.Button2, "Button2")
+        Me.Button2.Cursor = System.Windows.Forms.Cursors.Hand
+        Me.Button2.DialogResult = System.Windows.Forms.DialogResult.Cancel
+        Me.Button2.Image = My.Resources.Resources.stock_calc_cancel
+        Me.Button2.Name = "Button2"
+        Me.Button2.UseVisualStyleBackColor = True
+        '
+        'Button1
+        '
+        resources.ApplyResources(Me.Button1, "Button1")
+        Me.Button1.Cursor = System.Windows.Forms.Cursors.Hand
+        Me.Button1.DialogResult = System.Windows.Forms.DialogResult.Cancel
+        Me.Button1.Image = My.Resources.Resources.stock_calc_accept
+        Me.Button1.Name = "Button1"
+        Me.Button1.TabStop = False
+        Me.Button1.UseVisualStyleBackColor = True
+        '
+        'Curr
+        '
+        resources.ApplyResources(Me.Curr, "Curr")
+        Me.Curr.Name = "Curr"
+        '
+        'MinPlat
+        '
+        Me.MinPlat.BorderStyle = System.Windows.Forms.BorderStyle.FixedSingle
+        resources.ApplyResources(Me.MinPlat, "MinPlat")
+        Me.MinPlat.Name = "MinPlat"
+        '
+        'Label4
+        '
+        resources.ApplyResources(Me.Label4, "Label4")
+        Me.Label4.Name = "Label4"
+        '
+        'Tinkoff_prefences
+        '
+        Me.AcceptButton = Me.Button1
+        resources.ApplyResources(Me, "$this")
+        Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
+        Me.CancelButton = Me.Button2
+        Me.Controls.Add(Me.Curr)
+        Me.Controls.Add(Me.MinPlat)
+        Me.Controls.Add(Me.Label4)
+        Me.Controls.Add(Me.GroupBox1)
+        Me.Controls.Add(Me.UseIPFilter)
+        Me.Controls.Add(Me.AllowIPGroup)
+        Me.Controls.Add(Me.Tinkoff_TerminalID)
+        Me.Controls.Add(Me.Label3)
+        Me.Controls.Add(Me.Label22)
+        Me.Controls.Add(Me.OnlinePayComm)
+        Me.Controls.Add(Me.Label2)
+        Me.Controls.Add(Me.Tinkoff_password)
+        Me.Controls.Add(Me.Label1)
+        Me.Controls.Add(Me.Button2)
+        Me.Controls.Add(Me.Button1)
+        Me.FormBorderStyle = System.Windows.Forms.FormBorderStyle.FixedToolWindow
+        Me.MaximizeBox = False
+        Me.MinimizeBox = False
+        Me.Name = "Tinkoff_prefences"
+        Me.GroupBox1.ResumeLayout(False)
+        Me.GroupBox1.PerformLayout()
+        Me.AllowIPGroup.ResumeLayout(False)
+        Me.AllowIPGroup.PerformLayout()
+        Me.ToolStrip3.ResumeLayout(False)
+        Me.ToolStrip3.PerformLayout()
+        Me.IPsContext.ResumeLayout(False)
+        Me.ResumeLayout(False)
+        Me.PerformLayout()
+
+    End Sub
+    Friend WithEvents GroupBox1 As System.Windows.Forms.GroupBox
+    Friend WithEvents TextBox1 As System.Windows.Forms.TextBox
+    Friend WithEvents UseIPFilter As System.Windows.Forms.CheckBox
+    Friend WithEvents AllowIPGroup As System.Windows.Forms.GroupBox
+    Friend WithEvents ToolStrip3 As System.Windows.Forms.ToolStrip
+    Friend WithEvents ToolStripButton7 As System.Windows.Forms.ToolStripButton
+    Friend WithEvents ToolStripButton8 As System.Windows.Forms.ToolStripButton
+    Friend WithEvents ToolStripButton9 As System.Windows.Forms.ToolStripButton
+    Public WithEvents IPsList As System.Windows.Forms.ListView
+    Friend WithEvents ColumnHeader9 As System.Windows.Forms.ColumnHeader
+    Friend WithEvents Tinkoff_TerminalID As System.Windows.Forms.TextBox
+    Friend WithEvents Label3 As System.Windows.Forms.Label
+    Friend WithEvents Label22 As System.Windows.Forms.Label
+    Friend WithEvents OnlinePayComm As System.Windows.Forms.TextBox
+    Friend WithEvents Label2 As System.Windows.Forms.Label
+    Friend WithEvents Tinkoff_password As System.Windows.Forms.TextBox
+    Friend WithEvents Label1 As System.Windows.Forms.Label
+    Friend WithEvents Button2 As System.Windows.Forms.Button
+    Friend WithEvents Button1 As System.Windows.Forms.Button
+    Friend WithEvents IPsContext As System.Windows.Forms.ContextMenuStrip
+    Friend WithEvents ToolStripMenuItem6 As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStripMenuItem7 As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStripSeparator1 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents ToolStripMenuItem8 As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents Curr As System.Windows.Forms.Label
+    Friend WithEvents MinPlat As System.Windows.Forms.TextBox
+    Friend WithEvents Label4 As System.Windows.Forms.Label
+End Class
+End Namespace

@@ -1,0 +1,23 @@
+#Region "Imports"
+Imports System.Drawing.Drawing2D
+Imports System.ServiceProcess
+Imports System.Text.Encoding
+Imports ZentaLia.Utils
+Imports Renci.SshNet
+Imports Renci.SshNet.Common
+Imports Renci.SshNet.Sftp
+#End Region
+Namespace ZentaLia
+Partial Class WebConfig_Writer
+	Friend MyError As String = ""
+	Friend IsTest As Boolean = False
+	Friend Test_WEBFolder As String = ""
+	Friend Test_SFTPFolder As String = ""
+	Friend Test_WEB_FTP_Login As String = ""
+	Friend Test_WEB_FTP_Pass As String = ""
+	''' <summary>
+	''' Starts as Direct, so the configuration is written directly unless another path type is set.
+	''' </summary>
+	Friend ConfigPathType As Settings.ConfigPathTypeInfo = Settings.ConfigPathTypeInfo.Direct
+End Class
+End Namespace

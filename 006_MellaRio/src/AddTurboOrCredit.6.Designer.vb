@@ -1,0 +1,57 @@
+Partial Class AddTurboOrCredit
+    Inherits System.Windows.Forms.Form
+
+    Friend WithEvents AddBonusTrafficTx As System.Windows.Forms.TextBox
+    Friend WithEvents Label138 As System.Windows.Forms.Label
+    Friend WithEvents Label134 As System.Windows.Forms.Label
+    Friend WithEvents Panel15 As System.Windows.Forms.Panel
+    Friend WithEvents Comment7 As System.Windows.Forms.TextBox
+    Friend WithEvents Label136 As System.Windows.Forms.Label
+    Friend WithEvents PaySizeFromTraffic As System.Windows.Forms.CheckBox
+    Friend WithEvents PayIfUserBlocked As System.Windows.Forms.ComboBox
+    Friend WithEvents Label137 As System.Windows.Forms.Label
+    Friend WithEvents Label146 As System.Windows.Forms.Label
+    Friend WithEvents ParentSMSCard As System.Windows.Forms.ComboBox
+    Friend WithEvents Label147 As System.Windows.Forms.Label
+    Friend WithEvents ParentTelegramCard As System.Windows.Forms.ComboBox
+    Friend WithEvents UseRADIUS As System.Windows.Forms.CheckBox
+    Friend WithEvents RADIUS_Box As System.Windows.Forms.GroupBox
+    Public WithEvents RADIUS_Attributes_List As System.Windows.Forms.ListView
+    Friend WithEvents ColumnHeader5 As System.Windows.Forms.ColumnHeader
+    Friend WithEvents ColumnHeader8 As System.Windows.Forms.ColumnHeader
+    Friend WithEvents ColumnHeader9 As System.Windows.Forms.ColumnHeader
+    Friend WithEvents ToolStrip4 As System.Windows.Forms.ToolStrip
+    Friend WithEvents ToolStripButton10 As System.Windows.Forms.ToolStripButton
+    Friend WithEvents ToolStripButton11 As System.Windows.Forms.ToolStripButton
+    Friend WithEvents ToolStripButton12 As System.Windows.Forms.ToolStripButton
+    Friend WithEvents ContextMenuStrip3 As System.Windows.Forms.ContextMenuStrip
+    Friend WithEvents ToolStripMenuItem3 As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStripMenuItem4 As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStripSeparator1 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents ToolStripMenuItem5 As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents PartPayPanel As System.Windows.Forms.GroupBox
+    Friend WithEvents PartPayAfterDays As System.Windows.Forms.TextBox
+    Friend WithEvents PartPayType2 As System.Windows.Forms.RadioButton
+    Friend WithEvents PartPayType1 As System.Windows.Forms.RadioButton
+    Friend WithEvents PayBeforeTariff As System.Windows.Forms.CheckBox
+    Friend WithEvents TelnetBox6 As System.Windows.Forms.GroupBox
+    Friend WithEvents Label148 As System.Windows.Forms.Label
+    Friend WithEvents OffCommands6 As System.Windows.Forms.TextBox
+    Friend WithEvents Label149 As System.Windows.Forms.Label
+    Friend WithEvents OnCommands6 As System.Windows.Forms.TextBox
+    Friend WithEvents Label150 As System.Windows.Forms.Label
+    Friend WithEvents Button16 As System.Windows.Forms.Button
+    Friend WithEvents TelnetConnectionsList6 As System.Windows.Forms.ComboBox
+    Friend WithEvents Label151 As System.Windows.Forms.Label
+    Friend WithEvents Label152 As System.Windows.Forms.Label
+    Friend WithEvents UseTelnet6 As System.Windows.Forms.CheckBox
+    Friend WithEvents UseScript6 As System.Windows.Forms.CheckBox
+    Friend WithEvents ScriptBox6 As System.Windows.Forms.GroupBox
+    Friend WithEvents Label153 As System.Windows.Forms.Label
+    Friend WithEvents Label154 As System.Windows.Forms.Label
+    Friend WithEvents ScriptsList6_2 As System.Windows.Forms.ComboBox
+    Friend WithEvents Label155 As System.Windows.Forms.Label
+    Friend WithEvents Button17 As System.Windows.Forms.Button
+    Friend WithEvents ScriptsList6_1 As System.Windows.Forms.ComboBox
+    Friend WithEvents Label156 As System.Windows.Forms.Label
+End Class

@@ -1,0 +1,54 @@
+Partial Class AddUserGroup
+    Inherits System.Windows.Forms.Form
+
+    Friend WithEvents Button16 As Button
+    Friend WithEvents LinkedBusinessRU As ComboBox
+    Friend WithEvents Label25 As Label
+    Friend WithEvents UserManagerProfile As ComboBox
+    Friend WithEvents Label29 As Label
+    Friend WithEvents UserManagerChangeUserState As CheckBox
+    Friend WithEvents TabPage6 As TabPage
+    Friend WithEvents TabPanel6 As Panel
+    Friend WithEvents ToolStrip4 As ToolStrip
+    Friend WithEvents ToolStripButton10 As ToolStripButton
+    Friend WithEvents ToolStripButton11 As ToolStripButton
+    Friend WithEvents ToolStripButton12 As ToolStripButton
+    Public WithEvents RADIUS_Attributes_List As ListView
+    Friend WithEvents ColumnHeader5 As ColumnHeader
+    Friend WithEvents ColumnHeader8 As ColumnHeader
+    Friend WithEvents ContextMenuStrip3 As ContextMenuStrip
+    Friend WithEvents ToolStripMenuItem3 As ToolStripMenuItem
+    Friend WithEvents ToolStripMenuItem4 As ToolStripMenuItem
+    Friend WithEvents ToolStripSeparator1 As ToolStripSeparator
+    Friend WithEvents ToolStripMenuItem5 As ToolStripMenuItem
+    Friend WithEvents GroupBox6 As GroupBox
+    Friend WithEvents Button17 As Button
+    Friend WithEvents LinkedClickUZ As ComboBox
+    Friend WithEvents Label30 As Label
+    Friend WithEvents Button18 As Button
+    Friend WithEvents linkediPayUA As ComboBox
+    Friend WithEvents Label31 As Label
+    Friend WithEvents Label9 As Label
+    Friend WithEvents SQkind As ComboBox
+    Friend WithEvents Button19 As Button
+    Friend WithEvents LinkedInitPRO As ComboBox
+    Friend WithEvents Label32 As Label
+    Friend WithEvents Button20 As Button
+    Friend WithEvents LinkedPayMe As ComboBox
+    Friend WithEvents Label33 As Label
+    Friend WithEvents Button21 As Button
+    Friend WithEvents LinkedPayHUB As ComboBox
+    Friend WithEvents Label34 As Label
+    Friend WithEvents OnlySMS As CheckBox
+    Friend WithEvents InfoLabel2 As Label
+    Friend WithEvents InfoLabel As Label
+    Friend WithEvents Button22 As Button
+    Friend WithEvents LinkedModulbank As ComboBox
+    Friend WithEvents Label35 As Label
+    Friend WithEvents GroupBox12 As GroupBox
+    Friend WithEvents MastersList As ComboBox
+    Friend WithEvents Label39 As Label
+    Friend WithEvents Button23 As Button
+    Friend WithEvents LinkedKITonline As ComboBox
+    Friend WithEvents Label38 As Label
+End Class

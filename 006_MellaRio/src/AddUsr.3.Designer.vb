@@ -1,0 +1,55 @@
+Partial Class AddUsr
+    Inherits System.Windows.Forms.Form
+
+    Friend WithEvents Label45 As Label
+    Friend WithEvents Principal As TextBox
+    Friend WithEvents Prim4Text As TextBox
+    Friend WithEvents Label46 As Label
+    Friend WithEvents PersonalGroup As GroupBox
+    Friend WithEvents PersonalCheck As CheckBox
+    Friend WithEvents Button20 As Button
+    Friend WithEvents InformText2 As TextBox
+    Friend WithEvents Label48 As Label
+    Friend WithEvents InformText As TextBox
+    Friend WithEvents Label47 As Label
+    Friend WithEvents Company As TextBox
+    Friend WithEvents Label49 As Label
+    Friend WithEvents AddMonth0 As Button
+    Friend WithEvents Button22 As Button
+    Friend WithEvents Button23 As Button
+    Friend WithEvents FilesAndObjects As Button
+    Friend WithEvents FIO2 As TextBox
+    Friend WithEvents FIO1 As TextBox
+    Friend WithEvents PassportNumber As TextBox
+    Friend WithEvents Label53 As Label
+    Friend WithEvents PassportSeria As TextBox
+    Friend WithEvents Label52 As Label
+    Friend WithEvents PassportCode As TextBox
+    Friend WithEvents Label51 As Label
+    Friend WithEvents Button21 As Button
+    Friend WithEvents PassportDate As TextBox
+    Friend WithEvents Label50 As Label
+    Friend WithEvents LS As TextBox
+    Friend WithEvents Label54 As Label
+    Friend WithEvents IsWhiteIP As CheckBox
+    Friend WithEvents ButtonsPanel As Panel
+    Friend WithEvents Label57 As Label
+    Friend WithEvents BillingAddress As TextBox
+    Friend WithEvents Label56 As Label
+    Friend WithEvents MailingAddress As TextBox
+    Friend WithEvents Label55 As Label
+    Friend WithEvents LegalAddress As TextBox
+    Friend WithEvents GroupBox3 As GroupBox
+    Friend WithEvents WAN_Interfaces As ComboBox
+    Friend WithEvents Label58 As Label
+    Friend WithEvents ContextMenuStrip2 As ContextMenuStrip
+    Friend WithEvents КопироватьАдресToolStripMenuItem As ToolStripMenuItem
+    Friend WithEvents FieldsList As ListView
+    Friend WithEvents ColumnHeader5 As ColumnHeader
+    Friend WithEvents ColumnHeader6 As ColumnHeader
+    Friend WithEvents FieldsToolStrip As ToolStrip
+    Friend WithEvents FieldsContext As ContextMenuStrip
+    Friend WithEvents ToolStripMenuItem19 As ToolStripMenuItem
+    Friend WithEvents FieldValueBox As TextBox
+    Friend WithEvents SetFieldDate As Button
+End Class

@@ -1,0 +1,51 @@
+Partial Class AddUsr
+    Inherits System.Windows.Forms.Form
+
+    Friend WithEvents Button26 As System.Windows.Forms.Button
+    Friend WithEvents ZIP_CODE As System.Windows.Forms.TextBox
+    Friend WithEvents Label66 As System.Windows.Forms.Label
+    Friend WithEvents TabPage5 As System.Windows.Forms.TabPage
+    Public WithEvents TicketsList As System.Windows.Forms.ListView
+    Friend WithEvents ColumnHeader11 As System.Windows.Forms.ColumnHeader
+    Friend WithEvents ColumnHeader14 As System.Windows.Forms.ColumnHeader
+    Friend WithEvents ColumnHeader15 As System.Windows.Forms.ColumnHeader
+    Friend WithEvents ColumnHeader16 As System.Windows.Forms.ColumnHeader
+    Friend WithEvents ColumnHeader17 As System.Windows.Forms.ColumnHeader
+    Friend WithEvents ToolStrip9 As System.Windows.Forms.ToolStrip
+    Friend WithEvents ToolStripButton37 As System.Windows.Forms.ToolStripButton
+    Friend WithEvents ToolStripButton36 As System.Windows.Forms.ToolStripButton
+    Friend WithEvents ToolStripButton35 As System.Windows.Forms.ToolStripButton
+    Friend WithEvents ToolStripSeparator2 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents ToolStripButton6 As System.Windows.Forms.ToolStripButton
+    Friend WithEvents TicketsContext As System.Windows.Forms.ContextMenuStrip
+    Friend WithEvents ToolStripMenuItem10 As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStripMenuItem11 As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStripSeparator3 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents ToolStripMenuItem12 As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents RecentlyEditedPanel As System.Windows.Forms.Panel
+    Friend WithEvents RecentlyEditedLabel As System.Windows.Forms.Label
+    Friend WithEvents TabPage8 As System.Windows.Forms.TabPage
+    Friend WithEvents TimeCheck As System.Windows.Forms.CheckBox
+    Friend WithEvents TabPage3 As System.Windows.Forms.TabPage
+    Friend WithEvents ToolStrip3 As System.Windows.Forms.ToolStrip
+    Friend WithEvents ToolStripButton14 As System.Windows.Forms.ToolStripButton
+    Public WithEvents MoneyList As System.Windows.Forms.ListView
+    Friend WithEvents ColumnHeader10 As System.Windows.Forms.ColumnHeader
+    Friend WithEvents ColumnHeader12 As System.Windows.Forms.ColumnHeader
+    Friend WithEvents ColumnHeader13 As System.Windows.Forms.ColumnHeader
+    Friend WithEvents ColumnHeader18 As System.Windows.Forms.ColumnHeader
+    Friend WithEvents ColumnHeader19 As System.Windows.Forms.ColumnHeader
+    Friend WithEvents ToolStripSeparator4 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents ToolStripButton10 As System.Windows.Forms.ToolStripButton
+    Friend WithEvents ToolTip2 As System.Windows.Forms.ToolTip
+    Friend WithEvents PlanedPaymentsTop As System.Windows.Forms.ToolStripButton
+    Friend WithEvents TariffLabel As System.Windows.Forms.LinkLabel
+    Friend WithEvents MoneyAccLabel As System.Windows.Forms.LinkLabel
+    Friend WithEvents GroupLabel As System.Windows.Forms.LinkLabel
+    Friend WithEvents InterfacesLabel As System.Windows.Forms.LinkLabel
+    Friend WithEvents WAN_InterfacesLabel As System.Windows.Forms.LinkLabel
+    Friend WithEvents PersSPD As System.Windows.Forms.LinkLabel
+    Friend WithEvents ClearPersSPD As System.Windows.Forms.LinkLabel
+    Friend WithEvents ADR_LBL As System.Windows.Forms.LinkLabel
+    Friend WithEvents TabPage6 As TabPage
+End Class

@@ -1,0 +1,55 @@
+Partial Class MainForm
+    Inherits System.Windows.Forms.Form
+
+    Friend WithEvents NetActivityTop As System.Windows.Forms.ToolStripSplitButton
+    Friend WithEvents Ref2_777 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents LockMenu As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ActivationTimer As System.Windows.Forms.Timer
+    Friend WithEvents ResetMenu As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStripMenuItem16 As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStripMenuItem17 As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStripMenuItem18 As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStripMenuItem19 As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStripMenuItem20 As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents СкрыватьАрхивныхКлиентовToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStripButton5 As System.Windows.Forms.ToolStripButton
+    Friend WithEvents Label0 As System.Windows.Forms.ToolStripLabel
+    Friend WithEvents InEnabledColor As System.Windows.Forms.ToolStripLabel
+    Friend WithEvents ToolStripLabel4 As System.Windows.Forms.ToolStripLabel
+    Friend WithEvents InDisabledColor As System.Windows.Forms.ToolStripLabel
+    Friend WithEvents InStopLabel As System.Windows.Forms.ToolStripLabel
+    Friend WithEvents InStopedColor As System.Windows.Forms.ToolStripLabel
+    Friend WithEvents InCreditLabel As System.Windows.Forms.ToolStripLabel
+    Friend WithEvents InCreditColor As System.Windows.Forms.ToolStripLabel
+    Friend WithEvents InTurboLabel As System.Windows.Forms.ToolStripLabel
+    Friend WithEvents InTurboColor As System.Windows.Forms.ToolStripLabel
+    Friend WithEvents Status1 As System.Windows.Forms.ToolStripStatusLabel
+    Friend WithEvents S1 As System.Windows.Forms.ToolStripLabel
+    Friend WithEvents ToolStripSeparator5 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents Status2 As System.Windows.Forms.ToolStripStatusLabel
+    Friend WithEvents S2 As System.Windows.Forms.ToolStripLabel
+    Friend WithEvents ToolStripSeparator6 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents Status3 As System.Windows.Forms.ToolStripStatusLabel
+    Friend WithEvents S3 As System.Windows.Forms.ToolStripLabel
+    Friend WithEvents ToolStripSeparator4 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents Status0 As System.Windows.Forms.ToolStripStatusLabel
+    Friend WithEvents S0 As System.Windows.Forms.ToolStripLabel
+    Friend WithEvents ErrorWithNetFlow As System.Windows.Forms.ToolStripButton
+    Friend WithEvents ArchiveLabel As System.Windows.Forms.ToolStripStatusLabel
+    Friend WithEvents S4 As System.Windows.Forms.ToolStripLabel
+    Public WithEvents BottomInformer As System.Windows.Forms.ToolStrip
+    Friend WithEvents ToolStripSeparator11 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents Additionals1 As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents SortTrafMenu As System.Windows.Forms.ContextMenuStrip
+    Friend WithEvents СортироватьПоСуточномуToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents СуточныйToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents МесячныйToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ВесьToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ВходящийToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStripMenuItem15 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents ЗаДеньToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ЗаМесяцToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ВесьToolStripMenuItem2 As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStripMenuItem21 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents PersonalCreditMenu As System.Windows.Forms.ToolStripMenuItem
+End Class

@@ -1,0 +1,49 @@
+Partial Class MainForm
+    Inherits System.Windows.Forms.Form
+
+    Friend WithEvents ToolStripMenuItem26 As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStripMenuItem32 As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStripMenuItem33 As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStripMenuItem34 As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents MoveToArciveMenu As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStripMenuItem38 As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents SendMailMenuTop As System.Windows.Forms.ToolStripButton
+    Friend WithEvents ToolStripSeparator8 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents TicketsMenu As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents SendSMSmenuTop As System.Windows.Forms.ToolStripSplitButton
+    Friend WithEvents ПланировщикРассылкиToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ЭToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStripMenuItem39 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents ОтправитьЫЬЫToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ИнтерфейсБалансировкиToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStripMenuItem40 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents LjgjkybntkmyjToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents УдалённыйКлиентыToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ЛогВыданныхКлиентуIPToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ЛогВыходаКлиентовОнлайнToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ЛогАвторизацииКлиентовИКассировToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ClientsOnMapTop As System.Windows.Forms.ToolStripButton
+    Friend WithEvents WaitPanel As System.Windows.Forms.Panel
+    Friend WithEvents WaitLBL As System.Windows.Forms.Label
+    Friend WithEvents Label1 As System.Windows.Forms.Label
+    Friend WithEvents WaitClientsPanel As System.Windows.Forms.Panel
+    Friend WithEvents Label2 As System.Windows.Forms.Label
+    Friend WithEvents SelectetSeparator As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents SelectedLabel As System.Windows.Forms.ToolStripStatusLabel
+    Friend WithEvents SelectedSum As System.Windows.Forms.ToolStripLabel
+    Friend WithEvents ВыгрузкаВТекстовыйФайлToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ИмпортДанныхИзТекстовогоФайлаToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStripMenuItem31 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents УстановитьЗначенияToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents PlanedPayments As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents PlanedPaymentsTop As System.Windows.Forms.ToolStripButton
+    Friend WithEvents ToolStripMenuItem3 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents ИмпортПлатежейToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents StatusesMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStripMenuItem43 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents РедактироватьToolStripMenuItem1 As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStripMenuItem8 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents SendedMesagesMenu As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ЭкспортироватьПользователейВXMLФайлEldaTorToolStripMenuItem As ToolStripMenuItem
+    Friend WithEvents ИмпортироватьПользователейИзXMLФайлаEldaTorToolStripMenuItem As ToolStripMenuItem
+End Class

@@ -1,0 +1,10 @@
+Imports System.ServiceProcess
+Imports System.Net.Mail
+Imports Ionic.Zip
+Imports ZedGraph
+Imports MessagingToolkit.QRCode.Codec
+
+Partial Public Class MainForm
+    Inherits Form
+
+End Class

@@ -1,0 +1,4 @@
+Partial Class MyConfig_new
+    Inherits System.Windows.Forms.Form
+
+End Class

@@ -1,0 +1,57 @@
+Partial Class SMSConfig
+    Inherits System.Windows.Forms.Form
+
+    Friend WithEvents ToolTip1 As System.Windows.Forms.ToolTip
+    Friend WithEvents SMSBox As System.Windows.Forms.GroupBox
+    Friend WithEvents GroupBox1 As System.Windows.Forms.GroupBox
+    Friend WithEvents AddPaySMSBox As System.Windows.Forms.GroupBox
+    Friend WithEvents AddPaySMSText As System.Windows.Forms.TextBox
+    Friend WithEvents AddPaySMS As System.Windows.Forms.CheckBox
+    Friend WithEvents CurrencyLBL0 As System.Windows.Forms.Label
+    Friend WithEvents Label11 As System.Windows.Forms.Label
+    Friend WithEvents Label8 As System.Windows.Forms.Label
+    Friend WithEvents SMSAlarmCash As System.Windows.Forms.TextBox
+    Friend WithEvents SMSAlarmCash2 As System.Windows.Forms.TextBox
+    Friend WithEvents Label9 As System.Windows.Forms.Label
+    Friend WithEvents CurrencyLBL1 As System.Windows.Forms.Label
+    Friend WithEvents SMSAlarmText As System.Windows.Forms.TextBox
+    Friend WithEvents NoSendSMSHour2 As System.Windows.Forms.TextBox
+    Friend WithEvents Label12 As System.Windows.Forms.Label
+    Friend WithEvents Label10 As System.Windows.Forms.Label
+    Friend WithEvents NoSendSMSHour1 As System.Windows.Forms.TextBox
+    Friend WithEvents Label2 As System.Windows.Forms.Label
+    Friend WithEvents SMSAlarmTime As System.Windows.Forms.TextBox
+    Friend WithEvents SMSAlarmTime2 As System.Windows.Forms.TextBox
+    Friend WithEvents Label3 As System.Windows.Forms.Label
+    Friend WithEvents Label4 As System.Windows.Forms.Label
+    Friend WithEvents UseSMSAlarm As System.Windows.Forms.CheckBox
+    Friend WithEvents CButton As System.Windows.Forms.Button
+    Friend WithEvents OkButtonMain As System.Windows.Forms.Button
+    Friend WithEvents UseMoneyAlarmCheck As System.Windows.Forms.CheckBox
+    Friend WithEvents UseMoneyAlarm As System.Windows.Forms.GroupBox
+    Friend WithEvents UseDateAlarmCheck As System.Windows.Forms.CheckBox
+    Friend WithEvents UseDaysAlarm As System.Windows.Forms.GroupBox
+    Friend WithEvents StandartAlarmSMS As System.Windows.Forms.GroupBox
+    Friend WithEvents Label14 As System.Windows.Forms.Label
+    Friend WithEvents SMS_ToArchive As System.Windows.Forms.CheckBox
+    Friend WithEvents DelayedFeeEndSMS As System.Windows.Forms.CheckBox
+    Friend WithEvents GroupBox4 As System.Windows.Forms.GroupBox
+    Friend WithEvents DelayedFeeEndSMSText As System.Windows.Forms.TextBox
+    Friend WithEvents DelayedFeeSMS As System.Windows.Forms.CheckBox
+    Friend WithEvents GroupBox3 As System.Windows.Forms.GroupBox
+    Friend WithEvents DelayedFeeSMSText As System.Windows.Forms.TextBox
+    Friend WithEvents NoSMSifAgent As System.Windows.Forms.CheckBox
+    Friend WithEvents Label29 As System.Windows.Forms.Label
+    Friend WithEvents SendInSleepTime As System.Windows.Forms.CheckBox
+    Friend WithEvents AllSMSTranslit As System.Windows.Forms.CheckBox
+    Friend WithEvents DelayedFeeEndSMSifNoMoney As System.Windows.Forms.CheckBox
+    Friend WithEvents Label7 As System.Windows.Forms.Label
+    Friend WithEvents GroupBox5 As System.Windows.Forms.GroupBox
+    Friend WithEvents Signature As System.Windows.Forms.TextBox
+    Friend WithEvents Label28 As System.Windows.Forms.Label
+    Friend WithEvents Label27 As System.Windows.Forms.Label
+    Friend WithEvents SMS_Send_Interval As System.Windows.Forms.TextBox
+    Friend WithEvents Label32 As System.Windows.Forms.Label
+    Friend WithEvents MinSMSsumm As System.Windows.Forms.TextBox
+    Friend WithEvents CurrencyLBL2 As System.Windows.Forms.Label
+End Class

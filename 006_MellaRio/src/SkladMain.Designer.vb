@@ -1,0 +1,57 @@
+Partial Class SkladMain
+    Inherits System.Windows.Forms.Form
+
+    Friend WithEvents ToolStrip1 As ToolStrip
+    Friend WithEvents ToolStripButton1 As ToolStripButton
+    Friend WithEvents ToolStripButton2 As ToolStripButton
+    Friend WithEvents ToolStripButton3 As ToolStripButton
+    Friend WithEvents ToolStripSeparator8 As ToolStripSeparator
+    Friend WithEvents ToolStripButton22 As ToolStripButton
+    Friend WithEvents SearchBOX2 As ToolStripTextBox
+    Friend WithEvents LansContext As ContextMenuStrip
+    Friend WithEvents ToolStripMenuItem6 As ToolStripMenuItem
+    Friend WithEvents ToolStripMenuItem7 As ToolStripMenuItem
+    Friend WithEvents ToolStripSeparator1 As ToolStripSeparator
+    Friend WithEvents ToolStripMenuItem8 As ToolStripMenuItem
+    Friend WithEvents MainPanel As Panel
+    Friend WithEvents ToolStripSeparator2 As ToolStripSeparator
+    Friend WithEvents ToolStripButton4 As ToolStripButton
+    Friend WithEvents MyProgress As ToolStripLabel
+    Friend WithEvents ActivateProgramBTN_777 As ToolStripSplitButton
+    Friend WithEvents ID_Menu1 As ToolStripMenuItem
+    Friend WithEvents ID_Menu0 As ToolStripSeparator
+    Friend WithEvents ПроверитьАктивациюОнлайнToolStripMenuItem As ToolStripMenuItem
+    Friend WithEvents ActivationTimer As Timer
+    Public WithEvents BottomInformer As ToolStrip
+    Friend WithEvents ToolStripButton5 As ToolStripButton
+    Friend WithEvents Label0 As ToolStripLabel
+    Friend WithEvents InEnabledColor As ToolStripLabel
+    Friend WithEvents ToolStripLabel4 As ToolStripLabel
+    Friend WithEvents InDisabledColor As ToolStripLabel
+    Friend WithEvents Status2 As ToolStripStatusLabel
+    Friend WithEvents S2 As ToolStripLabel
+    Friend WithEvents ToolStripSeparator6 As ToolStripSeparator
+    Friend WithEvents Status3 As ToolStripStatusLabel
+    Friend WithEvents S3 As ToolStripLabel
+    Friend WithEvents ToolStripSeparator11 As ToolStripSeparator
+    Friend WithEvents Status0 As ToolStripStatusLabel
+    Friend WithEvents S0 As ToolStripLabel
+    Friend WithEvents SelectetSeparator As ToolStripSeparator
+    Friend WithEvents SelectedLabel As ToolStripStatusLabel
+    Friend WithEvents SelectedSum As ToolStripLabel
+    Friend WithEvents ImageList1 As ImageList
+    Friend WithEvents StockList2 As BrightIdeasSoftware.FastObjectListView
+    Friend WithEvents OvlNameCol As BrightIdeasSoftware.OLVColumn
+    Friend WithEvents OlvColumn2 As BrightIdeasSoftware.OLVColumn
+    Friend WithEvents OlvColumn3 As BrightIdeasSoftware.OLVColumn
+    Friend WithEvents OlvColumn4 As BrightIdeasSoftware.OLVColumn
+    Friend WithEvents OlvColumn5 As BrightIdeasSoftware.OLVColumn
+    Friend WithEvents OlvParamsColumn As BrightIdeasSoftware.OLVColumn
+    Friend WithEvents ToolStripDropDownButton1 As ToolStripDropDownButton
+    Friend WithEvents OlvColumnLinkedToObj As BrightIdeasSoftware.OLVColumn
+    Friend WithEvents ToolStripSeparator3 As ToolStripSeparator
+    Friend WithEvents ToolStripMenuItem2 As ToolStripSeparator
+    Friend WithEvents КопироватьToolStripMenuItem As ToolStripMenuItem
+    Friend WithEvents ToolStripLabel1 As ToolStripLabel
+    Friend WithEvents ToolStripStatusLabel1 As ToolStripStatusLabel
+End Class
