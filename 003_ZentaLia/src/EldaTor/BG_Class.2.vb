@@ -6,7 +6,7 @@ Imports System.Text
 Imports System.Threading
 Imports EldaTor.Core_Base
 
-Namespace EldaTor
+Namespace ZentaLia
 Partial Class BG_Class
     Friend IgnoreBadHostsTime As Boolean
     Friend IgnoreGoodHostsTime As Boolean

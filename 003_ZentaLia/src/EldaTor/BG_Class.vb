@@ -16,7 +16,7 @@ Imports MySqlConnector
 
 #End Region
 
-Namespace EldaTor
+Namespace ZentaLia
 Partial Class BG_Class
     Friend CheckedHTTPS As Boolean
 

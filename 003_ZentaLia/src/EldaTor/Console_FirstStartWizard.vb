@@ -25,7 +25,7 @@ Imports EldaTor.CryptoControler
 Imports System.ServiceModel.Channels
 
 
-Namespace EldaTor
+Namespace ZentaLia
 Partial Module FindIndexCore
 
     ''' <summary>

@@ -4,7 +4,7 @@ Imports System.Text
 Imports System.Threading
 Imports EldaTor
 
-Namespace EldaTor
+Namespace ZentaLia
 Module Core_Unix
     Private _BaseConfPath As String = Nothing
 

@@ -7,7 +7,7 @@ Imports MySqlConnector
 Imports ServiceReferenceNetBill
 
 
-Namespace EldaTor
+Namespace ZentaLia
 Partial Class DBExport
 
 

@@ -3,7 +3,7 @@ Imports Newtonsoft.Json
 Imports System.Text.RegularExpressions
 Imports System.Security.Cryptography
 
-Namespace EldaTor
+Namespace ZentaLia
 Partial Class DBExport
     ''' <summary>
     ''' Drains the `addcash2` payment queue. Column 0 is the subscriber short GUID, 1 the money

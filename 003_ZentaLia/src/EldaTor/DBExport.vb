@@ -1,7 +1,7 @@
 Imports System.IO
 Imports MySqlConnector
 
-Namespace EldaTor
+Namespace ZentaLia
 Partial Class DBExport
 
     ''' <summary>

@@ -1,4 +1,4 @@
-Namespace EldaTor
+Namespace ZentaLia
 ''' <summary>
 ''' Holds one UdpState per listening socket.
 ''' </summary>

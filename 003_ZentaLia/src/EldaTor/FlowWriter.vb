@@ -1,4 +1,4 @@
-Namespace EldaTor
+Namespace ZentaLia
 Class FlowWriter
     Friend SQLobj As SQL
     Friend RereadTables As Boolean = True

@@ -1,6 +1,6 @@
 Imports System.Text
 
-Namespace EldaTor
+Namespace ZentaLia
 ''' <summary>
 ''' One parsed router record. Which fields are filled depends on MTRI_Type and the kind of entry
 ''' read.

@@ -2,7 +2,7 @@ Imports System.Net.Security
 Imports EldaTor
 Imports Renci.SshNet.Security
 
-Namespace EldaTor
+Namespace ZentaLia
 Partial Class MT_Controller
     ''' <summary>
     ''' One pass of the per-router loop. It returns whether the main API object is logged in, also

@@ -1,6 +1,6 @@
 Imports EldaTor
 
-Namespace EldaTor
+Namespace ZentaLia
 Partial Class MT_Controller
 
 

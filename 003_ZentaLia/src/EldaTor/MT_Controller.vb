@@ -1,4 +1,4 @@
-Namespace EldaTor
+Namespace ZentaLia
 Partial Class MT_Controller
     ''' <summary>
     ''' LastSyncStarted stays at MaxValue while no sync runs. SyncStates sets it to Now for the

@@ -1,4 +1,4 @@
-Namespace EldaTor
+Namespace ZentaLia
 ''' <summary>
 ''' Holds the state of one server: its router connections, sync flags, delayed task lists and the
 ''' simple queue list from the last sync.

@@ -1,4 +1,4 @@
-Namespace EldaTor
+Namespace ZentaLia
 Class MoneyRates
     ''' <summary>
     ''' Stores the conversion factors into the billing currency and saves the web config. An

@@ -3,7 +3,7 @@ Imports System.Xml
 Imports Ionic.Zip
 
 
-Namespace EldaTor
+Namespace ZentaLia
 Class NewBadHost
 
     Private VigruzkaURL As String = "http://vigruzki.rkn.gov.ru/services/OperatorRequest/"

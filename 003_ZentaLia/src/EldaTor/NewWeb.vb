@@ -1,4 +1,4 @@
-Namespace EldaTor
+Namespace ZentaLia
 Partial Class NewWeb
     ''' <summary>
     ''' Builds the whole online-payment configuration as one JSON object and queues one upsert

@@ -4,7 +4,7 @@ Imports System.Text
 Imports System.Threading
 Imports Newtonsoft.Json
 
-Namespace EldaTor
+Namespace ZentaLia
 Class SMS
 
     Public SMSText As String = ""

@@ -1,6 +1,6 @@
 Imports System.IO
 Imports System.IO.Ports
-Namespace EldaTor
+Namespace ZentaLia
 Friend Class SMS_BG_Read
     Friend LastSMSRead As DateTime = DateTime.MinValue
     Friend MSG As String = ""

@@ -1,4 +1,4 @@
-Namespace EldaTor
+Namespace ZentaLia
     Partial Class SaveLoadCore
 
         ''' <summary>

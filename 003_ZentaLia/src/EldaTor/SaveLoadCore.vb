@@ -1,7 +1,7 @@
 Imports System.IO
 Imports MySql.Data.MySqlClient
 Imports Newtonsoft.Json
-Namespace EldaTor
+Namespace ZentaLia
 Partial Class SaveLoadCore
 
     ''' <summary>

@@ -11,7 +11,7 @@ Imports Newtonsoft.Json
 Imports Newtonsoft.Json.Linq
 Imports Renci.SshNet
 
-Namespace EldaTor
+Namespace ZentaLia
 Partial Friend Class ServiceBG
 
 

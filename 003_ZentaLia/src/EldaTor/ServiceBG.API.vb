@@ -2,7 +2,7 @@ Imports System.IO
 Imports EldaTor.Settings
 Imports Newtonsoft
 
-Namespace EldaTor
+Namespace ZentaLia
 Partial Module ServiceBG_Core
 
     Friend Sub Service_SET_IP_DATA(ByVal ConnectedTerminal As ConnectedTerminalInfo, ByVal SBG As ServiceBG, ByVal MyCommand() As String, CIND As CashierInfo)

@@ -7,7 +7,7 @@ Imports System.Xml
 Imports Newtonsoft.Json
 Imports OpenPop
 
-Namespace EldaTor
+Namespace ZentaLia
 Partial Module ServiceBG_Core
 
     Friend SVCc As ServiceBG

@@ -6,7 +6,7 @@ Imports System.Threading
 Imports EldaTor.Core_Base
 Imports Newtonsoft.Json
 
-Namespace EldaTor
+Namespace ZentaLia
 Partial Class ServiceBG
 
     Friend CrpPHP As Crypto

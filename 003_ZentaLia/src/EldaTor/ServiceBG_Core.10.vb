@@ -1,4 +1,4 @@
-Namespace EldaTor
+Namespace ZentaLia
 Partial Module ServiceBG_Core
     Friend Sub Waiter_SEND_MAIL(ByVal ConnectedTerminal As ConnectedTerminalInfo, ByVal WBG As Waiter_BG, ByVal MyCommand() As String)
         Try

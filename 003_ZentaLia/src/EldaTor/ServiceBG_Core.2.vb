@@ -1,4 +1,4 @@
-Namespace EldaTor
+Namespace ZentaLia
 Partial Module ServiceBG_Core
 
     Public ConnectedTerminals As List(Of Settings.ConnectedTerminalInfo)

@@ -2,7 +2,7 @@ Imports System.Data.Common
 Imports System.IO.Compression
 Imports Newtonsoft.Json
 
-Namespace EldaTor
+Namespace ZentaLia
 Partial Module ServiceBG_Core
     ''' <summary>
     ''' Applies the SMS, Telegram and phone-format settings from a positional command. Each field

@@ -1,4 +1,4 @@
-Namespace EldaTor
+Namespace ZentaLia
 Partial Module ServiceBG_Core
     ''' <summary>
     ''' Answers an administrator's request for the TelCell settings. If CIND is Nothing or lacks

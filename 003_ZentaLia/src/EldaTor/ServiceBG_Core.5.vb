@@ -9,7 +9,7 @@ Imports System.Text.Json.Serialization
 Imports MySqlConnector
 Imports EldaTor.Settings
 
-Namespace EldaTor
+Namespace ZentaLia
 Partial Module ServiceBG_Core
     ''' <summary>
     ''' Every handler in this module follows the same pattern. A cashier with the Administration

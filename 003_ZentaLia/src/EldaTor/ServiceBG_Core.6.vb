@@ -16,7 +16,7 @@ Imports Newtonsoft.Json
 Imports OpenPop.Pop3
 Imports OpenPop.Mime
 Imports OpenPop.Common.Logging
-Namespace EldaTor
+Namespace ZentaLia
 Partial Module ServiceBG_Core
 #Region "WAITERS"
 

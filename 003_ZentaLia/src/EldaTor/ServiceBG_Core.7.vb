@@ -3,7 +3,7 @@ Imports Newtonsoft.Json
 Imports TStuff
 Imports System.Net.NetworkInformation
 
-Namespace EldaTor
+Namespace ZentaLia
 Partial Module ServiceBG_Core
 
     Friend Sub Service_SET_TELNET_DATA(ByVal ConnectedTerminal As ConnectedTerminalInfo, ByVal SBG As ServiceBG, ByVal MyCommand() As String, ByVal CIND As CashierInfo)

@@ -7,7 +7,7 @@ Imports System.Text
 Imports MikroTikObjects
 Imports Newtonsoft.Json
 
-Namespace EldaTor
+Namespace ZentaLia
 Partial Module ServiceBG_Core
     Friend Sub Waiter_GET_OMEGA_CNANNELS(ConnectedTerminal As Settings.ConnectedTerminalInfo, WBG As Waiter_BG, MyCommand() As String)
         Dim Result As String = ""

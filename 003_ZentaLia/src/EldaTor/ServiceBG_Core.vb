@@ -1,4 +1,4 @@
-Namespace EldaTor
+Namespace ZentaLia
 Partial Module ServiceBG_Core
 
 #Region "API Parts"

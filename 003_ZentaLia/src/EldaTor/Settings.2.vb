@@ -1,7 +1,7 @@
 Imports Newtonsoft.Json
 Imports TurboWinBoxPB
 
-Namespace EldaTor
+Namespace ZentaLia
 Partial Class Settings
 
 #Region "Type dec"

@@ -1,6 +1,6 @@
 Imports System.Text
 
-Namespace EldaTor
+Namespace ZentaLia
 Partial Class Settings
 
     Partial Class IP_MAC_Info

@@ -2,7 +2,7 @@ Imports System.Net.Sockets
 Imports Newtonsoft
 Imports EldaTor
 
-Namespace EldaTor
+Namespace ZentaLia
 Partial Class Settings
 
 

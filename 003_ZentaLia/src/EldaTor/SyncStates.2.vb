@@ -1,6 +1,6 @@
 Imports EldaTor.Settings
 
-Namespace EldaTor
+Namespace ZentaLia
 Partial Class SyncStates
     Dim PPPprofiles As List(Of String)
 

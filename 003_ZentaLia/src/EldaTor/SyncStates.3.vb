@@ -1,6 +1,6 @@
 Imports EldaTor.Settings
 
-Namespace EldaTor
+Namespace ZentaLia
 Partial Class SyncStates
 
 Public Sub CheckFWRule(ByVal M As MTRI, ByVal MyDeny As DenyListInfo, ByVal MyTik As MikroTik)

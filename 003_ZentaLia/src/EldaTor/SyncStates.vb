@@ -1,7 +1,7 @@
 Imports System.Text
 Imports EldaTor
 
-Namespace EldaTor
+Namespace ZentaLia
 Partial Class SyncStates
     Private UsersOnThisTik As List(Of User)
 

@@ -1,7 +1,7 @@
 Imports System.IO
 Imports System.Threading
 
-Namespace EldaTor
+Namespace ZentaLia
 ''' <summary>
 ''' One Telnet session to one device. Bytes are read and written directly on the TcpClient stream,
 ''' and option negotiation is answered inline while reading.

@@ -1,7 +1,7 @@
 Imports System.Threading
 Imports Renci.SshNet
 
-Namespace EldaTor
+Namespace ZentaLia
 ''' <summary>
 ''' Owns one device connection (Telnet or SSH, per IsSSH) and drains ActionStack on it. Go never
 ''' returns.

@@ -1,6 +1,6 @@
 Imports System.Net
 Imports System.Reflection
-Namespace EldaTor
+Namespace ZentaLia
 ''' <summary>
 ''' Fetches release-note text and sets UpdateStatus from the update server's replies. Failures are
 ''' logged, not thrown.

@@ -1,6 +1,6 @@
 Imports System.Threading
 
-Namespace EldaTor
+Namespace ZentaLia
 Partial Friend Class UpdateDBWorker
     ''' <summary>
     ''' Offline alerts go to this terminal's CMD_Stack. When it is Nothing, those alerts are

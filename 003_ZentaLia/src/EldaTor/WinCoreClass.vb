@@ -10,7 +10,7 @@ Imports System.Text
 Imports System.Drawing
 Imports System.Runtime.InteropServices.Marshal
 
-Namespace EldaTor
+Namespace ZentaLia
 
     Class WinCoreClass
         Private Const DNS_TYPE_PTR As Short = &HCS

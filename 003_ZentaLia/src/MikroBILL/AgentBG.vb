@@ -1,7 +1,7 @@
 Imports System.Net
 Imports System.Net.Sockets
 
-Namespace MikroBILL
+Namespace ZentaLia
 Class AgentBG
     Dim Tlister As TcpListener
     Public Property ConnectedClients As New List(Of ConnectedAgentInfo)

@@ -12,7 +12,7 @@ Imports System.Reflection
 Imports ConverterToRSC
 Imports REST_API
 
-Namespace MikroBILL
+Namespace ZentaLia
 Partial Module ApiCore
     ''' <summary>
     ''' Applies an 11-element script array to a subscriber; an element equal to "NOTHING" leaves

@@ -2,7 +2,7 @@ Imports System.IO
 Imports MikroBILL.DialerAttr
 Imports Newtonsoft.Json
 
-Namespace MikroBILL
+Namespace ZentaLia
 Partial Module ApiCore
     '----------------------------------------------------------------------------
     Friend Function API_AddBonusMonthTraffic(ByVal Params() As String, ByVal SE As ScriptEngine) As String

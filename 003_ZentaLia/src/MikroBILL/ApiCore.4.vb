@@ -1,7 +1,7 @@
 Imports System.IO
 Imports System.Text
 
-Namespace MikroBILL
+Namespace ZentaLia
 Partial Module ApiCore
     Friend Function API_ResetMonthTraffic(ByVal Params() As String, ByVal SE As ScriptEngine) As Boolean
         If IsNothing(Params) = False Then

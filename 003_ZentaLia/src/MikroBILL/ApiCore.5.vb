@@ -1,7 +1,7 @@
 Imports System.Text
 Imports MySqlConnector
 
-Namespace MikroBILL
+Namespace ZentaLia
 Partial Module ApiCore
 
 

@@ -4,7 +4,7 @@ Imports System.Security.Cryptography
 Imports Microsoft.VisualBasic.FileIO
 Imports MikroTikPPPOE
 
-Namespace MikroBILL
+Namespace ZentaLia
 Partial Module ApiCore
     ''' <summary>
     ''' Renews the subscriber's IP address; Params(0) identifies the subscriber and the optional

@@ -22,7 +22,7 @@ Imports OpenPop.Pop3
 Imports OpenPop.Common
 Imports Connection
 
-Namespace MikroBILL
+Namespace ZentaLia
 Partial Module ApiCore
 
 #Region "Scripts"

@@ -14,7 +14,7 @@ Imports MySqlConnector
 Imports Renci.SshNet
 
 
-Namespace MikroBILL
+Namespace ZentaLia
 Partial Module ApiCore
     ''' <summary>
     ''' Runs a VBScript-style pattern over the first parameter and reports whether it matched.

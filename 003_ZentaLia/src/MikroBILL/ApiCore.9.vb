@@ -5,7 +5,7 @@ Imports System.ServiceProcess
 Imports System.Text
 Imports Renci.SshNet
 
-Namespace MikroBILL
+Namespace ZentaLia
 Partial Module ApiCore
 
     Friend Function API_DisableService(Params() As String, SE As ScriptEngine) As Boolean

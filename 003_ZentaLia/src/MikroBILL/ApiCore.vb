@@ -10,7 +10,7 @@ Imports System.Text.RegularExpressions
 Imports System.Text
 
 
-Namespace MikroBILL
+Namespace ZentaLia
 Partial Module ApiCore
 
 

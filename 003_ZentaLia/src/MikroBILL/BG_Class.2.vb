@@ -2,7 +2,7 @@ Imports System.Net.NetworkInformation
 Imports System.Threading
 Imports MikroBILL.Settings
 
-Namespace MikroBILL
+Namespace ZentaLia
 Partial Class BG_Class
 
     Public Sub IntegrityChecks()

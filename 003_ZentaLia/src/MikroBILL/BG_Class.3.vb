@@ -1,7 +1,7 @@
 Imports System.Net.Mail
 Imports System.Runtime.CompilerServices
 
-Namespace MikroBILL
+Namespace ZentaLia
 Partial Friend Class BG_Class
 
     Friend Sub CheckApacheVersion()

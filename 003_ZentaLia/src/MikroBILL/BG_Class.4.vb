@@ -16,7 +16,7 @@ Imports MikroBILL.WorkWithSmotreshka.Module_Smotreshka
 Imports MikroBILL.WorkWithSweet.Module_Sweet
 Imports System.Runtime.ConstrainedExecution
 
-Namespace MikroBILL
+Namespace ZentaLia
 Partial Friend Class BG_Class
 
     ''' <summary>

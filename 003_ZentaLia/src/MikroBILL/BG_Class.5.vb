@@ -4,7 +4,7 @@ Imports Newtonsoft.Json
 Imports Renci.SshNet
 Imports Renci.SshNet.Common
 
-Namespace MikroBILL
+Namespace ZentaLia
 Partial Class BG_Class
     ''' <summary>
     ''' This registers IPTVPORTAL tariffs as services, then copies subscriber logins and passwords

@@ -5,7 +5,7 @@ Imports MikroBILL.Settings
 Imports MikroBILL.FindIndexCore
 Imports MikroBILL.Core_Base
 
-Namespace MikroBILL
+Namespace ZentaLia
 Partial Class BG_Class
 
     Friend Sub ProcessOmegaTV()

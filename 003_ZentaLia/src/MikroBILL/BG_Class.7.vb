@@ -2,7 +2,7 @@ Imports System.Net
 Imports System.Text
 Imports Newtonsoft.Json
 
-Namespace MikroBILL
+Namespace ZentaLia
 Partial Friend Class BG_Class
     ''' <summary>
     ''' Sets 24h.TV access from payment state, disables removed users, then links unmatched provider

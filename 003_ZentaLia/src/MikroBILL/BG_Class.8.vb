@@ -3,7 +3,7 @@ Imports System.IO
 Imports System.IO.Ports
 Imports System.Threading
 
-Namespace MikroBILL
+Namespace ZentaLia
 Partial Class BG_Class
     ''' <summary>
     ''' Three passes in order: groups, tariffs, then every user. Each pass has its own Try, so a

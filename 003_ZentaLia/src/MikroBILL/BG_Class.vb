@@ -16,7 +16,7 @@ Imports Newtonsoft.Json
 Imports System.Linq
 Imports System.Runtime.InteropServices
 
-Namespace MikroBILL
+Namespace ZentaLia
 Partial Class BG_Class
     Private ReCheckLicenseTime As Date = Now
     Friend PrevCheckBadHosts As Date = Date.MinValue

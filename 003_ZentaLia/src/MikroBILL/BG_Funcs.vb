@@ -1,4 +1,4 @@
-Namespace MikroBILL
+Namespace ZentaLia
 Class BG_Funcs
     Friend Usr As User
     Friend Sub _GetMAC()

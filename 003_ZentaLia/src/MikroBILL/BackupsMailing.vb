@@ -3,7 +3,7 @@ Imports System.Text
 Imports System.IO
 Imports Ionic.Zip
 
-Namespace MikroBILL
+Namespace ZentaLia
 ''' <summary>
 ''' Dumps tables, zips them with the settings file, delivers the archive and prunes old backups.
 ''' </summary>

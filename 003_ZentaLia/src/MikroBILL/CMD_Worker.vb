@@ -7,7 +7,7 @@ Imports System.ServiceModel.Channels
 Imports System.ServiceModel.Description
 Imports System.Security.Cryptography
 
-Namespace MikroBILL
+Namespace ZentaLia
 Class CMD_Worker
     Private FileName As String = ""
     Private Args As String = ""

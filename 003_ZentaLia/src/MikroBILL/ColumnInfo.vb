@@ -1,4 +1,4 @@
-Namespace MikroBILL
+Namespace ZentaLia
 Class ColumnInfo
 
     Implements ICloneable

@@ -1,7 +1,7 @@
 Imports System.Security.Cryptography.X509Certificates
 Imports System.Net.Security
 
-Namespace MikroBILL
+Namespace ZentaLia
 Partial Module ApiCore
 
     Friend Function API_AddToInterfaceBallance(ByVal Params() As String) As Boolean

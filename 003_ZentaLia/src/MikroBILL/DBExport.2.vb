@@ -1,6 +1,6 @@
 Imports System.Text
 
-Namespace MikroBILL
+Namespace ZentaLia
 Partial Class DBExport
 
     Public Sub LocalUpdateDB(SqlObj As SQL)

@@ -1,4 +1,4 @@
-Namespace MikroBILL
+Namespace ZentaLia
 Partial Class DBExport
 
     Dim LastExportUsers As DateTime = Now.AddSeconds(-30)

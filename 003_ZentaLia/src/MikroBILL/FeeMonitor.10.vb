@@ -1,4 +1,4 @@
-Namespace MikroBILL
+Namespace ZentaLia
 Partial Class FeeMonitor
     Sub LeaveTariffAction(Usr As User, MyNewTariff As Settings.TarifInfo, MyPrevTariff As Settings.TarifInfo, DaysInLastMonthWithNegativeBallance2 As List(Of Date), DaysInLastMonthWithPositiveBallance2 As List(Of Date), FromCreate As Boolean, Optional NoWaitCash As Boolean = False)
         Try

@@ -1,6 +1,6 @@
 Imports MySqlConnector
 
-Namespace MikroBILL
+Namespace ZentaLia
 Partial Class FeeMonitor
 
     'Обрабатываем запланированные платежи из объектов привязанных к счёту

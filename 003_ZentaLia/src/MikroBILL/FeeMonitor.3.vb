@@ -5,7 +5,7 @@ Imports System.Text.RegularExpressions
 Imports OpenPop.Pop3.Exceptions
 Imports System.Net.Mime
 
-Namespace MikroBILL
+Namespace ZentaLia
 Partial Class FeeMonitor
     ''' <summary>
     ''' Processes one scheduled pay for its subscriber and returns the signed amount; charges are

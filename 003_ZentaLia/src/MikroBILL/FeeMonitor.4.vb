@@ -1,4 +1,4 @@
-Namespace MikroBILL
+Namespace ZentaLia
 Partial Class FeeMonitor
 
     Friend Function CheckTurboFee(Usr As User, DaysInLastMonthWithNegativeBallance2 As List(Of Date), DaysInLastMonthWithPositiveBallance2 As List(Of Date), Optional ByVal SummPayments As Boolean = False) As User.BillingInfo.ScheduledPayingInfo

@@ -9,7 +9,7 @@ Imports MySql.Data
 Imports Newtonsoft.Json.Linq
 Imports System.ServiceModel.Channels
 
-Namespace MikroBILL
+Namespace ZentaLia
 Partial Class FeeMonitor
 
     ''' <summary>

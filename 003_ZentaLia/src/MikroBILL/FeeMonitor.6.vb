@@ -1,6 +1,6 @@
 Imports Renci
 
-Namespace MikroBILL
+Namespace ZentaLia
 Partial Class FeeMonitor
 
 

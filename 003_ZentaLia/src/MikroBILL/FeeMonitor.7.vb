@@ -1,7 +1,7 @@
 Imports MySqlConnector
 Imports Microsoft.VisualBasic.DateAndTime
 Imports Microsoft.VisualBasic.FileIO.FileSystem
-Namespace MikroBILL
+Namespace ZentaLia
 Partial Class FeeMonitor
 #Region "FeeDate Utils"
     'Следующая дата списания абонплаты

@@ -1,6 +1,6 @@
 Imports System.Net.Sockets
 
-Namespace MikroBILL
+Namespace ZentaLia
 Partial Class FeeMonitor
 
 #Region "ServiceSQL"

@@ -5,7 +5,7 @@ Imports MikroBILL.Settings
 Imports MySqlConnector
 Imports System.Threading
 
-Namespace MikroBILL
+Namespace ZentaLia
 Partial Friend Class FeeMonitor
     Friend Sub Go()
         If NO_PROCESS_FEE Then

@@ -5,7 +5,7 @@ Imports MikroBILL.MyTurbo
 Imports Newtonsoft.Json
 Imports Renci.SshNet
 
-Namespace MikroBILL
+Namespace ZentaLia
 Partial Module FindIndexCore
     ''' <summary>
     ''' Поиск счета по коду

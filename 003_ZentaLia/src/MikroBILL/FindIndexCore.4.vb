@@ -6,7 +6,7 @@ Imports OpenPop.Pop3
 Imports Renci.SshNet.Messages
 Imports Renci.SshNet.Security.Cryptography
 
-Namespace MikroBILL
+Namespace ZentaLia
 Partial Module FindIndexCore
 
     ''' <summary>

@@ -1,4 +1,4 @@
-Namespace MikroBILL
+Namespace ZentaLia
 Partial Friend Module FindIndexCore
     ''' <summary>
     ''' Matches the scheduled payment's own GUID, and gives Nothing when there is no match or the

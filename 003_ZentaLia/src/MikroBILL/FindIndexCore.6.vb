@@ -24,7 +24,7 @@ Imports System.Xml.XPath
 Imports System.Data.SqlClient
 Imports System.Xml.Serialization
 
-Namespace MikroBILL
+Namespace ZentaLia
 Partial Module FindIndexCore
 
     ''' <summary>

@@ -2,7 +2,7 @@ Imports System.IO
 Imports System.Runtime.Serialization.Formatters.Binary
 Imports MikroBILL.Settings
 
-Namespace MikroBILL
+Namespace ZentaLia
 Partial Module FindIndexCore
 
     ''' <summary>

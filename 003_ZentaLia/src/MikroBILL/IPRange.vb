@@ -1,4 +1,4 @@
-Namespace MikroBILL
+Namespace ZentaLia
 ''' <summary>
 ''' A range of addresses, or a host entry, with numeric bounds IP1/IP2 kept alongside the text for
 ''' sorting.

@@ -1,4 +1,4 @@
-Namespace MikroBILL
+Namespace ZentaLia
 ''' <summary>
 ''' Holds one router interface's speed limits, hourly schedule, traffic counters and up/down state.
 ''' It also sends a notice when the link state changes.

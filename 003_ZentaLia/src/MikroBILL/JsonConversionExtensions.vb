@@ -3,7 +3,7 @@ Imports System.Text
 Imports System.Xml
 Imports Newtonsoft.Json
 
-Namespace MikroBILL
+Namespace ZentaLia
 Module JsonConversionExtensions
     ''' <summary>
     ''' Set by StopMikroBILL on its first call only, so the shutdown message is logged once. Later

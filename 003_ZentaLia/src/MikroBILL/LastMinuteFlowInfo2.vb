@@ -1,4 +1,4 @@
-Namespace MikroBILL
+Namespace ZentaLia
 Class LastMinuteFlowInfo2
     'Время создания элемента
     Public CreateTime As Date = Now

@@ -1,4 +1,4 @@
-Namespace MikroBILL
+Namespace ZentaLia
 Class MT_Base
     Friend MT_Objs As New List(Of MikroTikObjects)
     Friend StopThisThread As Boolean = False

@@ -1,6 +1,6 @@
 Imports System.Runtime.CompilerServices
 
-Namespace MikroBILL
+Namespace ZentaLia
 Module MTstackF
 	Friend TemporaryNoSyncStates As Boolean = False
 #Region "MTRI"

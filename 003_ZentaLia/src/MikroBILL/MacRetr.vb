@@ -1,6 +1,6 @@
 Imports System.Threading
 Imports MikroBILL
-Namespace MikroBILL
+Namespace ZentaLia
 ''' <summary>
 ''' Finds the MAC for IP on one router. It tries DHCP leases first, then the ARP table, then active
 ''' PPP sessions.

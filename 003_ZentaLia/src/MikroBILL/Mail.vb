@@ -1,7 +1,7 @@
 Imports System.IO
 Imports System.Net.Mail
 
-Namespace MikroBILL
+Namespace ZentaLia
 ''' <summary>
 ''' One e-mail notice. It is filled from a template and the subscriber's data, sent over SMTP, and
 ''' logged to the mails table.

@@ -3,7 +3,7 @@ Imports OpenPop.Mime
 Imports OpenPop.Mime.Header
 Imports OpenPop.Pop3
 
-Namespace MikroBILL
+Namespace ZentaLia
 Class Mail_BG
     Friend LastEmailRead As Date = Now.AddMinutes(-MyParams.EmailPaymentReadInterval)
 

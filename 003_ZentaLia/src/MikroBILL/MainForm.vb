@@ -1,4 +1,4 @@
-Namespace MikroBILL
+Namespace ZentaLia
 Partial Class MainForm
     Friend LastCheckLicense As Date = Now
     Dim PrevHDDfreeAlert1 As Single = 1000000000 '10^9 it's 1Gb afte this size we inform user

@@ -6,7 +6,7 @@ Imports System.Security.Cryptography
 Imports System.Text
 Imports System.Threading
 
-Namespace MikroBILL
+Namespace ZentaLia
     Friend Class MikroTik
         ''' <summary>
         ''' Ver_INT packs the version as major*100+minor. For example 6.48 gives 648.

@@ -1,6 +1,6 @@
 Imports System.ServiceModel
 
-Namespace MikroBILL
+Namespace ZentaLia
 Class NewGoodHost
     Dim VigruzkaURL As String = "http://vigruzki2.rkn.gov.ru/services/OperatorRequest/"
     Friend GoodHostFile As String = "" 'файл с хостами

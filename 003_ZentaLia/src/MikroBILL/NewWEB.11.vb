@@ -1,7 +1,7 @@
 Imports System.Text.RegularExpressions
 Imports System.Text
 
-Namespace MikroBILL
+Namespace ZentaLia
 Partial Class NewWeb
 
     Friend UsersToUpdate As New List(Of User)

@@ -1,6 +1,6 @@
 Imports System.Text
 
-Namespace MikroBILL
+Namespace ZentaLia
 Partial Class NewWeb
 
     Public Sub MakeCashierString(ByVal GIND As Integer, ByRef SQL_O As List(Of Object), ByRef UI As List(Of Integer), ByRef SQL_A As List(Of String), Optional ByVal Forced As Boolean = False)

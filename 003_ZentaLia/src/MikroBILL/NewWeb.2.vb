@@ -10,7 +10,7 @@ Imports System.Security.Cryptography.X509Certificates
 Imports Renci.SshNet
 Imports Renci.SshNet.Sftp
 
-Namespace MikroBILL
+Namespace ZentaLia
 Partial Class NewWeb
     <STAThread()>
     Public Sub MakeUserString2(Usr As User, ByRef SQL_A As List(Of String), Optional Forced As Boolean = False)

@@ -19,7 +19,7 @@ Imports Newtonsoft.Json.Serialization
 Imports Renci
 Imports System.Runtime.InteropServices
 
-Namespace MikroBILL
+Namespace ZentaLia
 Partial Class NewWeb
     <STAThread()>
     Public Sub MakeUserString(Usr As User, ByRef SQL_A As List(Of String), Optional Forced As Boolean = False)

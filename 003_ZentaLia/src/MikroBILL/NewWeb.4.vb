@@ -1,6 +1,6 @@
 Imports System.Text
 
-Namespace MikroBILL
+Namespace ZentaLia
 Partial Friend Class NewWeb
 
     Public Sub ExportTrafficOfDay(SQLobj As SQL)

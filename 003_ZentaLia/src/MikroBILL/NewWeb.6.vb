@@ -3,7 +3,7 @@ Imports MikroBILL.BitConvertor
 Imports Newtonsoft.Json
 Imports System.Data.Common
 
-Namespace MikroBILL
+Namespace ZentaLia
 Partial Class NewWeb
     ''' <summary>
     ''' Builds the finance record and adds one upsert to SQL_A; the caller runs the statements. The

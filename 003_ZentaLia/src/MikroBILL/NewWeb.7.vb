@@ -1,6 +1,6 @@
 Imports Newtonsoft.Json
 
-Namespace MikroBILL
+Namespace ZentaLia
 Partial Friend Class NewWeb
 
     ''' <summary>

@@ -1,7 +1,7 @@
 Imports MikroBILL.Settings
 Imports MikroBILL.Core_Base
 
-Namespace MikroBILL
+Namespace ZentaLia
 Partial Class NewWeb
 
     ''' <summary>

@@ -6,7 +6,7 @@ Imports System.Net.Mail
 Imports System.Net.Sockets
 Imports System.Net.NetworkInformation
 
-Namespace MikroBILL
+Namespace ZentaLia
 Partial Class NewWeb
 
     Public Sub MakeTarifString(TIND As Integer, ByRef SQL_O As List(Of Object), ByRef UI As List(Of Integer), ByRef SQL_A As List(Of String), Optional Forced As Boolean = False)

@@ -6,7 +6,7 @@ Imports System.Text.Json
 Imports System.Threading
 Imports Renci.SshNet
 
-Namespace MikroBILL
+Namespace ZentaLia
 Partial Friend Class NewWeb
     '---------------------- Веб клиент -------------------------
 

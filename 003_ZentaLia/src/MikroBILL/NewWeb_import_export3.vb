@@ -1,7 +1,7 @@
 Imports Newtonsoft.Json
 Imports MikroBILL.Core_Base
 
-Namespace MikroBILL
+Namespace ZentaLia
 Partial Class NewWeb
     ''' <summary>
     ''' Builds the JSON record for one group and appends a single upsert statement to SQL_A; nothing

@@ -1,4 +1,4 @@
-Namespace MikroBILL
+Namespace ZentaLia
 ''' <summary>
 ''' Telnet option codes, sent after a WILL, WONT, DO or DONT verb.
 ''' </summary>

@@ -2,7 +2,7 @@ Imports System.Text
 Imports MikroBILL
 Imports Newtonsoft.Json.Linq
 
-Namespace MikroBILL
+Namespace ZentaLia
 Partial Module PHP_Core
     ''' <summary>
     ''' Answers one condition of a tariff, chosen by Path(3). A Nothing Value reads the setting and

@@ -2,7 +2,7 @@ Imports System.Net.Sockets
 Imports MikroBILL.FindIndexCore
 Imports MikroBILL.ServiceBG
 
-Namespace MikroBILL
+Namespace ZentaLia
 Partial Module PHP_Core
 
     ''' <summary>

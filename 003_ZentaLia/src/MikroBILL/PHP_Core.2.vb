@@ -1,7 +1,7 @@
 Imports System.Net.Sockets
 Imports Newtonsoft.Json.Linq
 
-Namespace MikroBILL
+Namespace ZentaLia
 Partial Module PHP_Core
 
     ''' <summary>

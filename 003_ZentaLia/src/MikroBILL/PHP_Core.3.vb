@@ -4,7 +4,7 @@ Imports MikroBILL.Settings
 Imports Newtonsoft.Json.Linq
 
 
-Namespace MikroBILL
+Namespace ZentaLia
 Partial Module PHP_Core
     ''' <summary>
     ''' Handles the billing branch of a cashier request, with the property path in Path from index 3

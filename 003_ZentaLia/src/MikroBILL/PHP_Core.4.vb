@@ -21,7 +21,7 @@ Imports System.Security.Cryptography.X509Certificates
 Imports System.Text.Json.Serialization
 Imports MikroBILL.Modules.Connection_module
 
-Namespace MikroBILL
+Namespace ZentaLia
 Partial Module PHP_Core
 #Region "Client"
     Friend Sub PHP_Client_AutorizeInfo(ByRef Path As List(Of String), ByRef CMD_Level As Integer, Usr As User, SBG As ServiceBG, CIND As CashierInfo, client As TcpClient, Value As Dictionary(Of String, Object), PHPterminl As ConnectedPHPTerminalInfo, ByRef BasePathLevel As Integer, dict As Dictionary(Of String, Object))

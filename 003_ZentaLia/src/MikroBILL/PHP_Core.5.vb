@@ -3,7 +3,7 @@ Imports MikroBILL.Settings
 Imports MikroBILL.ServiceBG
 Imports MikroBILL.Extensions
 
-Namespace MikroBILL
+Namespace ZentaLia
 Partial Module PHP_Core
 #Region "PHP Tariff"
     ''' <summary>

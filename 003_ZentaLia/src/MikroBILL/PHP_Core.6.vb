@@ -10,7 +10,7 @@ Imports MikroBILL.Log
 Imports MikroBILL.Settings.ServicesInfo
 Imports MikroBILL.Services
 
-Namespace MikroBILL
+Namespace ZentaLia
 Partial Module PHP_Core
     ''' <summary>
     ''' Handles one automation setting of a tariff, chosen by Path(3). A Nothing Value means a read,

@@ -7,7 +7,7 @@ Imports CP1251Support
 Imports System.IO
 Imports System.Runtime.InteropServices
 
-Namespace MikroBILL
+Namespace ZentaLia
 Partial Module PHP_Core
 
     ''' <summary>

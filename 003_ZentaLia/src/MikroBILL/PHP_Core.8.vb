@@ -5,7 +5,7 @@ Imports System.IO
 Imports System.Text
 Imports System.Web
 Imports MikroBILL.Core_Base
-Namespace MikroBILL
+Namespace ZentaLia
 Partial Module PHP_Core
 
     ''' <summary>

@@ -6,7 +6,7 @@ Imports MikroBILL.SyncBase_Core
 Imports MikroBILL.ServiceBG
 Imports Newtonsoft.Json
 
-Namespace MikroBILL
+Namespace ZentaLia
 Partial Module PHP_Core
     ''' <summary>
     ''' Answers a cashier terminal about one linked service or flag of a tariff, chosen by Path(3).

@@ -6,7 +6,7 @@ Imports System.Net.Http
 Imports System.Security.Cryptography
 Imports System.Text
 Imports Newtonsoft.Json.Linq
-Namespace MikroBILL
+Namespace ZentaLia
 Partial Module PHP_Core
     ''' <summary>
     ''' Answers level-3 status queries for one subscriber, and Path(3) names the field. A Value of

@@ -1,7 +1,7 @@
 Imports System.Text
 Imports MySqlConnector
 
-Namespace MikroBILL
+Namespace ZentaLia
 ''' <summary>
 ''' Pings the subscriber's first IP from each reachable router and stores the report, or "Error!",
 ''' in workparams under UID.

@@ -1,4 +1,4 @@
-Namespace MikroBILL
+Namespace ZentaLia
 ''' <summary>
 ''' Drives one router connection. It sends the three delayed queues through Parent.MTik4, and runs a
 ''' full consistency pass while the first sync has not finished. It also flushes API logs to disk.

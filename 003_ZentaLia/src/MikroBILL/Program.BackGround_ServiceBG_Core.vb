@@ -14,7 +14,7 @@ Imports System.Runtime.InteropServices.RuntimeInformation
 Imports System.Runtime.InteropServices.OSPlatform
 Imports Newtonsoft.Json
 
-Namespace MikroBILL
+Namespace ZentaLia
 Partial Module ServiceBG_Core
 
     ''' <summary>

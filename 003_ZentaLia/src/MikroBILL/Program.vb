@@ -1,4 +1,4 @@
-Namespace MikroBILL
+Namespace ZentaLia
 Module Program
     <STAThread>
     Sub Main(args As String())

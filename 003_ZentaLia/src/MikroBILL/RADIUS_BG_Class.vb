@@ -1,7 +1,7 @@
 Imports System.Net.Sockets
 Imports System.Threading
 
-Namespace MikroBILL
+Namespace ZentaLia
 Class RADIUS_BG_Class
     Friend LastLicError As Date = Date.MinValue
 

@@ -1,6 +1,6 @@
 Imports System.Net.Sockets
 
-Namespace MikroBILL
+Namespace ZentaLia
 Class ReCheckLicense
     Friend Sub Go()
         ' RemoteParams is switched to a new Settings only for the disk scan, then set back to

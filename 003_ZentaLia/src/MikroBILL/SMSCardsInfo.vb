@@ -1,4 +1,4 @@
-Namespace MikroBILL
+Namespace ZentaLia
 ''' <summary>
 ''' One SMS sending channel. GUID is its internal number, and Name is its id in the system.
 ''' </summary>

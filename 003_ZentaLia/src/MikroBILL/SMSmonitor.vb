@@ -1,4 +1,4 @@
-Namespace MikroBILL
+Namespace ZentaLia
 Class SMSMonitor
     Dim SMSObj As SMS
     Dim EM As Mail

@@ -1,7 +1,7 @@
 Imports MySqlConnector
 
 
-Namespace MikroBILL
+Namespace ZentaLia
 Partial Class SQL
 
     Friend Pooling As String = "Pooling=false;"

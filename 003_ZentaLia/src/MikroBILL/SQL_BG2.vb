@@ -8,7 +8,7 @@ Imports System.Net.WebRequestMethods
 Imports MikroBILL.Settings
 Imports MikroBILL.Form1
 
-Namespace MikroBILL
+Namespace ZentaLia
 ''' <summary>
 ''' Flush loops for three queues of delayed SQL, plus the startup reconciliation of balances, fee
 ''' dates and blocked state against the latest `moneys` rows.

@@ -2,7 +2,7 @@ Imports System.Threading
 Imports MySqlConnector
 
 
-Namespace MikroBILL
+Namespace ZentaLia
 Partial Class SQL
     ''' <summary>
     ''' With _IsTest only IsTest is set. The other arguments are ignored and New2 is never called.

@@ -3,7 +3,7 @@ Imports MySqlConnector
 Imports System.IO
 Imports System.Threading
 
-Namespace MikroBILL
+Namespace ZentaLia
 ''' <summary>
 ''' Saves the whole configuration, and depending on the branch the users as well, into one XML
 ''' document built in memory. It then replaces the config file through a temporary file, keeps

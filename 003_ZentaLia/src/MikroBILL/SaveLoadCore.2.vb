@@ -5,7 +5,7 @@ Imports System.Threading
 Imports System.Xml
 Imports MikroBILL.Settings
 
-Namespace MikroBILL
+Namespace ZentaLia
 Partial Friend Class SaveLoadCore
 
     ''' <summary>

@@ -7,7 +7,7 @@ Imports MikroBILL.FunctionsAndSubs
 Imports System.Data.Common
 Imports MikroBILL.Settings
 
-Namespace MikroBILL
+Namespace ZentaLia
 Partial Friend Class SaveLoadCore
 #Region "savecode"
 

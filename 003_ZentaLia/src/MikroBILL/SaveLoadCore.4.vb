@@ -7,7 +7,7 @@ Imports Newtonsoft.Json
 Imports Renci.SshNet
 Imports MikroTikAPI
 
-Namespace MikroBILL
+Namespace ZentaLia
 #Disable Warning IDE1006 ' Naming Styles
 Partial Class SaveLoadCore
 #Enable Warning IDE1006 ' Naming Styles

@@ -5,7 +5,7 @@ Imports System.Timers
 Imports System.Xml
 Imports Newtonsoft.Json
 
-Namespace MikroBILL
+Namespace ZentaLia
 Partial Friend Class SaveLoadCore
     Friend OldTiksToTarifs As New List(Of String())
     Friend OldTelnetConnections As New List(Of String())

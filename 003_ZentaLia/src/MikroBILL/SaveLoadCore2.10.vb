@@ -1,6 +1,6 @@
 Imports System.Text.RegularExpressions
 Imports System.Xml
-Namespace MikroBILL
+Namespace ZentaLia
 Partial Class SaveLoadCore2
 #Region "CFG_SAVE"
 

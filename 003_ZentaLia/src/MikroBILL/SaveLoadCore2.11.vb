@@ -2,7 +2,7 @@ Imports MikroBILL.Settings
 Imports System.Xml
 Imports MikroBILL.Core_Base
 
-Namespace MikroBILL
+Namespace ZentaLia
 Partial Class SaveLoadCore2
 
     ''' <summary>

@@ -10,7 +10,7 @@ Imports System.ServiceModel
 Imports Renci.SshNet
 Imports MikrotikAPI
 
-Namespace MikroBILL
+Namespace ZentaLia
 
 
     Partial Friend Class SaveLoadCore2

@@ -1,4 +1,4 @@
-Namespace MikroBILL
+Namespace ZentaLia
 Partial Class SaveLoadCore2
     'Создание объекта пользователя на основе строки XML входных данных
     Public Function GetUserFromXML(ByVal XML As String, Optional ByVal NoAddUsrToTarifArray As Boolean = False) As User

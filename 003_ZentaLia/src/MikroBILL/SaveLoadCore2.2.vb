@@ -8,7 +8,7 @@ Imports MikroBILL.NetFlowExporter
 Imports MikroBILL.Settings
 Imports MikroBILL.ConversionMiniLibrary
 
-Namespace MikroBILL
+Namespace ZentaLia
 Partial Class SaveLoadCore2
     ''' <summary>
     ''' Builds one subscriber record. Fields are joined by DvD, and a field's position in the record

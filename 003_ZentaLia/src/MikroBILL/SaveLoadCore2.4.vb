@@ -4,7 +4,7 @@ Imports MikroBILL.FindIndexCore
 Imports MikroBILL.PoolsCore
 Imports Newtonsoft.Json
 
-Namespace MikroBILL
+Namespace ZentaLia
 Partial Class SaveLoadCore2
 
     ''' <summary>

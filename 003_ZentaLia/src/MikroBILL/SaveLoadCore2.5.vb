@@ -1,7 +1,7 @@
 Imports System.Xml.Serialization
 Imports MikroBILL.User.BillingInfo
 
-Namespace MikroBILL
+Namespace ZentaLia
 #Disable Warning
 Partial Friend Class SaveLoadCore2
 #Enable Warning

@@ -2,7 +2,7 @@ Imports System.Xml
 Imports InvoicesValueTypes
 Imports Renci.SshNet
 
-Namespace MikroBILL
+Namespace ZentaLia
 Partial Class SaveLoadCore2
 
 #Region "Settings"

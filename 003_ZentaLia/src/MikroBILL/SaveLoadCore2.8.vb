@@ -1,6 +1,6 @@
 Imports System.Xml
 
-Namespace MikroBILL
+Namespace ZentaLia
 Partial Friend Class SaveLoadCore2
 
 #Region "Import Load"

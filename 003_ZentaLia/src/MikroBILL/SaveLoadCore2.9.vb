@@ -1,6 +1,6 @@
 Imports MikroBILL.Settings
 
-Namespace MikroBILL
+Namespace ZentaLia
 Partial Class SaveLoadCore2
     ''' <summary>
     ''' Builds a group from one saved group node. If a group with the record's GUID already exists,

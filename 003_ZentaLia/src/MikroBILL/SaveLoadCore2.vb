@@ -8,7 +8,7 @@ Imports System.Xml.Serialization
 Imports System.Reflection.PropertyInfo
 Imports Newtonsoft.Json
 Imports MySqlConnector
-Namespace MikroBILL
+Namespace ZentaLia
 Partial Class SaveLoadCore2
     Friend Crp As New Crypto
     ''' <summary>

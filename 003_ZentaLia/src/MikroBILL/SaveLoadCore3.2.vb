@@ -1,7 +1,7 @@
 Imports System.IO
 Imports System.Xml
 
-Namespace MikroBILL
+Namespace ZentaLia
 Partial Class SaveLoadCore3
     '--------------------------------------------------------------
     Friend Function GetDelayedPayXMLstring(ByVal DelayedPay As Settings.DelayedFeeInfo) As String

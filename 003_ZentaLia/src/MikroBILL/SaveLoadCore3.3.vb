@@ -8,7 +8,7 @@ Imports Newtonsoft.Json.Linq
 Imports System.Security.Cryptography
 Imports System.Net.NetworkInformation
 
-Namespace MikroBILL
+Namespace ZentaLia
 Partial Class SaveLoadCore3
 
     ''' <summary>

@@ -1,7 +1,7 @@
 Imports System.Xml
 Imports MySQLscripts
 
-Namespace MikroBILL
+Namespace ZentaLia
 Partial Class SaveLoadCore3
 
     ''' <summary>

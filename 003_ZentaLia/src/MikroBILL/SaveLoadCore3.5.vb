@@ -1,7 +1,7 @@
 Imports MikroTikClasses
 Imports MySqlConnector
 
-Namespace MikroBILL
+Namespace ZentaLia
 Partial Friend Class SaveLoadCore3
 
     ''' <summary>

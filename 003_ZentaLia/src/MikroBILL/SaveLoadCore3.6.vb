@@ -2,7 +2,7 @@ Imports System.Buffers
 Imports System.Text
 Imports Newtonsoft.Json.Linq
 
-Namespace MikroBILL
+Namespace ZentaLia
 
     Partial Friend Class SaveLoadCore3
 

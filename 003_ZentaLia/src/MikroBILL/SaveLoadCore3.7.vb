@@ -5,7 +5,7 @@ Imports MikroBILL.Core_Base
 Imports System.Text
 Imports System.Xml
 Imports System.IO
-Namespace MikroBILL
+Namespace ZentaLia
 Partial Class SaveLoadCore3
 
 

@@ -1,4 +1,4 @@
-Namespace MikroBILL
+Namespace ZentaLia
 ''' <summary>
 ''' Базовые функции сохранения и загрузки конфигурации.
 ''' </summary>

@@ -1,6 +1,6 @@
 Imports System.Xml
 
-Namespace MikroBILL
+Namespace ZentaLia
 Partial Class SaveLoadCore3
 
     ''' <summary>

@@ -1,4 +1,4 @@
-Namespace MikroBILL
+Namespace ZentaLia
 Friend Partial Class SaveLoadCore3
 
     ''' <summary>

@@ -8,7 +8,7 @@ Imports Newtonsoft.Json
 Imports System.Net.Sockets
 Imports Renci.SshNet
 
-Namespace MikroBILL
+Namespace ZentaLia
 Partial Class ServiceBG
     Private FullStack As Boolean
     Friend LastCheckInterfaces As DateTime

@@ -8,7 +8,7 @@ Imports MySqlConnector
 Imports Newtonsoft.Json
 Imports Renci.SshNet
 
-Namespace MikroBILL
+Namespace ZentaLia
 Partial Class ServiceBG
     Friend CrpPHP As Crypto
 

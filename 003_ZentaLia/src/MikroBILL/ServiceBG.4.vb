@@ -1,7 +1,7 @@
 Imports System.Net.Sockets
 Imports System.Text
 
-Namespace MikroBILL
+Namespace ZentaLia
 Partial Class ServiceBG
 
     Sub SendSMSParams(ByVal ConnectedTerminal As Settings.ConnectedTerminalInfo)

@@ -1,6 +1,6 @@
 Imports MikroBILL.Core_Base
 
-Namespace MikroBILL
+Namespace ZentaLia
 Partial Class ServiceBG
 
     Sub SendParams(ByVal ConnectedTerminal As Settings.ConnectedTerminalInfo)

@@ -31,7 +31,7 @@ Imports OpenPop.Mime
 Imports MySqlConnector
 Imports System.Reflection.MethodBase
 
-Namespace MikroBILL
+Namespace ZentaLia
 Partial Class ServiceBG
 
     ''' <summary>

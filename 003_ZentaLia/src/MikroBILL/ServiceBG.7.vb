@@ -1,4 +1,4 @@
-Namespace MikroBILL
+Namespace ZentaLia
 Partial Class ServiceBG
     Enum PHP_State
         GoodAction = 0

@@ -3,7 +3,7 @@ Imports Ionic.Zip
 Imports MikroBILL.Core_Base
 Imports MikroBILL.Settings
 
-Namespace MikroBILL
+Namespace ZentaLia
 Partial Module ServiceBG_Core
 
 #Region "cards_multireaders"

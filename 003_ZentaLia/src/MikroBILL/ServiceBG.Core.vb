@@ -1,6 +1,6 @@
 Imports System.Threading
 
-Namespace MikroBILL
+Namespace ZentaLia
 Partial Module ServiceBG_Core
 #Region "GLOBAL VARS DIM"
 #Enable Warning BC42105 ' Function doesn't return a value on all code paths

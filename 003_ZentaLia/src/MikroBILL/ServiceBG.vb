@@ -5,7 +5,7 @@ Imports MikroBILL.Settings
 Imports MySqlConnector
 Imports Newtonsoft.Json
 
-Namespace MikroBILL
+Namespace ZentaLia
 Partial Class ServiceBG
     Friend Sub ProcessPHPcommand(ByVal PHPterminl As Settings.ConnectedPHPTerminalInfo, ByVal Path As List(Of String), ByVal Value As Dictionary(Of String, Object), Optional PacketQuery As Boolean = False)
         Try

@@ -8,7 +8,7 @@ Imports System.Text
 Imports System.Net.Mime.MediaTypeNames
 Imports MikroTikService
 
-Namespace MikroBILL
+Namespace ZentaLia
 Partial Module ServiceBG_Core
 
 #Region "Служебные методы"

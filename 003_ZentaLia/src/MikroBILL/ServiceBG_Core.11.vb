@@ -1,7 +1,7 @@
 Imports System.Data.Common
 Imports MySqlConnector
 Imports Newtonsoft.Json
-Namespace MikroBILL
+Namespace ZentaLia
 Partial Module ServiceBG_Core
 #Region "IPTVPORTAL"
     ''' <summary>

@@ -1,6 +1,6 @@
 Imports MikroBILL.Settings
 
-Namespace MikroBILL
+Namespace ZentaLia
 Partial Module ServiceBG_Core
 
     Friend Sub Service_REMOVE_SHORTCUT(ConnectedTerminal As Settings.ConnectedTerminalInfo, SBG As ServiceBG, MyCommand() As String, CIND As Settings.CashierInfo) 'REMOVE_SHORTCUT

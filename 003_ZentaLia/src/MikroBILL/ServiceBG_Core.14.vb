@@ -2,7 +2,7 @@ Imports System.Net.Sockets
 Imports System.Text
 Imports System.Xml.Serialization
 
-Namespace MikroBILL
+Namespace ZentaLia
 Partial Module ServiceBG_Core
 
 

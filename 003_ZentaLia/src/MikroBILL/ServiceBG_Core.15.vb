@@ -11,7 +11,7 @@ Imports System.Security.Cryptography.X509Certificates
 Imports System.Net.Mail
 Imports System.Reflection
 
-Namespace MikroBILL
+Namespace ZentaLia
 Partial Module ServiceBG_Core
 	''' <summary>
 	''' Handles an API request that appends one access-server attribute to a tariff. MyCommand(1) is

@@ -6,7 +6,7 @@ Imports System.Xml
 Imports MySql.Data.MySqlClient
 Imports Newtonsoft.Json
 Imports Renci.SshNet
-Namespace MikroBILL
+Namespace ZentaLia
 Partial Module ServiceBG_Core
     ''' <summary>
     ''' Пересылает в WEB список SMS карт в виде XML

@@ -3,7 +3,7 @@ Imports System.Security.Cryptography
 Imports System.Xml
 Imports Newtonsoft.Json
 
-Namespace MikroBILL
+Namespace ZentaLia
 Partial Module [ServiceBG_Core]
     ''' <summary>
     ''' Enables or disables delayed fees in bulk for a cashier with ProcessServices permission. Each

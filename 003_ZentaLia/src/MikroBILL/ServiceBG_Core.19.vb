@@ -2,7 +2,7 @@ Imports System.Threading
 Imports System.Text
 Imports MikroBILL.Settings
 
-Namespace MikroBILL
+Namespace ZentaLia
 Partial Module ServiceBG_Core
 
 

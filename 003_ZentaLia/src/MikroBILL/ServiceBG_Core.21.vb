@@ -1,7 +1,7 @@
 Imports System.Threading
 Imports MikroBILL.Settings
 
-Namespace MikroBILL
+Namespace ZentaLia
 Partial Module ServiceBG_Core
     ''' <summary>
     ''' API only. Fields: 1 request id echoed in every reply, 2 client short GUID, 3 IP, 4 MAC, 5

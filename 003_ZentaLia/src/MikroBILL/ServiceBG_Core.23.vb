@@ -1,7 +1,7 @@
 Imports System.Net.Sockets
 Imports MikroBILL.Settings
 
-Namespace MikroBILL
+Namespace ZentaLia
 Partial Module ServiceBG_Core
     ''' <summary>
     ''' Handles a speed/time interval command. MyCommand(1) is the request id echoed in every reply,

@@ -6,7 +6,7 @@ Imports MikroTikHostSpot
 Imports MySqlConnector
 Imports Newtonsoft.Json
 
-Namespace MikroBILL
+Namespace ZentaLia
 Partial Module ServiceBG_Core
 
 

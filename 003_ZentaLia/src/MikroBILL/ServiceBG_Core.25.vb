@@ -2,7 +2,7 @@ Imports System.Text.Json
 Imports MikroBILL.Settings
 Imports Newtonsoft.Json.Linq
 
-Namespace MikroBILL
+Namespace ZentaLia
 Partial Module ServiceBG_Core
 
     ''' <summary>

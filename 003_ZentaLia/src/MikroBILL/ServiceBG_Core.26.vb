@@ -1,7 +1,7 @@
 Imports System.Xml.Serialization
 Imports MikroBILL.Core_Base
 
-Namespace MikroBILL
+Namespace ZentaLia
 Partial Module ServiceBG_Core
     ''' <summary>
     ''' Adds a tariff or replaces one that has the same GUID. Non-API terminals send the whole

@@ -3,7 +3,7 @@ Imports MikroBILL.Settings
 
 Imports System.Data.Common
 
-Namespace MikroBILL
+Namespace ZentaLia
 Partial Module ServiceBG_Core
     ''' <summary>
     ''' Applies one tariff-setting command and replies to the terminal, echoing MyCommand(1) so the

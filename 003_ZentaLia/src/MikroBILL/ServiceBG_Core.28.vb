@@ -1,4 +1,4 @@
-Namespace MikroBILL
+Namespace ZentaLia
 Partial Module ServiceBG_Core
     ''' <summary>
     ''' Applies one remote change to a single group setting. MyCommand(1) is the request id echoed

@@ -1,6 +1,6 @@
 Imports Ionic.Zip
 
-Namespace MikroBILL
+Namespace ZentaLia
 Partial Module ServiceBG_Core
 
 #Region "SERVICE"

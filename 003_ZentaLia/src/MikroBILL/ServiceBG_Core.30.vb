@@ -5,7 +5,7 @@ Imports System.Threading
 Imports MySqlConnector
 Imports Newtonsoft
 
-Namespace MikroBILL
+Namespace ZentaLia
 Partial Module ServiceBG_Core
 
     ''' <summary>

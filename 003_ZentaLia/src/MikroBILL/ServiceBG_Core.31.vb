@@ -3,7 +3,7 @@ Imports System.Net.NetworkInformation
 Imports MikroBILL.Settings
 Imports Newtonsoft.Json
 
-Namespace MikroBILL
+Namespace ZentaLia
 Partial Module ServiceBG_Core
     Friend Sub Service_SET_SPEED_AND_TIME_INTERVAL_FOR_MIKROTIK2(ByVal ConnectedTerminal As ConnectedTerminalInfo, ByVal SBG As ServiceBG, ByVal MyCommand() As String, ByVal CIND As CashierInfo)
         Try

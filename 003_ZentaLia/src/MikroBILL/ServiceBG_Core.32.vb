@@ -1,6 +1,6 @@
 Imports System.Threading
 
-Namespace MikroBILL
+Namespace ZentaLia
 Partial Module ServiceBG_Core
     Friend Sub Service_Logon(ConnectedTerminal As Settings.ConnectedTerminalInfo, SBG As ServiceBG, MyCommand() As String, CIND As Settings.CashierInfo)
         Try

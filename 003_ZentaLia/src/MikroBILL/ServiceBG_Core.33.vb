@@ -1,5 +1,5 @@
 Imports MikroBILL.Core_Base
-Namespace MikroBILL
+Namespace ZentaLia
 Partial Module ServiceBG_Core
 
     ''' <summary>

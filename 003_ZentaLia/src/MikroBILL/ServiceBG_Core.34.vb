@@ -1,7 +1,7 @@
 Imports System.Text
 Imports MikroTikService
 
-Namespace MikroBILL
+Namespace ZentaLia
 Partial Module ServiceBG_Core
 
     Friend Sub Service_EDIT_USER(ConnectedTerminal As Settings.ConnectedTerminalInfo, SBG As ServiceBG, MyCommand() As String, CIND As Settings.CashierInfo)

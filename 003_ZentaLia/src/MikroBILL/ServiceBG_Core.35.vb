@@ -8,7 +8,7 @@ Imports MySqlConnector
 Imports System.Net.Mail
 Imports MikroBILL
 Imports MikrotikLib
-Namespace MikroBILL
+Namespace ZentaLia
 Partial Module ServiceBG_Core
     ''' <summary>
     ''' Handles REMOVE_OMEGA_DEVICES. MyCommand(1) is echoed back so the terminal can match the

@@ -2,7 +2,7 @@ Imports MySql.Data.MySqlClient
 Imports System.Net
 Imports Newtonsoft.Json
 
-Namespace MikroBILL
+Namespace ZentaLia
 Partial Module ServiceBG_Core
 
     ''' <summary>

@@ -9,7 +9,7 @@ Imports OpenPop.Mime
 Imports System.Net
 Imports System.Net.Mail
 
-Namespace MikroBILL
+Namespace ZentaLia
 Partial Module ServiceBG_Core
     Friend Sub Waiter_REMOVE_IPTVPORTAL_DEVICES(ConnectedTerminal As Settings.ConnectedTerminalInfo, WBG As Waiter_BG, MyCommand() As String)
         Dim ret As String = ""

@@ -7,7 +7,7 @@ Imports MikroBILL.Converter
 Imports MySqlConnector
 
 
-Namespace MikroBILL
+Namespace ZentaLia
 Partial Module ServiceBG_Core
 
 #Region "Command: WAITER_USERS_SET_CASH"

@@ -4,7 +4,7 @@ Imports System.Threading
 Imports System.Timers
 Imports Newtonsoft.Json
 
-Namespace MikroBILL
+Namespace ZentaLia
 Partial Module ServiceBG_Core
 
 

@@ -1,4 +1,4 @@
-Namespace MikroBILL
+Namespace ZentaLia
 Partial Module ServiceBG_Core
     ''' <summary>
     ''' Command layout: fields 1 to 6 are decimal traffic values, field 7 is the user short GUID and

@@ -8,7 +8,7 @@ Imports Newtonsoft.Json
 Imports System.ServiceModel
 Imports System.Security
 
-Namespace MikroBILL
+Namespace ZentaLia
 Partial Module ServiceBG_Core
 
     ''' <summary>

@@ -1,7 +1,7 @@
 Imports System.Text
 Imports MikroBILL.Settings.ConnectedTerminalInfo
 
-Namespace MikroBILL
+Namespace ZentaLia
 Partial Module ServiceBG_Core
 
     Friend Sub Service_SET_GOODHOSTS_PARAMS(ByVal ConnectedTerminal As Settings.ConnectedTerminalInfo, ByVal SBG As ServiceBG, ByVal MyCommand() As String, ByVal CIND As Settings.CashierInfo)

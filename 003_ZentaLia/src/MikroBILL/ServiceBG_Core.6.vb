@@ -1,7 +1,7 @@
 Imports System.Net.Mail
 Imports Newtonsoft.Json
 
-Namespace MikroBILL
+Namespace ZentaLia
 Partial Friend Module ServiceBG_Core
 
     'GET AND SET PARAMS

@@ -1,6 +1,6 @@
 Imports MikroBILL.Core_Base
 
-Namespace MikroBILL
+Namespace ZentaLia
 Partial Module ServiceBG_Core
 
     ''' <summary>

@@ -2,7 +2,7 @@ Imports System.Net.Mail
 Imports System.Threading
 Imports Newtonsoft.Json
 Imports Renci.SshNet
-Namespace MikroBILL
+Namespace ZentaLia
 Partial Module ServiceBG_Core
     Friend Sub Service_SET_SPEED_LIMITS_TARIFF(ByVal ConnectedTerminal As ConnectedTerminalInfo, ByVal SBG As ServiceBG, ByVal MyCommand() As String, CIND As CashierInfo)
         Try

@@ -1,4 +1,4 @@
-Namespace MikroBILL
+Namespace ZentaLia
 Partial Class Settings
     Partial Class IP_MAC_Info
 

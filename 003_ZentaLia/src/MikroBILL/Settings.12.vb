@@ -1,7 +1,7 @@
 Imports System.Text.RegularExpressions
 Imports Newtonsoft.Json
 
-Namespace MikroBILL
+Namespace ZentaLia
 Partial Class Settings
 
 #Region "Enums"

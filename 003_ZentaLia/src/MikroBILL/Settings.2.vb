@@ -1,6 +1,6 @@
 Imports System.IO
 
-Namespace MikroBILL
+Namespace ZentaLia
 Partial Class Settings
 
     Friend Property GlobalVAT As Single

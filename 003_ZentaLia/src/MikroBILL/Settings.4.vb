@@ -1,4 +1,4 @@
-Namespace MikroBILL
+Namespace ZentaLia
 Partial Class Settings
 
         Friend Class DeletedMasterInfo

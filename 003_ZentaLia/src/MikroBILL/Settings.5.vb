@@ -7,7 +7,7 @@ Imports Newtonsoft.Json
 Imports System.Net.Mail
 Imports System.Net.Sockets
 
-Namespace MikroBILL
+Namespace ZentaLia
 Partial Class Settings
 #Region "Settings types"
     Partial Class MoneyAccountInfo

@@ -1,4 +1,4 @@
-Namespace MikroBILL
+Namespace ZentaLia
 Partial Friend Class Settings
 
     Partial Friend Class Connection : Implements ICloneable

@@ -4,7 +4,7 @@ Imports System.Xml.Serialization
 Imports Newtonsoft.Json
 Imports Renci.SshNet
 
-Namespace MikroBILL
+Namespace ZentaLia
 Partial Class Settings
     Partial Class TarifInfo
 

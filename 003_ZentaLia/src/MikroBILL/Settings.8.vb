@@ -4,7 +4,7 @@ Imports Newtonsoft.Json
 Imports MikroBILL.Core_Base
 Imports MikroBILL.Payments
 
-Namespace MikroBILL
+Namespace ZentaLia
 Partial Class Settings
     Partial Friend Class TarifInfo
         ''' <summary>

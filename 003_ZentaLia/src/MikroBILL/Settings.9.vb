@@ -2,7 +2,7 @@ Imports Microsoft.Win32
 Imports System.ComponentModel
 Imports System.Text
 Imports MO = MikroBILL.MyObjects
-Namespace MikroBILL
+Namespace ZentaLia
 Partial Class Settings
 
 Partial Friend Class GroupInfo

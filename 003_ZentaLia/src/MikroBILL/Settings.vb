@@ -3,7 +3,7 @@ Imports System.Threading
 Imports MikroBILL.Core_Base
 Imports Renci.SshNet
 
-Namespace MikroBILL
+Namespace ZentaLia
 Partial Class Settings
 
     ''' <summary>

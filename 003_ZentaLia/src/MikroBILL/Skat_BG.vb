@@ -1,6 +1,6 @@
 Imports MikroBILL
 
-Namespace MikroBILL
+Namespace ZentaLia
 ''' <summary>
 ''' Runs queued gateway commands over one SSH session from a background loop.
 ''' </summary>

@@ -1,6 +1,6 @@
 Imports System.Threading
 
-Namespace MikroBILL
+Namespace ZentaLia
 Class States_BG
     Dim LastMyTickTime As Date = Now
     Dim PrevAddToGroups As Date = Date.MinValue

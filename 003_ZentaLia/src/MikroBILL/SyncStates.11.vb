@@ -1,7 +1,7 @@
 Imports System.Text
 Imports System.Threading    'подключаем пространство имён System.Threading
 
-Namespace MikroBILL
+Namespace ZentaLia
 Partial Class SyncStates
 
     ''' <summary>

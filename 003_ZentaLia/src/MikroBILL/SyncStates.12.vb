@@ -1,6 +1,6 @@
 Imports System.Text
 
-Namespace MikroBILL
+Namespace ZentaLia
 Partial Class SyncStates
     ''' <summary>
     ''' Reads the router's static firewall address-list entries and returns those in billing lists

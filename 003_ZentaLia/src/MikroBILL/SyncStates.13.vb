@@ -1,7 +1,7 @@
 Imports System.Text.RegularExpressions
 Imports OpenPop.Mime.Header
 
-Namespace MikroBILL
+Namespace ZentaLia
 Partial Friend Class SyncStates
 
     ''' <summary>

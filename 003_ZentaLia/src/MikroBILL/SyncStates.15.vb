@@ -1,6 +1,6 @@
 Imports System.Text
 
-Namespace MikroBILL
+Namespace ZentaLia
 Partial Class SyncStates
 
   ''' <summary>

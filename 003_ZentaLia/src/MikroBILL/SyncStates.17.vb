@@ -2,7 +2,7 @@ Imports MikroBILL.MT_Controller
 Imports MikroTikPPPOEWEBAPI
 Imports Renci.SshNet
 
-Namespace MikroBILL
+Namespace ZentaLia
 Partial Friend Class SyncStates
 
     Protected Friend Sub DoFWFilters(ByRef RValue As List(Of String), MyTik As MikroTik, MyConnection As Settings.Connection)

@@ -5,7 +5,7 @@ Imports Newtonsoft.Json.Linq
 
 Imports System.Net.NetworkInformation
 
-Namespace MikroBILL
+Namespace ZentaLia
 Partial Class SyncStates
 
     ''' <summary>

@@ -1,7 +1,7 @@
 Imports System.Text
 Imports MikroBillPlugs
 
-Namespace MikroBILL
+Namespace ZentaLia
 Partial Class SyncStates
 
     ''' <summary>

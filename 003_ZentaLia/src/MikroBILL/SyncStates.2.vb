@@ -7,7 +7,7 @@ Imports Renci.SshNet
 Imports System.Data.Common
 Imports System.Net
 Imports System.Net.Sockets
-Namespace MikroBILL
+Namespace ZentaLia
 Partial Class SyncStates
 
     ''' <summary>

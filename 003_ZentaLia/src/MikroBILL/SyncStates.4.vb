@@ -1,4 +1,4 @@
-Namespace MikroBILL
+Namespace ZentaLia
 Partial Friend Class SyncStates
     ''' <summary>
     ''' Its Parent is passed when raw queue data is parsed, so it must be set before

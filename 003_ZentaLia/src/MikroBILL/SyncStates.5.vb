@@ -1,7 +1,7 @@
 Imports System.Text
 Imports MySqlConnector
 
-Namespace MikroBILL
+Namespace ZentaLia
 Partial Friend Class SyncStates
     ''' <summary>
     ''' Brings the router's PCQ queue types into line with the tarifs for eight slots per tarif,

@@ -2,7 +2,7 @@ Imports System.Linq.Enumerable
 Imports System.Text
 Imports Renci.SshNet.Common
 Imports MikroBILL.Settings
-Namespace MikroBILL
+Namespace ZentaLia
 Partial Friend Class SyncStates
 
     Public Sub InitQueueTree(ByRef Tree As List(Of MTRI), MyConnection As Connection, Tarifs As List(Of TarifInfo), Groups As List(Of GroupInfo), MyTik As MikroTik)

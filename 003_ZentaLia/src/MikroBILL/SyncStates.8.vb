@@ -2,7 +2,7 @@ Imports Newtonsoft.Json
 Imports Renci.SshNet
 Imports System.Text
 
-Namespace MikroBILL
+Namespace ZentaLia
 Partial Class SyncStates
 
     ''' <summary>

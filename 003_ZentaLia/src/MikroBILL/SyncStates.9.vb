@@ -1,7 +1,7 @@
 Imports System.Text
 Imports MikroBILL.FindIndexCore
 
-Namespace MikroBILL
+Namespace ZentaLia
 Partial Class SyncStates
 
     Public Function ProcessARP(ARPList As List(Of MTRI), MyTik As MikroTik, MyConnection As Settings.Connection) As Boolean

@@ -1,5 +1,5 @@
 Imports System.Text
-Namespace MikroBILL
+Namespace ZentaLia
 Partial Friend Class SyncStates
     Private _SyncStarted As Boolean
     Friend Property Back_MT_Controller As MT_Controller

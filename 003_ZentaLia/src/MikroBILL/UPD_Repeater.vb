@@ -2,7 +2,7 @@ Imports System.Net
 Imports System.Net.NetworkInformation
 Imports System.Net.Sockets
 Imports System.Threading
-Namespace MikroBILL
+Namespace ZentaLia
 
 Friend Class UPD_Repeater
   Const Port As Integer = 7402

@@ -1,7 +1,7 @@
 Imports System.Text
 Imports MikroBILL.Settings.ConnectedTerminalInfo
 
-Namespace MikroBILL
+Namespace ZentaLia
 Partial Class UpdateDBWorker
 
     ''' <summary>

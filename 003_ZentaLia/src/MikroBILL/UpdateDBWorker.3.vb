@@ -1,7 +1,7 @@
 Imports System.IO
 Imports System.Threading
 
-Namespace MikroBILL
+Namespace ZentaLia
 Partial Friend Class UpdateDBWorker
 
     ''' <summary>

@@ -1,4 +1,4 @@
-Namespace MikroBILL
+Namespace ZentaLia
 Partial Friend Class UpdateDBWorker
 
     Private Sub UpdateFrom178(SQLobj As SQL)

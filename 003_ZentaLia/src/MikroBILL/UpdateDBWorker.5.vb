@@ -2,7 +2,7 @@ Imports System.ComponentModel
 Imports System.Net.Mail
 Imports System.Threading
 
-Namespace MikroBILL
+Namespace ZentaLia
 Partial Friend Class UpdateDBWorker
 
     Private Sub UpdateFrom175(SQLobj As SQL)

@@ -1,6 +1,6 @@
 Imports System.Threading
 
-Namespace MikroBILL
+Namespace ZentaLia
 Partial Class UpdateDBWorker
     Friend SQLobj As SQL
     Public NowClosing As Boolean = False

@@ -11,7 +11,7 @@ Imports MikroBILL.Settings
 Imports VB = Microsoft.VisualBasic
 Imports System.ComponentModel
 
-Namespace MikroBILL
+Namespace ZentaLia
 Partial Friend Class User
     Implements ICloneable
     ''' <summary>

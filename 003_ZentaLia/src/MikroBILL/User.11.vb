@@ -1,4 +1,4 @@
-Namespace MikroBILL
+Namespace ZentaLia
 Partial Class User
     ''' <summary>
     ''' Класс хранения лимитов авторизации/доступа

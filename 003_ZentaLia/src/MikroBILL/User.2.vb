@@ -1,4 +1,4 @@
-Namespace MikroBILL
+Namespace ZentaLia
 Partial Class User
     Implements ICloneable
     Partial Friend Class BillingInfo

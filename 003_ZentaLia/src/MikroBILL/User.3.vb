@@ -1,7 +1,7 @@
 Imports MikroBILL.Core_Base
 Imports MikroBILL.Settings
 
-Namespace MikroBILL
+Namespace ZentaLia
 Partial Friend Class User
     Implements ICloneable
 

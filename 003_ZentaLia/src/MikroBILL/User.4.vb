@@ -1,7 +1,7 @@
 Imports System.Net.Sockets
 Imports Newtonsoft.Json
 
-Namespace MikroBILL
+Namespace ZentaLia
 Partial Friend Class User
     Implements ICloneable
 

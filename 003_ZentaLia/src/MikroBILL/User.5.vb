@@ -4,7 +4,7 @@ Imports System.Net.Mail
 
 
 
-Namespace MikroBILL
+Namespace ZentaLia
 Partial Class User
     Implements ICloneable
 

@@ -1,6 +1,6 @@
 Imports MikroBILL.Settings
 
-Namespace MikroBILL
+Namespace ZentaLia
 Partial Class User
     Implements ICloneable
 

@@ -1,7 +1,7 @@
 Imports MikroBILL.Settings
 Imports MikroTikSDNc.MikroTik
 
-Namespace MikroBILL
+Namespace ZentaLia
 Partial Class User
     Implements ICloneable
 

@@ -1,6 +1,6 @@
 Imports System.Collections.ObjectModel
 
-Namespace MikroBILL
+Namespace ZentaLia
 Partial Class User
     Implements ICloneable
     Friend Partial Class BillingInfo

@@ -1,5 +1,5 @@
 Imports VB = Microsoft.VisualBasic
-Namespace MikroBILL
+Namespace ZentaLia
 Partial Class User
 
     Partial Friend Class DayLimits

@@ -1,7 +1,7 @@
 Imports Newtonsoft.Json
 
 
-Namespace MikroBILL
+Namespace ZentaLia
 Partial Friend Class User
     Implements ICloneable
 

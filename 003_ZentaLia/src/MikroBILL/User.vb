@@ -1,6 +1,6 @@
 Imports Newtonsoft.Json
 
-Namespace MikroBILL
+Namespace ZentaLia
 Partial Friend Class User
     ''' <summary>
     ''' Personal details of one subscriber. The name setters keep the transliterated copies in step,

@@ -1,7 +1,7 @@
 Imports Newtonsoft.Json
 Imports System.Net
 
-Namespace MikroBILL
+Namespace ZentaLia
 Public Class UserSide_BG
     Friend WC As MyWebClient
 

@@ -2,7 +2,7 @@ Imports Newtonsoft.Json.Linq
 Imports System.Security.Principal
 Imports MySqlConnector
 
-Namespace MikroBILL
+Namespace ZentaLia
 Partial Class User
 
     Implements ICloneable

@@ -1,4 +1,4 @@
-Namespace MikroBILL
+Namespace ZentaLia
 ''' <summary>
 ''' Telnet command bytes. IAC (255) must precede every verb byte.
 ''' </summary>

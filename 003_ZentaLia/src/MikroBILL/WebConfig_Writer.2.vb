@@ -3,7 +3,7 @@
 
 Imports MikroBILL.Settings
 
-Namespace MikroBILL
+Namespace ZentaLia
 Partial Friend Class WebConfig_Writer
     ''' <summary>
     ''' Builds plugin_init.php for the portal and for the kassa folder, robots.txt when indexing is

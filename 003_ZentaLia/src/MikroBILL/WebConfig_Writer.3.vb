@@ -1,4 +1,4 @@
-Namespace MikroBILL
+Namespace ZentaLia
 Partial Friend Class WebConfig_Writer
     Sub Add_IP(IP As String, SB_IP As List(Of String))
         Try

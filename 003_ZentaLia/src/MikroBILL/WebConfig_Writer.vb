@@ -1,4 +1,4 @@
-Namespace MikroBILL
+Namespace ZentaLia
 Partial Friend Class WebConfig_Writer
 
     Friend MyError As String = ""

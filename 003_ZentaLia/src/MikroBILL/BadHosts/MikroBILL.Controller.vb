@@ -1,6 +1,6 @@
 Imports System.ServiceModel
 
-Namespace MikroBILL.BadHosts
+Namespace ZentaLia.BadHosts
 
     <System.CodeDom.Compiler.GeneratedCodeAttribute("System.ServiceModel", "4.0.0.0"), _
      System.Diagnostics.DebuggerStepThroughAttribute(), _

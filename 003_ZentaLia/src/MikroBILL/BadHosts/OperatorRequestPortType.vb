@@ -1,7 +1,7 @@
 Imports System.CodeDom.Compiler
 Imports System.ServiceModel
 
-Namespace MikroBILL.BadHosts
+Namespace ZentaLia.BadHosts
 ''' <summary>
 ''' ConfigurationName must match the contract name in the client endpoint configuration. Namespace
 ''' sets the XML namespace of the SOAP body elements.

@@ -2,7 +2,7 @@ Imports System.ComponentModel
 Imports System.Runtime.Serialization
 Imports System.ServiceModel
 
-Namespace MikroBILL.BadHosts
+Namespace ZentaLia.BadHosts
     
     ''' <summary>
     ''' Body of the sendRequest message. Member Order fixes the sequence of elements on the wire, so

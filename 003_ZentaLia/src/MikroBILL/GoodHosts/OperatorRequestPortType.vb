@@ -1,7 +1,7 @@
 Imports System.CodeDom.Compiler
 Imports System.ServiceModel
 
-Namespace MikroBILL.GoodHosts
+Namespace ZentaLia.GoodHosts
 ''' <summary>
 ''' This contract is kept apart from BadHosts.OperatorRequestPortType, so its ConfigurationName lets
 ''' it bind to its own endpoint configuration.

@@ -2,7 +2,7 @@ Imports System.ComponentModel
 Imports System.Runtime.Serialization
 Imports System.ServiceModel
 
-Namespace MikroBILL.GoodHosts
+Namespace ZentaLia.GoodHosts
     
     ''' <summary>
     ''' Wrapped message contract. lastDumpDate is written inside a getLastDumpDateResponse wrapper
