@@ -357,19 +357,13 @@ FromSchedule:
         Friend ClientStopServicesListGUIDs2 As List(Of Long)
         Friend FeeAfterNpays As Integer
         Friend RADIUS_Attributes As List(Of RADIUS_Attribute_Info)
-        Private _SetRx As Long
-        Private _SetTx As Long
 
         Friend SimpleQueueParent As String
-
-        Friend SQkind_UP As String
-        Private _SQkind As String
 
         Friend SQL_tarifs_list_Data
         Friend SQL_tarifs_list_Data2
 
         Friend UseTelnet As Boolean
-        Friend _TelnetConnection As Long
         Friend TelnetOnCommands As String
         Friend TelnetOffCommands As String
         Friend UseScript As Boolean
@@ -387,33 +381,12 @@ FromSchedule:
         Friend UserManagerProfile As String
 
         Friend UseFriendlyAccess As Boolean
-        Private _LinkedFriendlyAccess As Long
 
         Friend TarifFeeTime As TarifFeeTimeType
-        Friend FeeDivSecs As Integer
 
-        Friend FeeDivSecs2 As Integer
-
-        Private _FeeTime As String
-
-        Friend PCQ_Blocled_UP_ID As List(Of Core_Base.IDsAndTiks4)
-        Friend PCQ_Blocled_DOWN_ID As List(Of Core_Base.IDsAndTiks4)
-
-        Friend PCQ_Credit_UP_ID As List(Of Core_Base.IDsAndTiks4)
-        Friend PCQ_Credit_DOWN_ID As List(Of Core_Base.IDsAndTiks4)
-
-        Friend PCQ_Turbo_UP_ID As List(Of Core_Base.IDsAndTiks4)
-        Friend PCQ_Turbo_DOWN_ID As List(Of Core_Base.IDsAndTiks4)
-
-        Friend PCQ_UP_ID As List(Of Core_Base.IDsAndTiks4)
         Friend PCQ_DOWN_ID As List(Of Core_Base.IDsAndTiks4)
 
-        Public AccessWhenBlockedSpeedPercent As Single
-
-        Public AccessWhenBlockedType As Integer
-
         Private _CreditSpeedProz As Single
-        Public CreditSpeedType As Integer
         Friend MinTrafficSize As Single
 
         Friend GetoutAfterPeriod As Boolean
@@ -462,9 +435,6 @@ FromSchedule:
 #Region "02"
         Friend BlockIfNoMoneyToPay As Boolean
 #End Region
-
-        Friend Information As String
-
 
 #End Region
 #Region "03"
@@ -518,7 +488,6 @@ FromSchedule:
         Private _DelayedFeeEnabled As Boolean
 
         Friend _Turbo As TurboInfo
-        Friend _CurFrienlyAccess As CustomServiceInfo
         Friend _DelayedFee As DelayedFeeInfo
 
         Friend TmpValue
@@ -536,7 +505,6 @@ FromSchedule:
 
         Public HideTrafficLimits As Boolean
 
-        Public BurstProz As Integer
         Public BurstTime As Integer
         Public Priority As Integer
 

@@ -5,33 +5,9 @@ Partial Class Settings
 
     Partial Class IP_MAC_Info
 
-        ''' <summary>
-        ''' Static address or CIDR text after filtering. Writing the field directly bypasses pool,
-        ''' router and event handling.
-        ''' </summary>
-        Friend _IP As String
-        Private _PPP_IP As String
-        Friend _Connected As Boolean
-        ''' <summary>
-        ''' Stays 0 when the PPP address is empty or cannot be converted.
-        ''' </summary>
-        Friend PPP_IP_INT As Int32
-        Friend Parent As User
-
-
-        Friend Octets() As Byte
-        Friend IP_LONG As Long
-        Friend IP_HALF_LONG As Long
         Friend Property IP_HALF As String
         Friend Property IP_HALF2 As String
         Friend Property IsWhiteIP As Boolean
-        ''' <summary>
-        ''' The three lists hold each range address in three forms, added in the same order. Index i
-        ''' refers to the same address in all of them.
-        ''' </summary>
-        Friend AdditionalIPs As List(Of Int64)
-        Friend AdditionalIPs2 As List(Of String)
-        Friend AdditionalIPs3 As List(Of Int32)
 
         ''' <summary>
         ''' Writes an address history row and keeps the Billing.IPandPool entry for this object in
@@ -535,17 +511,6 @@ Partial Class Settings
             End Set
         End Property
 
-        Friend _IP_INT As Int32
-        Friend MAC_Upper As String
-        Friend _MAC As String
-        Friend MAC_INT As Int64
-        Friend ChangeMACmakeAction As Boolean
-
-        ''' <summary>
-        ''' Active PPP session IDs, one entry per router, matched by TikName against the connection
-        ''' GUID.
-        ''' </summary>
-        Friend PPPActiveID As List(Of IDsAndTiks4)
         Private Sub CheckServicesAddrLists(ByVal MT_Obj As MikroTikObjects, Optional ByVal Priority As Boolean = False)
             Try
                 With Parent

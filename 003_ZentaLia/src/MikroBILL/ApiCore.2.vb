@@ -478,21 +478,5 @@ Partial Module ApiCore
         Return """False"""
     End Function
 
-    Friend Function API_SetMonthTraffic(ByVal Params As String(), ByVal SE As ScriptEngine) As String
-        If IsNothing(Params) = False Then
-            If Params.Length > 0 Then
-                Dim usr As User = FindUSRindex2(Params(0).Trim(" "c).Trim(""""c), Nothing, False, -1, False)
-                If IsNothing(usr) = False And IsNumeric(Params(1).Trim(" "c).Trim(""""c).Replace(BadDecimalSeparator, GoodDecimalSeparator)) And IsNumeric(Params(2).Trim(" "c).Trim(""""c).Replace(BadDecimalSeparator, GoodDecimalSeparator)) Then
-                    Dim monthrx As Single = Params(1).Trim(" "c).Trim(""""c).Replace(BadDecimalSeparator, GoodDecimalSeparator)
-                    Dim monthtx As Single = Params(2).Trim(" "c).Trim(""""c).Replace(BadDecimalSeparator, GoodDecimalSeparator)
-                    SetUserTraffic(usr, -1, -1, monthrx, monthtx, -1, -1, InitiatorType.Script, SE.GUID, Nothing)
-                End If
-            Else
-                Return """False"""
-            End If
-        End If
-        Return """False"""
-    End Function
-
 End Module
 End Namespace

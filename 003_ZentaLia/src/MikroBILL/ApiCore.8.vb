@@ -574,31 +574,5 @@ DEF:
         Return OK
     End Function
 
-    ''' <summary>
-    ''' The first parameter names the service and the rest name subscribers. An unknown service
-    ''' returns False. Otherwise the result is True if at least one subscriber was found.
-    ''' </summary>
-    Function API_EnableService(Params() As String, SE As ScriptEngine) As Boolean
-        If Not IsNothing(Params) Then
-            If Params.Length > 0 Then
-                Dim tempInfo As CustomServiceInfo = FindIndexCore.FindServiceIndex(Params(0).Trim(" "c).Trim(""""c))
-                If Not IsNothing(tempInfo) Then
-                    Dim OK As Boolean
-                    For i = 1 To Params.Length - 1
-                        Dim tempuser As User = FindIndexCore.FindUSRindex2(Params(i).Trim(" "c).Trim(""""c), Nothing, False, -1, False)
-                        If Not IsNothing(tempuser) Then
-                            OK = True
-                            ProcessServiceEnable(tempInfo, tempuser, False, True, InitiatorType.Script, SE.GUID, False, 0, False, 0, Nothing)
-                        End If
-                    Next
-
-                    Return OK
-                End If
-            End If
-        End If
-
-        Return False
-    End Function
-
 End Module
 End Namespace

@@ -28,12 +28,12 @@ Partial Class FeeMonitor
                     If CurTurbo.PayTime = Settings.PayTimeInfo.PostFee Then
                         ' The charge is negative and falls on the next tariff fee date after now.
                         ' The string is seven characters drawn from the digits 0 to 9.
-                        Dim NewTurbBoPay As New User.BillingInfo.ScheduledPayingInfo(GetNextTariffFeeDateFromDate(Usr, Usr.Billing.Tarif, Now, False), -CurTurbo.TurboCost, Usr, GetRandomString(7, {0, 1, 2, 3, 4, 5, 6, 7, 8, 9}), User.BillingInfo.ScheduledPayingServiceInitializer.TurboFee, CurTurbo.GUID, 0, User.BillingInfo.ScheduledPayingServiceAction.Turbo, False, True, False, False, False)
+                        Dim NewTurbBoPay As New User.BillingInfo.ScheduledPayingInfo(GetNextTariffFeeDateFromDate(Usr, Usr.Billing.Tarif, Now), -CurTurbo.TurboCost, Usr, GetRandomString(7, {0, 1, 2, 3, 4, 5, 6, 7, 8, 9}), User.BillingInfo.ScheduledPayingServiceInitializer.TurboFee, CurTurbo.GUID, 0, User.BillingInfo.ScheduledPayingServiceAction.Turbo, False, True, False, False, False)
                         If IsNothing(VPNPay) Then
                             If Not IsNothing(NewTurbBoPay) Then
                                 ' PlannedPaySize is computed only after parameters are
                                 ' initialized; until then it keeps the constructor's value.
-                                If Core_Base.MyParams.Initialized Then NewTurbBoPay.PlannedPaySize = ProcessNewFee(NewTurbBoPay, DaysInLastMonthWithNegativeBallance2, DaysInLastMonthWithPositiveBallance2, 0, False, False, 0, True, False, 0, False, False, False, False, False)
+                                If Core_Base.MyParams.Initialized Then NewTurbBoPay.PlannedPaySize = ProcessNewFee(NewTurbBoPay, DaysInLastMonthWithNegativeBallance2, DaysInLastMonthWithPositiveBallance2, 0, False, False, 0, True, False, 0, False, False, False)
                                 Usr.Billing.ScheduledPaying.Add(NewTurbBoPay)
                                 VPNPay = NewTurbBoPay
                             End If
@@ -44,7 +44,7 @@ Partial Class FeeMonitor
                             If Not VPNPay.Changed Then
                                 VPNPay.PayDate = NewTurbBoPay.PayDate
                                 VPNPay.PaySize = NewTurbBoPay.PaySize
-                                If Core_Base.MyParams.Initialized Then VPNPay.PlannedPaySize = ProcessNewFee(VPNPay, DaysInLastMonthWithNegativeBallance2, DaysInLastMonthWithPositiveBallance2, 0, False, False, 0, True, False, 0, False, False, False, False, False)
+                                If Core_Base.MyParams.Initialized Then VPNPay.PlannedPaySize = ProcessNewFee(VPNPay, DaysInLastMonthWithNegativeBallance2, DaysInLastMonthWithPositiveBallance2, 0, False, False, 0, True, False, 0, False, False, False)
                             Else
                                 VPNPay.PlannedPaySize = VPNPay.PaySize
                             End If
@@ -100,7 +100,7 @@ Partial Class FeeMonitor
                         Dim NewPromisedPay As New User.BillingInfo.ScheduledPayingInfo(NewDate, -Usr.Billing.DelayedPayPrevSize, Usr, GetRandomString(7, {0, 1, 2, 3, 4, 5, 6, 7, 8, 9}), User.BillingInfo.ScheduledPayingServiceInitializer.PromisedPayment, CurPromisedPay.GUID, 0, User.BillingInfo.ScheduledPayingServiceAction.DelayedFee, False, False, False, False, False)
                         If IsNothing(PromisedPay) Then
                             If Not IsNothing(NewPromisedPay) Then
-                                If Core_Base.MyParams.Initialized Then NewPromisedPay.PlannedPaySize = ProcessNewFee(NewPromisedPay, DaysInLastMonthWithNegativeBallance2, DaysInLastMonthWithPositiveBallance2, 0, False, False, 0, True, False, 0, False, False, False, False, False)
+                                If Core_Base.MyParams.Initialized Then NewPromisedPay.PlannedPaySize = ProcessNewFee(NewPromisedPay, DaysInLastMonthWithNegativeBallance2, DaysInLastMonthWithPositiveBallance2, 0, False, False, 0, True, False, 0, False, False, False)
                                 Usr.Billing.ScheduledPaying.Add(NewPromisedPay)
                                 PromisedPay = NewPromisedPay
                             End If
@@ -129,7 +129,7 @@ Partial Class FeeMonitor
                                 Dim NewPromisedPayFEE As New User.BillingInfo.ScheduledPayingInfo(FastReturn_NoFeeDate, DelayedPayAbonPayment, Usr, GetRandomString(7, {0, 1, 2, 3, 4, 5, 6, 7, 8, 9}), User.BillingInfo.ScheduledPayingServiceInitializer.PromisedPaymentFee, CurPromisedPay.GUID, 0, User.BillingInfo.ScheduledPayingServiceAction.DelayedFee, False, False, False, False, False)
                                 If IsNothing(PromisedPayFEE) Then
                                     If Not IsNothing(NewPromisedPayFEE) Then
-                                        If Core_Base.MyParams.Initialized Then NewPromisedPayFEE.PlannedPaySize = ProcessNewFee(NewPromisedPayFEE, DaysInLastMonthWithNegativeBallance2, DaysInLastMonthWithPositiveBallance2, 0, False, False, 0, True, False, 0, False, False, False, False, False)
+                                        If Core_Base.MyParams.Initialized Then NewPromisedPayFEE.PlannedPaySize = ProcessNewFee(NewPromisedPayFEE, DaysInLastMonthWithNegativeBallance2, DaysInLastMonthWithPositiveBallance2, 0, False, False, 0, True, False, 0, False, False, False)
                                         Usr.Billing.ScheduledPaying.Add(NewPromisedPayFEE)
                                         PromisedPayFEE = NewPromisedPayFEE
                                     End If

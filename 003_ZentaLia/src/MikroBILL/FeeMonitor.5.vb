@@ -66,11 +66,11 @@ Partial Class FeeMonitor
                             FindScheduledPay.DstGUID = AddedPayInfo.DstGUID
                             FindScheduledPay.Part = AddedPayInfo.Part
                             ' Without MyParams.Initialized, PlannedPaySize keeps its old value.
-                            If MyParams.Initialized Then FindScheduledPay.PlannedPaySize = ProcessNewFee(FindScheduledPay, DaysInLastMonthWithNegativeBallance2, DaysInLastMonthWithPositiveBallance2, 0, False, False, 0, True, False, 0, False, False, False, False, False)
+                            If MyParams.Initialized Then FindScheduledPay.PlannedPaySize = ProcessNewFee(FindScheduledPay, DaysInLastMonthWithNegativeBallance2, DaysInLastMonthWithPositiveBallance2, 0, False, False, 0, True, False, 0, False, False, False)
                             FindScheduledPay.PrevGUID = AddedPayInfo.PrevGUID
                             Return FindScheduledPay
                         Else
-                            If MyParams.Initialized Then AddedPayInfo.PlannedPaySize = ProcessNewFee(AddedPayInfo, DaysInLastMonthWithNegativeBallance2, DaysInLastMonthWithPositiveBallance2, 0, False, False, 0, True, False, 0, False, False, False, False, False)
+                            If MyParams.Initialized Then AddedPayInfo.PlannedPaySize = ProcessNewFee(AddedPayInfo, DaysInLastMonthWithNegativeBallance2, DaysInLastMonthWithPositiveBallance2, 0, False, False, 0, True, False, 0, False, False, False)
                             Usr.Billing.ScheduledPaying.Add(AddedPayInfo)
                             Return AddedPayInfo
                         End If
@@ -79,7 +79,7 @@ Partial Class FeeMonitor
                         ' added, yet Nothing is returned for it.
                         If IsNothing(FindScheduledPay) Then
                             If Not IsNothing(AddedPayInfo) Then
-                                If MyParams.Initialized Then AddedPayInfo.PlannedPaySize = ProcessNewFee(AddedPayInfo, DaysInLastMonthWithNegativeBallance2, DaysInLastMonthWithPositiveBallance2, 0, False, False, 0, True, False, 0, False, False, False, False, False)
+                                If MyParams.Initialized Then AddedPayInfo.PlannedPaySize = ProcessNewFee(AddedPayInfo, DaysInLastMonthWithNegativeBallance2, DaysInLastMonthWithPositiveBallance2, 0, False, False, 0, True, False, 0, False, False, False)
                                 Usr.Billing.ScheduledPaying.Add(AddedPayInfo)
                             End If
                         End If
@@ -178,7 +178,7 @@ Partial Class FeeMonitor
         If ReturnRealPaySize Then
             ' Ignores AddOptions, always computes both entries, and leaves the schedule untouched.
             Return AddNextTariffSubscrFee(Usr, MyTariff, PersonalFeeDate, New AddSubscrFeeOptionsInfo() {AddSubscrFeeOptionsInfo.StandartFee, AddSubscrFeeOptionsInfo.PortFee}, False, DaysInLastMonthWithNegativeBallance2,
-                                           DaysInLastMonthWithPositiveBallance2, False)
+                                           DaysInLastMonthWithPositiveBallance2)
         Else
             Try
                 Dim Fee1Findscp As Boolean = False
@@ -229,7 +229,7 @@ Partial Class FeeMonitor
                     End If
                 End If
                 Dim AddedPayInfo As User.BillingInfo.ScheduledPayingInfo() = AddNextTariffSubscrFee(Usr, MyTariff, PersonalFeeDate, New AddSubscrFeeOptionsInfo() {AddSubscrFeeOptionsInfo.StandartFee, AddSubscrFeeOptionsInfo.PortFee},
-                                                                                                    False, DaysInLastMonthWithNegativeBallance2, DaysInLastMonthWithPositiveBallance2, FromEnter)
+                                                                                                    False, DaysInLastMonthWithNegativeBallance2, DaysInLastMonthWithPositiveBallance2)
                 If Not NoAdd Then
                     ' Only fees named in AddOptions are refreshed or added; the NoAdd branch below
                     ' ignores AddOptions.
@@ -247,11 +247,11 @@ Partial Class FeeMonitor
                                     FindScheduledPay(0).Changed = False
                                 End If
                             End If
-                            If MyParams.Initialized Then FindScheduledPay(0).PlannedPaySize = ProcessNewFee(FindScheduledPay(0), DaysInLastMonthWithNegativeBallance2, DaysInLastMonthWithPositiveBallance2, 0, False, False, 0, True, False, 0, False, NoLoop, False, False, False)
+                            If MyParams.Initialized Then FindScheduledPay(0).PlannedPaySize = ProcessNewFee(FindScheduledPay(0), DaysInLastMonthWithNegativeBallance2, DaysInLastMonthWithPositiveBallance2, 0, False, False, 0, True, False, 0, False, NoLoop, False)
                             FindScheduledPay(0).PrevGUID = AddedPayInfo(0).PrevGUID
                         Else
                             If Not IsNothing(AddedPayInfo(0)) Then
-                                If MyParams.Initialized Then AddedPayInfo(0).PlannedPaySize = ProcessNewFee(AddedPayInfo(0), DaysInLastMonthWithNegativeBallance2, DaysInLastMonthWithPositiveBallance2, 0, False, False, 0, True, False, 0, False, NoLoop, False, False, False)
+                                If MyParams.Initialized Then AddedPayInfo(0).PlannedPaySize = ProcessNewFee(AddedPayInfo(0), DaysInLastMonthWithNegativeBallance2, DaysInLastMonthWithPositiveBallance2, 0, False, False, 0, True, False, 0, False, NoLoop, False)
                                 Usr.Billing.ScheduledPaying.Add(AddedPayInfo(0))
                                 FindScheduledPay(0) = AddedPayInfo(0)
                             End If
@@ -269,11 +269,11 @@ Partial Class FeeMonitor
                                     FindScheduledPay(1).Changed = False
                                 End If
                             End If
-                            If MyParams.Initialized Then FindScheduledPay(1).PlannedPaySize = ProcessNewFee(FindScheduledPay(1), DaysInLastMonthWithNegativeBallance2, DaysInLastMonthWithPositiveBallance2, 0, False, False, 0, True, False, 0, False, NoLoop, False, False, False)
+                            If MyParams.Initialized Then FindScheduledPay(1).PlannedPaySize = ProcessNewFee(FindScheduledPay(1), DaysInLastMonthWithNegativeBallance2, DaysInLastMonthWithPositiveBallance2, 0, False, False, 0, True, False, 0, False, NoLoop, False)
                             FindScheduledPay(1).PrevGUID = AddedPayInfo(1).PrevGUID
                         Else
                             If Not IsNothing(AddedPayInfo(1)) Then
-                                If MyParams.Initialized Then AddedPayInfo(1).PlannedPaySize = ProcessNewFee(AddedPayInfo(1), DaysInLastMonthWithNegativeBallance2, DaysInLastMonthWithPositiveBallance2, 0, False, False, 0, True, False, 0, False, NoLoop, False, False, False)
+                                If MyParams.Initialized Then AddedPayInfo(1).PlannedPaySize = ProcessNewFee(AddedPayInfo(1), DaysInLastMonthWithNegativeBallance2, DaysInLastMonthWithPositiveBallance2, 0, False, False, 0, True, False, 0, False, NoLoop, False)
                                 Usr.Billing.ScheduledPaying.Add(AddedPayInfo(1))
                                 FindScheduledPay(1) = AddedPayInfo(1)
                             End If
@@ -284,13 +284,13 @@ Partial Class FeeMonitor
                     ' The returned slots hold only entries that were already there.
                     If IsNothing(FindScheduledPay(0)) Then
                         If Not IsNothing(AddedPayInfo(0)) Then
-                            If MyParams.Initialized Then AddedPayInfo(0).PlannedPaySize = ProcessNewFee(AddedPayInfo(0), DaysInLastMonthWithNegativeBallance2, DaysInLastMonthWithPositiveBallance2, 0, False, False, 0, True, False, 0, False, NoLoop, False, False, False)
+                            If MyParams.Initialized Then AddedPayInfo(0).PlannedPaySize = ProcessNewFee(AddedPayInfo(0), DaysInLastMonthWithNegativeBallance2, DaysInLastMonthWithPositiveBallance2, 0, False, False, 0, True, False, 0, False, NoLoop, False)
                             Usr.Billing.ScheduledPaying.Add(AddedPayInfo(0))
                         End If
                     End If
                     If IsNothing(FindScheduledPay(1)) Then
                         If Not IsNothing(AddedPayInfo(1)) Then
-                            If MyParams.Initialized Then AddedPayInfo(1).PlannedPaySize = ProcessNewFee(AddedPayInfo(1), DaysInLastMonthWithNegativeBallance2, DaysInLastMonthWithPositiveBallance2, 0, False, False, 0, True, False, 0, False, NoLoop, False, False, False)
+                            If MyParams.Initialized Then AddedPayInfo(1).PlannedPaySize = ProcessNewFee(AddedPayInfo(1), DaysInLastMonthWithNegativeBallance2, DaysInLastMonthWithPositiveBallance2, 0, False, False, 0, True, False, 0, False, NoLoop, False)
                             Usr.Billing.ScheduledPaying.Add(AddedPayInfo(1))
                         End If
                     End If
@@ -350,7 +350,7 @@ skipprepartpay:
 
                     Dim DaysWithPositiveBallance As Integer = 0
                     Dim PrevFeeDate As Date = GetPrevTariffFeeDateFromDate(Usr, MyTariff, CurScheduledPay.PayDate, False, False)
-                    Dim NextFeeDate As Date = GetNextTariffFeeDateFromDate(Usr, MyTariff, PrevFeeDate, False)
+                    Dim NextFeeDate As Date = GetNextTariffFeeDateFromDate(Usr, MyTariff, PrevFeeDate)
                     ' Converting TotalDays to Integer rounds to a whole number of days.
                     Dim DaysInPeriod As Integer = (NextFeeDate - PrevFeeDate).TotalDays
                     ' Remaining days are rounded up. With 10.2 days left in a 30-day period, 11/30

@@ -1,141 +1,5 @@
 Namespace ZentaLia
 Partial Class FeeMonitor
-
-    ''' <summary>
-    ''' Builds the ledger comment from the delayed-pay name and the optional scheduled comment in
-    ''' parentheses. An unknown GUID leaves the name empty.
-    ''' </summary>
-    Friend Function GetPromisedPaymentSQL(Usr As User, CurScheduledPay As User.BillingInfo.ScheduledPayingInfo, EscString As Boolean) As String
-        Try
-            Dim PromisedPaimentInfo As Settings.DelayedFeeInfo = FindIndexCore.FindDelayedPayFromGUID(CurScheduledPay.DstGUID)
-
-            Dim PromisedPaimentName As String = ""
-            If Not IsNothing(PromisedPaimentInfo) Then
-                PromisedPaimentName = PromisedPaimentInfo.Name
-                Core_Base.ProcessDelayedFeeActions(Usr, PromisedPaimentInfo)
-            End If
-
-            If EscString Then
-                ' On any error an empty string is returned, and the ledger row is then written
-                ' with an empty comment.
-                GetPromisedPaymentSQL = Core_Base.EscapeString(String.Format(Core_Base.Strings(922), PromisedPaimentName)) & If(CurScheduledPay.Comment.Trim.Length > 0, " (" & Core_Base.EscapeString(CurScheduledPay.Comment) & ")", "")
-            Else
-                GetPromisedPaymentSQL = String.Format(Core_Base.Strings(922), PromisedPaimentName) & If(CurScheduledPay.Comment.Trim.Length > 0, " (" & CurScheduledPay.Comment & ")", "")
-            End If
-        Catch ex As Exception
-            ErrorToLog(ex, "", False, False, False)
-            Return ""
-        End Try
-    End Function
-
-    Friend Sub WritePromisedPaymentSQL(Usr As User, CurScheduledPay As User.BillingInfo.ScheduledPayingInfo)
-        Try
-            Dim PayAmount As Single = CurScheduledPay.PaySize
-            ' This call also runs the delayed-fee actions, not only the text building. Any extra
-            ' call to GetPromisedPaymentSQL repeats those actions.
-            Dim Comment As String = GetPromisedPaymentSQL(Usr, CurScheduledPay, True)
-            ' Amounts are rounded to 2 places away from zero, and a comma decimal separator
-            ' becomes a dot for SQL. For example, 0.125 is written as "0.13".
-            Dim strPayAmount As String = Math.Round(CDec(PayAmount), 2, MidpointRounding.AwayFromZero).ToString.Replace(",", ".")
-
-            ' Comment is already escaped because EscString was True, so it is inserted as is.
-            ' Escaping it again would double the backslashes. Unlike the fee writers, this one
-            ' writes a row even when the amount is zero.
-            AddToSQLStack("INSERT INTO `moneys` (`user_name`,`moneytime`,`cash`,`cash_name`,`value1`,`actball`," _
-                 & "`client_login`,`actionid`,`actionsubid`,`corrected`,`basevalue`,`actionsubsubid`,`moneytype`) " _
-                 & "VALUES ('" & EscapeString(Usr.Autorize.MoneyAccountOrShortGUID) & "','" & DateToUNIXtime2(Now) & "', '" & strPayAmount & "','" & EscapeString(MyParams.CurrencyName) & "','" & Comment & "','" & Math.Round(CDec(Usr.Billing.Money), 2, MidpointRounding.AwayFromZero).ToString.Replace(",", ".") & "','" & EscapeString(Usr.Autorize.ShortGUID) & "',16, '" & Usr.Billing.Tarif.GUID & "', 0, '" & strPayAmount & "','',0);", True, "-1", Settings.PaymentTypeID.BusinessRU, Nothing, False)
-
-        Catch ex As Exception
-            ErrorToLog(ex, "", False, False, False)
-        End Try
-    End Sub
-
-    Friend Function GertPromisedPaymentFeeSQLComment(Usr As User, CurScheduledPay As User.BillingInfo.ScheduledPayingInfo, EscString As Boolean) As String
-        Try
-            Dim PromisedPaimentInfo As Settings.DelayedFeeInfo = FindIndexCore.FindDelayedPayFromGUID(CurScheduledPay.DstGUID)
-
-            Dim PromisedPaimentName As String = ""
-            If Not IsNothing(PromisedPaimentInfo) Then PromisedPaimentName = PromisedPaimentInfo.Name
-            If EscString Then
-                GertPromisedPaymentFeeSQLComment = EscapeString(String.Format(Core_Base.Strings(838), PromisedPaimentName)) & If(CurScheduledPay.Comment.Trim.Length > 0, " (" & EscapeString(CurScheduledPay.Comment) & ")", "")
-            Else
-                GertPromisedPaymentFeeSQLComment = String.Format(Core_Base.Strings(838), PromisedPaimentName) & If(CurScheduledPay.Comment.Trim.Length > 0, " (" & CurScheduledPay.Comment & ")", "")
-            End If
-        Catch ex As Exception
-            ErrorToLog(ex, "", False, False, False)
-            Return ""
-        End Try
-    End Function
-
-    Friend Sub WritePromisedPaymentFeeSQL(Usr As User, CurScheduledPay As User.BillingInfo.ScheduledPayingInfo)
-        Try
-            Dim PayAmount As Single = CurScheduledPay.PaySize
-            Dim Comment As String = GertPromisedPaymentFeeSQLComment(Usr, CurScheduledPay, True)
-            Dim strPayAmount As String = ""
-            ' A zero amount writes no ledger row.
-            If PayAmount = 0 Then Exit Sub
-            strPayAmount = Math.Round(CDec(PayAmount), 2, MidpointRounding.AwayFromZero).ToString.Replace(",", ".")
-
-            AddToSQLStack("INSERT INTO `moneys` (`user_name`,`moneytime`,`cash`,`cash_name`,`value1`,`actball`," _
-                 & "`client_login`,`actionid`,`actionsubid`,`corrected`,`basevalue`,`actionsubsubid`,`moneytype`) " _
-                 & "VALUES ('" & EscapeString(Usr.Autorize.MoneyAccountOrShortGUID) & "','" & DateToUNIXtime2(Now) & "', '" & strPayAmount & "','" & EscapeString(MyParams.CurrencyName) & "','" & Comment & "','" & Math.Round(CDec(Usr.Billing.Money), 2, MidpointRounding.AwayFromZero).ToString.Replace(",", ".") & "','" & EscapeString(Usr.Autorize.ShortGUID) & "',15, '" & Usr.Billing.Tarif.GUID & "', 0, '" & strPayAmount & "','',0);", True, "-1", Settings.PaymentTypeID.BusinessRU, Nothing, False)
-
-        Catch ex As Exception
-            ErrorToLog(ex, "", False, False, False)
-        End Try
-    End Sub
-
-    Friend Function GetReservSQLComment(Usr As User, CurScheduledPay As User.BillingInfo.ScheduledPayingInfo, EscString As Boolean) As String
-        Try
-            Dim PromisedPaimentInfo As Settings.ReservingInfo = FindIndexCore.FindReservationFromGUID(CurScheduledPay.DstGUID)
-
-            Dim PromisedPaimentName As String = ""
-            If Not IsNothing(PromisedPaimentInfo) Then PromisedPaimentName = PromisedPaimentInfo.Name
-            If EscString Then
-                GetReservSQLComment = EscapeString(String.Format(Core_Base.Strings(1255), PromisedPaimentName)) & If(CurScheduledPay.Comment.Trim.Length > 0, " (" & EscapeString(CurScheduledPay.Comment) & ")", "")
-            Else
-                GetReservSQLComment = String.Format(Core_Base.Strings(1255), PromisedPaimentName) & If(CurScheduledPay.Comment.Trim.Length > 0, " (" & CurScheduledPay.Comment & ")", "")
-            End If
-        Catch ex As Exception
-            ErrorToLog(ex, "", False, False, False)
-            Return ""
-        End Try
-    End Function
-
-    Friend Sub WriteReservFeeSQL(Usr As User, CurScheduledPay As User.BillingInfo.ScheduledPayingInfo)
-        Try
-            Dim PayAmount As Single = CurScheduledPay.PaySize
-            Dim Comment As String = GetReservSQLComment(Usr, CurScheduledPay, True)
-            Dim strPayAmount As String = ""
-            If PayAmount = 0 Then Exit Sub
-            strPayAmount = Math.Round(CDec(PayAmount), 2, MidpointRounding.AwayFromZero).ToString.Replace(",", ".")
-
-            AddToSQLStack("INSERT INTO `moneys` (`user_name`,`moneytime`,`cash`,`cash_name`,`value1`,`actball`," _
-                 & "`client_login`,`actionid`,`actionsubid`,`corrected`,`basevalue`,`actionsubsubid`,`moneytype`) " _
-                 & "VALUES ('" & EscapeString(Usr.Autorize.MoneyAccountOrShortGUID) & "','" & DateToUNIXtime2(Now) & "', '" & strPayAmount & "','" & EscapeString(MyParams.CurrencyName) & "','" & Comment & "','" & Math.Round(CDec(Usr.Billing.Money), 2, MidpointRounding.AwayFromZero).ToString.Replace(",", ".") & "','" & EscapeString(Usr.Autorize.ShortGUID) & "',18, '" & Usr.Billing.Tarif.GUID & "', 0, '" & strPayAmount & "','" & CStr(0) & "',0);", True, "-1", Settings.PaymentTypeID.BusinessRU, Nothing, False)
-
-        Catch ex As Exception
-            ErrorToLog(ex, "", False, False, False)
-        End Try
-    End Sub
-
-    Friend Function GetTurboSQLComment(Usr As User, CurScheduledPay As User.BillingInfo.ScheduledPayingInfo, EscString As Boolean) As String
-        Try
-            Dim PromisedPaimentInfo As Settings.TurboInfo = FindIndexCore.FindTurboFromGUID(CurScheduledPay.DstGUID)
-
-            Dim PromisedPaimentName As String = ""
-            If Not IsNothing(PromisedPaimentInfo) Then PromisedPaimentName = PromisedPaimentInfo.Name
-            If EscString Then
-                GetTurboSQLComment = EscapeString(String.Format(Core_Base.Strings(838), PromisedPaimentName)) & If(CurScheduledPay.Comment.Trim.Length > 0, " (" & EscapeString(CurScheduledPay.Comment) & ")", "")
-            Else
-                GetTurboSQLComment = String.Format(Core_Base.Strings(838), PromisedPaimentName) & If(CurScheduledPay.Comment.Trim.Length > 0, " (" & CurScheduledPay.Comment & ")", "")
-            End If
-        Catch ex As Exception
-            ErrorToLog(ex, "", False, False, False)
-            Return ""
-        End Try
-    End Function
-
     Friend Sub WriteTurboFeeSQL(Usr As User, CurScheduledPay As User.BillingInfo.ScheduledPayingInfo)
         Try
             Dim PayAmount As Single = CurScheduledPay.PaySize
@@ -303,7 +167,7 @@ Partial Class FeeMonitor
                 Or MyTariff.DayOrMonthCost = Settings.TarifInfo.TariffPaymentType.Everymonth _
                 Or MyTariff.DayOrMonthCost = Settings.TarifInfo.TariffPaymentType.FromCreationDate Then
                 ' Both dates are cut to midnight, so FullDaysCount is a whole number of days.
-                Dim NextFeeTime As Date = GetNextTariffFeeDateFromDate(Usr, MyTariff, Usr.Billing.FeeTime, False).Date
+                Dim NextFeeTime As Date = GetNextTariffFeeDateFromDate(Usr, MyTariff, Usr.Billing.FeeTime).Date
                 Dim PrevFeeTime As Date = GetPrevTariffFeeDateFromDate(Usr, MyTariff, NextFeeTime, False, False).Date
 
                 Dim FullDaysCount As Integer = (NextFeeTime - PrevFeeTime).TotalDays
@@ -354,8 +218,8 @@ Partial Class FeeMonitor
                     NewScheduledPayX2.PrevGUID = MyTariff.GUID
                     NewScheduledPayX.FixedSumm = True
                     NewScheduledPayX2.FixedSumm = True
-                    ProcessNewFee(NewScheduledPayX, DaysInLastMonthWithNegativeBallance2, DaysInLastMonthWithPositiveBallance2, 1, True, True, 0, False, False, 0, False, False, False, False, False)
-                    ProcessNewFee(NewScheduledPayX2, DaysInLastMonthWithNegativeBallance2, DaysInLastMonthWithPositiveBallance2, 2, True, True, 0, False, False, 0, False, False, False, False, False)
+                    ProcessNewFee(NewScheduledPayX, DaysInLastMonthWithNegativeBallance2, DaysInLastMonthWithPositiveBallance2, 1, True, True, 0, False, False, 0, False, False, False)
+                    ProcessNewFee(NewScheduledPayX2, DaysInLastMonthWithNegativeBallance2, DaysInLastMonthWithPositiveBallance2, 2, True, True, 0, False, False, 0, False, False, False)
                     ' Setting this flag makes the guard at the top exit on any later call, so one
                     ' tariff period yields at most one refund pair.
                     Usr.Billing.MinusOnPrevPay = True
@@ -365,6 +229,5 @@ Partial Class FeeMonitor
             ErrorToLog(ex, "", False, False, False)
         End Try
     End Sub
-
 End Class
 End Namespace

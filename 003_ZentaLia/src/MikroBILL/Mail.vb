@@ -146,7 +146,7 @@ Class Mail
             If Not IsNothing(User) Then
                 With User
                     Dim dtp As String = ProcessStopDate(User, Now)
-                    Dim pAy As Single = GetRecomededPayFromDate(User, BG_Fee.GetNextTariffFeeDateFromDate(User, User.Billing.Tarif, Now, False), True, True, False, False, False, False, False)
+                    Dim pAy As Single = GetRecomededPayFromDate(User, BG_Fee.GetNextTariffFeeDateFromDate(User, User.Billing.Tarif, Now), True, True, False, False, False, False, False)
                     ' INFORM1, INFORM2 and COMMENT1–4 have no # marks, so they are replaced
                     ' wherever that text appears in the template.
                     Text = Text.Replace("#USRLOGIN#", .Autorize.Login) _
@@ -161,7 +161,7 @@ Class Mail
                         .Replace("#NEXTCASH#", GetNextCash3(User)) _
                         .Replace("#PAYSIZE#", pAy.ToString) _
                         .Replace("#IP#", .Autorize.IP_MAC(0).IP) _
-                        .Replace("#NEXTFEE#", BG_Fee.GetNextTariffFeeDateFromDate(User, User.Billing.Tarif, Now, False)) _
+                        .Replace("#NEXTFEE#", BG_Fee.GetNextTariffFeeDateFromDate(User, User.Billing.Tarif, Now)) _
                         .Replace("#RECOMMENDED_PAY#", Math.Round(GetNextCash(User), 2, MidpointRounding.AwayFromZero)) _
                         .Replace("#RECOMMENDED_PAY#", Math.Round(GetNextCash(User), 2, MidpointRounding.AwayFromZero)) _
                         .Replace("#CLIENT#", .Autorize.Client) _

@@ -7,49 +7,6 @@ Imports Newtonsoft.Json
 
 Namespace ZentaLia
 Partial Friend Class SaveLoadCore
-    Friend OldTiksToTarifs As New List(Of String())
-    Friend OldTelnetConnections As New List(Of String())
-    Friend LastSaveCFGTime As DateTime = Now
-    Private NeedDecrypt As Boolean
-    Private Crp As New Crypto
-    Friend OldTiksGUIDs As New List(Of String())
-    Friend OldMastersGUIDs As New List(Of String())
-    Friend OldUsersMaster As New List(Of String)
-    Friend TarifsToChangeList As New List(Of String)
-    Friend OldGroupGuids As New List(Of String())
-    Friend TarifsForReserving As New List(Of Long)
-    Friend InfAlpha As Double = 1
-    Friend OldDenyToTiks As New List(Of String)
-    Friend Global_Conf As String = ""
-    Sub SaveCFG(Optional ForceUpd As Boolean = False, Optional ExitAfterSave As Boolean = False, Optional RestartAfterSave As Boolean = False, Optional StopServiceAfterExit As Boolean = False, Optional ExtFile As String = "")
-        Try
-            ' Saving to an external file skips the no-save flag and all exit handling.
-            If ExtFile.Length > 0 Then
-                Global_Conf = ExtFile
-            Else
-                ' Set before the no-save check so that shutdown does not trigger a second save.
-                If ExitAfterSave = True Then ExitInitialized = True  'запрет на сохранение при выходе
-                'если выставлен запрет на сохранение после выхода, то просто выходим немедленно
-                If ExitAfterSave = True And GLOBAL_NO_SAVE = True Then
-                    NO_SAVE_ON_THIS_EXIT = True
-                    StopMikroBILL(False)
-                End If
-                If GLOBAL_NO_SAVE = True Then Exit Sub
-            End If
-            LastSaveCFGTime = Now
-            WaitSaveCFG(ForceUpd, ExitAfterSave, RestartAfterSave, StopServiceAfterExit, ExtFile)
-        Catch ex As Exception
-            ErrorToLog(ex)
-        End Try
-    End Sub
-    Sub ReadTranslation(FRM)
-        Try
-            ' On failure the thread keeps its previous UI culture.
-            Thread.CurrentThread.CurrentUICulture = New CultureInfo(GetCurrLanguage())
-        Catch ex As Exception
-            ErrorToLog(ex)
-        End Try
-    End Sub
 
     Friend Sub ReadUpdateParams()
         Try

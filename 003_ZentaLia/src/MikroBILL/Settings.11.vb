@@ -145,7 +145,7 @@ Partial Class Settings
         <CodeAnalysis.SuppressMessage("Style", "IDE0032:Используйте автоматическое свойство", Justification:="<Ожидание>")>
         Friend Property Acc_index As Integer = 0
 
-        Public Sub New(IP_ As String, MAC_ As String, IP_INT_ As Integer, Comment_ As String, GUID_ As Long, _Parent As Settings.User)
+        Public Sub New(IP_ As String, MAC_ As String, IP_INT_ As Integer, Comment_ As String, GUID_ As Long, _Parent As User)
             Parent = _Parent
             Try
                 If IP_.EndsWith("/32") Then

@@ -169,22 +169,6 @@ Partial Class Settings
         Friend Depth As Integer = 0
         Friend _LanText As String = ""
 
-        Friend TrafCostCorrectionRxVal As Single = 1
-        Private _TrafCostCorrectionRx As Single = 100
-        Friend TrafCostCorrectionTxVal As Single = 1
-
-        Private _TrafCostCorrectionTx As Single = 100
-
-        Friend RxTrafCorrectionVal As Single = 1
-
-        Private _RxTrafCorrection As Single = 100
-        Friend TxTrafCorrectionVal As Single = 1
-
-        Private _TxTrafCorrection As Single = 100
-
-        'For TI
-        Private _GUID As Long = 0
-
         Friend CurDayTraffic As ULong = 0
         Friend CurMonthTraffic As ULong = 0
         Friend Traffic As ULong = 0

@@ -268,8 +268,6 @@ Partial Friend Class IP_MAC_Info
     Friend Property CurDayTrafficOut As Double
     Friend Property CurMonthTraffic As Double
     Friend Property CurMonthTrafficOut As Double
-    Friend PrevFlowTimeTx As Date
-    Friend FlowTrafficTx As Long
     Friend Property LastActiveTime As Date
         Get
             Return _LastActiveTime
@@ -325,7 +323,6 @@ Partial Friend Class IP_MAC_Info
         End Set
     End Property
     Friend PPP_IP_INT As Integer
-    Friend IP_HALF_LONG As Long
     Friend _IP_INT As Integer
     Friend Parent As User
 

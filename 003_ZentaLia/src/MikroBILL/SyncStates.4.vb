@@ -1,12 +1,6 @@
 Namespace ZentaLia
 Partial Friend Class SyncStates
     ''' <summary>
-    ''' Its Parent is passed when raw queue data is parsed, so it must be set before
-    ''' ManageQueueTypes runs with raw data present.
-    ''' </summary>
-    Friend Property Back_MT_Controller As MT_Controller
-
-    ''' <summary>
     ''' Returns Nothing for an unhandled enum value or when building the rule throws.
     ''' </summary>
     Public Function GetMangleForBallance(InterfaceName As String, GetMangleForBallanceInfo_ As GetMangleForBallanceInfo) As MangleInfo
@@ -468,6 +462,5 @@ Partial Friend Class SyncStates
         ProcessDelayed(DelayedStuff)
 
     End Sub
-
 End Class
 End Namespace

@@ -123,7 +123,7 @@ Partial Friend Class User
         ''' builds the simple-queue command strings and adds them to DelayedActions3. They are
         ''' applied later, not sent from here. Errors are logged and not rethrown.
         ''' </summary>
-        Private Sub CheckSpdLimID(ByVal MT_Obj As MikroTikObjects, ByRef DelayedCMD As Text.StringBuilder)
+        Private Sub CheckSpdLimID(ByVal MT_Obj As MikroTikObjects, ByRef DelayedCMD As System.Text.StringBuilder)
             Try
                 Dim MyConnection As Settings.Connection = MT_Obj.MyConnection
                 If IsNothing(MyConnection) = False Then
@@ -151,7 +151,7 @@ Partial Friend Class User
 
             Try
                 If UserIndex < 0 Then Exit Sub
-                Dim DelayedCMD As New Text.StringBuilder
+                Dim DelayedCMD As New System.Text.StringBuilder
                 For ii = MyParams.MTikObjects.Count - 1 To 0 Step -1
                     Dim MT_Obj = MyParams.MTikObjects(ii)
                     Dim MyConnection As Settings.Connection = MT_Obj.MyConnection

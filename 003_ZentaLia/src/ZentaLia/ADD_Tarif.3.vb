@@ -7,7 +7,7 @@ Partial Class ADD_Tarif
     Inherits System.Windows.Forms.Form
 
     Public LinkedGroups As List(Of String) = New List(Of String), LinkedCashiers As New List(Of Long), MyGroup As String = "", ParentTarifGUID As Long = 0, UseFakeLimits As Boolean = False
-    Public MyIPRanges As List(Of Settings.IPRange) = New List(Of Settings.IPRange)
+    Public MyIPRanges As List(Of IPRange) = New List(Of IPRange)
     ''' <summary>
     ''' Both dialogs are created once and reused, so values typed in them stay through closing and
     ''' reopening.

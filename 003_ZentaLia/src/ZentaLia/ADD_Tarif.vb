@@ -157,15 +157,9 @@ Friend Partial Class ADD_Tarif
     Dim _LinkedGroups As List(Of String)
 
     ''' <summary>
-    ''' Friend, so any code in the assembly can set this before or after the form is shown. It is
-    ''' Nothing until assigned, and List(Of Long) does not reject the same id appearing twice.
-    ''' </summary>
-    Friend LinkedCashiers As List(Of Long)
-    ''' <summary>
     ''' Starts as False until set.
     ''' </summary>
     Friend UseTimePay As Boolean
-    Friend MyGroup As String
 
     ''' <summary>
     ''' Private, so only this class can change it. As a Long it holds 0 until something assigns it.
@@ -178,16 +172,7 @@ Friend Partial Class ADD_Tarif
     ''' </summary>
     Public FakeTopRx As Long
     Public FakeTopTx As Long
-    Public UseFakeLimits As Boolean
-
-    Private DL As DayPrior
 
     Friend components_ As System.ComponentModel.IContainer
-
-    ''' <summary>
-    ''' Also the Windows Forms timer, so Tick runs on the UI thread like Timer1's. Declaring it
-    ''' after the plain fields does not change how its Handles bindings work.
-    ''' </summary>
-    Friend WithEvents Timer2 As System.Windows.Forms.Timer
 End Class
 End Namespace

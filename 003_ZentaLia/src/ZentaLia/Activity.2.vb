@@ -2,8 +2,6 @@ Namespace ZentaLia
 Partial Friend Class Activity
     Inherits System.Windows.Forms.Form
 
-    Public Property Usr() As List(Of String)
-
 #Region "Перемещение элементов"
 
     Private Sub ActivityList_DragEnter(sender As Object, e As System.Windows.Forms.DragEventArgs) Handles ActivityList.DragEnter

@@ -4,8 +4,6 @@ Namespace ZentaLia
 Partial Class Activity
     Inherits System.Windows.Forms.Form
 
-    Public Property Usr As List(Of String)
-
     Private Sub ToolStripButton11_Click(sender As Object, e As EventArgs) Handles ToolStripButton11.Click
         On Error Resume Next
         FastList.VirtualListSize = 0 'обязательно очищать список, т.к. если там неприлично много строк - лист не сможет перерисоваться

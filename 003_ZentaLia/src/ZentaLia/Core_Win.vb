@@ -116,7 +116,7 @@ Module Core_Win
     ''' Registry.GetValue returns DefValue when the value is missing but Nothing when the key is
     ''' missing, so callers can receive Nothing.
     ''' </summary>
-    Friend Function ReadBaseParam(ParamName As String, DefValue) As String
+    Friend Function ReadBaseParam(ParamName As String, DefValue As Object) As String
         Try
             Return CStr(My.Computer.Registry.GetValue("HKEY_LOCAL_MACHINE\SOFTWARE\EldaTor", ParamName, DefValue))
         Catch ex As Exception

@@ -8,8 +8,6 @@ Partial Public Class MoneyBilling
 
 #End Region
 
-    Friend Property ClientsList As List(Of User)
-
     Private Sub MoneyBilling_Shown(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Shown
         On Error Resume Next
         If AllClients.Checked = True Or ClientsList.Count > 1 Then

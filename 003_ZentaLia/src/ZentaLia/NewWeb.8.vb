@@ -4,7 +4,6 @@ Namespace ZentaLia
 
     Partial Friend Class NewWeb
 
-        Friend WorkparamsArray As Object(,)
         Public Sub MakeCashierString(ByVal GIND As Integer, ByRef SQL_O As List(Of Object), ByRef UI As List(Of Integer), ByRef SQL_A As List(Of String), Optional ByVal Forced As Boolean = False)
             Try
                 Dim mp As Settings.CashierInfo = MyParams.CashiersList(GIND)

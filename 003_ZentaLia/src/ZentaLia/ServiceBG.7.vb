@@ -14,8 +14,8 @@ Imports System.Web.Script.Serialization
 
 Namespace ZentaLia
 Partial Class ServiceBG
-    Public ConnectedTerminals As New List(Of ConnectedTerminalInfo) 'Список подключённых касс с программной частью
-    Public ConnectedPHPTerminals As New List(Of ConnectedPHPTerminalInfo)
+    Public ConnectedTerminals As List(Of ConnectedTerminalInfo) = ServiceBG_Core.ConnectedTerminals 'Список подключённых касс с программной частью
+    Public ConnectedPHPTerminals As List(Of ConnectedPHPTerminalInfo) = ServiceBG_Core.ConnectedPHPTerminals
 
     Dim My_Hash As String = ""
     Friend LastConnectionTime As DateTime = Now 'Время последнего подключения терминалов

@@ -16,7 +16,7 @@ Partial Class ServiceBG
 
     Friend DSTterminal As ConnectedTerminalInfo 'Current terminal
 
-    Private Const CH1 As Char = ControlChars.SOH
+    Private Const CH1 As Char = ChrW(1)
 
     <STAThread>
     Friend Sub GoConector()

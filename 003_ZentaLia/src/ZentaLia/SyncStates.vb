@@ -4,11 +4,6 @@ Imports System.ServiceModel
 Namespace ZentaLia
 Partial Class SyncStates
     ''' <summary>
-    ''' This must be set before ProcessQueueTree, because its Parent is passed to GetMTRI.
-    ''' </summary>
-    Friend Property Back_MT_Controller As MT_Controller
-
-    ''' <summary>
     ''' Brings one router's mangle rules, routing tables, queue types and queue trees in line with
     ''' the settings. Router commands run at once, except the cleanup removals when queue trees are
     ''' off, which are queued and sent at the end.

@@ -208,6 +208,10 @@ Upd208:
 				Case "2.0.9"
 Upd209:
 					UpdateFrom209(SQLobj)
+				Case "2.0.10"
+					UpdateFrom2010(SQLobj)
+				Case "2.0.11"
+					UpdateFrom2011(SQLobj)
 			End Select
 			If Not IsNothing(Parent) Then
 				' This is reached even when a step logged an error, because steps do not rethrow.

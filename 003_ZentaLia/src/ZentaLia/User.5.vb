@@ -8,7 +8,6 @@ Imports System.Text
 Imports System.ServiceProcess
 Imports System.Net.Mail
 Imports OpenPop
-Imports my = My.Resources.Resources
 Imports System.Runtime.InteropServices
 Imports Renci.SshNet.Channels
 Imports MySql.Data.MySqlClient

@@ -460,9 +460,6 @@ Namespace ZentaLia
 
             Friend _BlockedWithNoMoney As Boolean
 
-            Friend Property SyncMacAndIP As Boolean
-            Friend Property SyncMacAndIP_Adr As Integer
-
             Friend LastFeeSize As Single
             Friend LastFeeSize2 As Single
 

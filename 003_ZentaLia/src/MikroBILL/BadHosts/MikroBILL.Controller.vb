@@ -84,41 +84,6 @@ Namespace ZentaLia.BadHosts
     <System.CodeDom.Compiler.GeneratedCodeAttribute("System.ServiceModel", "4.0.0.0"), _
      System.Diagnostics.DebuggerStepThroughAttribute(), _
      System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced), _
-     System.Runtime.Serialization.DataContractAttribute([Namespace]:="")> _
-    Friend Class getLastDumpDateExResponseBody
-
-        <System.Runtime.Serialization.DataMemberAttribute(Order:=0)> _
-        Public lastDumpDate As Long
-
-        <System.Runtime.Serialization.DataMemberAttribute(Order:=1)> _
-        Public lastDumpDateUrgently As Long
-
-        <System.Runtime.Serialization.DataMemberAttribute(EmitDefaultValue:=False, Order:=2)> _
-        Public webServiceVersion As String
-
-        <System.Runtime.Serialization.DataMemberAttribute(EmitDefaultValue:=False, Order:=3)> _
-        Public dumpFormatVersion As String
-
-        <System.Runtime.Serialization.DataMemberAttribute(EmitDefaultValue:=False, Order:=4)> _
-        Public docVersion As String
-
-        Public Sub New()
-            MyBase.New()
-        End Sub
-
-        Public Sub New(ByVal lastDumpDate As Long, ByVal lastDumpDateUrgently As Long, ByVal webServiceVersion As String, ByVal dumpFormatVersion As String, ByVal docVersion As String)
-            MyBase.New()
-            Me.lastDumpDate = lastDumpDate
-            Me.lastDumpDateUrgently = lastDumpDateUrgently
-            Me.webServiceVersion = webServiceVersion
-            Me.dumpFormatVersion = dumpFormatVersion
-            Me.docVersion = docVersion
-        End Sub
-    End Class
-
-    <System.CodeDom.Compiler.GeneratedCodeAttribute("System.ServiceModel", "4.0.0.0"), _
-     System.Diagnostics.DebuggerStepThroughAttribute(), _
-     System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced), _
      MessageContractAttribute(IsWrapped:=False)> _
     Friend Class sendRequestRequest
 
