@@ -8,12 +8,13 @@ Public Class MikroBG_Data_Transfer
     Public Tclient As New TcpClient
     Public Tstream As NetworkStream
     Public myReadBuffer() As Byte
-    Friend Crp As MikroCrypto
+    Friend Crp As Crypto
     Public ErrStr As String = ""
     Public AcceptedMessages As Boolean = False
     Dim CA() As Byte
     Friend HahdShake As Boolean = False
-    Private Shared ReadOnly SecureRng As New Security.Cryptography.RNGCryptoServiceProvider
+    Const vbSoh As String = Chr(1)
+    Private Shared ReadOnly SecureRng As New System.Security.Cryptography.RNGCryptoServiceProvider
 
     Private Shared Function SecureNext(ByVal MaxValue As Integer) As Integer
         If MaxValue <= 0 Then Return 0
@@ -175,7 +176,7 @@ Public Class MikroBG_Data_Transfer
                                 CMDStr(15) = Int(CMDStr(15)) / 4
                                 Dim InvertCA() As Byte = {CA(5), CA(12), CA(6), CA(14), CA(4), CA(13), CA(15),
                                                           CA(1), CA(3), CA(11), CA(0), CA(10), CA(8), CA(2), CA(7), CA(9)}
-                                Crp = New MikroCrypto({CByte(CMDStr(8)), CByte(CMDStr(11)), CByte(CMDStr(12)), CByte(CMDStr(4)),
+                                Crp = New Crypto({CByte(CMDStr(8)), CByte(CMDStr(11)), CByte(CMDStr(12)), CByte(CMDStr(4)),
                                                        CByte(CMDStr(1)), CByte(CMDStr(15)), CByte(CMDStr(10)), CByte(CMDStr(9)),
                                                        CByte(CMDStr(3)), CByte(CMDStr(2)), CByte(CMDStr(14)), CByte(CMDStr(6)),
                                                        CByte(CMDStr(16)), CByte(CMDStr(7)), CByte(CMDStr(13)), CByte(CMDStr(5))},
@@ -286,12 +287,12 @@ Public Class MikroBG_Data_Transfer
 
                                         If PPPFounded Then GoTo ConnectBook
 
-                                        Dim identity As Security.Principal.WindowsIdentity
-                                        Dim principal As Security.Principal.WindowsPrincipal
+                                        Dim identity As System.Security.Principal.WindowsIdentity
+                                        Dim principal As System.Security.Principal.WindowsPrincipal
                                         Dim isAdmin As Boolean
-                                        identity = Security.Principal.WindowsIdentity.GetCurrent()
-                                        principal = New Security.Principal.WindowsPrincipal(identity)
-                                        isAdmin = principal.IsInRole(Security.Principal.WindowsBuiltInRole.Administrator)
+                                        identity = System.Security.Principal.WindowsIdentity.GetCurrent()
+                                        principal = New System.Security.Principal.WindowsPrincipal(identity)
+                                        isAdmin = principal.IsInRole(System.Security.Principal.WindowsBuiltInRole.Administrator)
                                         If Not isAdmin Then
 RestBook:
                                             Dim info As New ProcessStartInfo()

@@ -104,6 +104,7 @@ Public Class MikroConfigForm
         SrvLogin = Login.Text
         SrvPass = PassText.Text
         OnTray = OnTrayCheck.Checked
+        FRMsTopMost = OnTopCheck.Checked
         Me.DialogResult = Windows.Forms.DialogResult.OK
         Me.Close()
     End Sub

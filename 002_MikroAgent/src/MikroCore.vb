@@ -27,7 +27,7 @@ Module MikroCore
     Friend ReadIP As Boolean = False
     Friend ReadedIP As String = ""
 
-    Friend Crp As New MikroCrypto
+    Friend Crp As New Crypto
     Friend Write_Logs As Boolean = False
 
 
@@ -77,6 +77,25 @@ Module MikroCore
 
     Private _NoConnectAgain As Boolean = False
 
+    ''' <summary>
+    ''' Start: /DIAGNOSE (the elevated restart asked by ChangeToDHCP) repairs the network first. The server
+    ''' search listener and the network thread (started by the main form when shown) are set up, then the
+    ''' main form runs.
+    ''' </summary>
+    <STAThread()>
+    Public Sub Main()
+        If Command.ToUpper.Contains("/DIAGNOSE") Then ChangeToDHCP()
+
+        Dim Reader As New MikroUDP_Receiver
+        Dim UDP_Listener As New Threading.Thread(AddressOf Reader.Listen)
+        UDP_Listener.IsBackground = True
+        UDP_Listener.Start()
+
+        Mform.Agent_Connector = New Threading.Thread(AddressOf Agent.go)
+        Mform.Agent_Connector.IsBackground = True
+        Application.Run(Mform)
+    End Sub
+
 
 
     ''' <summary>
@@ -101,7 +120,7 @@ Module MikroCore
                 SrvIP = ListCFG(0)
                 SrvLogin = ListCFG(1)
 
-                Dim Crp2 = New MikroCrypto
+                Dim Crp2 = New Crypto
                 Dim tmpPassDecrypted As String = ""
                 ' The password is stored Base64-encoded and encrypted. If decryption reports an
                 ' error, or gives nothing for a non-empty field, the stored text is used as the
@@ -139,7 +158,7 @@ Module MikroCore
 
     Public Sub SaveCFG()
         Try
-            Dim Mcrp = New MikroCrypto
+            Dim Mcrp = New Crypto
             ' Only the password is encoded, so Base64 keeps "||" out of it. The IP, login, entry
             ' name and path go in raw and must not contain "||", or the fields shift on the next
             ' read. Field 6 is always "1", so a saved config never sets NeedChanegeIP.

@@ -143,7 +143,7 @@ Public Class MikroMainForm
     End Function
 
 
-    Private Sub MainForm_LostFocus(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub MainForm_LostFocus(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.LostFocus
         On Error Resume Next
         ConfigBTN.BorderStyle = BorderStyle.None
         ConnectBTN.BorderStyle = BorderStyle.None
@@ -462,9 +462,9 @@ AppAc:
 
     End Sub
     Dim NoConnecTimer As Integer
-    Private USlimFont As Font
-    Private SlimFont As Font
-    Private FatFont As Font
+    Private USlimFont As Font = New Font("Microsoft Sans Serif", 6.75!, FontStyle.Bold, GraphicsUnit.Point, CType(204, Byte))
+    Private SlimFont As Font = New Font("Microsoft Sans Serif", 8.25!, FontStyle.Bold, GraphicsUnit.Point, CType(204, Byte))
+    Private FatFont As Font = New Font("Microsoft Sans Serif", 9.75!, FontStyle.Bold, GraphicsUnit.Point, CType(204, Byte))
     Private Sub BallanceVal_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles BallanceVal.TextChanged
 
     End Sub
