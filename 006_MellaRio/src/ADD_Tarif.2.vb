@@ -1,13 +1,6 @@
 Partial Class ADD_Tarif
     Inherits System.Windows.Forms.Form
 
-    Friend Property BackLink As ListView
-
-    Friend Property GroupOnBallance As Boolean
-    Friend Property LinkedGroups As List(Of String)
-    Friend Property LinkedCashiers As List(Of Int64)
-    Friend Property MyGroup As String
-
     Public Sub FillLinkedTarifs()
         Try
             ' Clearing first lets repeated calls avoid duplicate items.

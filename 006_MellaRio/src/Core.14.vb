@@ -106,7 +106,6 @@ Partial Module Core
 
 #Region "Constants"
 
-	Private Const WM_ERASEBKGND As Integer = 20
 
 #End Region
 

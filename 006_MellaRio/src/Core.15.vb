@@ -11,10 +11,6 @@ Imports Newtonsoft.Json
 
 Partial Module Core
 
-#Region "Vars"
-    Friend Const User_Credit As Integer = &H41
-
-#End Region
 
 #Region "FillClientsBox"
 

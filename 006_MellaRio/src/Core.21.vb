@@ -11,8 +11,6 @@ Imports System.Drawing.Drawing2D
 
 Partial Module Core
     Friend Property CancelMain2 As Boolean
-    Friend Property Strings As List(Of String)
-    Friend Property MyCashier As Settings.CashierInfo
     ''' <summary>
     ''' Builds the payment providers to offer, in a fixed order: built-in ones, then TV ones, then
     ''' loaded plugins. An optional ID filter is applied last.

@@ -9,7 +9,6 @@ Imports Newtonsoft.Json.Linq
 
 Partial Module Core
 
-    Friend Property Strings As List(Of String)
 
 
     Friend Sub AddUsr_ClearForm(ByVal sender As AddUsr, ByVal U As User)

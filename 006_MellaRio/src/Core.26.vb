@@ -14,8 +14,6 @@ Imports System.Security.Cryptography
 
 Partial Module Core
 
-    Friend Property MyCashier As Settings.CashierInfo
-    Friend Property Strings As List(Of String)
 
     ''' <summary>
     ''' Fills the current field according to the field type stored in SetFieldDate.Tag. Errors are

@@ -3,7 +3,6 @@ Imports System.Text
 Imports ZedGraph
 
 Partial Module Core
-    Friend Property Strings As List(Of String)
 
     Friend Sub FillGraphBar(ZG As ZedGraphControl, ArrList() As Decimal, Col As Color, Cap As String, Dev As Integer, Lables2() As String, ByVal BackLink As Object, Title As String)
         Try
@@ -243,8 +242,6 @@ LogOnly:
             Return _LastCP
         End Get
     End Property
-
-    Private Const WM_ERASEBKGND As Int32 = 20
 
     Friend Sub ScroolStripMenu(MenuObj As ContextMenuStrip, e As System.Windows.Forms.MouseEventArgs)
         Try

@@ -4,7 +4,6 @@ Imports System.Windows.Forms.VisualStyles.VisualStyleElement
 Imports MikroTikService
 
 Partial Module Core
-    Friend Property Strings As List(Of String)
 
     ''' <summary>
     ''' Opens the AddTik dialog for the first selected router in MF.TiksList. On OK it writes every

@@ -289,7 +289,10 @@ Partial Module Core
     Friend Const IDC_UP As UInteger = 32516
     Friend Const IDC_WAIT As UInteger = 32514
 
-    Friend StartParams As Char
+    ''' <summary>
+    ''' Separator of a message's fields; the handlers rejoin payloads split on it.
+    ''' </summary>
+    Friend StartParams As Char = ChrW(1)
     Friend EndLine As Char
     Friend NextKeyOffset As Integer
 

@@ -4,7 +4,7 @@ Imports Ionic.Zip
 Imports ZedGraph
 Imports MessagingToolkit.QRCode.Codec
 
-Partial Public Class MainForm
+Partial Friend Class MainForm
     Inherits Form
 
 End Class

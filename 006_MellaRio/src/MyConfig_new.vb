@@ -4,6 +4,13 @@ Partial Public Class MyConfig_new
     Inherits System.Windows.Forms.Form
 
     ''' <summary>
+    ''' The part of the settings the window opens on.
+    ''' </summary>
+    Friend Enum WhatAutoOpenInfo
+        FirstTab
+    End Enum
+
+    ''' <summary>
     ''' Every parameter handler follows the same steps: make a request number, queue a command for
     ''' the service, then open the matching dialog modally.
     ''' </summary>

@@ -1,3 +1,4 @@
+<Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()>
 Partial Class SMSConfig
     Inherits System.Windows.Forms.Form
 

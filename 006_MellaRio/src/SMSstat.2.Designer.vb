@@ -44,4 +44,24 @@ Partial Class SMSstat
     Friend WithEvents ЗаВсёВремяToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents ToolStripSeparator2 As System.Windows.Forms.ToolStripSeparator
     Friend WithEvents MyProgress As System.Windows.Forms.ToolStripLabel
+    Private components As System.ComponentModel.IContainer
+    Friend WithEvents ToolStripMenuItem3 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents ПополнитьБалансToolStripMenuItem1 As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents РедактироватьКлиентаToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ПерейтиКАбонентамToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStripButton7 As System.Windows.Forms.ToolStripButton
+    Friend WithEvents ToolStripSeparator11 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents TabPage4 As System.Windows.Forms.TabPage
+    Friend WithEvents TgList As System.Windows.Forms.ListView
+    Friend WithEvents ColumnHeader13 As System.Windows.Forms.ColumnHeader
+    Friend WithEvents ColumnHeader15 As System.Windows.Forms.ColumnHeader
+    Friend WithEvents ColumnHeader16 As System.Windows.Forms.ColumnHeader
+    Friend WithEvents ColumnHeader21 As System.Windows.Forms.ColumnHeader
+    Friend WithEvents TabPage5 As System.Windows.Forms.TabPage
+    Friend WithEvents PushsList As System.Windows.Forms.ListView
+    Friend WithEvents ColumnHeader17 As System.Windows.Forms.ColumnHeader
+    Friend WithEvents ColumnHeader18 As System.Windows.Forms.ColumnHeader
+    Friend WithEvents ColumnHeader19 As System.Windows.Forms.ColumnHeader
+    Friend WithEvents ColumnHeader20 As System.Windows.Forms.ColumnHeader
+    Friend WithEvents MainPanel As System.Windows.Forms.Panel
 End Class

@@ -215,7 +215,7 @@ Partial Class SaveLoadCore2
                     ' The time-billing data starts from empty arrays plus the stored ToStat text
                     ' split on "/\". TimeBill then receives those arrays before the entry is
                     ' stored.
-                    Dim TimeTarifInfo As New TimeBillingInfo(New Single(-1, -1) {}, New Single(-1, -1) {}, New Single(-1, -1) {}, Strings.Split(ToStat, "/\"), New Boolean(-1, -1) {})
+                    Dim TimeTarifInfo As New TimeBillingInfo(New Single(-1, -1) {}, New Single(-1, -1) {}, New Single(-1, -1) {}, Microsoft.VisualBasic.Strings.Split(ToStat, "/\"), New Boolean(-1, -1) {})
                     TimeBill(TimeTarifInfo.TimeBillingData, TimeTarifInfo.TopRx24h, TimeTarifInfo.TopTx24h, TimeTarifInfo.Priority24h, TimeTarifInfo.Comment24h, TimeTarifInfo.Useds, TimeTarifInfo.Access, False, False)
                     ' An entry with an empty interface name is parsed but not added.
                     If ifName.Length > 0 Then InterfaceBallance.Add(New InterfaceBallanceInfo(ifName, TopRx, TopTx, TimeTarifID, ReadFrom, ReadTo, TimeTarifInfo, IsDynamic, BlockTariff, BTName, BTPriority))

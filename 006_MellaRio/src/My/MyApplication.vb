@@ -9,6 +9,13 @@ Namespace My
         ''' domain.
         ''' </summary>
         Private WithEvents Domain As AppDomain = AppDomain.CurrentDomain
+
+        ''' <summary>
+        ''' Fills the message table before the first window is created.
+        ''' </summary>
+        Private Sub MyApplication_Startup(sender As Object, e As ApplicationServices.StartupEventArgs) Handles Me.Startup
+            InitStrings()
+        End Sub
         ''' <summary>
         ''' Runs only after normal probing fails. e.Name is the full display name, so each test is a
         ''' substring match and the first match wins.

@@ -1,0 +1,317 @@
+Imports System.Runtime.InteropServices
+Imports System.Security.Cryptography
+Imports System.Text
+
+Partial Module Core
+
+#Region "Types"
+    ''' <summary>
+    ''' A payment provider offered by the console: a built-in one (GetPayPlugins) or one the server
+    ''' lists in PLUGINS_LIST.
+    ''' </summary>
+    Friend Class Plugin
+        Friend Enum PluginTypes
+            PayPlugin
+        End Enum
+        Friend Name As String
+        Friend ID As Integer
+        Friend PluginIcon As Image
+        Friend Comment As String
+        Friend PHP_Command As String
+        Friend PluginType As PluginTypes
+        Friend Enabled As Boolean
+        Friend Sub New(Name As String, ID As Integer, PluginIcon As Image, Comment As String, PHP_Command As String, PluginType As PluginTypes, Enabled As Boolean)
+            Me.Name = Name
+            Me.ID = ID
+            Me.PluginIcon = PluginIcon
+            Me.Comment = Comment
+            Me.PHP_Command = PHP_Command
+            Me.PluginType = PluginType
+            Me.Enabled = Enabled
+        End Sub
+    End Class
+
+    ''' <summary>
+    ''' One traffic-flow record as SQL.ReadSQLFlow2 returns it.
+    ''' </summary>
+    Friend Class FlowStruct2
+    End Class
+
+    ''' <summary>
+    ''' A background job of GRPForm.
+    ''' </summary>
+    Friend Class GRP_BG_info
+    End Class
+
+    ''' <summary>
+    ''' The client-list filter: GUIDs of the ticked tariffs, groups, money accounts and services,
+    ''' indices of the ticked connections (routers) and the ticked conditions.
+    ''' </summary>
+    Friend Class FilterInfo
+        Friend Tarifs As New List(Of Long)
+        Friend Groups As New List(Of Long)
+        Friend GroupsAcc As New List(Of Long)
+        Friend Services As New List(Of Long)
+        Friend Connections As New List(Of Integer)
+        Friend Archive As Boolean
+        Friend Reserved As Boolean
+        Friend Stopped As Boolean
+        Friend Masters As Boolean
+        Friend LastUsers As Boolean
+        Friend WithPersonalFee As Boolean
+        Friend WithPersonalCredit As Boolean
+        Friend WithTurbo As Boolean
+        Friend WithDelauedFee As Boolean
+        Friend WithDelauedFeeAuto As Boolean
+        Friend WithPersSpeedLimit As Boolean
+    End Class
+
+    ''' <summary>
+    ''' Type of a client's extra field. Values 0 to 10 are those of the API library's
+    ''' API.FieldTypeInfo (004_TalraRen/src/API.24.vb); Master and Speed are the console's own.
+    ''' </summary>
+    Friend Enum FieldTypeInfo
+        Unknown = -1
+        TextValue = 0
+        NumValue = 1
+        DateValue = 2
+        FlagValue = 3
+        ListValue = 4
+        GPS_Coords = 5
+        IP_Address = 6
+        MAC_Address = 7
+        File = 8
+        Stock = 9
+        Traffic = 10
+        Master = 11
+        Speed = 12
+    End Enum
+
+    ''' <summary>
+    ''' Who did a logged action; the values are the actionslog2.initiator_type codes ActionsLog
+    ''' reads. NoLog is never written.
+    ''' </summary>
+    Friend Enum InitiatorType
+        NoLog = -1
+        Client = 0
+        Cashier = 1
+        Script = 2
+        Auto = 3
+        CashierAPI = 4
+        Card = 5
+    End Enum
+
+    ''' <summary>
+    ''' What a logged action did: the actionslog2.action code, passed through as it comes.
+    ''' </summary>
+    Friend Enum InitiatorAction As Byte
+        Unknown = 0
+    End Enum
+
+    <StructLayout(LayoutKind.Sequential)>
+    Friend Structure POINTAPI
+        Friend x As Integer
+        Friend y As Integer
+    End Structure
+
+    ''' <summary>
+    ''' The Win32 LVITEM structure of LVM_GETITEM/LVM_SETITEM.
+    ''' </summary>
+    <StructLayout(LayoutKind.Sequential, CharSet:=CharSet.Ansi)>
+    Friend Structure LVITEM
+        Friend mask As Integer
+        Friend iItem As Integer
+        Friend iSubItem As Integer
+        Friend state As Integer
+        Friend stateMask As Integer
+        Friend pszText As String
+        Friend cchTextMax As Integer
+        Friend iImage As Integer
+        Friend lParam As IntPtr
+        Friend iIndent As Integer
+    End Structure
+#End Region
+
+#Region "Protocol"
+    ''' <summary>
+    ''' Separator of a command's fields.
+    ''' </summary>
+    Friend Const cComandDelimiter As Char = ChrW(1)
+    ''' <summary>
+    ''' End of one command; ServiceConnector ends each message with it anyway.
+    ''' </summary>
+    Friend Const cLineEndDelimiter As Char = ChrW(0)
+#End Region
+
+#Region "Helpers"
+    Private Const StringsCount As Integer = 2000
+
+    ''' <summary>
+    ''' Fills the message table. Its texts are not part of this program, so every entry is a
+    ''' placeholder that names its index, e.g. Strings(1280) = "Strings(1280)".
+    ''' </summary>
+    Friend Sub InitStrings()
+        Dim S As New List(Of String)(StringsCount)
+        For i As Integer = 0 To StringsCount - 1
+            S.Add("Strings(" & i & ")")
+        Next
+        Strings = S
+    End Sub
+
+    ''' <summary>
+    ''' A string of Length characters, each drawn at random from Chars (numbers or strings).
+    ''' </summary>
+    Friend Function GetRandomString(Length As Integer, ParamArray Chars() As Object) As String
+        Dim SB As New StringBuilder(Length)
+        Dim Buf(3) As Byte
+        Using Rng As RandomNumberGenerator = RandomNumberGenerator.Create()
+            For i = 1 To Length
+                Rng.GetBytes(Buf)
+                SB.Append(CStr(Chars(CInt(BitConverter.ToUInt32(Buf, 0) Mod CUInt(Chars.Length)))))
+            Next
+        End Using
+        Return SB.ToString
+    End Function
+
+    ''' <summary>
+    ''' Shows Msg with the buttons of Style and returns True for OK or Yes. With Counter above 0
+    ''' the box closes by itself after Counter seconds with DefAction; -1 waits for the user.
+    ''' </summary>
+    Friend Function GetYesOrNo(Msg As String, Optional Caption As String = "", Optional Style As MsgBoxStyle = MsgBoxStyle.YesNo, Optional Counter As Integer = -1, Optional ShowInTaskbar As Boolean = False, Optional DefAction As DialogResult = DialogResult.OK) As Boolean
+        Using F As New Form With {.Text = If(Caption.Length > 0, Caption, Application.ProductName), .FormBorderStyle = FormBorderStyle.FixedDialog,
+                                  .StartPosition = FormStartPosition.CenterScreen, .MinimizeBox = False, .MaximizeBox = False,
+                                  .ShowInTaskbar = ShowInTaskbar, .AutoSize = True, .AutoSizeMode = AutoSizeMode.GrowAndShrink}
+            Dim L As New Label With {.Text = Msg, .AutoSize = True, .MaximumSize = New Size(480, 0), .Dock = DockStyle.Top, .Padding = New Padding(12)}
+            Dim P As New FlowLayoutPanel With {.FlowDirection = FlowDirection.RightToLeft, .AutoSize = True, .Dock = DockStyle.Bottom, .Padding = New Padding(6)}
+            Dim Results As DialogResult()
+            Select Case Style And 7
+                Case MsgBoxStyle.OkCancel : Results = {DialogResult.Cancel, DialogResult.OK}
+                Case MsgBoxStyle.YesNo : Results = {DialogResult.No, DialogResult.Yes}
+                Case MsgBoxStyle.YesNoCancel : Results = {DialogResult.Cancel, DialogResult.No, DialogResult.Yes}
+                Case MsgBoxStyle.RetryCancel : Results = {DialogResult.Cancel, DialogResult.Retry}
+                Case MsgBoxStyle.AbortRetryIgnore : Results = {DialogResult.Ignore, DialogResult.Retry, DialogResult.Abort}
+                Case Else : Results = {DialogResult.OK}
+            End Select
+            For Each R In Results
+                Dim B As New Button With {.Text = R.ToString, .DialogResult = R}
+                P.Controls.Add(B)
+                If R = DialogResult.Cancel Or R = DialogResult.No Then F.CancelButton = B
+                If R = DialogResult.OK Or R = DialogResult.Yes Then F.AcceptButton = B
+            Next
+            F.Controls.Add(P)
+            F.Controls.Add(L)
+            Dim T As New Timer
+            If Counter > 0 Then
+                T.Interval = Counter * 1000
+                AddHandler T.Tick, Sub()
+                                       T.Stop()
+                                       F.DialogResult = DefAction
+                                   End Sub
+                T.Start()
+            End If
+            Dim Res = F.ShowDialog()
+            T.Dispose()
+            Return Res = DialogResult.OK Or Res = DialogResult.Yes
+        End Using
+    End Function
+
+    ''' <summary>
+    ''' A sum for display: thousands grouped, two decimals; with TrimZeros a whole number loses
+    ''' its ",00".
+    ''' </summary>
+    Friend Function ProcessMoneyString(Value As Decimal, Optional TrimZeros As Boolean = False) As String
+        If TrimZeros AndAlso Value = Decimal.Truncate(Value) Then Return Value.ToString("#,0")
+        Return Value.ToString("#,0.00")
+    End Function
+
+    ''' <summary>
+    ''' A sum for export: no grouping, so a spreadsheet reads it as a number.
+    ''' </summary>
+    Friend Function ProcessMoneyString2(Value As Decimal) As String
+        Return Value.ToString("0.00")
+    End Function
+
+    Private ReadOnly TranslitTable As String() = {"a", "b", "v", "g", "d", "e", "zh", "z", "i", "y", "k", "l", "m", "n", "o", "p", "r", "s", "t", "u", "f", "kh", "ts", "ch", "sh", "shch", "", "y", "", "e", "yu", "ya"}
+
+    ''' <summary>
+    ''' Writes Cyrillic letters in Latin ones (e.g. "Щука" gives "Shchuka"); other characters stay.
+    ''' </summary>
+    Friend Function Translit(Source As String) As String
+        If IsNothing(Source) Then Return ""
+        Dim SB As New StringBuilder(Source.Length * 2)
+        For Each C As Char In Source
+            Dim Lower = Char.ToLowerInvariant(C)
+            Dim L As String = Nothing
+            If Lower >= "а"c And Lower <= "я"c Then
+                L = TranslitTable(AscW(Lower) - AscW("а"c))
+            ElseIf Lower = "ё"c Then
+                L = "yo"
+            End If
+            If IsNothing(L) Then
+                SB.Append(C)
+            ElseIf L.Length > 0 And Char.IsUpper(C) Then
+                SB.Append(Char.ToUpperInvariant(L(0))).Append(L.Substring(1))
+            Else
+                SB.Append(L)
+            End If
+        Next
+        Return SB.ToString
+    End Function
+
+    ''' <summary>
+    ''' Base64 of the text's bytes as GetByteArrayFromString gives them.
+    ''' </summary>
+    Friend Function GenerateBASE64_2(SourceText As String) As String
+        Return Convert.ToBase64String(GetByteArrayFromString(SourceText))
+    End Function
+
+    ''' <summary>
+    ''' Base64 of the MD5 of the text's UTF-16 bytes: the login and password hashes the agent
+    ''' sends (002_MikroAgent's GenerateMD5 computes the same).
+    ''' </summary>
+    Friend Function GenerateMD5(SourceText As String) As String
+        Using H As MD5 = MD5.Create()
+            Return Convert.ToBase64String(H.ComputeHash(Encoding.Unicode.GetBytes(SourceText)))
+        End Using
+    End Function
+
+    ''' <summary>
+    ''' The MD5 of the text's UTF-8 bytes as lower-case hex, as a web page's md5() writes it.
+    ''' </summary>
+    Friend Function GenerateMD5_UTF8(SourceText As String) As String
+        Using H As MD5 = MD5.Create()
+            Return GetHEXstringFromByteArray(H.ComputeHash(Encoding.UTF8.GetBytes(SourceText))).ToLowerInvariant
+        End Using
+    End Function
+
+    ''' <summary>
+    ''' A MAC address (hex pairs split by ":", "-" or ".", or none) as a number; 0 when it is no
+    ''' MAC address.
+    ''' </summary>
+    Friend Function MACtoLong(MAC As String) As Long
+        Dim Hex = MAC.Replace(":", "").Replace("-", "").Replace(".", "").Trim
+        Dim Res As Long
+        If Hex.Length <> 12 OrElse Not Long.TryParse(Hex, Globalization.NumberStyles.HexNumber, Nothing, Res) Then Return 0
+        Return Res
+    End Function
+
+    ''' <summary>
+    ''' Turns on the control's protected DoubleBuffered, so large lists redraw without flicker.
+    ''' </summary>
+    Friend Sub EnableDoubleBuffer(Ctrl As Control)
+        GetType(Control).GetProperty("DoubleBuffered", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).SetValue(Ctrl, True, Nothing)
+    End Sub
+
+    ''' <summary>
+    ''' Two upper-case hex digits per byte.
+    ''' </summary>
+    Friend Function GetHEXstringFromByteArray(Bytes As Byte()) As String
+        Dim SB As New StringBuilder(Bytes.Length * 2)
+        For Each B In Bytes
+            SB.Append(B.ToString("X2"))
+        Next
+        Return SB.ToString
+    End Function
+#End Region
+
+End Module
