@@ -1,0 +1,152 @@
+Imports System.IO
+Imports System.Net
+Imports System.Net.Sockets
+Imports System.Text
+Imports System.Threading
+Imports Xunit
+Imports ZentaLia
+
+''' <summary>
+''' The server's command dispatch (ServiceBG.ProcessCommand / ProcessCommand2 and Waiter_BG) as a
+''' terminal drives it, and the licence device engine.
+''' </summary>
+<Collection("Core state")>
+Public Class DispatcherTests
+
+    Private Const CH1 As Char = ChrW(1)
+
+    Private Shared Sub InitParams()
+        If IsNothing(Core.MyParams) Then Core.MyParams = New Settings
+        With Core.MyParams
+            If IsNothing(.CashiersList) Then .CashiersList = New List(Of Settings.CashierInfo)
+            If IsNothing(.Activation) Then .Activation = New Activation
+        End With
+    End Sub
+
+    ''' <summary>
+    ''' A terminal that has logged on as cashier GUID, with no socket: what is sent to it stays in
+    ''' its CMD_Stack.
+    ''' </summary>
+    Private Shared Function LoggedOnTerminal(GUID As Long, ConnectionType As Settings.ConnectedTerminalInfo.ConnectionTypeInfo) As Settings.ConnectedTerminalInfo
+        InitParams()
+        SyncLock Core.MyParams.CashiersList
+            If Not Core.MyParams.CashiersList.Exists(Function(C) C.GUID = GUID) Then
+                Core.MyParams.CashiersList.Add(New Settings.CashierInfo("cashier" & GUID, "pass", "", New List(Of String), "", GUID, "", "", New List(Of ULong), New List(Of ULong), 0, 0, Nothing))
+            End If
+        End SyncLock
+        Return New Settings.ConnectedTerminalInfo(Nothing, GUID) With {.HandShake = True, .GoodLogin = True, .ParentCashierGUID = GUID, .ConnectionType = ConnectionType}
+    End Function
+
+    Private Shared Function Queued(T As Settings.ConnectedTerminalInfo) As List(Of String)
+        SyncLock T.CMD_Stack
+            Return T.CMD_Stack.Where(Function(C) Not IsNothing(C) AndAlso Not IsNothing(C.CMD)).Select(Function(C) C.CMD).ToList
+        End SyncLock
+    End Function
+
+    Private Shared Function WaitQueued(T As Settings.ConnectedTerminalInfo, Start As String, Seconds As Integer) As Boolean
+        Dim Till = Now.AddSeconds(Seconds)
+        Do
+            If Queued(T).Exists(Function(C) C.StartsWith(Start)) Then Return True
+            Thread.Sleep(20)
+        Loop While Now < Till
+        Return False
+    End Function
+
+    ''' <summary>
+    ''' Reads one plain message (up to its Chr(0)) from the socket, waiting at most 5 seconds.
+    ''' </summary>
+    Private Shared Function ReadMessage(Client As TcpClient) As String
+        Client.ReceiveTimeout = 5000
+        Dim NS = Client.GetStream
+        Dim Bytes As New List(Of Byte)
+        Do
+            Dim B = NS.ReadByte()
+            If B <= 0 Then Exit Do
+            Bytes.Add(CByte(B))
+        Loop
+        Return Encoding.GetEncoding(1251).GetString(Bytes.ToArray)
+    End Function
+
+    <Fact>
+    Public Sub ConsoleHandshakeAndEncryptedLogonReachTheirHandlers()
+        InitParams()
+        Dim L As New TcpListener(IPAddress.Loopback, 0)
+        L.Start()
+        Using Client As New TcpClient
+            Client.Connect(IPAddress.Loopback, CType(L.LocalEndpoint, IPEndPoint).Port)
+            Using ServerSide = L.AcceptTcpClient()
+                L.Stop()
+                Dim T As New Settings.ConnectedTerminalInfo(ServerSide, 11)
+                Dim SBG As New ServiceBG
+
+                ' The hello carries the sixteen bytes of the IV; bytes 5, 8 and 15 go multiplied
+                ' by 2, 3 and 4.
+                Dim C(15) As Byte
+                For i = 0 To 15
+                    C(i) = CByte((i * 7 + 3) Mod 60)
+                Next
+                Dim Hello As New StringBuilder("HELLO" & CH1)
+                For i = 0 To 15
+                    Hello.Append(CInt(C(i)) * If(i = 5, 2, If(i = 8, 3, If(i = 15, 4, 1))) & CH1)
+                Next
+                SBG.ProcessCommand(T, {Hello.ToString, ""})
+                Assert.True(T.HandShake)
+
+                ' ACCEPT: the server's sixteen key bytes (2, 6 and 11 multiplied by 2, 3 and 4)
+                ' and its version encrypted with the new key.
+                Dim Parts = ReadMessage(Client).Split(CH1)
+                Assert.Equal("ACCEPT", Parts(0))
+                Dim S(15) As Byte
+                For i = 0 To 15
+                    S(i) = CByte(CInt(Parts(i + 1)) \ If(i = 2, 2, If(i = 6, 3, If(i = 11, 4, 1))))
+                Next
+                Dim Crp As New Crypto({S(7), S(4), S(11), S(3), S(0), S(14), S(9), S(8), S(2), S(1), S(13), S(5), S(15), S(6), S(12), S(10)},
+                                      {C(5), C(12), C(6), C(8), C(4), C(13), C(15), C(1), C(3), C(11), C(0), C(10), C(14), C(2), C(7), C(9)})
+                Dim Ver = Crp.DecryptBinary(New MemoryStream(Convert.FromBase64String(Parts(17))))
+                Assert.StartsWith("MY_VER" & CH1 & "1869", Ver)
+
+                ' LOGON of an unknown cashier, encrypted as a console sends it, is refused.
+                SBG.ProcessCommand(T, {Convert.ToBase64String(Crp.EncryptBinary4("LOGON" & CH1 & "nobody" & CH1 & "x")), ""})
+                Assert.Contains("BAD_LOGIN" & CH1 & "-1", Queued(T))
+                Assert.False(T.GoodLogin)
+            End Using
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub VerbsGoToWaiterThreadsOrAreRefused()
+        Dim SBG As New ServiceBG
+
+        ' A verb with only a Waiter_ handler runs on a Waiter_BG thread: GET_CORE_FILE without a
+        ' console package answers CORE_FILE with empty fields.
+        Dim T = LoggedOnTerminal(901, Settings.ConnectedTerminalInfo.ConnectionTypeInfo.MikroREMOTE)
+        SBG.ProcessCommand2({"GET_CORE_FILE", "5"}, T)
+        Assert.True(WaitQueued(T, "CORE_FILE", 10))
+
+        ' An API client gets WAITER_BAD with its tag for a verb nothing handles.
+        Dim A = LoggedOnTerminal(902, Settings.ConnectedTerminalInfo.ConnectionTypeInfo.API_Engine)
+        SBG.ProcessCommand2({"NO_SUCH_VERB", "42"}, A)
+        Assert.Contains("WAITER_BAD" & CH1 & "42" & CH1 & "Unknown command: NO_SUCH_VERB", Queued(A))
+
+        ' Before the logon only LOGON and PING are taken.
+        Dim N = LoggedOnTerminal(903, Settings.ConnectedTerminalInfo.ConnectionTypeInfo.API_Engine)
+        N.GoodLogin = False
+        SBG.ProcessCommand2({"GET_CORE_FILE", "7"}, N)
+        SBG.ProcessCommand2({"NO_SUCH_VERB", "8"}, N)
+        Assert.False(WaitQueued(N, "", 1))
+    End Sub
+
+    <Fact>
+    Public Sub DeviceCheckWithoutLicenceLeavesTheInstallUnlicensed()
+        InitParams()
+        Dim P As New Settings With {.Activation = New Activation}
+        P.Activation.NoProblem = True
+        P.Activation.USR_LIM = 1000
+        Dim D As New DevInfo_New With {.RemoteParams = P}
+        D.GetAllHDDs(True)
+        Assert.True(D.LicenseChecked)
+        Assert.False(P.Activation.NoProblem)
+        Assert.True(P.Activation.USR_LIM <= 20)
+    End Sub
+
+End Class
