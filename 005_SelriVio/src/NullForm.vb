@@ -197,7 +197,7 @@ con1:
                     End If
 
                     Try
-                        Dim HE_test = System.Net.Dns.GetHostEntry("validate.vendor.example")
+                        Dim HE_test = System.Net.Dns.GetHostEntry(New Uri(My.Settings.LicenseServer).Host)
                     Catch ex As Exception
                     End Try
 
@@ -208,7 +208,7 @@ con1:
                             If MB_LIC.Count > 0 Then
                                 Dim clnt = New MyWebClient
                                 For Each KeyStr As String In MB_LIC
-                                    Dim url As String = "https://validate.vendor.example/check_lic.php?id=" & KeyStr.Replace("+", "%2B") & "&filedate=" & DateToUNIXtime(MyParams.Magic_Date)
+                                    Dim url As String = My.Settings.LicenseServer & "check_lic.php?id=" & KeyStr.Replace("+", "%2B") & "&filedate=" & DateToUNIXtime(MyParams.Magic_Date)
                                     Dim lpacket = clnt.DownloadMyString(url, 15000)
                                     If lpacket = "1" Then
                                         GotLic = True

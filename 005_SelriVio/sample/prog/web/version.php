@@ -1,0 +1,2 @@
+<?php
+$kassa_ver_int = 1767225600;
