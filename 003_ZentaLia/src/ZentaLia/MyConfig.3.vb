@@ -154,28 +154,28 @@ Partial Class MyConfig
         ' With On Error Resume Next, a failing assignment is skipped and the remaining settings
         ' are still copied.
         On Error Resume Next
-        If EldaTor_Controlled.ShowDialog = Windows.Forms.DialogResult.OK Then
-            MyParams.BillParams.CreateNATrules = EldaTor_Controlled.NATCheck.Checked
-            MyParams.NoSendOthersLimitsDown = EldaTor_Controlled.OtherQueues.Checked
-            MyParams.UseSimpleQueues = EldaTor_Controlled.UseSimpleQueues.Checked
-            MyParams.ProcessPPP = EldaTor_Controlled.ProcessPPP.Checked
-            MyParams.OthrerNAT = EldaTor_Controlled.OthreNAT.Checked
-            MyParams.SimpleQueuesWithOnlyConnectedUsers = EldaTor_Controlled.SimpleQueueOnline.Checked
+        If MikroBILL_Controlled.ShowDialog = Windows.Forms.DialogResult.OK Then
+            MyParams.BillParams.CreateNATrules = MikroBILL_Controlled.NATCheck.Checked
+            MyParams.NoSendOthersLimitsDown = MikroBILL_Controlled.OtherQueues.Checked
+            MyParams.UseSimpleQueues = MikroBILL_Controlled.UseSimpleQueues.Checked
+            MyParams.ProcessPPP = MikroBILL_Controlled.ProcessPPP.Checked
+            MyParams.OthrerNAT = MikroBILL_Controlled.OthreNAT.Checked
+            MyParams.SimpleQueuesWithOnlyConnectedUsers = MikroBILL_Controlled.SimpleQueueOnline.Checked
             ' Inverted: a checked FirewallCheck means the other firewall is not used.
-            MyParams.UseOthersFirewall = Not EldaTor_Controlled.FirewallCheck.Checked
-            MyParams.ReadIPFromDHCP = EldaTor_Controlled.ReadDHCP.Checked
-            MyParams.ReadARPFromList = EldaTor_Controlled.ReadARPLiIst.Checked
+            MyParams.UseOthersFirewall = Not MikroBILL_Controlled.FirewallCheck.Checked
+            MyParams.ReadIPFromDHCP = MikroBILL_Controlled.ReadDHCP.Checked
+            MyParams.ReadARPFromList = MikroBILL_Controlled.ReadARPLiIst.Checked
         End If
     End Sub
 
     Private Sub Button10_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button10.Click
         On Error Resume Next
-        If EldaTor_InterfaceConfig.ShowDialog = Windows.Forms.DialogResult.OK Then
-            MyParams.HidePasswords = EldaTor_InterfaceConfig.HidePassCheck.Checked
-            MyParams.HideStart = EldaTor_InterfaceConfig.HideStartCheck.Checked
-            MyParams.ShowDayTraffic = EldaTor_InterfaceConfig.ShowDayTraffic.Checked
-            MyParams.ShowMonthTraffic = EldaTor_InterfaceConfig.ShowMonthTraffic.Checked
-            MyParams.ShowAllTraffic = EldaTor_InterfaceConfig.ShowAllTraffic.Checked
+        If MikroBILL_InterfaceConfig.ShowDialog = Windows.Forms.DialogResult.OK Then
+            MyParams.HidePasswords = MikroBILL_InterfaceConfig.HidePassCheck.Checked
+            MyParams.HideStart = MikroBILL_InterfaceConfig.HideStartCheck.Checked
+            MyParams.ShowDayTraffic = MikroBILL_InterfaceConfig.ShowDayTraffic.Checked
+            MyParams.ShowMonthTraffic = MikroBILL_InterfaceConfig.ShowMonthTraffic.Checked
+            MyParams.ShowAllTraffic = MikroBILL_InterfaceConfig.ShowAllTraffic.Checked
             ' Fallback chain for the traffic sort column when its column is hidden: day (0) moves
             ' to month (1), and month (1) moves to all (2). The order matters. With day and month
             ' both hidden, 0 becomes 1 and then 2. If all three are hidden, the column stays at 2.
@@ -192,9 +192,9 @@ Partial Class MyConfig
                     MyParams.TrafSortColumn = 0
                 End If
             End If
-            MyParams.SpeedInCap = EldaTor_InterfaceConfig.SpeedInCap.Checked
-            MyParams.ShowOutTraffic = EldaTor_InterfaceConfig.InOutTraf.Checked
-            MyParams.ShowTicketsAlert = EldaTor_InterfaceConfig.ShowTicketsAlert.Checked
+            MyParams.SpeedInCap = MikroBILL_InterfaceConfig.SpeedInCap.Checked
+            MyParams.ShowOutTraffic = MikroBILL_InterfaceConfig.InOutTraf.Checked
+            MyParams.ShowTicketsAlert = MikroBILL_InterfaceConfig.ShowTicketsAlert.Checked
 
         End If
     End Sub
@@ -241,7 +241,7 @@ Partial Class MyConfig
 
     Private Sub Button13_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button13.Click
         On Error Resume Next
-        Dim f As New EldaTor_UsersConfig
+        Dim f As New MikroBILL_UsersConfig
         f.ShowDialog()
         f.Dispose()
         f = Nothing
@@ -537,14 +537,14 @@ FoundSVC:
     End Sub
 
     Private Sub AgentParams_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles AgentParams.Click
-        Dim f As New EldaTor_AgentParams
+        Dim f As New MikroBILL_AgentParams
         f.ShowDialog()
         f.Dispose()
         f = Nothing
     End Sub
 
     Private Sub Button21_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button21.Click
-        Dim f As New EldaTor_OtherParams
+        Dim f As New MikroBILL_OtherParams
         f.ShowDialog()
         f.Dispose()
         f = Nothing

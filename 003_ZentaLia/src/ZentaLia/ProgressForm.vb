@@ -47,7 +47,7 @@ Friend Class ProgressForm
             ' With NoCopyFiles the form stays hidden and no upload is started.
             Visible = Not NoCopyFiles
             If Not NoCopyFiles Then
-                Dim PF As New Core_Base.ProgressForm2
+                Dim PF As New ProgressForm2
                 PF.FTP_Login = FTP_Login
                 PF.FTP_Pass = FTP_Pass
                 PF.SFTP_Path = SFTP_Path
