@@ -120,7 +120,7 @@ Public Class HTML_BG_Saver
 
         objWordApp.Quit()
         objwordApp = Nothing
-        Core.WaitALittle(1)
+        Core_Win.WaitALittle(1)
 
 
         ' UTF-8 without a byte order mark. The charset swap below must match this, because the

@@ -438,7 +438,7 @@ Partial Friend Class Activity
                                                      End Function)
             Case "INT"
                 Array.Sort(Of Core.SortStruct)(Arr2, Function(x, y)
-                                                         Return Comparer(Of Decimal).Default.Compare(x.val_int, y.val_int)
+                                                         Return Comparer(Of Long).Default.Compare(x.val_int3, y.val_int3)
                                                      End Function)
             Case "DAT"
                 Array.Sort(Of Core.SortStruct)(Arr2, Function(x, y)

@@ -273,7 +273,7 @@ Module Core_Win
             Dim Params = MyParams.FTPLogin & "||" & MyParams.FTPPass
             Params = " /FTP_LOGIN=""" & GenerateBASE64_2(CC.Encrypt(Params)) & """"
             CC = Nothing
-            WriteActionLog(ZentaLia.InitiatorAction.UpdateEldaTor, ZentaLia.InitiatorType.Cashier, InitiatorGUID)
+            WriteActionLog(InitiatorAction.UpdateEldaTor, InitiatorType.Cashier, InitiatorGUID)
             ' Fields joined by "||": server, login, password, an empty fourth field, UseFTPconfig,
             ' LooserCode.
             WriteBaseParam("CFG", MyParams.FTPSRV & "||" & MyParams.FTPLogin & "||" & MyParams.FTPPass & "||||" & MyParams.UseFTPconfig & "||" & MyParams.LooserCode)
@@ -912,7 +912,7 @@ ReSyncSRV_LoopRestart:
                                         MyParams.TIConnectionInfo.GroupsToSync.Add(TIUSR.Group)
                                         If TIUSR.Group.Length > 0 Then
                                             Dim NewTarif = New Settings.TarifInfo(TIUSR.Group, 0, 0, Settings.TarifInfo.TariffPaymentType.Everyday, False, 0, False)
-                                            WriteActionLog(ZentaLia.InitiatorAction.TariffAdd, ZentaLia.InitiatorType.Auto, 0, NewTarif.GUID,, NewTarif.Name)
+                                            WriteActionLog(InitiatorAction.TariffAdd, InitiatorType.Auto, 0, NewTarif.GUID,, NewTarif.Name)
                                             MyParams.Tarifs.Add(NewTarif)
                                             TRF = FindTarifIndex(TIUSR.Group)
                                             GrpIND1 = FindTISyncGroupIndex(TIUSR.Group)
@@ -1066,7 +1066,7 @@ ReSyncSRV_LoopRestart:
                                         If USRlimit < MyParams.Activation.USR_LIM Then
                                             NewUSR.Billing.LastProcessSubscriptionFee = Now()
                                             NewUSR.Billing.RemovedDate = Date.MaxValue
-                                            WriteActionLog(ZentaLia.InitiatorAction.ClientAdded, ZentaLia.InitiatorType.Auto, 9, NewUSR.Autorize.ShortGUID, Client:=NewUSR.Autorize.Client)
+                                            WriteActionLog(InitiatorAction.ClientAdded, InitiatorType.Auto, 9, NewUSR.Autorize.ShortGUID, Client:=NewUSR.Autorize.Client)
                                             UsersArray.Add(NewUSR)
                                             InitUser(NewUSR)
                                             RefreshWorkparams(NewUSR.Billing.Tarif, NewUSR.Billing.Group)

@@ -85,7 +85,7 @@ Namespace ZentaLia
                 TcpStream.Flush()
 
 
-                Core.WaitALittle(1)
+                Core_Win.WaitALittle(1)
 
             Catch ex As Exception
 

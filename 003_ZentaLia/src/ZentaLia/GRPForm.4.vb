@@ -565,9 +565,9 @@ Partial Friend Class GRPForm
             Dim NDENY As Settings.DenyListInfo = CreateDeny(DenF)
             Core.MyParams.DenyList.Add(NDENY)
             DenyList.VirtualListSize = Core.MyParams.DenyList.Count
-            ' NeeedToResend_Denys is set only when SVCc exists.
-            If IsNothing(Core.SVCc) = False Then
-                Core.SVCc.NeeedToResend_Denys = True
+            ' NeedToResend_Denys is set only when SVCc exists.
+            If IsNothing(ServiceBG_Core.SVCc) = False Then
+                NeedToResend_Denys = True
 
             End If
 

@@ -268,7 +268,7 @@ Partial Class SaveLoadCore3
 
             Return xmls_temp
         Catch ex As Exception
-            ZentaLia.Core_Base.ErrorToLog(ex, "", False, False, False)
+            Core_Base.ErrorToLog(ex, "", False, False, False)
         End Try
 
         Return ""

@@ -772,7 +772,7 @@ NextIFF_FR:
 
                     If SomeChanged Then
                         ' A change raises the resend flag only when SVCc is set.
-                        If Not IsNothing(Core_Base.SVCc) Then Core_Base.NeedToResend_MikroTiks = True
+                        If Not IsNothing(ServiceBG_Core.SVCc) Then Core_Base.NeedToResend_MikroTiks = True
                     End If
                 Catch ex As Exception
                     Core_Base.ErrorToLog(ex, "", True, False, False)

@@ -1,0 +1,251 @@
+Imports System.Globalization
+Imports System.Net
+Imports System.Net.NetworkInformation
+Imports System.Net.Sockets
+Imports System.Text
+
+' Small conversions and checks of the server: router time strings, MAC addresses, SMS hours,
+' dates of the web cabinet and this host's network.
+Partial Module Core
+
+    ''' <summary>
+    ''' Seconds of a RouterOS time string such as "1w2d3h4m5s" or "00:01:30"; 0 when it is
+    ''' empty or unreadable.
+    ''' </summary>
+    Friend Function ParseMikroTikTimeString(S As String) As Long
+        Try
+            If String.IsNullOrEmpty(S) Then Return 0
+            S = S.Trim
+            If S.Contains(":") Then
+                Dim TS As TimeSpan
+                If TimeSpan.TryParse(S, CultureInfo.InvariantCulture, TS) Then Return CLng(TS.TotalSeconds)
+                Return 0
+            End If
+            Dim Total As Long = 0, Num As Long = 0, HasNum As Boolean = False
+            For Each C As Char In S
+                If Char.IsDigit(C) Then
+                    Num = Num * 10 + AscW(C) - AscW("0"c)
+                    HasNum = True
+                Else
+                    Select Case C
+                        Case "w"c : Total += Num * 604800
+                        Case "d"c : Total += Num * 86400
+                        Case "h"c : Total += Num * 3600
+                        Case "m"c : Total += Num * 60
+                        Case "s"c : Total += Num
+                    End Select
+                    Num = 0
+                    HasNum = False
+                End If
+            Next
+            ' A bare number counts as seconds.
+            If HasNum Then Total += Num
+            Return Total
+        Catch ex As Exception
+            ErrorToLog(ex, "", True, False, False)
+        End Try
+        Return 0
+    End Function
+
+    ''' <summary>
+    ''' The MAC address ("00:0C:29:AB:CD:EF", "-" or no separators) as a number; 0 when it is
+    ''' unreadable.
+    ''' </summary>
+    Friend Function MACtoLong(MAC As String) As Long
+        Try
+            If String.IsNullOrEmpty(MAC) Then Return 0
+            Dim Hex As String = MAC.Replace(":", "").Replace("-", "").Replace(".", "").Trim
+            If Hex.Length <> 12 Then Return 0
+            Dim R As Long
+            If Long.TryParse(Hex, NumberStyles.HexNumber, CultureInfo.InvariantCulture, R) Then Return R
+        Catch ex As Exception
+            ErrorToLog(ex, "", True, False, False)
+        End Try
+        Return 0
+    End Function
+
+    ''' <summary>
+    ''' True when SMS may be sent at that time: from SendStartHour up to SendStopHour of the SMS
+    ''' settings (a range past midnight is allowed).
+    ''' </summary>
+    Friend Function IsSMStime(T As Date) As Boolean
+        Dim StartH As Integer = MyParams.SMSInformer.SendStartHour
+        Dim StopH As Integer = MyParams.SMSInformer.SendStopHour
+        If StartH = StopH Then Return True
+        If StartH < StopH Then Return T.Hour >= StartH And T.Hour < StopH
+        Return T.Hour >= StartH Or T.Hour < StopH
+    End Function
+
+    ''' <summary>
+    ''' How often Part occurs in Text from StartIndex on; Positions, when given, gets each place.
+    ''' </summary>
+    Friend Function GetNumOf(Text As String, Part As String, StartIndex As Integer, Positions As List(Of Integer)) As Integer
+        If String.IsNullOrEmpty(Text) Or String.IsNullOrEmpty(Part) Then Return 0
+        Dim N As Integer = 0
+        Dim P As Integer = Text.IndexOf(Part, Math.Max(StartIndex, 0), StringComparison.Ordinal)
+        While P >= 0
+            N += 1
+            If Not IsNothing(Positions) Then Positions.Add(P)
+            P = Text.IndexOf(Part, P + Part.Length, StringComparison.Ordinal)
+        End While
+        Return N
+    End Function
+
+    ''' <summary>
+    ''' Base64 of the bytes.
+    ''' </summary>
+    Friend Function GenerateBASE64_FromBytearray(Bytes As Byte()) As String
+        Return Convert.ToBase64String(Bytes)
+    End Function
+
+    ''' <summary>
+    ''' A Unix time for the unsigned int columns of the web tables: 0 to 4294967295.
+    ''' </summary>
+    Friend Function CheckCorrerctUNIXTIME(Value As Long) As Long
+        If Value < 0 Then Return 0
+        If Value > UInteger.MaxValue Then Return UInteger.MaxValue
+        Return Value
+    End Function
+
+    ''' <summary>
+    ''' Reads a date the web cabinet sends ("yyyy-MM-dd", with or without a time, or a Unix
+    ''' time) into Result; False leaves Result as it was.
+    ''' </summary>
+    Friend Function GetDateFromWEBformat(Value As String, ByRef Result As Date) As Boolean
+        Try
+            If String.IsNullOrEmpty(Value) Then Return False
+            Value = Value.Trim
+            Dim D As Date
+            If Date.TryParseExact(Value, {"yyyy-MM-dd", "yyyy-MM-dd HH:mm", "yyyy-MM-dd HH:mm:ss", "yyyy-MM-ddTHH:mm", "yyyy-MM-ddTHH:mm:ss"}, CultureInfo.InvariantCulture, DateTimeStyles.None, D) Then
+                Result = D
+                Return True
+            End If
+            Dim U As Long
+            If Long.TryParse(Value, U) Then
+                Result = DateFromUNIXtime(U)
+                Return True
+            End If
+        Catch ex As Exception
+            ErrorToLog(ex, "", True, False, False)
+        End Try
+        Return False
+    End Function
+
+    ''' <summary>
+    ''' The first IPv4 address of this host that is not a loopback one, or "127.0.0.1".
+    ''' </summary>
+    Friend Function GetMyFirstIP() As String
+        Try
+            For Each A In Dns.GetHostAddresses(Dns.GetHostName())
+                If A.AddressFamily = AddressFamily.InterNetwork AndAlso Not IPAddress.IsLoopback(A) Then Return A.ToString
+            Next
+        Catch ex As Exception
+            ErrorToLog(ex, "", True, False, False)
+        End Try
+        Return "127.0.0.1"
+    End Function
+
+    ''' <summary>
+    ''' True when the host answers a ping within Timeout milliseconds.
+    ''' </summary>
+    Friend Function PingTo(Host As String, Timeout As Integer) As Boolean
+        Try
+            Using P As New Ping
+                Return P.Send(Host, Timeout).Status = IPStatus.Success
+            End Using
+        Catch ex As Exception
+            ErrorToLog(ex, Host, True, False, False)
+        End Try
+        Return False
+    End Function
+
+    ''' <summary>
+    ''' Now when SMS may be sent now, else the next SendStartHour of the SMS settings.
+    ''' </summary>
+    Friend Function GetNextSMStime() As Date
+        If IsSMStime(Now) Then Return Now
+        Dim StartToday As Date = Today.AddHours(MyParams.SMSInformer.SendStartHour)
+        Return If(StartToday > Now, StartToday, StartToday.AddDays(1))
+    End Function
+
+    ''' <summary>
+    ''' Marks a client's tariff and group for the next export to the web cabinet (their
+    ''' parameters and client counts changed).
+    ''' </summary>
+    Friend Sub RefreshWorkparams(Tarif As Settings.TarifInfo, Group As Settings.GroupInfo)
+        If Not IsNothing(Tarif) Then Tarif.NeedToSync = True
+        If Not IsNothing(Group) Then Group.NeedToSync = True
+    End Sub
+
+
+    ''' <summary>
+    ''' The caller ID a router binds a client's address to: its MAC address in capitals, or ""
+    ''' when it has no valid one.
+    ''' </summary>
+    Friend Function GetCallerID(IP_Obj As Settings.IP_MAC_Info) As String
+        Try
+            If Not IsNothing(IP_Obj) AndAlso IP_Obj.IsCorrectMAC Then Return IP_Obj.MAC.ToUpperInvariant
+        Catch ex As Exception
+            ErrorToLog(ex, "", True, False, False)
+        End Try
+        Return ""
+    End Function
+
+
+    ''' <summary>
+    ''' The addresses an entry names: "a.b.c.d", a subnet "a.b.c.d/nn" (its prefix length goes to
+    ''' Cidr) or a range "a.b.c.d-e.f.g.h". A subnet or range gives every address in it, unless
+    ''' NoExpand asks for the written address alone.
+    ''' </summary>
+    Friend Function GetIpList(IP As String, Optional ByRef Cidr As String = "", Optional NoExpand As Boolean = False) As List(Of String)
+        Dim Result As New List(Of String)
+        Try
+            If String.IsNullOrEmpty(IP) Then Return Result
+            IP = IP.Trim
+            Dim First As UInteger, Last As UInteger
+            If IP.Contains("/") Then
+                Dim P = IP.Split("/"c)
+                Cidr = P(1).Trim
+                If NoExpand Then
+                    Result.Add(P(0).Trim)
+                    Return Result
+                End If
+                Dim Bits As Integer = CInt(Cidr)
+                Dim Mask As UInteger = If(Bits <= 0, 0UI, UInteger.MaxValue << (32 - Math.Min(Bits, 32)))
+                First = IPToUInt(P(0).Trim) And Mask
+                Last = First Or Not Mask
+            ElseIf IP.Contains("-") Then
+                Dim P = IP.Split("-"c)
+                If NoExpand Then
+                    Result.Add(P(0).Trim)
+                    Return Result
+                End If
+                First = IPToUInt(P(0).Trim)
+                Last = IPToUInt(P(1).Trim)
+            Else
+                Result.Add(IP)
+                Return Result
+            End If
+            For A As ULong = First To Last
+                Dim B = BitConverter.GetBytes(CUInt(A))
+                Result.Add(B(3) & "." & B(2) & "." & B(1) & "." & B(0))
+            Next
+        Catch ex As Exception
+            ErrorToLog(ex, IP, True, False, False)
+        End Try
+        Return Result
+    End Function
+
+    ''' <summary>
+    ''' The addresses of GetIpList as ConvertIPtoINT2 numbers.
+    ''' </summary>
+    Friend Function GetIpList3(IP As String) As List(Of Long)
+        Return GetIpList(IP).ConvertAll(Function(A) ConvertIPtoINT2(A))
+    End Function
+
+    Private Function IPToUInt(IP As String) As UInteger
+        Dim B = IPAddress.Parse(IP).GetAddressBytes
+        Return (CUInt(B(0)) << 24) Or (CUInt(B(1)) << 16) Or (CUInt(B(2)) << 8) Or B(3)
+    End Function
+
+End Module
