@@ -407,6 +407,7 @@ Partial Module JsonConversionExtensions
     ''' True for "true" or "false" in any case after trimming, and for any numeric text such as "2"
     ''' or "1.5". A Nothing value is logged and gives False.
     ''' </summary>
+    <Runtime.CompilerServices.Extension>
     Friend Function IsBoolean(Value As String) As Boolean
         Try
             Value = Value.Trim.ToLower
@@ -520,6 +521,7 @@ Partial Module JsonConversionExtensions
     ''' <summary>
     ''' Never returns Nothing: "" comes back when Join yields Nothing or throws.
     ''' </summary>
+    <Runtime.CompilerServices.Extension>
     Friend Function MyJoin(DstArrat As String(), Optional Delemiter As String = "") As String
         Try
             Dim retsTR As String = Join(DstArrat, Delemiter)
