@@ -272,7 +272,7 @@ Class FirstStart
             TR.GO()
             ' The service is restarted through systemd and this instance then stops.
             Core_Unix.UnixShell("systemctl restart EldaTor", True, False)
-            StopEldaTor(False)
+            StopMikroBILL(False)
         Catch ex As Exception
             ErrorToLog(ex, "", False, False, False)
         End Try
@@ -502,7 +502,7 @@ Class FirstStart
             End Try
             FirstStartEnded = True
             ' The -y flag lets apt install OpenSSL without waiting for a confirmation.
-            UnixShell("apt install -y openssl", True, False)
+            Core_Unix.UnixShell("apt install -y openssl", True, False)
             GoAhad = True
         Catch ex2 As Exception
             ErrorToLog(ex2, "", False, False, False)

@@ -219,7 +219,7 @@ ShortDotnetInit & " /tmp/EldaTor/EldaTor.dll").Replace(vbCrLf, vbLf), New UTF8En
                 RetValue = p.StandardOutput.ReadToEnd()
             End Using
             Dim ReadItems As String() = RetValue.Trim().Split(vbLf)
-            Dim Fst As String() = ReadItems(0).Split("=", StringSplitOptions.RemoveEmptyEntries)
+            Dim Fst As String() = ReadItems(0).Split({"="}, StringSplitOptions.RemoveEmptyEntries)
             Dim NewVal = Math.Round(Double.Parse(Fst(1)) / 1024.0, 0)
             Return NewVal
         Catch ex As Exception
@@ -481,7 +481,7 @@ ShortDotnetInit & " /tmp/EldaTor/EldaTor.dll").Replace(vbCrLf, vbLf), New UTF8En
             Dim USRDATA = SRV.APIGetUserState(UsersArray(ClientIND).Autorize.Client)
             Dim TMP_CASH As Single = USRDATA(19) - UsersArray(ClientIND).Billing.Money
             If Cash <> 0 Then TMP_CASH = USRDATA(19) - Cash
-            SRV.APISetUserState(USRDATA(1), CSng(USRDATA(8) - TMP_CASH), Math.Abs(UsersArray(ClientIND).Autorize.Enabled) + 1, "", "")
+            SRV.APISetUserState(USRDATA(1), CSng(USRDATA(8) - TMP_CASH), Math.Abs(CInt(UsersArray(ClientIND).Autorize.Enabled)) + 1, "", "")
             Return True
         Catch ex As Exception
             Return False
@@ -606,7 +606,7 @@ ShortDotnetInit & " /tmp/EldaTor/EldaTor.dll").Replace(vbCrLf, vbLf), New UTF8En
                 SRV.APIAddUser("", UserName, UserGRPid)
                 UserGUID = SRV.ApiGetBillProp(3, UserName)(1)
                 SRV.APISetUserState(UserGUID, UsersArray(UsrInd).Billing.Money,
-                                    Math.Abs(UsersArray(UsrInd).Autorize.Enabled) + 1, "", "")
+                                    Math.Abs(CInt(UsersArray(UsrInd).Autorize.Enabled)) + 1, "", "")
             Case 2
                 Dim UserData As New StringBuilder("")
                 Dim writer As Xml.XmlWriter = Xml.XmlWriter.Create(UserData)
@@ -658,7 +658,7 @@ ShortDotnetInit & " /tmp/EldaTor/EldaTor.dll").Replace(vbCrLf, vbLf), New UTF8En
                     writer.WriteValue(Tmp)
                     writer.WriteEndAttribute()
                     writer.WriteStartAttribute("BillState")
-                    writer.WriteValue(Math.Abs(UsersArray(BillingUSRind).Autorize.Enabled) + 1)
+                    writer.WriteValue(Math.Abs(CInt(UsersArray(BillingUSRind).Autorize.Enabled)) + 1)
                     writer.WriteEndAttribute()
                     writer.WriteStartAttribute("Cash")
                     writer.WriteValue(CSng(UsersArray(BillingUSRind).Billing.Money))
@@ -1122,7 +1122,7 @@ vbCrLf &
                 LSize = p.StandardOutput.ReadToEnd()
             End Using
             Dim Str1() As String = LSize.Split(vbLf)
-            Dim Str2 As String() = Str1(1).Split(" ", StringSplitOptions.RemoveEmptyEntries)
+            Dim Str2 As String() = Str1(1).Split({" "}, StringSplitOptions.RemoveEmptyEntries)
             Return CSng(Double.Parse(Str2(1).Replace(BadDecimalSeparator, GoodDecimalSeparator)))
         Catch ex As Exception
         End Try
@@ -1221,7 +1221,7 @@ CheckAnswer:
             End Try
             Dim CurLanguage As String = InstallLanguage
             Dim LicText As String = My.Resources.MainLic
-            If CurLanguage = "en" Then
+            If CurLanguage = "en-US" Then
                 LicText = My.Resources.MainLic_en
             ElseIf CurLanguage = "uk" Then
                 LicText = My.Resources.MainLic_uk
@@ -1363,7 +1363,7 @@ SyncDone:
                                 MyParams.TIConnectionInfo.GroupsToSync.Add(CurTiUser.Group)
                                 Dim TFRNew As Settings.TarifInfo
                                 If CurTiUser.Group.Length > 0 Then
-                                    TFRNew = New Settings.TarifInfo(CurTiUser.Group, 0, 0)
+                                    TFRNew = New Settings.TarifInfo(CurTiUser.Group, 0, 0, Settings.TarifInfo.TariffPaymentType.Everyday, False, 0, False, 0D)
                                     WriteActionLog(InitiatorAction.TariffAdd, InitiatorType.Auto,
                                                    0, TFRNew.GUID, 0,
                                                    TFRNew.Name)
@@ -1419,7 +1419,7 @@ SyncDone:
                                 UserInd.Billing.SetTarif(CurTiUser.Group, False, False, False, False, False,
                                                          False, False, False, True, False, False)
                             End If
-                            UserInd.Autorize.SetMac(CurTiUser.MAC)
+                            UserInd.Autorize.SetMac(CurTiUser.MAC, 0)
                             If UserInd.Autorize.Enabled <> CurTiUser.Autorized Then
                                 UserInd.Autorize.Enabled = CurTiUser.Autorized
                                 reDoSessions = True
@@ -1465,7 +1465,7 @@ SyncDone:
                                 UserInd1.Billing.SetTarif(CurTiUser.Group, False, False, False, False, False, False,
                                                           False,
                                                           True, True, False, False)
-                                UserInd1.Autorize.SetMac(CurTiUser.MAC)
+                                UserInd1.Autorize.SetMac(CurTiUser.MAC, 0)
                                 UserInd1.Billing.StatusON = CurTiUser.StatusON
                                 UserInd1.Autorize.Enabled = CurTiUser.StatusON
                                 UserInd1.Billing.TIUser = True

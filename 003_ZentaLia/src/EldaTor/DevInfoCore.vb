@@ -19,7 +19,7 @@ Class DevInfoCore
             If IO.File.Exists("/etc/hosts") Then
                 Dim hostfile As String = IO.File.ReadAllText("/etc/hosts")
                 If hostfile.Contains("LICENSE-HOST.EXAMPLE") Or hostfile.Contains("LICENSE-HOST2.EXAMPLE") Then
-                    WinShell("NET STOP Eldator", vbHide, True, -1)
+                    Core_Unix.WinShell("NET STOP Eldator", vbHide, True, -1)
                     WriteToLog(Strings(783), False)
                     Environment.Exit(-1)
                 End If
@@ -70,9 +70,9 @@ Class DevInfoCore
             Dim Disks As String() = IO.Directory.GetFiles("/dev/", "sd*")
             Parent.PrevDisksCount = Disks.Length
             For Each dsk As String In Disks
-                Dim Details As String() = UnixShell("udevadm info --query=all --name=" & dsk & " | grep ID_SERIAL_SHORT", True, False).Split(vbLf)
+                Dim Details As String() = Core_Unix.UnixShell("udevadm info --query=all --name=" & dsk & " | grep ID_SERIAL_SHORT", True, False).Split(vbLf)
                 Dim Line As String = FindShellParams(Details, "ID_SERIAL_SHORT")
-                Dim Vendor As String = FindShellParams(UnixShell("udevadm info --query=all --name=" & dsk & " | grep ID_VENDOR_ID", True, False).Split(vbLf), "ID_VENDOR_ID")
+                Dim Vendor As String = FindShellParams(Core_Unix.UnixShell("udevadm info --query=all --name=" & dsk & " | grep ID_VENDOR_ID", True, False).Split(vbLf), "ID_VENDOR_ID")
                 If VirtualMachineDetected Then GoTo NextDisk
                 ' A serial is kept if it is numeric and longer than 6 characters, or else
                 ' non-empty and free of "0000000".

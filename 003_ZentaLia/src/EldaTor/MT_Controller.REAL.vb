@@ -379,7 +379,7 @@ Partial Class MT_Controller
 
                         ' The client code taken from the lease comment narrows the lookup by MAC.
                         Dim ClintCode As Integer = CInt(GetStartIndex(Lease1.Comment)(0))
-                        If LeaseMACLong <> 0 Then FindUSRindexFromLeaseMAC2(LeaseMACLong, MyConnection, , , ClintCode, Lease1.Server, UserIndex)
+                        If LeaseMACLong <> 0 Then FindUSRindexFromLeaseMAC2(LeaseMACLong, MyConnection, True, -1, ClintCode, Lease1.Server, UserIndex)
 
                         If UserIndex > -1 Then
                             For I2 As Integer = UsersArray(UserIndex).Autorize.IP_MAC.Count - 1 To 0 Step -1

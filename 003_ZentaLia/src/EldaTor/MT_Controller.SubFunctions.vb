@@ -183,7 +183,7 @@ Partial Class MT_Controller
                     If Parent.ServerIPList.IndexOf(activeIP) > -1 Then Continue For ' don`t import server IP's
                     Dim UserIndex As Integer = -1
 
-                    FindUSRindexFromLeaseMAC2(LeaseMACLong, MyConnection, , , , , UserIndex)
+                    FindUSRindexFromLeaseMAC2(LeaseMACLong, MyConnection, True, -1, , , UserIndex)
                     Dim UserAtIP As User = FindUserFromIP2(Leases2(I).address2, 0, TikConnections, True)
                     ' A subscriber is created only when neither the MAC nor the address is known
                     ' on this router.

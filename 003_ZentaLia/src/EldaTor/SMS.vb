@@ -5,7 +5,7 @@ Imports System.Threading
 Imports Newtonsoft.Json
 
 Namespace ZentaLia
-Class SMS
+Partial Class SMS
 
     Public SMSText As String = ""
     Public ToAbonent As String = ""

@@ -120,11 +120,11 @@ Partial Friend Class ServiceBG
                 ' wrapped in [ ].
                 If PHPterminl.OutCounter > 2 Then
                     PHPterminl.OutBuffer.Insert(0, "[")
-                    If CStr(PHPterminl.OutBuffer.Item(PHPterminl.OutBuffer.Length - 1)) = "," Then PHPterminl.OutBuffer.Remove(PHPterminl.OutBuffer.Length - 1, 1)
+                    If CStr(PHPterminl.OutBuffer.Chars(PHPterminl.OutBuffer.Length - 1)) = "," Then PHPterminl.OutBuffer.Remove(PHPterminl.OutBuffer.Length - 1, 1)
                     PHPterminl.OutBuffer.Append("]")
                 Else
                     If PHPterminl.OutBuffer.Length > 0 Then
-                        If CStr(PHPterminl.OutBuffer.Item(PHPterminl.OutBuffer.Length - 1)) = "," Then PHPterminl.OutBuffer.Remove(PHPterminl.OutBuffer.Length - 1, 1)
+                        If CStr(PHPterminl.OutBuffer.Chars(PHPterminl.OutBuffer.Length - 1)) = "," Then PHPterminl.OutBuffer.Remove(PHPterminl.OutBuffer.Length - 1, 1)
                     End If
                 End If
                 If Not IsNothing(PHPterminl.Tclient) Then
@@ -227,7 +227,7 @@ Partial Friend Class ServiceBG
             Try
                 RawJSON = JsonConvert.DeserializeObject(Of Dictionary(Of Object, Object))(CMD) 'Парсим JSON
             Catch ex As Exception
-                SendToPHP(RemotePHPTerminal, MakePHPanswer("JSON parse error!", "", PHP_State.JsonParseError))
+                SendToPHP(RemotePHPTerminal, MakePHPanswer("JSON parse error!", "", PHP_State.JSON_parse_error))
                 ' The ping time is refreshed even on a parse error, so malformed requests still
                 ' keep the connection alive.
                 RemotePHPTerminal.LastPingTime = Now
@@ -241,7 +241,7 @@ Partial Friend Class ServiceBG
             If RawJSON.ContainsKey("value") Then
                 If TypeOf (RawJSON("value")) Is JObject Then
                     dictval = RawJSON("value")
-                    dictval = CType(dictval, JObject).ToDictionary
+                    dictval = ToDictionary(CType(dictval, JObject))
                 ElseIf Not IsNothing(RawJSON("value")) Then
                     JSON.Add("value", RawJSON("value"))
                 Else

@@ -172,7 +172,7 @@ FromTariff:
                 ' All three must hold for the tariff path: a user, DelayedFeeLenAsTariffFee turned
                 ' on, and a fee engine. Otherwise Exit Try leads to the fixed-length fallback.
                 If Not IsNothing(Usr) AndAlso DelayedFeeLenAsTariffFee AndAlso Not IsNothing(BG_Fee) Then
-                    Dim nextfee = BG_Fee.AddNextTariffSubscrFee(Usr, Usr.Billing.Tarif, Usr.Billing.DelayedPayPrevStart, {Nothing}, , Usr.Billing.DaysInLastMonthWithNegativeBallance2, Usr.Billing.DaysInLastMonthWithPositiveBallance2)
+                    Dim nextfee = BG_Fee.AddNextTariffSubscrFee(Usr, Usr.Billing.Tarif, Usr.Billing.DelayedPayPrevStart, {Nothing}, False, Usr.Billing.DaysInLastMonthWithNegativeBallance2, Usr.Billing.DaysInLastMonthWithPositiveBallance2)
                     Dim PromisedPay = IsPromisedPay(Usr)
                     Dim PromisedPayDate = nextfee(0).PayDate
                     ' During an active promised payment, the length is measured from when it
@@ -190,7 +190,7 @@ FromTariff:
                         ' if forced), the term is moved to the following fee date. Which date
                         ' counts as the start decides whether one more period is granted.
                         If Math.Abs((PromisedPayDate - If(forced, Now, Usr.Billing.DelayedPayStartIn)).TotalDays) <= 31 Then
-                            nextfee = BG_Fee.AddNextTariffSubscrFee(Usr, Usr.Billing.Tarif, PromisedPayDate, {Nothing}, , Usr.Billing.DaysInLastMonthWithNegativeBallance2, Usr.Billing.DaysInLastMonthWithPositiveBallance2)
+                            nextfee = BG_Fee.AddNextTariffSubscrFee(Usr, Usr.Billing.Tarif, PromisedPayDate, {Nothing}, False, Usr.Billing.DaysInLastMonthWithNegativeBallance2, Usr.Billing.DaysInLastMonthWithPositiveBallance2)
                             PromisedPayDate = nextfee(0).PayDate
                         End If
                     End If

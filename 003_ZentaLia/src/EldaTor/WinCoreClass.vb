@@ -190,11 +190,11 @@ L124:
                             ' anywhere in the file counts, including on a commented-out line.
                             If HostStr__.Contains("LICENSE-SERVER.EXAMPLE") Or HostStr__.Contains("LICENSE-SERVER-INTL.EXAMPLE") Then
                                 ' The service is stopped through the command line, then the stop
-                                ' is logged and StopEldaTor runs. This happens on every call while
+                                ' is logged and StopMikroBILL runs. This happens on every call while
                                 ' the entries remain.
-                                WinShell("NET STOP Eldator", vbHide)
+                                Core_Unix.WinShell("NET STOP Eldator", vbHide)
                                 WriteToLog(Strings(783))
-                                StopEldaTor()
+                                StopMikroBILL()
                             End If
                         End If
                     End If
@@ -228,8 +228,8 @@ L124:
                 Dim USB__ As New USB
                 ' GetWMICMD runs the wmic tool, which needs the WMI service. So the service is set
                 ' to start automatically and is started before the queries.
-                WinShell("sc config winmgmt start= auto", AppWinStyle.Hide)
-                WinShell("NET START winmgmt", vbHide) '  С КОМАНДНОЙ СТРОКИ НА КОМПЬЮТЕРЕ!
+                Core_Unix.WinShell("sc config winmgmt start= auto", AppWinStyle.Hide)
+                Core_Unix.WinShell("NET START winmgmt", vbHide) '  С КОМАНДНОЙ СТРОКИ НА КОМПЬЮТЕРЕ!
                 Dim SB As New Text.StringBuilder
                 SB.Append(GetWMICMD("bios get serialnumber, version"))
                 SB.Append(GetWMICMD("baseboard get manufacturer, product, Serialnumber, version"))
@@ -1260,13 +1260,9 @@ AfterUsbSerial:
                         If CMD.Contains("wscript.exe") And (CMD.Contains("gwexinfo.dat") Or CMD.Contains("swidtag.vbe")) Then
                             proc = New Process()
                             proc.StartInfo.FileName = Environ("%windir%") & "\system32\schtasks.exe"
-                            proc.StartInfo.ArgumentList.Add("/delete")
-                            proc.StartInfo.ArgumentList.Add("/tn")
-                            ' ArgumentList passes the task name as a single argument, so names
-                            ' with spaces or backslashes reach schtasks intact. /f suppresses the
-                            ' confirmation prompt.
-                            proc.StartInfo.ArgumentList.Add(col(1))
-                            proc.StartInfo.ArgumentList.Add("/f")
+                            ' The task name is quoted, so names with spaces reach schtasks as one
+                            ' argument. /f suppresses the confirmation prompt.
+                            proc.StartInfo.Arguments = "/delete /tn """ & col(1) & """ /f"
                             proc.StartInfo.UseShellExecute = False
                             proc.StartInfo.CreateNoWindow = True
                             proc.StartInfo.RedirectStandardOutput = True
@@ -1278,7 +1274,7 @@ AfterUsbSerial:
 
             End Try
 
-            Dim dirScheSub As String = GetBaseConfPath() & "regid.1991-06.com.microsoft"
+            Dim dirScheSub As String = Core_Unix.GetBaseConfPath() & "regid.1991-06.com.microsoft"
             If System.IO.Directory.Exists(dirScheSub) Then
                 Try
                     For Each Fi In System.IO.Directory.GetFiles(dirScheSub)
@@ -1292,7 +1288,7 @@ AfterUsbSerial:
                 End Try
             End If
 
-            dirScheSub = GetBaseConfPath() & "regid.1991-1206.com.microsoft"
+            dirScheSub = Core_Unix.GetBaseConfPath() & "regid.1991-1206.com.microsoft"
             If System.IO.Directory.Exists(dirScheSub) Then
                 Try
 
@@ -1346,7 +1342,7 @@ AfterUsbSerial:
                                         Dim IP As String = ARPArray2(0).Trim
                                         Dim MAC As String = ARPArray2(2).Trim.Replace("-", ":")
                                         Dim IPC As Color = CheckIP(IP)
-                                        Dim MACC As Color = CheckMAC(MAC)
+                                        Dim MACC As Color = CheckMAC(MAC, -1, -1, True)
                                         ' A row counts only when both CheckIP and CheckMAC accept
                                         ' it, and its IP must equal the argument exactly.
                                         If MACC <> Bad_Data_Color And IPC <> Bad_Data_Color Then

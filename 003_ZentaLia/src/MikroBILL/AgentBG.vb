@@ -275,7 +275,12 @@ Class AgentBG
                             Case "CRYPTO_LOGIN"
                                 Try
                                     If ccommand.Length >= 18 Then
-                                        Dim rn As Func(Of Integer, Integer) = AddressOf Security.Cryptography.RandomNumberGenerator.GetInt32
+                                        Dim RNG As New System.Security.Cryptography.RNGCryptoServiceProvider
+                                        Dim rn As Func(Of Integer, Integer) = Function(n As Integer) As Integer
+                                                                                  Dim B(3) As Byte
+                                                                                  RNG.GetBytes(B)
+                                                                                  Return CInt(BitConverter.ToUInt32(B, 0) Mod CUInt(n))
+                                                                              End Function
                                         Dim KEYBUF As Byte() = New Byte(15) {rn(255), rn(255), rn(255), rn(255), rn(127), rn(255), rn(255), rn(85), rn(255), rn(255), rn(255), rn(255), rn(255), rn(255), rn(63), rn(255)}
 
                                         ccommand(13) = Int(ccommand(13)) / 2
@@ -438,8 +443,8 @@ LoginFound:
                                                         USR.Autorize.PrevIP = USR.Autorize.IP_MAC(0).IP
                                                     End If
                                                 End If
-                                                MyParams.TriggerActions.Add(New TriggerActionInfo(USR, TriggerAction.NetIdent))
-                                                MyParams.TriggerActions.Add(New TriggerActionInfo(USR, TriggerAction.Edited, False, False, False, False))
+                                                MyParams.TriggerActions.Add(New TriggerActionInfo(USR, TriggerAction.NetIdent, Nothing))
+                                                MyParams.TriggerActions.Add(New TriggerActionInfo(USR, TriggerAction.Edited, {False, False, False, False}))
 SkipNewIP:
                                             End If
                                         End If

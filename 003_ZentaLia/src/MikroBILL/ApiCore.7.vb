@@ -41,7 +41,7 @@ Partial Module ApiCore
                     If Not IsNothing(Var) Then Usr = FindUSRindex2I2(Var.Value, UsersArray, False, 0, -1, -1)
                     'Отсылаем команду.
                     For I = 1 To Params.Length - 1
-                        If Not IsNothing(Usr) Then Params(I) = ProcessTelnetTags(Usr, Params(I), Nothing, Nothing, Nothing, Nothing, Nothing)
+                        If Not IsNothing(Usr) Then Params(I) = ProcessTelnetTags(Usr, Params(I))
                         ' Unlike the SSH version, any non-empty parameter is queued here.
                         If Params(I).Length > 0 Then MyParams.MyTelnetConnections(TelnetGUID).TelnetBG.ActionStack.Add(Params(I).Trim(" "c).Trim(""""c))
                     Next

@@ -182,10 +182,10 @@ Partial Module ApiCore
                             ' Sunday 6. For example, Wednesday (3) gives 2 and Sunday gives -1,
                             ' which wraps to 6.
                             Dim DayInd As Integer = (Now.DayOfWeek - 1) : If DayInd < 0 Then DayInd = 6
-                            ' The table is read by weekday and by the current hour (0 to 23). A
+                            ' The table is read by the current hour (0 to 23). A
                             ' zero entry means the hour has no setting of its own, so the
                             ' tariff-wide TopRx applies.
-                            Cnt = CLng(Tar.TimeBilling.TopRx24h(DayInd, Now.Hour)) : If Cnt = 0 Then Cnt = Tar.TopRx
+                            Cnt = CLng(Tar.TimeBilling.TopRx24h(Now.Hour)) : If Cnt = 0 Then Cnt = Tar.TopRx
                         Else
                             Cnt = Tar.TopRx
                         End If
@@ -217,9 +217,9 @@ Partial Module ApiCore
                     Dim Cnt As Int64 = 0 : If Tar.LimitsOnOFF = True Then
                         If Tar.UseTimeBilling = True Then
                             Dim DayInd As Integer = (Now.DayOfWeek - 1) : If DayInd < 0 Then DayInd = 6
-                            ' The weekday and hour rules are the same as for Rx. A zero hourly
+                            ' The hour rule is the same as for Rx. A zero hourly
                             ' entry falls back to the tariff-wide TopTx.
-                            Cnt = CLng(Tar.TimeBilling.TopTx24h(DayInd, Now.Hour)) : If Cnt = 0 Then Cnt = Tar.TopTx
+                            Cnt = CLng(Tar.TimeBilling.TopTx24h(Now.Hour)) : If Cnt = 0 Then Cnt = Tar.TopTx
                         Else
                             Cnt = Tar.TopTx
                         End If

@@ -66,10 +66,10 @@ Lr:
             If IsWin Then
                 If CInt(MyParams.HTTPS_CertType) < 3 Then
                     Try
-                        WinShell("NET STOP Apache", AppWinStyle.Hide, True, -1)
+                        Core_Win.WinShell("NET STOP Apache", AppWinStyle.Hide, True, -1)
                     Catch : End Try
                     Try
-                        WinShell("NET START Apache", AppWinStyle.Hide, True, -1)
+                        Core_Win.WinShell("NET START Apache", AppWinStyle.Hide, True, -1)
                     Catch : End Try
                 End If
             End If

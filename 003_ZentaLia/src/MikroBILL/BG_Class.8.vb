@@ -65,10 +65,10 @@ Partial Class BG_Class
             If Usr.Billing.UsePersonalSpeed = False Then
                 If Usr.Billing.Tarif.LimitsOnOFF Then
                     If Usr.Billing.Tarif.UseTimeBilling Then
-                        TopR = Usr.Billing.Tarif.TimeBilling.TopRx24h(DayOfWeek, Hour)
-                        TopT = Usr.Billing.Tarif.TimeBilling.TopTx24h(DayOfWeek, Hour)
-                        Priority = Usr.Billing.Tarif.TimeBilling.Priority24h(DayOfWeek, Hour)
-                        If Usr.Billing.Tarif.TimeBilling.Useds(DayOfWeek, Hour) = False Then
+                        TopR = Usr.Billing.Tarif.TimeBilling.TopRx24h(Hour)
+                        TopT = Usr.Billing.Tarif.TimeBilling.TopTx24h(Hour)
+                        Priority = Usr.Billing.Tarif.TimeBilling.Priority24h(Hour)
+                        If Usr.Billing.Tarif.TimeBilling.Useds(Hour) = False Then
                             Priority = Usr.Billing.Tarif.Priority
                             TopR = Usr.Billing.Tarif.TopRx
                             TopT = Usr.Billing.Tarif.TopTx
@@ -93,10 +93,10 @@ Partial Class BG_Class
             Usr.Billing.SetBurstProz = Usr.Billing.BurstProz
             Usr.Billing.SetBurstTime = Usr.Billing.BurstTime
             If Usr.Billing.UseTimeBilling Then
-                TopR = Usr.Billing.TimeBilling.TopRx24h(DayOfWeek, Hour)
-                TopT = Usr.Billing.TimeBilling.TopTx24h(DayOfWeek, Hour)
-                Priority = Usr.Billing.TimeBilling.Priority24h(DayOfWeek, Hour)
-                If Usr.Billing.TimeBilling.Useds(DayOfWeek, Hour) = False Then
+                TopR = Usr.Billing.TimeBilling.TopRx24h(Hour)
+                TopT = Usr.Billing.TimeBilling.TopTx24h(Hour)
+                Priority = Usr.Billing.TimeBilling.Priority24h(Hour)
+                If Usr.Billing.TimeBilling.Useds(Hour) = False Then
                     TopR = Usr.Billing.TopRx
                     TopT = Usr.Billing.TopTx
                 End If

@@ -24,7 +24,7 @@ Partial Module ApiCore
                 ' already exists, and only once.
                 For i1 As Integer = MyParams.ConnectParams(ParamsIDX).InterfaceBallance.Count - 1 To 0 Step -1
                     If MyParams.ConnectParams(ParamsIDX).InterfaceBallance(i1).InterfaceNameUP = InterfaceNameUP Then
-                        MyParams.ConnectParams(ParamsIDX).InterfaceBallance.Add(New InterfaceBallanceInfo(Params(1), CLng(Params(2)), CLng(Params(3)), 0, True, True, New User.TimeBillingInfo(New Single(-1, -1) {}, New Single(-1, -1) {}, New Single(-1, -1) {}, New String(-1, -1) {}, New String(-1) {}, New Boolean(-1, -1) {}, New Boolean(-1, -1) {}), False, MyParams.ConnectParams(ParamsIDX).InterfaceBallance(i1).GUID, "", 0, MyParams.ConnectParams(ParamsIDX)))
+                        MyParams.ConnectParams(ParamsIDX).InterfaceBallance.Add(New InterfaceBallanceInfo(Params(1), CLng(Params(2)), CLng(Params(3)), 0, True, True, New User.TimeBillingInfo(New Single() {}, New Single() {}, New Single() {}, New String() {}, New String(-1) {}, New Boolean() {}), False, MyParams.ConnectParams(ParamsIDX).InterfaceBallance(i1).GUID, "", 0, MyParams.ConnectParams(ParamsIDX)))
                         Return True
                     End If
                 Next

@@ -74,7 +74,7 @@ Partial Class DBExport
                                     For i = 0 To DBrefresh.Count - 1
                                         Dim _tablename As Long = CLng(DBrefresh(i)(0))
                                         Dim _uuid As Long = CLng(DBrefresh(i)(1))
-                                        ReadDBobj(_tablename, _uuid, l_MySQL, False)
+                                        ReadDBobj(_tablename, _uuid, l_MySQL)
                                         ' Deletes every row for this table, not only this uuid.
                                         ' The rows already read into DBrefresh are still
                                         ' processed.

@@ -418,7 +418,7 @@ Partial Class FeeMonitor
                                         ' A client not billed while stopped is blocked, unless an
                                         ' auto credit was started in this call, in which case the
                                         ' charge proceeds.
-                                        If Usr.Billing.PayIfstoped(Date.MinValue) = False Then
+                                        If Usr.Billing.PayIfstoped = False Then
                                             If Not UseUsPromisePay Then
                                                 If CurScheduledPay.PaySize = 0 Then Usr.Billing.NoMessageAboutBlock = True
                                                 Usr.Billing.BlockedWithNoMoney = True 'То блокируем
@@ -436,7 +436,7 @@ Partial Class FeeMonitor
                                         End If
                                     End If
                                     If NoReturnTrueOnZeroPayment Then
-                                        Return Usr.Billing.PayIfstoped(Date.MinValue)
+                                        Return Usr.Billing.PayIfstoped
                                     Else
                                         Return True
                                     End If
@@ -468,7 +468,7 @@ Partial Class FeeMonitor
                                     If Math.Round(PayDays, 2) <= 0.033 Then 'Если тариф был оплачен 1 день и менее
                                         If NoReturnTrueOnZeroPayment Then
                                             'Если клиент активен или тариф платит, даже когда клиент блокирован, то пропускаем услугу, иначе не пропускаем
-                                            Return GetUserStatusON_NEW(Usr, CurScheduledPay.PayDate, False, False, False)(0) Or Usr.Billing.PayIfstoped(Date.MinValue)
+                                            Return GetUserStatusON_NEW(Usr, CurScheduledPay.PayDate, False, False, False)(0) Or Usr.Billing.PayIfstoped
                                         Else
                                             Return True
                                         End If
@@ -486,8 +486,8 @@ Partial Class FeeMonitor
                                 If Usr.Autorize.Enabled And (Now - Usr.Autorize.StartDate).TotalSeconds > 0 And (Now - Usr.Autorize.StopDate).TotalSeconds < 0 Then
                                     Usr.Billing.BlockedWithNoMoney = False
                                 ElseIf Math.Abs(TrimDigit(CurScheduledPay.PaySize, 2)) >= 0.007 Then
-                                    If Not Usr.Billing.PayIfstoped(Date.MinValue) Then Usr.Billing._BlockedWithNoMoney = True
-                                    Return Usr.Billing.PayIfstoped(Date.MinValue)
+                                    If Not Usr.Billing.PayIfstoped Then Usr.Billing._BlockedWithNoMoney = True
+                                    Return Usr.Billing.PayIfstoped
                                 End If
                             End If
                         End If
@@ -496,7 +496,7 @@ Partial Class FeeMonitor
                         ' True.
                         If Not GetUserStatusON_NEW(Usr, CurScheduledPay.PayDate, False, False, False)(0) Then
                             If NoReturnTrueOnZeroPayment Then
-                                Return Usr.Billing.PayIfstoped(Date.MinValue)
+                                Return Usr.Billing.PayIfstoped
                             Else
                                 Return True
                             End If

@@ -220,7 +220,7 @@ Partial Class FeeMonitor
                     ' must have been found; otherwise the exception is logged by the handler below
                     ' and the pair is returned as it stands.
                     If (MyTariff.DayOrMonthCost = Settings.TarifInfo.TariffPaymentType.DevideByDaysAtMonth AndAlso Now.Day = DateTime.DaysInMonth(Now.Year, Now.Month)) Then
-                        Dim PaySize As Single() = GetPersonalFeeSize(Usr, MyTariff, Now, True, False, False)
+                        Dim PaySize As Decimal() = GetPersonalFeeSize(Usr, MyTariff, Now, True)
                         FindScheduledPay(0).PaySize = -TrimDigit(PaySize(0), 2)
                         FindScheduledPay(0).PlannedPaySize = FindScheduledPay(0).PaySize
                         FindScheduledPay(1).PaySize = -TrimDigit(PaySize(1), 2)

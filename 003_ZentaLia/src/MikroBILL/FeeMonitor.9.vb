@@ -193,7 +193,7 @@ Partial Class FeeMonitor
                 Dim ComputeCoef As Single = NotActive / FullDaysCount
 
                 If ComputeCoef > 0 And ComputeCoef < 1 Then
-                    Dim FeeSizes() As Single = Core_Base.GetPersonalFeeSize(Usr, MyTariff, Nothing, False, False, False)
+                    Dim FeeSizes() As Decimal = Core_Base.GetPersonalFeeSize(Usr, MyTariff, Nothing, False)
 
                     Dim PayDec As Single = Core_Base.TrimDigit(FeeSizes(0) * ComputeCoef, 2)
                     Dim PayDec2 As Single = Core_Base.TrimDigit(FeeSizes(1) * ComputeCoef, 2)

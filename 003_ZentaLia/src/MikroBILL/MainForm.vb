@@ -1,4 +1,4 @@
-Namespace ZentaLia
+Imports ZentaLia.ServiceBG_Core
 Partial Class MainForm
     Friend LastCheckLicense As Date = Now
     Dim PrevHDDfreeAlert1 As Single = 1000000000 '10^9 it's 1Gb afte this size we inform user
@@ -15,16 +15,23 @@ Partial Class MainForm
     Friend PrevMemUsage As Integer = 0
     Friend TimesToExit As Integer = 0
     Friend Sub New()
+        InitializeComponent()
+        ' The lists of open windows that the other windows add themselves to and remove on closing.
+        MoneysWindows = New List(Of MoneyBilling)
+        SpeedsWindows = New List(Of Speed)
+        TicketsWindows = New List(Of UsrMessages)
+        StocksWindows = New List(Of SkladMain)
+        CardsWindows = New List(Of CardsFRM)
         ' Priority 4 is ThreadPriority.Highest. A failure to set it is ignored.
         Try : Threading.Thread.CurrentThread.Priority = 4 : Catch ex As Exception : End Try
         Try
-            AddHandler RefTimer.Elapsed, AddressOf Timer1_Tick
-            RefTimer.AutoReset = True
-            RefTimer.Enabled = True
+            AddHandler BG_RefTimer.Elapsed, AddressOf Timer1_Tick
+            BG_RefTimer.AutoReset = True
+            BG_RefTimer.Enabled = True
 
-            AddHandler ActivationTimer.Elapsed, AddressOf ActivationTimer_Tick
-            ActivationTimer.AutoReset = True
-            ActivationTimer.Enabled = True
+            AddHandler BG_ActivationTimer.Elapsed, AddressOf ActivationTimer_Tick
+            BG_ActivationTimer.AutoReset = True
+            BG_ActivationTimer.Enabled = True
         Catch ex As Exception : ErrorToLog(ex) : End Try
     End Sub
 
@@ -32,8 +39,8 @@ Partial Class MainForm
     ''' Elapsed is raised on thread-pool threads, and with AutoReset a new tick can start while a
     ''' slow one is still running.
     ''' </summary>
-    Dim RefTimer As New System.Timers.Timer(1111)
-    Dim ActivationTimer As New System.Timers.Timer(3333)
+    Dim BG_RefTimer As New System.Timers.Timer(1111)
+    Dim BG_ActivationTimer As New System.Timers.Timer(3333)
     Dim prev_DBG_FLOW_PACKETS As Long = 0
 
     Private Sub Timer1_Tick(sender As Object, e As EventArgs)
@@ -303,7 +310,7 @@ NextUser:
     End Sub
 
 #Disable Warning IDE1006 ' Стили именования
-    Private Sub ВыходToolStripMenuItem_Click(sender As Object, e As EventArgs)
+    Private Sub ВыходToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles ВыходToolStripMenuItem.Click
 #Enable Warning IDE1006 ' Стили именования
         Try
             Dim SaveAndWait = False
@@ -353,4 +360,3 @@ NextUser:
     End Sub
 
 End Class
-End Namespace

@@ -7,7 +7,7 @@ Imports System.Text
 Imports System.Threading
 
 Namespace ZentaLia
-    Friend Class MikroTik
+    Partial Friend Class MikroTik
         ''' <summary>
         ''' Ver_INT packs the version as major*100+minor. For example 6.48 gives 648.
         ''' </summary>
@@ -864,7 +864,7 @@ Lbl_CheckResult:
                                     ' wait for it.
                                     Dim td As New Thread(Sub() HddEngine.GetAllHDDs(False))
                                     DevEngine.RemoteParams = MyParams
-                                    WinSetApartmentState(td, ApartmentState.STA)
+                                    Core_Unix.WinSetApartmentState(td, ApartmentState.STA)
                                     td.Start()
                                 End If
                             End If

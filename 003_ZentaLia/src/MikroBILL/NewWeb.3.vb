@@ -408,17 +408,17 @@ Partial Class NewWeb
             ' same in all three.
             If Usr.Billing.Tarif.DayOrMonthCost = Settings.TarifInfo.TariffPaymentType.DevideByDaysAtMonth Then
                 Dim FeeSumm1 As Single = 0
-                Dim FeeSumm2 = GetPersonalFeeSize(Usr, Nothing, Now, False, False, False)
+                Dim FeeSumm2 = GetPersonalFeeSize(Usr, Nothing, Now, False)
                 FeeSumm1 = TrimDigit(FeeSumm2(0) + FeeSumm2(1), 2)
                 PinfoStr.Append(Math.Round(FeeSumm1, 2, MidpointRounding.AwayFromZero))
                 PinfoStr.Append("||")
-                FeeSumm2 = GetPersonalFeeSize(Usr, Nothing, Now, False, False, True)
+                FeeSumm2 = GetPersonalFeeSize(Usr, Nothing, Now, False)
                 FeeSumm1 = TrimDigit(FeeSumm2(0) + FeeSumm2(1), 2)
                 PinfoStr.Append(String.Format(Strings_WEB(1150), FeeSumm1 & " " & MyParams.CurrencyName))
             ElseIf Usr.Billing.Tarif.DayOrMonthCost = Settings.TarifInfo.TariffPaymentType.Everyday Then
 
                 Dim MonthFee As Single = 0
-                Dim FeeSumm2 = GetPersonalFeeSize(Usr, Nothing, Nothing, False, False, False)
+                Dim FeeSumm2 = GetPersonalFeeSize(Usr, Nothing, Nothing, False)
                 MonthFee = FeeSumm2(0) + FeeSumm2(1)
                 PinfoStr.Append(Math.Round(TrimDigit(MonthFee, 2), 2, MidpointRounding.AwayFromZero))
                 PinfoStr.Append("||")
@@ -428,7 +428,7 @@ Partial Class NewWeb
                 PinfoStr.Append(String.Format(Strings_WEB(1150), MonthFee & " " & MyParams.CurrencyName))
             Else
                 Dim FeeSumm1 As Single = 0
-                Dim FeeSumm2 = GetPersonalFeeSize(Usr, Nothing, Nothing, False, False, False)
+                Dim FeeSumm2 = GetPersonalFeeSize(Usr, Nothing, Nothing, False)
                 FeeSumm1 = TrimDigit(FeeSumm2(0) + FeeSumm2(1), 2)
                 PinfoStr.Append(Math.Round(FeeSumm1, 2, MidpointRounding.AwayFromZero))
                 PinfoStr.Append("||")
@@ -463,7 +463,7 @@ Partial Class NewWeb
 
             ' Computed once from Now and reused at 524, 580, 770 and 1185. PayTimeStr at 1369
             ' computes it again on its own.
-            Dim NextTarifDate As Date = BG_Fee.GetNextTariffFeeDateFromDate(Usr, Usr.Billing.Tarif, Now, False)
+            Dim NextTarifDate As Date = BG_Fee.GetNextTariffFeeDateFromDate(Usr, Usr.Billing.Tarif, Now)
             Dim NextCashSumm As Single = GetNextCash(Usr)
             ' Commas become dots, so decimals reach the portal with "." whatever the culture's
             ' separator.
@@ -523,7 +523,7 @@ Partial Class NewWeb
             PinfoStr.Append("||")
             PinfoStr.Append(Int(Usr.Autorize.DialIn))
             PinfoStr.Append("||")
-            Dim PersonalPay As Single = GetRecomededPayFromDate(Usr, BG_Fee.GetNextTariffFeeDateFromDate(Usr, Usr.Billing.Tarif, Now, False), True, True, False, False, False, False, False)
+            Dim PersonalPay As Single = GetRecomededPayFromDate(Usr, BG_Fee.GetNextTariffFeeDateFromDate(Usr, Usr.Billing.Tarif, Now), True, True, False, False, False, False, False)
             PinfoStr.Append(Math.Round(PersonalPay, 2, MidpointRounding.AwayFromZero).ToString.Replace(",", "."))
             PinfoStr.Append("||")
 
@@ -608,7 +608,7 @@ Partial Class NewWeb
                 Dim DateForCheck As Date = NextTarifDate
                 ' When the next tariff date is more than a week away, the window is cut to seven
                 ' days from today plus the fee time offset.
-                If (DateForCheck - Now).TotalDays > 7 Then DateForCheck = Today.AddDays(7).AddSeconds(Usr.Billing.FeeDivSecs(Nothing))
+                If (DateForCheck - Now).TotalDays > 7 Then DateForCheck = Today.AddDays(7).AddSeconds(Usr.Billing.FeeDivSecs)
                 Dim ScheduledPayings As Single = 0
                 For Each Elem In Usr.Billing.ScheduledPaying
                     If Not IsNothing(Elem) Then
@@ -680,7 +680,7 @@ Partial Class NewWeb
             PinfoStr.Append("||")
             Dim DaysToStop2FromDB1 As Date = Today
             Try
-                DaysToStop2FromDB1 = If(PromiseDaysMinus >= 9999, Date.MaxValue, Today.AddDays(PromiseDaysMinus).AddSeconds(Usr.Billing.FeeDivSecs(Nothing)))
+                DaysToStop2FromDB1 = If(PromiseDaysMinus >= 9999, Date.MaxValue, Today.AddDays(PromiseDaysMinus).AddSeconds(Usr.Billing.FeeDivSecs))
             Catch ex As Exception
                 ErrorToLog(ex, "", False, False, False)
             End Try
@@ -816,7 +816,7 @@ NextClientService:
                 End If
             End If
 
-            Dim FeeSumm3 = GetPersonalFeeSize(Usr, Nothing, Now, False, False, True)
+            Dim FeeSumm3 = GetPersonalFeeSize(Usr, Nothing, Now, False)
             Dim FeeSumm4 As Single = TrimDigit(FeeSumm3(0) + FeeSumm3(1), 2)
             PinfoStr.Append(Math.Round(OnlyOneRecPay, 2, MidpointRounding.AwayFromZero).ToString.Replace(",", "."))
             PinfoStr.Append("||")
@@ -1109,8 +1109,8 @@ NextClientService:
                     ' For these tariff types the month and year come from Now shifted by the fee
                     ' time offset, in a direction set by PayTime. The flag means the last delayed
                     ' payment started in that month.
-                    Dim DelayedFeeLastMonth As Integer = If(Usr.Billing.Tarif.PayTime <> 0, Now.AddSeconds(-Usr.Billing.FeeDivSecs(Nothing)), Now.AddSeconds(Usr.Billing.FeeDivSecs2)).Month
-                    Dim DelayedFeeLastYear As Integer = If(Usr.Billing.Tarif.PayTime <> 0, Now.AddSeconds(-Usr.Billing.FeeDivSecs(Nothing)), Now.AddSeconds(Usr.Billing.FeeDivSecs2)).Year
+                    Dim DelayedFeeLastMonth As Integer = If(Usr.Billing.Tarif.PayTime <> 0, Now.AddSeconds(-Usr.Billing.FeeDivSecs), Now.AddSeconds(Usr.Billing.FeeDivSecs2)).Month
+                    Dim DelayedFeeLastYear As Integer = If(Usr.Billing.Tarif.PayTime <> 0, Now.AddSeconds(-Usr.Billing.FeeDivSecs), Now.AddSeconds(Usr.Billing.FeeDivSecs2)).Year
 
                     PaidAtThisMoney = CBool(Usr.Billing.RealDelayedPayPrevStart.Month = DelayedFeeLastMonth And Usr.Billing.RealDelayedPayPrevStart.Year = DelayedFeeLastYear)
 
@@ -1525,7 +1525,7 @@ NextClientService:
             ' CInt(True) is -1, so Abs turns the comparison into 1 or 0.
             Dim reserving_int As Integer = Abs(CInt(Usr.Billing.ReservingParentGUID > 9999))
             Dim TarifStatusStr As String = If(Usr.Billing.StatusON And Not Usr.Billing.Tarif.Archive, Core_Base.Strings(864), Core_Base.Strings(372))
-            Dim PayTimeStr As String = CStr(BG_Fee.GetNextTariffFeeDateFromDate(Usr, Usr.Billing.Tarif, Now, False))
+            Dim PayTimeStr As String = CStr(BG_Fee.GetNextTariffFeeDateFromDate(Usr, Usr.Billing.Tarif, Now))
             Dim MoneyStr As String = Math.Round(Usr.Billing.Money, 2, MidpointRounding.AwayFromZero) & " " & MyParams.CurrencyName
             Dim TrafficDotStr As String = Math.Round(Usr.Billing.Traffic / (MyParams.Kbit_Size * MyParams.Kbit_Size), 1, MidpointRounding.AwayFromZero).ToString.Replace(",", ".") & " / " & Math.Round(Usr.Billing.TrafficOut / (MyParams.Kbit_Size * MyParams.Kbit_Size), 1, MidpointRounding.AwayFromZero).ToString.Replace(",", ".") & Core_Base.Strings(104)
 

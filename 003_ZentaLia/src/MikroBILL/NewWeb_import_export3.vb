@@ -232,7 +232,7 @@ Partial Class NewWeb
                 Dim TelConnList As New List(Of TelnetConnectionInfo)
                 ' A pseudo connection is put first so the dropdown offers all telnet connections
                 ' ahead of the configured ones.
-                Dim AllCons As New TelnetConnectionInfo("", 0, "", "", 77777777777, "", True, "[All Telnet connections]")
+                Dim AllCons As New TelnetConnectionInfo("", 0, "", "", 77777777777, "", True, "[All Telnet connections]", False, False, 10)
                 TelConnList.Add(AllCons)
                 TelConnList.AddRange(MyParams.MyTelnetConnections)
 

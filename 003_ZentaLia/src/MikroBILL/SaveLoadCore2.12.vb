@@ -288,50 +288,50 @@ Namespace ZentaLia
                     ' The list is "|"-separated. Non-numeric and empty parts are dropped, while
                     ' order and duplicates are kept. For example, "12|x||34|12" gives {12, 34,
                     ' 12}. The other service lists below follow the same rule.
-                    For Each S In Tarifs_Node.Attributes("EnterTariffServicesListGUIDs").Value.Split("|"c, StringSplitOptions.None)
+                    For Each S In Tarifs_Node.Attributes("EnterTariffServicesListGUIDs").Value.Split({"|"c}, StringSplitOptions.None)
                         If IsNumeric(S) Then EnterTariffServicesListGUIDs.Add(CLng(S))
                     Next
                 End If
 
                 If Not IsNothing(Tarifs_Node.Attributes("EnterTariffServicesListGUIDs2")) Then
-                    For Each S In Tarifs_Node.Attributes("EnterTariffServicesListGUIDs2").Value.Split("|"c, StringSplitOptions.None)
+                    For Each S In Tarifs_Node.Attributes("EnterTariffServicesListGUIDs2").Value.Split({"|"c}, StringSplitOptions.None)
                         If IsNumeric(S) Then EnterTariffServicesListGUIDs2.Add(CLng(S))
                     Next
                 End If
 
                 If Not IsNothing(Tarifs_Node.Attributes("LeaveTariffServicesListGUIDs")) Then
-                    For Each S In Tarifs_Node.Attributes("LeaveTariffServicesListGUIDs").Value.Split("|"c, StringSplitOptions.None)
+                    For Each S In Tarifs_Node.Attributes("LeaveTariffServicesListGUIDs").Value.Split({"|"c}, StringSplitOptions.None)
                         If IsNumeric(S) Then LeaveTariffServicesListGUIDs.Add(CLng(S))
                     Next
                 End If
 
                 If Not IsNothing(Tarifs_Node.Attributes("LeaveTariffServicesListGUIDs2")) Then
-                    For Each S In Tarifs_Node.Attributes("LeaveTariffServicesListGUIDs2").Value.Split("|"c, StringSplitOptions.None)
+                    For Each S In Tarifs_Node.Attributes("LeaveTariffServicesListGUIDs2").Value.Split({"|"c}, StringSplitOptions.None)
                         If IsNumeric(S) Then LeaveTariffServicesListGUIDs2.Add(CLng(S))
                     Next
                 End If
 
 
                 If Not IsNothing(Tarifs_Node.Attributes("ClientStartServicesListGUIDs")) Then
-                    For Each S In Tarifs_Node.Attributes("ClientStartServicesListGUIDs").Value.Split("|"c, StringSplitOptions.None)
+                    For Each S In Tarifs_Node.Attributes("ClientStartServicesListGUIDs").Value.Split({"|"c}, StringSplitOptions.None)
                         If IsNumeric(S) Then ClientStartServicesListGUIDs.Add(CLng(S))
                     Next
                 End If
 
                 If Not IsNothing(Tarifs_Node.Attributes("ClientStartServicesListGUIDs2")) Then
-                    For Each S In Tarifs_Node.Attributes("ClientStartServicesListGUIDs2").Value.Split("|"c, StringSplitOptions.None)
+                    For Each S In Tarifs_Node.Attributes("ClientStartServicesListGUIDs2").Value.Split({"|"c}, StringSplitOptions.None)
                         If IsNumeric(S) Then ClientStartServicesListGUIDs2.Add(CLng(S))
                     Next
                 End If
 
                 If Not IsNothing(Tarifs_Node.Attributes("ClientStopServicesListGUIDs")) Then
-                    For Each S In Tarifs_Node.Attributes("ClientStopServicesListGUIDs").Value.Split("|"c, StringSplitOptions.None)
+                    For Each S In Tarifs_Node.Attributes("ClientStopServicesListGUIDs").Value.Split({"|"c}, StringSplitOptions.None)
                         If IsNumeric(S) Then ClientStopServicesListGUIDs.Add(CLng(S))
                     Next
                 End If
 
                 If Not IsNothing(Tarifs_Node.Attributes("ClientStopServicesListGUIDs2")) Then
-                    For Each S In Tarifs_Node.Attributes("ClientStopServicesListGUIDs2").Value.Split("|"c, StringSplitOptions.None)
+                    For Each S In Tarifs_Node.Attributes("ClientStopServicesListGUIDs2").Value.Split({"|"c}, StringSplitOptions.None)
                         If IsNumeric(S) Then ClientStopServicesListGUIDs2.Add(CLng(S))
                     Next
                 End If
@@ -714,14 +714,14 @@ Namespace ZentaLia
                     ' is parsed by CDate using the current culture.
                     Templist = Split(Tarifs_Node.Attributes("MonthTrafLimits").Value, "||")
                     If Not IsNothing(Templist) AndAlso Templist.Length > 9 Then
-                        TempTarif.MonthTrafLimits = New User.MonthLimits(CDec(Templist(0).Replace(Core_Base.BadDecimalSeparator, Core_Base.GoodDecimalSeparator)), Nothing, CLng(Templist(5)), CLng(Templist(6)), CSng(Templist(4).Replace(Core_Base.BadDecimalSeparator, Core_Base.GoodDecimalSeparator)), CLng(Templist(2)), CLng(Templist(3)), CSng(Templist(1).Replace(Core_Base.BadDecimalSeparator, Core_Base.GoodDecimalSeparator)), CBool(Templist(10)))
+                        TempTarif.MonthTrafLimits = New User.MonthLimits(CDec(Templist(0).Replace(Core_Base.BadDecimalSeparator, Core_Base.GoodDecimalSeparator)), Nothing, CLng(Templist(5)), CLng(Templist(6)), CSng(Templist(4).Replace(Core_Base.BadDecimalSeparator, Core_Base.GoodDecimalSeparator)), CLng(Templist(2)), CLng(Templist(3)), CSng(Templist(1).Replace(Core_Base.BadDecimalSeparator, Core_Base.GoodDecimalSeparator)), CBool(Templist(10)), 0, 0)
                         TempTarif.MonthTrafLimits.CurMonthStart = CDate(Templist(8))
                         TempTarif.MonthTrafLimits.ResetTrafficOn1stDayInMonth = CBool(Templist(9))
                     End If
                     Templist = Nothing
                     Templist = Split(Tarifs_Node.Attributes("DayTrafLimits").Value, "||")
                     If Not IsNothing(Templist) AndAlso Templist.Length > 9 Then
-                        TempTarif.DayTrafLimits = New User.DayLimits(CDec(Templist(0).Replace(Core_Base.BadDecimalSeparator, Core_Base.GoodDecimalSeparator)), Nothing, CLng(Templist(5)), CLng(Templist(6)), CSng(Templist(4).Replace(Core_Base.BadDecimalSeparator, Core_Base.GoodDecimalSeparator)), CLng(Templist(2)), CLng(Templist(3)), CSng(Templist(1).Replace(Core_Base.BadDecimalSeparator, Core_Base.GoodDecimalSeparator)), CBool(Templist(9)))
+                        TempTarif.DayTrafLimits = New User.DayLimits(CDec(Templist(0).Replace(Core_Base.BadDecimalSeparator, Core_Base.GoodDecimalSeparator)), Nothing, CLng(Templist(5)), CLng(Templist(6)), CSng(Templist(4).Replace(Core_Base.BadDecimalSeparator, Core_Base.GoodDecimalSeparator)), CLng(Templist(2)), CLng(Templist(3)), CSng(Templist(1).Replace(Core_Base.BadDecimalSeparator, Core_Base.GoodDecimalSeparator)), CBool(Templist(9)), 0, 0)
                     End If
                     Templist = Nothing
 
@@ -733,21 +733,21 @@ Namespace ZentaLia
                         Templist = Split(TimeBillingData, "/\")
                         If Not IsNothing(Templist) Then TempTarif.TimeBilling.TimeBillingData = Templist
                     End If
-                    ' These tables are indexed as (day 0..6, hour 0..23), giving 168 slots. Every
+                    ' These tables are indexed by hour 0..23, giving 24 slots. Every
                     ' slot is first set to the base TopTx/TopRx from "General", and only then does
                     ' TimeBill get the arrays. TopRx and TopTx must therefore be assigned before
                     ' this point.
-                    ReDim TempTarif.TimeBilling.TopTx24h(6, 23)
-                    ReDim TempTarif.TimeBilling.TopRx24h(6, 23)
+                    ReDim TempTarif.TimeBilling.TopTx24h(23)
+                    ReDim TempTarif.TimeBilling.TopRx24h(23)
 
                     For Hour As Integer = 0 To 23
                         For Week As Integer = 0 To 6
-                            TempTarif.TimeBilling.TopTx24h(Week, Hour) = TempTarif.TopTx
-                            TempTarif.TimeBilling.TopRx24h(Week, Hour) = TempTarif.TopRx
+                            TempTarif.TimeBilling.TopTx24h(Hour) = TempTarif.TopTx
+                            TempTarif.TimeBilling.TopRx24h(Hour) = TempTarif.TopRx
                         Next
                     Next
 
-                    Core_Base.TimeBill(TempTarif.TimeBilling.TimeBillingData, TempTarif.TimeBilling.TopRx24h, TempTarif.TimeBilling.TopTx24h, TempTarif.TimeBilling.Priority24h, TempTarif.TimeBilling.Comment24h, TempTarif.TimeBilling.Useds, TempTarif.TimeBilling.Access, False, False, False)
+                    Core_Base.TimeBill(TempTarif.TimeBilling.TimeBillingData, TempTarif.TimeBilling.TopRx24h, TempTarif.TimeBilling.TopTx24h, TempTarif.TimeBilling.Priority24h, TempTarif.TimeBilling.Comment24h, TempTarif.TimeBilling.Useds, False, False)
 
 
                     ' A negative value is clamped to 0 before the enum cast.
@@ -889,11 +889,11 @@ Namespace ZentaLia
                     ' Variable traffic cost uses the same "/\" record format as TimeBillingData.
                     ' It is parsed into a separate TimeBilling2 whose arrays start empty rather
                     ' than pre-filled. It is also the call where TimeBill's first flag is True.
-                    Dim TimeBilling2 As User.TimeBillingInfo = New User.TimeBillingInfo(New Single(,) {}, New Single(,) {}, New Single(,) {}, New String(,) {}, New String() {}, New Boolean(,) {}, New Boolean(,) {})
+                    Dim TimeBilling2 As User.TimeBillingInfo = New User.TimeBillingInfo(New Single() {}, New Single() {}, New Single() {}, New String() {}, New String() {}, New Boolean() {})
 
                     TimeBilling2.TimeBillingData = Split(VariableTrafficCost, "/\")
 
-                    Core_Base.TimeBill(TimeBilling2.TimeBillingData, TimeBilling2.TopRx24h, TimeBilling2.TopTx24h, TimeBilling2.Priority24h, TimeBilling2.Comment24h, TimeBilling2.Useds, TimeBilling2.Access, True, False, False)
+                    Core_Base.TimeBill(TimeBilling2.TimeBillingData, TimeBilling2.TopRx24h, TimeBilling2.TopTx24h, TimeBilling2.Priority24h, TimeBilling2.Comment24h, TimeBilling2.Useds, True, False)
 
                     TempTarif.TimeBilling2 = TimeBilling2
 

@@ -15,7 +15,7 @@ Partial Class SaveLoadCore3
         Try
 
             Dim MyMemoryStream As New IO.MemoryStream
-            Dim MyXmlTextWriter As New Xml.XmlTextWriter(MyMemoryStream, Enc)
+            Dim MyXmlTextWriter As New System.Xml.XmlTextWriter(MyMemoryStream, Enc)
 
             MyXmlTextWriter.WriteStartElement("PaymentItem")  ' <Empty>
             MyXmlTextWriter.WriteAttributeString("GUID", Payment.GUID)

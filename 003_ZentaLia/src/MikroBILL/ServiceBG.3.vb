@@ -55,7 +55,7 @@ Partial Class ServiceBG
                             MS.Flush()
                             Dim Ar As String() = Nothing
                             MS.Position = 0
-                            Ar = ConnectedTerminal.Crp.DecryptBinary(MS, 2).Split(StartParams, StringSplitOptions.None)
+                            Ar = ConnectedTerminal.Crp.DecryptBinary(MS, 2).Split({StartParams}, StringSplitOptions.None)
                             ProcessCommand2(Ar, ConnectedTerminal)
                             If readed > 3 Then
                                 CommandProcessed = True

@@ -22,7 +22,7 @@ Partial Module ServiceBG_Core
                                       baseDir & IO.Path.DirectorySeparatorChar)
         ' Windows paths compare without regard to case. Other systems compare them exactly, so
         ' C:\DATA and C:\data match only on Windows.
-        Dim cmp As StringComparison = If(OperatingSystem.IsWindows(), StringComparison.OrdinalIgnoreCase,
+        Dim cmp As StringComparison = If(Environment.OSVersion.Platform = PlatformID.Win32NT, StringComparison.OrdinalIgnoreCase,
                                          StringComparison.Ordinal)
         For Each entry As ZipEntry In zz
             Dim target As String = IO.Path.GetFullPath(IO.Path.Combine(baseDir, entry.FileName))

@@ -23,7 +23,7 @@ Partial Module ServiceBG_Core
                             ' but it still receives a success reply.
                             Dim A = FindIndexCore.FindTikIndex(MyCommand(3), CInt(MyCommand(4)), False)
                             If A < 0 Then
-                                Dim Conn As New Settings.Connection
+                                Dim Conn As New Settings.Connection(0) With {.GUID = 0}
                                 Conn.ConnectionName = MyCommand(2)
                                 Conn.IP = MyCommand(3)
                                 Conn.Port = CInt(MyCommand(4))

@@ -40,7 +40,7 @@ Partial Module ServiceBG_Core
                 Result = -1
                 For i = MyParams.CashiersList.Count - 1 To 0 Step -1
                     Dim C As Settings.CashierInfo = MyParams.CashiersList(i)
-                    If C.CashierLogin = MyCommand(1) And C.Enabled() Then
+                    If C.CashierLogin = MyCommand(1) And C.Enabled Then
                         If C.CashierPassword = MyCommand(2) Then
                             If C.UseMikroREMOTE Or (C.UseAPI_Engine And ConnectedTerminal.ConnectionType = Settings.ConnectedTerminalInfo.ConnectionTypeInfo.API_Engine) Then
                                 If Not C.UseAPI_Engine And ConnectedTerminal.ConnectionType = Settings.ConnectedTerminalInfo.ConnectionTypeInfo.API_Engine Then

@@ -475,14 +475,14 @@ Partial Class Settings
                                 TikConn.Send("/system/resource/usb/print", True)
                             End SyncLock
                             TikConn.TemporaryNoWriteAPIlogs = False
-                            Dim MTRIArr As List(Of MTstackF.MTRI) = MTstackF.GetMTRI(TikConn.ReadToEnd)
+                            Dim MTRIArr As List(Of MTRI) = MTstackF.GetMTRI(TikConn.ReadToEnd)
                             If TikConn.Connected = True Then
                                 ' The USB lists are cleared and refilled only while the connection
                                 ' is still open. Otherwise the previous serials stay.
                                 MyParams.ConnectParams(z).USB_Tick_Validated = True
                                 TikConn.USB_IDs.Clear()
                                 TikConn.USB_IDs_Names.Clear()
-                                For Each MTRIItem As MTstackF.MTRI In MTRIArr
+                                For Each MTRIItem As MTRI In MTRIArr
                                     Dim CLine As String = MTRIItem.Name.ToUpper
                                     Dim VENDOR As String = MTRIItem.Vendor.ToUpper
                                     ' Virtual, emulated and host-controller devices are skipped.

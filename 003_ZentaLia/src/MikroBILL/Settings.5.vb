@@ -230,7 +230,7 @@ Partial Class Settings
         Friend Usr As User
         Friend Action As TriggerAction
         Friend Objects As Object()
-        Public Sub New(Usr_ As User, Action_ As TriggerAction, Objects_ As Object())
+        Public Sub New(Usr_ As User, Action_ As TriggerAction, ParamArray Objects_ As Object())
             Usr = Usr_
             Action = Action_
             Objects = Objects_
@@ -487,7 +487,7 @@ Partial Class Settings
                 End Try
                 ' The apartment state has to be set before Start, because .NET rejects a change
                 ' once the thread is running.
-                WinSetApartmentState(TelnetBG.MyThread, ApartmentState.STA)
+                Core_Unix.WinSetApartmentState(TelnetBG.MyThread, ApartmentState.STA)
                 TelnetBG.MyThread.Start()
             Catch ex As Exception
                 ErrorToLog(ex, "", False, False, False)

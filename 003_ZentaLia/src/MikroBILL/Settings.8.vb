@@ -493,8 +493,8 @@ Partial Class Settings
             Priority = 8
             ' The (-1, -1) bounds create empty two-dimensional arrays rather than Nothing, so
             ' length checks work on a new plan.
-            TimeBilling = New User.TimeBillingInfo(New Single(-1, -1) {}, New Single(-1, -1) {}, New Single(-1, -1) {}, New String(-1, -1) {}, New String() {}, New Boolean(-1, -1) {}, New Boolean(-1, -1) {})
-            TimeBilling2 = New User.TimeBillingInfo(New Single(-1, -1) {}, New Single(-1, -1) {}, New Single(-1, -1) {}, New String(-1, -1) {}, New String() {}, New Boolean(-1, -1) {}, New Boolean(-1, -1) {})
+            TimeBilling = New User.TimeBillingInfo(New Single() {}, New Single() {}, New Single() {}, New String() {}, New String() {}, New Boolean() {})
+            TimeBilling2 = New User.TimeBillingInfo(New Single() {}, New Single() {}, New Single() {}, New String() {}, New String() {}, New Boolean() {})
             MonthTrafLimits = New User.MonthLimits(0, Nothing, 0, 0, 0.0!, 0, 0, 8, False, 0, 0)
             DayTrafLimits = New User.DayLimits(0, Nothing, 0, 0, 0.0!, 0, 0, 8, False, 0, 0)
             ThisIsBlocker = False
@@ -640,8 +640,8 @@ Partial Class Settings
             UseFakeLimits = False
             HideTrafficLimits = False
             Priority = 8
-            TimeBilling = New User.TimeBillingInfo(New Single(-1, -1) {}, New Single(-1, -1) {}, New Single(-1, -1) {}, New String(-1, -1) {}, New String() {}, New Boolean(-1, -1) {}, New Boolean(-1, -1) {})
-            TimeBilling2 = New User.TimeBillingInfo(New Single(-1, -1) {}, New Single(-1, -1) {}, New Single(-1, -1) {}, New String(-1, -1) {}, New String() {}, New Boolean(-1, -1) {}, New Boolean(-1, -1) {})
+            TimeBilling = New User.TimeBillingInfo(New Single() {}, New Single() {}, New Single() {}, New String() {}, New String() {}, New Boolean() {})
+            TimeBilling2 = New User.TimeBillingInfo(New Single() {}, New Single() {}, New Single() {}, New String() {}, New String() {}, New Boolean() {})
             MonthTrafLimits = New User.MonthLimits(0, Nothing, 0, 0, 0.0!, 0, 0, 8, False, 0, 0)
             DayTrafLimits = New User.DayLimits(0, Nothing, 0, 0, 0.0!, 0, 0, 8, False, 0, 0)
             ThisIsBlocker = False

@@ -1,5 +1,5 @@
 Imports System.Text
-Imports MikroBILL.Settings.ConnectedTerminalInfo
+Imports ZentaLia.Settings.ConnectedTerminalInfo
 
 Namespace ZentaLia
 Partial Class UpdateDBWorker
@@ -15,20 +15,21 @@ Partial Class UpdateDBWorker
             ' When there is no connection, no statement runs. An alert is queued only if Parent is
             ' set; otherwise nothing is reported beyond returning.
             If Not SQLobj.isConnected Then
-                notconnectedCMD = New ActionCommand(Strings(664) & NewLineConst & SQLobj.SQL_Status, ActionCommand.ActionTypeInfo.Alert)
+                notconnectedCMD = New ActionCommand(Strings(664) & NewLineConst & SQLobj.SQL_Status, ActionCommand.ActionTypeInfo.Alert, -1)
                 If Not IsNothing(notconnectedCMD) Then
                     If Not IsNothing(Parent) Then
                         Parent.CMD_Stack.Add(notconnectedCMD)
                     End If
                 End If
             Else
-                If Not SQLobj.isConnected Then SQLobj = New SQL("", master_db:=True)
+                If Not SQLobj.isConnected Then SQLobj = New SQL("", False, False, False, True, False, False, False, True, False, 0)
 
                 ' DB_VER is written before any other change, so a later failure still leaves the
                 ' new number recorded. ON DUPLICATE KEY UPDATE lets the row be rewritten on a
                 ' rerun. CREATE TABLE IF NOT EXISTS statements are no-ops on a rerun; ALTER and
                 ' DROP statements have no such guard.
-                NVKobj.QueryList = {"INSERT INTO `workparams` (`param_name`, `param_value`) VALUES ('DB_VER', '" & DBUpdateNum & "') ON DUPLICATE KEY UPDATE `param_name` = 'DB_VER', `param_value` = '" & DBUpdateNum & "';",
+                Dim DBUpdateNum As Integer = 315
+                Dim QueryList As String() = {"INSERT INTO `workparams` (`param_name`, `param_value`) VALUES ('DB_VER', '" & DBUpdateNum & "') ON DUPLICATE KEY UPDATE `param_name` = 'DB_VER', `param_value` = '" & DBUpdateNum & "';",
                                     "CREATE TABLE IF NOT EXISTS `operations_rnkb` (`id` int(11) NOT NULL AUTO_INCREMENT, `contract` varchar(100) NOT NULL, `sum` varchar(10) NOT NULL, `operation_id` varchar(255) NOT NULL, `date` datetime NOT NULL, PRIMARY KEY (`id`)) ENGINE=MyISAM DEFAULT CHARSET=utf8;",
                                     "CREATE TABLE IF NOT EXISTS `operations_psbank` (`id`  int(11) NOT NULL AUTO_INCREMENT, `shortguid` bigint(20) NOT NULL DEFAULT 0, `sum` decimal(18,2) NULL DEFAULT 0.00, `operation_id` varchar(64) CHARACTER SET utf8 COLLATE utf8_general_ci NULL DEFAULT '', `status` text CHARACTER SET utf8 COLLATE utf8_general_ci NULL, `actiondate`  datetime NULL DEFAULT '2000-01-01 00:00:00', PRIMARY KEY (`id`)) ENGINE=MyISAM DEFAULT CHARACTER SET=utf8 COLLATE=utf8_general_ci;",
                                     "CREATE TABLE IF NOT EXISTS `operations_alphabank` (`id`  int(11) NOT NULL AUTO_INCREMENT, `shortguid` bigint(20) NOT NULL DEFAULT 0, `sum` decimal(18,2) NULL DEFAULT 0.00, `operation_id` varchar(64) CHARACTER SET utf8 COLLATE utf8_general_ci NULL DEFAULT '', `status` text CHARACTER SET utf8 COLLATE utf8_general_ci NULL, `actiondate`  datetime NULL DEFAULT '2000-01-01 00:00:00', PRIMARY KEY (`id`)) ENGINE=MyISAM DEFAULT CHARACTER SET=utf8 COLLATE=utf8_general_ci;",
@@ -37,12 +38,12 @@ Partial Class UpdateDBWorker
                                     "CREATE TABLE IF NOT EXISTS `operations_idram` (`id` int(11) NOT NULL AUTO_INCREMENT, `contract` varchar(100) CHARACTER SET utf8 COLLATE utf8_general_ci NOT NULL, `sum` varchar(10) CHARACTER SET utf8 COLLATE utf8_general_ci NOT NULL, `operation_id` varchar(255) CHARACTER SET utf8 COLLATE utf8_general_ci NOT NULL, `date` datetime NOT NULL, PRIMARY KEY (`id`)) ENGINE=MyISAM DEFAULT CHARSET=utf8;",
                                     "CREATE TABLE IF NOT EXISTS `operations_psbank2` (`id` int(11) NOT NULL AUTO_INCREMENT, `contract` varchar(100) CHARACTER SET utf8 COLLATE utf8_general_ci DEFAULT NULL, `sum` float(5,2) DEFAULT NULL, `operation_id` varchar(45) CHARACTER SET utf8 COLLATE utf8_general_ci DEFAULT NULL, `date` datetime DEFAULT NULL, PRIMARY KEY (`id`), UNIQUE KEY `operation_id_UNIQUE` (`operation_id`) USING BTREE) ENGINE=MyISAM DEFAULT CHARSET=utf8;"}
 
-                For Each q In NVKobj.QueryList
+                For Each q In QueryList
 
                     ' The connection is checked again before each statement, so a dropped link
                     ' only affects the statement in flight. The new object goes to the ByVal
                     ' parameter, so the caller keeps its own SQL object.
-                    If Not SQLobj.isConnected Then SQLobj = New SQL("", master_db:=True)
+                    If Not SQLobj.isConnected Then SQLobj = New SQL("", False, False, False, True, False, False, False, True, False, 0)
                     SQLobj.ExecuteSQL(q)
 
                 Next

@@ -19,7 +19,7 @@ Partial Friend Class User
     ''' copy shares every list here (queue IDs, hotspot IDs, activity routers, MSGtoSend) and the
     ''' Parent reference with the original.
     ''' </summary>
-    Friend Class UserActiveStatus
+    Partial Friend Class UserActiveStatus
         Implements ICloneable
         Friend _SQL_users_Data_Full As Integer = 0
         Friend _SQL_users_Data_Clear As Integer = 0

@@ -172,27 +172,25 @@ Partial Class User
         ''' Приоритет, завязанный на переключение в оптимальный состав скорости
         ''' </summary>
         Friend PrevOut As Integer
-        Public TopRx24h(6, 23) As Single
-        Public TopTx24h(6, 23) As Single
+        Public TopRx24h(23) As Single
+        Public TopTx24h(23) As Single
         Public TimeBillingData(0 To 23) As String
-        Public Priority24h(6, 23) As Single
-        Public Comment24h(,) As String
-        Public Useds(6, 23) As Boolean
-        Public Access(6, 23) As Boolean
+        Public Priority24h(23) As Single
+        Public Comment24h() As String
+        Public Useds(23) As Boolean
 
         ''' <summary>
-        ''' The arrays are kept by reference and replace the default 7×24 arrays, so their sizes
+        ''' The arrays are kept by reference and replace the default 24-hour arrays, so their sizes
         ''' come from the caller.
         ''' </summary>
-        Public Sub New(TopRx24h_(,) As Single, TopTx24h_(,) As Single, Priority24h_(,) As Single, Comment24h_(,) As String, TimeBillingData_() As String,
-                       Useds_(,) As Boolean, Access_(,) As Boolean)
+        Public Sub New(TopRx24h_() As Single, TopTx24h_() As Single, Priority24h_() As Single, Comment24h_() As String, TimeBillingData_() As String,
+                       Useds_() As Boolean)
             TopRx24h = TopRx24h_
             TopTx24h = TopTx24h_
             TimeBillingData = TimeBillingData_
             Priority24h = Priority24h_
             Comment24h = Comment24h_
             Useds = Useds_
-            Access = Access_
         End Sub
 
         ''' <summary>

@@ -11,19 +11,19 @@ Partial Class User
         ''' </summary>
         Friend Sub AddLanFromBallance(GUID As Long, Dstinterface As String)
             Try
-                SyncLock _LanFromBallance
+                SyncLock _LansFromBallance
                     ' Walks backwards so RemoveAt cannot shift entries that are still unvisited.
-                    For i As Integer = _LanFromBallance.Count - 1 To 0 Step -1
-                        If _LanFromBallance(i).ParentTik = GUID Then
+                    For i As Integer = _LansFromBallance.Count - 1 To 0 Step -1
+                        If _LansFromBallance(i).ParentTik = GUID Then
                             If Dstinterface.Length > 0 Then
-                                _LanFromBallance(i).DstInterface = Dstinterface
+                                _LansFromBallance(i).DstInterface = Dstinterface
                             Else
-                                _LanFromBallance.RemoveAt(i)
+                                _LansFromBallance.RemoveAt(i)
                             End If
                             Return
                         End If
                     Next
-                    If Dstinterface.Length > 0 Then _LanFromBallance.Add(New User.BillingInfo.LansAndTiks(GUID, Dstinterface))
+                    If Dstinterface.Length > 0 Then _LansFromBallance.Add(New User.BillingInfo.LansAndTiks(GUID, Dstinterface))
                 End SyncLock
             Catch ex As Exception
                 Core_Base.ErrorToLog(ex, "", False, False, False)
@@ -34,9 +34,9 @@ Partial Class User
         ''' </summary>
         Friend Function GetLanFromBallance(GUID As Long) As String
             Try
-                SyncLock _LanFromBallance
-                    For i As Integer = _LanFromBallance.Count - 1 To 0 Step -1
-                        If _LanFromBallance(i).ParentTik = GUID Then Return _LanFromBallance(i).DstInterface
+                SyncLock _LansFromBallance
+                    For i As Integer = _LansFromBallance.Count - 1 To 0 Step -1
+                        If _LansFromBallance(i).ParentTik = GUID Then Return _LansFromBallance(i).DstInterface
                     Next
                 End SyncLock
             Catch ex As Exception

@@ -55,12 +55,12 @@ Partial Friend Class ADD_Tarif
         ' A Tag of Nothing means the month-limit dialog was never filled in, so the existing month
         ' limits are kept.
         If IsNothing(ML.MonthLimText.Tag) = False Then
-            tif.MonthTrafLimits = New User.MonthLimits(ML.MonthLimText.Tag, Nothing, ML.RxText.Tag, ML.TxText.Tag, ML.PriorityText.Tag, ML.MinRx.Tag, ML.MinTx.Tag, ML.MinPriority.Tag, ML.BlockOnZero.Tag)
+            tif.MonthTrafLimits = New User.MonthLimits(ML.MonthLimText.Tag, Nothing, ML.RxText.Tag, ML.TxText.Tag, ML.PriorityText.Tag, ML.MinRx.Tag, ML.MinTx.Tag, ML.MinPriority.Tag, ML.BlockOnZero.Tag, 0, 0)
             tif.MonthTrafLimits.ResetTrafficOn1stDayInMonth = ML.ResetTrafficoOn1st.Tag
         End If
         ' The same applies to day limits.
         If IsNothing(DL.DayLimText.Tag) = False Then
-            tif.DayTrafLimits = New User.DayLimits(DL.DayLimText.Tag, Nothing, DL.RxText.Tag, DL.TxText.Tag, DL.PriorityText.Tag, DL.MinRx.Tag, DL.MinTx.Tag, DL.MinPriority.Tag, DL.BlockOnZero.Tag)
+            tif.DayTrafLimits = New User.DayLimits(DL.DayLimText.Tag, Nothing, DL.RxText.Tag, DL.TxText.Tag, DL.PriorityText.Tag, DL.MinRx.Tag, DL.MinTx.Tag, DL.MinPriority.Tag, DL.BlockOnZero.Tag, 0, 0)
         End If
 
 

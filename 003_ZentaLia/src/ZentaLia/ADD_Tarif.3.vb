@@ -364,8 +364,8 @@ Partial Class ADD_Tarif
         ' DHCPPools plus one; the third pool lands at index 3.
         PoolCombo.Items.Add("")
 
-        For Each Pool As Settings.DHCPpool In MyParams.DHCPPools
-            PoolCombo.Items.Add(Pool.PoolName)
+        For Each Pool As DHCPpool In MyParams.DHCPPools
+            PoolCombo.Items.Add(Pool.Name)
             If PoolLinkToSetIndex = Pool.GUID Then
                 SelectPoolIndex = PoolCombo.Items.Count - 1
             End If
@@ -381,8 +381,8 @@ Partial Class ADD_Tarif
         PoolCombo2.Items.Clear()
         PoolCombo2.Items.Add("")
 
-        For Each Pool As Settings.DHCPpool In MyParams.DHCPPools
-            PoolCombo2.Items.Add(Pool.PoolName)
+        For Each Pool As DHCPpool In MyParams.DHCPPools
+            PoolCombo2.Items.Add(Pool.Name)
             If PoolLinkToSetIndex2 = Pool.GUID Then
                 SelectPoolIndex2 = PoolCombo2.Items.Count - 1
             End If

@@ -475,7 +475,7 @@ Partial Class ADD_Tarif
     Private Sub TurbosBOX_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs)
         ' A name not in MyParams.Turbos gives -1. Tag is then reset to 0 and the other turbo
         ' fields keep their values.
-        Dim tInf As Integer = FindTurboFromName(TurbosBOX.Text)
+        Dim tInf As Integer = MyParams.Turbos.IndexOf(FindTurboFromName(TurbosBOX.Text))
         If tInf > -1 Then
             TurbosBOX.Tag = MyParams.Turbos(tInf).GUID
             TurboType.SelectedIndex = MyParams.Turbos(tInf).TurboType
@@ -499,7 +499,7 @@ Partial Class ADD_Tarif
     Private Sub CreditsBOX_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs)
         ' AutoPanel is hidden first and shown again only for a found entry that has CashFromDays
         ' set.
-        Dim tInf As Integer = FindDelayedPayFromName(CreditsBOX.Text) : AutoPanel.Visible = False
+        Dim tInf As Integer = MyParams.DelayedPays.IndexOf(FindDelayedPayFromName(CreditsBOX.Text)) : AutoPanel.Visible = False
         If tInf > -1 Then
             CreditsBOX.Tag = MyParams.DelayedPays(tInf).GUID
             DelayedFeeAddDays.Text = MyParams.DelayedPays(tInf).DelayedFeeAddDays

@@ -143,7 +143,7 @@ Partial Friend Class Activity
         ' Each Usr entry is parsed as a Long short GUID; entries with no matching user are not
         ' linked.
         For Each userGuid As String In Me.Usr
-            item = FindUSRindexFromShortGUID(CLng(userGuid), 0, 0L)
+            item = FindUSRindexFromShortGUID(CLng(userGuid), 0, Nothing)
             If Not IsNothing(item) Then
                 _connectionlog.LinkedUsers.Add(item)
             End If
@@ -159,7 +159,7 @@ Partial Friend Class Activity
         _connectionlog.DataText2.Text = Me.DataText2.Text
         Dim item As User
         For Each userGuid As String In Me.Usr
-            item = FindUSRindexFromShortGUID(CLng(userGuid), 0, 0L)
+            item = FindUSRindexFromShortGUID(CLng(userGuid), 0, Nothing)
             If Not IsNothing(item) Then
                 _connectionlog.LinkedUsers.Add(item)
             End If

@@ -177,8 +177,8 @@ Partial Class Activity
         If startDate > endDate Then Dim zx = startDate : startDate = endDate : endDate = zx
 
         Dim UsrList As New List(Of String)
-        For Each val In Usr
-            Dim U As User = FindUSRindexFromShortGUID(CLng(val), 0, 0L)
+        For Each val As Object In Usr
+            Dim U As User = FindUSRindexFromShortGUID(CLng(val), 0, Nothing)
             If Not IsNothing(U) Then
                 UsrList.Add("usr=" & U.Autorize.ShortGUID2)
             End If
@@ -201,7 +201,7 @@ Partial Class Activity
         Dim usrf As New System.Text.StringBuilder
         If Not AllClients Then
             For cc = 0 To Usr.Count - 1
-                Dim U As User = FindUSRindexFromShortGUID(CLng(Usr(cc)), 0, 0L)
+                Dim U As User = FindUSRindexFromShortGUID(CLng(Usr(cc)), 0, Nothing)
                 If Not IsNothing(U) Then
                     usrf.Append(" #TBL#.`usr` = " & U.Autorize.ShortGUID2 & " or ")
                 End If
@@ -262,8 +262,8 @@ Partial Class Activity
             If startDate > endDate Then Dim zx = startDate : startDate = endDate : endDate = zx
 
             Dim UsrList As New List(Of String)
-            For Each val In Usr
-                Dim U As User = FindUSRindexFromShortGUID(CLng(val), 0, 0L)
+            For Each val As Object In Usr
+                Dim U As User = FindUSRindexFromShortGUID(CLng(val), 0, Nothing)
                 If Not IsNothing(U) Then
                     UsrList.Add("usr=" & U.Autorize.ShortGUID2)
                 End If
@@ -285,7 +285,7 @@ Partial Class Activity
             Dim usrf As New System.Text.StringBuilder
             If Not AllClients Then
                 For cc = 0 To Usr.Count - 1
-                    Dim U As User = FindUSRindexFromShortGUID(CLng(Usr(cc)), 0, 0L)
+                    Dim U As User = FindUSRindexFromShortGUID(CLng(Usr(cc)), 0, Nothing)
                     If Not IsNothing(U) Then
                         usrf.Append(" #TBL#.`usr` = " & U.Autorize.ShortGUID2 & " or ")
                     End If

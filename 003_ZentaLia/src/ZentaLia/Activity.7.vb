@@ -679,7 +679,7 @@ Partial Class Activity
         _buttPosition.Size = New Point(16, 16)
 
 
-        AddHandler ToolTipTimer.Tick, AddressOf mw
+        AddHandler ToolTipTimer.Tick, AddressOf ToolTipTimer_Tick
 
 
         ShowRx.Checked = MyParams.ShowActivityRx

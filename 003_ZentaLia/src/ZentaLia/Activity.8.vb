@@ -1,4 +1,4 @@
-Imports MySql.Data.MySqlClient
+Imports MySqlHelper = MySql.Data.MySqlClient.MySqlHelper
 
 Namespace ZentaLia
 Partial Class Activity
@@ -62,7 +62,8 @@ Partial Class Activity
             ' WhereClient, when present, ends in " and " so it prefixes the date condition. Both
             ' date bounds are inclusive.
             Query = String.Format(Query, WhereClient, unx1, unx2)
-            FastDATA = WaitBGsql(New SQL_BG(SQLObj2, Query), False, Me, WaitLBL)
+            Dim Rows As List(Of Object()) = WaitBGsql(New SQL_BG(SQLObj2, Query), False, Me, WaitLBL)
+            FastDATA = If(IsNothing(Rows), Nothing, New List(Of Object)(Rows))
 
             If MyParams.FastTrafPeriod = 1 Then ' Объединяем по месяцам
                 Dim CashStr As Object

@@ -37,7 +37,7 @@ Friend Class AddSMSCard
                 End If
                 ' An empty modem channel is stored as -1. Any non-empty text must convert to an
                 ' integer, or CInt throws and the catch below logs it.
-                Dim mCard As New SMSCardsInfo(NameText.Text, LoginText.Text, 0, GetSMSCardEnumFromName(CardName), PassText.Text, TikGuId, PORT.Text, PassText2.Text, 0, False, CInt(If(ModemChannel.Text.Length > 0, ModemChannel.Text, -1)))
+                Dim mCard As New SMSCardsInfo(NameText.Text, LoginText.Text, 0, GetSMSCardEnumFromName(CardName), PassText.Text, TikGuId, PORT.Text, PassText2.Text, 0, False, CInt(If(ModemChannel.Text.Length > 0, ModemChannel.Text, -1)), False, New List(Of SMSCardsInfo.HTTP_Header_Info), "", "")
                 ' This is evaluated before the Add below, so the count does not include the new
                 ' card. Moving the Add above this line changes which card becomes active.
                 mCard.Active = MyParams.SMSCards.Count = 1
@@ -57,7 +57,7 @@ Friend Class AddSMSCard
                     Dim buf1 = MyParams.SMSCards(indx).Active
                     Dim buf2 = MyParams.SMSCards(indx).GUID
                     Dim buf3 = MyParams.SMSCards(indx).IsDefault
-                    MyParams.SMSCards(indx) = New SMSCardsInfo(NameText.Text, LoginText.Text, 0, GetSMSCardEnumFromName(CardName), PassText.Text, TikGuId, PORT.Text, PassText2.Text, buf2, buf3, CInt(If(ModemChannel.Text.Length > 0, ModemChannel.Text, -1)))
+                    MyParams.SMSCards(indx) = New SMSCardsInfo(NameText.Text, LoginText.Text, 0, GetSMSCardEnumFromName(CardName), PassText.Text, TikGuId, PORT.Text, PassText2.Text, buf2, buf3, CInt(If(ModemChannel.Text.Length > 0, ModemChannel.Text, -1)), MyParams.SMSCards(indx).UseBasicAuth, MyParams.SMSCards(indx).HTTP_Headers, MyParams.SMSCards(indx).HTTP_Basic_Login, MyParams.SMSCards(indx).HTTP_Basic_Password)
                     MyParams.SMSCards(indx).Active = buf1
                     MyParams.SMSCards(indx).PinCode = PinCode.Text
                     MyParams.SMSCards(indx).POST_Query = POST_Query.Text
@@ -249,7 +249,7 @@ Friend Class AddSMSCard
         If ftb.Length < 4 Then Exit Sub
         Dim tb As New TextBox
         tb.Text = ftb
-        CheckMobileTel(tb)
+        CheckMobileTel(tb.Text)
         MyParams.AdminsTel = tb.Text
         ' CheckMobileTel reports validity through ForeColor. ToArgb compares only the colour
         ' value, since Color equality also compares names.

@@ -1,5 +1,5 @@
 Imports System.IO
-Imports MySql.Data.MySqlClient
+Imports MySqlConnector
 
 Namespace ZentaLia
 Public Class AddScan

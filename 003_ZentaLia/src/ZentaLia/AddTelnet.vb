@@ -68,7 +68,7 @@ Public Class AddTelnet
             ' Lets the wait form and cursor paint before the blocking login.
             Application.DoEvents()
 
-            Dim connection As New TelnetConnections(IPText.Text, CInt(PortText.Text))
+            Dim connection As New TelnetConnections(IPText.Text, CInt(PortText.Text), 10)
 
             connection.Login(LoginText.Text, PassText.Text, 100)
 

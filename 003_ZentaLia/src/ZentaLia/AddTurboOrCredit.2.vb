@@ -266,11 +266,10 @@ Partial Class AddTurboOrCredit
     Else
       Select Case TypeText.SelectedIndex
         Case 0 'Turbo
-          ' These Find functions return a negative index when the name is absent. The service and
-          ' reservation lookups below return Nothing instead.
-          NameText.ForeColor = If(FindTurboFromName(NameText.Text) < 0, Good_Data_Color, Bad_Data_Color)
+          ' Each Find function returns Nothing when the name is absent.
+          NameText.ForeColor = If(IsNothing(FindTurboFromName(NameText.Text)), Good_Data_Color, Bad_Data_Color)
         Case 1 'DelayedPay
-          NameText.ForeColor = If(FindDelayedPayFromName(NameText.Text) < 0, Good_Data_Color, Bad_Data_Color)
+          NameText.ForeColor = If(IsNothing(FindDelayedPayFromName(NameText.Text)), Good_Data_Color, Bad_Data_Color)
         ' The payment plan is checked against the same service names as type 3.
         Case 2
           NameText.ForeColor = If(IsNothing(FindServiceIndex(NameText.Text)) Or (NameText.Text = NameText.Tag), Good_Data_Color, Bad_Data_Color)

@@ -77,8 +77,8 @@ Friend Class AddUserGroup
         PoolCombo.Items.Add("")
         PoolCombo2.Items.Add("")
         For Each pool In MyParams.DHCPPools
-            PoolCombo.Items.Add(pool.PoolName)
-            PoolCombo2.Items.Add(pool.PoolName)
+            PoolCombo.Items.Add(pool.Name)
+            PoolCombo2.Items.Add(pool.Name)
         Next
     End Sub
 

@@ -87,7 +87,7 @@ Partial Class AddUsr
 
                 ' Regenerate the short GUID as 15 random decimal digits until no existing
                 ' subscriber holds it, so a lookup by short GUID finds one client only.
-                While Not IsNothing(FindIndexCore.FindUSRindexFromShortGUID(client.Autorize.ShortGUID, 0, 0))
+                While Not IsNothing(FindIndexCore.FindUSRindexFromShortGUID(client.Autorize.ShortGUID, 0, Nothing))
                     client.Autorize.ShortGUID = GetRandomString(15, {0, 1, 2, 3, 4, 5, 6, 7, 8, 9})
                 End While
 

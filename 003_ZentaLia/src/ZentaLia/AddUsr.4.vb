@@ -467,7 +467,7 @@ Partial Class AddUsr
 
             End If
 
-            Dim MonthLimit As New User.MonthLimits(_MonthLim, U, _Rx, _Tx, _Pr, _minRx, _minTx, _minPr, _BlockOnZero)
+            Dim MonthLimit As New User.MonthLimits(_MonthLim, U, _Rx, _Tx, _Pr, _minRx, _minTx, _minPr, _BlockOnZero, 0, 0)
 
             ' The current month start is preserved. For a new user it stays Date.MinValue.
             MonthLimit.CurMonthStart = CurMonthDateStartC
@@ -508,7 +508,7 @@ Partial Class AddUsr
 
                 End If
 
-                Dim DayLimit As New User.DayLimits(_DayLim, U, _Rx, _Tx, _Pr, _minRx, _minTx, _minPr, _BlockOnZero)
+                Dim DayLimit As New User.DayLimits(_DayLim, U, _Rx, _Tx, _Pr, _minRx, _minTx, _minPr, _BlockOnZero, 0, 0)
 
                 ' The current day start is preserved. For a new user it stays Date.MinValue.
                 DayLimit.CurDayStart = CurDayDateStartC
@@ -530,7 +530,7 @@ Partial Class AddUsr
             Dim PersonalInfo As New User.PersonalInfo2("", ADR.Text, BornIn.Text, PrimText.Text, ICQ.Text, REK.Text, DOG.Text, "", _
             HomeTel.Text, MobTel.Text, BornD, Principal.Text, Bank.Text, RS.Text, KS.Text, INN.Text, KPP.Text, BIK.Text, OGRN.Text, Prim2Text.Text, _
             Prim3Text.Text, U, ADR2.Text, Skype.Text, Prim4Text.Text, InformText.Text, InformText2.Text, Company.Text, FIO1.Text, FIO.Text, _
-            FIO2.Text, PassportVidan.Text, PasspD, PassportCode.Text, PassportSeria.Text, PassportNumber.Text)
+            FIO2.Text, PassportVidan.Text, PasspD, PassportCode.Text, PassportSeria.Text, PassportNumber.Text, U.PersonalInfo.LS, U.PersonalInfo.LegalAddress, U.PersonalInfo.MailingAddress, U.PersonalInfo.BillingAddress, U.PersonalInfo.ContactPerson, U.PersonalInfo.VAT, U.PersonalInfo.UseBaseVAT, True)
 
             ' An empty or flagged contract gets the first free contract number.
             If PersonalInfo.Contract.Length = 0 Or DOG.ForeColor = Bad_Data_Color Then PersonalInfo.Contract = GetFirstFreeContract(MTstackF.TemporaryNoSyncStates, 0)

@@ -594,7 +594,7 @@ BreakP4:
             ' number already used as another login is skipped with an extra step of ContractN.
             If MyParams.LoginEqContract Then
                 If s <> LoginText.Text Then
-                    Dim fUsr As User = FindUSRindex2(s, -1, False, 0, -1)
+                    Dim fUsr As User = FindUSRindex2(s, Nothing, False, 0, -1)
                     If IsNothing(fUsr) = False Then
                         ContractN = ContractN + 1
                     Else

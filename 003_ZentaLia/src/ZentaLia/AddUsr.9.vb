@@ -138,7 +138,7 @@ Partial Friend Class AddUsr
         Call CheckMyDate(sender, e)
     End Sub
     Private Sub PassportDate_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles PassportDate.TextChanged
-        InputCore.CheckDate(sender)
+        Core.CheckDate(sender)
     End Sub
 
     Private Sub Button21_Click_1(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button21.Click

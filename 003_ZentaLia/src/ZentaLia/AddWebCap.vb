@@ -86,7 +86,7 @@ Friend Class AddWebCap
             ' A missing "WhiteHosts" list is created and added to LansList before editing, and it
             ' stays there even if nothing is edited.
             If LanID < 0 Then
-                l = New Settings.LanListInfo("WhiteHosts", "", False, 0, 0, 0, 0, 0L, New List(Of Long))
+                l = New Settings.LanListInfo("WhiteHosts", "", False, 0, 0, 0, 0, 0L, New List(Of Long), 0, 0, 0, 0, 0, 0)
                 MyParams.LansList.Add(l)
             Else
                 l = MyParams.LansList(LanID)

@@ -174,7 +174,7 @@ Public Class Add_News
         Dim ml = SF.MenuList
         ml.BeginUpdate()
 
-        For Each tarif In MyParams.Tarifs
+        For Each tarif As Settings.TarifInfo In MyParams.Tarifs
             If tarif.Name.Length > 0 And Not tarif.Archive Then
                 Dim li2 As New ListViewItem(tarif.Name)
                 li2.Checked = objs.IndexOf(tarif.GUID) > -1

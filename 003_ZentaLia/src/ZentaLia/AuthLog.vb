@@ -27,7 +27,7 @@ Class AuthLog
     ''' cashier, (2) unix action time, (3) IP text, (4) an image index of 0 or 1. Column 5 is
     ''' written here as a name cache.
     ''' </summary>
-    Private IP_Ret As List(Of Object)
+    Private IP_Ret As List(Of Object())
     ' Заполняет массив сортировки id
     Public Sub FillList()
         ' The array is sized from IPList.VirtualListSize, so callers must set that to IP_Ret.Count
@@ -64,7 +64,7 @@ Class AuthLog
                         ' empty and is not looked up again on the next sort.
                         IP_Ret(p)(5) = ""
                         If CInt(IP_Ret(p)(1)) = 0 Then
-                            Dim UID As User = FindIndexCore.FindUSRindexFromShortGUID(IP_Ret(p)(0), 0, 0L) ' Ищем UID
+                            Dim UID As User = FindIndexCore.FindUSRindexFromShortGUID(IP_Ret(p)(0), 0, Nothing) ' Ищем UID
                             If Not IsNothing(UID) Then ' Нашли
                                 IP_Ret(p)(5) = UID.Autorize.Client
                             End If
@@ -410,7 +410,7 @@ Class AuthLog
             Dim indx As Integer = IP_Indixes(e.ItemIndex)
             Dim UserName As String = ""
             If CInt(IP_Ret(indx)(1)) = 0 Then
-                Dim UID As User = FindIndexCore.FindUSRindexFromShortGUID(IP_Ret(indx)(0), 0, 0L) ' Ищем UID
+                Dim UID As User = FindIndexCore.FindUSRindexFromShortGUID(IP_Ret(indx)(0), 0, Nothing) ' Ищем UID
                 If Not IsNothing(UID) Then ' Нашли
                     UserName = UID.Autorize.Client
                     ' Caches the resolved name so a later sort by name does not look it up again.

@@ -339,7 +339,7 @@ Partial Class BG_Class
             Dim myctent As String = File.ReadAllText(PreparePath(FilePath), New UTF8Encoding)
             If myctent.Length > 0 Then
 
-                Dim mysha As String = API_SHA1(myctent)
+                Dim mysha As String = API_SHA1({myctent})
 
                 If mysha.Length > 0 Then
                     If Not mysha = EtalonHash Then

@@ -288,7 +288,7 @@ Partial Class BG_Class
                 Dim cbk As String = PreparePath(ret & "\" & cDOMAIN & "-key.pem")
                 If IO.File.Exists(cbc) And IO.File.Exists(cbf) And IO.File.Exists(cbk) Then
                     WriteToLog("ACME cert created!", False)
-                    WaitALittle(1, False)
+                    Core_Win.WaitALittle(1, False)
                     InitHTTPS(True)
                 Else
                     WriteToLog("ACME certificate creation error: " & NewLineConst &
@@ -302,7 +302,7 @@ Partial Class BG_Class
                 Try
                     WriteToLog("[dbg] ACME#6", False)
                     ret = PreparePath("/root/.acme.sh/" & cDOMAIN)
-                    Dim ret2 = UnixShell("acme.sh --issue -d " & cDOMAIN & " --webroot " & PreparePath(MyParams.WEBFolder.TrimEnd(CChar(PathDelemiter))))
+                    Dim ret2 = Core_Win.UnixShell("acme.sh --issue -d " & cDOMAIN & " --webroot " & PreparePath(MyParams.WEBFolder.TrimEnd(CChar(PathDelemiter))))
                     WriteToLog("ACME Ret: " & NewLineConst & ret2, False)
                     Dim c1 As String = ret & "/fullchain.cer"
                     Dim c2 As String = ret & "/" & cDOMAIN & ".cer"
@@ -318,7 +318,7 @@ Partial Class BG_Class
                         Catch ex As Exception
                             ErrorToLog(ex, "", False, False, False)
                         End Try
-                        WaitALittle(1, False)
+                        Core_Win.WaitALittle(1, False)
                         InitHTTPS(True)
                     Else
                         WriteToLog("ACME certificate creation Error: " & NewLineConst & c1 & NewLineConst & c2 & NewLineConst & c3, False)

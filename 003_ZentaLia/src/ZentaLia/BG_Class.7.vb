@@ -300,7 +300,7 @@ Partial Class BG_Class
                 Dim TH As New Thread(myThreadDelegate)
                 ' Apartment state is set before Start, as .NET allows it only on a thread not yet
                 ' started.
-                WinSetApartmentState(TH, ApartmentState.STA)
+                Core_Win.WinSetApartmentState(TH, ApartmentState.STA)
                 Try
                     TH.Name = "CheckMoneyRates"
                 Catch ex As Exception
@@ -339,7 +339,7 @@ Partial Class BG_Class
                         Dim TS As New HostResolver(Nothing, -1)
                         Dim myThreadDelegate As New ThreadStart(AddressOf TS.StartResolveHostCache)
                         Dim CommonCacheTH As New Thread(myThreadDelegate)
-                        WinSetApartmentState(CommonCacheTH, ApartmentState.STA)
+                        Core_Win.WinSetApartmentState(CommonCacheTH, ApartmentState.STA)
                         CommonCacheTH.Start()
                     Else
                         ' Every path that starts no resolver thread sets FirstHostResolvingEnded,

@@ -85,7 +85,7 @@ Partial Class BG_Class
                 SMS_Thread.Name = "SMS_Worker"
                 ' The apartment state has to be set before Start; after that the thread's
                 ' apartment can no longer be changed.
-                WinSetApartmentState(SMS_Thread, Threading.ApartmentState.STA)
+                Core_Win.WinSetApartmentState(SMS_Thread, Threading.ApartmentState.STA)
                 SMS_Thread.Start()
                 If Not NO_TRAFFIC_FLOW Then
                     Dim Writer_Thread = New Threading.Thread(AddressOf FlowWriterObj.Go)
@@ -159,7 +159,7 @@ Partial Class BG_Class
                                     Dim ReCheckLicenseObj As New ReCheckLicense
                                     Dim CheckLicence = New Threading.Thread(AddressOf ReCheckLicenseObj.Go)
                                     CheckLicence.Name = "CheckDevices"
-                                    WinSetApartmentState(CheckLicence, Threading.ApartmentState.STA)
+                                    Core_Win.WinSetApartmentState(CheckLicence, Threading.ApartmentState.STA)
                                     CheckLicence.Start()
                                 End If
                             End If
@@ -248,7 +248,7 @@ Partial Class BG_Class
                         If (Now - BG_Started).TotalMinutes > 1 Then
                             BG_ApacheInit = True
                             Try
-                                WinShell("NET START Apache")
+                                Core_Win.WinShell("NET START Apache")
                             Catch ex As Exception
                             End Try
                         End If

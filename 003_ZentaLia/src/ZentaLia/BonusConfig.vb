@@ -49,7 +49,7 @@ Public Class BonusConfig
                 ' resend is flagged.
                 If (Not IsNumeric(abon.BonusPaySize.Text)) Or (Not IsNumeric(abon.BonusSize.Text)) Then Exit Sub
                 BonusList.BeginUpdate()
-                Dim NewInfo As Settings.BonusInfo = New Settings.BonusInfo(CSng(abon.BonusPaySize.Text), CSng(abon.BonusSize.Text), 0)
+                Dim NewInfo As Settings.BonusInfo = New Settings.BonusInfo(CSng(abon.BonusPaySize.Text), CSng(abon.BonusSize.Text), 0, Settings.BonusInfo.BonusTypeInfo.FromPaySize, Settings.BonusInfo.BonusTypeInfo.FromPaySize, New List(Of Long))
                 If Not IsNothing(NewInfo) Then
                     MyParams.PayBonuses.Add(NewInfo)
                 End If

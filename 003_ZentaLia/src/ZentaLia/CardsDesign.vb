@@ -32,8 +32,8 @@ Friend Class CardsDesign
         ' Under Resume Next a failing step is skipped and loading goes on with the next one, so a
         ' bad field leaves that label at its designer setting.
         On Error Resume Next
-        Dim H As Integer = ZentaLia.GetSystemMetrics(4)
-        Dim CH As Integer = ZentaLia.GetSystemMetrics(33)
+        Dim H As Integer = GetSystemMetrics(4)
+        Dim CH As Integer = GetSystemMetrics(33)
 
         Dim R As Integer = Width - ClientSize.Width
 
@@ -259,8 +259,8 @@ Friend Class CardsDesign
     ''' </summary>
     Private Sub Label1_MouseMove(sender As System.Object, e As System.Windows.Forms.MouseEventArgs) Handles CardN.MouseMove
         If e.Button = Windows.Forms.MouseButtons.Left Then
-            Dim H As Integer = ZentaLia.GetSystemMetrics(4)
-            Dim CH As Integer = ZentaLia.GetSystemMetrics(33)
+            Dim H As Integer = GetSystemMetrics(4)
+            Dim CH As Integer = GetSystemMetrics(33)
             H += CH + 2
             ' e is relative to the label, which moves with the mouse, so the shift is the distance
             ' from the grab point. Grabbed at X 10 with the mouse now at 14, the label moves 4

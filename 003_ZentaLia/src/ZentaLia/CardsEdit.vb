@@ -63,7 +63,7 @@ Friend Class CardsEdit
         If IsNothing(Me.Tag) Then Exit Sub
         ' A result above -1 means another card already has this login and password. Only login
         ' edits rerun this check.
-        If CardsForm.FindCardWithCrendential(LoginText.Text, PassText.Text, Me.Tag) > -1 Then
+        If ParentFRM.FindCardWithCrendential(LoginText.Text, PassText.Text, Me.Tag) > -1 Then
             LoginText.ForeColor = Bad_Data_Color
             PassText.ForeColor = Bad_Data_Color
         Else

@@ -490,11 +490,11 @@ Partial Friend Class CardsFRM
     Friend WithEvents СерииToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents ToGroup As System.Windows.Forms.ColumnHeader
 
-    Friend Cards As List(Of Object)
+    Friend Cards As List(Of Object())
     Public NowClosing As Boolean
 
     Private SQLobj2 As SQL
-    Friend Ret As List(Of Object)
+    Friend Ret As List(Of Object())
     Friend AllCardsReaded As Boolean
     Friend SQLobj As SQL
     Private NowFiltering As Boolean

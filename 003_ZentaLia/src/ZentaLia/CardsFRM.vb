@@ -7,7 +7,7 @@ Namespace ZentaLia
         Inherits System.Windows.Forms.Form
 
 
-        Friend ReadOnly Property CardPrintConfig As String
+        Friend Property CardPrintConfig As String
             Get
                 ' A statement that throws is skipped, so the returned string can hold fewer than
                 ' ten elements.
@@ -37,6 +37,23 @@ Namespace ZentaLia
                 End With
                 Return sb.ToString
             End Get
+            Set(value As String)
+                ' Each "/*\" part is read back into MyPrintInfo in the order Get writes them; a part
+                ' that is missing or does not parse leaves that element as it was.
+                Dim Parts() As String = Split(value, "/*\")
+                With MyPrintInfo
+                    ReadPrintItem(Parts, 0, .CardNPoint, .CardNVisible, .CardNFont, .CardNColor, .CardNText)
+                    ReadPrintItem(Parts, 1, .NominalPoint, .NominalVisible, .NominalFont, .NominalColor, .NominalText)
+                    ReadPrintItem(Parts, 2, .LoginPoint, .LoginVisible, .LoginFont, .LoginColor, .LoginText)
+                    ReadPrintItem(Parts, 3, .PasswordPoint, .PasswordVisible, .PasswordFont, .PasswordColor, .PasswordText)
+                    ReadPrintItem(Parts, 4, .TarifPoint, .TarifVisible, .TarifFont, .TarifColor, .TarifText)
+                    ReadPrintItem(Parts, 5, .CardNValuePoint, .CardNValueVisible, .CardNValueFont, .CardNValueColor, Nothing)
+                    ReadPrintItem(Parts, 6, .NominalValuePoint, .NominalValueVisible, .NominalValueFont, .NominalValueColor, Nothing)
+                    ReadPrintItem(Parts, 7, .LoginValuePoint, .LoginValueVisible, .LoginValueFont, .LoginValueColor, Nothing)
+                    ReadPrintItem(Parts, 8, .PasswordValuePoint, .PasswordValueVisible, .PasswordValueFont, .PasswordValueColor, Nothing)
+                    ReadPrintItem(Parts, 9, .TarifValuePoint, .TarifValueVisible, .TarifValueFont, .TarifValueColor, Nothing)
+                End With
+            End Set
         End Property
 
         Private Sub NewCard_Click(sender As System.Object, e As System.EventArgs) Handles NewCard.Click

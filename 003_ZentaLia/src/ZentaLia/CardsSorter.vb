@@ -8,7 +8,7 @@ Namespace ZentaLia
         Public SearchBOX, Search_Str As String
         Public SeriesFilter As List(Of Integer)
         Public AlternativeSearch As Boolean
-        Public Cards As List(Of Object)
+        Public Cards As List(Of Object())
         Public CardsIndixes As List(Of Integer)
         Public StartIndex As Int64 = 0, StopIndex As Int64 = 0
         Public Result As Int64 = 0

@@ -49,7 +49,7 @@ Friend Class ChangeNextTarif
     End Sub
 
     Private Sub DateText_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles DateText.TextChanged
-        InputCore.CheckDate(DateText)
+        Core.CheckDate(DateText)
     End Sub
 
     Sub New()

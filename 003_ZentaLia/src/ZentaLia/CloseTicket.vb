@@ -56,7 +56,7 @@ Friend Class CloseTicket
         For i = SelectedItems.Length - 1 To 0 Step -1
             Err.Description = ""
             lvi = BackLink.Items(SelectedItems(i))
-            Dim USR As User = FindUSRindexFromShortGUID(CLng(If(IsNumeric(lvi.SubItems(1).Tag), lvi.SubItems(1).Tag, -1)), 0, 0)
+            Dim USR As User = FindUSRindexFromShortGUID(CLng(If(IsNumeric(lvi.SubItems(1).Tag), lvi.SubItems(1).Tag, -1)), 0, Nothing)
             If Err.Description.Length = 0 Then
                 Dim TComm As String = If(ManyUsersPanel.Visible, "", " ticketcomment = '" & Comment.Text.Replace("\", "\\").Replace("'", "\'") & "', ")
                 Dim TComm2 As String = If(ManyUsersPanel2.Visible, "", " ticketcomment2 = '" & Comment2.Text.Replace("\", "\\").Replace("'", "\'") & "', ")
@@ -67,13 +67,13 @@ Friend Class CloseTicket
                     If TelPanel.Visible = False Then
                         If IsNothing(USR) Then GoTo nonum
                         If USR.PersonalInfo.MobileTel.Length > 5 Then
-                            MyParams.SMS_Stack.Add(New Settings.SMS_SEND_INFO(0, SMStext.Text, USR, 0, USR.PersonalInfo.MobileTel, True, Now, True, -1))
+                            MyParams.SMS_Stack.Add(New Settings.SMS_SEND_INFO(0, SMStext.Text, USR, 0, USR.PersonalInfo.MobileTel, True, Now, True, -1, False))
                         End If
                         GoTo numdone
                     End If
 nonum:
                     If MobTel.Text.Length > 5 Then
-                        MyParams.SMS_Stack.Add(New Settings.SMS_SEND_INFO(0, SMStext.Text, Nothing, 0, MobTel.Text, True, Now, True, -1))
+                        MyParams.SMS_Stack.Add(New Settings.SMS_SEND_INFO(0, SMStext.Text, Nothing, 0, MobTel.Text, True, Now, True, -1, False))
                     End If
 numdone:
                     If IsInEmailService(USR) Then
@@ -183,7 +183,7 @@ numdone:
         If BackLink.SelectedIndices.Count = 0 Then Exit Sub
 
         Dim lvi As ListViewItem = BackLink.Items(BackLink.SelectedIndices(0))
-        Dim USR As User = FindUSRindexFromShortGUID(CLng(If(IsNumeric(lvi.SubItems(1).Tag), lvi.SubItems(1).Tag, -1)), 0, 0)
+        Dim USR As User = FindUSRindexFromShortGUID(CLng(If(IsNumeric(lvi.SubItems(1).Tag), lvi.SubItems(1).Tag, -1)), 0, Nothing)
         If Not IsNothing(USR) Then MobTel.Text = USR.PersonalInfo.MobileTel
         FilesAndObjects.Visible = UNLOCK_V180
     End Sub

@@ -23,7 +23,7 @@ Public Class ConnectionLog
     Dim Btn1Down As Boolean = False
     Dim SavedCursor As Icon
     Dim SQLObj As SQL
-    Dim Connection_Ret As List(Of Object)
+    Dim Connection_Ret As List(Of Object())
 
     Sub FillList()
         On Error Resume Next
@@ -58,7 +58,7 @@ Public Class ConnectionLog
                     If IsNothing(Connection_Ret(i)(4)) Then
                         Connection_Ret(i)(4) = ""
 
-                        Dim IPAddrUser As User = FindUSRindexFromShortGUID(Connection_Ret(i)(0), 0, 0)
+                        Dim IPAddrUser As User = FindUSRindexFromShortGUID(Connection_Ret(i)(0), 0, Nothing)
                         If Not IsNothing(IPAddrUser) Then
                             Connection_Ret(i)(4) = IPAddrUser.Autorize.Client
                         End If
@@ -385,7 +385,7 @@ cont1:
             Dim li As New System.Windows.Forms.ListViewItem(CType(Connection_Ret(tempind)(1), Date).ToString("dd.MM.yyyy HH:mm"))
             Dim tempuser As String = ""
 
-            Dim IPAddrUser As User = FindUSRindexFromShortGUID(Connection_Ret(tempind)(0), 0, 0)
+            Dim IPAddrUser As User = FindUSRindexFromShortGUID(Connection_Ret(tempind)(0), 0, Nothing)
             If Not IsNothing(IPAddrUser) Then
                 tempuser = IPAddrUser.Autorize.Client
                 Connection_Ret(tempind)(4) = IPAddrUser.Autorize.Client

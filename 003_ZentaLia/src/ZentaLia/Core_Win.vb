@@ -202,8 +202,6 @@ Module Core_Win
 
     Friend Sub WinInit()
         Try
-            ' On Windows this is CR LF; GetMACfromARP splits command output on it.
-            NewLineConst = Environment.NewLine
         Catch ex As Exception
 
         End Try
@@ -461,7 +459,7 @@ Module Core_Win
                                         Dim NewIP = CMD_result_split2(0).Trim
                                         Dim NewMAC = CMD_result_split2(2).Trim.Replace("-", ":")
                                         Dim IPColor = CheckIP(NewIP)
-                                        Dim MACColor = CheckMAC(NewMAC)
+                                        Dim MACColor = CheckMAC(NewMAC, -1, -1, True)
                                         If MACColor <> Bad_Data_Color And IPColor <> Bad_Data_Color Then
                                             If ipAddress = NewIP Then
                                                 Return NewMAC
@@ -911,7 +909,7 @@ ReSyncSRV_LoopRestart:
                                     If MyParams.TIConnectionInfo.SyncAllGroups Then
                                         MyParams.TIConnectionInfo.GroupsToSync.Add(TIUSR.Group)
                                         If TIUSR.Group.Length > 0 Then
-                                            Dim NewTarif = New Settings.TarifInfo(TIUSR.Group, 0, 0, Settings.TarifInfo.TariffPaymentType.Everyday, False, 0, False)
+                                            Dim NewTarif = New Settings.TarifInfo(TIUSR.Group, 0, 0, Settings.TarifInfo.TariffPaymentType.Everyday, False, 0, False, 0D)
                                             WriteActionLog(InitiatorAction.TariffAdd, InitiatorType.Auto, 0, NewTarif.GUID,, NewTarif.Name)
                                             MyParams.Tarifs.Add(NewTarif)
                                             TRF = FindTarifIndex(TIUSR.Group)
@@ -982,7 +980,7 @@ ReSyncSRV_LoopRestart:
                                         US.Billing.ChangeTariffInitiator = 2
                                         US.Billing.SetTarif(TIUSR.Group, False)
                                     End If
-                                    US.Autorize.SetMac(TIUSR.MAC)
+                                    US.Autorize.SetMac(TIUSR.MAC, 0)
                                     If Not US.Autorize.Enabled = TIUSR.Autorized Then
                                         US.Autorize.Enabled = TIUSR.Autorized
                                         NeedToDisconnect = True
@@ -1043,8 +1041,8 @@ ReSyncSRV_LoopRestart:
                                         NewUSR.Billing.Connected = TIUSR.Autorized
                                         NewUSR.Billing.ChangeTariffInitiator = 2
                                         AddInitServicesForClient(NewUSR)
-                                        NewUSR.Billing.SetTarif(TIUSR.Group, False, ti:=True)
-                                        NewUSR.Autorize.SetMac(TIUSR.MAC)
+                                        NewUSR.Billing.SetTarif(TIUSR.Group, False)
+                                        NewUSR.Autorize.SetMac(TIUSR.MAC, 0)
                                         NewUSR.Billing.StatusON = TIUSR.StatusON
                                         NewUSR.Autorize.Enabled = TIUSR.StatusON
                                         NewUSR.Billing.TIUser = True

@@ -733,9 +733,9 @@ Partial Class DBExport
           MyParams.NeedUpdateVivaWallet = False
         End If
         If MyParams.NeedUpdateYaKassa Then
-          SqlObj.ExecuteSQL("DELETE FROM `payment_params` WHERE `name`='[main] Yandex.Kassa' and `type`=" & Settings.PaymentTypeID.YandexKassa, False)
+          SqlObj.ExecuteSQL("DELETE FROM `payment_params` WHERE `name`='[main] Yandex.Kassa' and `type`=" & Settings.PaymentTypeID.Yandex_Kassa, False)
           If (MyParams.YaKassaShopID.Length > 0) And (MyParams.YaKassaShopKey.Length > 0) Then
-            SqlObj.ExecuteSQL("INSERT INTO `payment_params` (`id`, `name`, `type`, `params`) VALUES (" & GetRandomString(13, 0, 1, 2, 3, 4, 5, 6, 7, 8, 9) & ",'[main] Yandex.Kassa'," & Settings.PaymentTypeID.YandexKassa & ",'" & "YaKassaShopID||" & EscapeString(MyParams.YaKassaShopID & "||YaKassaShopKey||" & MyParams.YaKassaShopKey) & "');", False)
+            SqlObj.ExecuteSQL("INSERT INTO `payment_params` (`id`, `name`, `type`, `params`) VALUES (" & GetRandomString(13, 0, 1, 2, 3, 4, 5, 6, 7, 8, 9) & ",'[main] Yandex.Kassa'," & Settings.PaymentTypeID.Yandex_Kassa & ",'" & "YaKassaShopID||" & EscapeString(MyParams.YaKassaShopID & "||YaKassaShopKey||" & MyParams.YaKassaShopKey) & "');", False)
           End If
           MyParams.NeedUpdateYaKassa = False
         End If

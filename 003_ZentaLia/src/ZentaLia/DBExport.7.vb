@@ -216,7 +216,7 @@ Partial Class DBExport
                                 ' "||" parameters.
                                 If MyParams.UsePayBonus And MyParams.PayBonuses.Count > 0 And Not x1(u)(3).Contains("chaiser") Then
                                     '---------Начисление бонуса на счет---------------------
-                                    Dim PersonalFee As Single() = Core_Base.GetPersonalFeeSize(currentUSER)
+                                    Dim PersonalFee As Decimal() = Core_Base.GetPersonalFeeSize(currentUSER)
                                     Dim TariffFee As Single = currentUSER.Billing.Tarif.DayCost
                                     Try
                                         ' The personal fee parts replace the tariff day cost when
@@ -405,7 +405,7 @@ Partial Class DBExport
                                                                         curUser.LinkedObjects.IndexOf(currentUSER.Billing.Group.GUID) >= 0 Then
                                                                         Dim newcmd As New ConnectedTerminalInfo.ActionCommand("ALERT_PAY" & Chr(1) & DateToBinary(DateTime.Now) &
                                                                             Chr(1) & CStr(currentUSER.Autorize.Client) &
-                                                                            Chr(1) & paymentsumm2, ConnectedTerminalInfo.ActionCommand.ActionTypeInfo.Alert)
+                                                                            Chr(1) & paymentsumm2, ConnectedTerminalInfo.ActionCommand.ActionTypeInfo.Alert, -1)
                                                                         If Not IsNothing(newcmd) Then SVCc.ConnectedTerminals(i).CMD_Stack.Add(newcmd)
                                                                     End If
                                                                 End If
@@ -662,7 +662,7 @@ exitInitPRO:
                                     If MyParams.BillParams.TISyncDirection = False Then
                                         Dim TIR As Object = Nothing
                                         If Core_Base.BG_TI.ConnectToTI(TIR) Then
-                                            Call TICore.TISetCash(TIR, Core_Base.UsersArray.IndexOf(currentUSER), currentUSER.Billing.Money)
+                                            Call TISetCash(TIR, Core_Base.UsersArray.IndexOf(currentUSER), currentUSER.Billing.Money)
                                         End If
                                     End If
                                 End If
@@ -828,7 +828,7 @@ nextpayment:
                                         If MyParams.BillParams.TISyncDirection = False Then
                                             Dim TIR As Object = Nothing
                                             If Core_Base.BG_TI.ConnectToTI(TIR) Then
-                                                Call TICore.TIAddDays(TIR, Core_Base.UsersArray.IndexOf(currentUSER), CInt(x1(u)(2)))
+                                                Call TIAddDays(TIR, Core_Base.UsersArray.IndexOf(currentUSER), CInt(x1(u)(2)))
                                             End If
                                         End If
                                     End If

@@ -1,5 +1,5 @@
 Namespace ZentaLia
-Friend Class DHCPpool
+Partial Friend Class DHCPpool
     Public Property Name As String
     Get
         Return _Name

@@ -258,7 +258,7 @@ NoFullPay1:
                                     If CurState Then
                                         Dim WriteOffInfo = FeeMonitor.MoneyWriteDiscountInfo.NoDiscount
                                         If PaySize <> 0 Then
-                                            WriteOffInfo = FeeMonitor.MoneyWriteDiscountInfo.MinTraffic
+                                            WriteOffInfo = FeeMonitor.MoneyWriteDiscountInfo.ZeroTraffic
                                         End If
                                         If OnlyReturnFeeSize = False Then
                                             WriteTariffMoneyAction(Tarif.DayOrMonthCost, WriteOffInfo, P, Tarif, 0, CurScheduledPay, AddSeconds, DateCorrector, False)
@@ -272,7 +272,7 @@ NoFullPay1:
                                     If CurState Then
                                         Dim WriteOffInfo = FeeMonitor.MoneyWriteDiscountInfo.NoDiscount
                                         If PaySize <> 0 Then
-                                            WriteOffInfo = FeeMonitor.MoneyWriteDiscountInfo.PayIfActive
+                                            WriteOffInfo = FeeMonitor.MoneyWriteDiscountInfo.NoActive
                                         End If
                                         If OnlyReturnFeeSize = False Then
                                             WriteTariffMoneyAction(Tarif.DayOrMonthCost, WriteOffInfo, P, Tarif, 0, CurScheduledPay, AddSeconds, DateCorrector, False)
@@ -341,7 +341,7 @@ NoFullPay1:
                         End If
                         ' A zero amount is still written when a personal fee algorithm is active,
                         ' except for port fees.
-                        If PaySize <> 0 Or (P.Billing.PersonalFeeAlgoritm <> User.BillingInfo.PersonalFeeOrCreditAlgoritmType.None And CurScheduledPay.SystemPayAction <> User.BillingInfo.ScheduledPayingServiceAction.PortPay) Then
+                        If PaySize <> 0 Or (P.Billing.PersonalFeeAlgoritm <> User.BillingInfo.PersonalFeeOrCreditAlgoritmType.AsInTariff And CurScheduledPay.SystemPayAction <> User.BillingInfo.ScheduledPayingServiceAction.PortPay) Then
                             P.Billing.NoSendSMSAfterChangeBallance = True
                             SendMoneyOfDay(P)
                             ' WriteTariffMoneyAction is called twice: once with True to build the
@@ -804,9 +804,9 @@ NoCheckPrePostFee:
                         ' The second text is used only when the subscriber is linked to Telegram,
                         ' marked good and opted in.
                         If MyParams.UseTelegramMessages And P.Billing.TelegramUserID > -1 And P.Billing.TelegramGoodUser And P.Billing.SendToTelegram Then
-                            MultiText = MyParams.SMSInformer.DelayedFeeEndSMSText2
+                            MultiText = MyParams.SMSInformer.DelayedFeeEndSMSText2(P.Billing.UserWEBlanguage)
                         Else
-                            MultiText = MyParams.SMSInformer.DelayedFeeEndSMSText
+                            MultiText = MyParams.SMSInformer.DelayedFeeEndSMSText(P.Billing.UserWEBlanguage)
                         End If
                         MyParams.SMS_Stack.Add(New Settings.SMS_SEND_INFO(0, MultiText, P, 1, P.PersonalInfo.MobileTel, False, Nothing, False, -1, MyParams.SMSOnlyToMessangers, False, False))
                         P.Billing.SMSFirstSend_ByMoney = True

@@ -181,7 +181,7 @@ Partial Class FeeMonitor
         Dim ReturnArray() As User.BillingInfo.ScheduledPayingInfo = New User.BillingInfo.ScheduledPayingInfo() {Nothing, Nothing}
         Try
             Dim NewFeeDate As Date = GetNextTariffFeeDateFromDate(Usr, MyTariff, If(MyTariff.PayTime = Settings.PayTimeInfo.PreFee, LastFeeDate, LastFeeDate))
-            Dim spays() As Single = GetPersonalFeeSize(Usr, Nothing, NewFeeDate, False, False)
+            Dim spays() As Decimal = GetPersonalFeeSize(Usr, Nothing, NewFeeDate, False)
             ' Sizes are negated into charges and rounded to two decimals away from zero, so 0.125
             ' becomes -0.13.
             Dim spay As Single = CSng(Math.Round(-spays(0), 2, MidpointRounding.AwayFromZero))

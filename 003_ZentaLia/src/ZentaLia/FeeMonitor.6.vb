@@ -45,7 +45,7 @@ Partial Class FeeMonitor
 
             Select Case Act
 
-                Case Settings.TarifInfo.TariffPaymentType.MonthlyFee, Settings.TarifInfo.TariffPaymentType.DailyFee
+                Case Settings.TarifInfo.TariffPaymentType.Everyday, Settings.TarifInfo.TariffPaymentType.DevideByDaysAtMonth
 
                     ' This overrides any DateCorrector the caller passed. Example: FeeDivSecs
                     ' 30000 on a PreFee tariff gives DateModifier 1 + (-1) = 0. On a post-paid
@@ -123,7 +123,7 @@ Partial Class FeeMonitor
                     ' tariff asks for a reset.
                     If Not OnlyReturnComment Then If Not CurScheduledPay.FromChangeTariff Or MyTariff.ResetTrafficAfterSetTarif Then ResetUserTraffic(Usr, ResetTrafficInfo.DayTraffic, InitiatorType.NoLog, 0, True)
 
-                Case Settings.TarifInfo.TariffPaymentType.MonthlyPostFee, Settings.TarifInfo.TariffPaymentType.QuarterlyPostFee, Settings.TarifInfo.TariffPaymentType.YearlyPostFee
+                Case Settings.TarifInfo.TariffPaymentType.AtSelectedDay, Settings.TarifInfo.TariffPaymentType.FromCreationDate, Settings.TarifInfo.TariffPaymentType.Everymonth
 
                     ' Post-paid periods shift by whole months and ignore DateCorrector and
                     ' FeeDivSecs.

@@ -36,7 +36,7 @@ Partial Class FeeMonitor
             If PaysCount < 0 Then Exit Sub
 
             Dim PartOfMonth As Single = PaysCount / Count
-            Dim FeeAndPortSize() As Single = GetPersonalFeeSize(Usr, MyPrevTariff, DateTime.MinValue, False, False)
+            Dim FeeAndPortSize() As Decimal = GetPersonalFeeSize(Usr, MyPrevTariff, DateTime.MinValue, False)
 
             Dim PrevFeeSumm As Single = TrimDigit(FeeAndPortSize(0) * PartOfMonth, 2)
             Dim PrevPortSumm As Single = TrimDigit(FeeAndPortSize(1) * PartOfMonth, 2)
@@ -56,8 +56,8 @@ Partial Class FeeMonitor
 
             'NotAddBlock
 
-            Dim NewFee As New User.BillingInfo.ScheduledPayingInfo(Today.AddSeconds(Usr.Billing.FeeDivSecs), PrevFeeSumm, Usr, GetRandomString(7, "0", "1", "2", "3", "4", "5", "6", "7", "8", "9"), User.BillingInfo.ScheduledPayingServiceInitializer.Tariff, MyNewTariff.GUID, MyPrevTariff.GUID, User.BillingInfo.ScheduledPayingServiceAction.Recalculate, False, False, If(Usr.Billing.PersonalFeeAlgoritm > User.PersonalFeeAlgoritmEnum.ByDefault, True, False), False, False)
-            Dim NewFee2 As New User.BillingInfo.ScheduledPayingInfo(Today.AddSeconds(Usr.Billing.FeeDivSecs), PrevPortSumm, Usr, GetRandomString(7, "0", "1", "2", "3", "4", "5", "6", "7", "8", "9"), User.BillingInfo.ScheduledPayingServiceInitializer.Tariff, MyNewTariff.GUID, MyPrevTariff.GUID, User.BillingInfo.ScheduledPayingServiceAction.RecalculatePort, False, False, If(Usr.Billing.PersonalFeeAlgoritm > User.PersonalFeeAlgoritmEnum.ByDefault, True, False), False, False)
+            Dim NewFee As New User.BillingInfo.ScheduledPayingInfo(Today.AddSeconds(Usr.Billing.FeeDivSecs), PrevFeeSumm, Usr, GetRandomString(7, "0", "1", "2", "3", "4", "5", "6", "7", "8", "9"), User.BillingInfo.ScheduledPayingServiceInitializer.Tariff, MyNewTariff.GUID, MyPrevTariff.GUID, User.BillingInfo.ScheduledPayingServiceAction.Recalculate, False, False, If(Usr.Billing.PersonalFeeAlgoritm > User.BillingInfo.PersonalFeeOrCreditAlgoritmType.AsInTariff, True, False), False, False)
+            Dim NewFee2 As New User.BillingInfo.ScheduledPayingInfo(Today.AddSeconds(Usr.Billing.FeeDivSecs), PrevPortSumm, Usr, GetRandomString(7, "0", "1", "2", "3", "4", "5", "6", "7", "8", "9"), User.BillingInfo.ScheduledPayingServiceInitializer.Tariff, MyNewTariff.GUID, MyPrevTariff.GUID, User.BillingInfo.ScheduledPayingServiceAction.RecalculatePort, False, False, If(Usr.Billing.PersonalFeeAlgoritm > User.BillingInfo.PersonalFeeOrCreditAlgoritmType.AsInTariff, True, False), False, False)
             NewFee.PrevGUID = MyPrevTariff.GUID
             NewFee2.PrevGUID = MyPrevTariff.GUID
             NewFee.FixedSumm = True
@@ -99,14 +99,14 @@ Partial Class FeeMonitor
             PartOfMonth = PaysCount / Count
           End If
 
-          Dim FeeAndPortSize() As Single = GetPersonalFeeSize(Usr, MyPrevTariff, DateTime.MinValue, False, False)
+          Dim FeeAndPortSize() As Decimal = GetPersonalFeeSize(Usr, MyPrevTariff, DateTime.MinValue, False)
 
           Dim PrevFeeSumm As Single = -TrimDigit(FeeAndPortSize(0) * PartOfMonth, 2)
           Dim PrevPortSumm As Single = -TrimDigit(FeeAndPortSize(1) * PartOfMonth, 2)
 
           'NotAddBlock
-          Dim NewFee As New User.BillingInfo.ScheduledPayingInfo(Now, PrevFeeSumm, Usr, GetRandomString(7, "0", "1", "2", "3", "4", "5", "6", "7", "8", "9"), User.BillingInfo.ScheduledPayingServiceInitializer.Tariff, MyPrevTariff.GUID, 0, User.BillingInfo.ScheduledPayingServiceAction.ProcessFee, False, False, If(Usr.Billing.PersonalFeeAlgoritm > User.PersonalFeeAlgoritmEnum.ByDefault, True, False), False, False)
-          Dim NewFee2 As New User.BillingInfo.ScheduledPayingInfo(Now, PrevPortSumm, Usr, GetRandomString(7, "0", "1", "2", "3", "4", "5", "6", "7", "8", "9"), User.BillingInfo.ScheduledPayingServiceInitializer.Tariff, MyPrevTariff.GUID, 0, User.BillingInfo.ScheduledPayingServiceAction.PortPay, False, False, If(Usr.Billing.PersonalFeeAlgoritm > User.PersonalFeeAlgoritmEnum.ByDefault, True, False), False, False)
+          Dim NewFee As New User.BillingInfo.ScheduledPayingInfo(Now, PrevFeeSumm, Usr, GetRandomString(7, "0", "1", "2", "3", "4", "5", "6", "7", "8", "9"), User.BillingInfo.ScheduledPayingServiceInitializer.Tariff, MyPrevTariff.GUID, 0, User.BillingInfo.ScheduledPayingServiceAction.ProcessFee, False, False, If(Usr.Billing.PersonalFeeAlgoritm > User.BillingInfo.PersonalFeeOrCreditAlgoritmType.AsInTariff, True, False), False, False)
+          Dim NewFee2 As New User.BillingInfo.ScheduledPayingInfo(Now, PrevPortSumm, Usr, GetRandomString(7, "0", "1", "2", "3", "4", "5", "6", "7", "8", "9"), User.BillingInfo.ScheduledPayingServiceInitializer.Tariff, MyPrevTariff.GUID, 0, User.BillingInfo.ScheduledPayingServiceAction.PortPay, False, False, If(Usr.Billing.PersonalFeeAlgoritm > User.BillingInfo.PersonalFeeOrCreditAlgoritmType.AsInTariff, True, False), False, False)
           NewFee.FixedSumm = True
           NewFee2.FixedSumm = True
 
@@ -117,14 +117,14 @@ Partial Class FeeMonitor
       ElseIf MyPrevTariff.PayTime = PayTimeInfo.PostFee Then
 
 
-        Dim FeeAndPortSize() As Single = GetPersonalFeeSize(Usr, MyPrevTariff, DateTime.MinValue, False, False)
+        Dim FeeAndPortSize() As Decimal = GetPersonalFeeSize(Usr, MyPrevTariff, DateTime.MinValue, False)
         ' Postpaid tariffs charge the full fee, rounded to cents away from zero.
         Dim PrevFeeSumm As Single = Round(-FeeAndPortSize(0), 2, MidpointRounding.AwayFromZero)
         Dim PrevPortSumm As Single = Round(-FeeAndPortSize(1), 2, MidpointRounding.AwayFromZero)
 
         WaitNewCash(Usr)
-        Dim NewFee As New User.BillingInfo.ScheduledPayingInfo(Now, PrevFeeSumm, Usr, GetRandomString(7, "0", "1", "2", "3", "4", "5", "6", "7", "8", "9"), User.BillingInfo.ScheduledPayingServiceInitializer.Tariff, MyPrevTariff.GUID, 0, User.BillingInfo.ScheduledPayingServiceAction.ProcessFee, False, False, If(Usr.Billing.PersonalFeeAlgoritm > User.PersonalFeeAlgoritmEnum.ByDefault, True, False), False, False)
-        Dim NewFee2 As New User.BillingInfo.ScheduledPayingInfo(Now, PrevPortSumm, Usr, GetRandomString(7, "0", "1", "2", "3", "4", "5", "6", "7", "8", "9"), User.BillingInfo.ScheduledPayingServiceInitializer.Tariff, MyPrevTariff.GUID, 0, User.BillingInfo.ScheduledPayingServiceAction.PortPay, False, False, If(Usr.Billing.PersonalFeeAlgoritm > User.PersonalFeeAlgoritmEnum.ByDefault, True, False), False, False)
+        Dim NewFee As New User.BillingInfo.ScheduledPayingInfo(Now, PrevFeeSumm, Usr, GetRandomString(7, "0", "1", "2", "3", "4", "5", "6", "7", "8", "9"), User.BillingInfo.ScheduledPayingServiceInitializer.Tariff, MyPrevTariff.GUID, 0, User.BillingInfo.ScheduledPayingServiceAction.ProcessFee, False, False, If(Usr.Billing.PersonalFeeAlgoritm > User.BillingInfo.PersonalFeeOrCreditAlgoritmType.AsInTariff, True, False), False, False)
+        Dim NewFee2 As New User.BillingInfo.ScheduledPayingInfo(Now, PrevPortSumm, Usr, GetRandomString(7, "0", "1", "2", "3", "4", "5", "6", "7", "8", "9"), User.BillingInfo.ScheduledPayingServiceInitializer.Tariff, MyPrevTariff.GUID, 0, User.BillingInfo.ScheduledPayingServiceAction.PortPay, False, False, If(Usr.Billing.PersonalFeeAlgoritm > User.BillingInfo.PersonalFeeOrCreditAlgoritmType.AsInTariff, True, False), False, False)
         NewFee.FixedSumm = True
         NewFee2.FixedSumm = True
 

@@ -20,7 +20,7 @@ Partial Class FeeMonitor
     Public Sub EnterTariffAction(ByVal Usr As User, ByVal MyNewTariff As Settings.TarifInfo, ByVal MyPrevTariff As Settings.TarifInfo, ByVal DaysInLastMonthWithNegativeBallance2 As List(Of Date), ByVal DaysInLastMonthWithPositiveBallance2 As List(Of Date), ByVal FromCreate As Boolean, Optional ByVal NoPortPay As Boolean = False, Optional ByVal FromChangeTariff As Boolean = False, Optional ByVal NoWaitCash As Boolean = False, Optional ByVal FromUnblock As Boolean = False)
         Try
 
-            Dim TotalNewFee(0 To 1) As Single
+            Dim TotalNewFee(0 To 1) As Decimal
             Dim ExistScheduledPayings = Core_Base.BG_Fee.CheckTariffFeeExist(Usr, DaysInLastMonthWithNegativeBallance2, DaysInLastMonthWithPositiveBallance2, False, False, Nothing, Nothing, False, False)
             Dim Exist As Integer
             Exist = 0
@@ -32,7 +32,7 @@ Partial Class FeeMonitor
             ' The fee is recalculated when either existing charge is missing or the tariff
             ' changes. Otherwise the scheduled amounts are reused.
             If Exist < 2 Or MyPrevTariff.GUID <> MyNewTariff.GUID Then
-                TotalNewFee = GetPersonalFeeSize(Usr, MyNewTariff, Nothing, False, False)
+                TotalNewFee = GetPersonalFeeSize(Usr, MyNewTariff, Nothing, False)
             End If
 
             Dim IsPhysical As Integer = 0

@@ -8,7 +8,7 @@ Module FillSaveCore
         ' skipped.
         GroupsBOX.Items.Add("")
         If Not IsNothing(MyParams.Tarifs) Then
-            For Each Tarif In MyParams.Tarifs
+            For Each Tarif As Settings.TarifInfo In MyParams.Tarifs
                 If Tarif.Name.ToString.Length > 0 Then GroupsBOX.Items.Add(Tarif.Name)
             Next
         End If
@@ -20,7 +20,7 @@ Module FillSaveCore
         ' The blank first entry allows no group to be chosen. Groups with empty names are skipped.
         GroupsBOX.Items.Add("")
         If Not IsNothing(MyParams.Groups) Then
-            For Each Group In MyParams.Groups
+            For Each Group As Settings.GroupInfo In MyParams.Groups
                 If Group.Name.ToString.Length > 0 Then GroupsBOX.Items.Add(Group.Name)
             Next
         End If

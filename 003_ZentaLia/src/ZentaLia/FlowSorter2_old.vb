@@ -26,7 +26,7 @@ Namespace ZentaLia
                         ' id keeps the row index so that the sorted keys map back to FlowDATA2
                         ' rows.
                         TmpArr(i).id = i
-                        TmpArr(i).val_date = FlowDATA2(i).ActionDate
+                        TmpArr(i).val_date = DateFromUNIXtime(FlowDATA2(i).ActionDate)
                     Next
                 Case 1          ' PUID
                     For i2 = StartIndex To StopIndex

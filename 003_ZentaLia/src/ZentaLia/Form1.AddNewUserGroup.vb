@@ -58,7 +58,7 @@ Partial Friend Class AddUsr
             ElseIf Me.IpText.ForeColor = Bad_Data_Color And Me.Visible = True Then
                 ' If a user is found for this IP, the address is reported as already in use.
                 ' Otherwise it is reported as invalid.
-                If Not IsNothing(FindUserFromIP_old(Me.IpText.Text, 0L, -1, -1, False)) Then
+                If Not IsNothing(FindUserFromIP_old(Me.IpText.Text, 0L, Nothing, Nothing, -1, False)) Then
                     MsgBox(Core.Strings.Item(9), MsgBoxStyle.Exclamation) 'Этот Ip уже используется
                 Else
                     MsgBox(Core.Strings.Item(10), MsgBoxStyle.Exclamation) 'Неправильный ip адрес

@@ -111,7 +111,8 @@ Partial Class GRPForm
                         If IsNumeric(FT.FastReturn_NoFee_Size.Text) = False Then FT.FastReturn_NoFee_Size.Text = 0
 
 
-                        Dim F As New DelayedFeeInfo(0, FT.NameText.Text, FT.DelayedFeeAddMoney.Text, FT.DelayedFeeAddDays.Text, FT.DelayedFeeLen.Text, FT.DelayedFeeCost.Text, FT.DelayedFeeOnlyOnInMonth.Checked, FT.DelayedFeeOnlyNegative.Checked, FT.CashFromDays.Checked, FT.CashFromDaysMin.Text, FT.UseDaysCalculation.Checked, FT.AutoFinish.Checked, FT.DelayedFeeOnOff.Checked, 0, FT.AsTarifCost.Checked, FT.IfPayLarger.Checked)
+                        Dim F As New DelayedFeeInfo(0, FT.NameText.Text, FT.DelayedFeeAddMoney.Text, FT.DelayedFeeAddDays.Text, FT.DelayedFeeLen.Text, FT.DelayedFeeCost.Text, FT.DelayedFeeOnlyOnInMonth.Checked, FT.CashFromDays.Checked, FT.CashFromDaysMin.Text, FT.AutoFinish.Checked, FT.DelayedFeeOnOff.Checked, 0, FT.AsTarifCost.Checked, FT.IfPayLarger.Checked)
+                        F.DelayedFeeOnlyNegative = FT.DelayedFeeOnlyNegative.Checked : F.UseDaysCalculation = FT.UseDaysCalculation.Checked
                         F.FastReturn_NoFee = FT.FastReturn_NoFee.Checked
                         F.AutoEndIfClientStoped = FT.AutoEndIfClientStoped.Checked
                         ' Only this field has BadDecimalSeparator swapped for GoodDecimalSeparator

@@ -149,8 +149,8 @@ Partial Friend Class GRPForm
         Dim WorkThread As Thread
         If CardsList.SelectedIndices.Count = 0 Then Exit Sub
         Dim SMS As New SMS
-        ' APIKey receives the row index of the selected card, not a key string.
-        SMS.APIKey = CardsList.Items(CardsList.SelectedIndices(0)).Index
+        ' APIKey receives the card of the selected row.
+        SMS.APIKey = MyParams.SMSCards(CardsList.Items(CardsList.SelectedIndices(0)).Index)
         WorkThread = New Thread(AddressOf SMS.TestCard)
         ' The apartment state must be set before Start; it cannot be changed once the thread runs.
         WorkThread.SetApartmentState(ApartmentState.STA)
@@ -161,8 +161,8 @@ Partial Friend Class GRPForm
     Private Sub СтатусОтправленыхSMSToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles СтатусОтправленыхSMSToolStripMenuItem.Click
         Dim WorkThread As Thread
         Dim SMS As New SMS
-        ' Same hand-off as the test handler: the worker gets the selected row index in APIKey.
-        SMS.APIKey = CardsList.Items(CardsList.SelectedIndices(0)).Index
+        ' Same hand-off as the test handler: the worker gets the selected card in APIKey.
+        SMS.APIKey = MyParams.SMSCards(CardsList.Items(CardsList.SelectedIndices(0)).Index)
         WorkThread = New Thread(AddressOf SMS.GetSMSInfo)
         WorkThread.SetApartmentState(ApartmentState.STA)
         WorkThread.Start()

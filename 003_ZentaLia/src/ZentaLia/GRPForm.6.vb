@@ -113,7 +113,7 @@ Partial Friend Class GRPForm
 
         ' The action comes from the box position. Index 0 gives False and any other index gives
         ' True, so index 1 gives 0 - 1 = -1, which is not 0, so the value is True.
-        Return New DenyListInfo(AtAddr, AtType, ToAddr, ToType, If(0 - DF.ActionBox.SelectedIndex = 0, False, True), DF.OnOff.Checked, DF.AtPort.Text, DF.ToPort.Text, 0, GetProtocolInd(DF.ProtoBox.Text), Ticks, DF.NameText.Text, 0)
+        Return New DenyListInfo(AtAddr, AtType, ToAddr, ToType, If(0 - DF.ActionBox.SelectedIndex = 0, False, True), DF.OnOff.Checked, DF.AtPort.Text, DF.ToPort.Text, 0, GetProtocolInd(DF.ProtoBox.Text), Ticks, DF.NameText.Text, 0, False)
     End Function
 
     Private Sub EditDenyList()

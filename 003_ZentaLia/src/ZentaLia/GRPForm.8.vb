@@ -38,12 +38,12 @@ Partial Friend Class GRPForm
         ' A result of -1 means no pool has this GUID, and the combo is left empty.
         idx = FindDHCPPoolIndexFromGUID(MyParams.Groups.Item(SelectedItem.Tag).LinkedPoolGUID)
         If idx > -1 Then
-            s = MyParams.DHCPPools.Item(idx).PoolName
+            s = MyParams.DHCPPools.Item(idx).Name
         End If
         AddGroup.PoolCombo.Text = s
         idx = FindDHCPPoolIndexFromGUID(MyParams.Groups.Item(SelectedItem.Tag).LinkedPoolGUID2)
         If idx > -1 Then
-            h = MyParams.DHCPPools.Item(idx).PoolName
+            h = MyParams.DHCPPools.Item(idx).Name
         End If
         AddGroup.PoolCombo2.Text = h
 

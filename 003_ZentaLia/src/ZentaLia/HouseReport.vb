@@ -398,7 +398,7 @@ nxtk:
         If KvartiraList.SelectedIndices.Count = 0 Then Return
         ' Only the first selected apartment is shown on the map.
         Dim SLVI = KvartiraList.Items(KvartiraList.SelectedIndices(0))
-        Dim User = FindIndexCore.FindUSRindexFromShortGUID(SLVI.Tag, 0, 0L)
+        Dim User = FindIndexCore.FindUSRindexFromShortGUID(SLVI.Tag, 0, Nothing)
         If IsNothing(User) Then Return
         Dim adr As String
         With New BrowseTec

@@ -48,7 +48,7 @@ Class IPLog
                     ' later sorts by client skip the user lookup.
                     If IsNothing(IP_Ret(i)(3)) Then
                         IP_Ret(i)(3) = ""
-                        Dim UsrInd As User = FindUSRindexFromShortGUID(IP_Ret(i)(0), 0, 0)
+                        Dim UsrInd As User = FindUSRindexFromShortGUID(IP_Ret(i)(0), 0, Nothing)
                         If Not IsNothing(UsrInd) Then IP_Ret(i)(3) = UsrInd.Autorize.Client
                     End If
                     SortIT(i).val_str = IP_Ret(i)(3)
@@ -255,7 +255,7 @@ Class IPLog
     End Sub
 
     Dim SQLObj As SQL
-    Dim IP_Ret As List(Of Object)
+    Dim IP_Ret As List(Of Object())
 
     Private Sub ToolStripButton3_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ToolStripButton3.Click
         On Error Resume Next
@@ -419,7 +419,7 @@ SkipConnect:
             ' Display rows are mapped through IP_Indixes, so sorting never reorders IP_Ret itself.
             Dim ReturnIndex As Integer = IP_Indixes(e.ItemIndex)
 
-            Dim UsrInd As User = FindUSRindexFromShortGUID(IP_Ret(ReturnIndex)(0), 0, 0)
+            Dim UsrInd As User = FindUSRindexFromShortGUID(IP_Ret(ReturnIndex)(0), 0, Nothing)
             Dim UsrName As String = ""
             If Not IsNothing(UsrInd) Then
                 UsrName = UsrInd.Autorize.Client

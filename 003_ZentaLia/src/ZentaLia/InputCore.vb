@@ -1,5 +1,5 @@
 Namespace ZentaLia
-Module InputCore
+Partial Module InputCore
 
     ''' <summary>
     ''' Cleans the number in place instead of rejecting it, so "+7 (912) 3" becomes "+79123".

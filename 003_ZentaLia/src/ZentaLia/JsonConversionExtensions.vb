@@ -59,6 +59,7 @@ Module JsonConversionExtensions
         Return value
     End Function
 
+    <System.Runtime.CompilerServices.Extension>
     Friend Function SHA1(Text As String) As String
         Dim SHA1CryptoServiceProvider As Security.Cryptography.SHA1Managed = New Security.Cryptography.SHA1Managed
         ' The SHA-1 of the UTF-8 bytes is 20 bytes, and ToLower keeps the hex lowercase whatever

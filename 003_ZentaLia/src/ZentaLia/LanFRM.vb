@@ -49,7 +49,7 @@ Partial Class LanFRM
             ' Line breaks are stored as "||"; GUID 0 is passed for a new list.
             Dim New_Lantik As New LanListInfo(NameText.Text, LansList.Text.Replace(vbCrLf, "||"), UseTrafficCost.Checked, _
                                               CInt(RxCorrection.Text), CInt(TxCorrection.Text), _
-                                              CInt(RxTrafCorrection.Text), CInt(TxTrafCorrection.Text), 0, LinkedToTik)
+                                              CInt(RxTrafCorrection.Text), CInt(TxTrafCorrection.Text), 0, LinkedToTik, 0, 0, 0, 0, 0, 0)
             New_Lantik.ProcessBad()
             MyParams.LansList.Add(New_Lantik)
             ' BackLink is read through VirtualListSize, so the size must follow the list count
@@ -82,7 +82,9 @@ Partial Class LanFRM
                 MyParams.LansList.Item(ItenIndex) = New LanListInfo(NameText.Text, LansList.Text.Replace(vbCrLf, "||"), UseTrafficCost.Checked, _
                                                                     CInt(RxCorrection.Text), CInt(TxCorrection.Text), _
                                                                     CInt(RxTrafCorrection.Text), CInt(TxTrafCorrection.Text), _
-                                                                MyParams.LansList.Item(ItenIndex).GUID, LinkedToTik)
+                                                                MyParams.LansList.Item(ItenIndex).GUID, LinkedToTik,
+                                                                MyParams.LansList.Item(ItenIndex).CurDayTraffic, MyParams.LansList.Item(ItenIndex).CurMonthTraffic, MyParams.LansList.Item(ItenIndex).Traffic,
+                                                                MyParams.LansList.Item(ItenIndex).CurDayTrafficOut, MyParams.LansList.Item(ItenIndex).CurMonthTrafficOut, MyParams.LansList.Item(ItenIndex).TrafficOut)
                 MyParams.LansList.Item(ItenIndex).ProcessBad()
                 Dim Resolver As New HostResolver(Nothing, Nothing, -1)
                 Resolver.ResolveLanGUID = (MyParams.LansList.Item(ItenIndex).GUID)

@@ -90,7 +90,8 @@ Class Masters
                 Return
             End If
 
-            Dim newmaster As New Settings.MasterInfo(AddForm.FIO.Text, AddForm.Tel.Text, AddForm.Comment.Text, 0, AddForm.Email.Text)
+            Dim newmaster As New Settings.MasterInfo("", "", "", AddForm.Tel.Text, AddForm.Comment.Text, 0, AddForm.Email.Text, "", "", False, False, True)
+            newmaster.FIO = AddForm.FIO.Text
 
             newmaster.CreateLinkedUser = AddForm.CreateLinkedUser.Checked
             ' The master is stored first so its GUID can be linked to the new client account.
@@ -115,7 +116,7 @@ Class Masters
 
                 ' Regenerates the 15-digit ShortGUID until no existing client has it; 15 digits
                 ' always fit in a Long.
-                While Not IsNothing(FindUSRindexFromShortGUID(newuser.Autorize.ShortGUID, 0, 0))
+                While Not IsNothing(FindUSRindexFromShortGUID(newuser.Autorize.ShortGUID, 0, Nothing))
                     WriteToLog("Null GUID: " & System.Environment.StackTrace)
                     newuser.Autorize.ShortGUID = CLng(GetRandomString(15, "0", "1", "2", "3", "4", "5", "6", "7", "8", "9"))
                 End While
@@ -158,7 +159,7 @@ Class Masters
 
                 ' The linked client is looked up before the master is removed, because the GUID is
                 ' read from that entry.
-                Dim usrindex = FindClientLinkedToMasterGUID(MyParams.TicketsMasters(MastersList.SelectedIndices(i)).GUID)
+                Dim usrindex = UsersArray.IndexOf(FindClientLinkedToMasterGUID(MyParams.TicketsMasters(MastersList.SelectedIndices(i)).GUID))
 
                 MyParams.TicketsMasters.RemoveAt(MastersList.SelectedIndices(i))
 
@@ -232,7 +233,7 @@ Class Masters
 
 
                 ' The linked client is found by the master's GUID, which editing does not change.
-                Dim usrindex = FindClientLinkedToMasterGUID(MyParams.TicketsMasters(index).GUID)
+                Dim usrindex = UsersArray.IndexOf(FindClientLinkedToMasterGUID(MyParams.TicketsMasters(index).GUID))
 
 
                 MyParams.TicketsMasters(index).FIO = AddForm.FIO.Text
@@ -274,7 +275,7 @@ Class Masters
                         newuser.Autorize.Pass = GetRandomString(8, MyParams.CharsToLogin)
                         newuser.Billing.MasterGUID = MyParams.TicketsMasters(index).GUID
 
-                        While Not IsNothing(FindUSRindexFromShortGUID(newuser.Autorize.ShortGUID, 0, 0))
+                        While Not IsNothing(FindUSRindexFromShortGUID(newuser.Autorize.ShortGUID, 0, Nothing))
                             WriteToLog("Null GUID: " & System.Environment.StackTrace)
                             newuser.Autorize.ShortGUID = CLng(GetRandomString(15, "0", "1", "2", "3", "4", "5", "6", "7", "8", "9"))
                         End While

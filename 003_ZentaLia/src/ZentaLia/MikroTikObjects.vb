@@ -1,5 +1,5 @@
 Namespace ZentaLia
-Class MikroTikObjects
+Partial Class MikroTikObjects
     ''' <summary>
     ''' StateObj gets this instance as its owner when the fields are initialised, before either
     ''' constructor body runs.

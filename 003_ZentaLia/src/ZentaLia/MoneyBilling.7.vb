@@ -459,7 +459,7 @@ Partial Public Class MoneyBilling
     End Sub
 
     Private Sub DataText2_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles DataText2.TextChanged
-        InputCore.CheckDate(sender)
+        Core.CheckDate(sender)
     End Sub
 
     Private Sub MoneyBilling_Resize(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Resize

@@ -269,10 +269,10 @@ gotolable:
                             ' ", " & CurrencyName.
                             BillingList.Columns(i).Text = Core.Strings(610) & ", " & MyParams.CurrencyName
                             'balans
-                        Case Is = CByte(MoneyColumns.ColBALANS)
+                        Case Is = CByte(TabColumns.ColBALANS)
                             BillingList.Columns(i).Text = Core.Strings(804) & ", " & MyParams.CurrencyName
                             'cs
-                        Case Is = CByte(MoneyColumns.ColCheckSumm)
+                        Case Is = CByte(TabColumns.ColCheckSumm)
                             BillingList.Columns(i).Text = Core.Strings(1005) & ", " & MyParams.CurrencyName
                     End Select
                 End If

@@ -200,7 +200,7 @@ Friend Class MoneyReport
             Dim Iters As Integer = 100000
 
 
-            Dim LineMoneys As List(Of Object)
+            Dim LineMoneys As List(Of Object())
 
             ' Rows are read in pages of Iters using LIMIT offset, count. A page shorter than
             ' Iters, or Nothing, ends the loop.

@@ -96,7 +96,7 @@ Friend Class MsgToAgent
             ' UsersList sets the loop count but UsersList2 is what gets indexed, so UsersList2
             ' must hold at least as many entries, position for position. Users that
             ' FindUSRindexFromShortGUID does not find are skipped.
-            Dim US As User = FindUSRindexFromShortGUID(UsersList2(i), 0, 0)
+            Dim US As User = FindUSRindexFromShortGUID(UsersList2(i), 0, Nothing)
             If Not IsNothing(US) Then
                 SendMessageToAgent(US, MsgRich.Rtf)
 

@@ -30,7 +30,7 @@ Partial Class MyConfig
             End If
         Catch ex As Exception
             ErrorToLog(ex, "", False, False)
-            ex.MsgBox3
+            MsgBox3(ex)
         End Try
     End Sub
 

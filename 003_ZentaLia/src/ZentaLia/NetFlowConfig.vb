@@ -24,8 +24,8 @@ Class NetFlowConfig
         ' Any failing step is skipped and the rest still runs, so the dialog closes with OK even
         ' if closing the connection fails.
         On Error Resume Next
-        FlowWriterObj.SQLobj.con.Close()
-        FlowWriterObj.RereadTables = True
+        BG_Worker.FlowWriterObj.SQLobj.con.Close()
+        BG_Worker.FlowWriterObj.RereadTables = True
         myParams.FlowTables.Clear()
         DialogResult = Windows.Forms.DialogResult.OK
         Me.Close()

@@ -334,7 +334,7 @@ Friend Class NetReport
         ' advances, so later positions stay aligned.
         Dim CH2(BackLink.Usr.Count - 1) As String
         For Each SS In BackLink.Usr
-            Us = FindUSRindexFromShortGUID(CLng(SS), 0, 0)
+            Us = FindUSRindexFromShortGUID(CLng(SS), 0, Nothing)
             If Not IsNothing(Us) Then
                 CH2(ids) = Us.Autorize.Client
             End If
@@ -619,7 +619,7 @@ Star:
         AutoResolveHosts.Checked = MyParams.AutoResolveHostsInReport
         Dim BU As New StringBuilder
         For Each SS As String In BackLink.Usr
-            Dim User1 As User = FindUSRindexFromShortGUID(CLng(SS), 0, 0)
+            Dim User1 As User = FindUSRindexFromShortGUID(CLng(SS), 0, Nothing)
             If Not IsNothing(User1) Then
                 BU.Append(User1.Autorize.Client & ", ")
             End If

@@ -432,7 +432,7 @@ Partial Class NewWeb
             ' empty field. This keeps the layout the same whatever the tariff type.
             If Usr.Billing.Tarif.DayOrMonthCost = TarifInfo.TariffPaymentType.DevideByDaysAtMonth Then
                 Dim tmp1 As Single = 0
-                Dim res9 As Single() = GetPersonalFeeSize(Usr, Nothing, Now)
+                Dim res9 As Decimal() = GetPersonalFeeSize(Usr, Nothing, Now)
                 tmp1 = res9(0) + res9(1)
                 ' The daily amount is scaled to the whole current month. For example, 10 per day
                 ' in a 31-day month gives a plan_payment of 310.
@@ -446,7 +446,7 @@ Partial Class NewWeb
                 End If
             Else
                 Dim tmp1 As Single = 0
-                Dim res9 As Single() = GetPersonalFeeSize(Usr, Nothing)
+                Dim res9 As Decimal() = GetPersonalFeeSize(Usr, Nothing)
                 tmp1 = res9(0) + res9(1)
 
                 If Usr.Billing.Tarif.DayOrMonthCost = TarifInfo.TariffPaymentType.Everyday Then
@@ -1179,10 +1179,10 @@ CONTINUE_FOR3:
             If Not IsNothing(Usr.Billing.Tarif.DelayedFee) And Usr.Billing.Tarif.DelayedFeeEnabled = True Then
                 If Usr.Billing.Tarif.DayOrMonthCost < 2 Then
                     ' The billing month is shifted by the fee offset: back by FeeDivSecs for
-                    ' AfterFee tariffs and forward by FeeDivSecs2 otherwise. The promised payment
+                    ' PostFee tariffs and forward by FeeDivSecs2 otherwise. The promised payment
                     ' counts as active when its real start falls in that shifted month and year.
-                    Dim thisMonth As Integer = If(Usr.Billing.Tarif.PayTime = PayTimeInfo.AfterFee, Now.AddSeconds(-Usr.Billing.FeeDivSecs).Month, Now.AddSeconds(Usr.Billing.FeeDivSecs2).Month)
-                    Dim thisYear As Integer = If(Usr.Billing.Tarif.PayTime = PayTimeInfo.AfterFee, Now.AddSeconds(-Usr.Billing.FeeDivSecs).Year, Now.AddSeconds(Usr.Billing.FeeDivSecs2).Year)
+                    Dim thisMonth As Integer = If(Usr.Billing.Tarif.PayTime = PayTimeInfo.PostFee, Now.AddSeconds(-Usr.Billing.FeeDivSecs).Month, Now.AddSeconds(Usr.Billing.FeeDivSecs2).Month)
+                    Dim thisYear As Integer = If(Usr.Billing.Tarif.PayTime = PayTimeInfo.PostFee, Now.AddSeconds(-Usr.Billing.FeeDivSecs).Year, Now.AddSeconds(Usr.Billing.FeeDivSecs2).Year)
                     delayedIsActive = Usr.Billing.RealDelayedPayPrevStart.Month = thisMonth And Usr.Billing.RealDelayedPayPrevStart.Year = thisYear
                 Else
                     ' For the other cost types, the promised payment is active when it started on
@@ -1349,7 +1349,7 @@ CONTINUE_FOR3:
 
                         ' System payments are not listed. sysTariff keeps the day of month of the
                         ' last tariff service payment, or -1 when there is none.
-                        If sch.SystemPayAction = User.BillingInfo.ScheduledPayingServicePayAction.PayForService Then
+                        If sch.SystemPayAction = User.BillingInfo.ScheduledPayingServiceAction.ProcessFee Then
                             If sch.SystemPayInitializer = User.BillingInfo.ScheduledPayingServiceInitializer.Tariff Then
                                 sysTariff = sch.PayDate.Day
                             End If
@@ -1388,15 +1388,15 @@ CONTINUE_FOR3:
             strr.Append("||") : strr.Append(Usr.PersonalInfo.LS)
             strr.Append("||") : strr.Append(Usr.PersonalInfo.RS)
             strr.Append("||") : strr.Append(Usr.PersonalInfo.INN)
-            ' AddressComponents must hold at least seven items. With fewer, Item throws, the outer
+            ' AddressComponents must hold at least seven items. With fewer, indexing throws, the outer
             ' Catch logs the error and nothing is queued for this user.
-            strr.Append("||") : strr.Append(Usr.PersonalInfo.AddressComponents.Item(0))
-            strr.Append("||") : strr.Append(Usr.PersonalInfo.AddressComponents.Item(1))
-            strr.Append("||") : strr.Append(Usr.PersonalInfo.AddressComponents.Item(2))
-            strr.Append("||") : strr.Append(Usr.PersonalInfo.AddressComponents.Item(3))
-            strr.Append("||") : strr.Append(Usr.PersonalInfo.AddressComponents.Item(4))
-            strr.Append("||") : strr.Append(Usr.PersonalInfo.AddressComponents.Item(5))
-            strr.Append("||") : strr.Append(Usr.PersonalInfo.AddressComponents.Item(6))
+            strr.Append("||") : strr.Append(Usr.PersonalInfo.AddressComponents(0))
+            strr.Append("||") : strr.Append(Usr.PersonalInfo.AddressComponents(1))
+            strr.Append("||") : strr.Append(Usr.PersonalInfo.AddressComponents(2))
+            strr.Append("||") : strr.Append(Usr.PersonalInfo.AddressComponents(3))
+            strr.Append("||") : strr.Append(Usr.PersonalInfo.AddressComponents(4))
+            strr.Append("||") : strr.Append(Usr.PersonalInfo.AddressComponents(5))
+            strr.Append("||") : strr.Append(Usr.PersonalInfo.AddressComponents(6))
 
             tmpstr.Length = 0
             ' Custom fields are emitted as GUID**type**value, with "/\" after each one, in reverse

@@ -130,8 +130,8 @@ Partial Class NewWeb
                 For z1 As Integer = 0 To .TimeBilling.TimeBillingData.Length - 1 Step 1
                     Dim zz As String = .TimeBilling.TimeBillingData(z1)
                     If zz.Length > 5 Then
-                        Dim mass0 As String() = Strings.Split(zz & "||||||||", "||")
-                        Dim mass1 As String() = Strings.Split(mass0(0), "  --  ")
+                        Dim mass0 As String() = Split(zz & "||||||||", "||")
+                        Dim mass1 As String() = Split(mass0(0), "  --  ")
                         Dim str_time As New StringBuilder
                         If mass1.Length > 1 Then
                             Dim time_first As String = mass1(0).Split(":")(0)
@@ -246,8 +246,8 @@ Partial Class NewWeb
                 For z1 As Integer = 0 To .TimeBilling2.TimeBillingData.Length - 1 Step 1
                     Dim zz As String = .TimeBilling2.TimeBillingData(z1)
                     If zz.Length > 5 Then
-                        Dim mass0 As String() = Strings.Split(zz & "||||||||", "||")
-                        Dim mass1 As String() = Strings.Split(mass0(0), "  --  ")
+                        Dim mass0 As String() = Split(zz & "||||||||", "||")
+                        Dim mass1 As String() = Split(mass0(0), "  --  ")
                         Dim str_time As New StringBuilder
                         If mass1.Length > 1 Then
                             Dim time_first As String = mass1(0).Split(":")(0)

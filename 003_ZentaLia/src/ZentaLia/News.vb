@@ -109,7 +109,7 @@ Partial Public Class News
                 x = " AND (`newsheader` LIKE '%" & SearchText & "%' or `planetext` LIKE '%" & SearchText & "%')"
             End If
             MyProgress.Visible = False : Application.DoEvents()
-            Dim NewsArr As List(Of Object) = WaitBGsql(New SQL_BG(SQLobj, "SELECT * FROM `news` WHERE (`actiondate` BETWEEN " & d1 & " AND " & d2 & ") " & x), False, Me, MyProgress)
+            Dim NewsArr As List(Of Object()) = WaitBGsql(New SQL_BG(SQLobj, "SELECT * FROM `news` WHERE (`actiondate` BETWEEN " & d1 & " AND " & d2 & ") " & x), False, Me, MyProgress)
             NewsList.BeginUpdate()
             NewsList.VirtualListSize = 0
             MyNews.Clear()
@@ -215,10 +215,10 @@ Partial Public Class News
         CheckMyDate(sender, e)
     End Sub
     Private Sub Date2_TextBoxTextAlignChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles Date2.TextBoxTextAlignChanged
-        InputCore.CheckDate(sender)
+        Core.CheckDate(sender)
     End Sub
     Private Sub Date2_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles Date2.TextChanged
-        InputCore.CheckDate(sender)
+        Core.CheckDate(sender)
     End Sub
     Private Sub ToolStripButton10_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ToolStripButton10.Click
         On Error Resume Next

@@ -52,7 +52,7 @@ Class ProcessDelayedActions
                     End If
 
 
-                    Dim Ret As String = Parent.MTik4.ConnectToMikroTik(False)
+                    Dim Ret As Net.Sockets.TcpClient = Parent.MTik4.ConnectToMikroTik(False)
                     ' Nothing returned by ConnectToMikroTik means the connect failed. Sending is
                     ' skipped, but diagnosis and log flushing still run. A failed login closes
                     ' MTik4 and leaves the queues untouched.

@@ -185,7 +185,7 @@ Friend Class RemovedClients
                 ' A removed entry is matched against active users, first by login and then by
                 ' client name. On a match it stays in the removed list and a warning is shown
                 ' after the loop.
-                FindedClient = FindUSRindex2(MyParams.RemovedUsers(nLVI.Tag).Autorize.Login, -1, False, 0, -1)
+                FindedClient = FindUSRindex2(MyParams.RemovedUsers(nLVI.Tag).Autorize.Login, Nothing, False, 0, -1)
                 If IsNothing(FindedClient) Then
                     FindedClient2 = FindUSRindex(MyParams.RemovedUsers(nLVI.Tag).Autorize.Client, False, -1, False)
                 End If

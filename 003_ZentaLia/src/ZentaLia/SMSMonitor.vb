@@ -88,7 +88,7 @@ Class SMSMonitor
                             If Not usr.Billing.SMSFirstSend_ByMoney Then
                                 usr.Billing.LastSMSSendAction = Now
                                 If MyParams.UseTelegramMessages And usr.Billing.TelegramUserID > -1 And usr.Billing.TelegramGoodUser And usr.Billing.SendToTelegram Then
-                                    SMStext = MyParams.SMSInformer.SMSInformerTextCash2.Replace("#USRLOGIN#", usr.Autorize.Login). _
+                                    SMStext = MyParams.SMSInformer.SMSInformerTextCash2(usr.Billing.UserWEBlanguage).Replace("#USRLOGIN#", usr.Autorize.Login). _
                                         Replace("#USRPASS#", usr.Autorize.Pass). _
                                         Replace("#STOPDATE#", usr.ActiveState.DaysToStop2.ToString). _
                                         Replace("#NAME#", usr.PersonalInfo.FIO2). _
@@ -97,7 +97,7 @@ Class SMSMonitor
                                         Replace("#CASHNAME#", MyParams.CurrencyName). _
                                         Replace("#CONTRACT#", usr.Billing.MyContractPreffix & usr.PersonalInfo.Contract)
                                 Else
-                                    SMStext = MyParams.SMSInformer.SMSInformerTextCash.Replace("#USRLOGIN#", usr.Autorize.Login). _
+                                    SMStext = MyParams.SMSInformer.SMSInformerTextCash(usr.Billing.UserWEBlanguage).Replace("#USRLOGIN#", usr.Autorize.Login). _
                                         Replace("#USRPASS#", usr.Autorize.Pass). _
                                         Replace("#STOPDATE#", usr.ActiveState.DaysToStop2.ToString()). _
                                         Replace("#NAME#", usr.PersonalInfo.FIO2). _
@@ -108,8 +108,8 @@ Class SMSMonitor
                                 End If
 
                                 Try
-                                    If MyParams.SMSInformer.SMSInformerTextCash3 > -1 Then
-                                        Dim mFile As Settings.WEB_Template_Info = FindWEBTemplateByID(MyParams.SMSInformer.SMSInformerTextCash3)
+                                    If MyParams.SMSInformer.SMSInformerTextCash3(usr.Billing.UserWEBlanguage) > -1 Then
+                                        Dim mFile As Settings.WEB_Template_Info = FindWEBTemplateByID(MyParams.SMSInformer.SMSInformerTextCash3(usr.Billing.UserWEBlanguage))
                                         If Not IsNothing(mFile) Then
                                             If MyParams.ConfigPathType = ZentaLia.Settings.ConfigPathTypeInfo.Direct Then
                                                 m_Template_Path = PreparePath(MyParams.WEBFolder & "files\templates\for_clients\" & mFile.FileName)
@@ -135,7 +135,7 @@ Class SMSMonitor
                             If Not usr.Billing.SMSSecondSend_ByMoney And MyParams.SMSInformer.MinBal2 > -usr.Billing.MyCredit Then
                                 usr.Billing.LastSMSSendAction = Now
                                 If MyParams.UseTelegramMessages And usr.Billing.TelegramUserID > -1 And usr.Billing.TelegramGoodUser And usr.Billing.SendToTelegram Then
-                                    SMStext = MyParams.SMSInformer.SMSInformerTextCash2.Replace("#USRLOGIN#", usr.Autorize.Login). _
+                                    SMStext = MyParams.SMSInformer.SMSInformerTextCash2(usr.Billing.UserWEBlanguage).Replace("#USRLOGIN#", usr.Autorize.Login). _
                                         Replace("#USRPASS#", usr.Autorize.Pass). _
                                         Replace("#STOPDATE#", usr.ActiveState.DaysToStop2.ToString). _
                                         Replace("#NAME#", usr.PersonalInfo.FIO2). _
@@ -144,7 +144,7 @@ Class SMSMonitor
                                         Replace("#CASHNAME#", MyParams.CurrencyName). _
                                         Replace("#CONTRACT#", usr.Billing.MyContractPreffix & usr.PersonalInfo.Contract)
                                 Else
-                                    SMStext = MyParams.SMSInformer.SMSInformerTextCash.Replace("#USRLOGIN#", usr.Autorize.Login). _
+                                    SMStext = MyParams.SMSInformer.SMSInformerTextCash(usr.Billing.UserWEBlanguage).Replace("#USRLOGIN#", usr.Autorize.Login). _
                                          Replace("#USRPASS#", usr.Autorize.Pass). _
                                          Replace("#STOPDATE#", usr.ActiveState.DaysToStop2.ToString()). _
                                          Replace("#NAME#", usr.PersonalInfo.FIO2). _
@@ -158,8 +158,8 @@ Class SMSMonitor
                                 usr.Billing.SMSSecondSend_ByMoney = True
 
                                 Try
-                                    If MyParams.SMSInformer.SMSInformerTextCash3 > -1 Then
-                                        Dim mFile As Settings.WEB_Template_Info = FindWEBTemplateByID(MyParams.SMSInformer.SMSInformerTextCash3)
+                                    If MyParams.SMSInformer.SMSInformerTextCash3(usr.Billing.UserWEBlanguage) > -1 Then
+                                        Dim mFile As Settings.WEB_Template_Info = FindWEBTemplateByID(MyParams.SMSInformer.SMSInformerTextCash3(usr.Billing.UserWEBlanguage))
                                         If Not IsNothing(mFile) Then
                                             If MyParams.ConfigPathType = ZentaLia.Settings.ConfigPathTypeInfo.Direct Then
                                                 m_Template_Path = PreparePath(MyParams.WEBFolder & "files\templates\for_clients\" & mFile.FileName)
@@ -195,7 +195,7 @@ Class SMSMonitor
                             ElseIf Days <= MyParams.SMSInformer.SMSSendPeriod2 And Days > 0 And usr.ActiveState.DaysToStop2 <> Nothing Then
                                 If Not usr.Billing.SMSSecondSend_ByDays Then
                                     If MyParams.SMSCards.Count > 0 And usr.PersonalInfo.MobileTel.Length > 5 Then
-                                        SMStext = MyParams.SMSInformer.SMSInformerTextCash.Replace("#USRLOGIN#", usr.Autorize.Login). _
+                                        SMStext = MyParams.SMSInformer.SMSInformerTextCash(usr.Billing.UserWEBlanguage).Replace("#USRLOGIN#", usr.Autorize.Login). _
                                             Replace("#USRPASS#", usr.Autorize.Pass). _
                                             Replace("#STOPDATE#", usr.ActiveState.DaysToStop2). _
                                             Replace("#NAME#", usr.PersonalInfo.FIO2). _
@@ -208,8 +208,8 @@ Class SMSMonitor
                                         usr.Billing.SMSSecondSend_ByDays = True
 
                                         Try
-                                            If MyParams.SMSInformer.SMSInformerTextCash3 > -1 Then
-                                                Dim mFile As Settings.WEB_Template_Info = FindWEBTemplateByID(MyParams.SMSInformer.SMSInformerTextCash3)
+                                            If MyParams.SMSInformer.SMSInformerTextCash3(usr.Billing.UserWEBlanguage) > -1 Then
+                                                Dim mFile As Settings.WEB_Template_Info = FindWEBTemplateByID(MyParams.SMSInformer.SMSInformerTextCash3(usr.Billing.UserWEBlanguage))
                                                 If Not IsNothing(mFile) Then
                                                     If MyParams.ConfigPathType = ZentaLia.Settings.ConfigPathTypeInfo.Direct Then
                                                         m_Template_Path = PreparePath(MyParams.WEBFolder & "files\templates\for_clients\" & mFile.FileName)
@@ -236,7 +236,7 @@ Class SMSMonitor
                                 If Not usr.Billing.SMSFirstSend_ByDays Then
                                     If MyParams.SMSCards.Count > 0 And usr.PersonalInfo.MobileTel.Length > 5 Then
                                         usr.Billing.SMSFirstSend_ByDays = True
-                                        SMStext = MyParams.SMSInformer.SMSInformerTextCash.Replace("#USRLOGIN#", usr.Autorize.Login). _
+                                        SMStext = MyParams.SMSInformer.SMSInformerTextCash(usr.Billing.UserWEBlanguage).Replace("#USRLOGIN#", usr.Autorize.Login). _
                                             Replace("#USRPASS#", usr.Autorize.Pass). _
                                             Replace("#STOPDATE#", usr.ActiveState.DaysToStop2). _
                                             Replace("#NAME#", usr.PersonalInfo.FIO2). _
@@ -247,8 +247,8 @@ Class SMSMonitor
 
 
                                         Try
-                                            If MyParams.SMSInformer.SMSInformerTextCash3 > -1 Then
-                                                Dim mFile As Settings.WEB_Template_Info = FindWEBTemplateByID(MyParams.SMSInformer.SMSInformerTextCash3)
+                                            If MyParams.SMSInformer.SMSInformerTextCash3(usr.Billing.UserWEBlanguage) > -1 Then
+                                                Dim mFile As Settings.WEB_Template_Info = FindWEBTemplateByID(MyParams.SMSInformer.SMSInformerTextCash3(usr.Billing.UserWEBlanguage))
                                                 If Not IsNothing(mFile) Then
                                                     If MyParams.ConfigPathType = ZentaLia.Settings.ConfigPathTypeInfo.Direct Then
                                                         m_Template_Path = PreparePath(MyParams.WEBFolder & "files\templates\for_clients\" & mFile.FileName)
@@ -271,7 +271,7 @@ Class SMSMonitor
                                 If Not usr.Billing.SMSFirstSend_ByDays Then
                                     If MyParams.SMSCards.Count > 0 And usr.PersonalInfo.MobileTel.Length > 5 Then
                                         usr.Billing.SMSFirstSend_ByDays = True
-                                        SMStext = MyParams.SMSInformer.SMSInformerTextCash.Replace("#USRLOGIN#", usr.Autorize.Login). _
+                                        SMStext = MyParams.SMSInformer.SMSInformerTextCash(usr.Billing.UserWEBlanguage).Replace("#USRLOGIN#", usr.Autorize.Login). _
                                             Replace("#USRPASS#", usr.Autorize.Pass). _
                                             Replace("#STOPDATE#", usr.ActiveState.DaysToStop2). _
                                             Replace("#NAME#", usr.PersonalInfo.FIO2). _
@@ -281,8 +281,8 @@ Class SMSMonitor
                                             Replace("#CONTRACT#", usr.Billing.MyContractPreffix & usr.PersonalInfo.Contract)
 
                                         Try
-                                            If MyParams.SMSInformer.SMSInformerTextCash3 > -1 Then
-                                                Dim mFile As Settings.WEB_Template_Info = FindWEBTemplateByID(MyParams.SMSInformer.SMSInformerTextCash3)
+                                            If MyParams.SMSInformer.SMSInformerTextCash3(usr.Billing.UserWEBlanguage) > -1 Then
+                                                Dim mFile As Settings.WEB_Template_Info = FindWEBTemplateByID(MyParams.SMSInformer.SMSInformerTextCash3(usr.Billing.UserWEBlanguage))
                                                 If Not IsNothing(mFile) Then
                                                     If MyParams.ConfigPathType = ZentaLia.Settings.ConfigPathTypeInfo.Direct Then
                                                         m_Template_Path = PreparePath(MyParams.WEBFolder & "files\templates\for_clients\" & mFile.FileName)

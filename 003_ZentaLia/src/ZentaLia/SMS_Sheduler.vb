@@ -206,7 +206,7 @@ forUsr:
                                                          0, 0,
                                                          True,
                                                          frmAdd.MonthCalendar1.SelectionRange.Start.AddHours(frmAdd.HH.Text).AddMinutes(frmAdd.MM.Text),
-                                                         forced, -1)
+                                                         forced, -1, False)
                     MyParams.SMS_Stack.Add(tmpSMS_Send)
                     Dim sCore As New SaveLoadCore3
                 Else
@@ -226,7 +226,7 @@ forUsr:
                                                              0, frmAdd.ClientsBOX.Text,
                                                              True,
                                                              frmAdd.MonthCalendar1.SelectionRange.Start.AddHours(frmAdd.HH.Text).AddMinutes(frmAdd.MM.Text),
-                                                             forced, -1)
+                                                             forced, -1, False)
                         Dim sCore As New SaveLoadCore3
                         MyParams.SMS_Stack.Add(tmpSMS_Send)
                     End If

@@ -3,8 +3,8 @@ Public Class SMS_ToArchivePrefs
   Private Sub OKButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles OKButton.Click
     ' Every "||" pair in either text is saved as "ll", so stored texts never hold a double bar;
     ' "a||b" is saved as "allb".
-    MyParams.SMSInformer.SMS_ToArchiveText = SMS_ToArchiveText.Text.Replace("||", "ll")
-    MyParams.SMSInformer.SMS_FromArchiveText = SMS_FromArchiveText.Text.Replace("||", "ll")
+    MyParams.SMSInformer.SMS_ToArchiveText = Split(SMS_ToArchiveText.Text.Replace("||", "ll"), "/|\")
+    MyParams.SMSInformer.SMS_FromArchiveText = Split(SMS_FromArchiveText.Text.Replace("||", "ll"), "/|\")
     DialogResult = Windows.Forms.DialogResult.OK
     Close()
   End Sub
@@ -23,8 +23,8 @@ Public Class SMS_ToArchivePrefs
     ' Clears an Enter press left over from before the dialog opened, so it cannot confirm at once.
     GlobalEnterDown = False
     Timer1.Enabled = True
-    SMS_ToArchiveText.Text = MyParams.SMSInformer.SMS_ToArchiveText
-    SMS_FromArchiveText.Text = MyParams.SMSInformer.SMS_FromArchiveText
+    SMS_ToArchiveText.Text = ArrToStr(MyParams.SMSInformer.SMS_ToArchiveText)
+    SMS_FromArchiveText.Text = ArrToStr(MyParams.SMSInformer.SMS_FromArchiveText)
   End Sub
 
   Private Sub FRMHelpButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles FRMHelpButton.Click

@@ -931,7 +931,7 @@ write_users_to_xml:
 
                     Try
                         For i = 0 To RemovedUsers.Count - 1
-                            SLC.GetUSRString2(RemovedUsers(i), xml)
+                            SLC.GetUSRString2(RemovedUsers(i), xml, True, False, False)
                         Next
                     Catch ex As Exception
                         SaveCFG_Error = True
@@ -953,7 +953,7 @@ write_users_to_xml:
                     Try
                         For icu = 0 To UsersArray.Count - 1
                             U = UsersArray(icu)
-                            SLC.GetUSRString2(U, xml)
+                            SLC.GetUSRString2(U, xml, True, False, False)
                         Next
                     Catch ex As Exception
                         SaveCFG_Error = True
@@ -1320,9 +1320,9 @@ further_code:
                                 sCFGfile = Mid(fName, 1, fName.Length - 4) & ".xml"
 
                                 If sCFGfile <> fName Then
-                                    WaitALittle(1)
+                                    Core_Win.WaitALittle(1)
                                     IO.File.Copy(fName, sCFGfile, True)
-                                    WaitALittle(1)
+                                    Core_Win.WaitALittle(1)
                                 End If
                             Else
                                 sCFGfile = fName

@@ -239,7 +239,7 @@ Conf_chk:
                 Next
                 ArrCUR.Add(CStr(NullGroup.GUID))
 
-                Dim CINF As New Settings.CashierInfo("Admin", "Admin", "True||True||True||True||True||True||True||True||True||True||True||True||True||True||True||True||True||True||True||True||True||True||True||True||True||True||True||True||True||True||True||True||True||True||True||True||True||True||True||True||True", ArrCUR, "", 0, "", "", New List(Of ULong), New List(Of ULong), 0, 0)
+                Dim CINF As New Settings.CashierInfo("Admin", "Admin", "True||True||True||True||True||True||True||True||True||True||True||True||True||True||True||True||True||True||True||True||True||True||True||True||True||True||True||True||True||True||True||True||True||True||True||True||True||True||True||True||True", ArrCUR, "", 0, "", "", New List(Of ULong), New List(Of ULong), 0, 0, Nothing)
                 AddStandartTools(CINF)
                 Core_Base.MyParams.CashiersList.Add(CINF)
 ' The debug and admin cashier checks run whether or not the default Admin was just added.

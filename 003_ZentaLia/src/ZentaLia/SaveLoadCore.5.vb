@@ -1440,7 +1440,7 @@ Partial Friend Class SaveLoadCore
                             ' service. It is copied into ServicesWithPersonalFee whenever an
                             ' algorithm is set.
                             If CFG_VER2 < 35 Then
-                                If NewServ.PersonalFeeAlgoritm <> CurServiceInfo.PersonalFeeAlgoritmType.Disabled Then
+                                If NewServ.PersonalFeeAlgoritm <> CurServiceInfo.PersonalFeeAlgoritmType.AsInService Then
                                     Dim NewServicePF As User.BillingInfo.ServicesPersonalFee = New User.BillingInfo.ServicesPersonalFee(NewServ.DstGUID, NewServ.PersonalFee, NewServ.PersonalFeeAlgoritm, NewServ.PersonalFeePlaneDisable, NewServ.PersonalFeeDisableTime)
                                     If Not IsNothing(NewServicePF) Then NewUsr.Billing.ServicesWithPersonalFee.Add(NewServicePF)
                                 End If

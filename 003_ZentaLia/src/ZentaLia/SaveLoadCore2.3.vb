@@ -435,7 +435,7 @@ Partial Class SaveLoadCore2
 
             If IsNothing(TargetCashIndex) Then
                 TargetCashIndex = New Settings.CashierInfo(CashierLogin, CashierPass, CashierPermissions, CashierGroups, CashierFIO, CashierGUID, CashierTel, CashierEmail, HideObjects,
-                                                           ToolPanel, MasterGUID, NetMasterGUID)
+                                                           ToolPanel, MasterGUID, NetMasterGUID, Nothing)
             Else
                 TargetCashIndex.CashierLogin = CashierLogin
                 TargetCashIndex.CashierPassword = CashierPass

@@ -31,7 +31,7 @@ Partial Class SaveLoadCore2
 
             If Not IsNothing(Bonus_Node.Attributes("ScheduledPays")) Then ScheduledPayingString = Bonus_Node.Attributes("ScheduledPays").Value
 
-            Dim Pays() As String = Strings.Split(ScheduledPayingString, "/*\")
+            Dim Pays() As String = Split(ScheduledPayingString, "/*\")
 
 
             ' A bad Money value is logged and left at 0, and loading goes on.
@@ -44,7 +44,7 @@ Partial Class SaveLoadCore2
             ' and earlier ones are kept.
             Try
                 For Each iPay In Pays
-                    Dim Params() As String = Strings.Split(iPay, "**")
+                    Dim Params() As String = Split(iPay, "**")
                     ' Records with fewer than five "**"-separated fields are skipped without
                     ' logging.
                     If Params.Length > 4 Then
@@ -98,7 +98,7 @@ Partial Class SaveLoadCore2
             If Not IsNothing(Bonus_Node.Attributes("LinkedGUIDs")) Then
                 LinkedGUIDsstring = Bonus_Node.Attributes("LinkedGUIDs").Value
 
-                Dim LinkedGUIDsStrings = Strings.Split(LinkedGUIDsstring, "||")
+                Dim LinkedGUIDsStrings = Split(LinkedGUIDsstring, "||")
                 For Each LinkedBonusGUIDStr In LinkedGUIDsStrings
                     If IsNumeric(LinkedBonusGUIDStr) Then LinkedGUIDs.Add(CLng(LinkedBonusGUIDStr))
                 Next

@@ -90,7 +90,7 @@ Partial Class SaveLoadCore2
         Dim NotificationToMaster As Long = 0
         Dim AlertWhenWANdown As Boolean = False
         Dim SlowMode As Boolean = False
-        Dim CycleIntervals As New List(Of Integer)
+        Dim CycleIntervals As New List(Of Single)
         Dim Address_Lists_CreateFor_Tarifs As Boolean = True
         Dim Address_Lists_CreateFor_Tarifs_OFF As Boolean = True
         Dim Address_Lists_CreateFor_Tarifs_Credit As Boolean = True

@@ -235,7 +235,7 @@ Namespace ZentaLia
                 ' An icon failure is logged on its own. The Icon attribute is then left out, but
                 ' the rest of the element is still written.
                 Try
-                    wx.WriteAttributeString("Icon", GenerateBASE64_2byte(Plg.PluginIcon))
+                    wx.WriteAttributeString("Icon", GenerateBASE64_2byte(CType(New ImageConverter().ConvertTo(Plg.PluginIcon, GetType(Byte())), Byte())))
                 Catch ex As Exception
                     ErrorToLog(ex)
                 End Try

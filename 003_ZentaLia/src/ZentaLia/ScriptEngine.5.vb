@@ -17,10 +17,12 @@ Partial Friend Class ScriptEngine
     End Sub
 
     ''' <summary>
-    ''' One pass of the monitor: the scripts queued by Core.RunScript (MyParams.ScriptsStack),
-    ''' then the scheduled scripts that are due. Each runs on a thread of its own.
+    ''' One pass of the monitor: the triggers queued on MyParams.TriggerStack, the scripts queued by
+    ''' Core.RunScript (MyParams.ScriptsStack), then the scheduled scripts that are due. Each runs
+    ''' on a thread of its own.
     ''' </summary>
     Friend Sub ProcessScripts(CurTime As Date)
+        ProcessTriggersStack()
         If Not IsNothing(MyParams.ScriptsStack) Then
             Dim Queued As List(Of Settings.TriggerStackInfo)
             SyncLock MyParams.ScriptsStack

@@ -54,7 +54,7 @@ Public Class SelectTarif
             ' skipped.
             If TarifsBOX.SelectedIndex = -1 Then TarifsBOX.SelectedIndex = 0
             If DialIn_.SelectedIndex = -1 Then DialIn_.SelectedIndex = 0
-            TemplateText.Text = MyParams.SMSInformer.CreateClientSMSText
+            TemplateText.Text = ArrToStr(MyParams.SMSInformer.CreateClientSMSText)
         Else
             Dim _newTarifinfo As TarifInfo = FindTarifIndexFromGUID(MyParams.Email_Registr_Tarif)
             If Not IsNothing(_newTarifinfo) Then
@@ -70,7 +70,7 @@ Public Class SelectTarif
             DialIn_.Text = MyParams.Email_Registr_PPP
             If TarifsBOX.SelectedIndex = -1 Then TarifsBOX.SelectedIndex = 0
             If DialIn_.SelectedIndex = -1 Then DialIn_.SelectedIndex = 0
-            TemplateText.Text = MyParams.SMSInformer.CreateClientEmailText
+            TemplateText.Text = ArrToStr(MyParams.SMSInformer.CreateClientEmailText)
 
         End If
     End Sub

@@ -543,7 +543,7 @@ SkipFilter:
         Dim tmpCombo As New ComboBox
         ' Menu series come from column 12 of the rows loaded by the last refresh. An item is
         ' checked when its series is in SeriesFilter, and its Tag holds the series number.
-        Core.FillCardSeries(tmpCombo, CType(Ret, System.Collections.Generic.List(Of Object)), 12)
+        Core.FillCardSeries(tmpCombo, CType(Ret, System.Collections.Generic.List(Of Object())), 12)
         ToolStripSplitButton1.DropDownItems.Clear()
         Dim tmpMenuItem As ToolStripItem
         For i As Integer = 0 To tmpCombo.Items.Count - 1

@@ -486,7 +486,7 @@ Partial Friend Class ServiceBG
 
                         ' Keeps IPv4 addresses only, and drops those starting with "169." or
                         ' "127.".
-                        If ipX.Address.AddressFamily = Sockets.AddressFamily.InterNetwork And Not ipX.Address.ToString.StartsWith("169.") And Not ipX.Address.ToString.StartsWith("127.") Then
+                        If ipX.Address.AddressFamily = System.Net.Sockets.AddressFamily.InterNetwork And Not ipX.Address.ToString.StartsWith("169.") And Not ipX.Address.ToString.StartsWith("127.") Then
 
                             sB.Append(ipX.Address.ToString & ";")
 

@@ -52,6 +52,7 @@ Partial Class ServiceBG
         Bad_Date
         Already_processed
         Deny_ip_or_host
+        Other_Critical = Other
     End Enum
     Friend NSlT As Date = Date.MinValue
 

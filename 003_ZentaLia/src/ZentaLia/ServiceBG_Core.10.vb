@@ -414,7 +414,7 @@ Partial Module ServiceBG_Core
 
                     With MyParams
                         ' This stores one integer taken from index 1.
-                        .SMSInformer.RestorePassEmailText3 = CInt(MyCommand(1))
+                        FillIntegerArr(.SMSInformer.RestorePassEmailText3, MyCommand(1))
                     End With
                     WriteWEBConfig()
                 End If

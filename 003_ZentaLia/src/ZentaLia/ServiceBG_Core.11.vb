@@ -15,7 +15,7 @@ Partial Module ServiceBG_Core
                 If CIND.CheckPermission(CashierPermission.Administration) Then
                     Dim Ret As New StringBuilder
                     With MyParams
-                        AddArgsToString(Ret, .SMSInformer.RestorePassEmailText3)
+                        AddArgsToString(Ret, ArrToStr(.SMSInformer.RestorePassEmailText3))
                     End With
                     SBG.Send(ConnectedTerminal, "SET_CLIENTS_RESTORE_WITH_EMAIL_PARAMS", New String() {Ret.ToString}, False)
                     ' The request token from MyCommand(1) comes back with True after the data
@@ -42,7 +42,7 @@ Partial Module ServiceBG_Core
             If Not IsNothing(CIND) Then
                 If CIND.CheckPermission(CashierPermission.Administration) Then
                     With MyParams
-                        .SMSInformer.RestorePassSMSText = MyCommand(1)
+                        .SMSInformer.RestorePassSMSText = Split(MyCommand(1), "/|\")
                     End With
                     ' Saves all web settings, not just the one changed here.
                     WriteWEBConfig()
@@ -64,7 +64,7 @@ Partial Module ServiceBG_Core
                 If CIND.CheckPermission(CashierPermission.Administration) Then
                     Dim Ret As New StringBuilder
                     With MyParams
-                        AddArgsToString(Ret, .SMSInformer.RestorePassSMSText)
+                        AddArgsToString(Ret, ArrToStr(.SMSInformer.RestorePassSMSText))
                     End With
                     SBG.Send(ConnectedTerminal, "SET_CLIENTS_RESTORE_WITH_SMS_PARAMS", New String() {Ret.ToString}, False)
                     SBG.Send(ConnectedTerminal, "WAITER", New String() {MyCommand(1), True}, False)
@@ -90,13 +90,13 @@ Partial Module ServiceBG_Core
                         .Email_Registr_Group = MyCommand(2)
                         .Email_Registr_PPP = MyCommand(3)
                         .Email_Registr_LoginEqMail = MyCommand(4)
-                        .SMSInformer.CreateClientEmailText = MyCommand(5)
+                        .SMSInformer.CreateClientEmailText = Split(MyCommand(5), "/|\")
                         .GetClientsMAC3 = MyCommand(6)
                         .EmailRegistrClientsIP = MyCommand(7)
                         .Email_RegistrOnlyDirectLink = MyCommand(8)
                         .Email_RegistrFullData = MyCommand(9)
                         .Email_RegistrShowOferta = MyCommand(10)
-                        .SMSInformer.CreateClientEmailText3 = MyCommand(11)
+                        FillIntegerArr(.SMSInformer.CreateClientEmailText3, MyCommand(11))
                     End With
                     ' A command shorter than expected throws before this call. The fields already
                     ' assigned stay changed in MyParams but are not written.
@@ -123,13 +123,13 @@ Partial Module ServiceBG_Core
                             .Email_Registr_Group,
                             .Email_Registr_PPP,
                             Int(.Email_Registr_LoginEqMail),
-                            .SMSInformer.CreateClientEmailText,
+                            ArrToStr(.SMSInformer.CreateClientEmailText),
                             Int(.GetClientsMAC3),
                             .EmailRegistrClientsIP,
                             Int(.Email_RegistrOnlyDirectLink),
                             Int(.Email_RegistrFullData),
                             Int(.Email_RegistrShowOferta),
-                            .SMSInformer.CreateClientEmailText3
+                            ArrToStr(.SMSInformer.CreateClientEmailText3)
                             )
                     End With
                     SBG.Send(ConnectedTerminal, "SET_CLIENTS_CREATE_WITH_EMAIL_PARAMS", New String() {Ret.ToString}, False)
@@ -156,7 +156,7 @@ Partial Module ServiceBG_Core
                         .SMS_Registr_Group = MyCommand(2)
                         .SMS_Registr_PPP = MyCommand(3)
                         .SMS_Registr_LoginEqTel = MyCommand(4)
-                        .SMSInformer.CreateClientSMSText = MyCommand(5)
+                        .SMSInformer.CreateClientSMSText = Split(MyCommand(5), "/|\")
                         .GetClientsMAC2 = MyCommand(6)
                         .SmsRegistrClientsIP = MyCommand(7)
                         .SMS_RegistrOnlyDirectLink = MyCommand(8)
@@ -184,7 +184,7 @@ Partial Module ServiceBG_Core
                             .SMS_Registr_Group,
                             .SMS_Registr_PPP,
                             Int(.SMS_Registr_LoginEqTel),
-                            .SMSInformer.CreateClientSMSText,
+                            ArrToStr(.SMSInformer.CreateClientSMSText),
                             Int(.GetClientsMAC2),
                             .SmsRegistrClientsIP,
                             Int(.SMS_RegistrOnlyDirectLink),

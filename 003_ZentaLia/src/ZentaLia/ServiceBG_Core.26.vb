@@ -32,7 +32,7 @@ Partial Module ServiceBG_Core
                                             If FindUSRindex2_2(USR, MyCommand(3)) > -1 Then
                                                 ' The rejection is queued on the terminal's command
                                                 ' stack rather than sent through SBG.
-                                                Dim aCMD1 As New Settings.ConnectedTerminalInfo.ActionCommand("WAITER_BAD" & Chr(1) & MyCommand(1) & Chr(1) & String.Format("Client with login '{0}' already exist!", MyCommand(3)), Settings.ConnectedTerminalInfo.ActionCommand.ActionTypeInfo.Waiter)
+                                                Dim aCMD1 As New Settings.ConnectedTerminalInfo.ActionCommand("WAITER_BAD" & Chr(1) & MyCommand(1) & Chr(1) & String.Format("Client with login '{0}' already exist!", MyCommand(3)), Settings.ConnectedTerminalInfo.ActionCommand.ActionTypeInfo.Waiter, -1)
                                                 If Not IsNothing(aCMD1) Then ConnectedTerminal.CMD_Stack.Add(aCMD1)
                                                 ' Exit Try leaves only the inner Try, so a rejected
                                                 ' login still reaches the two trigger entries queued
@@ -64,7 +64,7 @@ Partial Module ServiceBG_Core
                                                 End If
                                             Next
                                             If logins.IndexOf(MyCommand(3)) > -1 Then
-                                                Dim aCMD1 As New Settings.ConnectedTerminalInfo.ActionCommand("WAITER_BAD" & Chr(1) & MyCommand(1) & Chr(1) & String.Format("Client with login {0} already exist!", MyCommand(3)), Settings.ConnectedTerminalInfo.ActionCommand.ActionTypeInfo.Waiter)
+                                                Dim aCMD1 As New Settings.ConnectedTerminalInfo.ActionCommand("WAITER_BAD" & Chr(1) & MyCommand(1) & Chr(1) & String.Format("Client with login {0} already exist!", MyCommand(3)), Settings.ConnectedTerminalInfo.ActionCommand.ActionTypeInfo.Waiter, -1)
                                                 If Not IsNothing(aCMD1) Then ConnectedTerminal.CMD_Stack.Add(aCMD1)
                                                 Exit Try
                                             End If
@@ -77,7 +77,7 @@ Partial Module ServiceBG_Core
                                     WriteActionLog(InitiatorAction.ClientEdited, InitiatorType.CashierAPI, CIND.GUID, USR.Autorize.ShortGUID, indx, USR.Autorize.Client)
                                     SBG.Send(ConnectedTerminal, "WAITER", New String() {MyCommand(1), True})
                                 Else
-                                    Dim aCMD1 As New Settings.ConnectedTerminalInfo.ActionCommand("WAITER_BAD" & Chr(1) & MyCommand(1) & Chr(1) & "Unknown parameter!", Settings.ConnectedTerminalInfo.ActionCommand.ActionTypeInfo.Waiter)
+                                    Dim aCMD1 As New Settings.ConnectedTerminalInfo.ActionCommand("WAITER_BAD" & Chr(1) & MyCommand(1) & Chr(1) & "Unknown parameter!", Settings.ConnectedTerminalInfo.ActionCommand.ActionTypeInfo.Waiter, -1)
                                     If Not IsNothing(aCMD1) Then ConnectedTerminal.CMD_Stack.Add(aCMD1)
                                 End If
                             Catch ex As Exception
@@ -88,8 +88,8 @@ Partial Module ServiceBG_Core
                             ' These triggers are queued on every path through the inner Try,
                             ' including a duplicate login, an unknown account index and a caught
                             ' exception.
-                            MyParams.TriggerActions.Add(New Settings.TriggerActionInfo(USR, Settings.TriggerAction.NetIdent))
-                            MyParams.TriggerActions.Add(New Settings.TriggerActionInfo(USR, Settings.TriggerAction.Edited, False, False, False, False))
+                            MyParams.TriggerActions.Add(New Settings.TriggerActionInfo(USR, Settings.TriggerAction.NetIdent, Nothing))
+                            MyParams.TriggerActions.Add(New Settings.TriggerActionInfo(USR, Settings.TriggerAction.Edited, {False, False, False, False}))
                         Else
                             SBG.Send(ConnectedTerminal, "WAITER_BAD", New String() {MyCommand(1), "Client not found!"})
                         End If
@@ -259,7 +259,7 @@ Partial Module ServiceBG_Core
                                 ' The short GUID is recorded here after the client has left both
                                 ' lists.
                                 NeedToRemove_Users.Add(USR.Autorize.ShortGUID)
-                                InitFee(USR, FeeType.PermanentlyDeleted)
+                                InitFee(USR, FeesType.PermanentlyDeleted)
                                 ' This starts from the enum value 1 and is replaced only for API
                                 ' connections.
                                 Dim iTypeTmp As InitiatorType = 1
@@ -313,8 +313,8 @@ Partial Module ServiceBG_Core
 
                                     ' Unlike Service_SET_LOGIN, triggers here are queued only
                                     ' after a successful add.
-                                    MyParams.TriggerActions.Add(New Settings.TriggerActionInfo(USR, Settings.TriggerAction.NetIdent))
-                                    MyParams.TriggerActions.Add(New Settings.TriggerActionInfo(USR, Settings.TriggerAction.Edited, False, False, False, False))
+                                    MyParams.TriggerActions.Add(New Settings.TriggerActionInfo(USR, Settings.TriggerAction.NetIdent, Nothing))
+                                    MyParams.TriggerActions.Add(New Settings.TriggerActionInfo(USR, Settings.TriggerAction.Edited, {False, False, False, False}))
                                 Else
                                     SBG.Send(ConnectedTerminal, "WAITER_BAD", New String() {MyCommand(1), "Client with same login already exist!"})
                                 End If
@@ -357,13 +357,13 @@ Partial Module ServiceBG_Core
                                     If USR.Autorize.IP_MAC.Count = 0 Then USR.Autorize.IP_MAC.Add(New Settings.IP_MAC_Info("", "", 0, "", 0, USR))
                                     SBG.Send(ConnectedTerminal, "WAITER", New String() {MyCommand(1), True})
                                 Else
-                                    Dim aCMD1 As New Settings.ConnectedTerminalInfo.ActionCommand("WAITER_BAD" & Chr(1) & MyCommand(1) & Chr(1) & "Unknown parameter!", Settings.ConnectedTerminalInfo.ActionCommand.ActionTypeInfo.Waiter)
+                                    Dim aCMD1 As New Settings.ConnectedTerminalInfo.ActionCommand("WAITER_BAD" & Chr(1) & MyCommand(1) & Chr(1) & "Unknown parameter!", Settings.ConnectedTerminalInfo.ActionCommand.ActionTypeInfo.Waiter, -1)
                                     If Not IsNothing(aCMD1) Then ConnectedTerminal.CMD_Stack.Add(aCMD1)
                                 End If
                                 ' These triggers are queued even when the account index was not
                                 ' found.
-                                MyParams.TriggerActions.Add(New Settings.TriggerActionInfo(USR, Settings.TriggerAction.NetIdent))
-                                MyParams.TriggerActions.Add(New Settings.TriggerActionInfo(USR, Settings.TriggerAction.Edited, False, False, False, False))
+                                MyParams.TriggerActions.Add(New Settings.TriggerActionInfo(USR, Settings.TriggerAction.NetIdent, Nothing))
+                                MyParams.TriggerActions.Add(New Settings.TriggerActionInfo(USR, Settings.TriggerAction.Edited, {False, False, False, False}))
                             Else
                                 SBG.Send(ConnectedTerminal, "WAITER_BAD", New String() {MyCommand(1), "Client not found!"})
                             End If

@@ -29,15 +29,15 @@ Partial Module ServiceBG_Core
                                         WriteActionLog(InitiatorAction.ClientEdited, InitiatorType.CashierAPI, CIND.GUID, USRInd.Autorize.ShortGUID, USRInd.Autorize.IP_MAC(i).Acc_index, USRInd.Autorize.Client)
                                         SBG.Send(ConnectedTerminal, "WAITER", New String() {MyCommand(1), True})
                                     Else
-                                        Dim ACMDE As New Settings.ConnectedTerminalInfo.ActionCommand("WAITER_BAD" & Chr(1) & MyCommand(1) & Chr(1) & "Unknown parameter!", Settings.ConnectedTerminalInfo.ActionCommand.ActionTypeInfo.Waiter)
+                                        Dim ACMDE As New Settings.ConnectedTerminalInfo.ActionCommand("WAITER_BAD" & Chr(1) & MyCommand(1) & Chr(1) & "Unknown parameter!", Settings.ConnectedTerminalInfo.ActionCommand.ActionTypeInfo.Waiter, -1)
                                         If Not IsNothing(ACMDE) Then ConnectedTerminal.CMD_Stack.Add(ACMDE)
                                     End If
                                 Else
                                     WriteActionLog(InitiatorAction.ClientEdited, InitiatorType.Cashier, CIND.GUID, USRInd.Autorize.ShortGUID, USRInd.Autorize.IP_MAC(MyCommand(Val + 2)).Acc_index, USRInd.Autorize.Client)
                                     USRInd.Autorize.IP_MAC(MyCommand(Val + 2)).MAC = MyCommand(Val + 1)
                                 End If
-                                MyParams.TriggerActions.Add(New Settings.TriggerActionInfo(USRInd, Settings.TriggerAction.NetIdent))
-                                MyParams.TriggerActions.Add(New Settings.TriggerActionInfo(USRInd, Settings.TriggerAction.Edited, False, False, False, False))
+                                MyParams.TriggerActions.Add(New Settings.TriggerActionInfo(USRInd, Settings.TriggerAction.NetIdent, Nothing))
+                                MyParams.TriggerActions.Add(New Settings.TriggerActionInfo(USRInd, Settings.TriggerAction.Edited, {False, False, False, False}))
                             Else
                                 If (ConnectedTerminal.ConnectionType = Settings.ConnectedTerminalInfo.ConnectionTypeInfo.API_Engine) Then SBG.Send(ConnectedTerminal, "WAITER_BAD", New String() {MyCommand(1), "Client not found!"})
                             End If
@@ -73,7 +73,7 @@ Partial Module ServiceBG_Core
                                     If (i > -1) Then
                                         USRInd.Autorize.IP_MAC(i).IP = MyCommand(Val + 2)
                                     Else
-                                        Dim ACMDE As New Settings.ConnectedTerminalInfo.ActionCommand("WAITER_BAD" & Chr(1) & MyCommand(1) & Chr(1) & "Unknown parameter!", Settings.ConnectedTerminalInfo.ActionCommand.ActionTypeInfo.Waiter)
+                                        Dim ACMDE As New Settings.ConnectedTerminalInfo.ActionCommand("WAITER_BAD" & Chr(1) & MyCommand(1) & Chr(1) & "Unknown parameter!", Settings.ConnectedTerminalInfo.ActionCommand.ActionTypeInfo.Waiter, -1)
                                         If Not IsNothing(ACMDE) Then ConnectedTerminal.CMD_Stack.Add(ACMDE)
                                     End If
                                     WriteActionLog(InitiatorAction.ClientEdited, InitiatorType.CashierAPI, CIND.GUID, USRInd.Autorize.ShortGUID, i, USRInd.Autorize.Client)
@@ -82,8 +82,8 @@ Partial Module ServiceBG_Core
                                     USRInd.Autorize.IP_MAC(MyCommand(Val + 2)).IP = MyCommand(Val + 1)
                                     WriteActionLog(InitiatorAction.ClientEdited, InitiatorType.Cashier, CIND.GUID, USRInd.Autorize.ShortGUID, USRInd.Autorize.IP_MAC(MyCommand(Val + 2)).Acc_index, USRInd.Autorize.Client)
                                 End If
-                                MyParams.TriggerActions.Add(New Settings.TriggerActionInfo(USRInd, Settings.TriggerAction.NetIdent))
-                                MyParams.TriggerActions.Add(New Settings.TriggerActionInfo(USRInd, Settings.TriggerAction.Edited, False, False, False, False))
+                                MyParams.TriggerActions.Add(New Settings.TriggerActionInfo(USRInd, Settings.TriggerAction.NetIdent, Nothing))
+                                MyParams.TriggerActions.Add(New Settings.TriggerActionInfo(USRInd, Settings.TriggerAction.Edited, {False, False, False, False}))
                             Else
                                 If (ConnectedTerminal.ConnectionType = Settings.ConnectedTerminalInfo.ConnectionTypeInfo.API_Engine) Then SBG.Send(ConnectedTerminal, "WAITER_BAD", New String() {MyCommand(1), "Client not found!"})
                             End If

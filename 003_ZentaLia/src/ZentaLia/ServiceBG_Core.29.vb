@@ -334,7 +334,7 @@ CalmlyComplete:
                                                                "False||False||False||False||False||False||False||False||False||False||False||False||False||" &
                                                                "False||False||False||False||False||False||False||False||False||False||False||False||False||" &
                                                                "False||False||False||False||False||False||False||False||False||False||False||False||False||" &
-                                                               "False||False||False||False||False||", i2, "", 0, "", "", New List(Of ULong), New List(Of ULong), 0, 0)
+                                                               "False||False||False||False||False||", i2, "", 0, "", "", New List(Of ULong), New List(Of ULong), 0, 0, Nothing)
 
                             If Not IsNothing(CI) Then
                                 CI.Comment = MyCommand(3)

@@ -114,7 +114,7 @@ Partial Module ServiceBG_Core
                 If Not IsNothing(CIND) Then
                     If CIND.CheckPermission(CashierPermission.ProcessTarifs) Then
                         If ConnectedTerminal.ConnectionType <> ConnectedTerminalInfo.ConnectionTypeInfo.API_Engine Then
-                            Dim MyXMLTarifInfo As New Xml.XmlDocument
+                            Dim MyXMLTarifInfo As New System.Xml.XmlDocument
                             ' With no resolver, external entities and DTDs referenced by the
                             ' incoming XML are not fetched.
                             MyXMLTarifInfo.XmlResolver = Nothing

@@ -395,7 +395,7 @@ skip0:
                                             InsertUserToRADIUS(NewUsr)
                                             RemoveUserFromSkat(OldUsr, OldUsr.Billing.Tarif.SKAT_DPI_Name)
                                             UpdateUserInSkat(NewUsr)
-                                            MyParams.TriggerActions.Add(New Settings.TriggerActionInfo(ActUsr, Settings.TriggerAction.NetIdent))
+                                            MyParams.TriggerActions.Add(New Settings.TriggerActionInfo(ActUsr, Settings.TriggerAction.NetIdent, Nothing))
                                         End If
                                         ' Start and stop dates always come from the live record,
                                         ' not from the terminal. LastDaysAddInitiator holds the

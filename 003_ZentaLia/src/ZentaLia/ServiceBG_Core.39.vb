@@ -270,7 +270,7 @@ Partial Module ServiceBG_Core
                             'is new group exist?
                             Dim NewGroup As GroupInfo = FindGroupIndex(MyCommand(2))
                             If IsNothing(NewGroup) Then
-                                NewGroup = New GroupInfo(MyCommand(2), GetRandomString(15, New String() {0, 1, 2, 3, 4, 5, 6, 7, 8, 9}), "")
+                                NewGroup = New GroupInfo(MyCommand(2), GetRandomString(15, New String() {0, 1, 2, 3, 4, 5, 6, 7, 8, 9}), "", 0, 0)
                                 'add group
                                 WriteActionLog(InitiatorAction.GroupAdd, InitiatorType.CashierAPI, CIND.GUID, NewGroup.GUID, 0, NewGroup.Name)
 

@@ -142,7 +142,7 @@ Partial Module ServiceBG_Core
     End Sub
     Friend Sub Waiter_SEND_MAIL(ConnectedTerminal As ConnectedTerminalInfo, WBG As Waiter_BG, MyCommand() As String)
         Try
-            Dim Mail As New Mail("", MyCommand(2))
+            Dim Mail As New Mail("", MyCommand(2), Nothing)
             Mail.Subject = MyCommand(3)
             Mail.Yell = False
             Mail.ToAdr = MyCommand(6)

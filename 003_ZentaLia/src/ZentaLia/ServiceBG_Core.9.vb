@@ -30,7 +30,7 @@ Partial Module ServiceBG_Core
                             ' 5 carries SMSSenderName, which the setter does not read. Positions
                             ' 20 and 24 are always empty, so the positions after them stay aligned
                             ' with the setter's indexes.
-                            SBG.Send(ConnectedTerminal, "SET_SMS_PARAMS" & Chr(1) & Int(cc.SMSInformer.UseSMSInformer) & Chr(1) & Int(cc.SMSInformer.UseDateAlarmCheck) & Chr(1) & Int(cc.SMSInformer.UseMoneyAlarmCheck) & Chr(1) & Int(cc.SMSInformer.UseSMSInformerWithAddCash) & Chr(1) & cc.SMSInformer.SMSSenderName & Chr(1) & cc.SMSInformer.SMSSendPeriod & Chr(1) & cc.SMSInformer.SMSSendPeriod2 & Chr(1) & cc.SMSInformer.SMSInformerTextCash & Chr(1) & cc.SMSInformer.SMSInformerAddCashText & Chr(1) & Int(cc.SMSInformer.UseDelayedFeeSMS) & Chr(1) & Int(cc.SMSInformer.UseDelayedFeeEndSMS) & Chr(1) & cc.SMSInformer.DelayedFeeSMSText & Chr(1) & cc.SMSInformer.DelayedFeeEndSMSText & Chr(1) & cc.SMSInformer.SendStartHour & Chr(1) & cc.SMSInformer.SendStopHour & Chr(1) & cc.SMSInformer.MinBal & Chr(1) & cc.SMSInformer.MinBal2 & Chr(1) & cc.SMSInformer.SendInSleepTime & Chr(1) & cc.SMSInformer.NoSMSifAgent & Chr(1) & Chr(1) & Int(cc.SMS_ToArchive) & Chr(1) & Int(cc.AutoSMSservice) & Chr(1) & Int(cc.AllSMSTranslit) & Chr(1) & "" & Chr(1) & Int(cc.SMSInformer.DelayedFeeEndSMSifNoMoney) & Chr(1) & cc.SMSInformer.ChangeTelText & Chr(1) & Int(cc.AutoEmailService) & Chr(1) & cc.SMSInformer.Signature & Chr(1) & cc.SMS_Tel_RemovePrefix & Chr(1) & cc.SMS_Tel_AddPrefix & Chr(1) & cc.SMS_Send_Interval & Chr(1) & cc.SMSInformer.MinSMSsumm & Chr(1) & Int(cc.AutoRecheckUsersMobTel) & Chr(1) & cc.AutoRecheckUsersMobTelInterval & Chr(1) & Int(cc.UseTelegramMessages) & Chr(1) & cc.TelegramHelloMessage & Chr(1) & Int(cc.UseMaskedTel) & Chr(1) & cc.TelPattern & Chr(1) & cc.TelPlaceholder & Chr(1) & cc.TelInputSlot & Chr(1) & Int(cc.SMSOnlyToMessangers) & Chr(1) & cc.SMSInformer.SMSInformerTextCash2 & Chr(1) & cc.SMSInformer.SMSInformerAddCashText2 & Chr(1) & cc.SMSInformer.DelayedFeeSMSText2 & Chr(1) & cc.SMSInformer.DelayedFeeEndSMSText2 & Chr(1) & cc.SMSInformer.Signature2 & Chr(1) & cc.SMSInformer.SMS_ToArchiveText2 & Chr(1) & cc.SMSInformer.SMS_FromArchiveText2 & Chr(1) & cc.SMSInformer.RestorePassSMSText & Chr(1) & cc.SMSInformer.RestorePassSMSText2 & Chr(1) & cc.SMSInformer.SMSInformerTextCash3 & Chr(1) & cc.SMSInformer.SMSInformerAddCashText3 & Chr(1) & cc.SMSInformer.SMS_ToArchiveText3 & Chr(1) & cc.SMSInformer.SMS_FromArchiveText3 & Chr(1) & cc.SMSInformer.DelayedFeeSMSText3 & Chr(1) & cc.SMSInformer.DelayedFeeEndSMSText3 & Chr(1) & cc.SMSInformer.RestorePassEmailText3 & Chr(1) & cc.SMSInformer.CreateClientEmailText3, Nothing, False)
+                            SBG.Send(ConnectedTerminal, "SET_SMS_PARAMS" & Chr(1) & Int(cc.SMSInformer.UseSMSInformer) & Chr(1) & Int(cc.SMSInformer.UseDateAlarmCheck) & Chr(1) & Int(cc.SMSInformer.UseMoneyAlarmCheck) & Chr(1) & Int(cc.SMSInformer.UseSMSInformerWithAddCash) & Chr(1) & cc.SMSInformer.SMSSenderName & Chr(1) & cc.SMSInformer.SMSSendPeriod & Chr(1) & cc.SMSInformer.SMSSendPeriod2 & Chr(1) & ArrToStr(cc.SMSInformer.SMSInformerTextCash) & Chr(1) & ArrToStr(cc.SMSInformer.SMSInformerAddCashText) & Chr(1) & Int(cc.SMSInformer.UseDelayedFeeSMS) & Chr(1) & Int(cc.SMSInformer.UseDelayedFeeEndSMS) & Chr(1) & ArrToStr(cc.SMSInformer.DelayedFeeSMSText) & Chr(1) & ArrToStr(cc.SMSInformer.DelayedFeeEndSMSText) & Chr(1) & cc.SMSInformer.SendStartHour & Chr(1) & cc.SMSInformer.SendStopHour & Chr(1) & cc.SMSInformer.MinBal & Chr(1) & cc.SMSInformer.MinBal2 & Chr(1) & cc.SMSInformer.SendInSleepTime & Chr(1) & cc.SMSInformer.NoSMSifAgent & Chr(1) & Chr(1) & Int(cc.SMS_ToArchive) & Chr(1) & Int(cc.AutoSMSservice) & Chr(1) & Int(cc.AllSMSTranslit) & Chr(1) & "" & Chr(1) & Int(cc.SMSInformer.DelayedFeeEndSMSifNoMoney) & Chr(1) & ArrToStr(cc.SMSInformer.ChangeTelText) & Chr(1) & Int(cc.AutoEmailService) & Chr(1) & ArrToStr(cc.SMSInformer.Signature) & Chr(1) & cc.SMS_Tel_RemovePrefix & Chr(1) & cc.SMS_Tel_AddPrefix & Chr(1) & cc.SMS_Send_Interval & Chr(1) & cc.SMSInformer.MinSMSsumm & Chr(1) & Int(cc.AutoRecheckUsersMobTel) & Chr(1) & cc.AutoRecheckUsersMobTelInterval & Chr(1) & Int(cc.UseTelegramMessages) & Chr(1) & cc.TelegramHelloMessage & Chr(1) & Int(cc.UseMaskedTel) & Chr(1) & cc.TelPattern & Chr(1) & cc.TelPlaceholder & Chr(1) & cc.TelInputSlot & Chr(1) & Int(cc.SMSOnlyToMessangers) & Chr(1) & ArrToStr(cc.SMSInformer.SMSInformerTextCash2) & Chr(1) & ArrToStr(cc.SMSInformer.SMSInformerAddCashText2) & Chr(1) & ArrToStr(cc.SMSInformer.DelayedFeeSMSText2) & Chr(1) & ArrToStr(cc.SMSInformer.DelayedFeeEndSMSText2) & Chr(1) & ArrToStr(cc.SMSInformer.Signature2) & Chr(1) & ArrToStr(cc.SMSInformer.SMS_ToArchiveText2) & Chr(1) & ArrToStr(cc.SMSInformer.SMS_FromArchiveText2) & Chr(1) & ArrToStr(cc.SMSInformer.RestorePassSMSText) & Chr(1) & ArrToStr(cc.SMSInformer.RestorePassSMSText2) & Chr(1) & ArrToStr(cc.SMSInformer.SMSInformerTextCash3) & Chr(1) & ArrToStr(cc.SMSInformer.SMSInformerAddCashText3) & Chr(1) & ArrToStr(cc.SMSInformer.SMS_ToArchiveText3) & Chr(1) & ArrToStr(cc.SMSInformer.SMS_FromArchiveText3) & Chr(1) & ArrToStr(cc.SMSInformer.DelayedFeeSMSText3) & Chr(1) & ArrToStr(cc.SMSInformer.DelayedFeeEndSMSText3) & Chr(1) & ArrToStr(cc.SMSInformer.RestorePassEmailText3) & Chr(1) & ArrToStr(cc.SMSInformer.CreateClientEmailText3), Nothing, False)
 
                             ' Tells the request waiting under MyCommand(1) that the reply was
                             ' sent.
@@ -78,12 +78,12 @@ Partial Module ServiceBG_Core
                             cc.SMSInformer.UseSMSInformerWithAddCash = CBool(MyCommand(4))
                             cc.SMSInformer.SMSSendPeriod = CInt(MyCommand(6))
                             cc.SMSInformer.SMSSendPeriod2 = CInt(MyCommand(7))
-                            cc.SMSInformer.SMSInformerTextCash = MyCommand(8)
-                            cc.SMSInformer.SMSInformerAddCashText = MyCommand(9)
+                            cc.SMSInformer.SMSInformerTextCash = Split(MyCommand(8), "/|\")
+                            cc.SMSInformer.SMSInformerAddCashText = Split(MyCommand(9), "/|\")
                             cc.SMSInformer.UseDelayedFeeSMS = CBool(MyCommand(10))
                             cc.SMSInformer.UseDelayedFeeEndSMS = CBool(MyCommand(11))
-                            cc.SMSInformer.DelayedFeeSMSText = MyCommand(12)
-                            cc.SMSInformer.DelayedFeeEndSMSText = MyCommand(13)
+                            cc.SMSInformer.DelayedFeeSMSText = Split(MyCommand(12), "/|\")
+                            cc.SMSInformer.DelayedFeeEndSMSText = Split(MyCommand(13), "/|\")
                             cc.SMSInformer.SendStartHour = CInt(MyCommand(14))
                             cc.SMSInformer.SendStopHour = CInt(MyCommand(15))
                             cc.SMSInformer.MinBal = CInt(MyCommand(16))
@@ -94,9 +94,9 @@ Partial Module ServiceBG_Core
                             cc.AutoSMSservice = CBool(MyCommand(22))
                             cc.AllSMSTranslit = CBool(MyCommand(23))
                             cc.SMSInformer.DelayedFeeEndSMSifNoMoney = CBool(MyCommand(25))
-                            cc.SMSInformer.ChangeTelText = MyCommand(26)
+                            cc.SMSInformer.ChangeTelText = Split(MyCommand(26), "/|\")
                             cc.AutoEmailService = CBool(MyCommand(27))
-                            cc.SMSInformer.Signature = MyCommand(28)
+                            cc.SMSInformer.Signature = Split(MyCommand(28), "/|\")
                             ' Both prefixes are trimmed, so stray spaces around them are never
                             ' stored.
                             cc.SMS_Tel_RemovePrefix = MyCommand(29).Trim
@@ -114,23 +114,23 @@ Partial Module ServiceBG_Core
                             cc.TelPlaceholder = MyCommand(39)
                             cc.TelInputSlot = MyCommand(40)
                             cc.SMSOnlyToMessangers = MyCommand(41)
-                            cc.SMSInformer.SMSInformerTextCash2 = MyCommand(42)
-                            cc.SMSInformer.SMSInformerAddCashText2 = MyCommand(43)
-                            cc.SMSInformer.DelayedFeeSMSText2 = MyCommand(44)
-                            cc.SMSInformer.DelayedFeeEndSMSText2 = MyCommand(45)
-                            cc.SMSInformer.Signature2 = MyCommand(46)
-                            cc.SMSInformer.SMS_ToArchiveText2 = MyCommand(47)
-                            cc.SMSInformer.SMS_FromArchiveText2 = MyCommand(48)
-                            cc.SMSInformer.RestorePassSMSText = MyCommand(49)
-                            cc.SMSInformer.RestorePassSMSText2 = MyCommand(50)
-                            cc.SMSInformer.SMSInformerTextCash3 = CInt(MyCommand(51))
-                            cc.SMSInformer.SMSInformerAddCashText3 = CInt(MyCommand(52))
-                            cc.SMSInformer.SMS_ToArchiveText3 = CInt(MyCommand(53))
-                            cc.SMSInformer.SMS_FromArchiveText3 = CInt(MyCommand(54))
-                            cc.SMSInformer.DelayedFeeSMSText3 = CInt(MyCommand(55))
-                            cc.SMSInformer.DelayedFeeEndSMSText3 = CInt(MyCommand(56))
-                            cc.SMSInformer.RestorePassEmailText3 = CInt(MyCommand(57))
-                            cc.SMSInformer.CreateClientEmailText3 = CInt(MyCommand(58))
+                            cc.SMSInformer.SMSInformerTextCash2 = Split(MyCommand(42), "/|\")
+                            cc.SMSInformer.SMSInformerAddCashText2 = Split(MyCommand(43), "/|\")
+                            cc.SMSInformer.DelayedFeeSMSText2 = Split(MyCommand(44), "/|\")
+                            cc.SMSInformer.DelayedFeeEndSMSText2 = Split(MyCommand(45), "/|\")
+                            cc.SMSInformer.Signature2 = Split(MyCommand(46), "/|\")
+                            cc.SMSInformer.SMS_ToArchiveText2 = Split(MyCommand(47), "/|\")
+                            cc.SMSInformer.SMS_FromArchiveText2 = Split(MyCommand(48), "/|\")
+                            cc.SMSInformer.RestorePassSMSText = Split(MyCommand(49), "/|\")
+                            cc.SMSInformer.RestorePassSMSText2 = Split(MyCommand(50), "/|\")
+                            FillIntegerArr(cc.SMSInformer.SMSInformerTextCash3, MyCommand(51))
+                            FillIntegerArr(cc.SMSInformer.SMSInformerAddCashText3, MyCommand(52))
+                            FillIntegerArr(cc.SMSInformer.SMS_ToArchiveText3, MyCommand(53))
+                            FillIntegerArr(cc.SMSInformer.SMS_FromArchiveText3, MyCommand(54))
+                            FillIntegerArr(cc.SMSInformer.DelayedFeeSMSText3, MyCommand(55))
+                            FillIntegerArr(cc.SMSInformer.DelayedFeeEndSMSText3, MyCommand(56))
+                            FillIntegerArr(cc.SMSInformer.RestorePassEmailText3, MyCommand(57))
+                            FillIntegerArr(cc.SMSInformer.CreateClientEmailText3, MyCommand(58))
 
 
                             ' Saves only after every field has been assigned without error.

@@ -132,7 +132,7 @@ Namespace ZentaLia
 
                                     NewTarif = FindTarifIndexFromGUID(CurrUser.Billing._PrevTarifGUID)
                                     If IsNothing(NewTarif) = False Then
-                                        PersonalFee = GetPersonalFeeSize(CurrUser, NewTarif)
+                                        PersonalFee = GetPersonalFeeSize(CurrUser, NewTarif)(0)
                                         If NewTarif.GUID <> CurrUser.Billing.Tarif.GUID Then
                                             ' Leaves the block tariff only if the balance after
                                             ' the fee stays above the negated credit. For example,

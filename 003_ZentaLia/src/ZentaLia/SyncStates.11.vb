@@ -1628,12 +1628,12 @@ SKIP_LINETARIFCHECK:
                                         Next
 
 
-                                        Dim DELAYEDACTION2 As Settings.IP_MAC_Info = FindIPIndex(User_A, ConvertIPtoINT(CurrentLine), False, "", -1, Nothing, False)
+                                        Dim CreditIP_Obj As Settings.IP_MAC_Info = FindIPIndex(User_A, ConvertIPtoINT(CurrentLine), False, "", -1, Nothing, False)
 
 
-                                        If Not IsNothing(DELAYEDACTION2) Then
-                                            DELAYEDACTION2.SetCreditUsersTariffAdrListID("", MyConnection.GUID)
-                                            Dim DelayedInfo2 As DelayedAction2 = New DelayedAction2(Nothing, DELAYEDACTION2, DelayedAction2.DelayedActionID.CreditAdrListID, Nothing, DelayedAction2.ActionType.Add, False, "")
+                                        If Not IsNothing(CreditIP_Obj) Then
+                                            CreditIP_Obj.SetCreditUsersTariffAdrListID("", MyConnection.GUID)
+                                            Dim DelayedInfo2 As DelayedAction2 = New DelayedAction2(Nothing, CreditIP_Obj, DelayedAction2.DelayedActionID.CreditAdrListID, Nothing, DelayedAction2.ActionType.Add, False, "")
                                             AddToActionStack(DelayedInfo2, Back_MT_Controller.Parent)
                                         End If
 

@@ -128,7 +128,7 @@ Partial Class SyncStates
                             If BadHosts_list.LinkedToTik.IndexOf(MyConnection.GUID) > -1 Or BadHosts_list.LinkedToTik.IndexOf(12211221122112) > -1 Then
                                 Dim MikroTik As New MikroTik(MyConnection.GUID)
                                 MikroTik.ParentGUID = MyConnection.GUID
-                                Dim Proxy_ As Proxy_Element = MikroTik.ConnectToMikroTik
+                                Dim Proxy_ As Net.Sockets.TcpClient = MikroTik.ConnectToMikroTik
                                 If IsNothing(Proxy_) = False Then
                                     If MikroTik.Login(MyConnection.Login, MyConnection.Pass) Then
                                         Dim StartedTime As Date = Now
@@ -180,7 +180,7 @@ Partial Class SyncStates
                                 ' entries are removed in batches.
                                 Dim MikroTik As New MikroTik(MyConnection.GUID)
                                 MikroTik.ParentGUID = MyConnection.GUID
-                                Dim Proxy_ As Proxy_Element = MikroTik.ConnectToMikroTik
+                                Dim Proxy_ As Net.Sockets.TcpClient = MikroTik.ConnectToMikroTik
                                 If IsNothing(Proxy_) = False Then
                                     If MikroTik.Login(MyConnection.Login, MyConnection.Pass) Then
                                         Dim StartedTime As Date = Now

@@ -969,6 +969,7 @@ AdrList:
             End If
             If Not Quick Then
                 AdrListsTMP = ReadAdrLists(MT, LanListUP, MT_Cntrls, Quick)
+                If Not IsNothing(AdrListsTMP) Then MT_Cntrls.AddressListsGlobalData = AdrListsTMP
                 If Not MT.Connected Then
                     Core_Base.WriteToLog("[dbg] Connection lost to '" & MT.ConnectID & "'." & System.Environment.NewLine & JsonConversionExtensions.GetStackTrace(), False)
                     Exit Sub

@@ -77,7 +77,7 @@ connect_:
             MyConnectionPort = MyTelnetConnection.Port
             MyTelnet = New TelnetConnections(MyTelnetConnection.IP, MyTelnetConnection.Port, MyTelnetConnection.Timeout)
 
-            MyTelnet.Login(MyTelnetConnection.Login, MyTelnetConnection.Pass)
+            MyTelnet.Login(MyTelnetConnection.Login, MyTelnetConnection.Pass, MyTelnetConnection.Timeout)
             ' An empty ErrMessage after Login is treated as a successful login.
             If String.IsNullOrEmpty(MyTelnet.ErrMessage) = True Then
                 MyTelnetConnection.Connected = True

@@ -132,7 +132,7 @@ Friend Class TelnetsForm
             If F.ShowDialog = Windows.Forms.DialogResult.OK Then
                 ' A non-numeric port makes CInt throw, so the entry is not added and the error is
                 ' logged.
-                Dim TS As New Settings.TelnetConnectionInfo(F.IPText.Text, CInt(F.PortText.Text), F.LoginText.Text, F.PassText.Text, 0L, F.CommentText.Text, F.OnOff.Checked, F.NameText.Text)
+                Dim TS As New Settings.TelnetConnectionInfo(F.IPText.Text, CInt(F.PortText.Text), F.LoginText.Text, F.PassText.Text, 0L, F.CommentText.Text, F.OnOff.Checked, F.NameText.Text, True, False, 10)
                 MyParams.MyTelnetConnections.Add(TS)
                 ' SVCc may be Nothing; the flag is set only when it exists, so the service resends
                 ' the list.

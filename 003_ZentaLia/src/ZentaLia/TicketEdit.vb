@@ -64,7 +64,8 @@ Class TicketEdit
                 If Core.MyParams.TicketsMasters(Index).Tel.Length > 4 Then
                     Dim ti As New SMS
                     ti.SenderName = Core.MyParams.SMSInformer.SMSSenderName
-                    ti.APIKey = FindIndexCore.GetFirstAliveCard(True)
+                    Dim AliveCard As Integer = FindIndexCore.GetFirstAliveCard(True)
+                    If AliveCard > -1 Then ti.APIKey = Core.MyParams.SMSCards(AliveCard)
                     Dim AddInfo = ""
                     Dim TmpUser As User = Nothing
                     TmpUser = FindIndexCore.FindUSRindex(Me.ClientsBOX.Text, False, -1, False)

@@ -108,7 +108,7 @@ Friend Class TriggersFRM
                                             telnetguid, CNF.TelnetCommands.Text, scriptguid, _
                                             CNF.TrafficLimit.Text, CNF.UseScript.Checked, _
                                             CNF.TrafType.SelectedIndex, _
-                                            CNF.TrafCalculationType.SelectedIndex, 0)
+                                            CNF.TrafCalculationType.SelectedIndex, 0, 0)
 
                 ' A trigger with TrafType 10 is stored with TicksWithoutPing set to -1. Edits
                 ' apply the same rule.

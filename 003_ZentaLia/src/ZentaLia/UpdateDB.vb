@@ -48,7 +48,6 @@ Class UpdateDB
         If NoQuestionWithStartUpdate OrElse MsgBox(Strings(661), MsgBoxStyle.OkCancel) = MsgBoxResult.Ok Then
             Dim t As System.Threading.Thread
             Dim BGW = New UpdateDBWorker
-            BGW.Parent = Me
             t = New System.Threading.Thread(AddressOf BGW.Go)
             t.Name = "BG_Upd"
             t.Start()

@@ -262,9 +262,9 @@ Partial Class User
                                 If Core_Base.MyParams.SMSInformer.UseSMSInformer And Core_Base.MyParams.SMSInformer.UseSMSInformerWithAddCash And CDbl(Math.Round(roundedDiff, 2, MidpointRounding.AwayFromZero)) >= Math.Round(CDbl(Core_Base.MyParams.SMSInformer.MinSMSsumm), 2, MidpointRounding.AwayFromZero) And Not usr.Billing.Tarif.Archive Then
                                     Dim msgText As String = ""
                                     If Core_Base.MyParams.UseTelegramMessages And usr.Billing.TelegramUserID > -1 And usr.Billing.TelegramGoodUser And usr.Billing.SendToTelegram Then
-                                        msgText = Core_Base.MyParams.SMSInformer.SMSInformerAddCashText2.Replace("#CASH+#", Core_Base.GetFormatedMoney(CSng(roundedDiff)))
+                                        msgText = Core_Base.MyParams.SMSInformer.SMSInformerAddCashText2(usr.Billing.UserWEBlanguage).Replace("#CASH+#", Core_Base.GetFormatedMoney(CSng(roundedDiff)))
                                     Else
-                                        msgText = Core_Base.MyParams.SMSInformer.SMSInformerAddCashText.Replace("#CASH+#", Core_Base.GetFormatedMoney(CSng(roundedDiff)))
+                                        msgText = Core_Base.MyParams.SMSInformer.SMSInformerAddCashText(usr.Billing.UserWEBlanguage).Replace("#CASH+#", Core_Base.GetFormatedMoney(CSng(roundedDiff)))
                                     End If
                                     ' After a promised payment closes, #CASH# is left unreplaced;
                                     ' the flag is passed on with the SMS.
@@ -296,9 +296,9 @@ Partial Class User
                                 If Core_Base.MyParams.SMSInformer.UseSMSInformer And Core_Base.MyParams.SMSInformer.UseDelayedFeeSMS And CDbl(roundedDiff) >= 1 Then
                                     Dim msgText As String = ""
                                     If Core_Base.MyParams.UseTelegramMessages And usr.Billing.TelegramUserID > -1 And usr.Billing.TelegramGoodUser And usr.Billing.SendToTelegram Then
-                                        msgText = Core_Base.MyParams.SMSInformer.DelayedFeeSMSText2.Replace("#CASH+#", Core_Base.GetFormatedMoney(CSng(roundedDiff)))
+                                        msgText = Core_Base.MyParams.SMSInformer.DelayedFeeSMSText2(usr.Billing.UserWEBlanguage).Replace("#CASH+#", Core_Base.GetFormatedMoney(CSng(roundedDiff)))
                                     Else
-                                        msgText = Core_Base.MyParams.SMSInformer.DelayedFeeSMSText.Replace("#CASH+#", Core_Base.GetFormatedMoney(CSng(roundedDiff)))
+                                        msgText = Core_Base.MyParams.SMSInformer.DelayedFeeSMSText(usr.Billing.UserWEBlanguage).Replace("#CASH+#", Core_Base.GetFormatedMoney(CSng(roundedDiff)))
                                     End If
                                     If Not afterDelayedPay Then msgText = msgText.Replace("#CASH#", Core_Base.GetFormatedMoney(value))
                                     If UseSMS And Not NoSendSMSAfterChangeBallance Then

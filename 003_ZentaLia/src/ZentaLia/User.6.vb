@@ -36,7 +36,7 @@ Partial Class User
                         GoTo 0
                     Else
                         If CreateGroupIfNone And GroupName.Length >= 3 Then
-                            Dim newGRoup As New Settings.GroupInfo(GroupName)
+                            Dim newGRoup As New Settings.GroupInfo(GroupName, 0, "", 0, 0)
                             gggO = newGRoup
                             ' A newly created group skips the whole change block: no discount
                             ' check, router sync, telnet, scripts or remote update. The method

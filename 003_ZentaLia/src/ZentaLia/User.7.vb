@@ -72,7 +72,7 @@ Partial Friend Class User
                                     ' allowed sending time. Either way it is scheduled 22 seconds
                                     ' later.
                                     Dim NextSMStime As Date = If(MyParams.SMSInformer.SendInSleepTime, Now, GetNextSMStime())
-                                    Dim SMS_info As New SMS_SEND_INFO(0, MyParams.SMSInformer.SMS_FromArchiveText, Parent, 0, 0, True, NextSMStime.AddSeconds(22), MyParams.SMSInformer.SendInSleepTime,
+                                    Dim SMS_info As New SMS_SEND_INFO(0, MyParams.SMSInformer.SMS_FromArchiveText(UserWEBlanguage), Parent, 0, 0, True, NextSMStime.AddSeconds(22), MyParams.SMSInformer.SendInSleepTime,
                                                                       -1,
                                                                       MyParams.SMSOnlyToMessangers, False, False)
                                     MyParams.SMS_Stack.Add(SMS_info)
@@ -153,7 +153,7 @@ Partial Friend Class User
                                     Next i
                                     If MyParams.SMS_ToArchive Then
                                         Dim NextSMStime As Date = If(MyParams.SMSInformer.SendInSleepTime, Now, GetNextSMStime())
-                                        Dim SMS_info As New SMS_SEND_INFO(0, MyParams.SMSInformer.SMS_ToArchiveText, Parent, 0, 0, True, NextSMStime.AddSeconds(22), MyParams.SMSInformer.SendInSleepTime,
+                                        Dim SMS_info As New SMS_SEND_INFO(0, MyParams.SMSInformer.SMS_ToArchiveText(UserWEBlanguage), Parent, 0, 0, True, NextSMStime.AddSeconds(22), MyParams.SMSInformer.SendInSleepTime,
                                                                       -1,
                                                                           MyParams.SMSOnlyToMessangers, False, False)
                                         MyParams.SMS_Stack.Add(SMS_info)
@@ -580,17 +580,18 @@ Exception2:
                 _FeeTime = Value
             End Set
         End Property
-        Friend ReadOnly Property FeeDivSecs As Integer
+        Friend ReadOnly Property FeeDivSecs(Optional OtherTarif As TarifInfo = Nothing) As Integer
             Get
                 Try
-                    Select Case Tarif.TarifFeeTime
+                    Dim Trf As TarifInfo = If(OtherTarif, Tarif)
+                    Select Case Trf.TarifFeeTime
                         Case TarifInfo.TarifFeeTimeType.ModeDefault
                             Return MyParams.FeeDivSecs
                         Case TarifInfo.TarifFeeTimeType.AsPrevPayment
                             ' 90 payment minutes give 5400 seconds.
                             Return PaymentMinutes * 60
                         Case TarifInfo.TarifFeeTimeType.SelectTime
-                            Return Tarif.FeeDivSecs
+                            Return Trf.FeeDivSecs
                     End Select
                 Catch ex As Exception
                     ErrorToLog(ex, "", False, False, False)

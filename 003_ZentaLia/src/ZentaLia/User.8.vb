@@ -153,7 +153,7 @@ Partial Class User
         ''' One scheduled payment. The first constructor makes a manual payment (IsSystemPayment
         ''' False, Tariff initializer); the second makes a system payment.
         ''' </summary>
-        Friend Class ScheduledPayingInfo
+        Partial Friend Class ScheduledPayingInfo
             Implements ICloneable
 
             ''' <summary>

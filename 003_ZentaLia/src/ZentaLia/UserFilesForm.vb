@@ -176,7 +176,7 @@ Public Class UserFilesForm
                         FromWho = MyCash.CashierLogin
                     End If
                 Else
-                    Dim tU As User = FindUSRindexFromShortGUID(Usr.PersonalInfo.UserFiles.Item(ND).Parent, 0, 0)
+                    Dim tU As User = FindUSRindexFromShortGUID(Usr.PersonalInfo.UserFiles.Item(ND).Parent, 0, Nothing)
                     If Not IsNothing(tU) Then FromWho = tU.Autorize.Client
                 End If
             Else
@@ -292,7 +292,7 @@ SQLok:
                         Dim FI As New IO.FileInfo(F)
                         Dim ObjectSize As Int64 = FI.Length
                         FI = Nothing
-                        Dim Synccommand As New MySql.Data.MySqlClient.MySqlCommand
+                        Dim Synccommand As New MySqlConnector.MySqlCommand
                         Synccommand.Connection = SQLObj.con
                         Synccommand.CommandText = "INSERT INTO `objects` (`object_name`, `object_data`, `file_size`) VALUES(@FileName, @File, @File_size)"
                         Synccommand.Parameters.AddWithValue("@FileName", IO.Path.GetFileName(F))

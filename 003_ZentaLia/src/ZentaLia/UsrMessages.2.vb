@@ -251,7 +251,7 @@ NoSearch:
                     Case 1
                         ' Sorting by client uses the client name from the user lookup. A
                         ' non-numeric key or no user sorts as "".
-                        Dim usr As User = If(IsNumeric(TicketsList(TicketsLayoutList(a))(1)), FindUSRindexFromShortGUID(TicketsList(TicketsLayoutList(a))(1), 0, 0), Nothing)
+                        Dim usr As User = If(IsNumeric(TicketsList(TicketsLayoutList(a))(1)), FindUSRindexFromShortGUID(TicketsList(TicketsLayoutList(a))(1), 0, Nothing), Nothing)
                         q(a).val_str = If(IsNothing(usr), "", usr.Autorize.Client)
 
                     Case 2

@@ -69,7 +69,7 @@ Partial Friend Class UsrMessages
             SQLobj1.AddFreeColumn = True
             SQLobj1.NFreeColumns = 5
             TicketsList = SQLobj1.ReadSQLQuery("SELECT * FROM tickets WHERE  (tickettime BETWEEN " & MinDate1 & "and " & MaxDate1 & ");")
-            If IsNothing(TicketsList) Then TicketsList = New List(Of Object)
+            If IsNothing(TicketsList) Then TicketsList = New List(Of Object())
             MsgsList.VirtualListSize = TicketsList.Count
             FirstFilter = True
             Dim TTT As Date = Now
@@ -153,7 +153,7 @@ Partial Friend Class UsrMessages
             EditTickFrm.ManyUsersPanel2.Visible = HaveToMark.Length > 1
             EditTickFrm.ChangedComment = False
             EditTickFrm.TicketText.Enabled = HaveToMark.Length = 1
-            Dim AssocUsr As User = FindUSRindexFromShortGUID(CLng(SelectedItem.SubItems(2).Tag), 0, 0)
+            Dim AssocUsr As User = FindUSRindexFromShortGUID(CLng(SelectedItem.SubItems(2).Tag), 0, Nothing)
             If Not IsNothing(AssocUsr) Then
                 EditTickFrm.ClientsBOX.Text = AssocUsr.Autorize.Client
                 EditTickFrm.Contract.Text = AssocUsr.PersonalInfo.Contract

@@ -101,7 +101,7 @@ Partial Friend Class UsrMessages
                 ' three characters is set.
                 If MyParams.TicketsToEmail AndAlso MyParams.MailInfo.SrvAcc.Length > 3 Then
                     ' SubItems(2).Tag holds the subscriber's short GUID.
-                    Dim foundedUsr = FindUSRindexFromShortGUID(li.SubItems(2).Tag, 0, 0L)
+                    Dim foundedUsr = FindUSRindexFromShortGUID(li.SubItems(2).Tag, 0, Nothing)
                     Dim FioMaster As String = ""
                     Dim MasterIndex As Integer = -1
                     MasterIndex = FindMasterIndex(li.SubItems(5).Text)
@@ -173,7 +173,7 @@ Partial Friend Class UsrMessages
 
         ' When the list is filtered to exactly one subscriber, that subscriber is preselected for
         ' the new ticket.
-        If UsersFilter.Count = 1 Then newcardForm.ClientsBOX.Text = FindUSRindexFromShortGUID(UsersFilter(0), 0, 0L).Autorize.Client
+        If UsersFilter.Count = 1 Then newcardForm.ClientsBOX.Text = FindUSRindexFromShortGUID(UsersFilter(0), 0, Nothing).Autorize.Client
 
         If newcardForm.ShowDialog = Windows.Forms.DialogResult.OK Then
             Dim ret As String = CreateTicket(newcardForm.ClientsBOX.Text, newcardForm.prichina.Text.Replace("""", ""), newcardForm.Theme.Text,

@@ -239,7 +239,7 @@ Partial Class UsrMessages
         ' Until this runs the size is empty, so Contains never matches and caption clicks go to
         ' the base handler.
         _buttPosition.Size = New Point(16, 16)
-        AddHandler ToolTipTimer.Tick, AddressOf pm
+        AddHandler ToolTipTimer.Tick, AddressOf ToolTipTimer_Tick
     End Sub
     Private Sub TopMostButton_Click(ByVal sender As Object, ByVal e As EventArgs)
         TopMost = Not TopMost

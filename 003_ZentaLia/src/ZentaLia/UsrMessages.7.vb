@@ -14,7 +14,7 @@ Partial Friend Class UsrMessages
         If MsgBox(Strings(1006), MsgBoxStyle.OkCancel) = MsgBoxResult.Ok Then
             Dim sms As New SMS()
             sms.SenderName = MyParams.SMSInformer.SMSSenderName
-            sms.APIKey = 0
+            If MyParams.SMSCards.Count > 0 Then sms.APIKey = MyParams.SMSCards(0)
             Dim MasterSMS As String = ""
             Dim st As String = SelectedItem.SubItems(10).Text   'адрес
             Dim tl As String = SelectedItem.SubItems(5).Text       'номер телефона из заявки

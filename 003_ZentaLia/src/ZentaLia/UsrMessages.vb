@@ -39,7 +39,7 @@ Partial Class UsrMessages
     ''' it.
     ''' </summary>
     Private CtrlDown As Boolean
-    Private TicketsList As List(Of Object)
+    Private TicketsList As List(Of Object())
     'List of CT for applying filters 
     'Time for applying 2nd filter 
     'Filter tickets by assigned user

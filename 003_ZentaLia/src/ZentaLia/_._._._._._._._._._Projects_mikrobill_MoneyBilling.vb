@@ -278,7 +278,7 @@ Partial Public Class MoneyBilling
             ' letters exist, so the table can span at most columns A to Z.
             Dim worksheet(99, BillingList.Columns.Count - 1)
             Dim rowCount As Integer = 1
-            ExcelApp.ActiveSheet.Range("A" & 1 & ":" & Letters.Item(BillingList.Columns.Count - 1) & 1).Font.Bold = True
+            ExcelApp.ActiveSheet.Range("A" & 1 & ":" & Letters.Chars(BillingList.Columns.Count - 1) & 1).Font.Bold = True
             worksheet(0, 0) = Strings(446)
             worksheet(0, 1) = Strings(447)
             worksheet(0, 2) = Strings(448)
@@ -320,7 +320,7 @@ Partial Public Class MoneyBilling
                     MyPrg.ProgressBar1.Value = ItemIndex
                     rowCount += PageID
                     Err.Description = ""
-                    ExcelApp.ActiveSheet.Range("A" & rowCount - PageID & ":" & Letters.Item(BillingList.Columns.Count - 1) & rowCount - 1).value = worksheet
+                    ExcelApp.ActiveSheet.Range("A" & rowCount - PageID & ":" & Letters.Chars(BillingList.Columns.Count - 1) & rowCount - 1).value = worksheet
                     If Err.Description.Length > 0 Then
                         Try
                             MyPrg.Close() : MyPrg.Dispose() : MyPrg = Nothing
@@ -342,7 +342,7 @@ Partial Public Class MoneyBilling
                 ' The final block is usually shorter than the buffer. The range is only PageID
                 ' rows tall, so Excel keeps just that part of the array, and rows left over from
                 ' the previous block are never written.
-                ExcelApp.ActiveSheet.Range("A" & rowCount - PageID & ":" & Letters.Item(BillingList.Columns.Count - 1) & rowCount - 1).value = worksheet
+                ExcelApp.ActiveSheet.Range("A" & rowCount - PageID & ":" & Letters.Chars(BillingList.Columns.Count - 1) & rowCount - 1).value = worksheet
                 PageID = 0
             End If
 1:

@@ -1,0 +1,191 @@
+Partial Class MainForm
+
+    ''' <summary>
+    ''' Watches the client list's scrolling (the field watcher).
+    ''' </summary>
+    Friend Class ListViewScrollWatcher
+    End Class
+
+    ''' <summary>
+    ''' Intercepts the client list's scroll messages (the field interceptor).
+    ''' </summary>
+    Friend Class ListViewScrollInterceptor
+    End Class
+
+    ''' <summary>
+    ''' An open stock window (the StocksWindows list).
+    ''' </summary>
+    Friend Class SkladMain
+        Inherits Form
+    End Class
+
+    ''' <summary>
+    ''' Opens the client card (AddUsr) for the clients at these UsersArray indexes: Tag 1 is the
+    ''' edit mode, and several clients are edited together (ManyUsers), where a DarkGray field
+    ''' keeps each client's stored value. Indexes outside UsersArray are skipped. Modal opens the
+    ''' card with ShowDialog, so a caller that is itself a dialog gets it on top.
+    ''' </summary>
+    Friend Sub EditUSR(USRindexes() As Integer, Optional Modal As Boolean = False, Optional FromLog As Boolean = False)
+        Try
+            Dim Users As New List(Of User)
+            For Each I As Integer In USRindexes
+                If I > -1 AndAlso I < UsersArray.Count Then Users.Add(UsersArray(I))
+            Next
+            If Users.Count = 0 Then Exit Sub
+            Dim FRM As New AddUsr
+            FRM.Tag = 1
+            FRM.SelectedUsers = Users
+            FRM.ManyUsers = Users.Count > 1
+            Dim U As User = Users(0)
+            If FRM.ManyUsers Then
+                FRM.UserFrame.Enabled = False
+                FRM.ManyUsersDatesPanel.Tag = True
+                FRM.TarifsBOX.ForeColor = Color.DarkGray
+                FRM.GroupsBOX.ForeColor = Color.DarkGray
+                FRM.PriorityBOX.ForeColor = Color.DarkGray
+                FRM.DialIn_.ForeColor = Color.DarkGray
+                FRM.OnOff.ForeColor = Color.DarkGray
+            Else
+                FRM.NameText.Text = U.Autorize.Client
+                FRM.LoginText.Text = U.Autorize.Login
+                FRM.PassText.Text = U.Autorize.Pass
+                If U.Autorize.IP_MAC.Count > 0 Then
+                    FRM.IpText.Text = U.Autorize.IP_MAC(0).IP
+                    FRM.IpText.Tag = FRM.IpText.Text
+                    FRM.MacText.Text = U.Autorize.IP_MAC(0).MAC
+                End If
+                FRM.DataText1.Text = U.Autorize.Date1
+                FRM.DataText2.Text = U.Autorize.Date2
+                FRM.OnOff.Checked = U.Autorize.Enabled
+            End If
+            FRM.TarifsBOX.Text = U.Billing.Tarif.Name
+            FRM.GroupsBOX.Text = U.Billing.Group.Name
+            If Modal Then
+                FRM.ShowDialog()
+            Else
+                FRM.Show()
+            End If
+        Catch ex As Exception
+            ErrorToLog(ex, "", False, True)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' Opens the top-up window (MoneyOrDays) for the clients at these UsersArray indexes; indexes
+    ''' outside UsersArray are skipped. The window adds the money or days itself.
+    ''' </summary>
+    Friend Sub AddCashLocal(USRindexes() As Integer)
+        Try
+            Dim FRM As New MoneyOrDays
+            FRM.SelectedUsers = New List(Of String)
+            FRM.SelectedUsers2 = New List(Of User)
+            For Each I As Integer In USRindexes
+                If I > -1 AndAlso I < UsersArray.Count Then
+                    FRM.SelectedUsers.Add(UsersArray(I).Autorize.Client)
+                    FRM.SelectedUsers2.Add(UsersArray(I))
+                End If
+            Next
+            If FRM.SelectedUsers2.Count = 0 Then Exit Sub
+            FRM.ShowDialog()
+        Catch ex As Exception
+            ErrorToLog(ex, "", False, True)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' Fills the client card with the next free name and login (GetFirstLogin) and a random
+    ''' password of the configured length and characters, as the card's own buttons do one by one.
+    ''' </summary>
+    Friend Sub GenNewCrendals(FRM As AddUsr, ByRef NumOfLogin As Integer)
+        Try
+            NumOfLogin += 1
+            Dim Crendals() As String = GetFirstLogin(NumOfLogin)
+            FRM.NameText.Text = Crendals(0)
+            FRM.LoginText.Text = Crendals(1)
+            FRM.PassText.Text = GetRandomString(MyParams.PassLenght, MyParams.CharsToLogin)
+        Catch ex As Exception
+            ErrorToLog(ex, "", False, True)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' Adds a header to the client list for each shown column of MyParams.Columns that has none,
+    ''' and removes the headers of hidden ones. Does nothing until ProcessColumns has run once.
+    ''' </summary>
+    Friend Sub InitializeColumns()
+        On Error Resume Next
+        If Not InitializedColumns Then Exit Sub
+        UsersList.BeginUpdate()
+        For i As Integer = 0 To MyParams.Columns.Count - 1
+            If MyParams.Columns.Item(i).ShowColumn Then
+                If FindColIndex2(UsersList, MyParams.Columns.Item(i).ColumnID) < 0 Then
+                    Dim ch As ColumnHeader = UsersList.Columns.Add(MyParams.Columns.Item(i).ColumnName, MyParams.Columns.Item(i).Text, MyParams.Columns.Item(i).Width)
+                    ch.Tag = CObj(MyParams.Columns.Item(i).ColumnID)
+                End If
+            End If
+        Next
+        For i As Integer = UsersList.Columns.Count - 1 To 0 Step -1
+            If Not IsNothing(UsersList.Columns(i).Tag) Then
+                Dim di As Integer = FindColIndex(MyParams.Columns, CByte(UsersList.Columns(i).Tag))
+                If di > -1 AndAlso MyParams.Columns.Item(di).ShowColumn = False Then UsersList.Columns.RemoveAt(i)
+            End If
+        Next
+        UsersList.EndUpdate()
+    End Sub
+
+    ''' <summary>
+    ''' Builds the client list's headers from MyParams.Columns and gives each its stored width and
+    ''' position.
+    ''' </summary>
+    Friend Sub ProcessColumns()
+        On Error Resume Next
+        InitializedColumns = True
+        InitializeColumns()
+        UsersList.BeginUpdate()
+        For i As Integer = 0 To MyParams.Columns.Count - 1
+            Dim c As Integer = FindColIndex2(UsersList, MyParams.Columns.Item(i).ColumnID)
+            If c > -1 Then
+                UsersList.Columns(c).Width = MyParams.Columns.Item(i).Width
+                If MyParams.Columns.Item(i).DisplayIndex < UsersList.Columns.Count Then UsersList.Columns(c).DisplayIndex = MyParams.Columns.Item(i).DisplayIndex
+            End If
+        Next
+        UsersList.EndUpdate()
+    End Sub
+
+    ''' <summary>
+    ''' Puts this text into the client list's filter box.
+    ''' </summary>
+    Friend WriteOnly Property SetFilter As String
+        Set(value As String)
+            Filter_777.Text = value
+        End Set
+    End Property
+
+    ''' <summary>
+    ''' The toolbar's synchronisation button: every router connection is marked to be synced.
+    ''' </summary>
+    Friend Sub ToolStripButton1_Click(sender As Object, e As EventArgs) Handles ToolStripButton1_777.Click
+        Try
+            For Each MT As Settings.Connection In MyParams.ConnectParams
+                MT.NeedToSync = True
+            Next
+        Catch ex As Exception
+            ErrorToLog(ex, "", False, True)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' The activation timer: the toolbar's activation button shows while the program is not
+    ''' activated.
+    ''' </summary>
+    Private Sub ActivationTimer_Tick(sender As Object, e As EventArgs)
+        Try
+            If Not IsHandleCreated Then Exit Sub
+            Dim NotActivated As Boolean = Not MyParams.Activation.NoProblem
+            BeginInvoke(Sub() ActivateProgramBTN_777.Visible = NotActivated)
+        Catch ex As Exception
+            ErrorToLog(ex)
+        End Try
+    End Sub
+
+End Class

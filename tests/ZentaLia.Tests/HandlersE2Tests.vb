@@ -1,0 +1,134 @@
+Imports Xunit
+Imports ZentaLia
+
+''' <summary>
+''' The server's command handlers as a console drives them through the dispatcher: their answers,
+''' the clients a console has open, and the lists the consoles are sent again after a change.
+''' </summary>
+<Collection("Core state")>
+Public Class HandlersE2Tests
+
+    Private Const CH1 As Char = ChrW(1)
+
+    Private Shared Sub InitParams()
+        If IsNothing(Core.MyParams) Then Core.MyParams = New Settings
+        With Core.MyParams
+            If IsNothing(.CashiersList) Then .CashiersList = New List(Of Settings.CashierInfo)
+            If IsNothing(.Activation) Then .Activation = New Activation
+        End With
+    End Sub
+
+    ''' <summary>
+    ''' A console logged on as cashier GUID (every permission when Admin is set), with no socket:
+    ''' what is sent to it stays in its CMD_Stack.
+    ''' </summary>
+    Private Shared Function LoggedConsole(GUID As Long, Admin As Boolean) As Settings.ConnectedTerminalInfo
+        InitParams()
+        Dim Perms As String = If(Admin, String.Join("||", Enumerable.Repeat("True", 120)), "")
+        SyncLock Core.MyParams.CashiersList
+            Core.MyParams.CashiersList.RemoveAll(Function(C) C.GUID = GUID)
+            Core.MyParams.CashiersList.Add(New Settings.CashierInfo("cashier" & GUID, "pass", Perms, New List(Of String), "", GUID, "", "", New List(Of ULong), New List(Of ULong), 0, 0, Nothing))
+        End SyncLock
+        Return New Settings.ConnectedTerminalInfo(Nothing, GUID) With {.HandShake = True, .GoodLogin = True, .ParentCashierGUID = GUID, .ConnectionType = Settings.ConnectedTerminalInfo.ConnectionTypeInfo.MikroREMOTE}
+    End Function
+
+    Private Shared Function Queued(T As Settings.ConnectedTerminalInfo) As List(Of String)
+        SyncLock T.CMD_Stack
+            Return T.CMD_Stack.Where(Function(C) Not IsNothing(C) AndAlso Not IsNothing(C.CMD)).Select(Function(C) C.CMD).ToList
+        End SyncLock
+    End Function
+
+    <Fact>
+    Public Sub ParamsRequestIsAnsweredWithTheFieldsAndTheTag()
+        Dim T = LoggedConsole(901, True)
+        Core.MyParams.UseKITonline = True
+        Core.MyParams.KITonline_SMSafterPayText = "after pay"
+        Dim SBG As New ServiceBG
+        SBG.ProcessCommand2({"GET_KITONLINE_PARAMS", "77"}, T)
+        Dim Q = Queued(T)
+        Assert.Contains("SET_KITONLINE_PARAMS" & CH1 & "-1" & CH1 & "0" & CH1 & "0" & CH1 & "after pay" & CH1, Q)
+        Assert.Contains("WAITER" & CH1 & "77" & CH1 & "True", Q)
+    End Sub
+
+    <Fact>
+    Public Sub ParamsRequestWithoutPermissionGetsNoParams()
+        Dim T = LoggedConsole(902, False)
+        Dim SBG As New ServiceBG
+        SBG.ProcessCommand2({"GET_KITONLINE_PARAMS", "78"}, T)
+        Assert.DoesNotContain(Queued(T), Function(C) C.StartsWith("SET_KITONLINE_PARAMS"))
+    End Sub
+
+    <Fact>
+    Public Sub ClientOpenInAConsoleIsListedUntilItIsFreed()
+        Dim T = LoggedConsole(903, False)
+        Dim SBG As New ServiceBG
+        Core.NeedToResend_TempUsers = False
+        SBG.ProcessCommand2({"ADD_TEMP_USER", "5551"}, T)
+        Assert.True(Core.RecentlyEditedUsers.Exists(Function(R) R.GUID = 5551 And R.SessionID = CStr(T.TerminalGUID)))
+        Assert.True(Core.NeedToResend_TempUsers)
+        SBG.ProcessCommand2({"ADD_TEMP_USER", "5551"}, T)
+        Assert.Equal(1, Core.RecentlyEditedUsers.FindAll(Function(R) R.GUID = 5551).Count)
+        SBG.ProcessCommand2({"FREE_TEMP_USER", "5551"}, T)
+        Assert.False(Core.RecentlyEditedUsers.Exists(Function(R) R.GUID = 5551))
+    End Sub
+
+    <Fact>
+    Public Sub ChangeMadeInTheLocalWindowsIsPushedToTheConsoles()
+        Dim T = LoggedConsole(904, False)
+        Dim SBG As New ServiceBG
+        SyncLock SBG.ConnectedTerminals
+            SBG.ConnectedTerminals.Add(T)
+        End SyncLock
+        Dim Prev = ServiceBG_Core.SVCc
+        ServiceBG_Core.SVCc = SBG
+        Try
+            SBG.NeeedToUpdate_LiqPays = True
+            Assert.True(Core.NeedToUpdate_LiqPays)
+            SBG.CheckResend()
+            Assert.Contains("UPDATE_LIQPAYS", Queued(T))
+            Assert.False(SBG.NeeedToUpdate_LiqPays)
+        Finally
+            ServiceBG_Core.SVCc = Prev
+            SyncLock SBG.ConnectedTerminals
+                SBG.ConnectedTerminals.Remove(T)
+            End SyncLock
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub SmsTextsOfEveryLanguageGoToTheConsole()
+        Dim T = LoggedConsole(905, True)
+        If IsNothing(Core.MyParams.SMSInformer) Then Core.MyParams.SMSInformer = New Settings.SMSInformerInfo
+        Core.MyParams.SMSInformer.SMSInformerTextCash = {"first text", "second text"}
+        Dim SBG As New ServiceBG
+        SBG.ProcessCommand2({"GET_SMS_PARAMS", "79"}, T)
+        Dim Msg = Queued(T).Find(Function(C) C.StartsWith("SET_SMS_PARAMS" & CH1))
+        Assert.NotNull(Msg)
+        Assert.Equal("first text/|\second text", Msg.Split(CH1)(8))
+    End Sub
+
+    <Fact>
+    Public Sub ClientAddressIsBuiltFromItsToponyms()
+        InitParams()
+        Dim Prev = Core.MyParams.Toponyms
+        Core.MyParams.Toponyms = New List(Of Settings.ToponymsClass) From {
+            New Settings.ToponymsClass(10, "City", 0, 0), New Settings.ToponymsClass(11, "[Region]", 1, 10),
+            New Settings.ToponymsClass(12, "Street", 2, 11), New Settings.ToponymsClass(13, "5", 3, 12),
+            New Settings.ToponymsClass(14, "7", 6, 13)}
+        Core.MyParams.UseApartmentPrefix = True
+        Core.MyParams.ApartmentPrefix = "ap."
+        Try
+            Dim U As New User
+            U.PersonalInfo.AddressComponents = {10, 11, 12, 13, -1, -1, 14}
+            Assert.Equal("City, Street, 5, ap. 7", Core.GetAddressFromComponents(U))
+            Assert.Equal("Street, 5, ap. 7", U.PersonalInfo.ShortAddress)
+            U.PersonalInfo.AddressComponents = {-1, -1, -1, -1, -1, -1, -1}
+            Assert.Equal("", Core.GetAddressFromComponents(U))
+            Assert.Equal("", U.PersonalInfo.ShortAddress)
+        Finally
+            Core.MyParams.Toponyms = Prev
+            Core.MyParams.UseApartmentPrefix = False
+        End Try
+    End Sub
+
+End Class

@@ -1,0 +1,62 @@
+Imports Newtonsoft.Json.Linq
+Imports Xunit
+Imports ZentaLia
+
+''' <summary>
+''' The web cabinet's side: the JSON records NewWeb writes to `system_objects`, the free addresses
+''' of a pool it lists, and a provider's JSON answer read for the TV packages.
+''' </summary>
+<Collection("Core state")>
+Public Class WebE1Tests
+
+    Private Shared Sub InitParams()
+        If IsNothing(Core.MyParams) Then Core.MyParams = New Settings
+        If IsNothing(Core.MyParams.DHCPPools) Then Core.MyParams.DHCPPools = New List(Of DHCPpool)
+        If IsNothing(Core.UsersArray) Then Core.UsersArray = New List(Of User)
+    End Sub
+
+    Private Shared Function AddPool(GUID As Long, FirstIP As String, LastIP As String) As DHCPpool
+        InitParams()
+        Dim P As New DHCPpool("pool" & GUID, New List(Of IPRange) From {New IPRange(FirstIP, LastIP, GUID + 1)}, GUID, False)
+        SyncLock Core.MyParams.DHCPPools
+            Core.MyParams.DHCPPools.RemoveAll(Function(X) X.GUID = GUID)
+            Core.MyParams.DHCPPools.Add(P)
+        End SyncLock
+        Return P
+    End Function
+
+    <Fact>
+    Public Sub PoolRecordIsTheJsonOfItsNameAndRanges()
+        Dim P = AddPool(7310000001, "10.1.0.1", "10.1.0.20")
+        Dim SQL_A As New List(Of String)
+        Call New NewWeb().MakeIPpoolString2(P, SQL_A)
+        Assert.Single(SQL_A)
+        Dim Start As Integer = SQL_A(0).IndexOf(",4,'") + 4
+        Dim JsonText As String = SQL_A(0).Substring(Start, SQL_A(0).IndexOf("', '')", Start) - Start)
+        Dim J As JObject = JObject.Parse(JsonText)
+        Assert.Equal("pool7310000001", CStr(J("Name")))
+        Assert.False(CBool(J("IsWhitePool")))
+        Assert.Equal("10.1.0.1", CStr(J("IPrangeItems")(0)("FirstIP")))
+        Assert.Equal("10.1.0.20", CStr(J("IPrangeItems")(0)("LastIP")))
+    End Sub
+
+    <Fact>
+    Public Sub FreeAddressesAreCountedInTheGivenPoolOnly()
+        AddPool(7310000011, "10.2.0.254", "10.2.1.1")
+        AddPool(7310000021, "10.3.0.1", "10.3.0.9")
+        Assert.Equal("10.2.0.254", Core.GetFirstFreeIP(True, 7310000011, 0))
+        ' The range runs over the end of the third octet.
+        Assert.Equal("10.2.1.0", Core.GetFirstFreeIP(True, 7310000011, 2))
+        Assert.Equal("", Core.GetFirstFreeIP(True, 7310000011, 4))
+    End Sub
+
+    <Fact>
+    Public Sub ProviderAnswerIsReadAsValuesInDocumentOrder()
+        Dim BG As New BG_Class
+        Dim L = BG.ProcessJSON("{""subscriptions"":[{""name"":""Base"",""channels"":[{""name"":""One"",""image"":""1.png""}]}]}")
+        Dim Pairs = L.Cast(Of BG_Class.JSON).Select(Function(X) X.Param_Name & "=" & X.Param_Value).ToArray
+        Assert.Equal({"name=Base", "name=One", "image=1.png"}, Pairs)
+        Assert.Empty(BG.ProcessJSON("not json"))
+    End Sub
+
+End Class
