@@ -149,7 +149,7 @@ Partial Class SMS
 
                 If Usr.ActiveState.ConnectedAgent And Usr.Billing.Connected And MyParams.SMSInformer.NoSMSifAgent Then
                     Dim id As Long = CLng(GetRandomString(15, "0", "1", "2", "3", "4", "5", "6", "7", "8", "9"))
-                    Usr.ActiveState.MSGtoSend.Add(id & "/*\" & GetRTFstring(SMSText))
+                    Usr.ActiveState.MSGtoSend.Add(id & "/*\" & Core_Unix.GetRTFstring(SMSText))
                     SUCCESS = True
                     IsError = False
                     Return
@@ -157,7 +157,7 @@ Partial Class SMS
 
                 If ReplyToAgent Then
                     Dim id As Long = CLng(GetRandomString(15, "0", "1", "2", "3", "4", "5", "6", "7", "8", "9"))
-                    Usr.ActiveState.MSGtoSend.Add(id & "/*\" & GetRTFstring(SMSText))
+                    Usr.ActiveState.MSGtoSend.Add(id & "/*\" & Core_Unix.GetRTFstring(SMSText))
                 End If
             Catch ex As Exception
                 ErrorToLog(ex)

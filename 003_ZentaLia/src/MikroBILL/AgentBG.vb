@@ -18,7 +18,7 @@ Class AgentBG
             Repeater_Thread = New System.Threading.Thread(AddressOf MyUDP_Repeater.Go)
             Repeater_Thread.IsBackground = True
 
-            WinSetApartmentState(Repeater_Thread, Threading.ApartmentState.STA)
+            Core_Unix.WinSetApartmentState(Repeater_Thread, Threading.ApartmentState.STA)
 
             Repeater_Thread.Start()
 

@@ -45,17 +45,17 @@ Partial Class MainForm
 
     Private Sub Timer1_Tick(sender As Object, e As EventArgs)
         Try
-            CheckSVCExit()
+            Core_Unix.CheckSVCExit()
             Dim exitval As String = ""
-            exitval = ReadBaseParam("StopAndExit")
+            exitval = Core_Unix.ReadBaseParam("StopAndExit")
             If Not IsNothing(exitval) Then
                 ' A value of "true", or one equal to CustomConfDirName in any case, shuts the
                 ' service down.
                 If exitval.ToLower = "true" Then
-                    ReadBaseParam("StopAndExit")
+                    Core_Unix.ReadBaseParam("StopAndExit")
                     ВыходToolStripMenuItem_Click(Me, Nothing)
                 ElseIf exitval.ToLower = CustomConfDirName.ToLower Then
-                    ReadBaseParam("StopAndExit")
+                    Core_Unix.ReadBaseParam("StopAndExit")
                     ВыходToolStripMenuItem_Click(Me, Nothing)
                 End If
             End If
@@ -95,7 +95,7 @@ Partial Class MainForm
                 ' giving 2048.
                 MemUsage = CInt(Process.GetCurrentProcess.WorkingSet64 \ (MyParams.Kbit_Size * MyParams.Kbit_Size))
                 If PrevMemUsage <> MemUsage And NO_ALERTS = False Then
-                    Dim PhFreeMem As Integer = If(IsWin, GetWinFreeMem(), GetUnixFreeMem)
+                    Dim PhFreeMem As Integer = If(IsWin, Core_Unix.GetWinFreeMem(), Core_Unix.GetUnixFreeMem)
                     ' Readings of 1 or below never raise an alert.
                     If PhFreeMem <= 512 And PrevMemAlert1 - PhFreeMem > 150 And PhFreeMem > 1 Then
                         PrevMemAlert1 = PhFreeMem
@@ -188,7 +188,7 @@ Partial Class MainForm
 FullLicChechRequired:
                                     LastCheckLicense = Now
                                     Dim t As New Threading.Thread(AddressOf DevEngine.GetAllHDDs)
-                                    WinSetApartmentState(t)
+                                    Core_Unix.WinSetApartmentState(t)
                                     DevEngine.RemoteParams = MyParams
                                     t.Start()
                                 End If
@@ -301,7 +301,7 @@ NextUser:
                         Skat_Thread.Interrupt()
                         Skat_Thread = Nothing
                         Skat_Thread = New Threading.Thread(AddressOf Skat.Go)
-                        WinSetApartmentState(Skat_Thread)
+                        Core_Unix.WinSetApartmentState(Skat_Thread)
                         Skat_Thread.Start()
                     End If
                 End If

@@ -98,7 +98,7 @@ Partial Module ServiceBG_Core
                                     If Not ConnectedTerminal.ConnectionType = Settings.ConnectedTerminalInfo.ConnectionTypeInfo.API_Engine And ConnectDBerrorOnReadUsers.Length = 0 Then
                                         Dim Prc1 As New Waiter_BG(ConnectedTerminal, MyCommand, Nothing)
                                         Dim th1 As New Thread(AddressOf Prc1.ProcessUsersStatesExt)
-                                        WinSetApartmentState(th1, ApartmentState.STA)
+                                        Core_Unix.WinSetApartmentState(th1, ApartmentState.STA)
                                         th1.Priority = ThreadPriority.Highest
                                         th1.Start()
                                     End If

@@ -45,7 +45,7 @@ Class Guard
                         If res <> crc Then
                             WriteToLog("CRC hash mismatch!", False)
                             MsgBox("CRC hash mismatch!", MsgBoxStyle.Critical)
-                            WaitALittle(1, False)
+                            Core_Win.WaitALittle(1, False)
                             End
                         End If
                         ' Only a matching hash reaches this line. Any other path falls through to
@@ -55,7 +55,7 @@ Class Guard
                 End If
                 WriteToLog("Guard resource not found!", False)
                 MsgBox("Guard resource not found!", MsgBoxStyle.Critical)
-                WaitALittle(1, False)
+                Core_Win.WaitALittle(1, False)
                 End
             End If
         Catch ex As Exception

@@ -196,7 +196,7 @@ Partial Module ServiceBG_Core
                         ' A failure to store the language is only logged. The remaining settings
                         ' are still applied and written.
                         Try
-                            WriteBaseParam("language", NewLng)
+                            Core_Win.WriteBaseParam("language", NewLng)
                         Catch ex As Exception
                             ErrorToLog(ex, "", True)
                         End Try

@@ -176,7 +176,7 @@ Partial Module ServiceBG_Core
                     Else
                         ' Elsewhere the flag is the negation of whether the version output
                         ' contains "acme.sh", so it is true when that text is absent.
-                        SBG.Send(ConnectedTerminal, "WAITER", New String() {MyCommand(1), Int(Not UnixShell("acme.sh --version").Contains("acme.sh")), MyParams.EmailsForACME}, False)
+                        SBG.Send(ConnectedTerminal, "WAITER", New String() {MyCommand(1), Int(Not Core_Win.UnixShell("acme.sh --version").Contains("acme.sh")), MyParams.EmailsForACME}, False)
                     End If
                 End If
             End If

@@ -379,7 +379,7 @@ ExitFunction:
                     ' exit code 9.
                     SaveCFGcore.ForceBackUP = False
                     SLC.SaveCFG(True, False, False, False, "")
-                    WaitALittle(3, False)
+                    Core_Win.WaitALittle(3, False)
                     Try
                         If File.Exists(PreparePath(ConfPath & "\save.mb")) Then
                             File.Delete(PreparePath(ConfPath & "\save.mb"))

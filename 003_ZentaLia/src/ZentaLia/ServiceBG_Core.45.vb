@@ -223,9 +223,9 @@ Partial Module ServiceBG_Core
                 webClient.DownloadFileAsync(New Uri("http://downloads.example/files/winacme.zip"), WBG.LastDownloadedFile)
             Else
                 MyParams.EmailsForACME = MyCommand(2)
-                UnixShell("wget -O - https://get.acme.sh | sh")
-                UnixShell("source ~/.bashrc")
-                UnixShell("acme.sh --register-account -m '" & Replace(MyParams.EmailsForACME, "'", "'\''") & "'")
+                Core_Win.UnixShell("wget -O - https://get.acme.sh | sh")
+                Core_Win.UnixShell("source ~/.bashrc")
+                Core_Win.UnixShell("acme.sh --register-account -m '" & Replace(MyParams.EmailsForACME, "'", "'\''") & "'")
 
                 Dim NTMACSM As New Threading.Thread(AddressOf UpdateTelegramHooks)
                 NTMACSM.Start()

@@ -103,7 +103,7 @@ Class WEBPersonalizeCopy
                     Next
                     ' Runs once after every entry has been attempted, because per-entry errors are
                     ' caught inside the loop.
-                    WinShell("NET START Apache", AppWinStyle.Hide, True, -1)
+                    Core_Win.WinShell("NET START Apache", AppWinStyle.Hide, True, -1)
 
                 Case Settings.ConfigPathTypeInfo.FTP
 
