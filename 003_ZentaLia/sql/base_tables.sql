@@ -52,7 +52,9 @@
 --            Columns: DELETE FROM moneyofday WHERE user_name = <number> and day = 'yyyy-MM-dd
 --            HH:mm:ss' in MoneyBilling.5.vb:284; UPDATE moneyofday SET user_name, client_login in
 --            UpdateDBWorker.8.vb:252 (user_name becomes the client's ShortGUID, as in moneys).
---            Types: from those values; client_login as UpdateDBWorker.8.vb:176.
+--            Types: from those values; client_login as UpdateDBWorker.8.vb:176. money (the fees
+--            of the day) and traf_money (money spent on traffic that day), one row a client and
+--            day: SendMoneyOfDay in Core_Base.G.vb.
 --
 -- Left out, with the reason:
 --   addcash, actions, actionslog, billing, operations_krasplat: only the database upgrade steps
@@ -193,5 +195,8 @@ CREATE TABLE IF NOT EXISTS `allstat` (
 CREATE TABLE IF NOT EXISTS `moneyofday` (
   `user_name` bigint(18) NULL DEFAULT NULL,
   `day` datetime NULL DEFAULT NULL,
-  `client_login` tinytext CHARACTER SET utf8 COLLATE utf8_general_ci NULL
+  `client_login` tinytext CHARACTER SET utf8 COLLATE utf8_general_ci NULL,
+  `money` float(18,2) NOT NULL DEFAULT 0,
+  `traf_money` float(18,2) NOT NULL DEFAULT 0,
+  UNIQUE KEY `user_day` (`user_name`,`day`)
 ) ENGINE = MyISAM CHARACTER SET = utf8 COLLATE = utf8_general_ci;

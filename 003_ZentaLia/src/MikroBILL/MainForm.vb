@@ -47,15 +47,15 @@ Partial Class MainForm
         Try
             Core_Unix.CheckSVCExit()
             Dim exitval As String = ""
-            exitval = Core_Unix.ReadBaseParam("StopAndExit")
+            exitval = Core_Unix.ReadBaseParam("StopAndExit", Nothing)
             If Not IsNothing(exitval) Then
                 ' A value of "true", or one equal to CustomConfDirName in any case, shuts the
                 ' service down.
                 If exitval.ToLower = "true" Then
-                    Core_Unix.ReadBaseParam("StopAndExit")
+                    Core_Unix.ReadBaseParam("StopAndExit", Nothing)
                     ВыходToolStripMenuItem_Click(Me, Nothing)
                 ElseIf exitval.ToLower = CustomConfDirName.ToLower Then
-                    Core_Unix.ReadBaseParam("StopAndExit")
+                    Core_Unix.ReadBaseParam("StopAndExit", Nothing)
                     ВыходToolStripMenuItem_Click(Me, Nothing)
                 End If
             End If
@@ -188,7 +188,7 @@ Partial Class MainForm
 FullLicChechRequired:
                                     LastCheckLicense = Now
                                     Dim t As New Threading.Thread(AddressOf DevEngine.GetAllHDDs)
-                                    Core_Unix.WinSetApartmentState(t)
+                                    Core_Unix.WinSetApartmentState(t, Threading.ApartmentState.STA)
                                     DevEngine.RemoteParams = MyParams
                                     t.Start()
                                 End If
@@ -301,7 +301,7 @@ NextUser:
                         Skat_Thread.Interrupt()
                         Skat_Thread = Nothing
                         Skat_Thread = New Threading.Thread(AddressOf Skat.Go)
-                        Core_Unix.WinSetApartmentState(Skat_Thread)
+                        Core_Unix.WinSetApartmentState(Skat_Thread, Threading.ApartmentState.STA)
                         Skat_Thread.Start()
                     End If
                 End If

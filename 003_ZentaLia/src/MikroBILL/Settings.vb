@@ -1426,7 +1426,7 @@ Partial Class Settings
     Friend MySQLSrv_RADIUS_ConnectionArray As List(Of String)
     Friend MySQLSrv_RADIUS_PrevGoodIPind As Integer
 
-    Friend freeRADIUS_Stack_Commands As List(Of String)
+    Friend freeRADIUS_Stack_Commands As New List(Of SQL_Delayed_RequestsInfo)
     Friend freeRADIUS_AlwaysPPP As Boolean
 
     Friend ClientEmail As String

@@ -217,6 +217,9 @@ Partial Class Activity
 
         Dim DestArray = Split(ActDATA.dst_address.ToString, ":")
         ip = DestArray(0)
+        ' A destination whose host name is resolved (ResolveHosts) shows that name.
+        Dim CachedHost As String = GetCachedHost(ip, True)
+        If CachedHost.Length > 0 Then ip = CachedHost
         Dim port As String = DestArray(1)
         Dim protocol As String = ActDATA.Protocol.ToString
         Dim lvi As ListViewItem

@@ -340,7 +340,7 @@ Partial Class AddTurboOrCredit
     rFrm = Nothing
     FillTelnetConnections(TelnetConnectionsList, ts)
   End Sub
-  Dim LinkedGUIDs As New List(Of Int64)
+  Friend LinkedGUIDs As New List(Of Int64)
   Public Sub New()
     SLC.ReadTranslation(Me)
 

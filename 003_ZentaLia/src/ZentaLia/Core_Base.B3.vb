@@ -110,7 +110,7 @@ Partial Module Core
     ''' Charges a client's traffic: bytes in and out at the tariff's traffic cost per megabyte.
     ''' Free traffic is not charged. PriceIn/PriceOut above -1 replace the tariff's prices.
     ''' </summary>
-    Friend Sub ProcessMoney2(Usr As User, BytesIn As Decimal, BytesOut As Decimal, PriceIn As Single, PriceOut As Single, Source As Object, Acc_index As Integer, Quiet As Boolean)
+    Friend Sub ProcessMoney2(Usr As User, BytesIn As Decimal, BytesOut As Decimal, PriceIn As Single, PriceOut As Single, Source As Object, Acc As Settings.IP_MAC_Info, Quiet As Boolean)
         Try
             Dim Trf = Usr.Billing.Tarif
             Dim CostIn As Decimal = CDec(If(PriceIn > -1, PriceIn, Trf.TrafficCost))
@@ -157,12 +157,13 @@ Partial Module Core
     End Sub
 
     ''' <summary>
-    ''' Gives a client new addresses from a pool (its tariff's pool when none is given): every
-    ''' address, or only the one at IP_Index.
+    ''' Gives a client new addresses from a pool (its tariff's pool when none, 0, is given): every
+    ''' address, or only the one at IP_Index. Returns the last new address ("" when none).
     ''' </summary>
-    Friend Sub RenewClientIP(Usr As User, Optional Pool As DHCPpool = Nothing, Optional IP_Index As Integer = -1)
+    Friend Function RenewClientIP(Usr As User, Optional Pool As Long = 0, Optional IP_Index As Integer = -1) As String
+        Dim Ret As String = ""
         Try
-            Dim PoolGUID As Long = If(IsNothing(Pool), Usr.Billing.Tarif.LinkedPoolGUID, Pool.GUID)
+            Dim PoolGUID As Long = If(Pool = 0, Usr.Billing.Tarif.LinkedPoolGUID, Pool)
             For i = 0 To Usr.Autorize.IP_MAC.Count - 1
                 If IP_Index > -1 And i <> IP_Index Then Continue For
                 Dim ipm = Usr.Autorize.IP_MAC(i)
@@ -171,12 +172,14 @@ Partial Module Core
                 SetPool(ipm.IP, False, PoolGUID)
                 ipm.IP = NewIP
                 SetPool(NewIP, True, PoolGUID)
+                Ret = NewIP
             Next
             WriteActionLog(InitiatorAction.ClientIPrefreshed, InitiatorType.Auto, 0, Usr.Autorize.ShortGUID, PoolGUID, Usr.Autorize.Client, "", "")
         Catch ex As Exception
             ErrorToLog(ex)
         End Try
-    End Sub
+        Return Ret
+    End Function
 
     ''' <summary>
     ''' Writes one row of a client's money history.

@@ -1004,7 +1004,7 @@ Partial Class DBExport
                         Dim curObj As Settings.Connection = FindIndexCore.FindTikIndexFromGUID2(GUID)
                         Dim IsNeedToAdd As Boolean = False
                         If IsNothing(curObj) Then
-                            curObj = New Settings.Connection
+                            curObj = New Settings.Connection(GUID)
                             IsNeedToAdd = True
                         End If
                         Try

@@ -32,7 +32,7 @@ Partial Friend Class GRPForm
                     lvi.ImageIndex = 1
                 ElseIf MyParams.ClientServices(e.ItemIndex).IsTVService > 0 Then
                     Select Case MyParams.ClientServices(e.ItemIndex).IsTVService
-                        Case TV_Service.Smotreshka
+                        Case Settings.CustomServiceInfo.ServiceTypeInfo.Smotreshka
                             lvi.ImageIndex = 7
                     End Select
                 Else

@@ -151,7 +151,7 @@ Partial Friend Class GRPForm
         Dim SMS As New SMS
         ' APIKey receives the card of the selected row.
         SMS.APIKey = MyParams.SMSCards(CardsList.Items(CardsList.SelectedIndices(0)).Index)
-        WorkThread = New Thread(AddressOf SMS.TestCard)
+        WorkThread = New Thread(AddressOf SMS.TestSMS)
         ' The apartment state must be set before Start; it cannot be changed once the thread runs.
         WorkThread.SetApartmentState(ApartmentState.STA)
         WorkThread.Start()

@@ -136,9 +136,9 @@ Partial Class MyConfig
         Dim dlg As New AddSMSTemplate
         ' The SMS template editor is reused here to edit the password-recovery e-mail text.
         dlg.Text = Strings(1101)
-        dlg.TemplateText.Text = MyParams.SMSInformer.RestorePassEmailText
+        dlg.TemplateText.Text = ArrToStr(MyParams.SMSInformer.RestorePassEmailText)
         If dlg.ShowDialog = Windows.Forms.DialogResult.OK Then
-            MyParams.SMSInformer.RestorePassEmailText = dlg.TemplateText.Text
+            MyParams.SMSInformer.RestorePassEmailText = Split(dlg.TemplateText.Text, "/|\")
         End If
 
         dlg.Dispose()
@@ -495,7 +495,7 @@ Partial Class MyConfig
             MyParams.Email_Registr_PPP = dlg.DialIn_.Text
             ' The checkbox keeps its SMS name, but here its state means "login equals e-mail".
             MyParams.Email_Registr_LoginEqMail = dlg.SMS_Registr_LoginEqTel.Checked
-            MyParams.SMSInformer.CreateClientEmailText = dlg.TemplateText.Text
+            MyParams.SMSInformer.CreateClientEmailText = Split(dlg.TemplateText.Text, "/|\")
 
         End If
 

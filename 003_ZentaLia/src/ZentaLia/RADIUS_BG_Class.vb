@@ -9,14 +9,14 @@ Again:
                     Dim MyDB As New SQL("", False, False, False, True, False, False, False, True, True, 0)
                     If MyDB.isConnected Then
                         Do While MyParams.freeRADIUS_Stack_Commands.Count > 0
-                            MyDB.ExecuteSQL(MyParams.freeRADIUS_Stack_Commands(0))
-                            ' A command is removed only after ExecuteSQL returns. If it throws, it
+                            MyDB.ExecuteSQLparams(MyParams.freeRADIUS_Stack_Commands(0).SQLtext, False, MyParams.freeRADIUS_Stack_Commands(0).Values)
+                            ' A command is removed only after ExecuteSQLparams returns. If it throws, it
                             ' stays first and is retried on the next pass.
                             MyParams.freeRADIUS_Stack_Commands.RemoveAt(0)
                         Loop
                     End If
                 Else
-                    MyParams.Skat_Stack_Commands.Clear()
+                    MyParams.freeRADIUS_Stack_Commands.Clear()
                     ' LastLicError starts at Date.MinValue, so the first warning is logged at
                     ' once, then at most every 5 minutes.
                     If (Now - LastLicError).TotalMinutes > 5 Then

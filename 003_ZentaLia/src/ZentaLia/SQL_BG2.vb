@@ -619,11 +619,12 @@ Class SQL_BG2
 
                         If Not IsNothing(r) Then
                             ' A text already among the last five accepted is dropped without
-                            ' running.
-                            If PrevInfinitySQL.IndexOf(r.SQLText) > -1 Then
+                            ' running; a statement with values is compared with its values.
+                            Dim Key As String = r.SQLText & If(IsNothing(r.Values), "", Chr(0) & String.Join(Chr(0), r.Values))
+                            If PrevInfinitySQL.IndexOf(Key) > -1 Then
 
                             Else
-                                PrevInfinitySQL.Add(r.SQLText)
+                                PrevInfinitySQL.Add(Key)
                                 If PrevInfinitySQL.Count > 5 Then PrevInfinitySQL.RemoveAt(0)
                                 FakeList.Add(r)
 
@@ -656,8 +657,9 @@ Class SQL_BG2
 
 
                         'Если PrevInsertID = -1, то просто пишем в базу - Это первый запрос сесии.
-                        If PrevInsertID = -1 Then
-                            SQLObj.ExecuteSQL(r.SQLText, False)
+                        ' A statement with values always runs alone.
+                        If PrevInsertID = -1 Or Not IsNothing(r.Values) Then
+                            SQLObj.ExecuteSQLparams(r.SQLText, False, If(r.Values, New Object() {}))
                             PrevInsertID = SQLObj.LastInsertID
                             DoNotBreakLoop0 = True
                             DoNotBreakLoop1 = True

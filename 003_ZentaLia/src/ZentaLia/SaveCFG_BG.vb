@@ -709,6 +709,12 @@ ext_file_save:
                                 ' Int of a Boolean gives -1 for True and 0 for False, and that
                                 ' number is what gets stored.
                                 xml.WriteAttributeString("Infinite", Int(c.InfinityStack))
+                                ' The values of a statement with parameters, in their order.
+                                If Not IsNothing(c.Values) Then
+                                    For Each V In c.Values
+                                        xml.WriteElementString("Value", Convert.ToString(V, Globalization.CultureInfo.InvariantCulture))
+                                    Next
+                                End If
                                 xml.WriteEndElement()
                             End If
                         End If

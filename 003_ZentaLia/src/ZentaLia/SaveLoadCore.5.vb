@@ -453,7 +453,7 @@ Partial Friend Class SaveLoadCore
                 ' fee date on the 10th becomes the 12th. With no tariff this throws and is only
                 ' logged.
                 If Ver < 82 Then
-                    NewUsr.Billing.FeeDate = If(NewUsr.Billing.Tarif.PayTime = Settings.TarifInfo.TariffPaymentTime.EveryMonth, NewUsr.Billing.FeeDate.AddDays(2), NewUsr.Billing.FeeDate)
+                    NewUsr.Billing.FeeDate = If(NewUsr.Billing.Tarif.DayOrMonthCost = Settings.TarifInfo.TariffPaymentType.Everymonth, NewUsr.Billing.FeeDate.AddDays(2), NewUsr.Billing.FeeDate)
                 End If
             Catch ex As Exception
                 ErrorToLog(ex)

@@ -96,7 +96,7 @@ Partial Module ServiceBG_Core
 
                     If DoThat Then
                         If User.Billing.MoneyAccount = 0 Or MyParams.CashFromUsersToMoneyAcc Then
-                            AddCash(User, CSng(MyCommand(i + 1)), CBool(MyCommand(i + 2)), CBool(MyCommand(i + 3)), MyCommand(i + 4), Nothing, Cashier, CBool(MyCommand(i + 5)))
+                            AddCash(User, CDec(MyCommand(i + 1)), CBool(MyCommand(i + 2)), CBool(MyCommand(i + 3)), MyCommand(i + 4), Nothing, Cashier, CBool(MyCommand(i + 5)))
                             If Not SendedOk Then
                                 SendedOk = True
                                 WBG.Send(ConnectedTerminal, "WAITER" & FieldsDivider & MyCommand(1) & FieldsDivider & CStr(True))

@@ -163,7 +163,7 @@ Namespace ZentaLia
                 If IsDate(CurrUser.Autorize.Date1) Then UserStartDate = CurrUser.Autorize.Date1
                 If IsDate(CurrUser.Autorize.Date2) Then UserStopDate = CurrUser.Autorize.Date2
 
-                StatusON = BillingCore.GetUserStatusON(UserStartDate, UserStopDate, CurrUser.Autorize.Enabled, CurrUser.Billing.Money, CurrUser.Billing.MyCredit, , CurrUser.Billing.ReservingParentGUID > 9999, UsersArray(CurrUserNum))
+                StatusON = BillingCore.GetUserStatusON_NEW(UsersArray(CurrUserNum), Now)(1)
                 Dim BlockWithoutAgent As Boolean = False
                 ' The group's setting takes precedence over the tariff's. With neither named, an
                 ' agent is not required.

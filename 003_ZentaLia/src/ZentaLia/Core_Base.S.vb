@@ -1,0 +1,63 @@
+Imports System.IO
+
+' The start of the server, shared by the console (start form Init) and the headless core
+' (Program.Main with /svc, SplashForm).
+Partial Module Core
+
+    Private CoreStarted As Boolean
+
+    ''' <summary>
+    ''' Creates the settings, the clients list and the background workers, loads the
+    ''' configuration (which also starts the console/API server, the agents' server and the
+    ''' payment readers) and starts BG_Class.GO on its own thread. Runs once; a second call does
+    ''' nothing. On the first start of the headless core (no MikroBILL.xml yet) the first-start
+    ''' wizard asks for the database and the administrator, and the configuration is then saved.
+    ''' </summary>
+    Friend Sub StartCore(ServiceMode As Boolean)
+        If CoreStarted Then Exit Sub
+        CoreStarted = True
+        BILLstartTime = Now
+        InitStrings()
+        DBCharset = "utf8"
+        MyParams = New Settings
+        MyParams.CreateLists()
+        MyParams.BillParams = New Settings.BillSettings
+        MyParams.Activation = New Activation
+        MyParams.ServiceMode = ServiceMode
+        UsersArray = New List(Of User)
+        ConfName = ""
+        PPP_Auth = New List(Of String)
+        ActivityWindows = New List(Of ZentaLia.Activity)
+        DHCP_POOL2 = New List(Of DHCP)
+        GRPForm_BG = New List(Of GRP_BG_info)
+        FilesToUpload = New List(Of FilesToUploadInfo)
+        NullTarif = New Settings.TarifInfo
+        NullGroup = New Settings.GroupInfo
+        NullConnection = New Settings.Connection(0)
+        ConfPath = PreparePath(If(IsWin(), Core_Win.GetConfPath(), Core_Unix.GetConfPath()))
+        Dim FirstRun As Boolean = Not File.Exists(PreparePath(ConfPath & "\MikroBILL.xml"))
+        DevEngine = New DevInfo_New
+        SLC = New SaveLoadCore
+        SLC2 = New SaveLoadCore2
+        SLC3 = New SaveLoadCore3
+        NW = New NewWeb
+        MT_ThreadController = New List(Of MT_ControllerObject)
+        DB_Background = New DBExport
+        BG_SQL_Worker = New SQL_BG2
+        SaveCFGcore = New SaveCFG_BG
+        BG_Fee = New FeeMonitor
+
+        SLC.ReadCFG()
+        PoolReadEnded = True
+        If FirstRun And ServiceMode And Not IsWin() Then
+            Dim FS As New FirstStart
+            FS.ShowDialog()
+            SaveCFGcore.SaveNow = True
+        End If
+
+        BG_Worker = New BG_Class
+        Dim BG_Thread As New Threading.Thread(AddressOf BG_Worker.GO)
+        BG_Thread.Name = "BG_Worker"
+        BG_Thread.Start()
+    End Sub
+End Module

@@ -1,0 +1,46 @@
+' The images the SMS log window's designer (006_MellaRio/src/SMSstat.Designer.vb) names as
+' My.Resources.Resources.X, read from this program's own resources by name.
+Namespace My.Resources
+
+    Partial Friend Module Resources
+
+        ''' <summary>
+        ''' The image of that name in the program's resources, or Nothing when it has none.
+        ''' </summary>
+        Private Function GetImageH(Name As String) As System.Drawing.Bitmap
+            Return TryCast(ResourceManager.GetObject(Name), System.Drawing.Bitmap)
+        End Function
+
+        Friend ReadOnly Property resend As System.Drawing.Bitmap
+            Get
+                Return GetImageH("resend")
+            End Get
+        End Property
+
+        Friend ReadOnly Property edit9 As System.Drawing.Bitmap
+            Get
+                Return GetImageH("edit9")
+            End Get
+        End Property
+
+        Friend ReadOnly Property family As System.Drawing.Bitmap
+            Get
+                Return GetImageH("family")
+            End Get
+        End Property
+
+        Friend ReadOnly Property calendar_left As System.Drawing.Bitmap
+            Get
+                Return GetImageH("calendar_left")
+            End Get
+        End Property
+
+        Friend ReadOnly Property clock4 As System.Drawing.Bitmap
+            Get
+                Return GetImageH("clock4")
+            End Get
+        End Property
+
+    End Module
+
+End Namespace
