@@ -680,7 +680,7 @@ Partial Class Settings
     Friend BlockMoneySize As Single
     Friend ScriptWindowDefSizeW As Integer
     Friend ScriptWindowDefSizeH As Integer
-    Friend CardsDesignerInfo As String
+    Friend CardsDesignerInfo As String = ""
     Friend ArchiveWEBLogin As Boolean
     Friend ShowActivityRx As Boolean
     Friend ShowActivityTx As Boolean
