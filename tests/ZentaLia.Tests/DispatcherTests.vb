@@ -100,13 +100,16 @@ Public Class DispatcherTests
                 For i = 0 To 15
                     S(i) = CByte(CInt(Parts(i + 1)) \ If(i = 2, 2, If(i = 6, 3, If(i = 11, 4, 1))))
                 Next
-                Dim Crp As New Crypto({S(7), S(4), S(11), S(3), S(0), S(14), S(9), S(8), S(2), S(1), S(13), S(5), S(15), S(6), S(12), S(10)},
-                                      {C(5), C(12), C(6), C(8), C(4), C(13), C(15), C(1), C(3), C(11), C(0), C(10), C(14), C(2), C(7), C(9)})
-                Dim Ver = Crp.DecryptBinary(New MemoryStream(Convert.FromBase64String(Parts(17))))
+                ' The program's Crypto class through reflection: another Crypto is visible to this project too.
+                Dim CrpType As Type = GetType(ServiceBG).Assembly.GetType("Crypto")
+                Dim Crp As Object = Activator.CreateInstance(CrpType, Reflection.BindingFlags.Instance Or Reflection.BindingFlags.Public Or Reflection.BindingFlags.NonPublic, Nothing, New Object() {New Byte() {S(7), S(4), S(11), S(3), S(0), S(14), S(9), S(8), S(2), S(1), S(13), S(5), S(15), S(6), S(12), S(10)},
+                                      New Byte() {C(5), C(12), C(6), C(8), C(4), C(13), C(15), C(1), C(3), C(11), C(0), C(10), C(14), C(2), C(7), C(9)}}, Nothing)
+                Dim CrpCall = Function(Name As String, Arg As Object) CrpType.GetMethods(Reflection.BindingFlags.Instance Or Reflection.BindingFlags.Public Or Reflection.BindingFlags.NonPublic).First(Function(M) M.Name = Name AndAlso M.GetParameters().Length = 1).Invoke(Crp, {Arg})
+                Dim Ver = CrpCall("DecryptBinary", New MemoryStream(Convert.FromBase64String(Parts(17))))
                 Assert.StartsWith("MY_VER" & CH1 & "1869", Ver)
 
                 ' LOGON of an unknown cashier, encrypted as a console sends it, is refused.
-                SBG.ProcessCommand(T, {Convert.ToBase64String(Crp.EncryptBinary4("LOGON" & CH1 & "nobody" & CH1 & "x")), ""})
+                SBG.ProcessCommand(T, {Convert.ToBase64String(CrpCall("EncryptBinary4", "LOGON" & CH1 & "nobody" & CH1 & "x")), ""})
                 Assert.Contains("BAD_LOGIN" & CH1 & "-1", Queued(T))
                 Assert.False(T.GoodLogin)
             End Using

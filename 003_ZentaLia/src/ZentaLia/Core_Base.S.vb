@@ -17,6 +17,8 @@ Partial Module Core
         If CoreStarted Then Exit Sub
         CoreStarted = True
         BILLstartTime = Now
+        ExecutableFile = Reflection.Assembly.GetEntryAssembly().Location
+        ExecutablePath = GetProcessPath()
         InitStrings()
         DBCharset = "utf8"
         MyParams = New Settings
@@ -41,6 +43,7 @@ Partial Module Core
         SLC2 = New SaveLoadCore2
         SLC3 = New SaveLoadCore3
         NW = New NewWeb
+        Agent = New AgentBG
         MT_ThreadController = New List(Of MT_ControllerObject)
         DB_Background = New DBExport
         BG_SQL_Worker = New SQL_BG2

@@ -433,7 +433,7 @@ Partial Class User
 
         Private _Pass As String
 
-        Friend IP_MAC As List(Of Settings.IP_MAC_Info)
+        Friend IP_MAC As New List(Of Settings.IP_MAC_Info)
         Friend _StartDate As DateTime
         Friend _Date1 As String
         Friend _StopDate As DateTime
