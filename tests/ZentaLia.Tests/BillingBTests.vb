@@ -8,14 +8,15 @@ Imports ZentaLia
 <Collection("Core state")>
 Public Class BillingBTests
 
-    Private Shared Sub InitParams()
-        If IsNothing(Core.MyParams) Then Core.MyParams = New Settings
-        If IsNothing(Core.UsersArray) Then Core.UsersArray = New List(Of User)
+    ''' <summary>
+    ''' Each test starts from the settings and lists the core starts from.
+    ''' </summary>
+    Public Sub New()
+        Core.CreateParams(False)
     End Sub
 
     <Fact>
     Public Sub TimeBillFillsTheHoursOfItsRowsAndKeepsTheOthers()
-        InitParams()
         Dim Rx(23) As Single, Tx(23) As Single
         For h = 0 To 23
             Rx(h) = 100 : Tx(h) = 50
@@ -40,7 +41,6 @@ Public Class BillingBTests
 
     <Fact>
     Public Sub FriendlyAccessRunsOnlyForItsPeriodInMinutes()
-        InitParams()
         Dim U As New User
         U.Billing.LastFriendlyAccess = 12345678901234
         U.Billing.FriendlyAccessPrevPeriod = 10
@@ -55,7 +55,6 @@ Public Class BillingBTests
 
     <Fact>
     Public Sub DayResetZeroesTheDayCountersAndKeepsTheMonth()
-        InitParams()
         Dim U As New User
         Dim IP As New Settings.IP_MAC_Info("10.0.0.5", "", Core.ConvertIPtoINT("10.0.0.5"), "", 0, U)
         U.Autorize.IP_MAC.Add(IP)

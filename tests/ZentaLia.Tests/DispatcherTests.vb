@@ -15,12 +15,11 @@ Public Class DispatcherTests
 
     Private Const CH1 As Char = ChrW(1)
 
-    Private Shared Sub InitParams()
-        If IsNothing(Core.MyParams) Then Core.MyParams = New Settings
-        With Core.MyParams
-            If IsNothing(.CashiersList) Then .CashiersList = New List(Of Settings.CashierInfo)
-            If IsNothing(.Activation) Then .Activation = New Activation
-        End With
+    ''' <summary>
+    ''' Each test starts from the settings and lists the core starts from.
+    ''' </summary>
+    Public Sub New()
+        Core.CreateParams(False)
     End Sub
 
     ''' <summary>
@@ -28,7 +27,6 @@ Public Class DispatcherTests
     ''' its CMD_Stack.
     ''' </summary>
     Private Shared Function LoggedOnTerminal(GUID As Long, ConnectionType As Settings.ConnectedTerminalInfo.ConnectionTypeInfo) As Settings.ConnectedTerminalInfo
-        InitParams()
         SyncLock Core.MyParams.CashiersList
             If Not Core.MyParams.CashiersList.Exists(Function(C) C.GUID = GUID) Then
                 Core.MyParams.CashiersList.Add(New Settings.CashierInfo("cashier" & GUID, "pass", "", New List(Of String), "", GUID, "", "", New List(Of ULong), New List(Of ULong), 0, 0, Nothing))
@@ -69,7 +67,6 @@ Public Class DispatcherTests
 
     <Fact>
     Public Sub ConsoleHandshakeAndEncryptedLogonReachTheirHandlers()
-        InitParams()
         Dim L As New TcpListener(IPAddress.Loopback, 0)
         L.Start()
         Using Client As New TcpClient
@@ -104,7 +101,11 @@ Public Class DispatcherTests
                 Dim CrpType As Type = GetType(ServiceBG).Assembly.GetType("Crypto")
                 Dim Crp As Object = Activator.CreateInstance(CrpType, Reflection.BindingFlags.Instance Or Reflection.BindingFlags.Public Or Reflection.BindingFlags.NonPublic, Nothing, New Object() {New Byte() {S(7), S(4), S(11), S(3), S(0), S(14), S(9), S(8), S(2), S(1), S(13), S(5), S(15), S(6), S(12), S(10)},
                                       New Byte() {C(5), C(12), C(6), C(8), C(4), C(13), C(15), C(1), C(3), C(11), C(0), C(10), C(14), C(2), C(7), C(9)}}, Nothing)
-                Dim CrpCall = Function(Name As String, Arg As Object) CrpType.GetMethods(Reflection.BindingFlags.Instance Or Reflection.BindingFlags.Public Or Reflection.BindingFlags.NonPublic).First(Function(M) M.Name = Name AndAlso M.GetParameters().Length = 1).Invoke(Crp, {Arg})
+                ' The method of that name taking Arg, its optional parameters left at their defaults.
+                Dim CrpCall = Function(Name As String, Arg As Object)
+                                  Dim M = CrpType.GetMethods(Reflection.BindingFlags.Instance Or Reflection.BindingFlags.Public Or Reflection.BindingFlags.NonPublic).First(Function(X) X.Name = Name AndAlso X.GetParameters()(0).ParameterType.IsInstanceOfType(Arg) AndAlso X.GetParameters().Skip(1).All(Function(P) P.IsOptional))
+                                  Return M.Invoke(Crp, M.GetParameters().Select(Function(P, i) If(i = 0, Arg, P.DefaultValue)).ToArray)
+                              End Function
                 Dim Ver = CrpCall("DecryptBinary", New MemoryStream(Convert.FromBase64String(Parts(17))))
                 Assert.StartsWith("MY_VER" & CH1 & "1869", Ver)
 
@@ -122,17 +123,17 @@ Public Class DispatcherTests
 
         ' A verb with only a Waiter_ handler runs on a Waiter_BG thread: GET_CORE_FILE without a
         ' console package answers CORE_FILE with empty fields.
-        Dim T = LoggedOnTerminal(901, Settings.ConnectedTerminalInfo.ConnectionTypeInfo.MikroREMOTE)
+        Dim T = LoggedOnTerminal(74901, Settings.ConnectedTerminalInfo.ConnectionTypeInfo.MikroREMOTE)
         SBG.ProcessCommand2({"GET_CORE_FILE", "5"}, T)
         Assert.True(WaitQueued(T, "CORE_FILE", 10))
 
         ' An API client gets WAITER_BAD with its tag for a verb nothing handles.
-        Dim A = LoggedOnTerminal(902, Settings.ConnectedTerminalInfo.ConnectionTypeInfo.API_Engine)
+        Dim A = LoggedOnTerminal(74902, Settings.ConnectedTerminalInfo.ConnectionTypeInfo.API_Engine)
         SBG.ProcessCommand2({"NO_SUCH_VERB", "42"}, A)
         Assert.Contains("WAITER_BAD" & CH1 & "42" & CH1 & "Unknown command: NO_SUCH_VERB", Queued(A))
 
         ' Before the logon only LOGON and PING are taken.
-        Dim N = LoggedOnTerminal(903, Settings.ConnectedTerminalInfo.ConnectionTypeInfo.API_Engine)
+        Dim N = LoggedOnTerminal(74903, Settings.ConnectedTerminalInfo.ConnectionTypeInfo.API_Engine)
         N.GoodLogin = False
         SBG.ProcessCommand2({"GET_CORE_FILE", "7"}, N)
         SBG.ProcessCommand2({"NO_SUCH_VERB", "8"}, N)
@@ -141,7 +142,6 @@ Public Class DispatcherTests
 
     <Fact>
     Public Sub DeviceCheckWithoutLicenceLeavesTheInstallUnlicensed()
-        InitParams()
         Dim P As New Settings With {.Activation = New Activation}
         P.Activation.NoProblem = True
         P.Activation.USR_LIM = 1000

@@ -10,12 +10,11 @@ Public Class HandlersE2Tests
 
     Private Const CH1 As Char = ChrW(1)
 
-    Private Shared Sub InitParams()
-        If IsNothing(Core.MyParams) Then Core.MyParams = New Settings
-        With Core.MyParams
-            If IsNothing(.CashiersList) Then .CashiersList = New List(Of Settings.CashierInfo)
-            If IsNothing(.Activation) Then .Activation = New Activation
-        End With
+    ''' <summary>
+    ''' Each test starts from the settings and lists the core starts from.
+    ''' </summary>
+    Public Sub New()
+        Core.CreateParams(False)
     End Sub
 
     ''' <summary>
@@ -23,7 +22,6 @@ Public Class HandlersE2Tests
     ''' what is sent to it stays in its CMD_Stack.
     ''' </summary>
     Private Shared Function LoggedConsole(GUID As Long, Admin As Boolean) As Settings.ConnectedTerminalInfo
-        InitParams()
         Dim Perms As String = If(Admin, String.Join("||", Enumerable.Repeat("True", 120)), "")
         SyncLock Core.MyParams.CashiersList
             Core.MyParams.CashiersList.RemoveAll(Function(C) C.GUID = GUID)
@@ -40,19 +38,20 @@ Public Class HandlersE2Tests
 
     <Fact>
     Public Sub ParamsRequestIsAnsweredWithTheFieldsAndTheTag()
-        Dim T = LoggedConsole(901, True)
+        Dim T = LoggedConsole(74901, True)
         Core.MyParams.UseKITonline = True
         Core.MyParams.KITonline_SMSafterPayText = "after pay"
         Dim SBG As New ServiceBG
         SBG.ProcessCommand2({"GET_KITONLINE_PARAMS", "77"}, T)
         Dim Q = Queued(T)
-        Assert.Contains("SET_KITONLINE_PARAMS" & CH1 & "-1" & CH1 & "0" & CH1 & "0" & CH1 & "after pay" & CH1, Q)
+        ' A flag goes as Int of the Boolean, whose value for True is the VB runtime's own (-1 or 1).
+        Assert.Contains("SET_KITONLINE_PARAMS" & CH1 & Int(True) & CH1 & "0" & CH1 & "0" & CH1 & "after pay" & CH1, Q)
         Assert.Contains("WAITER" & CH1 & "77" & CH1 & "True", Q)
     End Sub
 
     <Fact>
     Public Sub ParamsRequestWithoutPermissionGetsNoParams()
-        Dim T = LoggedConsole(902, False)
+        Dim T = LoggedConsole(74902, False)
         Dim SBG As New ServiceBG
         SBG.ProcessCommand2({"GET_KITONLINE_PARAMS", "78"}, T)
         Assert.DoesNotContain(Queued(T), Function(C) C.StartsWith("SET_KITONLINE_PARAMS"))
@@ -60,7 +59,7 @@ Public Class HandlersE2Tests
 
     <Fact>
     Public Sub ClientOpenInAConsoleIsListedUntilItIsFreed()
-        Dim T = LoggedConsole(903, False)
+        Dim T = LoggedConsole(74903, False)
         Dim SBG As New ServiceBG
         Core.NeedToResend_TempUsers = False
         SBG.ProcessCommand2({"ADD_TEMP_USER", "5551"}, T)
@@ -74,7 +73,7 @@ Public Class HandlersE2Tests
 
     <Fact>
     Public Sub ChangeMadeInTheLocalWindowsIsPushedToTheConsoles()
-        Dim T = LoggedConsole(904, False)
+        Dim T = LoggedConsole(74904, False)
         Dim SBG As New ServiceBG
         SyncLock SBG.ConnectedTerminals
             SBG.ConnectedTerminals.Add(T)
@@ -97,7 +96,7 @@ Public Class HandlersE2Tests
 
     <Fact>
     Public Sub SmsTextsOfEveryLanguageGoToTheConsole()
-        Dim T = LoggedConsole(905, True)
+        Dim T = LoggedConsole(74905, True)
         If IsNothing(Core.MyParams.SMSInformer) Then Core.MyParams.SMSInformer = New Settings.SMSInformerInfo
         Core.MyParams.SMSInformer.SMSInformerTextCash = {"first text", "second text"}
         Dim SBG As New ServiceBG
@@ -109,7 +108,6 @@ Public Class HandlersE2Tests
 
     <Fact>
     Public Sub ClientAddressIsBuiltFromItsToponyms()
-        InitParams()
         Dim Prev = Core.MyParams.Toponyms
         Core.MyParams.Toponyms = New List(Of Settings.ToponymsClass) From {
             New Settings.ToponymsClass(10, "City", 0, 0), New Settings.ToponymsClass(11, "[Region]", 1, 10),

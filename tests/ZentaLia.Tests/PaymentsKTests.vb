@@ -40,7 +40,7 @@ Public Class PaymentsKTests
         IO.Directory.CreateDirectory(Dir)
         Dim OldPath As String = Core.ExecutablePath
         Try
-            If IsNothing(Core.MyParams) Then Core.MyParams = New Settings
+            Core.CreateParams(False)
             IO.File.WriteAllBytes(Dir & "MikroAgent.exe", Text.Encoding.ASCII.GetBytes("MZbody[ImgRegion]old"))
             IO.File.WriteAllBytes(Dir & "bg.png", New Byte() {1, 2, 200})
             Core.ExecutablePath = Dir

@@ -8,15 +8,11 @@ Imports ZentaLia
 <Collection("Core state")>
 Public Class RouterDTests
 
-    Private Shared Sub InitParams()
-        If IsNothing(Core.MyParams) Then Core.MyParams = New Settings
-        With Core.MyParams
-            If IsNothing(.Activation) Then .Activation = New Activation
-            If IsNothing(.ConnectParams) Then .ConnectParams = New List(Of Settings.Connection)
-            If IsNothing(.MTikObjects) Then .MTikObjects = New List(Of MikroTikObjects)
-            If IsNothing(.DHCPPools) Then .DHCPPools = New List(Of DHCPpool)
-        End With
-        If IsNothing(Core.UsersArray) Then Core.UsersArray = New List(Of User)
+    ''' <summary>
+    ''' Each test starts from the settings and lists the core starts from.
+    ''' </summary>
+    Public Sub New()
+        Core.CreateParams(False)
     End Sub
 
     Private Shared Function Client(Contract As String) As User
@@ -37,7 +33,6 @@ Public Class RouterDTests
 
     <Fact>
     Public Sub RouterObjectsFollowTheConnections()
-        InitParams()
         Dim PrevConn As New List(Of Settings.Connection)(Core.MyParams.ConnectParams)
         Dim PrevObjs As New List(Of MikroTikObjects)(Core.MyParams.MTikObjects)
         Try
@@ -63,7 +58,6 @@ Public Class RouterDTests
 
     <Fact>
     Public Sub ClientIsListedOnceAndNotBeyondTheLicenceLimit()
-        InitParams()
         Dim Prev As New List(Of User)(Core.UsersArray)
         Try
             Core.UsersArray.Clear()
@@ -88,7 +82,6 @@ Public Class RouterDTests
 
     <Fact>
     Public Sub NewClientGetsTheContractAfterTheHighestOrTheFirstGap()
-        InitParams()
         Dim Prev As New List(Of User)(Core.UsersArray)
         Try
             Core.UsersArray.Clear()
@@ -104,7 +97,6 @@ Public Class RouterDTests
 
     <Fact>
     Public Sub WhiteAddressIsOneInAWhitePool()
-        InitParams()
         Dim Pool As New DHCPpool("white", New List(Of IPRange) From {New IPRange("198.51.100.1", "198.51.100.20", 7402000002)}, 7402000001, True)
         SyncLock Core.MyParams.DHCPPools
             Core.MyParams.DHCPPools.Add(Pool)

@@ -8,14 +8,11 @@ Imports ZentaLia
 <Collection("Core state")>
 Public Class TriggerTests
 
-    Private Shared Sub InitParams()
-        If IsNothing(Core.MyParams) Then Core.MyParams = New Settings
-        With Core.MyParams
-            .Triggers = New List(Of Settings.TriggerInfo)
-            .ScriptsList = New List(Of ScriptInfo)
-            .ScriptsStack = New List(Of Settings.TriggerStackInfo)
-            .TriggerStack = New List(Of Settings.TriggerStackInfo)
-        End With
+    ''' <summary>
+    ''' Each test starts from the settings and lists the core starts from.
+    ''' </summary>
+    Public Sub New()
+        Core.CreateParams(False)
     End Sub
 
     Private Shared Function AddScript(GUID As Long) As ScriptInfo
@@ -33,7 +30,6 @@ Public Class TriggerTests
 
     <Fact>
     Public Sub ServiceEditedQueuesTheScriptsOfTheEnabledTriggersLinkedToTheService()
-        InitParams()
         Dim Service As New Settings.CustomServiceInfo()
         Service._GUID = 55555555555
         Dim Linked = AddScript(10001)
@@ -59,7 +55,6 @@ Public Class TriggerTests
 
     <Fact>
     Public Sub ScriptsMonitorRunsTheQueuedTriggersAndLeavesOtherItems()
-        InitParams()
         Dim SI = AddScript(10011)
         AddTrigger(20011, Core.TriggerTypeInfo.BalanceChanged, True, 10011, Core.TRIGGER_ALL_OBJECTS)
         Dim Other As New Settings.TriggerStackInfo(123456789, Nothing, Settings.ScritStackObjectType.Other, 0)
@@ -89,7 +84,6 @@ Public Class TriggerTests
 
     <Fact>
     Public Sub ServicesAreOrderedAsATreeAndNoneIsLost()
-        InitParams()
         Dim Parent As New Settings.CustomServiceInfo() With {.Name = "parent"}
         Parent._GUID = 30001
         Dim Child As New Settings.CustomServiceInfo() With {.Name = "child", .RootService = 30001}

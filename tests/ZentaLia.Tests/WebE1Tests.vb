@@ -9,14 +9,14 @@ Imports ZentaLia
 <Collection("Core state")>
 Public Class WebE1Tests
 
-    Private Shared Sub InitParams()
-        If IsNothing(Core.MyParams) Then Core.MyParams = New Settings
-        If IsNothing(Core.MyParams.DHCPPools) Then Core.MyParams.DHCPPools = New List(Of DHCPpool)
-        If IsNothing(Core.UsersArray) Then Core.UsersArray = New List(Of User)
+    ''' <summary>
+    ''' Each test starts from the settings and lists the core starts from.
+    ''' </summary>
+    Public Sub New()
+        Core.CreateParams(False)
     End Sub
 
     Private Shared Function AddPool(GUID As Long, FirstIP As String, LastIP As String) As DHCPpool
-        InitParams()
         Dim P As New DHCPpool("pool" & GUID, New List(Of IPRange) From {New IPRange(FirstIP, LastIP, GUID + 1)}, GUID, False)
         SyncLock Core.MyParams.DHCPPools
             Core.MyParams.DHCPPools.RemoveAll(Function(X) X.GUID = GUID)

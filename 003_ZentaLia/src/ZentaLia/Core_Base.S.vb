@@ -20,22 +20,7 @@ Partial Module Core
         ExecutableFile = Reflection.Assembly.GetEntryAssembly().Location
         ExecutablePath = GetProcessPath()
         InitStrings()
-        DBCharset = "utf8"
-        MyParams = New Settings
-        MyParams.CreateLists()
-        MyParams.BillParams = New Settings.BillSettings
-        MyParams.Activation = New Activation
-        MyParams.ServiceMode = ServiceMode
-        UsersArray = New List(Of User)
-        ConfName = ""
-        PPP_Auth = New List(Of String)
-        ActivityWindows = New List(Of ZentaLia.Activity)
-        DHCP_POOL2 = New List(Of DHCP)
-        GRPForm_BG = New List(Of GRP_BG_info)
-        FilesToUpload = New List(Of FilesToUploadInfo)
-        NullTarif = New Settings.TarifInfo
-        NullGroup = New Settings.GroupInfo
-        NullConnection = New Settings.Connection(0)
+        CreateParams(ServiceMode)
         ConfPath = PreparePath(If(IsWin(), Core_Win.GetConfPath(), Core_Unix.GetConfPath()))
         Dim FirstRun As Boolean = Not File.Exists(PreparePath(ConfPath & "\MikroBILL.xml"))
         DevEngine = New DevInfo_New
@@ -62,5 +47,30 @@ Partial Module Core
         Dim BG_Thread As New Threading.Thread(AddressOf BG_Worker.GO)
         BG_Thread.Name = "BG_Worker"
         BG_Thread.Start()
+    End Sub
+
+    ''' <summary>
+    ''' The settings and lists the core starts from, before the configuration is read.
+    ''' </summary>
+    Friend Sub CreateParams(ServiceMode As Boolean)
+        DBCharset = "utf8"
+        MyParams = New Settings
+        MyParams.CreateLists()
+        MyParams.BillParams = New Settings.BillSettings
+        MyParams.Activation = New Activation
+        MyParams.ServiceMode = ServiceMode
+        UsersArray = New List(Of User)
+        ConfName = ""
+        PPP_Auth = New List(Of String)
+        ActivityWindows = New List(Of ZentaLia.Activity)
+        DHCP_POOL2 = New List(Of DHCP)
+        GRPForm_BG = New List(Of GRP_BG_info)
+        FilesToUpload = New List(Of FilesToUploadInfo)
+        NullTarif = New Settings.TarifInfo
+        NullGroup = New Settings.GroupInfo
+        NullConnection = New Settings.Connection(0)
+        MyParams.EtalonChars = Split("0 1 2 3 4 5 6 7 8 9 A B C D E F G H I J K L M N O P Q R S T U V W X Y Z a b c d e f g h i j k l m n o p q r s t u v w x y z")
+        MyParams.CharsToLogin = MyParams.EtalonChars
+        MyParams.CharsToLogin0 = MyParams.EtalonChars
     End Sub
 End Module
