@@ -820,7 +820,7 @@ Partial Class Settings
             End Set
         End Property
 
-        Friend UsersFromGroup As List(Of User)
+        Friend UsersFromGroup As New List(Of User)
         Private _NeedToUpdateSpeedLimits As Boolean
         Friend Property NeedToUpdateSpeedLimits As Boolean
             Get

@@ -49,13 +49,15 @@ Partial Module Core
 
     ''' <summary>
     ''' Hands a router change to the router's object: ProcessDelayedActions sends its actions
-    ''' to the router.
+    ''' to the router, first to last. A priority action goes ahead of the queued ones that are
+    ''' not.
     ''' </summary>
     Friend Sub AddToActionStack(Action As DelayedAction2, MTikObj As MikroTikObjects)
         Try
             If IsNothing(Action) Or IsNothing(MTikObj) Then Exit Sub
             SyncLock MTikObj.DelayedActions2
-                MTikObj.DelayedActions2.Add(Action)
+                Dim At As Integer = If(Action.Priority, MTikObj.DelayedActions2.FindIndex(Function(A) Not A.Priority), -1)
+                If At < 0 Then MTikObj.DelayedActions2.Add(Action) Else MTikObj.DelayedActions2.Insert(At, Action)
             End SyncLock
         Catch ex As Exception
             ErrorToLog(ex, "", False, False, False)

@@ -384,6 +384,7 @@ Partial Class User
                        ByVal BurstProz_ As Integer, ByVal BurstTime_ As Integer, _
                        ByVal LastCashAdd_ As DateTime, ByVal CreationDate_ As DateTime, ByVal Parent_ As User)
             Parent = Parent_
+            Group = NullGroup
             PrevConnectionEstablishedAt = PrevConnectionEstablishedAt_
             ConnectionEstablishedAt = ConnectionEstablishedAt_
             NoChangeMonthPay = False

@@ -19,7 +19,7 @@ Namespace ZentaLia
             Implements ICloneable
             Friend CheckUnblockAfterChangeBalance As Boolean
             Friend PrevOut As Integer
-            Friend ScheduledPaying As List(Of ScheduledPayingInfo)
+            Friend ScheduledPaying As New List(Of ScheduledPayingInfo)
             ''' <summary>
             ''' This is False whenever the tariff has PayIfStoped off. Otherwise it counts stopped
             ''' days from StopedDate2 or from the negative-balance day list, depending on
@@ -401,7 +401,7 @@ Namespace ZentaLia
                     Return False
                 End Get
             End Property
-            Friend _RemovedDate As Date
+            Friend _RemovedDate As Date = Date.MaxValue
             Friend AgentLastConnectionTime As Date
             Friend PrevMyCredit As Single
             Friend UserMikrotikTraffic As List(Of TrafficAndTiks)
@@ -588,7 +588,7 @@ Namespace ZentaLia
             '========================
 
             Friend TimeBilling As TimeBillingInfo
-            Friend CurServices As List(Of CurServiceInfo)
+            Friend CurServices As New List(Of CurServiceInfo)
             Friend _MinusOnPrevPay As Boolean
             Friend PayDateChangedAfterMinus As Boolean
             Friend MinusOnTarifGUID As Int64
@@ -653,9 +653,9 @@ Namespace ZentaLia
             Friend LastPayInCurMonth As Date
             Friend DaysInLastMonthWithNegativeBallance As Integer
             Friend DaysInLastMonthWithNetActivity As List(Of DateTime)
-            Friend DaysInLastMonthWithNegativeBallance2 As List(Of DateTime)
-            Friend DaysInLastMonthWithPositiveBallance2 As List(Of DateTime)
-            Friend DaysInLastMonthWithCurTariff As List(Of DateTime)
+            Friend DaysInLastMonthWithNegativeBallance2 As New List(Of DateTime)
+            Friend DaysInLastMonthWithPositiveBallance2 As New List(Of DateTime)
+            Friend DaysInLastMonthWithCurTariff As New List(Of DateTime)
             Friend CurrMonthOnNegativeBallance As Date
             Friend DaysInLastMonthWithReservation As Integer
             Friend CurrMonthOnReservation As Date
