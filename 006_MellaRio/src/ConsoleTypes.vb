@@ -50,13 +50,7 @@ End Class
 Friend Class FilesToUploadInfo
 End Class
 
-Friend Class DirectMesageInfo
-End Class
-
 Friend Class ChangedFieldInfo
-End Class
-
-Friend Class ActivityFilterInfo
 End Class
 
 Friend Class FilterList

@@ -1,4 +1,5 @@
 Imports System.Data
+Imports SQL = MellaRio.ZentaLia.SQL
 Imports System.Data.SqlTypes
 Imports System.Reflection
 Imports System.Runtime.InteropServices

@@ -6,38 +6,6 @@ Partial Module Core
 
 #Region "Types"
     ''' <summary>
-    ''' A payment provider offered by the console: a built-in one (GetPayPlugins) or one the server
-    ''' lists in PLUGINS_LIST.
-    ''' </summary>
-    Friend Class Plugin
-        Friend Enum PluginTypes
-            PayPlugin
-        End Enum
-        Friend Name As String
-        Friend ID As Integer
-        Friend PluginIcon As Image
-        Friend Comment As String
-        Friend PHP_Command As String
-        Friend PluginType As PluginTypes
-        Friend Enabled As Boolean
-        Friend Sub New(Name As String, ID As Integer, PluginIcon As Image, Comment As String, PHP_Command As String, PluginType As PluginTypes, Enabled As Boolean)
-            Me.Name = Name
-            Me.ID = ID
-            Me.PluginIcon = PluginIcon
-            Me.Comment = Comment
-            Me.PHP_Command = PHP_Command
-            Me.PluginType = PluginType
-            Me.Enabled = Enabled
-        End Sub
-    End Class
-
-    ''' <summary>
-    ''' One traffic-flow record as SQL.ReadSQLFlow2 returns it.
-    ''' </summary>
-    Friend Class FlowStruct2
-    End Class
-
-    ''' <summary>
     ''' A background job of GRPForm.
     ''' </summary>
     Friend Class GRP_BG_info
@@ -66,70 +34,12 @@ Partial Module Core
         Friend WithPersSpeedLimit As Boolean
     End Class
 
-    ''' <summary>
-    ''' Type of a client's extra field. Values 0 to 10 are those of the API library's
-    ''' API.FieldTypeInfo (004_TalraRen/src/API.24.vb); Master and Speed are the console's own.
-    ''' </summary>
-    Friend Enum FieldTypeInfo
-        Unknown = -1
-        TextValue = 0
-        NumValue = 1
-        DateValue = 2
-        FlagValue = 3
-        ListValue = 4
-        GPS_Coords = 5
-        IP_Address = 6
-        MAC_Address = 7
-        File = 8
-        Stock = 9
-        Traffic = 10
-        Master = 11
-        Speed = 12
-    End Enum
-
-    ''' <summary>
-    ''' Who did a logged action; the values are the actionslog2.initiator_type codes ActionsLog
-    ''' reads. NoLog is never written.
-    ''' </summary>
-    Friend Enum InitiatorType
-        NoLog = -1
-        Client = 0
-        Cashier = 1
-        Script = 2
-        Auto = 3
-        CashierAPI = 4
-        Card = 5
-    End Enum
-
-    ''' <summary>
-    ''' What a logged action did: the actionslog2.action code, passed through as it comes.
-    ''' </summary>
-    Friend Enum InitiatorAction As Byte
-        Unknown = 0
-    End Enum
-
     <StructLayout(LayoutKind.Sequential)>
     Friend Structure POINTAPI
         Friend x As Integer
         Friend y As Integer
     End Structure
 
-    ''' <summary>
-    ''' The Win32 LVITEM structure of LVM_GETITEM/LVM_SETITEM.
-    ''' </summary>
-    <StructLayout(LayoutKind.Sequential, CharSet:=CharSet.Ansi)>
-    Friend Structure LVITEM
-        Friend mask As Integer
-        Friend iItem As Integer
-        Friend iSubItem As Integer
-        Friend state As Integer
-        Friend stateMask As Integer
-        Friend pszText As String
-        Friend cchTextMax As Integer
-        Friend iImage As Integer
-        Friend lParam As IntPtr
-        Friend iIndent As Integer
-    End Structure
 #End Region
 
 #Region "Protocol"
