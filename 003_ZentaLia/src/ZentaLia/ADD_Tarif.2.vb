@@ -536,6 +536,32 @@ Partial Friend Class ADD_Tarif
         CheckInt(sender, True, -32000.0F, 32000.0F)
     End Sub
 
+    Private Sub TrafCost_KeyPress(sender As Object, e As System.Windows.Forms.KeyPressEventArgs) Handles TrafCost.KeyPress
+        CheckMyInt(sender, e)
+    End Sub
+
+    Private Sub TrafCost_TextChanged(sender As Object, e As System.EventArgs) Handles TrafCost.TextChanged
+        CheckInt(sender, True, -32000.0F, 32000.0F)
+    End Sub
+
+    Private Sub NameText_KeyPress(sender As Object, e As System.Windows.Forms.KeyPressEventArgs) Handles NameText.KeyPress
+        CheckName(sender, e)
+    End Sub
+
+    Private Sub NameText_TextChanged(sender As Object, e As System.EventArgs) Handles NameText.TextChanged
+        ' The name the tariff had when opened (Tag) counts as good; OKButton_Click refuses a name
+        ' shown in Bad_Data_Color.
+        If NameText.Text = NameText.Tag Then
+            NameText.ForeColor = Good_Data_Color
+        Else
+            NameText.ForeColor = If(NameText.Text.Trim.Length = 0 OrElse Not IsNothing(FindTarifIndex(NameText.Text, False, Nothing)), Bad_Data_Color, Good_Data_Color)
+        End If
+    End Sub
+
+    Private Sub ADD_Tarif_BackgroundImageChanged(sender As Object, e As System.EventArgs) Handles Me.BackgroundImageChanged
+        Me.Enabled = Not Locked
+    End Sub
+
 #End Region
 
 End Class

@@ -299,6 +299,16 @@ Partial Class Activity
         ResolveHosts(ind)
     End Sub
 
+    Private Sub РаспознатьХостToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles РаспознатьХостToolStripMenuItem.Click
+        On Error Resume Next
+        ' The flow list's rows map to FlowDATA2 through FlowIndixes.
+        Dim Rows As New List(Of FlowStruct2)
+        For Each I As Integer In FlowList.SelectedIndices
+            Rows.Add(FlowDATA2(FlowIndixes(I)))
+        Next
+        ResolveHosts2(Rows.ToArray)
+    End Sub
+
     Private Sub WaitPanel_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles WaitPanel.Paint
 
     End Sub

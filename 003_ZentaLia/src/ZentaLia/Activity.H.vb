@@ -43,13 +43,13 @@ Partial Class Activity
     ''' Gives the rows of the flow list their host names ("=" and the name, as the list shows
     ''' them): from ResolveCache, and with name resolving on (MyParams.DNSResolve) the addresses
     ''' not in it are looked up, in the background. Reloading or closing the window (StopAll)
-    ''' stops it.
+    ''' stops it. Given rows (Selected) are looked up whatever MyParams.DNSResolve says.
     ''' </summary>
-    Private Sub ResolveHosts2()
+    Private Sub ResolveHosts2(Optional Selected As FlowStruct2() = Nothing)
         If NowResolving Then Exit Sub
-        Dim Rows As FlowStruct2() = FlowDATA2.ToArray
+        Dim Rows As FlowStruct2() = If(Selected, FlowDATA2.ToArray)
         If Rows.Length = 0 Then Exit Sub
-        Dim OnlyCached As Boolean = Not MyParams.DNSResolve
+        Dim OnlyCached As Boolean = Not MyParams.DNSResolve AndAlso IsNothing(Selected)
         NowResolving = True
         NowResolving3 = True
         Dim Trd As New Thread(Sub()

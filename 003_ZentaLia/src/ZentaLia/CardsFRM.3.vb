@@ -381,6 +381,12 @@ Partial Class CardsFRM
         ВыбратьПунктПродажиToolStripMenuItem.Enabled = N
     End Sub
 
+    Private Sub КопироватьToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles КопироватьToolStripMenuItem.Click
+        On Error Resume Next
+        Clipboard.Clear()
+        Clipboard.SetText(GetSelectedCardsTXT)
+    End Sub
+
     Private Sub ВExcelToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles ВExcelToolStripMenuItem.Click
         On Error Resume Next
         ' Under On Error Resume Next, CleanExcelUp still runs if the export fails.

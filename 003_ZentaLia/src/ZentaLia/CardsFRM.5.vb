@@ -106,6 +106,30 @@ Partial Friend Class CardsFRM
     Private Sub CardsList_MouseDown(sender As Object, e As MouseEventArgs) Handles CardsList.MouseDown
 
     End Sub
+
+    ''' <summary>
+    ''' Builds a row of the virtual list from Cards (in the order of the SELECT in CardsFRM_Shown)
+    ''' through CardsIndixes. The parameter column keeps the card type in its Tag and the next
+    ''' column the stored parameter, as ИзменитьToolStripMenuItem_Click reads them back; a disabled
+    ''' card is shown grey.
+    ''' </summary>
+    Private Sub CardsList_RetrieveVirtualItem(sender As Object, e As RetrieveVirtualItemEventArgs) Handles CardsList.RetrieveVirtualItem
+        Dim Card As Object() = Cards(CardsIndixes(e.ItemIndex))
+        Dim CardType As Integer = CInt(Card(5))
+        Dim TarifObj As Settings.TarifInfo = FindTarifIndexFromGUID(CLng(Val(Card(9))))
+        Dim GroupObj As Settings.GroupInfo = FindGroupIndexFromGUID(CLng(Val(Card(13))))
+        Dim PointObj As Settings.SellingPointInfo = FindSellingPointIndexFromGUID2(CLng(Val(Card(11))))
+        Dim LI As New ListViewItem(New String() {CStr(Card(0)), CStr(Card(1)), CStr(Card(2)),
+                                                 If(CardType = 1, SpanDate(CSng(Val(Card(3)))), CStr(Card(3))), CStr(Card(4)),
+                                                 If(CardType < NewCardFRM.CashNameCombo.Items.Count, CStr(NewCardFRM.CashNameCombo.Items(CardType)), ""),
+                                                 CStr(Card(6)), CStr(Card(7)), CStr(Card(8)),
+                                                 If(IsNothing(TarifObj), "", TarifObj.Name), If(IsNothing(GroupObj), "", GroupObj.Name),
+                                                 If(IsNothing(PointObj), "", PointObj.Name), CStr(Card(12))}, 0)
+        LI.SubItems(3).Tag = CardType
+        LI.SubItems(4).Tag = CStr(Card(3))
+        LI.ForeColor = If(CInt(Card(10)) = 0, Color.Gray, Color.Black)
+        e.Item = LI
+    End Sub
     ''' <summary>
     ''' Shows count, used count and total value of the selected rows. With nothing selected the
     ''' array is empty and the label is cleared.

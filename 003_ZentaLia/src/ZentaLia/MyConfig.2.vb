@@ -272,7 +272,7 @@ Partial Class MyConfig
         InputCore.CheckInt(sender, True, -32000, 32000)
     End Sub
 
-    Private Sub Button4_Click_1(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub Button4_Click_1(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button4.Click
         MsgBox(Strings(25), MsgBoxStyle.Information)
     End Sub
 

@@ -492,7 +492,7 @@ FoundSVC:
         End If
     End Sub
 
-    Private Sub Button18_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub Button18_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button18.Click
         AutoBackup.ShowDialog(Me)
     End Sub
 

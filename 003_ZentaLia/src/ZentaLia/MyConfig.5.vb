@@ -115,6 +115,13 @@ Partial Class MyConfig
         CheckInt(sender, True, 65535, 1)
     End Sub
 
+    Private Sub MySQL_Port_KeyPress(sender As System.Object, e As System.Windows.Forms.KeyPressEventArgs) Handles MySQL_Port.KeyPress
+        CheckMyInt(sender, e)
+    End Sub
+    Private Sub MySQL_Port_TextChanged(sender As Object, e As EventArgs) Handles MySQL_Port.TextChanged
+        CheckInt(sender, True, 65535, 1)
+    End Sub
+
     Private Sub Button44_Click(sender As System.Object, e As System.EventArgs) Handles Button44.Click
         Try
             Dim frm As New Smotreshka_Prefences

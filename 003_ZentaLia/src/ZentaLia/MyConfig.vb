@@ -101,6 +101,101 @@ Partial Class MyConfig
         Me.Close()
     End Sub
 
+    Private Sub Button1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button1.Click
+        ' Reads back what Config_Shown put on the screen. Under On Error Resume Next a value that
+        ' does not convert keeps the stored one.
+        On Error Resume Next
+        MyParams.RefreshTime = CInt(RefreshText.Text) * 1000
+        MyParams.BillParams.ShareTraffic = CheckBox3.Checked
+        MyParams.BillParams.UseWEB = EnableWEB.Checked
+        MyParams.ArchiveWEBLogin = ArchiveWEBLogin.Checked
+        MyParams.DBsyncTime = DSNt.Text
+        MyParams.MikroREMOTE_Port = MikroREMOTE_Port.Text
+        MyParams.BillParams.UseTimeBilling = TimeCheck.Checked
+        MyParams.ShowContractOnFirstLogon = ShowContractOnFirstLogon.Checked
+        MyParams.CanSendMoney = CanSendMoney.Checked
+        MyParams.TicketsToEmail = TicketToEmail.Checked
+        MyParams.FirstLogonPage = FirstLogonPage.Text
+        MyParams.UserCanChangePassword = UserCanChangePassword.Checked
+        MyParams.LKStartWithNews = LKStartWithNews.Checked
+        MyParams.WhenLogonGotoHotspot = WhenLogonGotoHotspot.Checked
+        MyParams.InfiniteAPIConnection = InfiniteAPIConnection.Checked
+        MyParams.PaySite = PaySite.Text
+        MyParams.UseEmailPayment = UseEmailPayment.Checked
+        MyParams.UseSMSPayment = UseSmsPayment.Checked
+        MyParams.AutoPrintReceipt = AutoPrintReceipt.Checked
+        MyParams.DoubleReceipt = DoubleReceipt.Checked
+        MyParams.UsePayBonus = UsePayBonus.Checked
+        MyParams.CMDsPerTick = CMDsPerTick.Text
+        MyParams.NoMoneyToWEB = NoMoneyToWeb.Checked
+        MyParams.NoMoneyToWEB2 = NoMoneyToWeb2.Checked
+        MyParams.SaveSpeeds = SaveSpeeds.Checked
+        MyParams.UseComepay = UseComepay.Checked
+        MyParams.UseYa = UseYaMoney.Checked
+        MyParams.UserCanStartAt1st = UserCanStartAt1st.Checked
+        MyParams.UseQiwi = UseQiwi.Checked
+        MyParams.AutoLogonIfIPMatch = AutoLogin.Checked
+        MyParams.SingleIPLogon = IpCheck.Checked
+        MyParams.UseCitypaySU = UseCitypaySU.Checked
+        MyParams.UseTinkoff = UseTinkoff.Checked
+        MyParams.Use_ROBOKASSA = EnablePayROBOKASSA.Checked
+        MyParams.WEBDebug = WEBDebug.Checked
+        MyParams.UseCardEnter = UseCardEnter.Checked
+        MyParams.UseWEBAuth = UseWEBAuth.Checked
+        MyParams.SaveChangeOnOfflineStatus = SaveChangeOnOfflineStatus.Checked
+        MyParams.UsePhpTime = UsePhpTime.Checked
+        MyParams.UseEasypaySU = UseEasypaySU.Checked
+        MyParams.EmailsToTickets = EmailsToTickets.Text
+        MyParams.UseSber = UseSber.Checked
+        MyParams.JavaIP = JavaIP.Checked
+        MyParams.EnablePayCards = EnablePayCards.Checked
+        MyParams.EnablePayCreditCards = EnablePayCreditCards.Checked
+        MyParams.AllowAutoCredit = AllowAutoCredit.Checked
+        MyParams.WEB_Pass_Restore = WEB_Pass_Restore.Checked
+        MyParams.WEB_Pass_Restore_Email = WEB_Pass_Restore_Email.Checked
+        MyParams.SMS_Registr = SMS_Registr.Checked
+        MyParams.Email_Registr = Email_Registr.Checked
+        MyParams.UseQiwiBox = UseQiwiBox.Checked
+        MyParams.HTTP_Back = HTTP_Back.Text
+        MyParams.ShowNews = ShowNews.Checked
+        MyParams.UseKrasplat = UseKrasplat.Checked
+        MyParams.SyncMoneyInDBAndInConfig = SyncMoneyInDBAndInConfig.Checked
+        MyParams.UseCitypay = UseCitypay.Checked
+        MyParams.UseSmotreshka = UseSmotreshka.Checked
+        MyParams.UseFTPconfig = UseFTPConfig.Checked
+        MyParams.SleepGane = SleepGane.Text
+        MyParams.UseChannelOfSlippedUsers = GaneCheck.Checked
+        MyParams.PreventSleep = PreventSleep.Checked
+        MyParams.UserCanChangeTarif = UserCanChangeTarif.Checked
+        MyParams.EnablePayWithPayeer = EnablePayWithPayeer.Checked
+        MyParams.UseOnpay = UseOnpay.Checked
+        MyParams.UseNonStop = UseNonStop.Checked
+        MyParams.UseCity24 = UseCity24.Checked
+        MyParams.UsePrivat24 = UsePrivat24.Checked
+        MyParams.UseTelCell = UseTelCell.Checked
+        MyParams.UserCanChangeWEBlanguage = UserCanChangeWEBlanguage.Checked
+        MyParams.BillParams.EnableKassa = EnableKass.Checked
+        MyParams.WEBFolder = WEBPath.Text
+        MyParams.WEB_FTP = FTP.Checked
+        MyParams.SavePPP_IPs = SavePPP_IPs.Checked
+        MyParams.EnableUseServices = EnableUseServices.Checked
+        MyParams.SaveTrafOfDay = SaveTrafOfDay.Checked
+        MyParams.SMS_RestoreWithoutLogin = Not SMS_RestoreWithoutLogin.Checked
+        MyParams.UsePayplug = UsePayplug.Checked
+        MyParams.ActivateInAllTiks = Not ActivateInAllTiks.Checked
+        MyParams.ClientCanReadTickets = ClientCanReadTickets.Checked
+        Select Case WEB_Language.SelectedIndex
+            Case 0 : MyParams.WEB_Language = "rus"
+            Case 1 : MyParams.WEB_Language = "eng"
+            Case 2 : MyParams.WEB_Language = "ukr"
+            Case 3 : MyParams.WEB_Language = "hay"
+            Case Else : MyParams.WEB_Language = WEB_Language.Text
+        End Select
+        CheckDBCOnProp()
+        Me.DialogResult = Windows.Forms.DialogResult.OK
+        Me.Close()
+    End Sub
+
     Private Sub TimeCheck_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles TimeCheck.CheckedChanged
         ' The interval list can be edited only while the checkbox is checked.
         TimeList.Enabled = TimeCheck.Checked
