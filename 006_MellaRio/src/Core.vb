@@ -33,7 +33,6 @@ Partial Module Core
 
     Friend IsFirstConnect As Boolean ' Если запуск программы первый, а не сразу после закрытия окна ввода серийников
 
-    Friend BG_Worker As BG_Class 'Фоновый поток для закачки файлов и запрос лицензий
     ''' <summary>
     ''' An AutoResetEvent releases one waiting thread per Set and then resets itself. Several Sets
     ''' before a wait collapse into a single write.

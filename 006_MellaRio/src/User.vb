@@ -869,6 +869,19 @@ Friend Class User
     End Class
     Friend Class BillingInfo
         Implements ICloneable
+        ''' <summary>
+        ''' The address a client holds in a pool for one of his address objects (-1: none).
+        ''' </summary>
+        Friend Class IPandPoolInfo
+            Friend IP_INT As Integer = -1
+            Friend PoolGUID As Long = -1
+            Friend ParentIPobj As Long = -1
+            Public Sub New(ByVal IP_INT_ As Integer, ByVal PoolGUID_ As Long, ByVal ParentIPobj_ As Long)
+                IP_INT = IP_INT_
+                PoolGUID = PoolGUID_
+                ParentIPobj = ParentIPobj_
+            End Sub
+        End Class
         Friend ScheduledPaying As New List(Of ScheduledPayingInfo)
         Friend ServiceStartPlanner As New List(Of ServiceStartPlannerInfo)
         Friend MegaFonLock As MegafonLockInfo = MegafonLockInfo.NoLock

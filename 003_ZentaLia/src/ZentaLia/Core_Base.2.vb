@@ -219,4 +219,18 @@ Partial Module Core
     End Structure
 #End Region
 
+
+    ''' <summary>
+    ''' A script variable (ScriptEngine.Variables) or a global one (MyParams.GlobalVariables).
+    ''' Value holds text, a number, True/False or an array.
+    ''' </summary>
+    Friend Class VariablesInfo
+        Friend Name As String = ""
+        Friend Value As Object
+
+        Public Sub New(Name_ As String, Value_ As Object)
+            Name = Name_
+            Value = Value_
+        End Sub
+    End Class
 End Module

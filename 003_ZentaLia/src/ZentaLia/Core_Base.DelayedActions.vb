@@ -190,13 +190,6 @@ Partial Module Core
         Friend Cancel_Text As String = ""
         Friend ShownFor As New List(Of Long)
     End Class
-
-    ''' <summary>
-    ''' Core_Base.MyWebClient is the shared web client (MyWebClient.vb).
-    ''' </summary>
-    Friend Class MyWebClient
-        Inherits Global.MyWebClient
-    End Class
 #End Region
 
 #Region "Billing states"

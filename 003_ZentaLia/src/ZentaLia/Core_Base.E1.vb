@@ -770,4 +770,10 @@ Partial Module Core
     End Sub
 
 
+    ''' <summary>
+    ''' Core_Base.MyWebClient is the shared web client (MyWebClient.vb).
+    ''' </summary>
+    Friend Class MyWebClient
+        Inherits Global.MyWebClient
+    End Class
 End Module

@@ -14,4 +14,17 @@ Partial Class MikroTikObjects
     ''' </summary>
     Friend AddressListsGlobalData As New List(Of MTRI)
 End Class
+
+''' <summary>
+''' Whether a PPP record was found on a router, and the router's GUID.
+''' </summary>
+Friend Class IDsAndTiks5
+    Friend State As Boolean
+    Friend TikName As Long
+
+    Friend Sub New(State_ As Boolean, TikName_ As Long)
+        State = State_
+        TikName = TikName_
+    End Sub
+End Class
 End Namespace

@@ -5,20 +5,6 @@ Partial Module Core
     Friend Script_BG As New ScriptEngine("", "")
 
     ''' <summary>
-    ''' A script variable (ScriptEngine.Variables) or a global one (MyParams.GlobalVariables).
-    ''' Value holds text, a number, True/False or an array.
-    ''' </summary>
-    Friend Class VariablesInfo
-        Friend Name As String = ""
-        Friend Value As Object
-
-        Public Sub New(Name_ As String, Value_ As Object)
-            Name = Name_
-            Value = Value_
-        End Sub
-    End Class
-
-    ''' <summary>
     ''' Queues the script to run for the client (CLIENTEXT holds his login). ObjType and ObjGUID
     ''' name the tariff, group or other object whose change starts it. The scripts monitor
     ''' (Script_BG) runs the queue.

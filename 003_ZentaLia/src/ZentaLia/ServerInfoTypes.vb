@@ -112,19 +112,6 @@ Friend Class FilterInfo
 End Class
 
 ''' <summary>
-''' Whether a PPP record was found on a router, and the router's GUID.
-''' </summary>
-Friend Class IDsAndTiks5
-    Friend State As Boolean
-    Friend TikName As Long
-
-    Friend Sub New(State_ As Boolean, TikName_ As Long)
-        State = State_
-        TikName = TikName_
-    End Sub
-End Class
-
-''' <summary>
 ''' A client file opened for editing from the client files window: the client, the file's record,
 ''' the local copy and its write time when it was opened (a later time means it was changed).
 ''' </summary>
