@@ -1519,7 +1519,7 @@ Partial Class Settings
     Friend DaysToMoney As Boolean
     Friend EnablePayCards As Boolean
     Friend EnablePayCreditCards As Boolean
-    Friend CardsConfig As CardsInfo
+    Friend CardsConfig As New CardsInfo
     Friend DenyList As List(Of DenyListInfo)
     Friend BadHosts As List(Of BadHostsInfo)
     Friend TIConnectionInfo As TIConnect

@@ -136,7 +136,7 @@ Partial Class ADD_Tarif
         Catch ex As Exception : ErrorToLog(ex, "", False, False) : End Try
     End Sub
 
-    Private Sub Button2_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub Button2_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles Button2.Click
         On Error Resume Next
         Dim tInf As Settings.TarifInfo = FindTarifIndex(MyGroup, False, Nothing)
         Dim tGUID As Long = 0
@@ -265,17 +265,17 @@ Partial Class ADD_Tarif
             Call ToolStripButton4_Click(Me, Nothing)
         End If
     End Sub
-    Private Sub FreeTraf_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs)
+    Private Sub FreeTraf_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles FreeTraf.KeyPress
         CheckMyInt(sender, e)
     End Sub
-    Private Sub FreeTraf_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub FreeTraf_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles FreeTraf.TextChanged
         CheckInt(sender, False, -32000, 0)
     End Sub
 
-    Private Sub BlockedSpeed_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs)
+    Private Sub BlockedSpeed_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles BlockedSpeed.KeyPress
         CheckMyInt(sender, e)
     End Sub
-    Private Sub BlockedSpeed_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub BlockedSpeed_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles BlockedSpeed.TextChanged
         CheckInt(sender, True, -32000, 32000)
     End Sub
 
@@ -285,10 +285,10 @@ Partial Class ADD_Tarif
         If CallerIDMode.SelectedIndex = -1 Then CallerIDMode.SelectedIndex = 0
     End Sub
 
-    Private Sub ToolStripMenuItem9_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub ToolStripMenuItem9_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles ToolStripMenuItem9.Click
         Call ToolStripButton4_Click(Me, Nothing)
     End Sub
-    Private Sub ToolStripButton4_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub ToolStripButton4_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles ToolStripButton4.Click
         Dim form As New IP3
         If form.ShowDialog = DialogResult.OK Then
             If form.IpText.Text.Trim.Length > 6 Then
@@ -300,7 +300,7 @@ Partial Class ADD_Tarif
             End If
         End If
     End Sub
-    Private Sub ToolStripButton5_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub ToolStripButton5_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles ToolStripButton5.Click
         If IPsList.SelectedIndices.Count = 0 Then Exit Sub
         Dim form As New IP3
         form.IpText.Text = MyIPRanges(IPsList.SelectedIndices(0)).StartIP : form.IpText2.Text = MyIPRanges(IPsList.SelectedIndices(0)).StopIP
@@ -309,10 +309,10 @@ Partial Class ADD_Tarif
             IPsList.VirtualListSize = MyIPRanges.Count : IPsList.Refresh()
         End If
     End Sub
-    Private Sub ToolStripMenuItem11_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub ToolStripMenuItem11_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles ToolStripMenuItem11.Click
         Call ToolStripButton5_Click(Me, Nothing)
     End Sub
-    Private Sub ToolStripButton6_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub ToolStripButton6_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles ToolStripButton6.Click
         On Error Resume Next
         If IPsList.SelectedIndices.Count = 0 Then Exit Sub
         If MsgBox(Strings(236), MsgBoxStyle.DefaultButton1 + MsgBoxStyle.OkCancel) = MsgBoxResult.Ok Then
@@ -325,17 +325,17 @@ Partial Class ADD_Tarif
             IPsList.VirtualListSize = MyIPRanges.Count : IPsList.EndUpdate() : IPsList.Refresh()
         End If
     End Sub
-    Private Sub ToolStripMenuItem10_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub ToolStripMenuItem10_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles ToolStripMenuItem10.Click
         Call ToolStripButton6_Click(Me, Nothing)
     End Sub
 
-    Private Sub IPsList_DoubleClick(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub IPsList_DoubleClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles IPsList.DoubleClick
         ToolStripButton5_Click(Me, Nothing)
     End Sub
-    Private Sub IPsList_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs)
+    Private Sub IPsList_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles IPsList.KeyDown
         If e.KeyCode = Keys.Enter Then ToolStripButton5_Click(Me, Nothing)
     End Sub
-    Private Sub IPsList_RetrieveVirtualItem(ByVal sender As Object, ByVal e As System.Windows.Forms.RetrieveVirtualItemEventArgs)
+    Private Sub IPsList_RetrieveVirtualItem(ByVal sender As Object, ByVal e As System.Windows.Forms.RetrieveVirtualItemEventArgs) Handles IPsList.RetrieveVirtualItem
         On Error Resume Next
         Dim itm As New ListViewItem(MyIPRanges(e.ItemIndex).StartIP)
         Dim sb As New ListViewItem.ListViewSubItem(itm, MyIPRanges(e.ItemIndex).StopIP)
@@ -344,7 +344,7 @@ Partial Class ADD_Tarif
         itm.ImageIndex = -1
         e.Item = itm
     End Sub
-    Private Sub IPsList_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub IPsList_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles IPsList.SelectedIndexChanged
         If IPsList.SelectedIndices.Count = 0 Then
             ToolStripMenuItem10.Enabled = False
             ToolStripMenuItem11.Enabled = False
@@ -357,7 +357,7 @@ Partial Class ADD_Tarif
             ToolStripButton6.Enabled = True
         End If
     End Sub
-    Private Sub IPContext_Opening(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs)
+    Private Sub IPContext_Opening(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles IPContext.Opening
 
     End Sub
 
@@ -391,6 +391,14 @@ Partial Class ADD_Tarif
         Timer2.Enabled = True
     End Sub
 
+    Private Sub ADD_Tarif_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
+        ' Timer2 (started on Load) and the two limit dialogs belong to this window but are not in
+        ' components, so they are stopped and disposed here.
+        Timer2.Enabled = False
+        DL.Dispose()
+        ML.Dispose()
+    End Sub
+
     Private Sub TurboGroup_Enter(ByVal sender As Object, ByVal e As System.EventArgs) Handles TurboGroup.Enter
 
     End Sub
@@ -402,7 +410,7 @@ Partial Class ADD_Tarif
         DefaultBallancePanel.Enabled = PayTime.SelectedIndex = 1
     End Sub
 
-    Private Sub SelectCashiers_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub SelectCashiers_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles SelectCashiers.Click
         On Error Resume Next
         Dim form As New MenuForm, FrmItmes As New List(Of ListViewItem)
         form.CustomPos = True : form.MenuList.BeginUpdate()
@@ -442,21 +450,21 @@ Partial Class ADD_Tarif
         Next
     End Sub
 
-    Private Sub TarifFeeDate_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs)
+    Private Sub TarifFeeDate_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles TarifFeeDate.KeyPress
         CheckMyInt(sender, e)
     End Sub
-    Private Sub TarifFeeDate_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub TarifFeeDate_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles TarifFeeDate.TextChanged
         CheckInt(sender, True, 31, 1)
     End Sub
-    Private Sub UseTelnet_CheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub UseTelnet_CheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles UseTelnet.CheckedChanged
         TelnetBox.Enabled = UseTelnet.Checked
     End Sub
 
-    Private Sub Label37_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub Label37_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles Label37.Click
         Dim st As String = Strings(237)
         MsgBox(st, MsgBoxStyle.Information)
     End Sub
-    Private Sub PersButton_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub PersButton_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles PersButton.Click
         Dim cText As String = TelnetConnectionsList.Text
         ' TelnetsForm is modal. The list is refilled afterwards and keeps the previously shown
         ' connection text.
@@ -472,7 +480,7 @@ Partial Class ADD_Tarif
         ' Tag 0 marks that no stored turbo is selected.
         TurbosBOX.Text = "" : TurbosBOX.Tag = 0 : TurboType.SelectedIndex = 0 : TurboLen.Text = "" : TurboCost.Text = "" : TurboPause.Text = "" : TurboOnOff.Checked = False : TurboProz.Text = "" : TurboProzTx.Text = ""
     End Sub
-    Private Sub TurbosBOX_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub TurbosBOX_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles TurbosBOX.SelectedIndexChanged
         ' A name not in MyParams.Turbos gives -1. Tag is then reset to 0 and the other turbo
         ' fields keep their values.
         Dim tInf As Integer = MyParams.Turbos.IndexOf(FindTurboFromName(TurbosBOX.Text))
@@ -496,7 +504,7 @@ Partial Class ADD_Tarif
         CreditsBOX.Text = "" : CreditsBOX.Tag = 0 : DelayedFeeAddDays.Text = "" : DelayedFeeAddMoney.Text = "" : DelayedFeeCost.Text = "" : DelayedFeeLen.Text = ""
         DelayedFeeOnOff.Checked = False : DelayedFeeOnlyNegative.Checked = False
     End Sub
-    Private Sub CreditsBOX_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub CreditsBOX_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles CreditsBOX.SelectedIndexChanged
         ' AutoPanel is hidden first and shown again only for a found entry that has CashFromDays
         ' set.
         Dim tInf As Integer = MyParams.DelayedPays.IndexOf(FindDelayedPayFromName(CreditsBOX.Text)) : AutoPanel.Visible = False

@@ -137,7 +137,7 @@ Partial Class AddUsr
     Private Sub PriorityBOX_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles PriorityBOX.SelectedIndexChanged
     End Sub
 
-    Private Sub ManyUsersLimsPanel_Paint(ByVal sender As System.Object, ByVal e As System.Windows.Forms.PaintEventArgs)
+    Private Sub ManyUsersLimsPanel_Paint(ByVal sender As System.Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles ManyUsersLimsPanel.Paint
 
     End Sub
 

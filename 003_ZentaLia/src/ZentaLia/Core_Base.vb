@@ -20,8 +20,8 @@ Partial Module Core
     Friend NullGroup As Settings.GroupInfo
     Friend OldTarifGuids As List(Of String())
     Friend PluginsList As List(Of Plugin)
-    Friend Good_Data_Color As Color
-    Friend Bad_Data_Color As Color
+    Friend Good_Data_Color As Color = Color.Black
+    Friend Bad_Data_Color As Color = Color.Red
     Friend GlobalCtrlDown As Boolean
     Friend GlobalEnterDown As Boolean
     Friend NowMB1Presssed_Long As Boolean

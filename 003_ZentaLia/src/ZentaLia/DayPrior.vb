@@ -53,7 +53,7 @@ Friend Class DayPrior
     Private Sub TxText_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles TxText.TextChanged
         CheckInt(sender, True, -32000, 1)
     End Sub
-    Private Sub PriorityText_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub PriorityText_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles PriorityText.TextChanged
         CheckInt(sender, True, -32000, 32000)
     End Sub
 

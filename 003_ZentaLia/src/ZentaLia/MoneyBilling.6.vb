@@ -313,7 +313,7 @@ Partial Public Class MoneyBilling
     Private Sub Button1_Click(sender As Object, e As EventArgs)
     End Sub
 
-    Private Sub Button1_MouseDown(sender As Object, e As MouseEventArgs)
+    Private Sub Button1_MouseDown(sender As Object, e As MouseEventArgs) Handles Button1.MouseDown
     End Sub
 
 

@@ -67,7 +67,7 @@ Friend Class MonthLims
         Call InputCore.CheckInt(sender, False, -32000, 1)
     End Sub
 
-    Private Sub MinPriority_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub MinPriority_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles MinPriority.TextChanged
 
         Call InputCore.CheckInt(sender, False, -32000, 32000)
 
