@@ -3,7 +3,7 @@
 ' window owned by the form, kept at the right end of its title bar left of the caption buttons, holds the
 ' buttons at the positions the caller gives them.
 
-Namespace TheCodeKing.ActiveButtons.Controls
+Namespace Global.TheCodeKing.ActiveButtons.Controls
 
     ''' <summary>
     ''' A title-bar button: an ordinary button.

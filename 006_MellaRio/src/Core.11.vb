@@ -181,6 +181,15 @@ restartDLG:
             Call ErrorToLog(ex, "", False, False)
         End Try
     End Sub
+    ''' <summary>
+    ''' Whether the logged-in cashier (MyCashier) holds the permission; False while no cashier
+    ''' is logged in.
+    ''' </summary>
+    Friend Function CheckPermission(Permission As CashierPermission) As Boolean
+        If IsNothing(MyCashier) Then Return False
+        Return MyCashier.CheckPermission(Permission)
+    End Function
+
     Friend Property MyCashier As Settings.CashierInfo
         Get
             Return _MyCashier

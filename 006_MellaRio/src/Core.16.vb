@@ -23,7 +23,7 @@ Partial Module Core
             If U.ActiveState.DetailViewEnabled Then If U.Autorize.IP_MAC.Count < 2 Then U.ActiveState.DetailViewEnabled = False
             ' Divisor for the traffic columns: Kbit_Size squared in MB mode, cubed in GB mode. For
             ' example, with Kbit_Size 1000 in MB mode, a counter of 2,500,000 shows as 2.5.
-            Dim TrafSizes = If(TrafficInMB, Kbit_Size * Kbit_Size, Kbit_Size * Kbit_Size * Kbit_Size)
+            Dim TrafSizes = If(MyParams.TrafficInMB, MyParams.Kbit_Size * MyParams.Kbit_Size, MyParams.Kbit_Size * MyParams.Kbit_Size * MyParams.Kbit_Size)
 
             For Each I In ColumnsName
                 Select Case I
@@ -79,7 +79,7 @@ Partial Module Core
                         Subitems.Add(U.Autorize.Login)
                     Case 8 'Password
                         ' The mask has one asterisk for each character of the password.
-                        Subitems.Add(If(HidePasswords, New String("*", U.Autorize.Pass.ToString.Length), U.Autorize.Pass))
+                        Subitems.Add(If(MyParams.HidePasswords, New String("*", U.Autorize.Pass.ToString.Length), U.Autorize.Pass))
                     Case 12 'MAC
                         If OnlyFirst = False Then
                             Dim TMP1 As New System.Text.StringBuilder
@@ -99,7 +99,7 @@ Partial Module Core
                         Dim sb1 As New System.Text.StringBuilder
                         Dim Size1 As Integer = 0
                         If OnlyFirst = False Then
-                            If ShowDayTraffic Then
+                            If MyParams.ShowDayTraffic Then
                                 ' One decimal, with halves rounded away from zero, so 2.25 shows
                                 ' as 2.3 rather than 2.2.
                                 sb1.Append(Math.Round(U.DayTrafLimits.CurDayTraffic / TrafSizes, 1, MidpointRounding.AwayFromZero))
@@ -107,37 +107,37 @@ Partial Module Core
                                 ' In a single-line If, every colon-separated statement after Then
                                 ' belongs to the condition. The counter, the " / " separator and
                                 ' the outbound value are therefore added together or not at all.
-                                If ShowOutTraffic Then Size1 += 1 : sb1.Append(" / ") : sb1.Append(Math.Round(U.DayTrafLimits.CurDayTrafficOut / TrafSizes, 1, MidpointRounding.AwayFromZero))
+                                If MyParams.ShowOutTraffic Then Size1 += 1 : sb1.Append(" / ") : sb1.Append(Math.Round(U.DayTrafLimits.CurDayTrafficOut / TrafSizes, 1, MidpointRounding.AwayFromZero))
                                 sb1.Append("   ")
                             End If
-                            If ShowMonthTraffic Then
+                            If MyParams.ShowMonthTraffic Then
                                 Size1 += 1
                                 sb1.Append(Math.Round(U.MonthTrafLimits.CurMonthTraffic / TrafSizes, 1, MidpointRounding.AwayFromZero))
-                                If ShowOutTraffic Then Size1 += 1 : sb1.Append(" / ") : sb1.Append(Math.Round(U.MonthTrafLimits.CurMonthTrafficOut / TrafSizes, 1, MidpointRounding.AwayFromZero))
+                                If MyParams.ShowOutTraffic Then Size1 += 1 : sb1.Append(" / ") : sb1.Append(Math.Round(U.MonthTrafLimits.CurMonthTrafficOut / TrafSizes, 1, MidpointRounding.AwayFromZero))
                                 sb1.Append("   ")
                             End If
-                            If ShowAllTraffic Then
+                            If MyParams.ShowAllTraffic Then
                                 Size1 += 1
                                 sb1.Append(Math.Round(U.Billing.Traffic / TrafSizes, 1, MidpointRounding.AwayFromZero))
-                                If ShowOutTraffic Then Size1 += 1 : sb1.Append(" / ") : sb1.Append(Math.Round(U.Billing.TrafficOut / TrafSizes, 1, MidpointRounding.AwayFromZero))
+                                If MyParams.ShowOutTraffic Then Size1 += 1 : sb1.Append(" / ") : sb1.Append(Math.Round(U.Billing.TrafficOut / TrafSizes, 1, MidpointRounding.AwayFromZero))
                             End If
                         Else
-                            If ShowDayTraffic Then
+                            If MyParams.ShowDayTraffic Then
                                 sb1.Append(Math.Round(U.Autorize.IP_MAC(0).CurDayTraffic / TrafSizes, 1, MidpointRounding.AwayFromZero))
                                 Size1 += 1
-                                If ShowOutTraffic Then Size1 += 1 : sb1.Append(" / ") : sb1.Append(Math.Round(U.Autorize.IP_MAC(0).CurDayTrafficOut / TrafSizes, 1, MidpointRounding.AwayFromZero))
+                                If MyParams.ShowOutTraffic Then Size1 += 1 : sb1.Append(" / ") : sb1.Append(Math.Round(U.Autorize.IP_MAC(0).CurDayTrafficOut / TrafSizes, 1, MidpointRounding.AwayFromZero))
                                 sb1.Append("   ")
                             End If
-                            If ShowMonthTraffic Then
+                            If MyParams.ShowMonthTraffic Then
                                 Size1 += 1
                                 sb1.Append(Math.Round(U.Autorize.IP_MAC(0).CurMonthTraffic / TrafSizes, 1, MidpointRounding.AwayFromZero))
-                                If ShowOutTraffic Then Size1 += 1 : sb1.Append(" / ") : sb1.Append(Math.Round(U.Autorize.IP_MAC(0).CurMonthTrafficOut / TrafSizes, 1, MidpointRounding.AwayFromZero))
+                                If MyParams.ShowOutTraffic Then Size1 += 1 : sb1.Append(" / ") : sb1.Append(Math.Round(U.Autorize.IP_MAC(0).CurMonthTrafficOut / TrafSizes, 1, MidpointRounding.AwayFromZero))
                                 sb1.Append("   ")
                             End If
-                            If ShowAllTraffic Then
+                            If MyParams.ShowAllTraffic Then
                                 Size1 += 1
                                 sb1.Append(Math.Round(U.Autorize.IP_MAC(0).Traffic / TrafSizes, 1, MidpointRounding.AwayFromZero))
-                                If ShowOutTraffic Then Size1 += 1 : sb1.Append(" / ") : sb1.Append(Math.Round(U.Autorize.IP_MAC(0).TrafficOut / TrafSizes, 1, MidpointRounding.AwayFromZero))
+                                If MyParams.ShowOutTraffic Then Size1 += 1 : sb1.Append(" / ") : sb1.Append(Math.Round(U.Autorize.IP_MAC(0).TrafficOut / TrafSizes, 1, MidpointRounding.AwayFromZero))
                             End If
                         End If
                         ' _TrafItemsCount is a module-level field, and every traffic column
@@ -169,12 +169,12 @@ Partial Module Core
                         If U.ActiveState.Connected Then
                             If OnlyFirst = False Then
                                 Dim CurSpeedIN As Long = 0, CurSpeedOut As Long = 0
-                                If SpeedInKB Then
+                                If MyParams.SpeedInKB Then
                                     CurSpeedIN = U.ActiveState.CurRx 'УБРАЛИ ДЕЛЕНИЕ НА 8
                                     CurSpeedOut = U.ActiveState.CurTx
                                 Else
-                                    CurSpeedIN = Math.Round(U.ActiveState.CurRx / Kbit_Size, 1)
-                                    CurSpeedOut = Math.Round(U.ActiveState.CurTx / Kbit_Size, 1)
+                                    CurSpeedIN = Math.Round(U.ActiveState.CurRx / MyParams.Kbit_Size, 1)
+                                    CurSpeedOut = Math.Round(U.ActiveState.CurTx / MyParams.Kbit_Size, 1)
                                 End If
                                 ' When both directions are below 1, the column shows a dash
                                 ' instead of "0 / 0".
@@ -185,12 +185,12 @@ Partial Module Core
                                 End If
                             Else
                                 Dim CurSpeedIN As Long = 0, CurSpeedOut As Long = 0
-                                If SpeedInKB Then
+                                If MyParams.SpeedInKB Then
                                     CurSpeedIN = U.Autorize.IP_MAC(0).CurRx
                                     CurSpeedOut = U.Autorize.IP_MAC(0).CurTx
                                 Else
-                                    CurSpeedIN = Math.Round(U.Autorize.IP_MAC(0).CurRx / Kbit_Size, 1)
-                                    CurSpeedOut = Math.Round(U.Autorize.IP_MAC(0).CurTx / Kbit_Size, 1)
+                                    CurSpeedIN = Math.Round(U.Autorize.IP_MAC(0).CurRx / MyParams.Kbit_Size, 1)
+                                    CurSpeedOut = Math.Round(U.Autorize.IP_MAC(0).CurTx / MyParams.Kbit_Size, 1)
                                 End If
                                 If CurSpeedIN >= 1 Or CurSpeedOut >= 1 Then
                                     Subitems.Add(ProcessMoneyString(CurSpeedIN, True) & " / " & ProcessMoneyString(CurSpeedOut, True))
@@ -219,7 +219,7 @@ Partial Module Core
                             DLimit = "-"
                         Else
                             If U.Billing.SetRx > 0 And U.Billing.PrevSetRx < 4290000 Then
-                                If SpeedInKB Then DLimit = U.Billing.SetRx Else DLimit = Math.Round(U.Billing.SetRx / Kbit_Size, 1)
+                                If MyParams.SpeedInKB Then DLimit = U.Billing.SetRx Else DLimit = Math.Round(U.Billing.SetRx / MyParams.Kbit_Size, 1)
                                 ' The view formats DLimit by converting it back to Decimal. Export
                                 ' keeps the plain number.
                                 If Not Export Then DLimit = ProcessMoneyString(CDec(DLimit), True)
@@ -229,9 +229,9 @@ Partial Module Core
                             DLimit &= " / "
                             If U.Billing.SetTx > 0 And U.Billing.PrevSetTx < 4290000 Then
                                 If Not Export Then
-                                    If SpeedInKB Then DLimit &= ProcessMoneyString(U.Billing.SetTx, True) Else DLimit &= ProcessMoneyString(Math.Round(U.Billing.SetTx / Kbit_Size, 1), True)
+                                    If MyParams.SpeedInKB Then DLimit &= ProcessMoneyString(U.Billing.SetTx, True) Else DLimit &= ProcessMoneyString(Math.Round(U.Billing.SetTx / MyParams.Kbit_Size, 1), True)
                                 Else
-                                    If SpeedInKB Then DLimit &= U.Billing.SetTx Else DLimit &= Math.Round(U.Billing.SetTx / Kbit_Size, 1)
+                                    If MyParams.SpeedInKB Then DLimit &= U.Billing.SetTx Else DLimit &= Math.Round(U.Billing.SetTx / MyParams.Kbit_Size, 1)
                                 End If
                             Else
                                 ' A side without a limit is shown as "-" after the " / "
@@ -282,7 +282,7 @@ Partial Module Core
                                 If U.Billing.PersonalCreditAlgoritm = 1 Then
                                     Subitems.Add("-" & S1 & " %")
                                 ElseIf U.Billing.PersonalCreditAlgoritm = 2 Then
-                                    Subitems.Add("-" & S1 & " " & CurrencyName)
+                                    Subitems.Add("-" & S1 & " " & MyParams.CurrencyName)
                                 End If
                             Else
                                 Subitems.Add(ProcessMoneyString(-Math.Round(U.Billing.MyCredit, 2, MidpointRounding.AwayFromZero)))
@@ -300,7 +300,7 @@ Partial Module Core
                         Subitems.Add(U.PersonalInfo.Contract)
                     Case 22 'Address
                         If ShowPersonalInfo Then
-                            If ShortAddress And Not Export Then
+                            If MyParams.ShortAddress And Not Export Then
                                 Subitems.Add(U.PersonalInfo.ShortAddress)
                             Else
                                 Subitems.Add(U.PersonalInfo.Address)
@@ -323,9 +323,9 @@ Partial Module Core
                             Subitems.Add("-")
                         Else
                             Dim sb1 As New System.Text.StringBuilder
-                            For i2 = 0 To ConnectParams.Count - 1
-                                If U.Billing.LinkedToTik3(ConnectParams.Item(i2)) Then
-                                    sb1.Append(ConnectParams.Item(i2).ConnectionName & "; ")
+                            For i2 = 0 To MyParams.ConnectParams.Count - 1
+                                If U.Billing.LinkedToTik3(MyParams.ConnectParams.Item(i2)) Then
+                                    sb1.Append(MyParams.ConnectParams.Item(i2).ConnectionName & "; ")
                                 End If
                             Next
                             Subitems.Add(sb1.ToString.TrimEnd.TrimEnd(CChar(";")))
@@ -398,9 +398,9 @@ Partial Module Core
                         ElseIf U.Billing.PersonalFeeAlgoritm = 1 Then '% 
                             Subitems.Add("-" & S1 & " %")
                         ElseIf U.Billing.PersonalFeeAlgoritm = 2 Then '1 - amount of money
-                            Subitems.Add(S1 & " " & CurrencyName)
+                            Subitems.Add(S1 & " " & MyParams.CurrencyName)
                         ElseIf U.Billing.PersonalFeeAlgoritm = 3 Then '1 - amount of money
-                            Subitems.Add("-" & S1 & " " & CurrencyName)
+                            Subitems.Add("-" & S1 & " " & MyParams.CurrencyName)
                         End If
                     Case 36 'M.Fee date
                         Subitems.Add(If(U.Billing.FeeTime = Nothing, "-", CStr(U.Billing.FeeTime)))
@@ -496,9 +496,9 @@ Partial Module Core
                                 sb1 = ""
                                 For ix = 0 To U.Autorize.IP_MAC.Count - 1
                                     Dim D1a = Now
-                                    ' A PPP_Uptime of -1 keeps an empty slot, so the uptimes line
+                                    ' An unset PPP_Uptime (Date.MinValue) keeps an empty slot, so the uptimes line
                                     ' up with the connection entries.
-                                    If U.Autorize.IP_MAC(ix).PPP_Uptime > -1 Then
+                                    If U.Autorize.IP_MAC(ix).PPP_Uptime <> Date.MinValue Then
                                         sb1 &= UptimeToString(U.Autorize.IP_MAC(ix).PPP_Uptime) & "; "
                                     Else
                                         sb1 &= "; "
@@ -585,9 +585,9 @@ Partial Module Core
                         ' the tariff or group is not in the list.
                         Subitems.Add(U.NumID)
                     Case 56 'Tarifa i index
-                        Subitems.Add(Tarifs.IndexOf(U.Billing.Tarif))
+                        Subitems.Add(MyParams.Tarifs.IndexOf(U.Billing.Tarif))
                     Case 57 'Group i index
-                        Subitems.Add(Groups.IndexOf(U.Billing.Group))
+                        Subitems.Add(MyParams.Groups.IndexOf(U.Billing.Group))
                     Case 58 'last feewrotoff2
                         Subitems.Add(If(U.Billing.LastFeeWriteOff2 = Nothing, "-", CStr(U.Billing.LastFeeWriteOff2)))
                     Case 59 'telegram
@@ -608,9 +608,9 @@ Partial Module Core
                             ' leaves 1200 s, shown as "00:20:00".
                             Dim DT2 As Long = (U.Billing.WebAuthStarted - U.ActiveState.LastActiveTime2).TotalSeconds
                             If DT2 > 0 Then
-                                DT2 = ((WebAuthorityTimeout * 60) - (Now - U.Billing.WebAuthStarted).TotalSeconds)
+                                DT2 = ((MyParams.WebAuthorityTimeout * 60) - (Now - U.Billing.WebAuthStarted).TotalSeconds)
                             Else
-                                DT2 = DT2 - (WebAuthorityTimeout * 60)
+                                DT2 = DT2 - (MyParams.WebAuthorityTimeout * 60)
                             End If
                             If DT2 > 0 Then
                                 Dim D As Date = Nothing
@@ -628,16 +628,16 @@ Partial Module Core
                     Case 65 'TrafCur БОНУСНЫЙ
                         Dim sb1 As New System.Text.StringBuilder
                         Dim Size1 As Integer = 0
-                        If ShowDayBonusTraffic Then
+                        If MyParams.ShowDayBonusTraffic Then
                             sb1.Append(Math.Round(CDbl(U.DayTrafLimits.BonusDayTrafRx / TrafSizes), 1, MidpointRounding.AwayFromZero))
                             Size1 += 1
-                            If ShowOutBonusTraffic Then Size1 += 1 : sb1.Append(" / ") : sb1.Append(Math.Round(CDbl(U.DayTrafLimits.BonusDayTrafTx / TrafSizes), 1, MidpointRounding.AwayFromZero))
+                            If MyParams.ShowOutBonusTraffic Then Size1 += 1 : sb1.Append(" / ") : sb1.Append(Math.Round(CDbl(U.DayTrafLimits.BonusDayTrafTx / TrafSizes), 1, MidpointRounding.AwayFromZero))
                             sb1.Append("   ")
                         End If
-                        If ShowMonthBonusTraffic Then
+                        If MyParams.ShowMonthBonusTraffic Then
                             Size1 += 1
                             sb1.Append(Math.Round(CDbl(U.MonthTrafLimits.BonusMonthTrafRx / TrafSizes), 1, MidpointRounding.AwayFromZero))
-                            If ShowOutBonusTraffic Then Size1 += 1 : sb1.Append(" / ") : sb1.Append(Math.Round(CDbl(U.MonthTrafLimits.BonusMonthTrafRx / TrafSizes), 1, MidpointRounding.AwayFromZero))
+                            If MyParams.ShowOutBonusTraffic Then Size1 += 1 : sb1.Append(" / ") : sb1.Append(Math.Round(CDbl(U.MonthTrafLimits.BonusMonthTrafRx / TrafSizes), 1, MidpointRounding.AwayFromZero))
                             sb1.Append("   ")
                         End If
                         _TrafItemsCount = Size1
@@ -699,9 +699,9 @@ Partial Module Core
                             ' The money account's recommendation replaces the subscriber's own
                             ' only when FullPayRecomendationOnMoneyAccAdmin is off,
                             ' FullPayRecomendationOnMoneyAcc is on and an account is linked.
-                            If Not FullPayRecomendationOnMoneyAccAdmin Then
+                            If Not MyParams.FullPayRecomendationOnMoneyAccAdmin Then
                                 Dim MONAcc = U.Billing.MoneyAccountObj
-                                If Not IsNothing(MONAcc) And FullPayRecomendationOnMoneyAcc Then
+                                If Not IsNothing(MONAcc) And MyParams.FullPayRecomendationOnMoneyAcc Then
                                     RP1 = ProcessMoneyString(MONAcc.RecomendedPay)
                                 End If
                             End If
@@ -1002,10 +1002,10 @@ Partial Module Core
                                             Dim Subitem = V.SpeedField
                                             If Not IsNothing(Subitem) Then
                                                 If Subitem.CurRx > 0 Or Subitem.CurTx > 0 Then
-                                                    If SpeedInKB Then
+                                                    If MyParams.SpeedInKB Then
                                                         Subitems.Add(Subitem.CurRx & " / " & Subitem.CurTx)
                                                     Else
-                                                        Subitems.Add(Math.Round(Subitem.CurRx / Kbit_Size, 1) & " / " & Math.Round(Subitem.CurTx / Kbit_Size, 1))
+                                                        Subitems.Add(Math.Round(Subitem.CurRx / MyParams.Kbit_Size, 1) & " / " & Math.Round(Subitem.CurTx / MyParams.Kbit_Size, 1))
                                                     End If
                                                 Else
                                                     Subitems.Add("")

@@ -292,7 +292,7 @@ Partial Module Core
                                         Dim ltype = l.LinkedToType
 
                                         Select Case ltype
-                                            Case Settings.StockItemInfo.LinketToTypeInfo.ToUser
+                                            Case Settings.StockItemInfo.LinketToTypeInfo.User
                                                 Dim usr As User = FindIndexCore.FindUSRindexFromShortGUID(l.LinkedTo, -1, False, False)
                                                 If Not IsNothing(usr) Then
                                                     Dim UsrField = ""

@@ -188,17 +188,17 @@ Partial Module Core
                 Dim mmm As ColumnInfo = MyColumnsTmp(i)
                 toSort(i) = New SortArr
                 toSort(i).id = i
-                ' Columns with ColumnID below 999 sort by DisplayIndex2. The others get 999 + i,
+                ' Columns with ColumnID below 999 sort by DisplayIndex. The others get 999 + i,
                 ' which keeps their order among themselves and places them after columns with
                 ' lower display indexes. For example, a column at i = 2 with ColumnID 1000 gets
                 ' 1001.
                 If mmm.ColumnID < 999 Then
-                    toSort(i).val_int = mmm.DisplayIndex2
+                    toSort(i).val_int = mmm.DisplayIndex
                 Else
                     toSort(i).val_int = 999 + i
                 End If
             Next
-            ' Array.Sort is not stable, so columns with equal DisplayIndex2 values may come out in
+            ' Array.Sort is not stable, so columns with equal DisplayIndex values may come out in
             ' either order.
             Array.Sort(toSort, Function(x As SortArr, y As SortArr) CompareDecimal(CDbl(x.val_int), CDbl(y.val_int)))
             For i As Integer = 0 To MyColumnsTmp.Count - 1

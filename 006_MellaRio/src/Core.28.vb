@@ -224,8 +224,8 @@ Partial Module Core
                                                 Dim L() As String = data(3).Split("*")
                                                 For i2 As Integer = .Autorize.IP_MAC.Count - 1 To 0 Step -1
                                                     If IsNumeric(L(i2)) Then
-                                                        Dim delta = CLng(L(i2) - .Autorize.IP_MAC(.Autorize.IP_MAC.Count - 1 - i2).PPP_Uptime)
-                                                        .Autorize.IP_MAC(.Autorize.IP_MAC.Count - 1 - i2).PPP_Uptime = L(i2)
+                                                        Dim delta = (DateFromBinary(L(i2)) - .Autorize.IP_MAC(.Autorize.IP_MAC.Count - 1 - i2).PPP_Uptime).Ticks
+                                                        .Autorize.IP_MAC(.Autorize.IP_MAC.Count - 1 - i2).PPP_Uptime = DateFromBinary(L(i2))
                                                     End If
                                                 Next
                                             End If
@@ -734,8 +734,8 @@ Skip3:
                                             For i2 As Integer = .Autorize.IP_MAC.Count - 1 To 0 Step -1
                                                 If u1.Length > i2 Then
                                                     If IsNumeric(u1(i2)) Then
-                                                        Dim delta = CLng(u1(i2) - .Autorize.IP_MAC(.Autorize.IP_MAC.Count - 1 - i2).PPP_Uptime)
-                                                        .Autorize.IP_MAC(.Autorize.IP_MAC.Count - 1 - i2).PPP_Uptime = u1(i2)
+                                                        Dim delta = (DateFromBinary(u1(i2)) - .Autorize.IP_MAC(.Autorize.IP_MAC.Count - 1 - i2).PPP_Uptime).Ticks
+                                                        .Autorize.IP_MAC(.Autorize.IP_MAC.Count - 1 - i2).PPP_Uptime = DateFromBinary(u1(i2))
                                                     End If
                                                 End If
                                             Next

@@ -89,10 +89,10 @@ Partial Module Core
     End Property
 
 
-    Friend Sub WriteToLog(Msg As String)
+    Friend Sub WriteToLog(Msg As String, Optional Important As Boolean = False)
         Try
             If IsNothing(MyParams) Then Exit Sub
-            If Not MyParams.WriteLogs Then Exit Sub
+            If Not MyParams.WriteLogs And Not Important Then Exit Sub
             ' The log is capped at 99999 entries. Anything beyond that is dropped silently.
             If MyParams.LogStack.Count >= 99999 Then Exit Sub
             MyParams.LogStack.Add(Date.Now & " || " & Msg)
@@ -159,7 +159,7 @@ Partial Module Core
         End Try
     End Sub
 
-    Friend Sub ErrorToLog(ex As Exception, Optional OtherText As String = "", Optional NoWebLog As Boolean = False, Optional ShowDebugWindow As Boolean = False)
+    Friend Sub ErrorToLog(ex As Exception, Optional OtherText As String = "", Optional NoWebLog As Boolean = False, Optional ShowDebugWindow As Boolean = False, Optional EnableSTCErrorHandler As Boolean = False)
         Try
             Dim ErrCode As String = ""
             Try

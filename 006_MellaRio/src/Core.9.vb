@@ -68,14 +68,15 @@ Partial Module Core
         Return Nothing
     End Function
 
-    Friend Sub AddToSQLStack(ByVal SQLtext As String, Optional ByVal InfinityStack As Boolean = False)
+    Friend Sub AddToSQLStack(ByVal SQLtext As String, Optional ByVal InfinityStack As Boolean = False, Optional ByVal LogToBusiness As String = "-1", Optional ByVal LogPaymentType As Settings.PaymentTypeID = Settings.PaymentTypeID.BusinessRU, Optional ByVal ReceiptObj As ReceiptObjectInfo = Nothing, Optional ByVal Priority As Boolean = False)
         Try
             ' When memory use and the queue length are both over their limits, the statement is
             ' dropped without any error.
             If MemUsage > 1200 And MyParams.SQL_Delayed_Requests.Count > 999999 Then Exit Sub
             ' Every queued statement ends with ";".
             If Not SQLtext.TrimEnd.EndsWith(";") Then SQLtext += ";"
-            MyParams.SQL_Delayed_Requests.Add(New Settings.SQL_Delayed_RequestsInfo(SQLtext, True, InfinityStack))
+            Dim R As New Settings.SQL_Delayed_RequestsInfo(SQLtext, True, InfinityStack, LogToBusiness, LogPaymentType, ReceiptObj, Priority)
+            If Priority Then MyParams.SQL_Delayed_Requests.Insert(0, R) Else MyParams.SQL_Delayed_Requests.Add(R)
         Catch ex As Exception
             ErrorToLog(ex)
         End Try

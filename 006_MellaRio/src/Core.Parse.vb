@@ -112,7 +112,7 @@ Partial Module Core
                                 RU0 = New User
                                 RU0.Autorize.ShortGUID = Usr_GUID
                                 ' UsersArray stays locked across the deleted-user check, the
-                                ' append and CalculateUsers. RecentlyDeletedList is taken while
+                                ' append and CalcUsersInGroupsAndTarifs. RecentlyDeletedList is taken while
                                 ' UsersArray is held, so any other code taking both locks must
                                 ' take them in the same order.
                                 SyncLock UsersArray
@@ -154,12 +154,12 @@ Partial Module Core
                                     End If
 
                                     ' Reaching USERS_TOTAL ends the initial load. With USERS_TOTAL
-                                    ' at 0 this is true after the first append. CalculateUsers
+                                    ' at 0 this is true after the first append. CalcUsersInGroupsAndTarifs
                                     ' runs here only while the list has at most 10000 users.
                                     If UsersArray.Count >= USERS_TOTAL Then
                                         FirstUserState = False
                                         If UsersArray.Count <= 10000 Then
-                                            CalculateUsers()
+                                            CalcUsersInGroupsAndTarifs()
                                         End If
                                     End If
                                 End SyncLock
@@ -289,8 +289,8 @@ Partial Module Core
 
                                                 For FNC = ADUser.Autorize.IP_MAC.Count - 1 To 0 Step -1
                                                     If IsNumeric(SubVals2(FNC)) Then
-                                                        Dim UDIF As Long = SubVals2(FNC) - ADUser.Autorize.IP_MAC(ADUser.Autorize.IP_MAC.Count - 1 - FNC).PPP_Uptime
-                                                        ADUser.Autorize.IP_MAC(ADUser.Autorize.IP_MAC.Count - 1 - FNC).PPP_Uptime = SubVals2(FNC)
+                                                        Dim UDIF As Long = (DateFromBinary(SubVals2(FNC)) - ADUser.Autorize.IP_MAC(ADUser.Autorize.IP_MAC.Count - 1 - FNC).PPP_Uptime).Ticks
+                                                        ADUser.Autorize.IP_MAC(ADUser.Autorize.IP_MAC.Count - 1 - FNC).PPP_Uptime = DateFromBinary(SubVals2(FNC))
                                                     End If
 
                                                 Next
@@ -790,8 +790,8 @@ Ex0:
                                         Dim Vals2() = Vals(74).Split("*"c)
                                         For FNC = ADUser.Autorize.IP_MAC.Count - 1 To 0 Step -1
                                             If IsNumeric(Vals2(FNC)) Then
-                                                Dim uDIF As Long = Vals2(FNC) - ADUser.Autorize.IP_MAC(ADUser.Autorize.IP_MAC.Count - 1 - FNC).PPP_Uptime
-                                                ADUser.Autorize.IP_MAC(ADUser.Autorize.IP_MAC.Count - 1 - FNC).PPP_Uptime = Vals2(FNC)
+                                                Dim uDIF As Long = (DateFromBinary(Vals2(FNC)) - ADUser.Autorize.IP_MAC(ADUser.Autorize.IP_MAC.Count - 1 - FNC).PPP_Uptime).Ticks
+                                                ADUser.Autorize.IP_MAC(ADUser.Autorize.IP_MAC.Count - 1 - FNC).PPP_Uptime = DateFromBinary(Vals2(FNC))
                                             End If
                                         Next
                                     End If

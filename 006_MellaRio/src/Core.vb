@@ -93,8 +93,8 @@ Partial Module Core
 #End Region
     Friend IconsAndExtensions As List(Of IconsAndExtensionsInfo)
 
-    Friend RecentlyLock As Object
-    Friend RecentlyEdited As List(Of RecentlyEditedInfo)
+    Friend RecentlyLock As New Object
+    Friend RecentlyEdited As New List(Of RecentlyEditedInfo)
 
     Friend IGNORE_VERSION_CHECK As Boolean
     Friend CUSTOM_TIMER As Date
@@ -550,6 +550,7 @@ Partial Module Core
     ''' LVM_FIRST + 43 = 4139.
     ''' </summary>
     Friend Const LVM_SETITEMSTATE As Integer = LVM_FIRST + 43
+    Friend Const LVIS_SELECTED As Integer = &H2
 #End Region
 
 
@@ -627,7 +628,7 @@ Partial Module Core
     Friend UsrsGUID As List(Of Long)
     Friend CREATE_DB_Q() As String
     Friend NeedRefillList As Boolean
-    Friend RecentlyDeletedList As List(Of RecentlyDeleted)
+    Friend RecentlyDeletedList As New List(Of RecentlyDeleted)
     Private _MyCashier As Settings.CashierInfo
 
     Friend GlobalArchiveIndex As Integer

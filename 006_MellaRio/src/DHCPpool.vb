@@ -18,7 +18,19 @@ Class DHCPpool
             PoolNameUP = value.ToUpper
         End Set
     End Property
-    Public Sub New(ByVal PoolName_ As String, ByVal Ranges_ As List(Of IPRange), ByVal GUID_ As Long, ByVal IsWhitePool_ As Boolean, ByVal Comment_ As String)
+    ''' <summary>
+    ''' The pool's name (PoolName) under the name the configuration code shared with the server
+    ''' (SaveLoadCore2, SaveLoadCore3) uses.
+    ''' </summary>
+    Public Property Name As String
+        Get
+            Return PoolName
+        End Get
+        Set(value As String)
+            PoolName = value
+        End Set
+    End Property
+    Public Sub New(ByVal PoolName_ As String, ByVal Ranges_ As List(Of IPRange), ByVal GUID_ As Long, ByVal IsWhitePool_ As Boolean, Optional ByVal Comment_ As String = "")
         PoolName = PoolName_
         Ranges = Ranges_
         IsWhitePool = IsWhitePool_

@@ -4315,4 +4315,52 @@ IN2:
 
 #End Region
 
+#Region "Find from GUID (the lists the server sends)"
+
+    Public Function FindTriggerIndexFromGUID2(GUID As Long) As Settings.TriggerInfo
+        Try
+            For i As Integer = MyParams.Triggers.Count - 1 To 0 Step -1
+                If Not IsNothing(MyParams.Triggers(i)) AndAlso MyParams.Triggers(i).GUID = GUID Then Return MyParams.Triggers(i)
+            Next
+        Catch ex As Exception
+            ErrorToLog(ex)
+        End Try
+        Return Nothing
+    End Function
+
+    Public Function FindTelnetIndexFromGUID2(GUID As Long) As Settings.TelnetConnectionInfo
+        Try
+            For i As Integer = MyParams.MyTelnetConnections.Count - 1 To 0 Step -1
+                If Not IsNothing(MyParams.MyTelnetConnections(i)) AndAlso MyParams.MyTelnetConnections(i).GUID = GUID Then Return MyParams.MyTelnetConnections(i)
+            Next
+        Catch ex As Exception
+            ErrorToLog(ex)
+        End Try
+        Return Nothing
+    End Function
+
+    Public Function FindLanIndexFromGUID2(GUID As Long) As Settings.LanListInfo
+        Try
+            For i As Integer = MyParams.LansList.Count - 1 To 0 Step -1
+                If Not IsNothing(MyParams.LansList(i)) AndAlso MyParams.LansList(i).GUID = GUID Then Return MyParams.LansList(i)
+            Next
+        Catch ex As Exception
+            ErrorToLog(ex)
+        End Try
+        Return Nothing
+    End Function
+
+    Public Function FindPayBonusFromGUID2(GUID As Long) As Settings.BonusInfo
+        Try
+            For i As Integer = MyParams.PayBonuses.Count - 1 To 0 Step -1
+                If Not IsNothing(MyParams.PayBonuses(i)) AndAlso MyParams.PayBonuses(i).GUID = GUID Then Return MyParams.PayBonuses(i)
+            Next
+        Catch ex As Exception
+            ErrorToLog(ex)
+        End Try
+        Return Nothing
+    End Function
+
+#End Region
+
 End Module

@@ -33,6 +33,11 @@ Partial Class SMSConfig
     Friend WithEvents Label20 As Label
     Friend WithEvents Label39 As Label
 
+    Friend CurLanguage As UserWEBlanguageInfo = UserWEBlanguageInfo.Unknown
+
+    Friend LocalSMSInformerTextCash(), LocalSMSInformerTextCash2(), LocalSMSInformerAddCashText(), LocalSMSInformerAddCashText2(), LocalChangeTelText(), LocalDelayedFeeSMSText(), LocalDelayedFeeSMSText2(), LocalDelayedFeeEndSMSText(), LocalDelayedFeeEndSMSText2(), LocalSignature(), LocalSignature2(), LocalRestorePassSMSText(), LocalRestorePassSMSText2(), LocalStartClientSMSText(), LocalStartClientSMSText2(), LocalStopClientSMSText(), LocalStopClientSMSText2() As String
+    Friend LocalSMSInformerTextCash3(), LocalSMSInformerAddCashText3(), LocalDelayedFeeSMSText3(), LocalDelayedFeeEndSMSText3(), LocalRestorePassEmailText3(), LocalStartClientSMSText3(), LocalStopClientSMSText3(), LocalSMSInformerTextCash3_2(), LocalSMSInformerAddCashText3_2(), LocalDelayedFeeSMSText3_2(), LocalDelayedFeeEndSMSText3_2(), LocalStartClientSMSText3_2(), LocalStopClientSMSText3_2() As Integer
+
     ''' <summary>
     ''' Copies every per-language text and template-ID table from MyParams.SMSInformer into the
     ''' Local fields this form edits. LoadLanguage and SaveLanguage work only on these Local fields,

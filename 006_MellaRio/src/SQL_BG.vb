@@ -259,7 +259,7 @@ Friend Class SQL_BG_FLOW
             If Not SQLobj.ConnectionError And SQLobj.isConnected Then
                 ' Only the first statement is read. An empty SQL_A throws here, and the exception
                 ' is logged.
-                ReadedData2 = SQLobj.ReadSQLFlow2(SQL_A(0))
+                ReadedData2 = SQLobj.ReadSQLFlow2(SQL_A(0))?.ToArray
                 If NeedToCloseConnection Then SQLobj.ConnectionClose()
                 If SQLobj.MemoryWarning Then Core.GetYesOrNo(Core.Strings(902), "", MsgBoxStyle.Exclamation, 3, False, DialogResult.OK)
             End If

@@ -1,5 +1,6 @@
 Imports MellaRio.User
 
+Namespace ZentaLia
 Partial Class SaveLoadCore2
 
     ''' <summary>
@@ -552,3 +553,4 @@ Partial Class SaveLoadCore2
 
 
 End Class
+End Namespace

@@ -3,6 +3,7 @@ Imports MellaRio.Templates
 Imports MellaRio.User
 Imports Newtonsoft.Json
 
+Namespace ZentaLia
 Partial Class SaveLoadCore2
     ''' <summary>
     ''' Must be set before GetMikrotikFromString2 runs. Below 103, the record's NetFlow stat mode
@@ -364,3 +365,4 @@ Partial Class SaveLoadCore2
 
 
 End Class
+End Namespace

@@ -9,7 +9,8 @@ Imports System.Threading
 ''' and its parameters joined by Chr(1) and ended by Chr(0). The hello and the server's ACCEPT go
 ''' as plain text; ACCEPT carries the key, the hello the IV, and from then on every message is
 ''' encrypted with Crypto and sent as base64. After ACCEPT the client sends LOGON with the login
-''' and password; the server answers GOOD_LOGIN (then its lists) or BAD_LOGIN. Replies that carry
+''' and password; the server answers GOOD_LOGIN (then its lists) or BAD_LOGIN. Once a console's
+''' logon is accepted the server reads its messages as frames (see WriteMessage). Replies that carry
 ''' the GUID of a command ("WAITER", "WAITER_BAD", ...) go to Waiters; every other verb is handed
 ''' to the Service_VERB method of HandlersType. This class holds no UI.
 ''' </summary>
@@ -173,7 +174,7 @@ Partial Friend Class ServiceConnector
             Try
                 If IsNothing(Tclient) OrElse Not Tclient.Connected Then Exit Do
                 Dim Worked As Boolean = False
-                If HandShake Then Worked = ProcessStack()
+                If GoodLogin Then Worked = ProcessStack()
                 If ReadAndDispatch() Then Worked = True
                 ' An idle link sends PING every 30 seconds so the server keeps it.
                 If GoodLogin And (Now - LastSendTime).TotalSeconds > 30 Then WriteMessage("PING")
@@ -215,7 +216,10 @@ Partial Friend Class ServiceConnector
     End Function
 
     Private Sub WriteRaw(Text As String)
-        Dim B = Enc.GetBytes(Text)
+        WriteBytes(Enc.GetBytes(Text))
+    End Sub
+
+    Private Sub WriteBytes(B As Byte())
         Dim NS = Tclient.GetStream()
         NS.Write(B, 0, B.Length)
         NS.Flush()
@@ -223,12 +227,22 @@ Partial Friend Class ServiceConnector
     End Sub
 
     ''' <summary>
-    ''' Encrypts one command and writes it as base64 ended by Chr(0).
+    ''' Encrypts one command. Until the logon is accepted it goes as base64 ended by Chr(0). After
+    ''' GOOD_LOGIN the server reads a console (any connection but the API library's) frame by
+    ''' frame: the length of the encrypted bytes as a 4-byte Int32, then those bytes.
     ''' </summary>
     Private Sub WriteMessage(Cmd As String)
         Cmd = Cmd.TrimEnd(CH0)
         If Cmd.Length = 0 Then Return
-        WriteRaw(Convert.ToBase64String(Crp.EncryptBinary4(Cmd)) & CH0)
+        Dim B = Crp.EncryptBinary4(Cmd)
+        If GoodLogin AndAlso ConnectionType <> "API_Engine" Then
+            Dim Frame(B.Length + 3) As Byte
+            BitConverter.GetBytes(B.Length).CopyTo(Frame, 0)
+            B.CopyTo(Frame, 4)
+            WriteBytes(Frame)
+        Else
+            WriteRaw(Convert.ToBase64String(B) & CH0)
+        End If
     End Sub
 
     ''' <summary>

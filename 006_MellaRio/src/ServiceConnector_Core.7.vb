@@ -348,4 +348,21 @@ Partial Module ServiceConnector_Core
         End Try
     End Sub
 
+    ''' <summary>
+    ''' Fills Arr in place from a text joined with "/|\" and never resizes it. Extra fields are
+    ''' ignored and non-numeric fields keep the old value: "5/|\x/|\7" into {0,0} gives {5,0}.
+    ''' </summary>
+    Friend Sub FillIntegerArr(ByRef Arr() As Integer, Str As String)
+        Try
+            Dim strArr() As String = Split(Str, "/|\")
+            For i As Integer = 0 To strArr.Length - 1
+                If i < Arr.Length Then
+                    If IsNumeric(strArr(i)) Then Arr(i) = CInt(strArr(i))
+                End If
+            Next
+        Catch ex As Exception
+            ErrorToLog(ex)
+        End Try
+    End Sub
+
 End Module

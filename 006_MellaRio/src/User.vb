@@ -852,7 +852,7 @@ Friend Class User
                     If LoadICO Then
                         ' The icon is looked up by file extension only; failures are logged and
                         ' leave the blank bitmap.
-                        Dim BigICO As Icon = GetIconFromShell(IO.Path.GetExtension(_FileName))
+                        Dim BigICO As Icon = GetIconFromShell(IO.Path.GetExtension(_FileName), True)
                         If Not IsNothing(BigICO) Then
                             Ico = BigICO.ToBitmap()
                         End If

@@ -396,6 +396,10 @@ Partial Class Settings
             SweetTV
             Zajzev
             Wink
+            TVIPmedia
+            Tvime
+            Moovi
+            Microimpuls
         End Enum
         ''' <summary>
         ''' Implicit values run 0 to 6; the field default Everymonth is 4.

@@ -7,7 +7,7 @@ Friend Class ColumnInfo
     Friend DisplayIndex As Integer
     Friend Width As Integer = 60
     Friend ShownFromBILL As Boolean = False
-    Friend ColumnID As Byte
+    Friend ColumnID As Long
     Friend HiddenColumn As Boolean = False
     Friend Property ShowColumn As Boolean
         Get
@@ -31,7 +31,7 @@ Friend Class ColumnInfo
     End Function
 
     Private _ShowColumn As Boolean
-    Public Sub New(ColumnName_ As String, DisplayIndex_ As Integer, Width_ As Integer, Text_ As String, ShowColumn_ As Boolean, ColumnID_ As Byte, Optional HiddenColumn_ As Boolean = False)
+    Public Sub New(ColumnName_ As String, DisplayIndex_ As Integer, Width_ As Integer, Text_ As String, ShowColumn_ As Boolean, ColumnID_ As Long, Optional HiddenColumn_ As Boolean = False)
         MyBase.New()
         ColumnName = ColumnName_
         DisplayIndex = DisplayIndex_

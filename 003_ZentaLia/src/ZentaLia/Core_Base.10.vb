@@ -65,18 +65,6 @@ Partial Module Core
     End Function
 
     ''' <summary>
-    ''' True when SMS may be sent at that time: from SendStartHour up to SendStopHour of the SMS
-    ''' settings (a range past midnight is allowed).
-    ''' </summary>
-    Friend Function IsSMStime(T As Date) As Boolean
-        Dim StartH As Integer = MyParams.SMSInformer.SendStartHour
-        Dim StopH As Integer = MyParams.SMSInformer.SendStopHour
-        If StartH = StopH Then Return True
-        If StartH < StopH Then Return T.Hour >= StartH And T.Hour < StopH
-        Return T.Hour >= StartH Or T.Hour < StopH
-    End Function
-
-    ''' <summary>
     ''' How often Part occurs in Text from StartIndex on; Positions, when given, gets each place.
     ''' </summary>
     Friend Function GetNumOf(Text As String, Part As String, StartIndex As Integer, Positions As List(Of Integer)) As Integer
@@ -160,15 +148,6 @@ Partial Module Core
     End Function
 
     ''' <summary>
-    ''' Now when SMS may be sent now, else the next SendStartHour of the SMS settings.
-    ''' </summary>
-    Friend Function GetNextSMStime() As Date
-        If IsSMStime(Now) Then Return Now
-        Dim StartToday As Date = Today.AddHours(MyParams.SMSInformer.SendStartHour)
-        Return If(StartToday > Now, StartToday, StartToday.AddDays(1))
-    End Function
-
-    ''' <summary>
     ''' Marks a client's tariff and group for the next export to the web cabinet (their
     ''' parameters and client counts changed).
     ''' </summary>
@@ -193,59 +172,10 @@ Partial Module Core
 
 
     ''' <summary>
-    ''' The addresses an entry names: "a.b.c.d", a subnet "a.b.c.d/nn" (its prefix length goes to
-    ''' Cidr) or a range "a.b.c.d-e.f.g.h". A subnet or range gives every address in it, unless
-    ''' NoExpand asks for the written address alone.
-    ''' </summary>
-    Friend Function GetIpList(IP As String, Optional ByRef Cidr As String = "", Optional NoExpand As Boolean = False) As List(Of String)
-        Dim Result As New List(Of String)
-        Try
-            If String.IsNullOrEmpty(IP) Then Return Result
-            IP = IP.Trim
-            Dim First As UInteger, Last As UInteger
-            If IP.Contains("/") Then
-                Dim P = IP.Split("/"c)
-                Cidr = P(1).Trim
-                If NoExpand Then
-                    Result.Add(P(0).Trim)
-                    Return Result
-                End If
-                Dim Bits As Integer = CInt(Cidr)
-                Dim Mask As UInteger = If(Bits <= 0, 0UI, UInteger.MaxValue << (32 - Math.Min(Bits, 32)))
-                First = IPToUInt(P(0).Trim) And Mask
-                Last = First Or Not Mask
-            ElseIf IP.Contains("-") Then
-                Dim P = IP.Split("-"c)
-                If NoExpand Then
-                    Result.Add(P(0).Trim)
-                    Return Result
-                End If
-                First = IPToUInt(P(0).Trim)
-                Last = IPToUInt(P(1).Trim)
-            Else
-                Result.Add(IP)
-                Return Result
-            End If
-            For A As ULong = First To Last
-                Dim B = BitConverter.GetBytes(CUInt(A))
-                Result.Add(B(3) & "." & B(2) & "." & B(1) & "." & B(0))
-            Next
-        Catch ex As Exception
-            ErrorToLog(ex, IP, True, False, False)
-        End Try
-        Return Result
-    End Function
-
-    ''' <summary>
     ''' The addresses of GetIpList as ConvertIPtoINT2 numbers.
     ''' </summary>
     Friend Function GetIpList3(IP As String) As List(Of Long)
         Return GetIpList(IP).ConvertAll(Function(A) ConvertIPtoINT2(A))
-    End Function
-
-    Private Function IPToUInt(IP As String) As UInteger
-        Dim B = IPAddress.Parse(IP).GetAddressBytes
-        Return (CUInt(B(0)) << 24) Or (CUInt(B(1)) << 16) Or (CUInt(B(2)) << 8) Or B(3)
     End Function
 
 End Module

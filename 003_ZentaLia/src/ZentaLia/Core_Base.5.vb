@@ -109,13 +109,6 @@ Partial Module Core
 
 #Region "Input checks of the windows"
     ''' <summary>
-    ''' KeyPress check of a field for a whole number: digits and control keys only.
-    ''' </summary>
-    Friend Sub CheckMyInt(sender As Object, e As KeyPressEventArgs)
-        If Not Char.IsDigit(e.KeyChar) And Not Char.IsControl(e.KeyChar) Then e.Handled = True
-    End Sub
-
-    ''' <summary>
     ''' KeyPress check of a field for a number with decimals and sign: the typed separator
     ''' becomes this culture's one.
     ''' </summary>

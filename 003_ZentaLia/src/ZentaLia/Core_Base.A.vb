@@ -141,24 +141,6 @@ Partial Module Core
         Return Line.Trim
     End Function
 
-    ''' <summary>
-    ''' The culture name of a language as the settings name it ("Русский", "Українська",
-    ''' "English", …); with "" the current setting MyParams.Language. Russian is the default.
-    ''' </summary>
-    Friend Function GetCurrLanguage(Optional Language As String = "") As String
-        If Language.Length = 0 AndAlso Not IsNothing(MyParams) Then Language = MyParams.Language
-        If String.IsNullOrEmpty(Language) Then Return "ru-RU"
-        Language = Language.Split({" ("}, StringSplitOptions.None)(0).Trim
-        Select Case Language
-            Case "Русский", "RUS" : Return "ru-RU"
-            Case "Українська" : Return "uk-UA"
-            Case "English" : Return "en-US"
-        End Select
-        For Each C As Globalization.CultureInfo In Globalization.CultureInfo.GetCultures(Globalization.CultureTypes.SpecificCultures)
-            If String.Equals(C.NativeName.Split(" "c)(0), Language, StringComparison.OrdinalIgnoreCase) Or String.Equals(C.EnglishName.Split(" "c)(0), Language, StringComparison.OrdinalIgnoreCase) Then Return C.Name
-        Next
-        Return "ru-RU"
-    End Function
 #End Region
 
 #Region "Database: custom fields"

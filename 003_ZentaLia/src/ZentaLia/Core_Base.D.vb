@@ -443,32 +443,6 @@ Wait:
     End Class
 #End Region
 
-    ''' <summary>
-    ''' Rebuilds each tariff's and each group's list of its clients from UsersArray.
-    ''' </summary>
-    Friend Sub CalcUsersInGroupsAndTarifs()
-        Try
-            Dim UsersCopy As New List(Of User)
-            SyncLock UsersArray
-                UsersCopy.AddRange(UsersArray)
-            End SyncLock
-            For Each T As Settings.TarifInfo In MyParams.Tarifs
-                If IsNothing(T.UsersFromTarif) Then T.UsersFromTarif = New List(Of User) Else T.UsersFromTarif.Clear()
-                For Each U As User In UsersCopy
-                    If Not IsNothing(U) AndAlso U.Billing.Tarif.GUID = T.GUID Then T.UsersFromTarif.Add(U)
-                Next
-            Next
-            For Each G As Settings.GroupInfo In MyParams.Groups
-                If IsNothing(G.UsersFromGroup) Then G.UsersFromGroup = New List(Of User) Else G.UsersFromGroup.Clear()
-                For Each U As User In UsersCopy
-                    If Not IsNothing(U) AndAlso U.Billing.Group.GUID = G.GUID Then G.UsersFromGroup.Add(U)
-                Next
-            Next
-        Catch ex As Exception
-            ErrorToLog(ex)
-        End Try
-    End Sub
-
 #Region "Installation language"
     ''' <summary>
     ''' The language chosen at installation (culture name, e.g. ru-RU).

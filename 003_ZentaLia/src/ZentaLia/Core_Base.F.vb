@@ -241,24 +241,6 @@ Partial Module Core
     End Sub
 
     ''' <summary>
-    ''' Widens a combo box's drop-down list to its widest item.
-    ''' </summary>
-    Friend Sub SetDropDownWidth(Box As Object)
-        Try
-            Dim CB As ComboBox = CType(Box, ComboBox)
-            Dim W As Integer = CB.Width
-            Using G As Graphics = CB.CreateGraphics
-                For Each Item As Object In CB.Items
-                    W = Math.Max(W, CInt(G.MeasureString(CB.GetItemText(Item), CB.Font).Width) + SystemInformation.VerticalScrollBarWidth)
-                Next
-            End Using
-            CB.DropDownWidth = W
-        Catch ex As Exception
-            ErrorToLog(ex, "", False, False)
-        End Try
-    End Sub
-
-    ''' <summary>
     ''' KeyPress check of a field against a set of allowed characters: others are dropped, control
     ''' keys pass.
     ''' </summary>
@@ -271,24 +253,6 @@ Partial Module Core
     ''' </summary>
     Friend Sub CheckMyTel(sender As Object, e As KeyPressEventArgs)
         If Not Char.IsDigit(e.KeyChar) And Not Char.IsControl(e.KeyChar) And e.KeyChar <> "+"c Then e.Handled = True
-    End Sub
-
-    ''' <summary>
-    ''' KeyPress check of a name field: the quote characters, which the stored records and SQL
-    ''' texts cannot hold, are dropped.
-    ''' </summary>
-    Friend Sub CheckName(sender As Object, e As KeyPressEventArgs)
-        If e.KeyChar = "'"c Or e.KeyChar = """"c Then e.Handled = True
-    End Sub
-
-    ''' <summary>
-    ''' Colours a telephone field: good for an optional "+" followed by 5 to 15 digits.
-    ''' </summary>
-    Friend Sub CheckTel(Box As TextBox, Optional Colorize As Boolean = True)
-        Dim T As String = Box.Text.Trim
-        If T.StartsWith("+") Then T = T.Substring(1)
-        Dim Good As Boolean = T.Length >= 5 AndAlso T.Length <= 15 AndAlso T.All(Function(C) Char.IsDigit(C))
-        If Colorize Then Box.ForeColor = If(Good, Good_Data_Color, Bad_Data_Color)
     End Sub
 
     ''' <summary>
@@ -338,28 +302,6 @@ Partial Module Core
         Dim T As String = Box.Text.Trim
         Box.ForeColor = If(T.Length = 0 OrElse FindPoolIndexFromName(T) > -1, Bad_Data_Color, Good_Data_Color)
     End Sub
-
-    ''' <summary>
-    ''' The kind of SMS card whose name this is ("smspilot.ru" is SMScard.smspilot_ru), or its number
-    ''' as text; an unknown name throws.
-    ''' </summary>
-    Friend Function GetSMSCardEnumFromName(Name As String) As SMScard
-        If IsNumeric(Name) Then Return CType(CInt(Name), SMScard)
-        Return CType([Enum].Parse(GetType(SMScard), Name.Trim.Replace(".", "_").Replace("-", "_"), True), SMScard)
-    End Function
-
-    ''' <summary>
-    ''' Positions of Chr in Text from StartIndex on.
-    ''' </summary>
-    Friend Function GetCharPoss(Text As String, Chr As Char, StartIndex As Integer, Positions As List(Of Integer)) As List(Of Integer)
-        If IsNothing(Positions) Then Positions = New List(Of Integer)
-        Dim P As Integer = Text.IndexOf(Chr, StartIndex)
-        While P > -1
-            Positions.Add(P)
-            P = Text.IndexOf(Chr, P + 1)
-        End While
-        Return Positions
-    End Function
 
     ''' <summary>
     ''' Fills the combo box with the names of the clients whose name holds its typed text (all when

@@ -98,15 +98,6 @@ Partial Module Core
 
 #Region "Console"
     ''' <summary>
-    ''' The limit of a time card, a number of days, as text: the whole days, and the hours and
-    ''' minutes of a part day ("30", "0 12:00").
-    ''' </summary>
-    Friend Function SpanDate(Days As Single) As String
-        Dim S As TimeSpan = TimeSpan.FromDays(Days)
-        Return CStr(S.Days) & If(S.Hours <> 0 Or S.Minutes <> 0, " " & S.ToString("hh\:mm"), "")
-    End Function
-
-    ''' <summary>
     ''' Gives the client list's balance column (at ColumnIndex) its caption with the currency, as
     ''' the payments list does: the column's text and ", " and the currency name.
     ''' </summary>

@@ -28,31 +28,6 @@ Partial Class SaveLoadCore
 	Friend OldDenyToTiks As New List(Of String)
 	Friend Global_Conf As String = ""
 
-    Public Sub SaveCFG(Optional ForceUpd As Boolean = False, Optional ExitAfterSave As Boolean = False, Optional RestartAfterSave As Boolean = False, Optional StopServiceAfterExit As Boolean = False, Optional ExtFile As String = "")
-        Try
-            ' An external file target skips the no-save setting and the exit flag, so export still
-            ' works when normal saving is off.
-            If ExtFile.Length > 0 Then
-                Global_Conf = ExtFile
-            Else
-                If ExitAfterSave = True Then
-                    ExitInitialized = True
-                End If
-                ' With saving disabled, an exit request ends the process at once with code 9;
-                ' nothing is written.
-                If ExitAfterSave = True And GLOBAL_NO_SAVE Then Environment.Exit(9)
-                If GLOBAL_NO_SAVE Then Exit Sub
-            End If
-
-            ' Set before saving, so it records the attempt even if the save throws.
-            LastSaveCFGTime = Now
-
-            WaitSaveCFG(ForceUpd, ExitAfterSave, RestartAfterSave, StopServiceAfterExit, ExtFile)
-
-        Catch ex As Exception
-			ErrorToLog(ex, "", False, False, False)
-		End Try
-    End Sub
 
 	Public Sub ReadTranslation(FRM As Object)
 

@@ -1,0 +1,196 @@
+Imports System.Net
+
+' Input checks and helpers of the windows and lists that the remote console (006_MellaRio)
+' shares with the server's console: 006 links this file into its Core module.
+Partial Module Core
+
+    ''' <summary>
+    ''' KeyPress check of a field for a whole number: digits and control keys only.
+    ''' </summary>
+    Friend Sub CheckMyInt(sender As Object, e As KeyPressEventArgs)
+        If Not Char.IsDigit(e.KeyChar) And Not Char.IsControl(e.KeyChar) Then e.Handled = True
+    End Sub
+
+    ''' <summary>
+    ''' KeyPress check of a name field: the quote characters, which the stored records and SQL
+    ''' texts cannot hold, are dropped.
+    ''' </summary>
+    Friend Sub CheckName(sender As Object, e As KeyPressEventArgs)
+        If e.KeyChar = "'"c Or e.KeyChar = """"c Then e.Handled = True
+    End Sub
+
+    ''' <summary>
+    ''' Colours a telephone field: good for an optional "+" followed by 5 to 15 digits.
+    ''' </summary>
+    Friend Sub CheckTel(Box As TextBox, Optional Colorize As Boolean = True)
+        Dim T As String = Box.Text.Trim
+        If T.StartsWith("+") Then T = T.Substring(1)
+        Dim Good As Boolean = T.Length >= 5 AndAlso T.Length <= 15 AndAlso T.All(Function(C) Char.IsDigit(C))
+        If Colorize Then Box.ForeColor = If(Good, Good_Data_Color, Bad_Data_Color)
+    End Sub
+
+    ''' <summary>
+    ''' Widens a combo box's drop-down list to its widest item.
+    ''' </summary>
+    Friend Sub SetDropDownWidth(Box As Object)
+        Try
+            Dim CB As ComboBox = CType(Box, ComboBox)
+            Dim W As Integer = CB.Width
+            Using G As Graphics = CB.CreateGraphics
+                For Each Item As Object In CB.Items
+                    W = Math.Max(W, CInt(G.MeasureString(CB.GetItemText(Item), CB.Font).Width) + SystemInformation.VerticalScrollBarWidth)
+                Next
+            End Using
+            CB.DropDownWidth = W
+        Catch ex As Exception
+            ErrorToLog(ex, "", False, False)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' The limit of a time card, a number of days, as text: the whole days, and the hours and
+    ''' minutes of a part day ("30", "0 12:00").
+    ''' </summary>
+    Friend Function SpanDate(Days As Single) As String
+        Dim S As TimeSpan = TimeSpan.FromDays(Days)
+        Return CStr(S.Days) & If(S.Hours <> 0 Or S.Minutes <> 0, " " & S.ToString("hh\:mm"), "")
+    End Function
+
+    ''' <summary>
+    ''' Rebuilds each tariff's and each group's list of its clients from UsersArray.
+    ''' </summary>
+    Friend Sub CalcUsersInGroupsAndTarifs()
+        Try
+            Dim UsersCopy As New List(Of User)
+            SyncLock UsersArray
+                UsersCopy.AddRange(UsersArray)
+            End SyncLock
+            For Each T As Settings.TarifInfo In MyParams.Tarifs
+                If IsNothing(T.UsersFromTarif) Then T.UsersFromTarif = New List(Of User) Else T.UsersFromTarif.Clear()
+                For Each U As User In UsersCopy
+                    If Not IsNothing(U) AndAlso U.Billing.Tarif.GUID = T.GUID Then T.UsersFromTarif.Add(U)
+                Next
+            Next
+            For Each G As Settings.GroupInfo In MyParams.Groups
+                If IsNothing(G.UsersFromGroup) Then G.UsersFromGroup = New List(Of User) Else G.UsersFromGroup.Clear()
+                For Each U As User In UsersCopy
+                    If Not IsNothing(U) AndAlso U.Billing.Group.GUID = G.GUID Then G.UsersFromGroup.Add(U)
+                Next
+            Next
+        Catch ex As Exception
+            ErrorToLog(ex)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' The kind of SMS card whose name this is ("smspilot.ru" is SMScard.smspilot_ru), or its number
+    ''' as text; an unknown name throws.
+    ''' </summary>
+    Friend Function GetSMSCardEnumFromName(Name As String) As SMScard
+        If IsNumeric(Name) Then Return CType(CInt(Name), SMScard)
+        Return CType([Enum].Parse(GetType(SMScard), Name.Trim.Replace(".", "_").Replace("-", "_"), True), SMScard)
+    End Function
+
+    ''' <summary>
+    ''' Positions of Chr in Text from StartIndex on.
+    ''' </summary>
+    Friend Function GetCharPoss(Text As String, Chr As Char, StartIndex As Integer, Positions As List(Of Integer)) As List(Of Integer)
+        If IsNothing(Positions) Then Positions = New List(Of Integer)
+        Dim P As Integer = Text.IndexOf(Chr, StartIndex)
+        While P > -1
+            Positions.Add(P)
+            P = Text.IndexOf(Chr, P + 1)
+        End While
+        Return Positions
+    End Function
+
+    ''' <summary>
+    ''' The culture name of a language as the settings name it ("Русский", "Українська",
+    ''' "English", …); with "" the current setting MyParams.Language. Russian is the default.
+    ''' </summary>
+    Friend Function GetCurrLanguage(Optional Language As String = "") As String
+        If Language.Length = 0 AndAlso Not IsNothing(MyParams) Then Language = MyParams.Language
+        If String.IsNullOrEmpty(Language) Then Return "ru-RU"
+        Language = Language.Split({" ("}, StringSplitOptions.None)(0).Trim
+        Select Case Language
+            Case "Русский", "RUS" : Return "ru-RU"
+            Case "Українська" : Return "uk-UA"
+            Case "English" : Return "en-US"
+        End Select
+        For Each C As Globalization.CultureInfo In Globalization.CultureInfo.GetCultures(Globalization.CultureTypes.SpecificCultures)
+            If String.Equals(C.NativeName.Split(" "c)(0), Language, StringComparison.OrdinalIgnoreCase) Or String.Equals(C.EnglishName.Split(" "c)(0), Language, StringComparison.OrdinalIgnoreCase) Then Return C.Name
+        Next
+        Return "ru-RU"
+    End Function
+
+    ''' <summary>
+    ''' The addresses an entry names: "a.b.c.d", a subnet "a.b.c.d/nn" (its prefix length goes to
+    ''' Cidr) or a range "a.b.c.d-e.f.g.h". A subnet or range gives every address in it, unless
+    ''' NoExpand asks for the written address alone.
+    ''' </summary>
+    Friend Function GetIpList(IP As String, Optional ByRef Cidr As String = "", Optional NoExpand As Boolean = False) As List(Of String)
+        Dim Result As New List(Of String)
+        Try
+            If String.IsNullOrEmpty(IP) Then Return Result
+            IP = IP.Trim
+            Dim First As UInteger, Last As UInteger
+            If IP.Contains("/") Then
+                Dim P = IP.Split("/"c)
+                Cidr = P(1).Trim
+                If NoExpand Then
+                    Result.Add(P(0).Trim)
+                    Return Result
+                End If
+                Dim Bits As Integer = CInt(Cidr)
+                Dim Mask As UInteger = If(Bits <= 0, 0UI, UInteger.MaxValue << (32 - Math.Min(Bits, 32)))
+                First = IPToUInt(P(0).Trim) And Mask
+                Last = First Or Not Mask
+            ElseIf IP.Contains("-") Then
+                Dim P = IP.Split("-"c)
+                If NoExpand Then
+                    Result.Add(P(0).Trim)
+                    Return Result
+                End If
+                First = IPToUInt(P(0).Trim)
+                Last = IPToUInt(P(1).Trim)
+            Else
+                Result.Add(IP)
+                Return Result
+            End If
+            For A As ULong = First To Last
+                Dim B = BitConverter.GetBytes(CUInt(A))
+                Result.Add(B(3) & "." & B(2) & "." & B(1) & "." & B(0))
+            Next
+        Catch ex As Exception
+            ErrorToLog(ex, IP, True, False, False)
+        End Try
+        Return Result
+    End Function
+
+    Private Function IPToUInt(IP As String) As UInteger
+        Dim B = IPAddress.Parse(IP).GetAddressBytes
+        Return (CUInt(B(0)) << 24) Or (CUInt(B(1)) << 16) Or (CUInt(B(2)) << 8) Or B(3)
+    End Function
+
+    ''' <summary>
+    ''' True when SMS may be sent at that time: from SendStartHour up to SendStopHour of the SMS
+    ''' settings (a range past midnight is allowed).
+    ''' </summary>
+    Friend Function IsSMStime(T As Date) As Boolean
+        Dim StartH As Integer = MyParams.SMSInformer.SendStartHour
+        Dim StopH As Integer = MyParams.SMSInformer.SendStopHour
+        If StartH = StopH Then Return True
+        If StartH < StopH Then Return T.Hour >= StartH And T.Hour < StopH
+        Return T.Hour >= StartH Or T.Hour < StopH
+    End Function
+
+    ''' <summary>
+    ''' Now when SMS may be sent now, else the next SendStartHour of the SMS settings.
+    ''' </summary>
+    Friend Function GetNextSMStime() As Date
+        If IsSMStime(Now) Then Return Now
+        Dim StartToday As Date = Today.AddHours(MyParams.SMSInformer.SendStartHour)
+        Return If(StartToday > Now, StartToday, StartToday.AddDays(1))
+    End Function
+
+End Module
