@@ -223,15 +223,13 @@ Partial Friend Class AddUsr
     Friend CreatingMany As Boolean
 
     ''' <summary>
-    ''' This auto-property has no initializer, so it is Nothing until a caller assigns a list.
-    ''' Readers must check for Nothing before enumerating it.
+    ''' The constructor gives it an empty list; the edit mode puts the clients edited in it.
     ''' </summary>
     Friend Property SelectedUsers() As List(Of User)
 
     Private ChangedSpeed As Boolean
     ''' <summary>
-    ''' None of these lists is created here. Each is Nothing until assigned, and Add on an
-    ''' unassigned one throws NullReferenceException. They are independent lists, and nothing here
+    ''' The constructor creates these lists. They are independent lists, and nothing here
     ''' keeps their lengths equal. Code that reads them, or the lists below, by one shared index
     ''' must add and remove entries in all of them together.
     ''' </summary>
@@ -270,9 +268,9 @@ Partial Friend Class AddUsr
     Friend ChangedFields As List(Of Long)
     Friend ChangedFields2 As List(Of ChangedFieldInfo)
     ''' <summary>
-    ''' This Private auto-property defaults to False, and no code outside AddUsr can set it.
+    ''' This auto-property defaults to False.
     ''' </summary>
-    Private Property PersSpeedEnabed() As Boolean
+    Friend Property PersSpeedEnabed() As Boolean
     Friend NoCkeckCorrection As Boolean
 
     Private ManualIPChanged As Boolean
@@ -362,7 +360,6 @@ Partial Friend Class AddUsr
     ''' called only from AddUsr.
     ''' </summary>
     Private Declare Sub keybd_event Lib "user32.dll" (ByVal bVk As Byte, ByVal bScan As Byte, ByVal dwFlags As UInt32, ByVal dwExtraInfo As Int32)
-    Private Property DDU() As User
     Friend Loadedtickets As Boolean
     Dim MyGRPfrm As GRPForm
     Dim LocalSMSstat As SMSstat

@@ -48,6 +48,12 @@ Partial Module Core
             ArgsString.Append(Args(i) & ChrW(1))
         Next
     End Sub
+    ''' <summary>
+    ''' The same for arguments given one by one.
+    ''' </summary>
+    Friend Sub AddArgsToString(ByRef ArgsString As StringBuilder, FirstArg As String, ByVal ParamArray OtherArgs() As String)
+        AddArgsToString(ArgsString, {FirstArg}.Concat(OtherArgs).ToArray)
+    End Sub
     Friend Function ReplaceResourceStrings(S As String)
         Try
             ' This runs once, before any substitution, so a "#13##10#" inside an inserted resource
@@ -110,9 +116,9 @@ Partial Module Core
     Public Sub CheckArchivePos()
         Try
             Dim a = FindIndexCore.FindArchiveIndex()
-            ' An index equal to Count means no archive tariff was found. Otherwise that tariff is
-            ' moved to the end of the list.
-            If (a <> MyParams.Tarifs.Count) Then
+            ' An index of -1 means no archive tariff was found. Otherwise that tariff is moved to
+            ' the end of the list.
+            If (a > -1) Then
                 Dim tmp As Settings.TarifInfo = MyParams.Tarifs(a).Clone
                 MyParams.Tarifs.RemoveAt(a)
                 MyParams.Tarifs.Add(tmp)

@@ -87,7 +87,7 @@ Partial Module Core
     ''' Shows Msg with the buttons of Style and returns True for OK or Yes. With Counter above 0
     ''' the box closes by itself after Counter seconds with DefAction; -1 waits for the user.
     ''' </summary>
-    Friend Function GetYesOrNo(Msg As String, Optional Caption As String = "", Optional Style As MsgBoxStyle = MsgBoxStyle.YesNo, Optional Counter As Integer = -1, Optional ShowInTaskbar As Boolean = False, Optional DefAction As DialogResult = DialogResult.OK) As Boolean
+    Friend Function GetYesOrNo(Optional Msg As String = "", Optional Caption As String = "", Optional Style As MsgBoxStyle = MsgBoxStyle.YesNo, Optional Counter As Integer = -1, Optional ShowInTaskbar As Boolean = False, Optional DefAction As DialogResult = DialogResult.OK) As Boolean
         Using F As New Form With {.Text = If(Caption.Length > 0, Caption, Application.ProductName), .FormBorderStyle = FormBorderStyle.FixedDialog,
                                   .StartPosition = FormStartPosition.CenterScreen, .MinimizeBox = False, .MaximizeBox = False,
                                   .ShowInTaskbar = ShowInTaskbar, .AutoSize = True, .AutoSizeMode = AutoSizeMode.GrowAndShrink}

@@ -1,4 +1,5 @@
 Imports System.Xml
+Imports SQL = MellaRio.ZentaLia.SQL
 
 ' The console's helpers of the client states it receives (UsrParamsParse), of the time-billing
 ' schedules of its tariff and client windows, and of the input boxes of the client window.
@@ -163,6 +164,240 @@ Partial Module Core
     ''' </summary>
     Friend Sub CleanName(Box As Control)
         Box.Text = Box.Text.Replace("'", "").Replace("""", "")
+    End Sub
+
+    ''' <summary>
+    ''' Stops a list box from changing its choice when the mouse wheel turns over it. VisibleHeight
+    ''' is the height of the part of the window the list lies in, as the callers pass it; the
+    ''' wheel event is marked handled whatever it is.
+    ''' </summary>
+    Friend Sub StopComboScroll(VisibleHeight As Integer, e As MouseEventArgs)
+        Dim HE As HandledMouseEventArgs = TryCast(e, HandledMouseEventArgs)
+        If Not IsNothing(HE) Then HE.Handled = True
+    End Sub
+
+    ''' <summary>
+    ''' False when the cashier has hidden the element of this name (MyCashier.HideObjects holds
+    ''' the hashes of the hidden elements' names, as ToolPanel does of its menu items).
+    ''' </summary>
+    Friend Function CheckHide(ObjectName As String) As Boolean
+        Return MyCashier.HideObjects.IndexOf(GetInt64HashCode(ObjectName)) < 0
+    End Function
+
+    ''' <summary>
+    ''' Colours a tariff name box: bad when empty or when another tariff has that name; the
+    ''' tariff the window edits (ADD_Tarif.ParentTarifGUID) may keep its own.
+    ''' </summary>
+    Friend Sub CheckTarif(Box As Object)
+        Dim T As String = Box.Text.Trim
+        Dim Found As Settings.TarifInfo = If(T.Length = 0, Nothing, FindTarifIndex(T, False, Nothing))
+        Dim Frm As ADD_Tarif = TryCast(Box.FindForm, ADD_Tarif)
+        If Not IsNothing(Found) AndAlso Not IsNothing(Frm) AndAlso Found.GUID = Frm.ParentTarifGUID Then Found = Nothing
+        Box.ForeColor = If(T.Length = 0 OrElse Not IsNothing(Found), Bad_Data_Color, Good_Data_Color)
+    End Sub
+
+    ''' <summary>
+    ''' Asks the user to go on, with OK and Cancel; True for OK. Question is the caller's number of
+    ''' the question (1: replace the file a field holds); the message table has no text for it.
+    ''' </summary>
+    Friend Function GetOkOrCancel(Question As Integer) As Boolean
+        Return GetYesOrNo("", "", MsgBoxStyle.OkCancel)
+    End Function
+
+    ''' <summary>
+    ''' A map field's value, "name (latitude;longitude)" as the map page answers it, as
+    ''' {"latitude;longitude", "name"}; a value without brackets is all coordinates.
+    ''' </summary>
+    Friend Function GetCoordsFromField(Value As String) As String()
+        Dim Open As Integer = Value.LastIndexOf("("c)
+        Dim Close As Integer = Value.LastIndexOf(")"c)
+        If Open < 0 Or Close < Open Then Return {Value.Trim, ""}
+        Return {Value.Substring(Open + 1, Close - Open - 1).Trim, Value.Substring(0, Open).Trim}
+    End Function
+
+    ''' <summary>
+    ''' The MAC address of this IP as the server reads it (its GET_MAC, for a client of USR's tariff
+    ''' and group); "" when there is no answer. NoAlert keeps a failure out of the error window.
+    ''' </summary>
+    Friend Function GetMac(IP As String, USR As User, Optional NoAlert As Boolean = False) As String
+        Try
+            Dim Waiter As Long = GetRandomString(15, {0, 1, 2, 3, 4, 5, 6, 7, 8, 9})
+            Dim TarifGUID As Long = If(IsNothing(USR.Billing.Tarif), 0, USR.Billing.Tarif.GUID)
+            Dim GroupGUID As Long = If(IsNothing(USR.Billing.Group), 0, USR.Billing.Group.GUID)
+            SVC_Connector.CMD_Stack.Add("GET_MAC" & ChrW(1) & Waiter & ChrW(1) & IP.Trim & ChrW(1) & TarifGUID & ChrW(1) & GroupGUID)
+            Dim Answer As ServiceConnector.WaiterInfo = GetWaiter(Waiter, True, True, 40, False)
+            If Not IsNothing(Answer) AndAlso Answer.Res.Length > 2 Then Return Answer.Res(2)
+        Catch ex As Exception
+            ErrorToLog(ex, "", False, Not NoAlert)
+        End Try
+        Return ""
+    End Function
+
+    ''' <summary>
+    ''' Whether the client works at CurDate: enabled, within its start and stop dates (Date1,
+    ''' Date2), not reserved, and with a balance and credit not below zero (and not blocked for
+    ''' the lack of money), or else on a promised payment or friendly access.
+    ''' </summary>
+    Friend Function GetUserStatusON_NEW(Usr As User, CurDate As Date) As Boolean
+        Try
+            Dim d1 As Date = Date.MinValue, d2 As Date = Date.MaxValue
+            If IsDate(Usr.Autorize.Date1) Then d1 = CDate(Usr.Autorize.Date1)
+            If IsDate(Usr.Autorize.Date2) Then d2 = CDate(Usr.Autorize.Date2)
+            If Not Usr.Autorize.Enabled Or CurDate < d1 Or CurDate > d2 Or IsReserving(Usr) Then Return False
+            If Usr.Billing.Money + Usr.Billing.MyCredit >= 0 And Not Usr.Billing.BlockedWithNoMoney Then Return True
+            Return IsPromisedPay(Usr) Or Usr.Billing.IsFriendlyAccess
+        Catch ex As Exception
+            ErrorToLog(ex, "", False, False)
+        End Try
+        Return False
+    End Function
+
+    ''' <summary>
+    ''' Tells the server this console's version (its digits, as the version checks here read it)
+    ''' and cashier (its MY_VER); a server of another version answers where its console is.
+    ''' </summary>
+    Friend Sub SendTerminalParams()
+        Try
+            SVC_Connector.CMD_Stack.Add("MY_VER" & ChrW(1) & CInt(My.Application.Info.Version.ToString.Replace(".", "")) & ChrW(1) & MyCashier.CashierLogin)
+        Catch ex As Exception
+            ErrorToLog(ex, "", False, False)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' Reads the address parts (`toponyms`: id, name, level, parent) into MyParams.Toponyms in the
+    ''' order of their ids (FindInToponymsByID searches them by halves): with Reload, or while none
+    ''' are loaded. SQLobj is used when connected, else a connection of its own (closed after).
+    ''' The console's callers give no address window (TP), level, node or options: those are not
+    ''' read here.
+    ''' </summary>
+    Friend Sub ReadToponyms(TP As Toponyms, Level As Integer, SQLobj As SQL, Reload As Boolean, Option1 As Boolean, Option2 As Boolean, Node As Object, ByRef NowClosing As Boolean)
+        Try
+            If Not Reload AndAlso Not IsNothing(MyParams.Toponyms) AndAlso MyParams.Toponyms.Count > 0 Then Exit Sub
+            Dim LoadedInternal As Boolean = IsNothing(SQLobj)
+            If Not CheckDB(SQLobj, NowClosing) Then Exit Sub
+            Dim Rows As List(Of Object()) = SQLobj.ReadSQLQuery("SELECT `id`,`name`,`type`,`parent` FROM `toponyms` ORDER BY `id`;", False)
+            If Not IsNothing(Rows) Then
+                Dim L As New List(Of Settings.ToponymsClass)
+                For Each R In Rows
+                    L.Add(New Settings.ToponymsClass(CLng(R(0)), If(IsDBNull(R(1)), "", CStr(R(1))), If(IsDBNull(R(2)), 0, CInt(R(2))), If(IsDBNull(R(3)), 0L, CLng(R(3)))))
+                Next
+                If IsNothing(MyParams.Toponyms) Then MyParams.Toponyms = New List(Of Settings.ToponymsClass)
+                SyncLock MyParams.Toponyms
+                    MyParams.Toponyms.Clear()
+                    MyParams.Toponyms.AddRange(L)
+                End SyncLock
+            End If
+            If LoadedInternal Then SQLobj.ConnectionClose()
+        Catch ex As Exception
+            ErrorToLog(ex, "", False, False)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' Reads the LiqPay accounts (`liqpay_params`) into MyParams.Liqpays, through SQLobj or a
+    ''' connection of its own (closed after).
+    ''' </summary>
+    Friend Sub ReadLiqpays(SQLobj As SQL, ByRef NowClosing As Boolean)
+        Try
+            Dim LoadedInternal As Boolean = IsNothing(SQLobj)
+            If Not CheckDB(SQLobj, NowClosing) Then Exit Sub
+            Dim Rows As List(Of Object()) = SQLobj.ReadSQLQuery("SELECT `guid`, `name`, `merchant_tel`, `key_1`, `key_2` FROM `liqpay_params`;", False)
+            If Not IsNothing(Rows) Then
+                If IsNothing(MyParams.Liqpays) Then MyParams.Liqpays = New List(Of Settings.LiqpayInfo)
+                SyncLock MyParams.Liqpays
+                    MyParams.Liqpays.Clear()
+                    For Each R As Object() In Rows
+                        MyParams.Liqpays.Add(New Settings.LiqpayInfo(CLng(R(0)), CStr(R(1)), CStr(R(2)), CStr(R(3)), CStr(R(4))))
+                    Next
+                End SyncLock
+            End If
+            If LoadedInternal Then SQLobj.ConnectionClose()
+        Catch ex As Exception
+            ErrorToLog(ex, "", False, False)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' Reads the YooMoney wallets (`yandex_params`) into MyParams.Yandexes, as ReadLiqpays.
+    ''' </summary>
+    Friend Sub ReadYandexes(SQLobj As SQL, ByRef NowClosing As Boolean)
+        Try
+            Dim LoadedInternal As Boolean = IsNothing(SQLobj)
+            If Not CheckDB(SQLobj, NowClosing) Then Exit Sub
+            Dim Rows As List(Of Object()) = SQLobj.ReadSQLQuery("SELECT `guid`, `name`, `yandex_purse`, `key_1` FROM `yandex_params`;", False)
+            If Not IsNothing(Rows) Then
+                If IsNothing(MyParams.Yandexes) Then MyParams.Yandexes = New List(Of Settings.YandexInfo)
+                SyncLock MyParams.Yandexes
+                    MyParams.Yandexes.Clear()
+                    For Each R As Object() In Rows
+                        MyParams.Yandexes.Add(New Settings.YandexInfo(CLng(R(0)), CStr(R(1)), CStr(R(2)), CStr(R(3))))
+                    Next
+                End SyncLock
+            End If
+            If LoadedInternal Then SQLobj.ConnectionClose()
+        Catch ex As Exception
+            ErrorToLog(ex, "", False, False)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' Refreshes a window's routers list (MF.TiksList, a virtual list whose rows are built from
+    ''' MyParams.ConnectParams): its size follows the routers and its rows from FirstRow on are
+    ''' drawn again.
+    ''' </summary>
+    Friend Sub FillTiks(MF As Object, FirstRow As Integer)
+        Try
+            MF.TiksList.VirtualListSize = MyParams.ConnectParams.Count
+            If MyParams.ConnectParams.Count > FirstRow Then MF.TiksList.RedrawItems(FirstRow, MyParams.ConnectParams.Count - 1, False)
+        Catch ex As Exception
+            ErrorToLog(ex, "", False, False)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' The settings window (ConfigFormObj); a new one after the last was closed.
+    ''' </summary>
+    Friend ReadOnly Property ConfigForm As MyConfig_new
+        Get
+            If IsNothing(ConfigFormObj) OrElse ConfigFormObj.IsDisposed Then ConfigFormObj = New MyConfig_new
+            Return ConfigFormObj
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' Gives a client the services every new client gets (MyParams.AutoAddServices) that it does
+    ''' not have yet, from now, and logs each.
+    ''' </summary>
+    Friend Sub AddSMSServiceForClient(Usr As User)
+        Try
+            If IsNothing(MyParams.AutoAddServices) Then Exit Sub
+            For Each SrvGUID As Long In MyParams.AutoAddServices
+                If Usr.Billing.CurServices.Exists(Function(C) C.DstGUID = SrvGUID) Then Continue For
+                Dim Srv As Settings.CustomServiceInfo = FindIndexCore.FindServiceIndexFromGUID(SrvGUID)
+                If IsNothing(Srv) Then Continue For
+                Usr.Billing.CurServices.Add(New CurServiceInfo(SrvGUID, Now, CStr(True), 0, Now, ""))
+                WriteActionLog(InitiatorAction.ClientServiceEnableOrDisable, InitiatorType.Cashier, MyCashier.GUID, Usr.Autorize.ShortGUID, SrvGUID, Usr.Autorize.Client, "1", Srv.Name)
+            Next
+        Catch ex As Exception
+            ErrorToLog(ex, "", False, False)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' Adds the archive tariff (Strings(170), GUID 0) at the end of the tariffs when there is
+    ''' none.
+    ''' </summary>
+    Friend Sub AddArchive()
+        Try
+            If FindIndexCore.FindArchiveIndex() > -1 Then Exit Sub
+            Dim Arch As New Settings.TarifInfo(Strings(170), 0, "0", Settings.TarifInfo.TariffPaymentType.Everyday, False, 0, False, 0D)
+            Arch.Archive = True
+            Arch.GUID = 0
+            MyParams.Tarifs.Add(Arch)
+        Catch ex As Exception
+            ErrorToLog(ex, "", False, False)
+        End Try
     End Sub
 
 End Module

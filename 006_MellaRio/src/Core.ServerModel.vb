@@ -6,7 +6,10 @@ Imports System.Threading
 ' web cabinet's configuration nor RADIUS. Its settings are never Initialized and its router list
 ' (MyParams.MTikObjects) stays empty, so the model's router work does not run here; the server's
 ' switches below keep their defaults, and the router objects (MikroTikObjects, SyncStates)
-' are declared with the members the model names and never created by the console.
+' are declared with the members the model names and never created by the console. So are the
+' server's fee worker (BG_Fee), its terminal server (SVCc), its router and resolver threads
+' and its device engine (DevEngine): the model uses them only once the settings are Initialized
+' or when they exist, and the console neither initializes its settings nor creates them.
 Partial Module Core
     ''' <summary>
     ''' The text encoding of the XML the console writes for the server (SaveLoadCore3).
@@ -204,7 +207,137 @@ Partial Module Core
     End Sub
     Friend Sub UpdateSMSservicePayment(Optional Usrs As List(Of User) = Nothing)
     End Sub
+    ' The server's form of a service's enable and disable (its service worker,
+    ' WorkWithServicesInfo.Go); the console's own form (by the service's GUID) asks the server.
+    Friend Sub ProcessServiceEnable(SVC As Settings.CustomServiceInfo, Usr As User, NoPay As Boolean, Forced As Boolean, Initiator As InitiatorType, InitiatorGUID As Long, ForceScripts As Boolean, Quantity As Decimal, NoWaitCash As Boolean, StartCost As Single, FromTariff As Settings.TarifInfo)
+    End Sub
+    Friend Sub ProcessServiceDisable(SVC As Settings.CustomServiceInfo, Usr As User, ForceScripts As Boolean, WithLog As Boolean, Initiator As InitiatorType, InitiatorGUID As Long, NoReturnMoney As Boolean, Quiet As Boolean, NoWaitCash As Boolean, NoWaitCash2 As Boolean)
+    End Sub
 #End Region
+
+#Region "The server's workers"
+    ''' <summary>
+    ''' The server's fee worker; Nothing on the console.
+    ''' </summary>
+    Friend BG_Fee As FeeMonitor
+    ''' <summary>
+    ''' The server's end of the terminals' protocol and the terminals connected to it; the console
+    ''' is a terminal itself (SVC_Connector).
+    ''' </summary>
+    Friend SVCc As ServiceBG
+    Friend ConnectedTerminals As New List(Of Settings.ConnectedTerminalInfo)
+    ''' <summary>
+    ''' The server's router threads; Nothing on the console.
+    ''' </summary>
+    Friend MT_ThreadController As List(Of MT_ControllerObject)
+    ''' <summary>
+    ''' The server's device engine; Nothing on the console.
+    ''' </summary>
+    Friend DevEngine As DevInfo_New
+    ''' <summary>
+    ''' The server's threads that look up the host names of flow addresses, and their cache.
+    ''' </summary>
+    Friend ResolverThreadsPool As New List(Of ResolverClass)
+    Friend ResolveCache As New List(Of HostItem)
+
+    ''' <summary>
+    ''' The router thread that serves the fewest routers, or Nothing when there is none.
+    ''' </summary>
+    Friend Function GetMinLoadedMT_Thread() As MT_ControllerObject
+        Dim Result As MT_ControllerObject = Nothing
+        If IsNothing(MT_ThreadController) Then Return Nothing
+        For Each TC As MT_ControllerObject In MT_ThreadController.ToArray
+            If IsNothing(TC) OrElse IsNothing(TC.MT_Base_Obj) Then Continue For
+            If IsNothing(Result) OrElse TC.MT_Base_Obj.MT_Objs.Count < Result.MT_Base_Obj.MT_Objs.Count Then Result = TC
+        Next
+        Return Result
+    End Function
+
+    Friend MustInherit Class FeeMonitor
+        Friend Enum AddSubscrFeeOptionsInfo
+            StandartFee = 0
+            PortFee = 1
+            Service = 2
+        End Enum
+        Friend MustOverride Function AddNextTariffSubscrFee(Usr As User, MyTariff As Settings.TarifInfo, LastFeeDate As Date, AddOptions() As AddSubscrFeeOptionsInfo, RealAdd As Boolean, DaysInLastMonthWithNegativeBallance2 As List(Of Date), DaysInLastMonthWithPositiveBallance2 As List(Of Date)) As User.BillingInfo.ScheduledPayingInfo()
+    End Class
+
+    Friend MustInherit Class ServiceBG
+        Friend MustOverride Sub Send(ConnectedAgent As Settings.ConnectedTerminalInfo, Cmd As String, ParamArray Params() As String)
+    End Class
+
+    Friend MustInherit Class DevInfo_New
+        Friend MustOverride Sub EnumDev()
+    End Class
+
+    ''' <summary>
+    ''' A router thread: the MT_Base that serves the routers and its thread.
+    ''' </summary>
+    Friend Class MT_ControllerObject
+        Friend MT_Base_Obj As MT_Base
+        Friend MT_Base_Thread As Threading.Thread
+
+        Friend Sub New(MT_Base_Obj_ As MT_Base, MT_Base_Thread_ As Threading.Thread)
+            MT_Base_Obj = MT_Base_Obj_
+            MT_Base_Thread = MT_Base_Thread_
+        End Sub
+    End Class
+
+    ''' <summary>
+    ''' The routers one router thread serves. The console polls no router.
+    ''' </summary>
+    Friend Class MT_Base
+        Friend MT_Objs As New List(Of MikroTikObjects)
+        Friend Sub Go()
+        End Sub
+    End Class
+
+    ''' <summary>
+    ''' A thread that looks up host names. The console starts none.
+    ''' </summary>
+    Friend Class ResolverClass
+        Friend ParentThread As Thread
+        Friend StopThis As Boolean
+        Friend Sub Go()
+        End Sub
+    End Class
+#End Region
+End Module
+
+''' <summary>
+''' Free memory in MiB (SQL's memory check while reading large results): -1 when unknown.
+''' </summary>
+Module Core_Win
+    Friend Function GetWinFreeMem() As Single
+        Try
+            Return CSng(CLng(New Microsoft.VisualBasic.Devices.ComputerInfo().AvailablePhysicalMemory) \ 1048576)
+        Catch ex As Exception
+        End Try
+        Return -1
+    End Function
+End Module
+
+Module Core_Unix
+    Friend Function GetUnixFreeMem() As Single
+        Try
+            For Each Line As String In IO.File.ReadAllLines("/proc/meminfo")
+                If Line.StartsWith("MemAvailable:") Then Return CSng(CLng(Line.Split({" "c}, StringSplitOptions.RemoveEmptyEntries)(1)) \ 1024)
+            Next
+        Catch ex As Exception
+        End Try
+        Return -1
+    End Function
+
+    ''' <summary>
+    ''' Sets a thread's apartment state before it starts; a failure is logged.
+    ''' </summary>
+    Friend Sub WinSetApartmentState(CurThread As Thread, ApartmentState As ApartmentState)
+        Try
+            CurThread.SetApartmentState(ApartmentState)
+        Catch ex As Exception
+            ErrorToLog(ex)
+        End Try
+    End Sub
 End Module
 
 Namespace ZentaLia
@@ -216,6 +349,22 @@ Namespace ZentaLia
         Friend DelayedActions2 As New List(Of DelayedAction2)
         Friend ActionStack As New List(Of String)
         Friend ServerIPList As New List(Of String)
+        ''' <summary>
+        ''' The server's API session with the router; Nothing on the console.
+        ''' </summary>
+        Friend MTik As MikroTik
+    End Class
+
+    ''' <summary>
+    ''' A router's API session on the server: whether it is logged in, and the router's version.
+    ''' </summary>
+    Friend MustInherit Class MikroTik
+        Friend Class VerInfo
+            Friend MajorVer As Integer
+            Friend MinorVer As Integer
+        End Class
+        Friend Ver As VerInfo
+        Friend MustOverride ReadOnly Property LogedIn As Boolean
     End Class
 
     ''' <summary>

@@ -996,6 +996,7 @@ Module FindIndexCore
     ''' <summary>
     ''' Поиск поля в пользователе
     ''' </summary>
+    <Runtime.CompilerServices.Extension>
     Public Function FindFieldInList(Fields As List(Of User.PersonalInfo2.FieldsAndValues), GUID As Long) As User.PersonalInfo2.FieldsAndValues
         Try
             For i = Fields.Count - 1 To 0 Step -1

@@ -187,19 +187,18 @@ Partial Class SMSConfig
 
                 Dim ToSave() As String
 
-                ' With this box checked, one set of texts overwrites the stored texts of all eight
-                ' listed languages. A language that is not in this list keeps its own stored
+                ' With this box checked, one set of texts overwrites the stored texts of the seven
+                ' languages the texts are kept for (RUS … HAY). A language that is not in this list keeps its own stored
                 ' texts.
                 If AllLanguagesOneText.Checked Then
                     ToSave = {
-                                 UserWEBlanguageInfo.English,
-                                 UserWEBlanguageInfo.Russian,
-                                 UserWEBlanguageInfo.Arab,
-                                 UserWEBlanguageInfo.Deutsch,
-                                 UserWEBlanguageInfo.French,
-                                 UserWEBlanguageInfo.Heber,
-                                 UserWEBlanguageInfo.Espanol,
-                                 UserWEBlanguageInfo.Italiano
+                                 UserWEBlanguageInfo.RUS,
+                                 UserWEBlanguageInfo.ENG,
+                                 UserWEBlanguageInfo.UKR,
+                                 UserWEBlanguageInfo.KAZ,
+                                 UserWEBlanguageInfo.GREEK,
+                                 UserWEBlanguageInfo.ROM,
+                                 UserWEBlanguageInfo.HAY
                                      }
                 Else
                     ToSave = {

@@ -23,7 +23,7 @@ Class SQL_BG
     ''' Uses the caller's SQL object, which stays open afterwards. If SQLobj_ is Nothing, ProcessSQL
     ''' skips the batch and the Read methods throw, and the exception is logged.
     ''' </summary>
-    Public Sub New(SQLobj_ As SQL, SQL_ As String, BackLink_ As Object)
+    Public Sub New(SQLobj_ As SQL, SQL_ As String, Optional BackLink_ As Object = Nothing)
         SQLobj = SQLobj_
         SQL_A.Add(SQL_)
         BackLink = BackLink_

@@ -278,10 +278,10 @@ Partial Module ServiceConnector_Core
                             MyParams.ClientServices.Clear()
                             MyParams.ClientServices.AddRange(_mylist)
                             ' After the service list is replaced, user figures are recalculated
-                            ' through CalculateUsers, but only when ChangedServiceGUID is set.
+                            ' through CalcUsersInGroupsAndTarifs, but only when ChangedServiceGUID is set.
                             If ChangedServiceGUID Then
                                 ChangedServiceGUID = True
-                                CalculateUsers()
+                                CalcUsersInGroupsAndTarifs()
                             End If
                         End SyncLock
                     Catch ex As Exception

@@ -188,7 +188,7 @@ Partial Module ServiceConnector_Core
                         If Not IsNothing(LastArch) Then
                             MyParams.Tarifs.Add(LastArch)
                         Else
-                            SaveLoadCore.AddArchive()
+                            AddArchive()
                         End If
                         ' Counts are recalculated only after users are relinked and the list is
                         ' rebuilt.

@@ -703,8 +703,9 @@ End Class
 
 ''' <summary>
 ''' A router of the server (Settings.MTikObjects). The console holds no router connections: the
-''' settings model it shares with the server names this type, the console never creates one
-''' (its members are in Core.ServerModel.vb).
+''' settings model it shares with the server names this type, and the console makes one only to
+''' write a router's record for the server (SaveLoadCore3.GetMikrotikXMLstring; its members are in
+''' Core.ServerModel.vb).
 ''' </summary>
 Partial Class MikroTikObjects
 End Class

@@ -122,6 +122,25 @@ Partial Class User
     End Class
 
     Partial Class UserActiveStatus
+        ''' <summary>
+        ''' Sums what the client's services (Billing.CurServices) cost a period into
+        ''' CurPaySizeServices: each service's PaySize times the client's multiplier; a service
+        ''' blocked for lack of money counts only WithBlocked.
+        ''' </summary>
+        Friend Sub LoadServices3(Usr As User, WithBlocked As Boolean)
+            Try
+                Dim Summ As Single = 0
+                For Each Handler As CurServiceInfo In Usr.Billing.CurServices.ToArray
+                    If Handler.BlockedWithNoMoney And Not WithBlocked Then Continue For
+                    Dim Svc As Settings.CustomServiceInfo = Handler.DstService
+                    If Not IsNothing(Svc) Then Summ += Svc.PaySize * Handler.PayMultiplier
+                Next
+                CurPaySizeServices = Summ
+            Catch ex As Exception
+                ErrorToLog(ex)
+            End Try
+        End Sub
+
         ' The IDs of the client's speed limit and hotspot session on each router
         Friend SpdLimIndexAndID As New List(Of Core.IDsAndTiks)
         Friend HotSpotUserIndexAndID As New List(Of Core.IDsAndTiks4)

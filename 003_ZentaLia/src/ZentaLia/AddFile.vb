@@ -6,11 +6,15 @@ Namespace ZentaLia
 Public Class AddFile
     Friend OnlyExcel As Boolean = False
     Friend FilesToAdd As New List(Of String)
+    ''' <summary>
+    ''' Whether several files may be chosen at once.
+    ''' </summary>
+    Friend Multiselect As Boolean = True
 
     Private Sub Button31_Click(sender As Object, e As System.EventArgs) Handles Button31.Click
         Try
             Dim openFileDialog1 As New OpenFileDialog()
-            openFileDialog1.Multiselect = True
+            openFileDialog1.Multiselect = Multiselect
             openFileDialog1.FileName = ""
             openFileDialog1.Title = Strings(967)
             If OnlyExcel Then

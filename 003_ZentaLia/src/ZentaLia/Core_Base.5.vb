@@ -121,13 +121,6 @@ Partial Module Core
     End Sub
 
     ''' <summary>
-    ''' KeyPress check of a date field: digits, the date and time separators and control keys.
-    ''' </summary>
-    Friend Sub CheckMyDate(sender As Object, e As KeyPressEventArgs)
-        If Not Char.IsDigit(e.KeyChar) And Not Char.IsControl(e.KeyChar) And ".:/- ".IndexOf(e.KeyChar) < 0 Then e.Handled = True
-    End Sub
-
-    ''' <summary>
     ''' KeyPress check of an address field: digits, dots and the "/" of a prefix length.
     ''' </summary>
     Friend Sub CheckMyIP(sender As Object, e As KeyPressEventArgs)

@@ -258,13 +258,6 @@ Partial Module Core
     End Sub
 
     ''' <summary>
-    ''' Colours a date-and-time box by whether its text is a date.
-    ''' </summary>
-    Friend Sub CheckDateTime(sender As Object)
-        sender.ForeColor = If(IsDate(sender.Text), Good_Data_Color, Bad_Data_Color)
-    End Sub
-
-    ''' <summary>
     ''' The money columns of the payments list (column IDs of MyParams.MoneyColumns: balance,
     ''' client credit, client credit 2), whose headers carry the currency.
     ''' </summary>

@@ -193,4 +193,77 @@ Partial Module Core
         Return If(StartToday > Now, StartToday, StartToday.AddDays(1))
     End Function
 
+    ''' <summary>
+    ''' KeyPress check of a date field: digits, the date and time separators and control keys.
+    ''' </summary>
+    Friend Sub CheckMyDate(sender As Object, e As KeyPressEventArgs)
+        If Not Char.IsDigit(e.KeyChar) And Not Char.IsControl(e.KeyChar) And ".:/- ".IndexOf(e.KeyChar) < 0 Then e.Handled = True
+    End Sub
+
+    ''' <summary>
+    ''' Colours a date-and-time box by whether its text is a date.
+    ''' </summary>
+    Friend Sub CheckDateTime(sender As Object)
+        sender.ForeColor = If(IsDate(sender.Text), Good_Data_Color, Bad_Data_Color)
+    End Sub
+
+    ''' <summary>
+    ''' Shows the card picture of this file as the form's background; Stretch fits it to the form.
+    ''' </summary>
+    Friend Sub CheckImage(FileName As String, FRM As Form, Stretch As Boolean)
+        Try
+            FRM.BackgroundImage = Image.FromStream(New IO.MemoryStream(IO.File.ReadAllBytes(PreparePath(FileName))))
+            FRM.BackgroundImageLayout = If(Stretch, ImageLayout.Stretch, ImageLayout.None)
+        Catch ex As Exception
+            ErrorToLog(ex, "", False, False)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' The quoted strings of one line, as zones relative to the line's start.
+    ''' </summary>
+    Friend Function FillBlindZones(ByVal Line As String) As List(Of BlindZone)
+        Dim Result As New List(Of BlindZone)
+        Dim Qou As Integer = InStr(1, Line, Chr(34))
+        Do While Qou > 0
+            Dim Pos2 As Integer = InStr(Qou + 1, Line, Chr(34))
+            If Pos2 = 0 Then Exit Do
+            Result.Add(New BlindZone(CStr(Qou - 1), CStr(Pos2)))
+            Qou = InStr(Pos2 + 1, Line, Chr(34))
+        Loop
+        Return Result
+    End Function
+
+    ''' <summary>
+    ''' True when Pos lies inside one of the zones; with IncludeEnd the position just past a zone
+    ''' counts as inside too.
+    ''' </summary>
+    Friend Function IsBlindZone(ByVal Zones As List(Of BlindZone), ByVal Pos As Integer, ByVal IncludeEnd As Boolean) As Boolean
+        For Each Z In Zones
+            If Pos >= Z.StartPos AndAlso (Pos < Z.StopPos OrElse (IncludeEnd AndAlso Pos = Z.StopPos)) Then Return True
+        Next
+        Return False
+    End Function
+
+    ''' <summary>
+    ''' Drops from a page of money records every row equal, field by field, to an earlier row (a
+    ''' record read twice); with KeepLast the later copy stays instead.
+    ''' </summary>
+    Friend Sub RemoveDoubleMoneyRecords(Rows As List(Of Object()), Optional KeepLast As Boolean = False)
+        Try
+            Dim Seen As New HashSet(Of String)
+            Dim Order As IEnumerable(Of Integer) = If(KeepLast, Enumerable.Range(0, Rows.Count).Reverse, Enumerable.Range(0, Rows.Count))
+            Dim Doubles As New List(Of Integer)
+            For Each i As Integer In Order
+                Dim Key As String = String.Join(ChrW(1), Rows(i).Select(Function(V) If(IsNothing(V) OrElse IsDBNull(V), "", V.ToString)))
+                If Not Seen.Add(Key) Then Doubles.Add(i)
+            Next
+            Doubles.Sort()
+            For j As Integer = Doubles.Count - 1 To 0 Step -1
+                Rows.RemoveAt(Doubles(j))
+            Next
+        Catch ex As Exception
+            ErrorToLog(ex)
+        End Try
+    End Sub
 End Module

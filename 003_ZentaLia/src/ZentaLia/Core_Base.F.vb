@@ -486,39 +486,6 @@ Partial Module Core
         End Get
     End Property
 
-    ''' <summary>
-    ''' Drops from a page of money records every row equal, field by field, to an earlier row (a
-    ''' record read twice); with KeepLast the later copy stays instead.
-    ''' </summary>
-    Friend Sub RemoveDoubleMoneyRecords(Rows As List(Of Object()), Optional KeepLast As Boolean = False)
-        Try
-            Dim Seen As New HashSet(Of String)
-            Dim Order As IEnumerable(Of Integer) = If(KeepLast, Enumerable.Range(0, Rows.Count).Reverse, Enumerable.Range(0, Rows.Count))
-            Dim Doubles As New List(Of Integer)
-            For Each i As Integer In Order
-                Dim Key As String = String.Join(ChrW(1), Rows(i).Select(Function(V) If(IsNothing(V) OrElse IsDBNull(V), "", V.ToString)))
-                If Not Seen.Add(Key) Then Doubles.Add(i)
-            Next
-            Doubles.Sort()
-            For j As Integer = Doubles.Count - 1 To 0 Step -1
-                Rows.RemoveAt(Doubles(j))
-            Next
-        Catch ex As Exception
-            ErrorToLog(ex)
-        End Try
-    End Sub
-
-    ''' <summary>
-    ''' Shows the card picture of this file as the form's background; Stretch fits it to the form.
-    ''' </summary>
-    Friend Sub CheckImage(FileName As String, FRM As Form, Stretch As Boolean)
-        Try
-            FRM.BackgroundImage = Image.FromStream(New IO.MemoryStream(IO.File.ReadAllBytes(PreparePath(FileName))))
-            FRM.BackgroundImageLayout = If(Stretch, ImageLayout.Stretch, ImageLayout.None)
-        Catch ex As Exception
-            ErrorToLog(ex, "", False, False)
-        End Try
-    End Sub
 
     ''' <summary>
     ''' The executable path of another process; "" when it cannot be read.

@@ -2,7 +2,7 @@ Namespace ZentaLia
 Public Class FilterConf
 
 
-    Private Sub FilterConf_Load(sender As System.Object, e As System.EventArgs) Handles MyBase.Load
+    Friend Sub FilterConf_Load(sender As System.Object, e As System.EventArgs) Handles MyBase.Load
 
     End Sub
 

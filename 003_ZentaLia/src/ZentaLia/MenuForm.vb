@@ -254,7 +254,7 @@ Friend Class MenuForm
         Me.Visible = False
     End Sub
 
-    Private Sub MenuForm_Load(sender As Object, e As System.EventArgs) Handles MyBase.Load
+    Friend Sub MenuForm_Load(sender As Object, e As System.EventArgs) Handles MyBase.Load
         On Error Resume Next
         Timer1.Interval = 10
 

@@ -140,7 +140,7 @@ Partial Class MyConfig
         GanePanel.Enabled = GaneCheck.Checked
     End Sub
 
-    Private Sub Button8_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub Button8_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button6.Click
         Dim F As New AddBug()
         ' ShowDialog runs on a new thread, which Windows Forms requires to be STA. This handler
         ' returns at once, and the dialog is not modal to this form.

@@ -11,10 +11,11 @@ Namespace My
         Private WithEvents Domain As AppDomain = AppDomain.CurrentDomain
 
         ''' <summary>
-        ''' Fills the message table before the first window is created.
+        ''' Fills the message table and creates the settings before the first window is created.
         ''' </summary>
         Private Sub MyApplication_Startup(sender As Object, e As ApplicationServices.StartupEventArgs) Handles Me.Startup
             InitStrings()
+            CreateParams()
         End Sub
         ''' <summary>
         ''' Runs only after normal probing fails. e.Name is the full display name, so each test is a

@@ -89,36 +89,6 @@ Namespace Global.My.Resources
             End Get
         End Property
 
-        Friend ReadOnly Property good_mark_3198 As System.Drawing.Bitmap
-            Get
-                Return Global.MellaRio.My.Resources.Resources.good_mark_3198
-            End Get
-        End Property
-
-        Friend ReadOnly Property mapset_edit_8245 As System.Drawing.Bitmap
-            Get
-                Return Global.MellaRio.My.Resources.Resources.mapset_edit_8245
-            End Get
-        End Property
-
-        Friend ReadOnly Property message_edit As System.Drawing.Bitmap
-            Get
-                Return Global.MellaRio.My.Resources.Resources.message_edit
-            End Get
-        End Property
-
-        Friend ReadOnly Property move_task_down_8021 As System.Drawing.Bitmap
-            Get
-                Return Global.MellaRio.My.Resources.Resources.move_task_down_8021
-            End Get
-        End Property
-
-        Friend ReadOnly Property page_attach_3432 As System.Drawing.Bitmap
-            Get
-                Return Global.MellaRio.My.Resources.Resources.page_attach_3432
-            End Get
-        End Property
-
         Friend ReadOnly Property page_copy As System.Drawing.Bitmap
             Get
                 Return Global.MellaRio.My.Resources.Resources.page_copy
@@ -128,18 +98,6 @@ Namespace Global.My.Resources
         Friend ReadOnly Property refresh_16 As System.Drawing.Bitmap
             Get
                 Return Global.MellaRio.My.Resources.Resources.refresh_16
-            End Get
-        End Property
-
-        Friend ReadOnly Property tick_circle_frame_9744 As System.Drawing.Bitmap
-            Get
-                Return Global.MellaRio.My.Resources.Resources.tick_circle_frame_9744
-            End Get
-        End Property
-
-        Friend ReadOnly Property tick_circle_frame_9744_4 As System.Drawing.Bitmap
-            Get
-                Return Global.MellaRio.My.Resources.Resources.tick_circle_frame_9744_4
             End Get
         End Property
 

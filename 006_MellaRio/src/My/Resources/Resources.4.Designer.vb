@@ -2200,44 +2200,9 @@ Namespace My.Resources
             End Get
         End Property
 
-        Friend ReadOnly Property mapset_edit_8245() As System.Drawing.Bitmap
-            Get
-                Dim obj As Object = ResourceManager.GetObject("mapset_edit_8245", resourceCulture)
-                Return CType(obj, System.Drawing.Bitmap)
-            End Get
-        End Property
-
-        Friend ReadOnly Property move_task_down_8021() As System.Drawing.Bitmap
-            Get
-                Dim obj As Object = ResourceManager.GetObject("move_task_down_8021", resourceCulture)
-                Return CType(obj, System.Drawing.Bitmap)
-            End Get
-        End Property
-
-        Friend ReadOnly Property page_attach_3432() As System.Drawing.Bitmap
-            Get
-                Dim obj As Object = ResourceManager.GetObject("page_attach_3432", resourceCulture)
-                Return CType(obj, System.Drawing.Bitmap)
-            End Get
-        End Property
-
         Friend ReadOnly Property page_copy() As System.Drawing.Bitmap
             Get
                 Dim obj As Object = ResourceManager.GetObject("page_copy", resourceCulture)
-                Return CType(obj, System.Drawing.Bitmap)
-            End Get
-        End Property
-
-        Friend ReadOnly Property tick_circle_frame_9744() As System.Drawing.Bitmap
-            Get
-                Dim obj As Object = ResourceManager.GetObject("tick_circle_frame_9744", resourceCulture)
-                Return CType(obj, System.Drawing.Bitmap)
-            End Get
-        End Property
-
-        Friend ReadOnly Property tick_circle_frame_9744_4() As System.Drawing.Bitmap
-            Get
-                Dim obj As Object = ResourceManager.GetObject("tick_circle_frame_9744_4", resourceCulture)
                 Return CType(obj, System.Drawing.Bitmap)
             End Get
         End Property

@@ -1,0 +1,7 @@
+''' <summary>
+''' A settings dialog of the settings window (MyConfig_new): the window queues GET_ONLINE_PAYMENT_GLOBALMONEY_PARAMS with a request
+''' number, puts the same number in Tag and shows this dialog modally.
+''' </summary>
+Partial Friend Class GlobalMoney_Prefences
+
+End Class

@@ -1,0 +1,19 @@
+Partial Friend Class SkladMain
+    Inherits System.Windows.Forms.Form
+
+    ''' <summary>
+    ''' Reloads the stock from the database and shows it again through the current filter.
+    ''' </summary>
+    Private Sub ToolStripButton4_Click(sender As Object, e As EventArgs) Handles ToolStripButton4.Click
+        Try
+            If CheckDB(SQLobj, NowClosing) Then
+                ReadStock(SQLobj, True, Nothing, NowClosing)
+                StockList2.Objects = MyParams.StockItems
+                FillList()
+            End If
+        Catch ex As Exception
+            ErrorToLog(ex, "", True, False)
+        End Try
+    End Sub
+
+End Class
