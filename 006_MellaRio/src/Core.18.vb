@@ -9,8 +9,9 @@ Imports System.Threading
 Partial Module Core
 
 
-    Friend Sub PrintReceipt(PaySize As Decimal, Comment As String, Caption As String, Usr As User, DstDate As Date, Optional PayID As Long = -1)
+    Friend Sub PrintReceipt(PaySize As Decimal, Comment As String, Caption As String, Usr As User, Optional DstDate As Date = Nothing, Optional PayID As Long = -1)
         Try
+            If DstDate = Nothing Then DstDate = Now
             ' Addresses shorter than 9 characters count as unset. The user is warned and nothing
             ' opens.
             If MyParams.PaySite.Trim.Length < 9 Then
@@ -130,26 +131,6 @@ Partial Module Core
             P.Start()
         Catch ex As Exception
             ErrorToLog(ex, "", False, False)
-        End Try
-    End Sub
-
-    Public Sub ImportFromXML()
-        Try
-            Dim OFD As OpenFileDialog
-            OFD = New OpenFileDialog With {.Filter = Strings(653)}
-            If OFD.ShowDialog = DialogResult.OK Then
-                Dim XMLImp As XMLImport
-                XMLImp = New XMLImport
-                If XMLImp.ShowDialog = DialogResult.OK Then
-                    SaveLoadCore.ReadCFG(OFD.FileName, XMLImp.ImportType.SelectedIndex = 0, XMLImp.RestoreOptions)
-                    GetYesOrNo(Strings(46), "", vbInformation, 3, False, DialogResult.OK)
-                End If
-            End If
-            ' Runs even when either dialog is cancelled, so the group and tariff counts are always
-            ' recalculated.
-            CalcUsersInGroupsAndTarifs()
-        Catch ex As Exception
-            ErrorToLog(ex, "", False, True)
         End Try
     End Sub
 

@@ -115,7 +115,7 @@ Partial Module Core
     End Function
     Public Sub CheckArchivePos()
         Try
-            Dim a = FindIndexCore.FindArchiveIndex()
+            Dim a = MyParams.Tarifs.IndexOf(FindIndexCore.FindArchiveIndex())
             ' An index of -1 means no archive tariff was found. Otherwise that tariff is moved to
             ' the end of the list.
             If (a > -1) Then

@@ -643,7 +643,7 @@ L1:
                 ' may itself contain that character, or the parts after it shift. The last part
                 ' comes from ChangedFields.Count > 0, while EDIT_USER below uses the opposite
                 ' test, Count = 0.
-                SVC_Connector.CMD_Stack2.Add(New ServiceConnector.CMD_Stack_info("ADD_USER" & ChrW(1) & gg & ChrW(1) & GetUserXMLstring(U) & ChrW(1) & Int(sender.ChangedFields.Count > 0), gg))
+                SVC_Connector.CMD_Stack2.Add(New ServiceConnector.CMD_Stack_info("ADD_USER" & ChrW(1) & gg & ChrW(1) & SLC3.GetUserXMLstring(U) & ChrW(1) & Int(sender.ChangedFields.Count > 0), gg))
                 GetWaiter(gg, False, True, 40, sender.NowClosing)
                 If Not IsNothing(sender.NewUserObj) Then
                     For Each pay_f In sender.NewUserObj.Billing.ScheduledPaying
@@ -735,7 +735,7 @@ L1:
                             ' Each user gets its own command tag.
                             gg = GetRandomString(15, {0, 1, 2, 3, 4, 5, 6, 7, 8, 9})
 
-                            SVC_Connector.CMD_Stack2.Add(New ServiceConnector.CMD_Stack_info("EDIT_USER" & ChrW(1) & gg & ChrW(1) & Int(sender.ChangedFields.Count = 0) & ChrW(1) & GetUserXMLstring(ll) & ChrW(1) & Int(sender.UseLoyalRecalc), gg))
+                            SVC_Connector.CMD_Stack2.Add(New ServiceConnector.CMD_Stack_info("EDIT_USER" & ChrW(1) & gg & ChrW(1) & Int(sender.ChangedFields.Count = 0) & ChrW(1) & SLC3.GetUserXMLstring(ll) & ChrW(1) & Int(sender.UseLoyalRecalc), gg))
 
                         End SyncLock
 

@@ -316,7 +316,11 @@ Partial Module Core
 #End Region
 
 #Region "Change Ballance"
-    Sub AddCash(ByVal Usr As User, ByVal PaySize As Decimal, ByVal ZeroBallance As Boolean, ByVal StartOn1st As Boolean, ByVal Comment As String, ByRef DataAlarm As Boolean, Optional ByVal NoSendSMS As Boolean = False)
+    ''' <summary>
+    ''' Cashier and PaymentType are the server's: the server takes the cashier of this console's
+    ''' logon and the cash payment type.
+    ''' </summary>
+    Sub AddCash(ByVal Usr As User, ByVal PaySize As Decimal, ByVal ZeroBallance As Boolean, ByVal StartOn1st As Boolean, ByVal Comment As String, ByRef DataAlarm As Boolean, Optional ByVal Cashier As Settings.CashierInfo = Nothing, Optional ByVal NoSendSMS As Boolean = False, Optional ByVal PaymentType As Integer = -1)
         Try
             Dim NewCmd As New System.Text.StringBuilder
             ' The local balance changes at once. The service applies the same change from the

@@ -397,7 +397,7 @@ Partial Module Core
         Return Str.ToString
     End Function
 
-    Friend Sub AddFilesToObj(ByVal Files As List(Of User.PersonalInfo2.UserFilesInfo), ByVal D As String, ByVal LoadICO As Boolean)
+    Friend Sub AddFilesToObj(ByVal Files As List(Of User.PersonalInfo2.UserFilesInfo), ByVal D As String, Optional ByVal LoadICO As Boolean = False)
         Dim t() As String = Split(D, "/|\")
         For Each s As String In t
             Dim val As String() = Split(s, "/*\")

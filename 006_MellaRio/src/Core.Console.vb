@@ -390,7 +390,7 @@ Partial Module Core
     ''' </summary>
     Friend Sub AddArchive()
         Try
-            If FindIndexCore.FindArchiveIndex() > -1 Then Exit Sub
+            If Not IsNothing(FindIndexCore.FindArchiveIndex()) Then Exit Sub
             Dim Arch As New Settings.TarifInfo(Strings(170), 0, "0", Settings.TarifInfo.TariffPaymentType.Everyday, False, 0, False, 0D)
             Arch.Archive = True
             Arch.GUID = 0

@@ -260,6 +260,18 @@ Partial Module Core
             Service = 2
         End Enum
         Friend MustOverride Function AddNextTariffSubscrFee(Usr As User, MyTariff As Settings.TarifInfo, LastFeeDate As Date, AddOptions() As AddSubscrFeeOptionsInfo, RealAdd As Boolean, DaysInLastMonthWithNegativeBallance2 As List(Of Date), DaysInLastMonthWithPositiveBallance2 As List(Of Date)) As User.BillingInfo.ScheduledPayingInfo()
+        Friend MustOverride Function GetPrevServiceFeeDateFromDate(Usr As User, MyService As Settings.CustomServiceInfo, LastFeeDate As Date, Optional AlwaysPrevMonth As Boolean = False) As Date
+        ''' <summary>
+        ''' A service's next fee date and its fee entry, as the client record's reader asks for
+        ''' them while it builds a client (BG_Fee is Nothing here): the console's own schedule
+        ''' functions answer and add no fee.
+        ''' </summary>
+        Friend Shared Function GetNextServiceFeeDateFromDate(Usr As User, MyService As Settings.CustomServiceInfo, LastFeeDate As Date, DaysInLastMonthWithNegativeBallance2 As List(Of Date), DaysInLastMonthWithPositiveBallance2 As List(Of Date), Optional ForceNextDate As Boolean = False, Optional TIND As Settings.TarifInfo = Nothing) As Date
+            Return Core.GetNextServiceFeeDateFromDate(Usr, MyService, LastFeeDate)
+        End Function
+        Friend Shared Function CheckServiceFeeExist(Usr As User, SVC As Settings.CustomServiceInfo, DaysInLastMonthWithNegativeBallance2 As List(Of Date), DaysInLastMonthWithPositiveBallance2 As List(Of Date), Optional NoAdd As Boolean = False, Optional ReturnRealPaySize As Boolean = False, Optional PersonalFeeDate As Date = Nothing, Optional SVC_Handler As CurServiceInfo = Nothing) As User.BillingInfo.ScheduledPayingInfo
+            Return Core.CheckServiceFeeExist(Usr, SVC)
+        End Function
     End Class
 
     Friend MustInherit Class ServiceBG

@@ -534,7 +534,7 @@ Partial Module Core
     Friend ReReadTypesOnMap As Boolean 'Необходимо перечитать всё оборудование
     Friend ReReadTemplate As Boolean 'Необходимо перечитать Шаблоны
     Private Const My_TAB As Char = Chr(9)
-    Private SLC3 As SaveLoadCore3
+    Private SLC3 As New SaveLoadCore3
 
     Friend Cashiers_PrivIDs1() As Integer 'Касса - привелегии
     Friend Cashiers_PrivIDs2() As Integer 'Аккаунтс - привелегии
@@ -663,7 +663,7 @@ Partial Module Core
     ''' An MD5 instance keeps state while hashing, so one shared hasher must not be used by two
     ''' threads at once.
     ''' </summary>
-    Private md5Hasher As System.Security.Cryptography.MD5
+    Private md5Hasher As System.Security.Cryptography.MD5 = System.Security.Cryptography.MD5.Create()
     Friend OptionalNoClearAddUserForm As Boolean
 
     ''' <summary>

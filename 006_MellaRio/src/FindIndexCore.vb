@@ -2427,17 +2427,17 @@ InL2:
     ''' <summary>
     ''' Ищем индекс Тарифной группы Archive
     ''' </summary>
-    Friend Function FindArchiveIndex() As Integer
+    Friend Function FindArchiveIndex() As Settings.TarifInfo
         Try
             For i = MyParams.Tarifs.Count - 1 To 0 Step -1
                 If MyParams.Tarifs.Item(i).Archive Then
-                    Return i
+                    Return MyParams.Tarifs.Item(i)
                 End If
             Next
         Catch ex As Exception
             ErrorToLog(ex)
         End Try
-        Return -1
+        Return Nothing
     End Function
 
     ''' <summary>

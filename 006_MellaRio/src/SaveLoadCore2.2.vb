@@ -340,18 +340,15 @@ Partial Class SaveLoadCore2
             UseScript = CBool(LNGNames(94))
             LinkedOnScriptGUID = CLng(LNGNames(95))
             LinkedOffScriptGUID = CLng(LNGNames(96))
-            ' Each attribute is a "**" entry of exactly five "||" parts with a numeric first part;
-            ' other entries are skipped. A bad number in part 3 or a bad flag in part 4 still
-            ' throws and fails the whole record.
+            ' Each attribute is a "**" entry of exactly three "||" parts (GUID, name, value) with
+            ' a numeric first part; other entries are skipped.
             For Each spt In Split(LNGNames(97), "**")
                 Dim tempSrr = Split(spt, "||")
-                If tempSrr.Length = 5 Then
+                If tempSrr.Length = 3 Then
                     If IsNumeric(tempSrr(0)) Then
                         Dim add As New Settings.RADIUS_Attribute_Info(CInt(tempSrr(0)),
                             tempSrr(1),
-                            tempSrr(2),
-                            CInt(tempSrr(3)),
-                            CBool(tempSrr(4)))
+                            tempSrr(2))
                         If Not IsNothing(add) Then
                             RADIUS_Attributes.Add(add)
                         End If

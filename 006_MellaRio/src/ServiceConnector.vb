@@ -321,7 +321,7 @@ Partial Friend Class ServiceConnector
         Crp = New Crypto(Key, IV)
         If Parts(17).Length > 0 Then
             Dim Ver = Crp.DecryptBinary(New MemoryStream(Convert.FromBase64String(Parts(17)))).Split(CH1)
-            If Ver.Length > 1 AndAlso Ver(0) = "MY_VER" Then ServerVersion = Ver(1)
+            If Ver.Length > 1 AndAlso Ver(0) = "MY_VER" Then ServerVersion = Ver(1) : Core.Ver = CInt(Val(ServerVersion)) : SLC2.Ver = Core.Ver
         End If
         HandShake = True
         WriteMessage("LOGON" & CH1 & Login & CH1 & Password & If(ConnectionType.Length > 0, CH1 & ConnectionType, ""))

@@ -235,7 +235,7 @@ Partial Module ServiceConnector_Core
                         doc.Load(ms)
                         Dim nodeList As XmlNodeList = doc.SelectNodes("/RemovedUsers/UserItem")
                         For Each node As Object In nodeList
-                            usr = SBG.SLC2.GetUserFromXML2(node, False)
+                            usr = SBG.SLC2.GetUserFromXML(node, False)
                             If Not IsNothing(usr) Then
                                 tmpRemovedUsers.Add(usr)
                             End If
@@ -281,7 +281,7 @@ Partial Module ServiceConnector_Core
                         doc.Load(ms)
                         Dim nodeList As XmlNodeList = doc.SelectNodes("/RemovedUsers/UserItem")
                         For Each node As Object In nodeList
-                            usr = SBG.SLC2.GetUserFromXML2(node, False)
+                            usr = SBG.SLC2.GetUserFromXML(node, False)
                             If Not IsNothing(usr) Then
                                 tmpRemovedUsers.Add(usr)
                             End If
@@ -402,7 +402,7 @@ Partial Module ServiceConnector_Core
                     doc.Load(ms)
                     Dim nodeList As XmlNodeList = doc.SelectNodes("/Users/UserItem")
                     For Each node As Object In nodeList
-                        Dim Usr As User = SBG.SLC2.GetUserFromXML2(node, True)
+                        Dim Usr As User = SBG.SLC2.GetUserFromXML(node, True)
                         If Not IsNothing(Usr) Then
                             SBG.MyUsersArray.Add(Usr)
                             ' UsersGuids is filled under the MyParams.UsersGUIDs lock, one short

@@ -52,6 +52,7 @@ Partial Class User
         Friend DaysInLastMonthWithPositiveBallance2 As New List(Of Date)
         Friend PrevDalayedFeeOnBlockedState As Boolean
         Friend Property NeedToUpdateRecomendations As Boolean
+        Friend LastUpdateRecomendation As Date
         Friend LastSpeedChanged As Date
         Friend IPandPool As New List(Of IPandPoolInfo)
 

@@ -67,7 +67,7 @@ Friend Class User
         newUser.Billing.TimeBilling = New TimeBillingInfo(New Single(,) {}, New Single(,) {}, New Single(,) {}, New String() {}, New Boolean(,) {})
         newUser.Billing.CurServices = New List(Of CurServiceInfo)
         newUser.Billing.FriendlyAccessStartLog = New List(Of Date)
-        newUser.Billing.LanFromBallance = New List(Of BillingInfo.LansAndTiks)
+        newUser.Billing.LanFromBallance = New BillingInfo.LansAndTiksList
 
         newUser.ActiveState = CType(ActiveState.Clone, UserActiveStatus)
         newUser.ActiveState.Parent = newUser
@@ -1916,7 +1916,7 @@ Friend Class User
         Friend Property IsTurbo As Boolean = False
         Friend IsReserving As Boolean
         Friend IsPromisedPay As Boolean
-        Friend LanFromBallance As New List(Of LansAndTiks)
+        Friend LanFromBallance As New LansAndTiksList
 
         Friend CurrTarifActivated As Date = Date.MinValue
         Private _NextTarif As Long = 0
@@ -1962,8 +1962,6 @@ Friend Class User
         Friend DropDynamicARP As Boolean = False
         Friend DropStaticARP As Boolean = False
 
-        Friend SMSFirstSend As Boolean
-        Friend SMSSecondSend As Boolean
         Friend LastSMSSendAction As Date = Date.MinValue
         Friend LastSMSWillBeSended As Date = Date.MinValue
         Friend NoSendSMMore As Boolean = False

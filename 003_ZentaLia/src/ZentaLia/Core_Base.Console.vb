@@ -266,4 +266,106 @@ Partial Module Core
             ErrorToLog(ex)
         End Try
     End Sub
+
+    ''' <summary>
+    ''' What the client pays for one day: the tariff's day share (fee and port) and, unless
+    ''' WithoutServices, the day share of the client's periodic services. With OnlyTariff the
+    ''' tariff's own cost is used, without the client's personal fee.
+    ''' </summary>
+    Friend Function GetDayCost(Usr As User, Optional WithoutServices As Boolean = False, Optional OnlyTariff As Boolean = False, Optional NextTariff As Boolean = False) As Single
+        Dim Cost As Decimal = 0
+        Try
+            Dim Trf As Settings.TarifInfo = Usr.Billing.Tarif
+            If NextTariff Then
+                Dim NT = FindIndexCore.FindTarifIndexFromGUID(Usr.Billing.NextTarif)
+                If Not IsNothing(NT) Then Trf = NT
+            End If
+            Dim Days As Integer = Date.DaysInMonth(Today.Year, Today.Month)
+            If OnlyTariff Then
+                If Trf.DayOrMonthCost = Settings.TarifInfo.TariffPaymentType.Everyday Then
+                    Cost = CDec(Trf.DayCost) + CDec(Trf.PortPay)
+                Else
+                    Cost = (CDec(Trf.DayCost) + CDec(Trf.PortPay)) / Days
+                End If
+            Else
+                Dim Fee = GetPersonalFeeSize(Usr, Trf, Today, True)
+                Cost = Fee(0) + Fee(1)
+            End If
+            If Not WithoutServices Then
+                For Each CS As CurServiceInfo In Usr.Billing.CurServices
+                    Dim Srv = CS.DstService
+                    If IsNothing(Srv) OrElse Srv.IsOnetimeService Then Continue For
+                    Dim Size As Decimal = GetPersonalServiceFeeSize(Usr, Srv, CS)
+                    If Srv.PayAfterDay2 = Settings.CustomServiceInfo.ServicePaymentType.Everyday Then
+                        Cost += Size
+                    Else
+                        Cost += Size / Days
+                    End If
+                Next
+            End If
+        Catch ex As Exception
+            ErrorToLog(ex)
+        End Try
+        Return CSng(Math.Round(Cost, 4, MidpointRounding.AwayFromZero))
+    End Function
+
+    ''' <summary>
+    ''' The fee of one service for a client: the service's PaySize times the client's pay
+    ''' multiplier, or the client's personal fee for it (a percent of it, or a fixed sum).
+    ''' </summary>
+    Friend Function GetPersonalServiceFeeSize(Usr As User, Srv As Settings.CustomServiceInfo, Handler As CurServiceInfo, Optional FeeDate As Date = Nothing) As Decimal
+        Try
+            If IsNothing(Srv) Then Return 0
+            Dim Size As Decimal = CDec(Srv.PaySize)
+            If Not IsNothing(Handler) Then
+                Select Case Handler.PersonalFeeAlgoritm
+                    Case CurServiceInfo.PersonalFeeAlgoritmType.PercentOf
+                        Size = Size * Handler.PersonalFee / 100
+                    Case CurServiceInfo.PersonalFeeAlgoritmType.Absolute
+                        Size = Handler.PersonalFee
+                    Case Else
+                        If Usr.Billing.PersonalFeeAlgoritm = User.BillingInfo.PersonalFeeOrCreditAlgoritmType.PercentOf Then
+                            Size = Size * CDec(Usr.Billing.PersonalFee) / 100
+                        End If
+                End Select
+                If Handler.PayMultiplier > 0 Then Size *= CDec(Handler.PayMultiplier)
+            End If
+            Return Math.Round(Size, 2, MidpointRounding.AwayFromZero)
+        Catch ex As Exception
+            ErrorToLog(ex)
+        End Try
+        Return 0
+    End Function
+
+    ''' <summary>
+    ''' Works out when the client's money runs out at its day cost, from FromDate: sets
+    ''' ActiveState.DaysToStop3 (days) and DaysToStop2 (the date) and returns the days as text.
+    ''' A client with no day cost gets 9999 days.
+    ''' </summary>
+    Friend Function ProcessStopDate(Usr As User, Optional FromDate As Date = Nothing) As String
+        Dim Days As Integer = 9999
+        Try
+            If FromDate = Nothing Then FromDate = Now
+            Dim Cost As Single = GetDayCost(Usr)
+            Dim Money As Decimal = CDec(Usr.Billing.Money) + CDec(Usr.Billing.MyCredit)
+            If Cost > 0 Then
+                Days = If(Money <= 0, 0, CInt(Math.Min(9999, Math.Floor(Money / CDec(Cost)))))
+            End If
+            Usr.ActiveState.DaysToStop3 = Days
+            Usr.ActiveState.DaysToStop2 = If(Days >= 9999, Date.MaxValue, FromDate.Date.AddDays(Days))
+            Usr.ActiveState.CurPaySize = Cost
+            Usr.Billing.NeedToUpdateRecomendations = False
+            Usr.Billing.LastUpdateRecomendation = Now
+        Catch ex As Exception
+            ErrorToLog(ex)
+        End Try
+        Return CStr(Days)
+    End Function
+
+    ''' <summary>
+    ''' KeyPress check of a telephone field: digits, "+" and control keys.
+    ''' </summary>
+    Friend Sub CheckMyTel(sender As Object, e As KeyPressEventArgs)
+        If Not Char.IsDigit(e.KeyChar) And Not Char.IsControl(e.KeyChar) And e.KeyChar <> "+"c Then e.Handled = True
+    End Sub
 End Module

@@ -249,13 +249,6 @@ Partial Module Core
     End Sub
 
     ''' <summary>
-    ''' KeyPress check of a telephone field: digits, "+" and control keys.
-    ''' </summary>
-    Friend Sub CheckMyTel(sender As Object, e As KeyPressEventArgs)
-        If Not Char.IsDigit(e.KeyChar) And Not Char.IsControl(e.KeyChar) And e.KeyChar <> "+"c Then e.Handled = True
-    End Sub
-
-    ''' <summary>
     ''' Colours a client name field: bad when shorter than 3 characters or when another client
     ''' (not the one at USRind) has that name.
     ''' </summary>

@@ -85,9 +85,6 @@ Partial Class SaveLoadCore
         End Try
     End Sub
 
-    Public Function GetParamString() As String
-        Return MyParams.GetParamString
-    End Function
     ''' <summary>
     ''' The field order and the "||" separators make up the stored format, so whatever reads it back
     ''' must use the same order. TimeBillingData stays unset when the source list is Nothing. Any

@@ -43,5 +43,9 @@ Partial Class SaveLoadCore
 
 #End Region
 
+
+    Public Function GetParamString() As String
+        Return MyParams.GetParamString
+    End Function
 End Class
 End Namespace

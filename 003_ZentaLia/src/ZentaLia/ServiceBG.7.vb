@@ -143,7 +143,7 @@ Partial Class ServiceBG
                     S.Append(SLC3.GetGroupString2(Gr))
                 Next
                 S.Append("</GroupsItems>")
-                Send(ConnectedTerminal, "GROUPS_LIST", {S.ToString}, False)
+                Send(ConnectedTerminal, "GROUPS_LIST", {Waiter_BG.PackList(Enc.GetBytes(S.ToString), "Groups.xml")}, False)
               
                 If ConnectedTerminal.ConnectionType = ConnectedTerminalInfo.ConnectionTypeInfo.API_Engine Then
                     If MyCommand.Length > 1 Then

@@ -107,6 +107,24 @@ Namespace Global.My.Resources
             End Get
         End Property
 
+        Friend ReadOnly Property move_task_down_8021 As System.Drawing.Bitmap
+            Get
+                Return Global.MellaRio.My.Resources.Resources.move_task_down_8021
+            End Get
+        End Property
+
+        Friend ReadOnly Property tick_circle_frame_9744 As System.Drawing.Bitmap
+            Get
+                Return Global.MellaRio.My.Resources.Resources.tick_circle_frame_9744
+            End Get
+        End Property
+
+        Friend ReadOnly Property tick_circle_frame_9744_4 As System.Drawing.Bitmap
+            Get
+                Return Global.MellaRio.My.Resources.Resources.tick_circle_frame_9744_4
+            End Get
+        End Property
+
     End Module
 
 End Namespace

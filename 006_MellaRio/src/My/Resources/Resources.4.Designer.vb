@@ -2214,6 +2214,27 @@ Namespace My.Resources
             End Get
         End Property
 
+        Friend ReadOnly Property move_task_down_8021() As System.Drawing.Bitmap
+            Get
+                Dim obj As Object = ResourceManager.GetObject("move_task_down_8021", resourceCulture)
+                Return CType(obj, System.Drawing.Bitmap)
+            End Get
+        End Property
+
+        Friend ReadOnly Property tick_circle_frame_9744() As System.Drawing.Bitmap
+            Get
+                Dim obj As Object = ResourceManager.GetObject("tick_circle_frame_9744", resourceCulture)
+                Return CType(obj, System.Drawing.Bitmap)
+            End Get
+        End Property
+
+        Friend ReadOnly Property tick_circle_frame_9744_4() As System.Drawing.Bitmap
+            Get
+                Dim obj As Object = ResourceManager.GetObject("tick_circle_frame_9744_4", resourceCulture)
+                Return CType(obj, System.Drawing.Bitmap)
+            End Get
+        End Property
+
     End Module
 
 End Namespace
