@@ -617,5 +617,23 @@ Partial Class MyConfig
         If EnablePayWithPayeer.Checked Then PayeerPreference_Click(Me, Nothing)
     End Sub
 
+    ' As with the form's other option boxes (UseKrasplat, EnablePayCreditCards, …), ticking these
+    ' is handled on Click and their CheckedChanged does nothing; the links of the web panel
+    ' (Label12, Label18) do nothing, as Label14 beside them.
+    Private Sub OptionBoxes_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles AdminAlarm.CheckedChanged, EnablePayWithPayeer.CheckedChanged, SMS_Registr.CheckedChanged, UseCardEnter.CheckedChanged, UseComepay.CheckedChanged, UseOnpay.CheckedChanged, UsePayBonus.CheckedChanged, UsePayplug.CheckedChanged, UseQiwiBox.CheckedChanged, WEB_Pass_Restore.CheckedChanged, UsePhpTime.CheckedChanged
+    End Sub
+
+    Private Sub UsePhpTime_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles UsePhpTime.Click
+    End Sub
+
+    Private Sub TabPage1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles TabPage1.Click
+    End Sub
+
+    Private Sub Label12_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Label12.Click
+    End Sub
+
+    Private Sub Label18_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Label18.Click
+    End Sub
+
 End Class
 End Namespace
