@@ -635,5 +635,50 @@ Partial Class MyConfig
     Private Sub Label18_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Label18.Click
     End Sub
 
+    ''' <summary>
+    ''' PayPlug: the same settings as Payeer's (shop, key, payment in a frame, minimum payment,
+    ''' commissions and its own address filter), edited in Payeer's dialog.
+    ''' </summary>
+    Private Sub Button23_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button23.Click
+        On Error Resume Next
+        Dim dlg As New PayeerPrefences With {.AllowedIP = MyParams.PayPlugAllowedIP}
+        dlg.PayeerShopID.Text = MyParams.PayPlug_Shop
+        dlg.PayeerShopKey.Text = MyParams.PayPlug_KEY
+        dlg.InIframe.Checked = MyParams.PayPlug_PayInIframe
+        dlg.MinPlat.Text = MyParams.PayplugMinPlat
+        dlg.OnlinePayComm.Text = MyParams.OnlinePayComm_PayPlug
+        dlg.OnlinePayComm2.Text = MyParams.OnlinePayComm_PayPlug2
+        dlg.UseIPFilter.Checked = MyParams.UsePayPlugIPFilter
+
+        If dlg.ShowDialog = Windows.Forms.DialogResult.OK Then
+            MyParams.PayPlug_Shop = dlg.PayeerShopID.Text
+            MyParams.PayPlug_KEY = dlg.PayeerShopKey.Text
+            MyParams.PayPlug_PayInIframe = dlg.InIframe.Checked
+            MyParams.PayplugMinPlat = dlg.MinPlat.Text
+            MyParams.OnlinePayComm_PayPlug = dlg.OnlinePayComm.Text
+            MyParams.OnlinePayComm_PayPlug2 = dlg.OnlinePayComm2.Text
+            MyParams.UsePayPlugIPFilter = dlg.UseIPFilter.Checked
+        End If
+
+        dlg.Dispose()
+        dlg = Nothing
+    End Sub
+
+    Private Sub UsePayplug_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles UsePayplug.Click
+        If UsePayplug.Checked Then Button23_Click(Me, Nothing)
+    End Sub
+
+    ''' <summary>
+    ''' QIWI Box: its terminal number.
+    ''' </summary>
+    Private Sub Button24_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button24.Click
+        Dim ID As String = InputBox("QIWI Box", , MyParams.QiwiBox_ID)
+        If IsNumeric(ID) Then MyParams.QiwiBox_ID = CLng(ID)
+    End Sub
+
+    Private Sub UseQiwiBox_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles UseQiwiBox.Click
+        If UseQiwiBox.Checked Then Button24_Click(Me, Nothing)
+    End Sub
+
 End Class
 End Namespace

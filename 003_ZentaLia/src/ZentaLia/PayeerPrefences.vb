@@ -1,5 +1,10 @@
 Namespace ZentaLia
 Friend Class PayeerPrefences
+  ''' <summary>
+  ''' The payment system's list of allowed addresses the dialog edits in place: Payeer's, or
+  ''' PayPlug's, whose settings are the same.
+  ''' </summary>
+  Friend AllowedIP As List(Of String) = MyParams.PayeerAllowedIP
   Public Sub New()
     SLC.ReadTranslation(Me)
     InitializeComponent()
@@ -86,9 +91,9 @@ Friend Class PayeerPrefences
   End Sub
   Private Sub IPsList_RetrieveVirtualItem(ByVal sender As Object, ByVal e As System.Windows.Forms.RetrieveVirtualItemEventArgs) Handles IPsList.RetrieveVirtualItem
     Try
-      ' Rows are read straight from the shared PayeerAllowedIP list. An index outside it falls to
+      ' Rows are read straight from the shared AllowedIP list. An index outside it falls to
       ' the catch below.
-      Dim lvt As New ListViewItem(MyParams.PayeerAllowedIP(e.ItemIndex))
+      Dim lvt As New ListViewItem(AllowedIP(e.ItemIndex))
       e.Item = lvt
     Catch ex As Exception
       RetGoodItem(IPsList)
@@ -124,8 +129,8 @@ Friend Class PayeerPrefences
                   IP = IP1 & "." & IP2 & "." & IP3 & "." & IP4
                   ' Addresses already in the list are skipped, so overlapping ranges add no
                   ' duplicates.
-                  If MyParams.PayeerAllowedIP.IndexOf(IP) < 0 Then
-                    MyParams.PayeerAllowedIP.Add(IP)
+                  If AllowedIP.IndexOf(IP) < 0 Then
+                    AllowedIP.Add(IP)
                   End If
                 Next
                 ' After the first pass the lower bounds restart at 1, not 0, so .0 addresses are
@@ -137,7 +142,7 @@ Friend Class PayeerPrefences
             sp(1) = "1"
           Next
         End If
-        IPsList.VirtualListSize = MyParams.PayeerAllowedIP.Count
+        IPsList.VirtualListSize = AllowedIP.Count
         IPsList.Refresh()
       End If
     Catch ex As Exception
@@ -154,16 +159,16 @@ Friend Class PayeerPrefences
       da.NoFillIPRange = True
       Dim itm As ListViewItem = IPsList.Items(IPsList.SelectedIndices(0))
       ' Only the first selected entry is edited, in place at its index, without a duplicate check.
-      da.IpText.Text = MyParams.PayeerAllowedIP(IPsList.SelectedIndices(0))
+      da.IpText.Text = AllowedIP(IPsList.SelectedIndices(0))
       If da.ShowDialog = System.Windows.Forms.DialogResult.OK Then
-        MyParams.PayeerAllowedIP(IPsList.SelectedIndices(0)) = da.IpText.Text
+        AllowedIP(IPsList.SelectedIndices(0)) = da.IpText.Text
       End If
-      For i = MyParams.PayeerAllowedIP.Count - 1 To 0 Step -1
-        If MyParams.PayeerAllowedIP(i) <= 6 Then
-          MyParams.PayeerAllowedIP.RemoveAt(i)
+      For i = AllowedIP.Count - 1 To 0 Step -1
+        If AllowedIP(i) <= 6 Then
+          AllowedIP.RemoveAt(i)
         End If
       Next
-      IPsList.VirtualListSize = MyParams.PayeerAllowedIP.Count
+      IPsList.VirtualListSize = AllowedIP.Count
       IPsList.Refresh()
       da.Dispose()
       da = Nothing
@@ -183,11 +188,11 @@ Friend Class PayeerPrefences
     ' Removing from the highest index down keeps the remaining selected indices valid. With
     ' nothing selected the array is empty and nothing is removed.
     For i As Integer = sel.Length - 1 To 0 Step -1
-      MyParams.PayeerAllowedIP.RemoveAt(sel(i))
+      AllowedIP.RemoveAt(sel(i))
     Next
-    ' In virtual mode the list holds no items of its own. The size must follow PayeerAllowedIP
+    ' In virtual mode the list holds no items of its own. The size must follow AllowedIP
     ' after every change, or RetrieveVirtualItem asks for indices that no longer exist.
-    IPsList.VirtualListSize = MyParams.PayeerAllowedIP.Count
+    IPsList.VirtualListSize = AllowedIP.Count
     IPsList.EndUpdate()
   End Sub
   Private Sub ToolStripMenuItem7_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ToolStripMenuItem7.Click
@@ -227,7 +232,7 @@ Friend Class PayeerPrefences
   Private Sub CitypayUA_Activated(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Activated
     EnableDoubleBuffer(IPsList)
     ' The IP list lives in MyParams, so its row count is resynced each time the form is activated.
-    IPsList.VirtualListSize = MyParams.PayeerAllowedIP.Count
+    IPsList.VirtualListSize = AllowedIP.Count
   End Sub
 
   Private Sub UseIPFilter_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles UseIPFilter.Click
