@@ -172,4 +172,24 @@ Public Class FormEventsTests
             End Sub)
     End Sub
 
+    <Fact>
+    Public Sub ActivityWindowOpensWithAnyProtocolAndFiltersByTheChosenOne()
+        OnWindowThread(
+            Sub()
+                Dim F As New Activity
+                Try
+                    F.Show()
+                    Assert.Equal("-", F.ProtocolText.Text)
+                    F.ProtocolText.SelectedItem = "UDP"
+                    Dim T = GetType(Activity)
+                    T.GetMethod("SetFilter", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(F, Nothing)
+                    Dim Filter As Core.ActivityFilterInfo = T.GetField("Filter", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(F)
+                    Assert.True(Filter.UseProtocolFilter)
+                    Assert.Equal(17, Filter.Protocol)
+                Finally
+                    F.Dispose()
+                End Try
+            End Sub)
+    End Sub
+
 End Class

@@ -412,6 +412,7 @@ Partial Class Activity
         Me.MyDate1.Size = New System.Drawing.Size(100, 25)
         Me.MyDate2.Size = New System.Drawing.Size(100, 25)
         Me.ProtocolText.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
+        Me.ProtocolText.Items.AddRange(New Object() {"-", "ICMP", "IGMP", "GGP", "IP-ENCAP", "ST", "TCP", "EGP", "PUP", "UDP", "HMP", "XNS-IDP", "RDP", "ISO-TP4", "XTP", "DDP", "IDPR-CMTP", "GRE", "IPSEC-ESP", "IPSEC-AH", "RSPF", "VMTP", "OSPF", "IPIP", "ENCAP", "IPX-IN-IP", "VRRP", "SM"})
         Me.ToolStripButton6.AllowDrop = True
         Me.ToolStripButton7.AllowDrop = True
         Me.ToolStripButton3.AllowDrop = True
