@@ -22,34 +22,6 @@ Imports MellaRio.CurServiceInfo
 
 Partial Module Core
 
-    Friend Function GetStringFromByteArray(ByVal buf() As Byte, Optional NoReplaceCommandChars As Boolean = False) As String
-        Dim myStr As New Text.StringBuilder(buf.Length)
-        For Each b As Byte In buf
-            myStr.Append(Chr(b))
-        Next
-        If NoReplaceCommandChars = True Then
-            Return myStr.ToString()
-        Else
-            Return myStr.ToString().Replace("||", "/*/")
-        End If
-    End Function
-
-    ''' <summary>
-    ''' Builds one byte per character with Asc. An empty string gives an empty array.
-    ''' </summary>
-    Friend Function GetByteArrayFromString(ByVal Text As String) As Byte()
-        Dim buf(Text.Length - 1) As Byte
-        For i As Integer = 0 To Text.Length - 1
-            buf(i) = Asc(Text(i))
-        Next
-        Return buf
-    End Function
-
-    Friend Function BASE64ToUTF8String(SourceText As String) As String
-        Dim encodeBytes() As Byte = Convert.FromBase64String(SourceText)
-        Return Encoding.UTF8.GetString(encodeBytes)
-    End Function
-
     ''' <summary>
     ''' Prefers the first address without "::" on an active adapter that has a physical address and
     ''' a gateway without "::". Otherwise it falls back to the host's DNS addresses. Returns an
@@ -139,76 +111,6 @@ GoutFromNets:
     End Function
 
 
-    ''' <summary>
-    ''' Widens the column BackDiv places from the end so all columns fill the list width, keeping 24
-    ''' pixels spare. Example: width 600 with the other columns totalling 400 gives 176 minus
-    ''' MinusSize.
-    ''' </summary>
-    Friend Sub LastRowFullSize(ByVal MyListView As ListView, Optional BackDiv As Integer = 0, Optional ByVal MinusSize As Integer = 0)
-        Try
-            Dim AllColumnsWidth As Integer = 0
-            Dim MyIndex As Integer = MyListView.Columns.Count - BackDiv - 1
-            Dim width As Integer
-            Dim LastIndex As Integer
-            For c As Integer = 0 To MyListView.Columns.Count - 1
-                Dim MyStr As String = MyListView.Columns(c).Text
-                If c <> MyIndex Then
-                    AllColumnsWidth += MyListView.Columns(c).Width
-                End If
-            Next
-            width = MyListView.Width - AllColumnsWidth - 24
-            LastIndex = MyListView.Columns.Count - 1 - BackDiv
-            ' A BackDiv outside the column range leaves every width unchanged.
-            If LastIndex > -1 And LastIndex < MyListView.Columns.Count Then
-                ' The 70-pixel floor is checked before MinusSize is subtracted, so the final width
-                ' can fall below 70.
-                If width >= 70 Then
-                    MyListView.Columns(LastIndex).Width = width - MinusSize
-                Else
-                    MyListView.Columns(LastIndex).Width = 70
-                End If
-            End If
-        Catch ex As Exception
-            ErrorToLog(ex, "", False, False)
-        End Try
-    End Sub
-
-    ''' <summary>
-    ''' Returns the first position whose ColumnID matches, or -1 when there is none.
-    ''' </summary>
-    Public Function FindColIndex(Columns As List(Of ColumnInfo), ColumnID As Long) As Integer
-        Try
-            For i As Integer = 0 To Columns.Count - 1
-                If Columns(i).ColumnID = ColumnID Then
-                    Return i
-                End If
-            Next
-        Catch ex As Exception
-            ErrorToLog(ex, "", False, False)
-        End Try
-        Return -1
-    End Function
-
-    ''' <summary>
-    ''' Matches a column by a numeric Tag. Late binding compares a numeric string such as "5" by
-    ''' value. Returns the first match, or -1.
-    ''' </summary>
-    Public Function FindColIndex2(MyListView As ListView, ColumnID As Long) As Integer
-        Try
-            For i As Integer = 0 To MyListView.Columns.Count - 1
-                If IsNumeric(MyListView.Columns(i).Tag) Then
-                    If Not IsNothing(MyListView.Columns(i).Tag) Then
-                        If MyListView.Columns(i).Tag = ColumnID Then
-                            Return i
-                        End If
-                    End If
-                End If
-            Next
-        Catch ex As Exception
-            ErrorToLog(ex, "", False, False)
-        End Try
-        Return -1
-    End Function
 
     Public Function GetNextCash2(Usr As User) As Single
         ' This is the balance left after the recommended payment is subtracted. Values of exactly
@@ -672,19 +574,6 @@ GoutFromNets:
         Catch ex As Exception
             ErrorToLog(ex, "", False, False)
         End Try
-    End Sub
-
-    ''' <summary>
-    ''' Only the top level of DST_Path is searched. A file that cannot be deleted is skipped
-    ''' silently, but a missing directory throws to the caller.
-    ''' </summary>
-    Friend Sub KillTMPinPath(DST_Path As String)
-        Dim T() As String = Directory.GetFiles(DST_Path, "*.tmp")
-        For Each s As String In T
-            Try
-                Kill(s)
-            Catch : End Try
-        Next
     End Sub
 
 End Module

@@ -35,34 +35,6 @@ Partial Module Core
     End Sub
 #End Region
     ''' <summary>
-    ''' Fills Series with the distinct values of column ColID, largest first, and selects the first.
-    ''' For example, 3, 1, 3 gives 3, 1 with 3 selected.
-    ''' </summary>
-    Friend Sub FillCardSeries(ByVal Series As ComboBox, ByVal Ret As List(Of Object()), Optional ByVal ColID As Byte = 2)
-        Try
-            Dim CardS As New List(Of Integer)
-            If Not IsNothing(Ret) Then
-                For i As Integer = 0 To Ret.Count - 1
-                    If CardS.IndexOf(Ret(i)(ColID)) < 0 Then
-                        CardS.Add(Ret(i)(ColID))
-                    End If
-                Next
-            End If
-            CardS.Sort()
-            Series.Items.Clear()
-            For i As Integer = CardS.Count - 1 To 0 Step -1
-                Series.Items.Add(CardS(i))
-            Next
-            ' A lone 0 on empty input keeps SelectedIndex = 0 valid.
-            If Series.Items.Count = 0 Then
-                Series.Items.Add(0)
-            End If
-            Series.SelectedIndex = 0
-        Catch ex As Exception
-            Call ErrorToLog(ex, "", False, False)
-        End Try
-    End Sub
-    ''' <summary>
     ''' True if any variant occurs inside SearchText. Upper-casing writes back into the caller's
     ''' list.
     ''' </summary>

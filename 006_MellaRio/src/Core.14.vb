@@ -14,94 +14,6 @@ Imports System.Reflection
 
 Partial Module Core
 #Region "Strings"
-
-	Friend Function GetProtocolInd(ProtocolName As String) As Integer
-		Select Case ProtocolName.ToUpper
-
-			' Input is upper-cased first, so "IPX-in-IP" from the reverse lookup maps back to 111.
-			' Unknown names give 0.
-			Case "ICMP" : Return 1
-			Case "IGMP" : Return 2
-			Case "GGP" : Return 3
-			Case "IP-ENCAP" : Return 4
-			Case "ST" : Return 5
-			Case "TCP" : Return 6
-			Case "EGP" : Return 8
-			Case "PUP" : Return 12
-			Case "UDP" : Return 17
-			Case "HMP" : Return 20
-			Case "XNS-IDP" : Return 22
-			Case "RDP" : Return 27
-			Case "ISO-TP4" : Return 29
-			Case "XTP" : Return 36
-			Case "DDP" : Return 37
-			Case "IDPR-CMTP" : Return 39
-			Case "GRE" : Return 47
-			Case "IPSEC-ESP" : Return 50
-			Case "IPSEC-AH" : Return 51
-			Case "RSPF" : Return 73
-			Case "VMTP" : Return 81
-			Case "OSPF" : Return 89
-			Case "IPIP" : Return 94
-			Case "ENCAP" : Return 98
-			Case "IPX-IN-IP" : Return 111
-			Case "VRRP" : Return 112
-			Case "SM" : Return 122
-		End Select
-
-		Return 0
-	End Function
-
-
-	Friend Function GetProtocolFromIND2(Protocol As Byte) As String
-		Select Case Protocol
-
-			Case 1 : Return "ICMP"
-			Case 2 : Return "IGMP"
-			Case 3 : Return "GGP"
-			Case 4 : Return "IP-ENCAP"
-			Case 5 : Return "ST"
-			Case 6 : Return "TCP"
-			Case 8 : Return "EGP"
-			Case 12 : Return "PUP"
-			Case 17 : Return "UDP"
-			Case 20 : Return "HMP"
-			Case 22 : Return "XNS-IDP"
-			Case 27 : Return "RDP"
-			Case 29 : Return "ISO-TP4"
-			Case 36 : Return "XTP"
-			Case 37 : Return "DDP"
-			Case 39 : Return "IDPR-CMTP"
-			Case 47 : Return "GRE"
-			Case 50 : Return "IPSEC-ESP"
-			Case 51 : Return "IPSEC-AH"
-			Case 73 : Return "RSPF"
-			Case 81 : Return "VMTP"
-			Case 89 : Return "OSPF"
-			Case 94 : Return "IPIP"
-			Case 98 : Return "ENCAP"
-			Case 111 : Return "IPX-in-IP"
-			Case 112 : Return "VRRP"
-			Case 122 : Return "SM"
-		End Select
-
-		' Unknown numbers come back as their decimal text, so 58 gives "58".
-		Return Protocol
-
-	End Function
-
-	Friend Function GetProtocolFromIND(Protocol As Integer) As String
-		Select Case Protocol
-			Case 1 : Return "ICMP"
-			Case 2 : Return "IGMP"
-			Case 6 : Return "TCP"
-			Case 17 : Return "UDP"
-		End Select
-
-		' Only these four are known. Anything else returns the text "0".
-		Return 0
-
-	End Function
 #End Region
 
 #Region "Constants"
@@ -213,28 +125,6 @@ Partial Module Core
 
 		Catch ex As Exception
 			Core.ErrorToLog(ex, "", True, False)
-		End Try
-	End Sub
-
-	Friend Sub SetPool(IP As String, Status As Boolean, PoolGUID As Long)
-		Try
-			If IP.Length < 7 Then Exit Sub
-
-			Dim ThisINT As Integer = ConvertIPtoINT(IP)
-			Dim Indx As DHCPpool = FindIndexCore.FindPoolIndexFromGUID(PoolGUID)
-			If IsNothing(Indx) = False Then
-				For a As Integer = Indx.EndPos - 1 To Indx.StartPos Step -1
-					If DHCP_POOL(a).IP_INT = ThisINT Then
-						DHCP_POOL(a).Status = Status
-
-						Exit Sub
-					End If
-				Next
-			End If
-
-
-		Catch ex As Exception
-			Core.ErrorToLog(ex, "", False, True)
 		End Try
 	End Sub
 

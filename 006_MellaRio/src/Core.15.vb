@@ -112,46 +112,6 @@ Partial Module Core
             ErrorToLog(ex, "", False, False)
         End Try
     End Sub
-    ''' <summary>
-    ''' PaySize is always reset to 0 first, so post-fee and one-time services return 0. PartFee is
-    ''' only ever set to True, so the caller must start it at False.
-    ''' </summary>
-    Public Sub GetServicePayOnEnableSumm(SVC As Settings.CustomServiceInfo, Usr As User, ByRef PaySize As Decimal, ByRef PartFee As Boolean)
-        Try
-            PaySize = 0
-            If SVC.PayTime = Settings.PayTimeInfo.PreFee And Not SVC.IsOnetimeService Then
-                PaySize = SVC.PaySize
-                If SVC.PartFee Then
-                    If SVC.PayAfterDay2 = Settings.CustomServiceInfo.ServicePaymentType.OneTime And SVC.OnetimePaymentType = Settings.CustomServiceInfo.ServiceOneTimePaymentType.AfterNdays And Not SVC.IsOnetimeService Then
-                        ' The share is taken against the length of the current month. If
-                        ' ServiceFeeDate equals today, the full PaySize is kept.
-                        Dim DaysInMoth = Date.DaysInMonth(Today.Year, Today.Month)
-                        If SVC.ServiceFeeDate > Today.Day Then
-                            ' For example, with fee day 20, today the 5th, a 30-day month and
-                            ' PaySize 300: d = 15, m = 0.5, and the charge is 150.00.
-                            Dim d = SVC.ServiceFeeDate - Today.Day
-                            Dim m = New Decimal(d / DaysInMoth)
-                            PaySize = Math.Round(PaySize * m, 2, MidpointRounding.AwayFromZero)
-                            PartFee = True
-                        ElseIf SVC.ServiceFeeDate < Today.Day Then
-                            ' Going forward one month and back to the fee day gives the next fee
-                            ' date. For example, with today June 25 and fee day 10, that is July
-                            ' 10: 15 days, 15/30 = 0.5. AddMonths clamps to the last day of a
-                            ' shorter month.
-                            Dim NextFeeDate = Today.AddMonths(1)
-                            Dim d = NextFeeDate.Day - SVC.ServiceFeeDate
-                            d = (NextFeeDate.AddDays(-d) - Today).TotalDays
-                            Dim m = New Decimal(d / DaysInMoth)
-                            PaySize = Math.Round(PaySize * m, 2, MidpointRounding.AwayFromZero)
-                            PartFee = True
-                        End If
-                    End If
-                End If
-            End If
-        Catch ex As Exception
-            ErrorToLog(ex, "", False, False)
-        End Try
-    End Sub
     Friend Function CheckPort(Port As Int32)
         Try
             ' The bind succeeds only if the port is free on all local addresses.
@@ -329,33 +289,6 @@ Partial Module Core
             pList.Text = ServiceName
         Catch ex As Exception
             ErrorToLog(ex, "", False, True)
-        End Try
-    End Sub
-    Friend Sub FillTelnetConnections(TelnetConnectionsList As ComboBox, ConnectionName As String)
-        Try
-            TelnetConnectionsList.Items.Clear()
-            TelnetConnectionsList.Items.Add("")
-            ' There are two fixed entries, so connection n is item n+2.
-            TelnetConnectionsList.Items.Add(Strings(1128))
-            For i = 0 To MyParams.MyTelnetConnections.Count - 1
-                Dim CurLanIP = MyParams.MyTelnetConnections(i)
-                TelnetConnectionsList.Items.Add(CurLanIP.IP & ":" & CurLanIP.Port)
-            Next
-            TelnetConnectionsList.Text = ConnectionName
-        Catch ex As Exception
-            ErrorToLog(ex, "", False, False)
-        End Try
-    End Sub
-    Friend Sub FillScriptsLists(ScriptsLists As ComboBox, ScriptName As String, Optional FirstNullTarif As Boolean = False)
-        Try
-            ScriptsLists.Items.Clear()
-            If FirstNullTarif Then ScriptsLists.Items.Add("")
-            For i = 0 To MyParams.ScriptsList.Count - 1
-                ScriptsLists.Items.Add(MyParams.ScriptsList(i).Name)
-            Next
-            ScriptsLists.Text = ScriptName
-        Catch ex As Exception
-            ErrorToLog(ex, "", False, False)
         End Try
     End Sub
     Friend Function GetNewSQLConnection(Optional IsNetFlowDB As Boolean = False, Optional BackLabel As Object = Nothing, Optional ByRef NowClosing As Boolean = False, Optional ShowGetingData As Boolean = True,

@@ -294,44 +294,6 @@ Partial Module Core
         End Try
     End Sub
 
-    ''' <summary>
-    ''' Reads HKLM NDP keys and returns True if any v4 "Full" subkey has a Version whose digits,
-    ''' with dots removed, start at 470 or higher. For example, "4.7.03190" gives 470 and
-    ''' "4.6.01590" gives 460. Key names are matched case-insensitively.
-    ''' </summary>
-    Friend Function DetectNetFramework()
-        Try
-            Dim NDP47find = False
-            Using ndpKey As Microsoft.Win32.RegistryKey = My.Computer.Registry.LocalMachine.OpenSubKey("SOFTWARE\Microsoft\NET Framework Setup\NDP\")
-                For Each versionKeyName In ndpKey.GetSubKeyNames()
-                    If versionKeyName.StartsWith("v") Then
-                        If versionKeyName.ToUpper.Contains("V4") Then
-                            For Each subdir As String In My.Computer.Registry.LocalMachine.OpenSubKey("SOFTWARE\Microsoft\NET Framework Setup\NDP\" & versionKeyName & "\").GetSubKeyNames()
-                                If subdir.ToUpper = "FULL" Then
-                                    For Each subdir2 As String In My.Computer.Registry.LocalMachine.OpenSubKey("SOFTWARE\Microsoft\NET Framework Setup\NDP\" & versionKeyName & "\" & subdir & "\").GetSubKeyNames()
-                                        For Each curval As String In My.Computer.Registry.LocalMachine.OpenSubKey("SOFTWARE\Microsoft\NET Framework Setup\NDP\" & versionKeyName & "\" & subdir & "\" & subdir2 & "\").GetValueNames
-                                            If curval.ToUpper = "VERSION" Then
-                                                Dim registryKey As Microsoft.Win32.RegistryKey = My.Computer.Registry.LocalMachine.OpenSubKey("SOFTWARE\Microsoft\NET Framework Setup\NDP\" & versionKeyName & "\" & subdir & "\" & subdir2)
-                                                Dim curvalverl = CStr(registryKey.GetValue(curval))
-                                                Dim RER = Mid(curvalverl.Replace(".", ""), 1, 3)
-                                                If IsNumeric(RER) Then
-                                                    If CInt(RER) >= 470 Then NDP47find = True
-                                                End If
-                                            End If
-                                        Next
-                                    Next
-                                End If
-                            Next
-                        End If
-                    End If
-                Next
-            End Using
-            Return NDP47find
-        Catch ex As Exception
-            ErrorToLog(ex, "", False, False)
-        End Try
-        Return True
-    End Function
 
 
     Public Sub MenuColumnClickInfo(sender As Object, e As EventArgs)
@@ -458,22 +420,6 @@ Partial Module Core
             Return Res.ToString.TrimEnd.TrimEnd(",")
         Catch ex As Exception
             ErrorToLog(ex, "", False, False)
-        End Try
-        Return ""
-    End Function
-
-    Friend Function GetHEHstringFromByteArray(b As Byte()) As String
-        'Возвращает строковое представление хеш-суммы
-        Try
-            Dim hashString = New System.Text.StringBuilder()
-            For Each x In b
-                ' "x2" gives two lowercase digits per byte, so 10 becomes "0a". A null array is
-                ' logged and gives "".
-                hashString.Append(x.ToString("x2"))
-            Next
-            Return hashString.ToString()
-        Catch ex As Exception
-            ErrorToLog(ex, "", True, False)
         End Try
         Return ""
     End Function

@@ -125,22 +125,6 @@ Partial Module Core
         End Using
     End Function
 
-    ''' <summary>
-    ''' A sum for display: thousands grouped, two decimals; with TrimZeros a whole number loses
-    ''' its ",00".
-    ''' </summary>
-    Friend Function ProcessMoneyString(Value As Decimal, Optional TrimZeros As Boolean = False) As String
-        If TrimZeros AndAlso Value = Decimal.Truncate(Value) Then Return Value.ToString("#,0")
-        Return Value.ToString("#,0.00")
-    End Function
-
-    ''' <summary>
-    ''' A sum for export: no grouping, so a spreadsheet reads it as a number.
-    ''' </summary>
-    Friend Function ProcessMoneyString2(Value As Decimal) As String
-        Return Value.ToString("0.00")
-    End Function
-
     Private ReadOnly TranslitTable As String() = {"a", "b", "v", "g", "d", "e", "zh", "z", "i", "y", "k", "l", "m", "n", "o", "p", "r", "s", "t", "u", "f", "kh", "ts", "ch", "sh", "shch", "", "y", "", "e", "yu", "ya"}
 
     ''' <summary>

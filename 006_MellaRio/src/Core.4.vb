@@ -412,29 +412,4 @@ Partial Module Core
         End If
     End Sub
 
-    Public Sub InsertPictureToRich(MsgRich As RichTextBox)
-        Try
-            Dim FileD As New OpenFileDialog
-            FileD.Multiselect = False
-            FileD.FileName = ""
-            FileD.Title = Strings(189)
-            FileD.Filter = Strings(190)
-
-            If FileD.ShowDialog = DialogResult.OK Then
-                Dim FileP As String = FileD.FileName
-
-                Dim bmp As New Bitmap(FileP)
-                ' The image is pasted through the clipboard, so the previous clipboard content is
-                ' saved here and put back after the paste.
-                Dim old As Object = Clipboard.GetDataObject
-                Clipboard.SetDataObject(bmp)
-                Dim fmt As DataFormats.Format = DataFormats.GetFormat(DataFormats.Bitmap)
-                MsgRich.Paste(fmt)
-                Clipboard.SetDataObject(old)
-            End If
-        Catch ex As Exception
-            ErrorToLog(ex, "", False, False)
-        End Try
-    End Sub
-
 End Module

@@ -4,69 +4,6 @@ Imports ZedGraph
 
 Partial Module Core
 
-    Friend Sub FillGraphBar(ZG As ZedGraphControl, ArrList() As Decimal, Col As Color, Cap As String, Dev As Integer, Lables2() As String, ByVal BackLink As Object, Title As String)
-        Try
-            ' BackLink is late-bound and must expose a writable myPane.
-            BackLink.myPane = ZG.GraphPane
-
-            ZG.GraphPane.CurveList.Clear()
-            ZG.GraphPane.GraphObjList.Clear()
-
-            BackLink.myPane.YAxis.IsVisible = False
-            BackLink.myPane.Y2Axis.IsVisible = False
-            BackLink.myPane.X2Axis.IsVisible = False
-            BackLink.myPane.XAxis.IsVisible = True
-            BackLink.myPane.XAxis.Title.Text = Cap
-            BackLink.myPane.YAxis.MajorTic.IsBetweenLabels = True
-            BackLink.myPane.YAxis.Type = AxisType.[Ordinal]
-            BackLink.myPane.XAxis.MajorGrid.IsZeroLine = True
-            BackLink.myPane.BarSettings.Base = ZedGraph.BarBase.Y
-            BackLink.myPane.BarSettings.MinClusterGap = 0.1
-
-            Dim MainBar As New PointPairList
-            For i As Integer = 0 To Lables2.Length - 1
-                ' Bars lie along X at Y = 1..n. ArrList needs at least as many entries as Lables2.
-                ' If Dev is 0, this throws and the error is logged.
-                MainBar.Add(Decimal.Divide(ArrList(i), Dev), i + 1)
-            Next
-
-            Dim BC As BarItem = BackLink.myPane.AddBar("", MainBar, Col)
-            BC.Bar.Fill = New Fill(Col, Color.White, Col, 90.0F)
-
-            BackLink.myPane.BarSettings.Base = BarBase.[Y]
-            BackLink.myPane.Title.text = Title
-            BackLink.myPane.Title.IsVisible = Title.Length > 0
-
-            BackLink.myPane.Chart.Fill = New Fill(Color.White, Color.FromArgb(255, 255, 166), 45.0F)
-            Dim Sz As Integer
-            ' Integer division binds before the minus. For example, 100 points give 12 - 5 = 7,
-            ' and 160 points give 4, which is raised to 5.
-            Sz = ClientDate_2 - BC.Points.Count \ 20
-            If Sz < 5 Then Sz = 5
-
-            For I As Integer = 0 To BC.Points.Count - 1
-                ' Each label starts at the end of its bar.
-                Dim marker As TextObj = New TextObj(Lables2(I), BC.Points(I).X, BC.Points(I).Y)
-                marker.Location.CoordinateFrame = CoordType.AxisXYScale
-                marker.FontSpec.Size = Sz
-                marker.FontSpec.FontColor = Color.Black
-                marker.FontSpec.Angle = 0
-                marker.Location.AlignH = AlignH.Left
-                marker.Location.AlignV = AlignV.Center
-                marker.FontSpec.Border.IsVisible = False
-                marker.FontSpec.Fill.IsVisible = False
-                BackLink.myPane.GraphObjList.Add(marker)
-            Next
-
-            BC.Label.IsVisible = True
-
-            ZG.AxisChange()
-            ZG.Invalidate()
-        Catch ex As Exception
-            ErrorToLog(ex)
-        End Try
-    End Sub
-
     ''' <summary>
     ''' Неправильная десятичная запятая для текущего язык
     ''' </summary>
@@ -96,19 +33,6 @@ Partial Module Core
             ' The log is capped at 99999 entries. Anything beyond that is dropped silently.
             If MyParams.LogStack.Count >= 99999 Then Exit Sub
             MyParams.LogStack.Add(Date.Now & " || " & Msg)
-        Catch
-        End Try
-    End Sub
-
-    Friend Sub WriteToLog2(Msg As String)
-        Try
-            ' Unlike WriteToLog, there is no MyParams check here. A Nothing value throws and is
-            ' swallowed by the Catch.
-            If Not MyParams.WriteLogs Then Exit Sub
-            If TestMode Then
-                If MyParams.LogStack.Count >= 99999 Then Exit Sub
-                MyParams.LogStack.Add(Date.Now & " || " & Msg)
-            End If
         Catch
         End Try
     End Sub
@@ -292,51 +216,6 @@ LogOnly:
         End Try
         ' This also runs after an exception, so the flag is never left set.
         NowScrolling = False
-    End Sub
-    Friend Function CheckIpFromFilter(FiltersList As List(Of Integer), IP As Integer)
-        Try
-            ' Each filter value is an index into MyParams.LansList.
-            For Each FilterIndx As Integer In FiltersList
-                For I As Integer = 0 To MyParams.LansList(FilterIndx).IpRanges.Count - 1
-                    If MyParams.LansList(FilterIndx).IpRanges(I).IsHost Then
-                        ' Host entries match the raw integer exactly against the list. Other
-                        ' entries use the combined value computed below.
-                        If MyParams.LansList(FilterIndx).IpRanges(I).HostAddresses3.IndexOf(IP) > -1 Then Return True
-                    Else
-                        Dim A() As Byte = BitConverter.GetBytes(IP)
-                        ' Bytes come in BitConverter's machine order and are weighted by 255, not
-                        ' 256. IP1 and IP2 must be built the same way. Example: bytes 1,2,3,4 give
-                        ' 1*16581375 + 2*65025 + 3*255 + 4 = 16712194.
-                        Dim Ln As Long = CLng(A(0)) * 255 * 255 * 255 + CLng(A(1)) * 255 * 255 + CLng(A(2)) * 255 + CLng(A(3))
-                        If MyParams.LansList(FilterIndx).IpRanges(I).IP1 <= Ln And MyParams.LansList(FilterIndx).IpRanges(I).IP2 >= Ln Then Return True
-                    End If
-                Next
-            Next
-        Catch ex As Exception
-            ErrorToLog(ex)
-        End Try
-        Return False
-    End Function
-
-    Friend Sub ResetStaticMAC(Usr As User)
-        Try
-            ' Only flags are set here. This reset clears FixedMAC, while ResetDynamicMAC sets it.
-            Usr.Billing.DropStaticMAC = True
-            Usr.Billing.DropStaticARP = True
-            Usr.Billing.FixedMAC = False
-        Catch ex As Exception
-            ErrorToLog(ex)
-        End Try
-    End Sub
-
-    Friend Sub ResetDynamicMAC(Usr As User)
-        Try
-            Usr.Billing.FixedMAC = True
-            Usr.Billing.DropDynamicMAC = True
-            Usr.Billing.DropDynamicARP = True
-        Catch ex As Exception
-            ErrorToLog(ex)
-        End Try
     End Sub
 
     Public Sub EndSession()

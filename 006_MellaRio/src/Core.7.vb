@@ -62,19 +62,6 @@ Partial Module Core
 
     End Sub
 
-    Friend Sub FillUserManagerOwners(ByVal Owners As ComboBox)
-        Try
-            Owners.Items.Clear()
-            SyncLock MyParams.UserManagerCustomers
-                For Each s As String In MyParams.UserManagerCustomers
-                    Owners.Items.Add(s)
-                Next
-            End SyncLock
-        Catch ex As Exception
-            ErrorToLog(ex)
-        End Try
-    End Sub
-
     Friend Sub FillUserManagerProfiles(ByVal Owners As ComboBox)
         Try
             Owners.Items.Clear()
@@ -319,32 +306,6 @@ Partial Module Core
 
     End Function
 
-    Friend Function ProcessTelnetTags(ByVal USR As User, ByVal Command As String) As String
-        Try
-
-            ' The unnumbered tags take entry 0 of IP_MAC. An empty IP_MAC throws, and the method
-            ' then returns "" instead of the command.
-            Command = Command.Replace("#IP#", USR.Autorize.IP_MAC(0).IP).Replace("#MAC#", USR.Autorize.IP_MAC(0).MAC).Replace("#LOGIN#", USR.Autorize.Login).Replace("#PASS#", USR.Autorize.Pass)
-            ' Numbered tags start at 1, so "#IP1#" is the second address. "#IP#" is not part of
-            ' "#IP1#", so the replace order is harmless.
-            For i As Integer = 1 To USR.Autorize.IP_MAC.Count - 1
-                Command = Command.Replace(String.Format("#IP{0}#", CStr(i)), USR.Autorize.IP_MAC(i).IP).Replace(String.Format("#MAC{0}#", CStr(i)), USR.Autorize.IP_MAC(i).MAC).Replace(String.Format("#LOGIN{0}#", CStr(i)), USR.Autorize.IP_MAC(i).AdditionalCrendential.Login).Replace(String.Format("#PASS{0}#", CStr(i)), USR.Autorize.IP_MAC(i).AdditionalCrendential.Pass)
-            Next
-
-            Command = Command.Replace("#COMMENT#", USR.PersonalInfo.Comments).Replace("#COMMENT2#", USR.PersonalInfo.Comments2).Replace("#COMMENT3#", USR.PersonalInfo.Comments3).Replace("#COMMENT4#", USR.PersonalInfo.Comments4).Replace("#CONTRACT#", USR.PersonalInfo.Contract)
-
-            For i As Integer = MyParams.FieldsList.Count - 1 To 0 Step -1
-                Command = Command.Replace("#FIELD_" & MyParams.FieldsList(i).FieldName & "#", GetFieldValue(USR, MyParams.FieldsList(i).GUID))
-            Next
-
-            Return Command
-
-        Catch ex As Exception
-            ErrorToLog(ex)
-        End Try
-        Return ""
-    End Function
-
     Friend Function GetStartIndex(Comment As String) As Long
         Try
 
@@ -387,14 +348,6 @@ Partial Module Core
         Dim res As String = utf8.GetString(a)
 
         Return res
-    End Function
-
-    Friend Function GetFilesStr(Files As List(Of User.PersonalInfo2.UserFilesInfo)) As String
-        Dim Str As New System.Text.StringBuilder()
-        For Each fi In Files
-            Str.Append(fi.ID & "/*\" & DateToBinary(fi.LoadDate) & "/*\" & fi.FileName & "/*\" & fi.Comment & "/*\" & fi.Parent & "/|\")
-        Next
-        Return Str.ToString
     End Function
 
     Friend Sub AddFilesToObj(ByVal Files As List(Of User.PersonalInfo2.UserFilesInfo), ByVal D As String, Optional ByVal LoadICO As Boolean = False)

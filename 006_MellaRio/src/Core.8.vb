@@ -325,51 +325,6 @@ Partial Module Core
             ErrorToLog(ex)
         End Try
     End Sub
-    ''' <summary>
-    ''' Returns only the first result set. It returns Nothing when that set is empty, when the form
-    ''' is closing, or on an exception. StatOut is late-bound, needs a Text property, and gets one
-    ''' dot per second of waiting.
-    ''' </summary>
-    Friend Function WaitBGsql(SQL_BGwrk As SQL_BG, Yell As Boolean, BackLink As Object, StatOut As Object) As List(Of Object())
-        Dim BackVar As List(Of Object()) = Nothing
-        Try
-            SQL_BGwrk.Yell = Yell
-            Dim SQLbgthrd As New Threading.Thread(AddressOf SQL_BGwrk.ReadSQL)
-            SQLbgthrd.Start()
-
-            Dim StatLastTime As DateTime = Now
-
-            If Not IsNothing(StatOut) Then StatOut.Text = Strings(206) & " "
-
-            Do
-                Threading.Thread.Sleep(3)
-
-                If Not IsNothing(StatOut) Then
-                    If (Now - StatLastTime).TotalSeconds > 1 Then
-                        StatOut.Text &= "."
-                        StatLastTime = Now
-                    End If
-                End If
-                If BackLink.NowClosing Then Return Nothing
-                Application.DoEvents()
-            Loop Until SQL_BGwrk.ReadDone
-
-            If Not IsNothing(SQL_BGwrk.ReadedData) Then
-                If SQL_BGwrk.ReadedData.Count > 0 Then
-                    BackVar = SQL_BGwrk.ReadedData(0)
-                End If
-            End If
-
-            If SQL_BGwrk.SQLobj.SQL_Status.Length > 5 Then
-                If Not IsNothing(StatOut) Then If Not IsNothing(StatOut) Then StatOut = SQL_BGwrk.SQLobj.SQL_Status
-            End If
-            SQL_BGwrk = Nothing
-        Catch ex As Exception
-            ErrorToLog(ex)
-        End Try
-        Return BackVar
-    End Function
-
 
     ''' <summary>
     ''' Unlike WaitBGsql, StatOut is used here without a Nothing check. A missing one raises an

@@ -199,9 +199,6 @@ Partial Module Core
         End Try
     End Sub
 
-    Friend Function IsHost(ByVal HostName As String) As Boolean
-        Return Not InputCore.CheckEtalon2(HostName, {0, 1, 2, 3, 4, 5, 6, 7, 8, 9, ".", " ", "/", "-"})
-    End Function
     Friend Function GetAddressesRangeFromLanList(ByVal LanListText As String) As List(Of IPRange)
         GetAddressesRangeFromLanList = New List(Of IPRange)
         Try
@@ -289,22 +286,6 @@ Partial Module Core
         Next ff
     End Function
 
-    Friend Function TrueDecimal(ByVal DecimaiInStr As String) As String
-        Try
-            ' Inserts a space before every third digit from the right. Example: "1234567" gets a
-            ' space at 4, then at 1, giving "1 234 567".
-            Dim ss As Integer = DecimaiInStr.Length - 3
-            For i As Integer = ss To 1 Step -2
-                DecimaiInStr = DecimaiInStr.Insert(i, " ")
-                ' Together with Step -2, this moves three positions back on each pass.
-                i += -1
-            Next
-        Catch ex As Exception
-            ErrorToLog(ex)
-        End Try
-        Return (DecimaiInStr)
-    End Function
-
     Friend Function CheckRemoteFileExist(ByVal FilePath As String) As Boolean
         Try
             If FilePath.Length = 0 Then Return False
@@ -361,24 +342,6 @@ Partial Module Core
         ' Parsing follows the current culture's number format.
         Return Single.TryParse(TestVal, Nothing)
     End Function
-
-    Friend Sub SendMessageToAgent(ByVal Usr As User, ByVal MsgRTF As String)
-        Try
-            Dim MsgGUID As Long = GetRandomString(15, {0, 1, 2, 3, 4, 5, 6, 7, 8, 9})
-            Usr.ActiveState.MSGtoSend.Add(CStr(MsgGUID) & "/*\" & MsgRTF)
-            Dim PlainText As String = MsgRTF
-            Dim RTFconv As New System.Windows.Forms.RichTextBox
-            ' The RichTextBox only converts RTF to plain text for the stored summary.
-            RTFconv.Rtf = MsgRTF
-            PlainText = RTFconv.Text
-            RTFconv.Dispose()
-            RTFconv = Nothing
-            ' Mid is 1-based, so the plain-text column gets at most the first 254 characters.
-            AddToSQLStack(String.Format("INSERT INTO `agent_msgs` VALUES('{0}','{1}','{2}','{3}','{4}','{5}', '{6}')", Usr.Autorize.Client, Usr.Autorize.ShortGUID, Now.ToString("yyyy-MM-dd HH:mm:ss"), EscapeString(MsgRTF), EscapeString(Mid(PlainText, 1, 254)), MsgGUID, 0), False)
-        Catch ex As Exception
-            ErrorToLog(ex)
-        End Try
-    End Sub
 
     Friend Sub SetNextTarif(ByVal Usr As User, ByVal Tarif As Settings.TarifInfo, ByVal ChangeDate As DateTime, ByVal ChangeTarifPay As Boolean, ByVal ChangeTarifPay2 As Boolean, ByVal NextTariffAtPayTime As Boolean)
         Try

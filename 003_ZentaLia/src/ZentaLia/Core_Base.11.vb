@@ -1,40 +1,7 @@
 Imports System.Runtime.InteropServices
 
-' Setters of a client's personal terms and messages to the subscriber's agent.
+' Setters of a client's personal terms and checks of its states.
 Partial Module Core
-    Friend Sub SendMessageToAgent(ByVal Usr As User, ByVal MsgRTF As String)
-        Try
-            Dim MsgGUID As Long = GetRandomString(15, {0, 1, 2, 3, 4, 5, 6, 7, 8, 9})
-            Usr.ActiveState.MSGtoSend.Add(CStr(MsgGUID) & "/*\" & MsgRTF)
-            Dim PlainText As String = MsgRTF
-            Dim RTFconv As New System.Windows.Forms.RichTextBox
-            ' The RichTextBox only converts RTF to plain text for the stored summary.
-            RTFconv.Rtf = MsgRTF
-            PlainText = RTFconv.Text
-            RTFconv.Dispose()
-            RTFconv = Nothing
-            ' Mid is 1-based, so the plain-text column gets at most the first 254 characters.
-            AddToSQLStack(String.Format("INSERT INTO `agent_msgs` VALUES('{0}','{1}','{2}','{3}','{4}','{5}', '{6}')", Usr.Autorize.Client, Usr.Autorize.ShortGUID, Now.ToString("yyyy-MM-dd HH:mm:ss"), EscapeString(MsgRTF), EscapeString(Mid(PlainText, 1, 254)), MsgGUID, 0), False)
-        Catch ex As Exception
-            ErrorToLog(ex)
-        End Try
-    End Sub
-
-    Friend Function TrueDecimal(ByVal DecimaiInStr As String) As String
-        Try
-            ' Inserts a space before every third digit from the right. Example: "1234567" gets a
-            ' space at 4, then at 1, giving "1 234 567".
-            Dim ss As Integer = DecimaiInStr.Length - 3
-            For i As Integer = ss To 1 Step -2
-                DecimaiInStr = DecimaiInStr.Insert(i, " ")
-                ' Together with Step -2, this moves three positions back on each pass.
-                i += -1
-            Next
-        Catch ex As Exception
-            ErrorToLog(ex)
-        End Try
-        Return (DecimaiInStr)
-    End Function
     ''' <summary>
     ''' Sets a client's personal guaranteed speed; type 0 is a percentage, kept within 0 to 100.
     ''' </summary>

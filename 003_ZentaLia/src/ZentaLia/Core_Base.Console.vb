@@ -368,4 +368,20 @@ Partial Module Core
     Friend Sub CheckMyTel(sender As Object, e As KeyPressEventArgs)
         If Not Char.IsDigit(e.KeyChar) And Not Char.IsControl(e.KeyChar) And e.KeyChar <> "+"c Then e.Handled = True
     End Sub
+
+    ''' <summary>
+    ''' A sum for display: thousands grouped, two decimals; with TrimZeros a whole number loses its
+    ''' decimals.
+    ''' </summary>
+    Friend Function ProcessMoneyString(Value As Decimal, Optional TrimZeros As Boolean = False) As String
+        If TrimZeros AndAlso Value = Decimal.Truncate(Value) Then Return Value.ToString("#,0")
+        Return Value.ToString("#,0.00")
+    End Function
+
+    ''' <summary>
+    ''' A sum for export: no grouping, so a spreadsheet reads it as a number.
+    ''' </summary>
+    Friend Function ProcessMoneyString2(Value As Decimal) As String
+        Return Value.ToString("0.00")
+    End Function
 End Module

@@ -971,22 +971,6 @@ Partial Module Core
     End Function
 
     ''' <summary>
-    ''' A sum for display: thousands grouped, two decimals; with TrimZeros a whole number loses its
-    ''' decimals.
-    ''' </summary>
-    Friend Function ProcessMoneyString(Value As Decimal, Optional TrimZeros As Boolean = False) As String
-        If TrimZeros AndAlso Value = Decimal.Truncate(Value) Then Return Value.ToString("#,0")
-        Return Value.ToString("#,0.00")
-    End Function
-
-    ''' <summary>
-    ''' A sum for export: no grouping, so a spreadsheet reads it as a number.
-    ''' </summary>
-    Friend Function ProcessMoneyString2(Value As Decimal) As String
-        Return Value.ToString("0.00")
-    End Function
-
-    ''' <summary>
     ''' Why the client may or may not start a promised payment, as the messages Strings(1625) to
     ''' Strings(1634), Strings(1641) and Strings(1644) tell it.
     ''' </summary>

@@ -1,0 +1,410 @@
+' The console's lookups that the server program (003_ZentaLia) links too; there (Mikrotik) the module stands in the ZentaLia namespace.
+#If Mikrotik Then
+Namespace ZentaLia
+#End If
+Partial Module FindIndexCore
+    Public Function FindColIndexFromTag(Tag As Long) As Integer
+        Try
+
+            Dim i As Integer
+
+            For i = MyParams.Columns.Count - 1 To 0 Step -1
+
+                If MyParams.Columns.Item(i).ColumnID = Tag Then
+                    Return i
+                End If
+
+            Next
+
+        Catch ex As Exception
+            ErrorToLog(ex)
+        End Try
+
+        Return -1
+
+    End Function
+
+    Public Function GetTelnetGUID(Sender As ComboBox) As Object
+        Dim T As Integer
+        T = -1
+        Dim Sel As Long = 0
+        Try
+
+            T = FindTelnetIndex(Sender.Text)
+            If T > -1 Then Sel = MyParams.MyTelnetConnections.Item(T).GUID
+            If Sender.SelectedIndex = 1 Then Sel = 77777777777
+
+        Catch ex As Exception
+            ErrorToLog(ex)
+        End Try
+        Return Sel
+    End Function
+
+    Public Sub SetTelnetIndex(ByRef Sender As ComboBox, TelnetGUID As Long)
+        Try
+
+            If TelnetGUID = 77777777777 Then
+                Sender.SelectedIndex = 1
+            Else
+                Dim Ind As Integer = FindTelnetIndexFromGUID(TelnetGUID)
+                If Ind > -1 Then
+                    Sender.SelectedIndex = Ind + 2
+                Else
+                    Sender.SelectedIndex = -1
+                End If
+            End If
+
+        Catch ex As Exception
+            ErrorToLog(ex)
+        End Try
+    End Sub
+
+    Public Function FindSellingPointIndexFromName(Name As String) As Integer
+        Try
+            Name = Name.ToUpper
+
+            For i = MyParams.SellingPoints.Count - 1 To 0 Step -1
+
+                If MyParams.SellingPoints.Item(i).NameUP = Name Then
+                    Return i
+                End If
+
+            Next
+
+        Catch ex As Exception
+            ErrorToLog(ex)
+        End Try
+
+        Return -1
+
+    End Function
+
+    Public Function FindColIndexFromName(ColumnName As String) As Integer
+        Try
+            For i = MyParams.Columns.Count - 1 To 0 Step -1
+
+                If MyParams.Columns.Item(i).ColumnName = ColumnName Then
+                    Return i
+                End If
+
+            Next
+
+        Catch ex As Exception
+            ErrorToLog(ex)
+        End Try
+
+        Return -1
+
+    End Function
+
+    ''' <summary>
+    ''' Ищу индекс пользователя по имени Тарифа
+    ''' </summary>
+    Friend Function FindUSRIndexFromTarif(GroupName As String) As User
+
+        Try
+
+            If GroupName.Length = 0 Then Return Nothing
+            GroupName = GroupName.ToUpper
+
+            'custom find users
+            For i3 = UsersArray.Count - 1 To 0 Step -1
+                Dim Usr As User = UsersArray.Item(i3)
+                If Usr.Billing.Tarif.NameUP = GroupName Then
+                    Return Usr
+                End If
+            Next
+
+        Catch ex As Exception
+            ErrorToLog(ex)
+        End Try
+        Return Nothing
+    End Function
+
+    ''' <summary>
+    ''' Ищу индекс пользователя по имени Тарифа
+    ''' </summary>
+    Friend Function FindUSRsIndexFromTarif(TarifName As String, Optional TikInd As Integer = -1) As List(Of Integer)
+        Dim Res As New List(Of Integer)
+        Try
+
+            If TarifName.Length = 0 Then Return Res
+            TarifName = TarifName.ToUpper
+
+            'custom find users
+            Dim i2 = 0
+
+            For i3 = UsersArray.Count - 1 To 0 Step -1
+                Dim Usr As User = UsersArray.Item(i3)
+                If TikInd = -1 Then
+                    If Usr.Billing.Tarif.NameUP = TarifName Then
+                        Res.Add(i3)
+                    End If
+                Else
+                    If Usr.Billing.LinkedToTik2(TikInd) Then
+                        If Usr.Billing.Tarif.NameUP = TarifName Then
+                            Res.Add(i3)
+                        End If
+                    End If
+                End If
+
+                i2 += 1
+            Next
+
+        Catch ex As Exception
+            ErrorToLog(ex)
+        End Try
+        Return Res
+    End Function
+
+    ''' <summary>
+    ''' Ищу индекс пользователя по имени группы
+    ''' </summary>
+    Friend Function FindUSRsIndexFromGroup(GroupName As String, Optional TikInd As Integer = -1) As List(Of Integer)
+        Dim Res As New List(Of Integer)
+
+        Try
+
+            If GroupName.Length = 0 Then Return Res
+            GroupName = GroupName.ToUpper
+
+            'custom find users
+            Dim i2 = 0
+
+            For i3 = UsersArray.Count - 1 To 0 Step -1
+                Dim Usr As User = UsersArray.Item(i3)
+                If TikInd = -1 Then
+                    If Usr.Billing.Group.NameUP = GroupName Then
+                        Res.Add(i3)
+                    End If
+                Else
+                    If Usr.Billing.LinkedToTik2(TikInd) Then
+                        If Usr.Billing.Group.NameUP = GroupName Then
+                            Res.Add(i3)
+                        End If
+                    End If
+                End If
+
+                i2 += 1
+            Next
+
+        Catch ex As Exception
+            ErrorToLog(ex)
+        End Try
+        Return Res
+    End Function
+
+    ''' <summary>
+    ''' Ищу индекс пользователя по GUID услуги
+    ''' </summary>
+    Friend Function FindUSRsIndexFromService(ServiceGUID As Long, Optional TikInd As Integer = -1) As List(Of Integer)
+        Dim Res As New List(Of Integer)
+
+        Try
+
+            Dim ServiceExists As Settings.CustomServiceInfo = FindServiceIndexFromGUID(ServiceGUID)
+            If Not IsNothing(ServiceExists) Then
+
+                'custom find users
+                Dim i2 = 0
+
+                For i3 = UsersArray.Count - 1 To 0 Step -1
+                    Dim Usr As User = UsersArray.Item(i3)
+                    If TikInd = -1 Then
+                        'no TikInd
+                        For Each CSI As CurServiceInfo In Usr.Billing.CurServices
+                            If CSI.DstGUID = ServiceExists.GUID Then
+                                Res.Add(i2)
+                                Exit For
+                            End If
+                        Next
+                    Else
+                        'with TikInd
+                        If Usr.Billing.LinkedToTik2(TikInd) Then
+                            For Each CSI As CurServiceInfo In Usr.Billing.CurServices
+                                If CSI.DstGUID = ServiceExists.GUID Then
+                                    Res.Add(i2)
+                                    Exit For
+                                End If
+                            Next
+                        End If
+                    End If
+
+
+                    i2 += 1
+                Next
+
+            End If
+
+        Catch ex As Exception
+            ErrorToLog(ex)
+        End Try
+        Return Res
+    End Function
+
+    ''' <summary>
+    ''' Ищу индекс пользователя по GUID Резервирования
+    ''' </summary>
+    Friend Function FindUSRsIndexInReserving(ReservingGUID As Long, Optional TikInd As Integer = -1) As List(Of Integer)
+        Dim Res As New List(Of Integer)
+        Try
+
+            'custom find users
+            Dim i2 = 0
+
+            For i3 = UsersArray.Count - 1 To 0 Step -1
+                Dim Usr As User = UsersArray.Item(i3)
+                If TikInd = -1 Then
+                    If Usr.Billing.ReservingParentGUID = ReservingGUID Then
+                        If IsReserving(Usr) Then Res.Add(i2)
+                    End If
+                Else
+                    'With TikInd
+                    If Usr.Billing.ReservingParentGUID = ReservingGUID Then
+                        If Usr.Billing.LinkedToTik2(TikInd) Then
+                            If IsReserving(Usr) Then Res.Add(i2)
+                        End If
+                    End If
+                End If
+
+                i2 += 1
+            Next
+
+        Catch ex As Exception
+            ErrorToLog(ex)
+        End Try
+        Return Res
+    End Function
+
+    Friend Function FindUSRindexFromShortGUID3I(ShortGUID As Long, Optional StartIndex As Integer = 0) As Integer
+        Try
+
+            If StartIndex >= UsersArray.Count Then StartIndex = 0
+            If StartIndex < 0 Then StartIndex = 0
+
+            For i = StartIndex To UsersArray.Count - 1
+
+                If UsersArray.Item(i).Autorize.ShortGUID = ShortGUID Then
+                    Return i
+                End If
+
+            Next
+
+            For i = 0 To StartIndex - 1
+
+                If UsersArray.Item(i).Autorize.ShortGUID = ShortGUID Then
+                    Return i
+                End If
+
+            Next
+
+        Catch ex As Exception
+            ErrorToLog(ex)
+        End Try
+        Return -1
+    End Function
+
+    Friend Function FindSMSCardIndex(Optional Name As String = "", Optional ID As String = "") As Integer
+        Try
+            If IsNothing(MyParams.SMSCards) = False Then
+
+                Dim Name2 As String = Name.ToUpper
+                If ID.Length = 0 Then ID = Chr(0)
+                For i = MyParams.SMSCards.Count - 1 To 0 Step -1
+                    Dim LI As SMSCardsInfo = MyParams.SMSCards.Item(i)
+                    If LI.CardNameUP = Name2 Or LI.ID = ID Then
+                        Return i
+                    End If
+                Next
+
+                Return -1
+
+            Else
+                Return -1
+            End If
+
+        Catch ex As Exception
+            ErrorToLog(ex)
+        End Try
+        Return -1
+    End Function
+
+    ''' <summary>
+    ''' Получаем все выделенные ЧЕКЕД элементы из списка
+    ''' </summary>
+    Friend Function GetCheckedItems2(ListObj As ListView) As Long()
+        Dim cache As New List(Of Long)
+        Try
+            For Each TmpIndex In ListObj.CheckedIndices
+                cache.Add(CLng(ListObj.Items.Item(TmpIndex).tag))
+            Next
+
+        Catch ex As Exception
+            ErrorToLog(ex)
+        End Try
+        Return cache.ToArray
+    End Function
+
+    Public Function CompareIPwithRange(IP_Obj As Settings.IP_MAC_Info, AdditionalIPs As List(Of Long)) As Boolean
+        Try
+            If IP_Obj.AdditionalIPs.Count <> AdditionalIPs.Count Then Return False
+            For i4 = IP_Obj.AdditionalIPs.Count - 1 To 0 Step -1
+                If IP_Obj.AdditionalIPs.Item(i4) <> AdditionalIPs.Item(i4) Then
+                    Return False
+                End If
+            Next
+            Return True
+        Catch ex As Exception
+            ErrorToLog(ex)
+        End Try
+        Return False
+    End Function
+
+    Public Function GetIpList2(ipBytes As Byte(), Suffix As Byte) As List(Of Long)
+        Dim Res As New List(Of Long)
+
+        Try
+            Dim Prefix As UInt32 = CType(Suffix, UInt32)
+            Dim suffixLen As UInt32 = 32 - Prefix
+            If Prefix < 18 Then Return Res
+            Dim Cnt As UInt32 = 1 << suffixLen
+
+            Dim networkMask As UInt32 = &HFFFFFFFFUI >> CInt(Prefix)
+            Dim networkMaskBytes As Byte() = BitConverter.GetBytes(networkMask)
+            Array.Reverse(networkMaskBytes)
+
+            Dim lowerBytes(0 To ipBytes.Length - 1) As Byte
+            For i As Integer = 0 To ipBytes.Length - 1
+                lowerBytes(i) = CByte(ipBytes(i) Or networkMaskBytes(i))
+            Next
+
+            Dim LowerLong() As Long 'in Integers
+            LowerLong = {lowerBytes(0), lowerBytes(1), lowerBytes(2), lowerBytes(3)}
+
+
+            For i As Integer = 0 To Cnt - 1
+                Res.Add(LowerLong(0) * 16581375 + LowerLong(1) * 65025 + LowerLong(2) * 255 + LowerLong(3))
+                LowerLong(3) -= 1
+                If LowerLong(3) < 0 Then
+                    LowerLong(3) = 255
+                    LowerLong(2) -= 1
+                    For i3 As Integer = 2 To 0 Step -1
+                        If LowerLong(i3) < 0 Then
+                            LowerLong(i3) = 255
+                            LowerLong(i3 - 1) -= 1
+                        End If
+                    Next
+                End If
+            Next
+
+        Catch ex As Exception
+            ErrorToLog(ex, , True)
+        End Try
+
+        Return Res
+
+    End Function
+End Module
+#If Mikrotik Then
+End Namespace
+#End If
