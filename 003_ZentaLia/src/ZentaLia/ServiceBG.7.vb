@@ -90,7 +90,7 @@ Partial Class ServiceBG
                         Exit Sub
                     Else
                         'отошлём список микротиков только если это не часть листа пользователей
-                        Send(ConnectedTerminal, "MIKROTIKS_LIST", {ZX.ToString}, False)
+                        Send(ConnectedTerminal, "MIKROTIKS_LIST", {Waiter_BG.PackList(Enc.GetBytes(ZX.ToString), "MikroTiks.xml")}, False)
                         If MyCommand.Length > 1 Then
                             Send(ConnectedTerminal, "WAITER", {MyCommand(1)}, False)
                         End If
@@ -400,7 +400,7 @@ Partial Class ServiceBG
                 Next
 
                 S.Append("</Tarifs>")
-                Send(ConnectedTerminal, "TARIFS_LIST", {S.ToString}, False)
+                Send(ConnectedTerminal, "TARIFS_LIST", {Waiter_BG.PackList(Enc.GetBytes(S.ToString), "Tarifs.xml")}, False)
                 If ConnectedTerminal.ConnectionType = ConnectedTerminalInfo.ConnectionTypeInfo.API_Engine Then
                     If MyCommand.Length > 1 Then
                         If IsNumeric(MyCommand(1)) Then
