@@ -237,44 +237,13 @@ Partial Class SaveLoadCore2
 
             dpi = Nothing
 
-            dpi = Split(LNGNames(57), "||")
-            If dpi.Length > 9 Then
-                ' The stored part order differs from the constructor's parameter order. Parts 0, 1
-                ' and 4 are decimals and have their separator normalised; parts 2, 3, 5 and 6 are
-                ' whole numbers; part 10 is a flag.
-                newTrf.MonthTrafLimits = New MonthLimits(CDec(dpi(0).Replace(BadDecimalSeparator, GoodDecimalSeparator)),
-                                                         Nothing,
-                                                         CLng(dpi(5)),
-                                                         CLng(dpi(6)),
-                                                         CSng(dpi(4).Replace(BadDecimalSeparator, GoodDecimalSeparator)),
-                                                         CLng(dpi(2)),
-                                                         CLng(dpi(3)),
-                                                         CSng(dpi(1).Replace(BadDecimalSeparator, GoodDecimalSeparator)),
-                                                         CBool(dpi(10)),
-                                                         0, 0)
-                ' CDate parses using the current culture, so the stored date must match the
-                ' culture that reads it.
-                newTrf.MonthTrafLimits.CurMonthStart = CDate(dpi(8))
-                newTrf.MonthTrafLimits.ResetTrafficOn1stDayInMonth = CBool(dpi(9))
-            End If
+            Dim ML As MonthLimits = MonthLimitsFromString(LNGNames(57))
+            If Not IsNothing(ML) Then newTrf.MonthTrafLimits = ML
 
             dpi = Nothing
 
-            dpi = Split(LNGNames(58), "||")
-            If dpi.Length > 5 Then
-                ' The arguments follow the same part layout as the month limits, but the flag is
-                ' taken from part 9.
-                newTrf.DayTrafLimits = New DayLimits(CDec(dpi(0).Replace(BadDecimalSeparator, GoodDecimalSeparator)),
-                                                         Nothing,
-                                                         CLng(dpi(5)),
-                                                         CLng(dpi(6)),
-                                                         CSng(dpi(4).Replace(BadDecimalSeparator, GoodDecimalSeparator)),
-                                                         CLng(dpi(2)),
-                                                         CLng(dpi(3)),
-                                                         CSng(dpi(1).Replace(BadDecimalSeparator, GoodDecimalSeparator)),
-                                                         CBool(dpi(9)),
-                                                         0, 0)
-            End If
+            Dim DL As DayLimits = DayLimitsFromString(LNGNames(58))
+            If Not IsNothing(DL) Then newTrf.DayTrafLimits = DL
 
             dpi = Nothing
             ' The schedule text is split on the two-character separator "/\".
@@ -340,21 +309,7 @@ Partial Class SaveLoadCore2
             UseScript = CBool(LNGNames(94))
             LinkedOnScriptGUID = CLng(LNGNames(95))
             LinkedOffScriptGUID = CLng(LNGNames(96))
-            ' Each attribute is a "**" entry of exactly three "||" parts (GUID, name, value) with
-            ' a numeric first part; other entries are skipped.
-            For Each spt In Split(LNGNames(97), "**")
-                Dim tempSrr = Split(spt, "||")
-                If tempSrr.Length = 3 Then
-                    If IsNumeric(tempSrr(0)) Then
-                        Dim add As New Settings.RADIUS_Attribute_Info(CInt(tempSrr(0)),
-                            tempSrr(1),
-                            tempSrr(2))
-                        If Not IsNothing(add) Then
-                            RADIUS_Attributes.Add(add)
-                        End If
-                    End If
-                End If
-            Next
+            AddRADIUSAttributes(LNGNames(97), RADIUS_Attributes)
             LinkedFriendlyAccess = CLng(LNGNames(99))
             For Each srv In LNGNames(100).Split("|"c)
                 If IsNumeric(srv) Then ClientStartServicesListGUIDs.Add(CLng(srv))
@@ -548,6 +503,71 @@ Partial Class SaveLoadCore2
         End Try
     End Function
 
+    ''' <summary>
+    ''' The month traffic limits of a tariff or group record part; Nothing when the part is short.
+    ''' </summary>
+    Private Shared Function MonthLimitsFromString(Text As String) As MonthLimits
+        Dim dpi As String() = Split(Text, "||")
+        If dpi.Length <= 9 Then Return Nothing
+        ' The stored part order differs from the constructor's parameter order. Parts 0, 1
+        ' and 4 are decimals and have their separator normalised; parts 2, 3, 5 and 6 are
+        ' whole numbers; part 10 is a flag.
+        Dim Limits As New MonthLimits(CDec(dpi(0).Replace(BadDecimalSeparator, GoodDecimalSeparator)),
+                                                 Nothing,
+                                                 CLng(dpi(5)),
+                                                 CLng(dpi(6)),
+                                                 CSng(dpi(4).Replace(BadDecimalSeparator, GoodDecimalSeparator)),
+                                                 CLng(dpi(2)),
+                                                 CLng(dpi(3)),
+                                                 CSng(dpi(1).Replace(BadDecimalSeparator, GoodDecimalSeparator)),
+                                                 CBool(dpi(10)),
+                                                 0, 0)
+        ' CDate parses using the current culture, so the stored date must match the
+        ' culture that reads it.
+        Limits.CurMonthStart = CDate(dpi(8))
+        Limits.ResetTrafficOn1stDayInMonth = CBool(dpi(9))
+        Return Limits
+    End Function
+
+    ''' <summary>
+    ''' The day traffic limits of a tariff or group record part; Nothing when the part is short.
+    ''' </summary>
+    Private Shared Function DayLimitsFromString(Text As String) As DayLimits
+        Dim dpi As String() = Split(Text, "||")
+        If dpi.Length <= 5 Then Return Nothing
+        ' The arguments follow the same part layout as the month limits, but the flag is
+        ' taken from part 9.
+        Return New DayLimits(CDec(dpi(0).Replace(BadDecimalSeparator, GoodDecimalSeparator)),
+                                                 Nothing,
+                                                 CLng(dpi(5)),
+                                                 CLng(dpi(6)),
+                                                 CSng(dpi(4).Replace(BadDecimalSeparator, GoodDecimalSeparator)),
+                                                 CLng(dpi(2)),
+                                                 CLng(dpi(3)),
+                                                 CSng(dpi(1).Replace(BadDecimalSeparator, GoodDecimalSeparator)),
+                                                 CBool(dpi(9)),
+                                                 0, 0)
+    End Function
+
+    ''' <summary>
+    ''' Adds the RADIUS attributes of a record part: each a "**" entry of exactly three "||" parts
+    ''' (GUID, name, value) with a numeric first part; other entries are skipped.
+    ''' </summary>
+    Private Shared Sub AddRADIUSAttributes(Text As String, Attributes As List(Of Settings.RADIUS_Attribute_Info))
+        For Each spt In Split(Text, "**")
+            Dim tempSrr = Split(spt, "||")
+            If tempSrr.Length = 3 Then
+                If IsNumeric(tempSrr(0)) Then
+                    Dim add As New Settings.RADIUS_Attribute_Info(CInt(tempSrr(0)),
+                        tempSrr(1),
+                        tempSrr(2))
+                    If Not IsNothing(add) Then
+                        Attributes.Add(add)
+                    End If
+                End If
+            End If
+        Next
+    End Sub
 
 End Class
 End Namespace

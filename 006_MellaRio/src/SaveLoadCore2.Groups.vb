@@ -107,45 +107,15 @@ Partial Class SaveLoadCore2
             newGrp.TopRx = CLng(F(67))
             newGrp.TopTx = CLng(F(68))
             newGrp.UseTimeBilling = CBool(F(69))
-            ' Each attribute is "GUID||name||value" followed by "**"; other entries are skipped.
             Dim RADIUS_Attributes As New List(Of Settings.RADIUS_Attribute_Info)
-            For Each spt In Split(F(70), "**")
-                Dim tempSrr = Split(spt, "||")
-                If tempSrr.Length = 3 Then
-                    If IsNumeric(tempSrr(0)) Then RADIUS_Attributes.Add(New Settings.RADIUS_Attribute_Info(CInt(tempSrr(0)), tempSrr(1), tempSrr(2)))
-                End If
-            Next
+            AddRADIUSAttributes(F(70), RADIUS_Attributes)
             newGrp.RADIUS_Attributes = RADIUS_Attributes
 
             ' The limits use the tariff record's part layout (SLC.GetGroupString).
-            Dim dpi As String() = Split(F(71), "||")
-            If dpi.Length > 9 Then
-                newGrp.MonthTrafLimits = New MonthLimits(CDec(dpi(0).Replace(BadDecimalSeparator, GoodDecimalSeparator)),
-                                                         Nothing,
-                                                         CLng(dpi(5)),
-                                                         CLng(dpi(6)),
-                                                         CSng(dpi(4).Replace(BadDecimalSeparator, GoodDecimalSeparator)),
-                                                         CLng(dpi(2)),
-                                                         CLng(dpi(3)),
-                                                         CSng(dpi(1).Replace(BadDecimalSeparator, GoodDecimalSeparator)),
-                                                         CBool(dpi(10)),
-                                                         0, 0)
-                newGrp.MonthTrafLimits.CurMonthStart = CDate(dpi(8))
-                newGrp.MonthTrafLimits.ResetTrafficOn1stDayInMonth = CBool(dpi(9))
-            End If
-            dpi = Split(F(72), "||")
-            If dpi.Length > 5 Then
-                newGrp.DayTrafLimits = New DayLimits(CDec(dpi(0).Replace(BadDecimalSeparator, GoodDecimalSeparator)),
-                                                     Nothing,
-                                                     CLng(dpi(5)),
-                                                     CLng(dpi(6)),
-                                                     CSng(dpi(4).Replace(BadDecimalSeparator, GoodDecimalSeparator)),
-                                                     CLng(dpi(2)),
-                                                     CLng(dpi(3)),
-                                                     CSng(dpi(1).Replace(BadDecimalSeparator, GoodDecimalSeparator)),
-                                                     CBool(dpi(9)),
-                                                     0, 0)
-            End If
+            Dim ML As MonthLimits = MonthLimitsFromString(F(71))
+            If Not IsNothing(ML) Then newGrp.MonthTrafLimits = ML
+            Dim DL As DayLimits = DayLimitsFromString(F(72))
+            If Not IsNothing(DL) Then newGrp.DayTrafLimits = DL
 
             ' The schedule rows are joined by "/\". Every hour starts at the group's flat speeds,
             ' so TopRx and TopTx must be set above; TimeBill keeps a priority already set.
