@@ -399,23 +399,7 @@ CheckAgain:
             ' items, and Pos1 holds that count as of the last visible separator. Example: items
             ' Sep, A, Sep, Sep, B, Sep end up shown as A, Sep, B.
             If NoUpdMemnu Then
-                Dim Count1 As Integer = 0, Pos1 As Integer = (-1), sP As ToolStripSeparator = Nothing
-                For Each M In ContextMenuStrip1.Items
-                    If TypeOf M Is ToolStripSeparator Then
-                        If Count1 = Pos1 Or Count1 = 0 Then M.available = False
-                    End If
-                    If TypeOf M Is ToolStripMenuItem And M.available Then
-                        CheckSeparators(M)
-                    End If
-                    If M.available Then
-                        Count1 += 1
-                        If TypeOf M Is ToolStripSeparator Then Pos1 = Count1 : sP = M
-                    End If
-                Next
-                ' If the last visible item is a separator, it is hidden too. sP is never Nothing
-                ' here, because Pos1 equals Count1 only after a visible separator has been
-                ' recorded.
-                If Pos1 = Count1 Then sP.Available = False
+                CheckSeparators(ContextMenuStrip1.Items)
                 ИзменитьИдентификаторВUserSideToolStripMenuItem.Enabled = Not MyParams.NewUserSide
 
                 ' In this pass, the external ID and TV items need both EditClient and
