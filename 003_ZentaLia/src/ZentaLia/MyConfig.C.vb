@@ -589,24 +589,32 @@ Partial Class MyConfig
     ''' filter (its list is edited in place).
     ''' </summary>
     Private Sub PayeerPreference_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles PayeerPreference.Click
+        EditPayeerLikeSettings(MyParams.PayeerShopID, MyParams.PayeerShopKey, MyParams.PayInIframe, MyParams.PayeerMinPlat, MyParams.OnlinePayComm_Payeer, MyParams.OnlinePayComm_Payeer2, MyParams.UsePayeerIPFilter, MyParams.PayeerAllowedIP)
+    End Sub
+
+    ''' <summary>
+    ''' Payeer's dialog over one payment system's settings (Payeer's, or PayPlug's, which are the
+    ''' same); the values come back only on OK, the address list is edited in place.
+    ''' </summary>
+    Private Sub EditPayeerLikeSettings(ByRef ShopID As String, ByRef ShopKey As String, ByRef InIframe As Boolean, ByRef MinPlat As Single, ByRef Comm As Single, ByRef Comm2 As Single, ByRef UseIPFilter As Boolean, AllowedIP As List(Of String))
         On Error Resume Next
-        Dim dlg As New PayeerPrefences
-        dlg.PayeerShopID.Text = MyParams.PayeerShopID
-        dlg.PayeerShopKey.Text = MyParams.PayeerShopKey
-        dlg.InIframe.Checked = MyParams.PayInIframe
-        dlg.MinPlat.Text = MyParams.PayeerMinPlat
-        dlg.OnlinePayComm.Text = MyParams.OnlinePayComm_Payeer
-        dlg.OnlinePayComm2.Text = MyParams.OnlinePayComm_Payeer2
-        dlg.UseIPFilter.Checked = MyParams.UsePayeerIPFilter
+        Dim dlg As New PayeerPrefences With {.AllowedIP = AllowedIP}
+        dlg.PayeerShopID.Text = ShopID
+        dlg.PayeerShopKey.Text = ShopKey
+        dlg.InIframe.Checked = InIframe
+        dlg.MinPlat.Text = MinPlat
+        dlg.OnlinePayComm.Text = Comm
+        dlg.OnlinePayComm2.Text = Comm2
+        dlg.UseIPFilter.Checked = UseIPFilter
 
         If dlg.ShowDialog = Windows.Forms.DialogResult.OK Then
-            MyParams.PayeerShopID = dlg.PayeerShopID.Text
-            MyParams.PayeerShopKey = dlg.PayeerShopKey.Text
-            MyParams.PayInIframe = dlg.InIframe.Checked
-            MyParams.PayeerMinPlat = dlg.MinPlat.Text
-            MyParams.OnlinePayComm_Payeer = dlg.OnlinePayComm.Text
-            MyParams.OnlinePayComm_Payeer2 = dlg.OnlinePayComm2.Text
-            MyParams.UsePayeerIPFilter = dlg.UseIPFilter.Checked
+            ShopID = dlg.PayeerShopID.Text
+            ShopKey = dlg.PayeerShopKey.Text
+            InIframe = dlg.InIframe.Checked
+            MinPlat = dlg.MinPlat.Text
+            Comm = dlg.OnlinePayComm.Text
+            Comm2 = dlg.OnlinePayComm2.Text
+            UseIPFilter = dlg.UseIPFilter.Checked
         End If
 
         dlg.Dispose()
@@ -640,28 +648,7 @@ Partial Class MyConfig
     ''' commissions and its own address filter), edited in Payeer's dialog.
     ''' </summary>
     Private Sub Button23_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button23.Click
-        On Error Resume Next
-        Dim dlg As New PayeerPrefences With {.AllowedIP = MyParams.PayPlugAllowedIP}
-        dlg.PayeerShopID.Text = MyParams.PayPlug_Shop
-        dlg.PayeerShopKey.Text = MyParams.PayPlug_KEY
-        dlg.InIframe.Checked = MyParams.PayPlug_PayInIframe
-        dlg.MinPlat.Text = MyParams.PayplugMinPlat
-        dlg.OnlinePayComm.Text = MyParams.OnlinePayComm_PayPlug
-        dlg.OnlinePayComm2.Text = MyParams.OnlinePayComm_PayPlug2
-        dlg.UseIPFilter.Checked = MyParams.UsePayPlugIPFilter
-
-        If dlg.ShowDialog = Windows.Forms.DialogResult.OK Then
-            MyParams.PayPlug_Shop = dlg.PayeerShopID.Text
-            MyParams.PayPlug_KEY = dlg.PayeerShopKey.Text
-            MyParams.PayPlug_PayInIframe = dlg.InIframe.Checked
-            MyParams.PayplugMinPlat = dlg.MinPlat.Text
-            MyParams.OnlinePayComm_PayPlug = dlg.OnlinePayComm.Text
-            MyParams.OnlinePayComm_PayPlug2 = dlg.OnlinePayComm2.Text
-            MyParams.UsePayPlugIPFilter = dlg.UseIPFilter.Checked
-        End If
-
-        dlg.Dispose()
-        dlg = Nothing
+        EditPayeerLikeSettings(MyParams.PayPlug_Shop, MyParams.PayPlug_KEY, MyParams.PayPlug_PayInIframe, MyParams.PayplugMinPlat, MyParams.OnlinePayComm_PayPlug, MyParams.OnlinePayComm_PayPlug2, MyParams.UsePayPlugIPFilter, MyParams.PayPlugAllowedIP)
     End Sub
 
     Private Sub UsePayplug_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles UsePayplug.Click
