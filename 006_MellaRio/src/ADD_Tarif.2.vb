@@ -43,24 +43,24 @@ Partial Class ADD_Tarif
         Close()
     End Sub
 
-    Private Sub Cancel_Button_Click(sender As System.Object, e As System.EventArgs)
+    Private Sub Cancel_Button_Click(sender As System.Object, e As System.EventArgs) Handles CButton.Click
         DialogResult = Windows.Forms.DialogResult.Cancel
         Close()
     End Sub
 
-    Private Sub TrafCost_KeyPress(sender As Object, e As System.Windows.Forms.KeyPressEventArgs)
+    Private Sub TrafCost_KeyPress(sender As Object, e As System.Windows.Forms.KeyPressEventArgs) Handles TrafCost.KeyPress
         CheckMyInt(sender, e)
     End Sub
 
-    Private Sub TrafCost_TextChanged(sender As Object, e As System.EventArgs)
+    Private Sub TrafCost_TextChanged(sender As Object, e As System.EventArgs) Handles TrafCost.TextChanged
         CheckInt(sender, True, -32000.0F, 32000.0F)
     End Sub
 
-    Private Sub NameText_KeyPress(sender As Object, e As System.Windows.Forms.KeyPressEventArgs)
+    Private Sub NameText_KeyPress(sender As Object, e As System.Windows.Forms.KeyPressEventArgs) Handles NameText.KeyPress
         CheckName(sender, e)
     End Sub
 
-    Private Sub NameText_TextChanged(sender As Object, e As System.EventArgs)
+    Private Sub NameText_TextChanged(sender As Object, e As System.EventArgs) Handles NameText.TextChanged
         CheckTarif(sender)
     End Sub
 

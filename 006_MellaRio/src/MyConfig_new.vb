@@ -14,7 +14,7 @@ Partial Public Class MyConfig_new
     ''' Every parameter handler follows the same steps: make a request number, queue a command for
     ''' the service, then open the matching dialog modally.
     ''' </summary>
-    Private Sub ProstoTVToolStripMenuItem_Click(sender As Object, e As EventArgs)
+    Private Sub ProstoTVToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles ProstoTVToolStripMenuItem.Click
         Try
 
             ' The request number is held as a Long, so GetRandomString's result must convert to a
@@ -39,7 +39,7 @@ Partial Public Class MyConfig_new
         End Try
     End Sub
 
-    Private Sub СкидкиПриСвоевременнойОплатеToolStripMenuItem_Click(sender As Object, e As EventArgs)
+    Private Sub СкидкиПриСвоевременнойОплатеToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles СкидкиПриСвоевременнойОплатеToolStripMenuItem.Click
         Try
             ' Users without Administration rights leave before the dialog is created, and no
             ' message is shown.
@@ -52,7 +52,7 @@ Partial Public Class MyConfig_new
         End Try
     End Sub
 
-    Private Sub GosbanksuToolStripMenuItem_Click(sender As Object, e As EventArgs)
+    Private Sub GosbanksuToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles GosbanksuToolStripMenuItem.Click
         Try
             Dim nnoo As Long = GetRandomString(15, 0, 1, 2, 3, 4, 5, 6, 7, 8, 9)
             SVC_Connector.CMD_Stack.Add($"GET_ONLINE_PAYMENT_GOSBANKSU_PARAMS{Chr(1)}" & nnoo.ToString)
@@ -66,7 +66,7 @@ Partial Public Class MyConfig_new
         End Try
     End Sub
 
-    Private Sub MegogoToolStripMenuItem_Click(sender As Object, e As EventArgs)
+    Private Sub MegogoToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles MegogoToolStripMenuItem.Click
         Try
 
             Dim nnoo As Long = GetRandomString(15, 0, 1, 2, 3, 4, 5, 6, 7, 8, 9)
@@ -81,7 +81,7 @@ Partial Public Class MyConfig_new
         End Try
     End Sub
 
-    Private Sub СбербанкОСМПToolStripMenuItem_Click(sender As Object, e As EventArgs)
+    Private Sub СбербанкОСМПToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles СбербанкОСМПToolStripMenuItem.Click
         Try
             Dim nnoo As Long = GetRandomString(15, 0, 1, 2, 3, 4, 5, 6, 7, 8, 9)
 
@@ -97,7 +97,7 @@ Partial Public Class MyConfig_new
         End Try
     End Sub
 
-    Private Sub ToolStripMenuItem5_Click(sender As Object, e As EventArgs)
+    Private Sub ToolStripMenuItem5_Click(sender As Object, e As EventArgs) Handles Kassa24_kz.Click
         Try
             Dim nnoo As Long = GetRandomString(15, 0, 1, 2, 3, 4, 5, 6, 7, 8, 9)
             SVC_Connector.CMD_Stack.Add($"GET_ONLINE_PAYMENT_KASSA24_PARAMS{Chr(1)}" & nnoo.ToString)
@@ -111,7 +111,7 @@ Partial Public Class MyConfig_new
         End Try
     End Sub
 
-    Friend Sub ToolStripMenuItem6_Click(sender As Object, e As EventArgs)
+    Friend Sub ToolStripMenuItem6_Click(sender As Object, e As EventArgs) Handles Prodamus_Menu.Click
         Try
             Dim nnoo As Long = GetRandomString(15, 0, 1, 2, 3, 4, 5, 6, 7, 8, 9)
             SVC_Connector.CMD_Stack.Add($"GET_ONLINE_PAYMENT_PRODAMUS_PARAMS{Chr(1)}" & nnoo.ToString)
@@ -125,7 +125,7 @@ Partial Public Class MyConfig_new
         End Try
     End Sub
 
-    Private Sub ToolStripMenuItem7_Click(sender As Object, e As EventArgs)
+    Private Sub ToolStripMenuItem7_Click(sender As Object, e As EventArgs) Handles GlobalMoneyMenu.Click
         Try
             Dim nnoo As Long = GetRandomString(15, 0, 1, 2, 3, 4, 5, 6, 7, 8, 9)
             SVC_Connector.CMD_Stack.Add($"GET_ONLINE_PAYMENT_GLOBALMONEY_PARAMS{Chr(1)}" & nnoo.ToString)
@@ -139,7 +139,7 @@ Partial Public Class MyConfig_new
         End Try
     End Sub
 
-    Friend Sub ToolStripMenuItem8_Click(sender As Object, e As EventArgs)
+    Friend Sub ToolStripMenuItem8_Click(sender As Object, e As EventArgs) Handles Business_ru_Menu.Click
         Try
             Dim nnoo As Long = GetRandomString(15, 0, 1, 2, 3, 4, 5, 6, 7, 8, 9)
             SVC_Connector.CMD_Stack.Add($"GET_BUSINESS_PARAMS{Chr(1)}" & nnoo.ToString)
@@ -153,7 +153,7 @@ Partial Public Class MyConfig_new
         End Try
     End Sub
 
-    Private Sub IPTVPORTALToolStripMenuItem_Click(sender As Object, e As EventArgs)
+    Private Sub IPTVPORTALToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles IPTVPORTALToolStripMenuItem.Click
         Try
             Dim nnoo As Long = GetRandomString(15, 0, 1, 2, 3, 4, 5, 6, 7, 8, 9)
             SVC_Connector.CMD_Stack.Add($"GET_TV_IPTVPORTAL_PARAMS{Chr(1)}" & nnoo.ToString)
@@ -167,7 +167,7 @@ Partial Public Class MyConfig_new
         End Try
     End Sub
 
-    Private Sub ToolStripMenuItem9_Click(sender As Object, e As EventArgs)
+    Private Sub ToolStripMenuItem9_Click(sender As Object, e As EventArgs) Handles LugaPay_Menu.Click
         Try
             Dim nnoo As Long = GetRandomString(15, 0, 1, 2, 3, 4, 5, 6, 7, 8, 9)
             SVC_Connector.CMD_Stack.Add($"GET_ONLINE_PAYMENT_LUGAPAY_PARAMS{Chr(1)}" & nnoo.ToString)
@@ -181,7 +181,7 @@ Partial Public Class MyConfig_new
         End Try
     End Sub
 
-    Private Sub ToolStripMenuItem10_Click(sender As Object, e As EventArgs)
+    Private Sub ToolStripMenuItem10_Click(sender As Object, e As EventArgs) Handles ToolStripMenuItem10.Click
         Try
             Dim nnoo As Long = GetRandomString(15, 0, 1, 2, 3, 4, 5, 6, 7, 8, 9)
             SVC_Connector.CMD_Stack.Add($"GET_TV_SWEET_PARAMS{Chr(1)}" & nnoo.ToString)
@@ -195,7 +195,7 @@ Partial Public Class MyConfig_new
         End Try
     End Sub
 
-    Private Sub Label4_Click(sender As Object, e As EventArgs)
+    Private Sub Label4_Click(sender As Object, e As EventArgs) Handles Label4.Click
         Try
             ' Clicking the label flips the check box. That raises CheckedChanged, which updates
             ' the port field.
@@ -204,7 +204,7 @@ Partial Public Class MyConfig_new
         End Try
     End Sub
 
-    Private Sub PHP_API_Check_CheckedChanged(sender As Object, e As EventArgs)
+    Private Sub PHP_API_Check_CheckedChanged(sender As Object, e As EventArgs) Handles PHP_API_Check.CheckedChanged
         Try
             ' The port can be edited only while the check box is ticked.
             PHP_API_Port.Enabled = PHP_API_Check.Checked
@@ -212,7 +212,7 @@ Partial Public Class MyConfig_new
         End Try
     End Sub
 
-    Private Sub СинхронизацияСFreeRADIUSToolStripMenuItem_Click(sender As Object, e As EventArgs)
+    Private Sub СинхронизацияСFreeRADIUSToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles СинхронизацияСFreeRADIUSToolStripMenuItem.Click
         Try
             Dim nnoo As Long = GetRandomString(15, 0, 1, 2, 3, 4, 5, 6, 7, 8, 9)
             SVC_Connector.CMD_Stack.Add($"GET_RADIUS_PARAMS{Chr(1)}" & nnoo.ToString)
@@ -230,7 +230,7 @@ Partial Public Class MyConfig_new
     ''' Runs every time the sync menu opens, so visibility and rights are read again on each opening
     ''' rather than fixed when the window loads.
     ''' </summary>
-    Private Sub SyncContext_Opening(sender As Object, e As CancelEventArgs)
+    Private Sub SyncContext_Opening(sender As Object, e As CancelEventArgs) Handles SyncContext.Opening
         ' The Zajzev item is hidden unless MyParams.UNLOCK_ZAJZEV is set. Its Enabled flag is
         ' still set below, so once shown it also needs Administration rights.
         Try

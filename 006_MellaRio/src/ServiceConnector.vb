@@ -331,6 +331,7 @@ Partial Friend Class ServiceConnector
     ''' Calls HandlersType's Service_VERB(Me, Parts); a verb without a handler is skipped.
     ''' </summary>
     Private Sub Dispatch(Verb As String, Parts As String())
+        KeepParams(Verb, Parts)
         If IsNothing(HandlersType) Then Return
         Dim M = HandlersType.GetMethod("Service_" & Verb, BindingFlags.Static Or BindingFlags.Public Or BindingFlags.NonPublic Or BindingFlags.IgnoreCase)
         If IsNothing(M) Then Return

@@ -158,6 +158,10 @@ Partial Class Settings
         iDRAM = 62
         PayAnyWay = 63
         PayKeeper = 64
+        ' The fiscal devices of the remote console's payment window (AddPayment's KIT terminal and
+        ' Greek tax-service panels).
+        KITterminalFA = 65
+        GreeceGov = 66
 
         PaymentCard = 99
     End Enum

@@ -63,27 +63,10 @@ Partial Class ADD_Tarif
         ОграниченияСкоростиToolStripMenuItem_Click(Me, Nothing)
     End Sub
     ''' <summary>
-    ''' Each radio button's Tag holds the tab index it opens. The checked button is drawn bold and
-    ''' indented to 18 px, and the others go back to regular at 12 px. Errors from the late-bound
-    ''' property access are swallowed.
+    ''' Each radio button's Tag holds the tab index it opens (MarkSideTab).
     ''' </summary>
     Private Sub CheckBox2_CheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles RadioButton1.CheckedChanged, RadioButton2.CheckedChanged, RadioButton3.CheckedChanged, RadioButton4.CheckedChanged, RadioButton5.CheckedChanged, RadioButton6.CheckedChanged, RadioButton7.CheckedChanged
-        Try
-            If sender.checked = True Then
-                Dim pg As Integer = sender.tag
-                TabControl1.SelectTab(pg)
-                sender.backcolor = Color.FromKnownColor(KnownColor.LightGray)
-                sender.font = New Font(CType(sender.font, Font).FontFamily, CType(sender.font, Font).Size, FontStyle.Bold)
-                sender.usevisualstylebackcolor = True
-                sender.left = 18
-            Else
-                sender.backcolor = Color.FromKnownColor(KnownColor.Control)
-                sender.font = New Font(CType(sender.font, Font).FontFamily, CType(sender.font, Font).Size, FontStyle.Regular)
-                sender.usevisualstylebackcolor = True
-                sender.left = 12
-            End If
-        Catch ex As Exception
-        End Try
+        MarkSideTab(sender, TabControl1)
     End Sub
 
     Private Sub TabControl1_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles TabControl1.SelectedIndexChanged

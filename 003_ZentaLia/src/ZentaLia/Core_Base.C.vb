@@ -338,20 +338,6 @@ Partial Module Core
     Friend Const IPGoods As String = "0123456789./"
 
     ''' <summary>
-    ''' Colours an address-list name field: bad when shorter than 2 characters or one of the
-    ''' lists the billing keeps on the routers itself.
-    ''' </summary>
-    Friend Sub CheckLanName(sender As Object)
-        Try
-            Dim T As String = CStr(sender.Text).Trim
-            Dim Reserved As Boolean = T = "MikroBill_All_Drop" Or T = "MikroBill_OFF_Users" Or T = "MikroBill_Users"
-            sender.ForeColor = If(T.Length < 2 Or Reserved, Bad_Data_Color, Good_Data_Color)
-        Catch ex As Exception
-            ErrorToLog(ex, "", False, False)
-        End Try
-    End Sub
-
-    ''' <summary>
     ''' The entries of an address list, one a line ("||" or a line break between them): an
     ''' address, a range "a-b", a network "a/n" or, for anything else, a host name (IsHost, its
     ''' addresses resolved later).

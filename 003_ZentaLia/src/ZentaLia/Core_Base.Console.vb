@@ -12,6 +12,55 @@ Partial Module Core
     End Sub
 
     ''' <summary>
+    ''' KeyPress check of a field for a number with decimals and sign: the typed separator
+    ''' becomes this culture's one.
+    ''' </summary>
+    Friend Sub CheckMyInt2(sender As Object, e As KeyPressEventArgs)
+        If e.KeyChar = "." Or e.KeyChar = "," Then
+            e.KeyChar = GoodDecimalSeparator
+            Exit Sub
+        End If
+        If Not Char.IsDigit(e.KeyChar) And Not Char.IsControl(e.KeyChar) And e.KeyChar <> "-" Then e.Handled = True
+    End Sub
+
+    ''' <summary>
+    ''' Colours an address-list name field: bad when shorter than 2 characters or one of the
+    ''' lists the billing keeps on the routers itself.
+    ''' </summary>
+    Friend Sub CheckLanName(sender As Object)
+        Try
+            Dim T As String = CStr(sender.Text).Trim
+            Dim Reserved As Boolean = T = "MikroBill_All_Drop" Or T = "MikroBill_OFF_Users" Or T = "MikroBill_Users"
+            sender.ForeColor = If(T.Length < 2 Or Reserved, Bad_Data_Color, Good_Data_Color)
+        Catch ex As Exception
+            ErrorToLog(ex, "", False, False)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' A side button of a window with pages: checked, it opens the page its Tag names and is drawn
+    ''' bold, set in to 18 px; the others go back to regular at 12 px.
+    ''' </summary>
+    Friend Sub MarkSideTab(sender As Object, Pages As TabControl)
+        Try
+            If sender.checked = True Then
+                Dim pg As Integer = sender.tag
+                Pages.SelectTab(pg)
+                sender.backcolor = Color.FromKnownColor(KnownColor.LightGray)
+                sender.font = New Font(CType(sender.font, Font).FontFamily, CType(sender.font, Font).Size, FontStyle.Bold)
+                sender.usevisualstylebackcolor = True
+                sender.left = 18
+            Else
+                sender.backcolor = Color.FromKnownColor(KnownColor.Control)
+                sender.font = New Font(CType(sender.font, Font).FontFamily, CType(sender.font, Font).Size, FontStyle.Regular)
+                sender.usevisualstylebackcolor = True
+                sender.left = 12
+            End If
+        Catch ex As Exception
+        End Try
+    End Sub
+
+    ''' <summary>
     ''' KeyPress check of a name field: the quote characters, which the stored records and SQL
     ''' texts cannot hold, are dropped.
     ''' </summary>
