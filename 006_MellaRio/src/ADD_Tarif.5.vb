@@ -27,7 +27,7 @@ Partial Class ADD_Tarif
 
     ''' <summary>
     ''' The lists the window chooses from: turbos, promised payments, reservations, friendly access,
-    ''' scripts, telnet connections, address pools and the tariffs to go on to.
+    ''' scripts, telnet connections, address pools, queue priorities and the tariffs to go on to.
     ''' </summary>
     Private Sub FillLists()
         Try
@@ -47,6 +47,9 @@ Partial Class ADD_Tarif
                 Box.Items.Add("")
                 Box.Items.AddRange(MyParams.DHCPPools.Select(Function(P) CObj(P.Name)).ToArray)
             Next
+            ' The queue priorities of the router, 1 (highest) to 8.
+            PriorityBOX.Items.Clear()
+            PriorityBOX.Items.AddRange(Enumerable.Range(1, 8).Select(Function(P) CObj(CStr(P))).ToArray)
             NextTarifsBOX.Items.Clear()
             NextTarifsBOX.Items.AddRange(MyParams.Tarifs.Where(Function(T) Not T.Archive).Select(Function(T) CObj(T.Name)).ToArray)
             For Each L In {CurrencyLBL0, CurrencyLBL1, CurrencyLBL2, CurrencyLBL3, CurrencyLBL5, CurrLBL}
@@ -58,24 +61,24 @@ Partial Class ADD_Tarif
     End Sub
 
     ''' <summary>
-    ''' A new tariff: the window's defaults (as the server's console starts one) and a new GUID.
+    ''' A new tariff: the boxes hold a new tariff's values (the settings model's defaults), the lists
+    ''' the server's console starts one with, and a new GUID.
     ''' </summary>
     Friend Sub PrepareNew()
+        Dim Title As String = Text
+        FillFromTariff(New TarifInfo)
         On Error Resume Next
+        Text = Title
         Tag = 0
         ParentTarifGUID = GetRandomString(14, 0, 1, 2, 3, 4, 5, 6, 7, 8, 9)
         MyGroup = ""
+        NameText.Tag = ""
+        NameText.Text = ""
         DayOrMonth.SelectedIndex = 0
-        PayOptions.SelectedIndex = 0
         CreditSpeedType.SelectedIndex = 0
         AccessWhenBlockedType.SelectedIndex = 0
         DayOrMonth2.SelectedIndex = 1
         PayTime.SelectedIndex = 1
-        TarifFeeTime.SelectedIndex = 0
-        PayIfStopedType.SelectedIndex = 0
-        PartPayType1.Checked = True
-        DefaultBallanceOption1.Checked = True
-        NameText.Tag = ""
         FillLinkedTarifs()
     End Sub
 

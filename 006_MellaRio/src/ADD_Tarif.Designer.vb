@@ -1709,7 +1709,7 @@ Partial Class ADD_Tarif
         Me.TimeList.ForeColor = System.Drawing.Color.Black
         Me.TimeList.FullRowSelect = true
         Me.TimeList.GridLines = true
-        Me.TimeList.Groups.AddRange(New System.Windows.Forms.ListViewGroup() {CType(resources.GetObject("TimeList.Groups"),System.Windows.Forms.ListViewGroup), CType(resources.GetObject("TimeList.Groups1"),System.Windows.Forms.ListViewGroup), CType(resources.GetObject("TimeList.Groups2"),System.Windows.Forms.ListViewGroup), CType(resources.GetObject("TimeList.Groups3"),System.Windows.Forms.ListViewGroup), CType(resources.GetObject("TimeList.Groups4"),System.Windows.Forms.ListViewGroup), CType(resources.GetObject("TimeList.Groups5"),System.Windows.Forms.ListViewGroup), CType(resources.GetObject("TimeList.Groups6"),System.Windows.Forms.ListViewGroup)})
+        Me.TimeList.Groups.AddRange(New System.Windows.Forms.ListViewGroup() {New System.Windows.Forms.ListViewGroup(""), New System.Windows.Forms.ListViewGroup(""), New System.Windows.Forms.ListViewGroup(""), New System.Windows.Forms.ListViewGroup(""), New System.Windows.Forms.ListViewGroup(""), New System.Windows.Forms.ListViewGroup(""), New System.Windows.Forms.ListViewGroup("")})
         Me.TimeList.HeaderStyle = System.Windows.Forms.ColumnHeaderStyle.Nonclickable
         Me.TimeList.HideSelection = false
         Me.TimeList.Name = "TimeList"
@@ -2788,7 +2788,7 @@ Partial Class ADD_Tarif
         Me.ServicesList.ContextMenuStrip = Me.ContextMenuStrip2
         Me.ServicesList.FullRowSelect = true
         Me.ServicesList.GridLines = true
-        Me.ServicesList.Groups.AddRange(New System.Windows.Forms.ListViewGroup() {CType(resources.GetObject("ServicesList.Groups"), System.Windows.Forms.ListViewGroup), CType(resources.GetObject("ServicesList.Groups1"), System.Windows.Forms.ListViewGroup), CType(resources.GetObject("ServicesList.Groups2"), System.Windows.Forms.ListViewGroup), CType(resources.GetObject("ServicesList.Groups3"), System.Windows.Forms.ListViewGroup)})
+        Me.ServicesList.Groups.AddRange(New System.Windows.Forms.ListViewGroup() {New System.Windows.Forms.ListViewGroup(""), New System.Windows.Forms.ListViewGroup(""), New System.Windows.Forms.ListViewGroup(""), New System.Windows.Forms.ListViewGroup("")})
         Me.ServicesList.HeaderStyle = System.Windows.Forms.ColumnHeaderStyle.Nonclickable
         Me.ServicesList.HideSelection = false
         Me.ServicesList.LargeImageList = Me.ImageList1

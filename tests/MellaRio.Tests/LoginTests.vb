@@ -11,12 +11,13 @@ Imports Xunit
 Public Class LoginTests
 
     ''' <summary>
-    ''' A server that knows one cashier and serves one terminal on a free loopback port.
+    ''' A server that knows one cashier (with Permissions, the cashier's "True||…" list) and serves
+    ''' one terminal on a free loopback port.
     ''' </summary>
-    Private Shared Function StartServer() As Integer
+    Friend Shared Function StartServer(Optional Permissions As String = "") As Integer
         Global.Core.CreateParams(False)
         Global.Core.SLC3 = New Global.ZentaLia.SaveLoadCore3
-        Global.Core.MyParams.CashiersList.Add(New Global.ZentaLia.Settings.CashierInfo("kassa", "pass1", "", New List(Of String), "", 555, "", "", New List(Of ULong), New List(Of ULong), 0, 0, Nothing))
+        Global.Core.MyParams.CashiersList.Add(New Global.ZentaLia.Settings.CashierInfo("kassa", "pass1", Permissions, New List(Of String), "", 555, "", "", New List(Of ULong), New List(Of ULong), 0, 0, Nothing))
         Dim L As New TcpListener(IPAddress.Loopback, 0)
         L.Start()
         Dim Srv As New Thread(Sub()
@@ -29,7 +30,7 @@ Public Class LoginTests
         Return CType(L.LocalEndpoint, IPEndPoint).Port
     End Function
 
-    Private Shared Function Connect(Port As Integer, Password As String) As MellaRio.ServiceConnector
+    Friend Shared Function Connect(Port As Integer, Password As String) As MellaRio.ServiceConnector
         MellaRio.Core.CreateParams()
         Dim C As New MellaRio.ServiceConnector("127.0.0.1", Port, "kassa", Password, GetType(MellaRio.ServiceConnector_Core))
         C.Connect()

@@ -35,77 +35,77 @@ Partial Class SaveLoadCore2
             Dim LinkedOnScriptGUID As Int64 = 0
             Dim LinkedOffScriptGUID As Int64 = 0
 
-            If Not IsNothing(Turbos_Node.Attributes.Item("GUID")) Then
+            If Not IsNothing(Turbos_Node.Attributes("GUID")) Then
                 ' Attribute text is converted implicitly to the variable's type. Text that cannot
                 ' convert throws, and the Catch drops the whole entry.
-                TGUID = Turbos_Node.Attributes.Item("GUID").Value
+                TGUID = Turbos_Node.Attributes("GUID").Value
             End If
-            If Not IsNothing(Turbos_Node.Attributes.Item("Enabled")) Then
+            If Not IsNothing(Turbos_Node.Attributes("Enabled")) Then
                 ' Boolean text converts from "True"/"False" or a number, where 0 is False and any
                 ' other number is True.
-                TBool = Turbos_Node.Attributes.Item("Enabled").Value
+                TBool = Turbos_Node.Attributes("Enabled").Value
             End If
-            If Not IsNothing(Turbos_Node.Attributes.Item("TurboName")) Then
-                TName = Turbos_Node.Attributes.Item("TurboName").Value
+            If Not IsNothing(Turbos_Node.Attributes("TurboName")) Then
+                TName = Turbos_Node.Attributes("TurboName").Value
             End If
-            If Not IsNothing(Turbos_Node.Attributes.Item("TurboType")) Then
-                TType = Turbos_Node.Attributes.Item("TurboType").Value
+            If Not IsNothing(Turbos_Node.Attributes("TurboType")) Then
+                TType = Turbos_Node.Attributes("TurboType").Value
             End If
-            If Not IsNothing(Turbos_Node.Attributes.Item("PayTime")) Then
+            If Not IsNothing(Turbos_Node.Attributes("PayTime")) Then
                 ' The enum is converted from the attribute text through its numeric value, so the
                 ' attribute must hold a number, not the member name.
-                TPay = Turbos_Node.Attributes.Item("PayTime").Value
+                TPay = Turbos_Node.Attributes("PayTime").Value
             End If
-            If Not IsNothing(Turbos_Node.Attributes.Item("TurboLen")) Then
+            If Not IsNothing(Turbos_Node.Attributes("TurboLen")) Then
                 ' The decimal separator is normalized before the implicit string-to-Single
                 ' conversion, because that conversion follows the current culture. Without it, a
                 ' value written under another culture may fail to convert or convert to the wrong
                 ' number.
-                TLen = Turbos_Node.Attributes.Item("TurboLen").Value.Replace(BadDecimalSeparator, GoodDecimalSeparator)
+                TLen = Turbos_Node.Attributes("TurboLen").Value.Replace(BadDecimalSeparator, GoodDecimalSeparator)
             End If
             ' Order matters here: TurboProz sets both directions first, then TurboProzRx and
             ' TurboProzTx override each direction on its own. For example, TurboProz=50 with
             ' TurboProzTx=80 gives Rx 50 and Tx 80. If TurboProz were read last, it would erase
             ' both.
-            If Not IsNothing(Turbos_Node.Attributes.Item("TurboProz")) Then
-                TProzRx = Turbos_Node.Attributes.Item("TurboProz").Value.Replace(BadDecimalSeparator, GoodDecimalSeparator)
+            If Not IsNothing(Turbos_Node.Attributes("TurboProz")) Then
+                TProzRx = Turbos_Node.Attributes("TurboProz").Value.Replace(BadDecimalSeparator, GoodDecimalSeparator)
                 TProzTx = TProzRx
             End If
-            If Not IsNothing(Turbos_Node.Attributes.Item("TurboProzRx")) Then
-                TProzRx = Turbos_Node.Attributes.Item("TurboProzRx").Value.Replace(BadDecimalSeparator, GoodDecimalSeparator)
+            If Not IsNothing(Turbos_Node.Attributes("TurboProzRx")) Then
+                TProzRx = Turbos_Node.Attributes("TurboProzRx").Value.Replace(BadDecimalSeparator, GoodDecimalSeparator)
             End If
-            If Not IsNothing(Turbos_Node.Attributes.Item("TurboProzTx")) Then
-                TProzTx = Turbos_Node.Attributes.Item("TurboProzTx").Value.Replace(BadDecimalSeparator, GoodDecimalSeparator)
+            If Not IsNothing(Turbos_Node.Attributes("TurboProzTx")) Then
+                TProzTx = Turbos_Node.Attributes("TurboProzTx").Value.Replace(BadDecimalSeparator, GoodDecimalSeparator)
             End If
-            If Not IsNothing(Turbos_Node.Attributes.Item("TurboCost")) Then
-                TCost = Turbos_Node.Attributes.Item("TurboCost").Value.Replace(BadDecimalSeparator, GoodDecimalSeparator)
+            If Not IsNothing(Turbos_Node.Attributes("TurboCost")) Then
+                TCost = Turbos_Node.Attributes("TurboCost").Value.Replace(BadDecimalSeparator, GoodDecimalSeparator)
             End If
-            If Not IsNothing(Turbos_Node.Attributes.Item("TurboPause")) Then
-                TPause = Turbos_Node.Attributes.Item("TurboPause").Value
-            End If
-
-            If Not IsNothing(Turbos_Node.Attributes.Item("UseTelnet")) Then
-                UseTelnet = Turbos_Node.Attributes.Item("UseTelnet").Value
-            End If
-            If Not IsNothing(Turbos_Node.Attributes.Item("TelnetConnection")) Then
-                TelnetConnection = Turbos_Node.Attributes.Item("TelnetConnection").Value
-            End If
-            If Not IsNothing(Turbos_Node.Attributes.Item("OnCommands")) Then
-                VPN_On_Commands = Turbos_Node.Attributes.Item("OnCommands").Value
-            End If
-            If Not IsNothing(Turbos_Node.Attributes.Item("OffCommands")) Then
-                VPN_Off_Commands = Turbos_Node.Attributes.Item("OffCommands").Value
+            If Not IsNothing(Turbos_Node.Attributes("TurboPause")) Then
+                TPause = Turbos_Node.Attributes("TurboPause").Value
             End If
 
+            If Not IsNothing(Turbos_Node.Attributes("UseTelnet")) Then
+                UseTelnet = Turbos_Node.Attributes("UseTelnet").Value
+            End If
+            If Not IsNothing(Turbos_Node.Attributes("TelnetConnection")) Then
+                TelnetConnection = Turbos_Node.Attributes("TelnetConnection").Value
+            End If
+            If Not IsNothing(Turbos_Node.Attributes("OnCommands")) Then
+                VPN_On_Commands = Turbos_Node.Attributes("OnCommands").Value
+            End If
+            If Not IsNothing(Turbos_Node.Attributes("OffCommands")) Then
+                VPN_Off_Commands = Turbos_Node.Attributes("OffCommands").Value
+            End If
 
-            If Not IsNothing(Turbos_Node.Attributes.Item("UseScript")) Then
-                UseScript = Turbos_Node.Attributes.Item("UseScript").Value
+
+            If Not IsNothing(Turbos_Node.Attributes("UseScript")) Then
+                UseScript = Turbos_Node.Attributes("UseScript").Value
             End If
-            If Not IsNothing(Turbos_Node.Attributes.Item("LinkedOnScriptGUID")) Then
-                LinkedOnScriptGUID = Turbos_Node.Attributes.Item("LinkedOnScriptGUID").Value
+            If Not IsNothing(Turbos_Node.Attributes("LinkedOnScriptGUID")) Then
+                LinkedOnScriptGUID = Turbos_Node.Attributes("LinkedOnScriptGUID").Value
             End If
-            If Not IsNothing(Turbos_Node.Attributes.Item("LinkedOffScriptGUID")) Then
-                LinkedOffScriptGUID = Turbos_Node.Attributes.Item("LinkedOffScriptGUID").Value
+            If Not IsNothing(Turbos_Node.Attributes("LinkedOffScriptGUID")) Then
+                LinkedOffScriptGUID = Turbos_Node.Attributes("LinkedOffScriptGUID").Value
             End If
 
             ' This checks Ver, not the CFG_VER parameter. Names read under Ver 143 have double
@@ -119,8 +119,8 @@ Partial Class SaveLoadCore2
             ' absent keeps whatever PayTime gave, or PreFee if PayTime was absent too.
             If CFG_VER < 23 Then
                 Dim PayWithSubscriptionFee As Boolean = False
-                If Not IsNothing(Turbos_Node.Attributes.Item("PayWithSubscriptionFee")) Then 'old version
-                    PayWithSubscriptionFee = Turbos_Node.Attributes.Item("PayWithSubscriptionFee").Value
+                If Not IsNothing(Turbos_Node.Attributes("PayWithSubscriptionFee")) Then 'old version
+                    PayWithSubscriptionFee = Turbos_Node.Attributes("PayWithSubscriptionFee").Value
                 End If
                 If PayWithSubscriptionFee = True Then
                     TPay = PayTimeInfo.PostFee
@@ -221,92 +221,92 @@ Partial Class SaveLoadCore2
             Dim LinkedOnScriptGUID As Int64 = 0
             Dim LinkedOffScriptGUID As Int64 = 0
 
-            If Not IsNothing(DelayedPays_Node.Attributes.Item("GUID")) Then
-                TGUID = DelayedPays_Node.Attributes.Item("GUID").Value
+            If Not IsNothing(DelayedPays_Node.Attributes("GUID")) Then
+                TGUID = DelayedPays_Node.Attributes("GUID").Value
             End If
 
-            If Not IsNothing(DelayedPays_Node.Attributes.Item("Enabled")) Then
-                TBool = DelayedPays_Node.Attributes.Item("Enabled").Value
+            If Not IsNothing(DelayedPays_Node.Attributes("Enabled")) Then
+                TBool = DelayedPays_Node.Attributes("Enabled").Value
             End If
-            If Not IsNothing(DelayedPays_Node.Attributes.Item("DelayedFeeName")) Then
-                TName = DelayedPays_Node.Attributes.Item("DelayedFeeName").Value
+            If Not IsNothing(DelayedPays_Node.Attributes("DelayedFeeName")) Then
+                TName = DelayedPays_Node.Attributes("DelayedFeeName").Value
             End If
-            If Not IsNothing(DelayedPays_Node.Attributes.Item("DelayedFeeAddMoney")) Then
-                TAddMoney = DelayedPays_Node.Attributes.Item("DelayedFeeAddMoney").Value.Replace(BadDecimalSeparator, GoodDecimalSeparator)
+            If Not IsNothing(DelayedPays_Node.Attributes("DelayedFeeAddMoney")) Then
+                TAddMoney = DelayedPays_Node.Attributes("DelayedFeeAddMoney").Value.Replace(BadDecimalSeparator, GoodDecimalSeparator)
             End If
-            If Not IsNothing(DelayedPays_Node.Attributes.Item("DelayedFeeAddDays")) Then
-                TAddDays = DelayedPays_Node.Attributes.Item("DelayedFeeAddDays").Value
+            If Not IsNothing(DelayedPays_Node.Attributes("DelayedFeeAddDays")) Then
+                TAddDays = DelayedPays_Node.Attributes("DelayedFeeAddDays").Value
             End If
-            If Not IsNothing(DelayedPays_Node.Attributes.Item("DelayedFeeLen")) Then
-                TLen = DelayedPays_Node.Attributes.Item("DelayedFeeLen").Value.Replace(BadDecimalSeparator, GoodDecimalSeparator)
+            If Not IsNothing(DelayedPays_Node.Attributes("DelayedFeeLen")) Then
+                TLen = DelayedPays_Node.Attributes("DelayedFeeLen").Value.Replace(BadDecimalSeparator, GoodDecimalSeparator)
             End If
-            If Not IsNothing(DelayedPays_Node.Attributes.Item("AutoFinish")) Then
-                TAutoFinish = DelayedPays_Node.Attributes.Item("AutoFinish").Value
+            If Not IsNothing(DelayedPays_Node.Attributes("AutoFinish")) Then
+                TAutoFinish = DelayedPays_Node.Attributes("AutoFinish").Value
             End If
-            If Not IsNothing(DelayedPays_Node.Attributes.Item("IfPayLarger")) Then
-                IfPayLarger = DelayedPays_Node.Attributes.Item("IfPayLarger").Value
-            End If
-
-
-            If Not IsNothing(DelayedPays_Node.Attributes.Item("UseCreditLimit")) Then
-                UseCreditLimit = DelayedPays_Node.Attributes.Item("UseCreditLimit").Value
+            If Not IsNothing(DelayedPays_Node.Attributes("IfPayLarger")) Then
+                IfPayLarger = DelayedPays_Node.Attributes("IfPayLarger").Value
             End If
 
 
-            If Not IsNothing(DelayedPays_Node.Attributes.Item("DelayedFeeCost")) Then
-                TCost = DelayedPays_Node.Attributes.Item("DelayedFeeCost").Value.Replace(BadDecimalSeparator, GoodDecimalSeparator)
-            End If
-            If Not IsNothing(DelayedPays_Node.Attributes.Item("DelayedFeeOnlyOneInMonth")) Then
-                TOnlyOne = DelayedPays_Node.Attributes.Item("DelayedFeeOnlyOneInMonth").Value
-            End If
-            If Not IsNothing(DelayedPays_Node.Attributes.Item("CashFromDays")) Then
-                TCashFromDays = DelayedPays_Node.Attributes.Item("CashFromDays").Value
-            End If
-            If Not IsNothing(DelayedPays_Node.Attributes.Item("CashFromDaysMin")) Then
-                TCashFromDaysMin = DelayedPays_Node.Attributes.Item("CashFromDaysMin").Value.Replace(BadDecimalSeparator, GoodDecimalSeparator)
-            End If
-            If Not IsNothing(DelayedPays_Node.Attributes.Item("AsTarifCost")) Then
-                AsTarifCost = DelayedPays_Node.Attributes.Item("AsTarifCost").Value.Replace(BadDecimalSeparator, GoodDecimalSeparator)
-            End If
-
-            If Not IsNothing(DelayedPays_Node.Attributes.Item("MaxAutoSumm")) Then
-                TMaxAutoSumm = DelayedPays_Node.Attributes.Item("MaxAutoSumm").Value.Replace(BadDecimalSeparator, GoodDecimalSeparator)
-            End If
-
-            If Not IsNothing(DelayedPays_Node.Attributes.Item("FastReturn_NoFee")) Then
-                FastReturn_NoFee = DelayedPays_Node.Attributes.Item("FastReturn_NoFee").Value
-            End If
-            If Not IsNothing(DelayedPays_Node.Attributes.Item("FastReturn_NoFee_Size")) Then
-                FastReturn_NoFee_Size = DelayedPays_Node.Attributes.Item("FastReturn_NoFee_Size").Value.Replace(BadDecimalSeparator, GoodDecimalSeparator)
-            End If
-
-            If Not IsNothing(DelayedPays_Node.Attributes.Item("AutoEndIfClientStoped")) Then
-                AutoEndIfClientStoped = DelayedPays_Node.Attributes.Item("AutoEndIfClientStoped").Value
+            If Not IsNothing(DelayedPays_Node.Attributes("UseCreditLimit")) Then
+                UseCreditLimit = DelayedPays_Node.Attributes("UseCreditLimit").Value
             End If
 
 
-            If Not IsNothing(DelayedPays_Node.Attributes.Item("UseTelnet")) Then
-                UseTelnet = DelayedPays_Node.Attributes.Item("UseTelnet").Value
+            If Not IsNothing(DelayedPays_Node.Attributes("DelayedFeeCost")) Then
+                TCost = DelayedPays_Node.Attributes("DelayedFeeCost").Value.Replace(BadDecimalSeparator, GoodDecimalSeparator)
             End If
-            If Not IsNothing(DelayedPays_Node.Attributes.Item("TelnetConnection")) Then
-                TelnetConnection = DelayedPays_Node.Attributes.Item("TelnetConnection").Value
+            If Not IsNothing(DelayedPays_Node.Attributes("DelayedFeeOnlyOneInMonth")) Then
+                TOnlyOne = DelayedPays_Node.Attributes("DelayedFeeOnlyOneInMonth").Value
             End If
-            If Not IsNothing(DelayedPays_Node.Attributes.Item("OnCommands")) Then
-                VPN_On_Commands = DelayedPays_Node.Attributes.Item("OnCommands").Value
+            If Not IsNothing(DelayedPays_Node.Attributes("CashFromDays")) Then
+                TCashFromDays = DelayedPays_Node.Attributes("CashFromDays").Value
             End If
-            If Not IsNothing(DelayedPays_Node.Attributes.Item("OffCommands")) Then
-                VPN_Off_Commands = DelayedPays_Node.Attributes.Item("OffCommands").Value
+            If Not IsNothing(DelayedPays_Node.Attributes("CashFromDaysMin")) Then
+                TCashFromDaysMin = DelayedPays_Node.Attributes("CashFromDaysMin").Value.Replace(BadDecimalSeparator, GoodDecimalSeparator)
+            End If
+            If Not IsNothing(DelayedPays_Node.Attributes("AsTarifCost")) Then
+                AsTarifCost = DelayedPays_Node.Attributes("AsTarifCost").Value.Replace(BadDecimalSeparator, GoodDecimalSeparator)
+            End If
+
+            If Not IsNothing(DelayedPays_Node.Attributes("MaxAutoSumm")) Then
+                TMaxAutoSumm = DelayedPays_Node.Attributes("MaxAutoSumm").Value.Replace(BadDecimalSeparator, GoodDecimalSeparator)
+            End If
+
+            If Not IsNothing(DelayedPays_Node.Attributes("FastReturn_NoFee")) Then
+                FastReturn_NoFee = DelayedPays_Node.Attributes("FastReturn_NoFee").Value
+            End If
+            If Not IsNothing(DelayedPays_Node.Attributes("FastReturn_NoFee_Size")) Then
+                FastReturn_NoFee_Size = DelayedPays_Node.Attributes("FastReturn_NoFee_Size").Value.Replace(BadDecimalSeparator, GoodDecimalSeparator)
+            End If
+
+            If Not IsNothing(DelayedPays_Node.Attributes("AutoEndIfClientStoped")) Then
+                AutoEndIfClientStoped = DelayedPays_Node.Attributes("AutoEndIfClientStoped").Value
             End If
 
 
-            If Not IsNothing(DelayedPays_Node.Attributes.Item("UseScript")) Then
-                UseScript = DelayedPays_Node.Attributes.Item("UseScript").Value
+            If Not IsNothing(DelayedPays_Node.Attributes("UseTelnet")) Then
+                UseTelnet = DelayedPays_Node.Attributes("UseTelnet").Value
             End If
-            If Not IsNothing(DelayedPays_Node.Attributes.Item("LinkedOnScriptGUID")) Then
-                LinkedOnScriptGUID = DelayedPays_Node.Attributes.Item("LinkedOnScriptGUID").Value
+            If Not IsNothing(DelayedPays_Node.Attributes("TelnetConnection")) Then
+                TelnetConnection = DelayedPays_Node.Attributes("TelnetConnection").Value
             End If
-            If Not IsNothing(DelayedPays_Node.Attributes.Item("LinkedOffScriptGUID")) Then
-                LinkedOffScriptGUID = DelayedPays_Node.Attributes.Item("LinkedOffScriptGUID").Value
+            If Not IsNothing(DelayedPays_Node.Attributes("OnCommands")) Then
+                VPN_On_Commands = DelayedPays_Node.Attributes("OnCommands").Value
+            End If
+            If Not IsNothing(DelayedPays_Node.Attributes("OffCommands")) Then
+                VPN_Off_Commands = DelayedPays_Node.Attributes("OffCommands").Value
+            End If
+
+
+            If Not IsNothing(DelayedPays_Node.Attributes("UseScript")) Then
+                UseScript = DelayedPays_Node.Attributes("UseScript").Value
+            End If
+            If Not IsNothing(DelayedPays_Node.Attributes("LinkedOnScriptGUID")) Then
+                LinkedOnScriptGUID = DelayedPays_Node.Attributes("LinkedOnScriptGUID").Value
+            End If
+            If Not IsNothing(DelayedPays_Node.Attributes("LinkedOffScriptGUID")) Then
+                LinkedOffScriptGUID = DelayedPays_Node.Attributes("LinkedOffScriptGUID").Value
             End If
             ' CashFromDaysMin is always kept at zero or below: a stored 500 becomes -500, and 0
             ' stays 0.
@@ -401,81 +401,81 @@ Partial Class SaveLoadCore2
             Dim LinkedOffScriptGUID As Int64 = 0
 
 
-            If Not IsNothing(Reservings_Node.Attributes.Item("GUID")) Then
-                TGUID = Reservings_Node.Attributes.Item("GUID").Value
+            If Not IsNothing(Reservings_Node.Attributes("GUID")) Then
+                TGUID = Reservings_Node.Attributes("GUID").Value
             End If
-            If Not IsNothing(Reservings_Node.Attributes.Item("Name")) Then
-                TName = Reservings_Node.Attributes.Item("Name").Value
-            End If
-
-
-            If Not IsNothing(Reservings_Node.Attributes.Item("Enabled")) Then
-                TEnabled = Reservings_Node.Attributes.Item("Enabled").Value
-            End If
-
-            If Not IsNothing(Reservings_Node.Attributes.Item("MaxReservingDays")) Then
-                TMaxDays = Reservings_Node.Attributes.Item("MaxReservingDays").Value
-            End If
-            If Not IsNothing(Reservings_Node.Attributes.Item("MinReservingDays")) Then
-                TMinDays = Reservings_Node.Attributes.Item("MinReservingDays").Value
-            End If
-
-            If Not IsNothing(Reservings_Node.Attributes.Item("ReservingCost")) Then
-                TCost = Reservings_Node.Attributes.Item("ReservingCost").Value.Replace(BadDecimalSeparator, GoodDecimalSeparator)
-            End If
-
-            If Not IsNothing(Reservings_Node.Attributes.Item("StartAtFeeDate")) Then
-                TStartOnFeeDate = Reservings_Node.Attributes.Item("StartAtFeeDate").Value
-            End If
-
-            If Not IsNothing(Reservings_Node.Attributes.Item("StartIfBlocked")) Then
-                TStartIfBlocked = Reservings_Node.Attributes.Item("StartIfBlocked").Value
-            End If
-            If Not IsNothing(Reservings_Node.Attributes.Item("CanSetStartDate")) Then
-                TCanSetStartDate = Reservings_Node.Attributes.Item("CanSetStartDate").Value
+            If Not IsNothing(Reservings_Node.Attributes("Name")) Then
+                TName = Reservings_Node.Attributes("Name").Value
             End If
 
 
-            If Not IsNothing(Reservings_Node.Attributes.Item("PaySize")) Then
-                TPaySize = Reservings_Node.Attributes.Item("PaySize").Value.Replace(BadDecimalSeparator, GoodDecimalSeparator)
+            If Not IsNothing(Reservings_Node.Attributes("Enabled")) Then
+                TEnabled = Reservings_Node.Attributes("Enabled").Value
             End If
 
-            If Not IsNothing(Reservings_Node.Attributes.Item("MaxStartsPerYear")) Then
-                TMaxYear = Reservings_Node.Attributes.Item("MaxStartsPerYear").Value
+            If Not IsNothing(Reservings_Node.Attributes("MaxReservingDays")) Then
+                TMaxDays = Reservings_Node.Attributes("MaxReservingDays").Value
+            End If
+            If Not IsNothing(Reservings_Node.Attributes("MinReservingDays")) Then
+                TMinDays = Reservings_Node.Attributes("MinReservingDays").Value
             End If
 
-            If Not IsNothing(Reservings_Node.Attributes.Item("UsePools")) Then
-                UsePools = Reservings_Node.Attributes.Item("UsePools").Value
-            End If
-            If Not IsNothing(Reservings_Node.Attributes.Item("LinkedPoolGUID")) Then
-                LinkedPoolGUID = Reservings_Node.Attributes.Item("LinkedPoolGUID").Value
-            End If
-            If Not IsNothing(Reservings_Node.Attributes.Item("LinkedPoolGUID2")) Then
-                LinkedPoolGUID2 = Reservings_Node.Attributes.Item("LinkedPoolGUID2").Value
+            If Not IsNothing(Reservings_Node.Attributes("ReservingCost")) Then
+                TCost = Reservings_Node.Attributes("ReservingCost").Value.Replace(BadDecimalSeparator, GoodDecimalSeparator)
             End If
 
-            If Not IsNothing(Reservings_Node.Attributes.Item("UseTelnet")) Then
-                UseTelnet = Reservings_Node.Attributes.Item("UseTelnet").Value
+            If Not IsNothing(Reservings_Node.Attributes("StartAtFeeDate")) Then
+                TStartOnFeeDate = Reservings_Node.Attributes("StartAtFeeDate").Value
             End If
-            If Not IsNothing(Reservings_Node.Attributes.Item("TelnetConnection")) Then
-                TelnetConnection = Reservings_Node.Attributes.Item("TelnetConnection").Value
+
+            If Not IsNothing(Reservings_Node.Attributes("StartIfBlocked")) Then
+                TStartIfBlocked = Reservings_Node.Attributes("StartIfBlocked").Value
             End If
-            If Not IsNothing(Reservings_Node.Attributes.Item("OnCommands")) Then
-                VPN_On_Commands = Reservings_Node.Attributes.Item("OnCommands").Value
-            End If
-            If Not IsNothing(Reservings_Node.Attributes.Item("OffCommands")) Then
-                VPN_Off_Commands = Reservings_Node.Attributes.Item("OffCommands").Value
+            If Not IsNothing(Reservings_Node.Attributes("CanSetStartDate")) Then
+                TCanSetStartDate = Reservings_Node.Attributes("CanSetStartDate").Value
             End If
 
 
-            If Not IsNothing(Reservings_Node.Attributes.Item("UseScript")) Then
-                UseScript = Reservings_Node.Attributes.Item("UseScript").Value
+            If Not IsNothing(Reservings_Node.Attributes("PaySize")) Then
+                TPaySize = Reservings_Node.Attributes("PaySize").Value.Replace(BadDecimalSeparator, GoodDecimalSeparator)
             End If
-            If Not IsNothing(Reservings_Node.Attributes.Item("LinkedOnScriptGUID")) Then
-                LinkedOnScriptGUID = Reservings_Node.Attributes.Item("LinkedOnScriptGUID").Value
+
+            If Not IsNothing(Reservings_Node.Attributes("MaxStartsPerYear")) Then
+                TMaxYear = Reservings_Node.Attributes("MaxStartsPerYear").Value
             End If
-            If Not IsNothing(Reservings_Node.Attributes.Item("LinkedOffScriptGUID")) Then
-                LinkedOffScriptGUID = Reservings_Node.Attributes.Item("LinkedOffScriptGUID").Value
+
+            If Not IsNothing(Reservings_Node.Attributes("UsePools")) Then
+                UsePools = Reservings_Node.Attributes("UsePools").Value
+            End If
+            If Not IsNothing(Reservings_Node.Attributes("LinkedPoolGUID")) Then
+                LinkedPoolGUID = Reservings_Node.Attributes("LinkedPoolGUID").Value
+            End If
+            If Not IsNothing(Reservings_Node.Attributes("LinkedPoolGUID2")) Then
+                LinkedPoolGUID2 = Reservings_Node.Attributes("LinkedPoolGUID2").Value
+            End If
+
+            If Not IsNothing(Reservings_Node.Attributes("UseTelnet")) Then
+                UseTelnet = Reservings_Node.Attributes("UseTelnet").Value
+            End If
+            If Not IsNothing(Reservings_Node.Attributes("TelnetConnection")) Then
+                TelnetConnection = Reservings_Node.Attributes("TelnetConnection").Value
+            End If
+            If Not IsNothing(Reservings_Node.Attributes("OnCommands")) Then
+                VPN_On_Commands = Reservings_Node.Attributes("OnCommands").Value
+            End If
+            If Not IsNothing(Reservings_Node.Attributes("OffCommands")) Then
+                VPN_Off_Commands = Reservings_Node.Attributes("OffCommands").Value
+            End If
+
+
+            If Not IsNothing(Reservings_Node.Attributes("UseScript")) Then
+                UseScript = Reservings_Node.Attributes("UseScript").Value
+            End If
+            If Not IsNothing(Reservings_Node.Attributes("LinkedOnScriptGUID")) Then
+                LinkedOnScriptGUID = Reservings_Node.Attributes("LinkedOnScriptGUID").Value
+            End If
+            If Not IsNothing(Reservings_Node.Attributes("LinkedOffScriptGUID")) Then
+                LinkedOffScriptGUID = Reservings_Node.Attributes("LinkedOffScriptGUID").Value
             End If
 
             If Ver < 143 Then
