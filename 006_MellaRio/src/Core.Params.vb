@@ -5,6 +5,7 @@ Partial Module Core
         DBCharset = "utf8"
         MyParams = New Settings
         MyParams.CreateLists()
+        MyParams.CreateColumnsList()
         MyParams.BillParams = New Settings.BillSettings
         MyParams.Activation = New Activation
         UsersArray = New List(Of User)

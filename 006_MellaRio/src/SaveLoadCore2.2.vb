@@ -117,7 +117,7 @@ Partial Class SaveLoadCore2
             Dim LinkedFriendlyAccess As Long = -1
             Dim NameLNG As New Dictionary(Of String, String)
             Dim NameOutLNG As New Dictionary(Of String, String)
-            ' Positions 0 to 116 are read, so a record with fewer fields fails as a whole.
+            ' Positions 0 to 104 are read, so a record with fewer fields fails as a whole.
             Dim LNGNames As String() = TarifString.Split(Chr(3))
             BasicString = LNGNames(0)
             Note = LNGNames(1)
@@ -176,9 +176,8 @@ Partial Class SaveLoadCore2
             Dim newTrf As Settings.TarifInfo
             Dim dpi As String()
             Dim ss As String()
-            Dim LNGTexts As String()
             Dim UseCustomGateway As Boolean
-            Dim CustomGateway As String
+            Dim CustomGateway As String = ""
             Dim useAutoGoToNextTariff As Boolean
             Dim AutoGoToNextTariffDaysAfter As Integer
             Dim AutoGoToNextTariffGuid As Long
@@ -324,29 +323,8 @@ Partial Class SaveLoadCore2
                 If IsNumeric(srv) Then ClientStopServicesListGUIDs2.Add(CLng(srv))
             Next
             AfterEndTarifUseRecalculate = CBool(LNGNames(104))
-            NoPayAtTheEnd = CSng(LNGNames(105).Replace(BadDecimalSeparator, GoodDecimalSeparator))
-            LNGTexts = Split(LNGNames(106), "**")
-            Dim lng As Integer
-            ' Translated names are matched to BaseLNG by position. Languages past the end of the
-            ' list fall back to BasicString: with three languages and "A**B", the third name is
-            ' BasicString. An empty field splits into one empty string, so the first language gets
-            ' "" rather than BasicString. A repeated key in BaseLNG makes Add throw.
-            For lng = 0 To BaseLNG.Length - 1
-                NameLNG.Add(BaseLNG(lng), If(lng < LNGTexts.Length, LNGTexts(lng), BasicString))
-            Next
-            LNGTexts = Split(LNGNames(107), "**")
-            For lng2 As Integer = 0 To BaseLNG.Length - 1
-                NameOutLNG.Add(BaseLNG(lng2), If(lng2 < LNGTexts.Length, LNGTexts(lng2), BasicString))
-            Next
-            MultiLinguale = CBool(LNGNames(108))
-            UseBlockDelay = CBool(LNGNames(109))
-            BlockDelaySize = CSng(LNGNames(110).Replace(BadDecimalSeparator, GoodDecimalSeparator))
-            UseCustomGateway = CBool(LNGNames(111))
-            CustomGateway = LNGNames(112)
-            useAutoGoToNextTariff = CBool(LNGNames(113))
-            AutoGoToNextTariffDaysAfter = CInt(LNGNames(114))
-            AutoGoToNextTariffGuid = CLng(LNGNames(115))
-            OnlyFullPayments = CBool(LNGNames(116))
+            ' The record ends here (the server's GetTarifString2): the fields it does not carry,
+            ' the names per language among them, keep their defaults above.
 
             ' The list name is derived from the tariff name, so renaming a tariff changes the list
             ' it refers to.

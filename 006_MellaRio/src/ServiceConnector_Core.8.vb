@@ -395,6 +395,7 @@ Partial Module ServiceConnector_Core
             If MyCommand.Length > 1 Then
                 Dim _mylist As New List(Of Settings.RenameInfo)
                 Dim FakeSettings As New Settings
+                FakeSettings.CreateLists()
                 FakeSettings.CreateColumnsList()
                 For i = MyParams.Columns.Count - 1 To 0 Step -1
                     ' Every column title is first reset from a fresh Settings default list, so a
