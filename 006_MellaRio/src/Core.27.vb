@@ -340,49 +340,6 @@ Partial Module Core
         Return DstPath
     End Function
 
-    ''' <summary>
-    ''' Only shortcuts with an icon id and no icon yet are fetched, all in one UNION query. Each row
-    ''' returns the image bytes first and the id second.
-    ''' </summary>
-    Friend Sub LoadShortcutIcons()
-        Try
-            Dim sbStrFind = New System.Text.StringBuilder
-            For Each it In MyParams.Shortcuts
-                If it.IconID > -1 And IsNothing(it.Icon) Then
-                    If sbStrFind.Length > 0 Then sbStrFind.Append("UNION ")
-                    sbStrFind.AppendLine("SELECT `object_data`,`id` FROM `objects` WHERE `id`=" & it.IconID)
-                End If
-            Next
-            If sbStrFind.Length > 0 Then
-                Dim MysqlCON = New SQL("", False, False, False, True, False, False, False, True, False, False)
-                If MysqlCON.isConnected Then
-                    Dim strres = MysqlCON.ReadSQLQuery(sbStrFind.ToString, False)
-                    If Not IsNothing(strres) Then
-                        For i = 0 To strres.Count - 1
-                            Dim IconID = CLng(strres(i)(1))
-                            Dim CurrentShortcut = FindShortcutByIconID(IconID)
-                            If Not IsNothing(CurrentShortcut) Then
-                                ' A bad image is logged and skipped without stopping the remaining
-                                ' icons.
-                                Try
-                                    Dim imgarr = CType(strres(i)(0), Byte())
-                                    ' The stream is not disposed, because GDI+ needs the source
-                                    ' stream for the lifetime of an image made with
-                                    ' Image.FromStream.
-                                    Dim ms = New IO.MemoryStream(imgarr)
-                                    CurrentShortcut.Icon = Image.FromStream(ms)
-                                Catch ex As Exception
-                                    ErrorToLog(ex, "", False, False)
-                                End Try
-                            End If
-                        Next
-                    End If
-                End If
-            End If
-        Catch ex As Exception
-            ErrorToLog(ex, "", False, False)
-        End Try
-    End Sub
 
     ''' <summary>
     ''' SHA-1 of the UTF-8 bytes as 40 lowercase hex characters.

@@ -105,7 +105,6 @@ Partial Module Core
     Friend HIDE_TICKETS_DATA As Boolean
 
     Friend SlowForms_AddUsr As AddUsr
-    Friend SlowForms_MenuForm As MenuForm
     Friend SlowForms_AddTariff As ADD_Tarif
     Friend SlowForms_AddUserGroup As AddUserGroup
     Friend SlowForms_GRPForm As GRPForm

@@ -3,6 +3,51 @@
 Namespace ZentaLia
 #End If
 Partial Module FindIndexCore
+    Public Function FindShortcutByIconID(IconID As Long) As Settings.ShortcutInfo
+        Try
+            For i = MyParams.Shortcuts.Count - 1 To 0 Step -1
+                Dim SI As Settings.ShortcutInfo = MyParams.Shortcuts.Item(i)
+                If SI.IconID = IconID Then
+                    Return SI
+                End If
+            Next
+        Catch ex As Exception
+            ErrorToLog(ex)
+        End Try
+        Return Nothing
+    End Function
+
+    Public Function FindRouterTypeIndexFromGUID(GUID As Long, Optional ByRef RouterTypeInd As Integer = -1) As Settings.RouterTypeInfo
+        Try
+            For i = MyParams.RouterTypes.Count - 1 To 0 Step -1
+                If MyParams.RouterTypes.Item(i).GUID = GUID Then
+                    RouterTypeInd = i
+                    Return MyParams.RouterTypes.Item(i)
+                End If
+            Next
+        Catch ex As Exception
+            ErrorToLog(ex)
+        End Try
+        Return Nothing
+    End Function
+
+    Friend Function FindCashierGroupIndexFromGUID(GUID As Long) As Settings.CashierGroupInfo
+        Try
+
+            For i = MyParams.CashierGroups.Count - 1 To 0 Step -1
+                Dim GrI As Settings.CashierGroupInfo = MyParams.CashierGroups.Item(i)
+                If IsNothing(GrI) Then Continue For
+                If GrI.GUID = GUID Then
+                    Return GrI
+                End If
+            Next
+
+        Catch ex As Exception
+            ErrorToLog(ex)
+        End Try
+        Return Nothing
+    End Function
+
     Public Function FindColIndexFromTag(Tag As Long) As Integer
         Try
 

@@ -1173,19 +1173,6 @@ Module FindIndexCore
         Return Nothing
     End Function
 
-    Public Function FindRouterTypeIndexFromGUID(GUID As Long, Optional ByRef RouterTypeInd As Integer = -1) As Settings.RouterTypeInfo
-        Try
-            For i = MyParams.RouterTypes.Count - 1 To 0 Step -1
-                If MyParams.RouterTypes.Item(i).GUID = GUID Then
-                    RouterTypeInd = i
-                    Return MyParams.RouterTypes.Item(i)
-                End If
-            Next
-        Catch ex As Exception
-            ErrorToLog(ex)
-        End Try
-        Return Nothing
-    End Function
 
     Public Function FindRouterTypeIndexByName(Name As String, Optional ByRef RouterTypeInd As Integer = -1) As Settings.RouterTypeInfo
         Try
@@ -2592,22 +2579,6 @@ InL2:
         End Try
         Return Nothing
     End Function
-    Friend Function FindCashierGroupIndexFromGUID(GUID As Long) As Settings.CashierGroupInfo
-        Try
-
-            For i = MyParams.CashierGroups.Count - 1 To 0 Step -1
-                Dim GrI As Settings.CashierGroupInfo = MyParams.CashierGroups.Item(i)
-                If IsNothing(GrI) Then Continue For
-                If GrI.GUID = GUID Then
-                    Return GrI
-                End If
-            Next
-
-        Catch ex As Exception
-            ErrorToLog(ex)
-        End Try
-        Return Nothing
-    End Function
 
     Friend Function FindContractIndex(Contract As String) As User
 
@@ -3730,19 +3701,6 @@ IN2:
         Return Nothing
     End Function
 
-    Public Function FindShortcutByIconID(IconID As Long) As Settings.ShortcutInfo
-        Try
-            For i = MyParams.Shortcuts.Count - 1 To 0 Step -1
-                Dim SI As Settings.ShortcutInfo = MyParams.Shortcuts.Item(i)
-                If SI.IconID = IconID Then
-                    Return SI
-                End If
-            Next
-        Catch ex As Exception
-            ErrorToLog(ex)
-        End Try
-        Return Nothing
-    End Function
 
     ''' <summary>
     ''' Топонимы отсортированы при чтении, делаем быстрый и медленный поиск

@@ -73,7 +73,7 @@ Partial Friend Class MainForm
             Dim Usrs As List(Of User) = GetSelectedUsers()
             If Usrs.Count = 0 Then Return
             Dim NowClosing As Boolean = False
-            Dim mySQL As SQL = GetNewSQLConnection(False, Nothing, NowClosing, True, False)
+            Dim mySQL As SQL = GetNewSQLConnection(False, Nothing, NowClosing)
             If Not mySQL.isConnected Then
                 GetYesOrNo(Strings(770), "", MsgBoxStyle.Exclamation, 3, False, DialogResult.OK)
                 Return

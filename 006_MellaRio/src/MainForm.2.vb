@@ -329,7 +329,7 @@ CheckAgain:
             ' MyParams.UsersStatuses order ahead of the fixed entries. They are available only
             ' with EditClient. Tag carries the status to SetStatus.
             For Each us As Settings.UsersStatusesInfo In MyParams.UsersStatuses
-                Dim itm As ToolStripMenuItem = New ToolStripMenuItem(us.StatusName, My.Resources.color_wheel_1494, New EventHandler(AddressOf SetStatus))
+                Dim itm As ToolStripMenuItem = New ToolStripMenuItem(us.StatusName, Global.MellaRio.My.Resources.Resources.color_wheel_1494, New EventHandler(AddressOf SetStatus))
                 itm.Available = access
                 itm.Name = "Status_" & us.GUID
                 itm.Tag = us
@@ -436,7 +436,7 @@ CheckAgain:
                 For Each Sh As Settings.ShortcutInfo In MyParams.Shortcuts
                     If Sh.Enabled Then
                         ' A shortcut without its own icon gets the link emblem.
-                        Dim ItemS As New ToolStripMenuItem(Sh.Name, If(IsNothing(Sh.Icon), My.Resources.emblem_link, Sh.Icon))
+                        Dim ItemS As New ToolStripMenuItem(Sh.Name, If(IsNothing(Sh.Icon), Global.MellaRio.My.Resources.Resources.emblem_link, Sh.Icon))
                         ItemS.Name = "Shortcut_" & Sh.GUID
                         ItemS.ShortcutKeys = CType(Sh.ShortcutKeys, Keys)
                         ItemS.Tag = Sh

@@ -86,6 +86,10 @@ Partial Friend Class User
             Friend LoadDate As Date = CDate(Nothing)
             Friend FileName As String = ""
             Friend Parent As Long = 0
+            ''' <summary>
+            ''' The file's icon in the console's print-template menu.
+            ''' </summary>
+            Friend Ico As New Bitmap(16, 16)
             Public Sub New(_ID As Long, _Comment As String, _FileName As String, _LoadDate As Date, _Parent As Long)
                 ID = _ID
                 Comment = _Comment

@@ -244,10 +244,7 @@ Partial Module Core
     ''' </summary>
     Friend Function IsFriendlyAccess(Usr As User) As Boolean
         If IsNothing(Usr) Then Return False
-        With Usr.Billing
-            If .LastFriendlyAccess = 0 Or .FriendlyAccessPrevPeriod <= 0 Then Return False
-            Return (Now - .FriendlyAccessLastStarted).TotalMinutes < .FriendlyAccessPrevPeriod
-        End With
+        Return Usr.Billing.IsFriendlyAccess
     End Function
 
     ''' <summary>

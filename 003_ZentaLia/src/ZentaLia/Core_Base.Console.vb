@@ -384,4 +384,74 @@ Partial Module Core
     Friend Function ProcessMoneyString2(Value As Decimal) As String
         Return Value.ToString("0.00")
     End Function
+
+    ''' <summary>
+    ''' Shows Msg with the buttons of Style and returns True for OK or Yes. With Counter above 0
+    ''' the box closes by itself after Counter seconds with DefAction; -1 waits for the user.
+    ''' </summary>
+    Friend Function GetYesOrNo(Optional Msg As String = "", Optional Caption As String = "", Optional Style As MsgBoxStyle = MsgBoxStyle.YesNo, Optional Counter As Integer = -1, Optional ShowInTaskbar As Boolean = False, Optional DefAction As DialogResult = DialogResult.OK) As Boolean
+        Using F As New Form With {.Text = If(Caption.Length > 0, Caption, Application.ProductName), .FormBorderStyle = FormBorderStyle.FixedDialog,
+                                  .StartPosition = FormStartPosition.CenterScreen, .MinimizeBox = False, .MaximizeBox = False,
+                                  .ShowInTaskbar = ShowInTaskbar, .AutoSize = True, .AutoSizeMode = AutoSizeMode.GrowAndShrink}
+            Dim L As New Label With {.Text = Msg, .AutoSize = True, .MaximumSize = New Size(480, 0), .Dock = DockStyle.Top, .Padding = New Padding(12)}
+            Dim P As New FlowLayoutPanel With {.FlowDirection = FlowDirection.RightToLeft, .AutoSize = True, .Dock = DockStyle.Bottom, .Padding = New Padding(6)}
+            Dim Results As DialogResult()
+            Select Case Style And 7
+                Case MsgBoxStyle.OkCancel : Results = {DialogResult.Cancel, DialogResult.OK}
+                Case MsgBoxStyle.YesNo : Results = {DialogResult.No, DialogResult.Yes}
+                Case MsgBoxStyle.YesNoCancel : Results = {DialogResult.Cancel, DialogResult.No, DialogResult.Yes}
+                Case MsgBoxStyle.RetryCancel : Results = {DialogResult.Cancel, DialogResult.Retry}
+                Case MsgBoxStyle.AbortRetryIgnore : Results = {DialogResult.Ignore, DialogResult.Retry, DialogResult.Abort}
+                Case Else : Results = {DialogResult.OK}
+            End Select
+            For Each R In Results
+                Dim B As New Button With {.Text = R.ToString, .DialogResult = R}
+                P.Controls.Add(B)
+                If R = DialogResult.Cancel Or R = DialogResult.No Then F.CancelButton = B
+                If R = DialogResult.OK Or R = DialogResult.Yes Then F.AcceptButton = B
+            Next
+            F.Controls.Add(P)
+            F.Controls.Add(L)
+            Dim T As New Timer
+            If Counter > 0 Then
+                T.Interval = Counter * 1000
+                AddHandler T.Tick, Sub()
+                                       T.Stop()
+                                       F.DialogResult = DefAction
+                                   End Sub
+                T.Start()
+            End If
+            Dim Res = F.ShowDialog()
+            T.Dispose()
+            Return Res = DialogResult.OK Or Res = DialogResult.Yes
+        End Using
+    End Function
+
+    ''' <summary>
+    ''' A menu window made ahead, taken by the next menu that opens.
+    ''' </summary>
+    Friend SlowForms_MenuForm As MenuForm
+
+    ''' <summary>
+    ''' The client-list filter: GUIDs of the ticked tariffs, groups, money accounts and services,
+    ''' indices of the ticked connections (routers) and the ticked conditions.
+    ''' </summary>
+    Friend Class FilterInfo
+        Friend Tarifs As New List(Of Long)
+        Friend Groups As New List(Of Long)
+        Friend GroupsAcc As New List(Of Long)
+        Friend Services As New List(Of Long)
+        Friend Connections As New List(Of Integer)
+        Friend Archive As Boolean
+        Friend Reserved As Boolean
+        Friend Stopped As Boolean
+        Friend Masters As Boolean
+        Friend LastUsers As Boolean
+        Friend WithPersonalFee As Boolean
+        Friend WithPersonalCredit As Boolean
+        Friend WithTurbo As Boolean
+        Friend WithDelauedFee As Boolean
+        Friend WithDelauedFeeAuto As Boolean
+        Friend WithPersSpeedLimit As Boolean
+    End Class
 End Module

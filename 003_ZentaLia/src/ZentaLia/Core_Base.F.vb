@@ -1,12 +1,6 @@
 Partial Module Core
 
     ''' <summary>
-    ''' The client-list filter of the main window (MainForm.FilterData).
-    ''' </summary>
-    Friend Class FilterInfo
-    End Class
-
-    ''' <summary>
     ''' The name of the configuration folder chosen instead of the standard one (CustomConfDir);
     ''' empty while the standard folder is used.
     ''' </summary>

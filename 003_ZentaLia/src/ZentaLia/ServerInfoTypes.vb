@@ -106,12 +106,6 @@ Friend Class GRP_BG_info
 End Class
 
 ''' <summary>
-''' The client-list filter of the settings (Settings.FilterData).
-''' </summary>
-Friend Class FilterInfo
-End Class
-
-''' <summary>
 ''' A client file opened for editing from the client files window: the client, the file's record,
 ''' the local copy and its write time when it was opened (a later time means it was changed).
 ''' </summary>

@@ -455,6 +455,21 @@ Namespace ZentaLia
             Friend FriendlyAccessPrevPeriod As Integer
             Friend LastFriendlyAccess As Int64
             Friend FriendlyAccessStartLog As List(Of DateTime)
+
+            ''' <summary>
+            ''' The tariff's friendly access is running: started within its period.
+            ''' </summary>
+            Friend ReadOnly Property IsFriendlyAccess As Boolean
+                Get
+                    If LastFriendlyAccess = 0 Or FriendlyAccessPrevPeriod <= 0 Then Return False
+                    Return (Now - FriendlyAccessLastStarted).TotalMinutes < FriendlyAccessPrevPeriod
+                End Get
+            End Property
+
+            ''' <summary>
+            ''' The client is left out of the assistant chat (the console's client menu).
+            ''' </summary>
+            Friend UserWithoutAIchat As Boolean
             Friend NoWaitCash As Boolean
             Friend NoMessageAboutBlock As Boolean
 
