@@ -11,6 +11,44 @@ Partial Public Class API
 
 #Region "Constructor"
 
+    ''' <summary>
+    ''' Connects to the billing service at Server:Port (its console/API port, MikroREMOTE_Port)
+    ''' and logs on as the cashier Login, whom the server must allow the API (UseAPI_Engine).
+    ''' Throws when the server cannot be reached or refuses the logon (its answer, e.g.
+    ''' "BAD_LOGIN -1", in the message).
+    ''' </summary>
+    Public Sub New(Server As String, Port As Integer, Login As String, Password As String)
+        API_BG = Me
+        DVD = ChrW(3)
+        BILL_Crp = New Crypto
+        ' The PPP methods in the order of AuthorizationType from PPP_Any (2) on.
+        PPP_Auth = New List(Of String) From {"any", "async", "l2tp", "ovpn", "pppoe", "pptp", "sstp"}
+        Tarifs = New List(Of Tariff)
+        TarifsOUT = New List(Of Tariff)
+        Groups = New List(Of Group)
+        GroupsOUT = New List(Of Group)
+        Cashiers = New List(Of Cashier)
+        ServicesObj = New List(Of Service)
+        Telnets = New List(Of TelnetConnection)
+        Scripts = New List(Of Script)
+        MikroTiks = New List(Of MikroTik)
+        Interfaces = New List(Of LANInterface)
+        DHCPPools = New List(Of IPPool)
+        MoneyAccounts = New List(Of MoneyAccountInfo)
+        FieldsList = New List(Of Fields)
+        SVC_Connector = New ServiceConnector(Server, Port, Login, Password, GetType(ServiceConnector_Core)) With {.ConnectionType = "API_Engine", .API_Parent = Me}
+        SVC_Connector.Connect()
+        Dim Till = Now.AddSeconds(30)
+        Do Until SVC_Connector.GoodLogin OrElse Not IsNothing(SVC_Connector.LoginResult) OrElse Now > Till
+            Threading.Thread.Sleep(10)
+        Loop
+        If Not SVC_Connector.GoodLogin Then
+            Dim Answer As String() = If(SVC_Connector.LoginResult, {"TIMEOUT"})
+            Close()
+            Throw New Exception("MikroBILL refused the logon: " & Join(Answer, " "))
+        End If
+    End Sub
+
 #End Region
 
 #Region "Getters"

@@ -8,7 +8,7 @@ Partial Public Class API
     ''' matched by ID. The hour rules are repeated in the two tariff versions below, so a change to
     ''' them has to be made in all three.
     ''' </summary>
-    Friend Function SetSpeedAndTimeInterval(ClientGUID As Long, TimeInterval As Client.BillingInfo.SpeedLimitsInfo.SpeedAndTimeInterval, SpeedAndTimeIntervalType As SpeedAndTimeIntervalType, Value) As Object
+    Friend Function SetSpeedAndTimeInterval(ClientGUID As Long, TimeInterval As Client.BillingInfo.SpeedLimitsInfo.SpeedAndTimeInterval, SpeedAndTimeIntervalType As SpeedAndTimeIntervalType, Value As Object) As Object
         ' This check sits outside the Try, so a missing connection reaches the caller as an
         ' exception. Every later failure is only logged.
         If Not isConnected Then Throw New Exception("EldaTor is not connected!")
@@ -86,7 +86,7 @@ Partial Public Class API
     ''' traffic cost interval. It is sent as SET_SPEED_AND_TIME_INTERVAL_FOR_TARIFF, and the tariff
     ''' GUID takes the place of the client GUID.
     ''' </summary>
-    Friend Function SetSpeedAndTimeInterval2(TariffGUID As Long, TimeInterval As Tariff.BillingInfo.VariableTrafficCostInfo, SpeedAndTimeIntervalType As SpeedAndTimeIntervalType, Value) As Object
+    Friend Function SetSpeedAndTimeInterval2(TariffGUID As Long, TimeInterval As Tariff.BillingInfo.VariableTrafficCostInfo, SpeedAndTimeIntervalType As SpeedAndTimeIntervalType, Value As Object) As Object
         If Not isConnected Then Throw New Exception("EldaTor is not connected!")
         Try
             Dim Argumensts As New StringBuilder
@@ -141,7 +141,7 @@ Partial Public Class API
     ''' as SET_SPEED_AND_TIME_INTERVAL_FOR_TARIFF2, which keeps it apart from the traffic cost
     ''' command above.
     ''' </summary>
-    Friend Function SetSpeedAndTimeInterval3(TariffGUID As Long, TimeInterval As Tariff.BillingInfo.SpeedLimitsInfo.SpeedAndTimeInterval, SpeedAndTimeIntervalType As SpeedAndTimeIntervalType, Value) As Object
+    Friend Function SetSpeedAndTimeInterval3(TariffGUID As Long, TimeInterval As Tariff.BillingInfo.SpeedLimitsInfo.SpeedAndTimeInterval, SpeedAndTimeIntervalType As SpeedAndTimeIntervalType, Value As Object) As Object
         If Not isConnected Then Throw New Exception("EldaTor is not connected!")
         Try
             Dim Argumensts As New StringBuilder

@@ -12,4 +12,9 @@ Partial Friend Class ServiceConnector
         ErrorToLog(ex, "", False, False)
     End Sub
 
+    Private Sub TakeServerVersion()
+        Core.Ver = CInt(Val(ServerVersion))
+        SLC2.Ver = Core.Ver
+    End Sub
+
 End Class

@@ -32,7 +32,7 @@ Partial Friend Class ServiceConnector
     ''' An answer to a command: Res is the whole message split on Chr(1), Res(0) the verb, Res(1)
     ''' the GUID and Res(2) onward the answer.
     ''' </summary>
-    Friend Class WaiterInfo
+    Partial Friend Class WaiterInfo
         Friend GUID As Long
         Friend Res As String()
         Friend Sub New(GUID As Long, Res As String())
@@ -321,10 +321,16 @@ Partial Friend Class ServiceConnector
         Crp = New Crypto(Key, IV)
         If Parts(17).Length > 0 Then
             Dim Ver = Crp.DecryptBinary(New MemoryStream(Convert.FromBase64String(Parts(17)))).Split(CH1)
-            If Ver.Length > 1 AndAlso Ver(0) = "MY_VER" Then ServerVersion = Ver(1) : Core.Ver = CInt(Val(ServerVersion)) : SLC2.Ver = Core.Ver
+            If Ver.Length > 1 AndAlso Ver(0) = "MY_VER" Then ServerVersion = Ver(1) : TakeServerVersion()
         End If
         HandShake = True
         WriteMessage("LOGON" & CH1 & Login & CH1 & Password & If(ConnectionType.Length > 0, CH1 & ConnectionType, ""))
+    End Sub
+
+    ''' <summary>
+    ''' The program that holds the connector takes the server's version (ServerVersion) here.
+    ''' </summary>
+    Partial Private Sub TakeServerVersion()
     End Sub
 
     ''' <summary>
