@@ -17,18 +17,6 @@ Imports System.Threading
 Partial Friend Class ServiceConnector
 
     ''' <summary>
-    ''' A queued command whose answer is awaited under GUID.
-    ''' </summary>
-    Friend Class CMD_Stack_info
-        Friend CMD As String
-        Friend GUID As Long
-        Friend Sub New(CMD As String, GUID As Long)
-            Me.CMD = CMD
-            Me.GUID = GUID
-        End Sub
-    End Class
-
-    ''' <summary>
     ''' An answer to a command: Res is the whole message split on Chr(1), Res(0) the verb, Res(1)
     ''' the GUID and Res(2) onward the answer.
     ''' </summary>

@@ -8,19 +8,7 @@ Imports System.Collections.ObjectModel
 ''' logged on as the administrator. The answers the handlers queue for that terminal are dropped:
 ''' the console already shares the server's state.
 ''' </summary>
-Friend Class ServiceConnector
-
-    ''' <summary>
-    ''' A command with the GUID its answer would carry (CMD_Stack2).
-    ''' </summary>
-    Friend Class CMD_Stack_info
-        Friend CMD As String
-        Friend GUID As Long
-        Friend Sub New(CMD As String, GUID As Long)
-            Me.CMD = CMD
-            Me.GUID = GUID
-        End Sub
-    End Class
+Partial Friend Class ServiceConnector
 
     ''' <summary>
     ''' A stack whose every added command is run at once.
