@@ -35,7 +35,9 @@ Partial Friend Class AddUsr
         PrevContract = -1
         PrevGroup = ""
         AddressComponents = New List(Of String)(6) {}
+        _GUIDforNewUser = GetRandomString(15, {0, 1, 2, 3, 4, 5, 6, 7, 8, 9})
         InitializeComponent()
+        FillLists()
     End Sub
 
     ''' <summary>

@@ -589,8 +589,8 @@ Partial Module Core
     Friend Credit_User_color As Color 'Цвет пользователя в базе
     Friend Turbo_User_color As Color 'Цвет пользователя в базе
 
-    Friend Good_Data_Color As Color
-    Friend Bad_Data_Color As Color
+    Friend Good_Data_Color As Color = Color.Black
+    Friend Bad_Data_Color As Color = Color.Red
 
     Friend Users_SleepGane As Integer 'Статистика «Засыпающих» пользователей — код включается в свойствах «Дополнительные функции»
     Friend DHCP_POOL As List(Of DHCP)

@@ -19,6 +19,7 @@ Partial Friend Class MainForm
             FRM.SelectedUsers = Users
             FRM.ManyUsers = Users.Count > 1
             Dim U As User = Users(0)
+            FRM.FillLists(U)
             If FRM.ManyUsers Then
                 FRM.UserFrame.Enabled = False
                 FRM.ManyUsersDatesPanel.Tag = True

@@ -144,60 +144,6 @@ Partial Class AddUsr
     Private Sub OnOff_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles OnOff.CheckedChanged
     End Sub
 
-    Public Sub ManipulateWithDate(sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
-        ' The sender is late-bound and CDate can fail, so any error here ends the step silently
-        ' instead of raising.
-        On Error Resume Next
-        ' Clicks within 0.27 s of the last accepted one are ignored. LastManipulate only moves on
-        ' accepted clicks, so with clicks at 0.00, 0.20 and 0.30 s the second is dropped and the
-        ' third is applied.
-        Dim diff As System.TimeSpan = Now - LastManipulate
-        If diff.TotalSeconds < 0.27 Then Exit Sub
-        LastManipulate = Now
-        If e.Button = Windows.Forms.MouseButtons.Left Then
-            ' The date only shifts when the text is marked valid by Good_Data_Color. Left adds a
-            ' month, right an hour, middle a day. Empty text starts from Today, so a right click
-            ' gives 01:00 of the current day.
-            If sender.ForeColor.ToArgb = Good_Data_Color.ToArgb Then
-                sender.Text = CStr(CDate(sender.Text).AddMonths(1))
-            Else
-                If sender.Text.Length = 0 Then
-                    sender.Text = Today.AddMonths(1)
-                Else
-                    MsgBox(Strings(315), MsgBoxStyle.Exclamation)
-                End If
-                sender.SelectAll()
-                sender.Focus()
-            End If
-        End If
-        If e.Button = Windows.Forms.MouseButtons.Right Then
-            If sender.ForeColor.ToArgb = Good_Data_Color.ToArgb Then
-                sender.Text = CStr(CDate(sender.Text).AddHours(1))
-            Else
-                If sender.Text.Length = 0 Then
-                    sender.Text = Today.AddHours(1)
-                Else
-                    MsgBox(Strings(315), MsgBoxStyle.Exclamation)
-                End If
-                sender.SelectAll()
-                sender.Focus()
-            End If
-        End If
-        If e.Button = Windows.Forms.MouseButtons.Middle Then
-            If sender.ForeColor.ToArgb = Good_Data_Color.ToArgb Then
-                sender.Text = CStr(CDate(sender.Text).AddDays(1))
-            Else
-                If sender.Text.Length = 0 Then
-                    sender.Text = Today.AddDays(1)
-                Else
-                    MsgBox(Strings(315), MsgBoxStyle.Exclamation)
-                End If
-                sender.SelectAll()
-                sender.Focus()
-            End If
-        End If
-    End Sub
-
     Private Sub OnOff_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles OnOff.Click
         OnOff.ForeColor = Color.Black
     End Sub

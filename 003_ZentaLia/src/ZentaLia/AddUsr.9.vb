@@ -63,11 +63,11 @@ Partial Friend Class AddUsr
         AddMonth0_MouseDown(DataText1, New MouseEventArgs(MouseButtons.Left, 0, 0, 0, 0))
     End Sub
     Private Sub AddMonth0_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles AddMonth0.MouseDown
-        ManipulateWithDate(DataText1, e)
+        ManipulateWithDate(DataText1, e, LastManipulate)
     End Sub
 
     Private Sub AddMonth_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles AddMonth.MouseDown
-        ManipulateWithDate(DataText2, e)
+        ManipulateWithDate(DataText2, e, LastManipulate)
     End Sub
 
     Private Sub Button22_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button22.Click

@@ -20,6 +20,139 @@ Partial Module Core
     End Sub
 
     ''' <summary>
+    ''' KeyPress check of a field against a set of allowed characters: others are dropped, control
+    ''' keys pass.
+    ''' </summary>
+    Friend Sub CheckMyEtalon(sender As Object, Etalon() As String, e As KeyPressEventArgs)
+        If Not Char.IsControl(e.KeyChar) AndAlso Array.IndexOf(Etalon, e.KeyChar.ToString) < 0 Then e.Handled = True
+    End Sub
+
+    ''' <summary>
+    ''' Colours a client name field: bad when shorter than 3 characters or when another client
+    ''' (not the one at USRind) has that name.
+    ''' </summary>
+    Friend Sub CheckClient(sender As Object, USRind As Integer)
+        Try
+            Dim T As String = CStr(sender.Text).Trim
+            Dim Other As User = If(T.Length > 0, FindUSRindex(T), Nothing)
+            Dim Taken As Boolean = Not IsNothing(Other) AndAlso UsersArray.IndexOf(Other) <> USRind
+            sender.ForeColor = If(T.Length < 3 Or Taken, Bad_Data_Color, Good_Data_Color)
+        Catch ex As Exception
+            ErrorToLog(ex, "", False, False)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' Colours a login field: bad when empty or when another client (not the one at USRind) has
+    ''' that login.
+    ''' </summary>
+    Friend Sub CheckLogin(sender As Object, USRind As Integer)
+        Try
+            Dim T As String = CStr(sender.Text).Trim
+            Dim Taken As Boolean = False
+            For i As Integer = 0 To UsersArray.Count - 1
+                If i <> USRind AndAlso String.Equals(UsersArray(i).Autorize.Login, T, StringComparison.OrdinalIgnoreCase) Then Taken = True : Exit For
+            Next
+            sender.ForeColor = If(T.Length = 0 Or Taken, Bad_Data_Color, Good_Data_Color)
+        Catch ex As Exception
+            ErrorToLog(ex, "", False, False)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' Colours a contract field: bad when another client has that contract; empty is good, and
+    ''' so is the contract the card's own client has (the box's Tag).
+    ''' </summary>
+    Friend Sub CheckContract(sender As Object)
+        Try
+            Dim T As String = CStr(sender.Text).Trim
+            Dim Taken As Boolean = T.Length > 0 AndAlso T <> CStr(sender.Tag) AndAlso UsersArray.Exists(Function(U) U.PersonalInfo.Contract = T)
+            sender.ForeColor = If(Taken, Bad_Data_Color, Good_Data_Color)
+        Catch ex As Exception
+            ErrorToLog(ex, "", False, False)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' Colours a free-text field of the client card: bad when it holds a quote character, which the
+    ''' stored records and SQL texts cannot hold, or is shorter than MinLength; an empty field is good
+    ''' when AllowEmpty.
+    ''' </summary>
+    Friend Sub CheckEtalon(sender As Object, AllowEmpty As Boolean, MinLength As Integer)
+        Try
+            Dim T As String = CStr(sender.Text)
+            Dim Good As Boolean
+            If T.Trim.Length = 0 Then
+                Good = AllowEmpty
+            Else
+                Good = Not (T.Contains("'") Or T.Contains("""")) AndAlso T.Trim.Length >= MinLength
+            End If
+            sender.ForeColor = If(Good, Good_Data_Color, Bad_Data_Color)
+        Catch ex As Exception
+            ErrorToLog(ex, "", False, False)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' The date buttons of the client card: a click moves the date in the box (sender) on by a
+    ''' month (left button), an hour (right) or a day (middle). LastManipulate is the card's time of
+    ''' the last accepted click.
+    ''' </summary>
+    Friend Sub ManipulateWithDate(sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs, ByRef LastManipulate As DateTime)
+        ' The sender is late-bound and CDate can fail, so any error here ends the step silently
+        ' instead of raising.
+        On Error Resume Next
+        ' Clicks within 0.27 s of the last accepted one are ignored. LastManipulate only moves on
+        ' accepted clicks, so with clicks at 0.00, 0.20 and 0.30 s the second is dropped and the
+        ' third is applied.
+        Dim diff As System.TimeSpan = Now - LastManipulate
+        If diff.TotalSeconds < 0.27 Then Exit Sub
+        LastManipulate = Now
+        If e.Button = Windows.Forms.MouseButtons.Left Then
+            ' The date only shifts when the text is marked valid by Good_Data_Color. Left adds a
+            ' month, right an hour, middle a day. Empty text starts from Today, so a right click
+            ' gives 01:00 of the current day.
+            If sender.ForeColor.ToArgb = Good_Data_Color.ToArgb Then
+                sender.Text = CStr(CDate(sender.Text).AddMonths(1))
+            Else
+                If sender.Text.Length = 0 Then
+                    sender.Text = Today.AddMonths(1)
+                Else
+                    MsgBox(Strings(315), MsgBoxStyle.Exclamation)
+                End If
+                sender.SelectAll()
+                sender.Focus()
+            End If
+        End If
+        If e.Button = Windows.Forms.MouseButtons.Right Then
+            If sender.ForeColor.ToArgb = Good_Data_Color.ToArgb Then
+                sender.Text = CStr(CDate(sender.Text).AddHours(1))
+            Else
+                If sender.Text.Length = 0 Then
+                    sender.Text = Today.AddHours(1)
+                Else
+                    MsgBox(Strings(315), MsgBoxStyle.Exclamation)
+                End If
+                sender.SelectAll()
+                sender.Focus()
+            End If
+        End If
+        If e.Button = Windows.Forms.MouseButtons.Middle Then
+            If sender.ForeColor.ToArgb = Good_Data_Color.ToArgb Then
+                sender.Text = CStr(CDate(sender.Text).AddDays(1))
+            Else
+                If sender.Text.Length = 0 Then
+                    sender.Text = Today.AddDays(1)
+                Else
+                    MsgBox(Strings(315), MsgBoxStyle.Exclamation)
+                End If
+                sender.SelectAll()
+                sender.Focus()
+            End If
+        End If
+    End Sub
+
+    ''' <summary>
     ''' Colours a telephone field: good for an optional "+" followed by 5 to 15 digits.
     ''' </summary>
     Friend Sub CheckTel(Box As TextBox, Optional Colorize As Boolean = True)

@@ -241,46 +241,6 @@ Partial Module Core
     End Sub
 
     ''' <summary>
-    ''' KeyPress check of a field against a set of allowed characters: others are dropped, control
-    ''' keys pass.
-    ''' </summary>
-    Friend Sub CheckMyEtalon(sender As Object, Etalon() As String, e As KeyPressEventArgs)
-        If Not Char.IsControl(e.KeyChar) AndAlso Array.IndexOf(Etalon, e.KeyChar.ToString) < 0 Then e.Handled = True
-    End Sub
-
-    ''' <summary>
-    ''' Colours a client name field: bad when shorter than 3 characters or when another client
-    ''' (not the one at USRind) has that name.
-    ''' </summary>
-    Friend Sub CheckClient(sender As Object, USRind As Integer)
-        Try
-            Dim T As String = CStr(sender.Text).Trim
-            Dim Other As User = If(T.Length > 0, FindUSRindex(T), Nothing)
-            Dim Taken As Boolean = Not IsNothing(Other) AndAlso UsersArray.IndexOf(Other) <> USRind
-            sender.ForeColor = If(T.Length < 3 Or Taken, Bad_Data_Color, Good_Data_Color)
-        Catch ex As Exception
-            ErrorToLog(ex, "", False, False)
-        End Try
-    End Sub
-
-    ''' <summary>
-    ''' Colours a login field: bad when empty or when another client (not the one at USRind) has
-    ''' that login.
-    ''' </summary>
-    Friend Sub CheckLogin(sender As Object, USRind As Integer)
-        Try
-            Dim T As String = CStr(sender.Text).Trim
-            Dim Taken As Boolean = False
-            For i As Integer = 0 To UsersArray.Count - 1
-                If i <> USRind AndAlso String.Equals(UsersArray(i).Autorize.Login, T, StringComparison.OrdinalIgnoreCase) Then Taken = True : Exit For
-            Next
-            sender.ForeColor = If(T.Length = 0 Or Taken, Bad_Data_Color, Good_Data_Color)
-        Catch ex As Exception
-            ErrorToLog(ex, "", False, False)
-        End Try
-    End Sub
-
-    ''' <summary>
     ''' Colours a group name field: bad when empty or when a group has that name already.
     ''' </summary>
     Friend Sub CheckGroup(Box As TextBox)
@@ -338,19 +298,6 @@ Partial Module Core
     End Sub
 
     ''' <summary>
-    ''' Colours a contract field: bad when another client has that contract; empty is good.
-    ''' </summary>
-    Friend Sub CheckContract(sender As Object)
-        Try
-            Dim T As String = CStr(sender.Text).Trim
-            Dim Taken As Boolean = T.Length > 0 AndAlso UsersArray.Exists(Function(U) U.PersonalInfo.Contract = T)
-            sender.ForeColor = If(Taken, Bad_Data_Color, Good_Data_Color)
-        Catch ex As Exception
-            ErrorToLog(ex, "", False, False)
-        End Try
-    End Sub
-
-    ''' <summary>
     ''' Colours an SMS card name field: bad when empty or when a card has that name already.
     ''' </summary>
     Friend Sub CheckCardName(sender As Object)
@@ -367,26 +314,6 @@ Partial Module Core
     ''' </summary>
     Friend Sub CheckSMSCard(Box As TextBox)
         Box.ForeColor = If(Box.Text.Trim.Length = 0, Bad_Data_Color, Good_Data_Color)
-    End Sub
-
-    ''' <summary>
-    ''' Colours a free-text field of the client card: bad when it holds a quote character, which the
-    ''' stored records and SQL texts cannot hold, or is shorter than MinLength; an empty field is good
-    ''' when AllowEmpty.
-    ''' </summary>
-    Friend Sub CheckEtalon(sender As Object, AllowEmpty As Boolean, MinLength As Integer)
-        Try
-            Dim T As String = CStr(sender.Text)
-            Dim Good As Boolean
-            If T.Trim.Length = 0 Then
-                Good = AllowEmpty
-            Else
-                Good = Not (T.Contains("'") Or T.Contains("""")) AndAlso T.Trim.Length >= MinLength
-            End If
-            sender.ForeColor = If(Good, Good_Data_Color, Bad_Data_Color)
-        Catch ex As Exception
-            ErrorToLog(ex, "", False, False)
-        End Try
     End Sub
 
     ''' <summary>

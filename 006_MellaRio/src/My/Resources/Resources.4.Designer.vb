@@ -765,6 +765,13 @@ Namespace My.Resources
             End Get
         End Property
 
+        Friend ReadOnly Property stock_save_4730() As System.Drawing.Bitmap
+            Get
+                Dim obj As Object = ResourceManager.GetObject("stock_save_4730", resourceCulture)
+                Return CType(obj, System.Drawing.Bitmap)
+            End Get
+        End Property
+
         Friend ReadOnly Property edit9() As System.Drawing.Bitmap
             Get
                 Dim obj As Object = ResourceManager.GetObject("edit9", resourceCulture)
