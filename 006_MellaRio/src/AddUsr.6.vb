@@ -349,18 +349,15 @@ Partial Friend Class AddUsr
     End Sub
 
     Friend Sub TariffLabel_LinkClicked(sender As Object, e As LinkLabelLinkClickedEventArgs) Handles TariffLabel.LinkClicked
-        TarifsBOX.Focus()
-        TarifsBOX.DroppedDown = True
+        OpenList(TarifsBOX)
     End Sub
 
     Friend Sub GroupLabel_LinkClicked(sender As Object, e As LinkLabelLinkClickedEventArgs) Handles GroupLabel.LinkClicked
-        GroupsBOX.Focus()
-        GroupsBOX.DroppedDown = True
+        OpenList(GroupsBOX)
     End Sub
 
     Friend Sub MoneyAccLabel_LinkClicked(sender As Object, e As LinkLabelLinkClickedEventArgs) Handles MoneyAccLabel.LinkClicked
-        MoneyAccountsBOX.Focus()
-        MoneyAccountsBOX.DroppedDown = True
+        OpenList(MoneyAccountsBOX)
     End Sub
 
     ''' <summary>

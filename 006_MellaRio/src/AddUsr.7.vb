@@ -105,16 +105,16 @@ Partial Friend Class AddUsr
             ADR_LBL_LinkClicked(sender, Nothing)
         ElseIf sender Is ClearPersSPD Then
             ClearPersSPD_LinkClicked(sender, Nothing)
-        ElseIf sender Is GroupLabel Then
-            GroupLabel_LinkClicked(sender, Nothing)
-        ElseIf sender Is InterfacesLabel Then
-            InterfacesLabel_LinkClicked(sender, Nothing)
-        ElseIf sender Is MoneyAccLabel Then
-            MoneyAccLabel_LinkClicked(sender, Nothing)
         ElseIf sender Is PersSPD Then
             PersSPD_LinkClicked(sender, Nothing)
         ElseIf sender Is TariffLabel Then
             TariffLabel_LinkClicked(sender, Nothing)
+        ElseIf sender Is GroupLabel Then
+            GroupLabel_LinkClicked(sender, Nothing)
+        ElseIf sender Is MoneyAccLabel Then
+            MoneyAccLabel_LinkClicked(sender, Nothing)
+        ElseIf sender Is InterfacesLabel Then
+            InterfacesLabel_LinkClicked(sender, Nothing)
         Else
             WAN_InterfacesLabel_LinkClicked(sender, Nothing)
         End If
@@ -128,14 +128,20 @@ Partial Friend Class AddUsr
         L.LinkArea = New LinkArea(0, L.Text.Length)
     End Sub
 
+    ''' <summary>
+    ''' A label's link opens the list under it.
+    ''' </summary>
+    Friend Sub OpenList(Box As ComboBox)
+        Box.Focus()
+        Box.DroppedDown = True
+    End Sub
+
     Private Sub InterfacesLabel_LinkClicked(sender As Object, e As LinkLabelLinkClickedEventArgs) Handles InterfacesLabel.LinkClicked
-        Interfaces.Focus()
-        Interfaces.DroppedDown = True
+        OpenList(Interfaces)
     End Sub
 
     Private Sub WAN_InterfacesLabel_LinkClicked(sender As Object, e As LinkLabelLinkClickedEventArgs) Handles WAN_InterfacesLabel.LinkClicked
-        WAN_Interfaces.Focus()
-        WAN_Interfaces.DroppedDown = True
+        OpenList(WAN_Interfaces)
     End Sub
 
     Private Sub WAN_Interfaces_SelectedIndexChanged(sender As Object, e As EventArgs) Handles WAN_Interfaces.SelectedIndexChanged
@@ -165,24 +171,12 @@ Partial Friend Class AddUsr
         ManipulateWithDate(DataText1, e, LastManipulate)
     End Sub
 
-    ''' <summary>
-    ''' Picks a date (not later than today) for the box from the calendar.
-    ''' </summary>
-    Private Sub PickDate(Box As TextBox)
-        Dim FRM As New CelendarFRM
-        FRM.ShowTime = False
-        FRM.MonthCalendar1.SetDate(If(IsDate(Box.Text), CDate(Box.Text), Today))
-        FRM.MonthCalendar1.MaxDate = Today
-        If FRM.ShowDialog() = DialogResult.OK Then Box.Text = FRM.MonthCalendar1.SelectionRange.Start
-        FRM.Dispose()
-    End Sub
-
     Private Sub Button19_Click(sender As Object, e As EventArgs) Handles Button19.Click
-        PickDate(BornDate)
+        PickPastDate(BornDate)
     End Sub
 
     Private Sub Button21_Click(sender As Object, e As EventArgs) Handles Button21.Click
-        PickDate(PassportDate)
+        PickPastDate(PassportDate)
     End Sub
 
     ''' <summary>
@@ -197,46 +191,14 @@ Partial Friend Class AddUsr
     End Sub
 
     ''' <summary>
-    ''' The scans of the passport (Button22) and of the address (Button23): the scan window keeps
-    ''' the picture in the database and gives back its object number, saved with the client.
+    ''' The scans of the passport (Button22) and of the address (Button23), saved with the client.
     ''' </summary>
     Private Sub Scans_Click(sender As Object, e As EventArgs) Handles Button22.Click, Button23.Click
-        Try
-            Dim FRM As New AddScan
-            FRM.ObjectID = sender.Tag
-            Dim sp() As String = Split(Me.Text, "-")
-            If sp.Length > 1 Then FRM.Text &= " -" & sp(1)
-            FRM.ShowDialog()
-            sender.Tag = FRM.ObjectID
-            FRM.Dispose()
-        Catch ex As Exception
-            ErrorToLog(ex, "", False, False)
-        End Try
+        EditScan(sender, Me.Text)
     End Sub
 
-    ''' <summary>
-    ''' An SMS to the mobile number, at the first hour SMS may be sent (a new client's five
-    ''' minutes later).
-    ''' </summary>
     Private Sub SMSto_Click(sender As Object, e As EventArgs) Handles SMSto.Click
-        Try
-            Dim FMSG As New AddSMS
-            FMSG.IWillSend = True
-            FMSG.Text = Strings(979)
-            Dim NewSMStime As Date = Now
-            For I As Integer = 0 To 23
-                If IsSMStime(NewSMStime) Then Exit For
-                NewSMStime = NewSMStime.AddHours(1)
-            Next
-            If Not IsSMStime(Now) Then NewSMStime = NewSMStime.AddMinutes(0 - NewSMStime.Minute)
-            If Tag = 0 Then NewSMStime = NewSMStime.AddMinutes(5)
-            FMSG.SetTime(NewSMStime)
-            FMSG.UserName = MobTel.Text
-            FMSG.Show()
-            FMSG.MessageTextBox.Focus()
-        Catch ex As Exception
-            ErrorToLog(ex, "", False, True)
-        End Try
+        ShowSMSWindow(MobTel.Text, Tag = 0)
     End Sub
 
     ''' <summary>

@@ -631,21 +631,7 @@ BreakPoint4:
     End Sub
 
     Private Sub Button3_Click_1(sender As Object, e As EventArgs) Handles Button19.Click
-        Dim dl As New CelendarFRM
-        dl.ShowTime = False
-        If IsDate(BornDate.Text) Then
-            dl.MonthCalendar1.SetDate(CDate(BornDate.Text))
-        Else
-            dl.MonthCalendar1.SetDate(Today)
-        End If
-        ' Birth dates after today cannot be picked.
-        dl.MonthCalendar1.MaxDate = Today
-
-        If dl.ShowDialog = Windows.Forms.DialogResult.OK Then
-            BornDate.Text = dl.MonthCalendar1.SelectionRange.Start
-        End If
-        dl.Dispose()
-        dl = Nothing
+        PickPastDate(BornDate)
     End Sub
 
     Private Sub MobTel_KeyPress(sender As Object, e As KeyPressEventArgs) Handles MobTel.KeyPress
@@ -666,34 +652,7 @@ BreakPoint4:
     End Sub
 
     Private Sub SMSto_Click(sender As Object, e As EventArgs) Handles SMSto.Click
-        Try
-            Dim FMSG As New AddSMS
-
-            FMSG.IWillSend = True
-            FMSG.Text = Strings(979)
-
-            Dim NewSMStime As Date
-            NewSMStime = Now
-            ' Steps forward an hour at a time to the first time IsSMStime accepts. If none
-            ' qualifies, the time ends 24 hours ahead.
-            For I As Integer = 0 To 23
-                If IsSMStime(NewSMStime) Then Exit For
-                NewSMStime = NewSMStime.AddHours(1)
-
-            Next
-            ' When sending is not allowed now, the chosen time is rounded down to the whole hour.
-            If Not IsSMStime(Now) Then
-                NewSMStime = NewSMStime.AddMinutes(0 - NewSMStime.Minute)
-            End If
-            If Me.Tag = 0 Then NewSMStime = NewSMStime.AddMinutes(5)
-            FMSG.SetTime(NewSMStime)
-            FMSG.UserName = MobTel.Text
-            FMSG.Show()
-            FMSG.MessageTextBox.Focus()
-
-        Catch ex As Exception
-            ErrorToLog(ex, "", False, True)
-        End Try
+        ShowSMSWindow(MobTel.Text, Me.Tag = 0)
     End Sub
 
     Private Sub PersonalCheck_Click(sender As Object, e As EventArgs) Handles PersonalCheck.Click

@@ -71,45 +71,11 @@ Partial Friend Class AddUsr
     End Sub
 
     Private Sub Button22_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button22.Click
-        Try
-            Dim FRM As AddScan = New AddScan
-            FRM.ObjectID = Button22.Tag
-            ' Only the text between the first and second "-" of this caption is appended. For
-            ' example, "Subscriber - Ivanov" gives the scan form the suffix " - Ivanov".
-            Dim sp() As String = Split(Me.Text, "-")
-            If sp.Length > 1 Then
-                FRM.Text &= " -" & sp(1)
-            End If
-
-
-            FRM.ShowDialog()
-            ' The scan dialog may change the object ID, so it is read back into Tag after the
-            ' dialog closes.
-            Button22.Tag = FRM.ObjectID
-            FRM.Dispose()
-            FRM = Nothing
-        Catch ex As Exception
-            ErrorToLog(ex, "", False, False)
-        End Try
+        EditScan(Button22, Me.Text)
     End Sub
 
     Private Sub Button23_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button23.Click
-        Try
-
-            Dim FRM As AddScan = New AddScan
-            FRM.ObjectID = Button23.Tag
-            Dim sp() As String = Split(Me.Text, "-")
-            If sp.Length > 1 Then
-                FRM.Text &= " -" & sp(1)
-            End If
-
-            FRM.ShowDialog()
-            Button23.Tag = FRM.ObjectID
-            FRM.Dispose()
-            FRM = Nothing
-        Catch ex As Exception
-            ErrorToLog(ex, "", False, False)
-        End Try
+        EditScan(Button23, Me.Text)
     End Sub
     Private Sub Button21_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles FilesAndObjects.Click
         Try
@@ -142,23 +108,7 @@ Partial Friend Class AddUsr
     End Sub
 
     Private Sub Button21_Click_1(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button21.Click
-        Dim FRM As New CelendarFRM
-        FRM.ShowTime = False
-        ' SetDate only receives text that IsDate accepts; otherwise the calendar opens on today.
-        If IsDate(PassportDate.Text) Then
-            FRM.MonthCalendar1.SetDate(PassportDate.Text)
-        Else
-            FRM.MonthCalendar1.SetDate(Today)
-        End If
-        ' A passport date cannot be later than today.
-        FRM.MonthCalendar1.MaxDate = Today
-        If FRM.ShowDialog() = DialogResult.OK Then
-            ' The selected date is written back as text, which IsDate above reads when the
-            ' calendar is opened again.
-            PassportDate.Text = FRM.MonthCalendar1.SelectionRange.Start
-        End If
-        FRM.Dispose()
-        FRM = Nothing
+        PickPastDate(PassportDate)
     End Sub
 
 End Class

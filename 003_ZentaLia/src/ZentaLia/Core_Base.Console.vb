@@ -94,6 +94,63 @@ Partial Module Core
     End Sub
 
     ''' <summary>
+    ''' The client card's calendar buttons: a date not later than today for the box, from the
+    ''' calendar (it opens on the box's date, or today).
+    ''' </summary>
+    Friend Sub PickPastDate(Box As TextBox)
+        Dim FRM As New CelendarFRM
+        FRM.ShowTime = False
+        FRM.MonthCalendar1.SetDate(If(IsDate(Box.Text), CDate(Box.Text), Today))
+        FRM.MonthCalendar1.MaxDate = Today
+        If FRM.ShowDialog() = DialogResult.OK Then Box.Text = FRM.MonthCalendar1.SelectionRange.Start
+        FRM.Dispose()
+    End Sub
+
+    ''' <summary>
+    ''' The client card's SMS button: an SMS to the number Tel at the first hour SMS may be sent
+    ''' (rounded down to the hour when none may be sent now; a new client's five minutes later).
+    ''' </summary>
+    Friend Sub ShowSMSWindow(Tel As String, NewClient As Boolean)
+        Try
+            Dim FMSG As New AddSMS
+            FMSG.IWillSend = True
+            FMSG.Text = Strings(979)
+            Dim NewSMStime As Date = Now
+            For I As Integer = 0 To 23
+                If IsSMStime(NewSMStime) Then Exit For
+                NewSMStime = NewSMStime.AddHours(1)
+            Next
+            If Not IsSMStime(Now) Then NewSMStime = NewSMStime.AddMinutes(0 - NewSMStime.Minute)
+            If NewClient Then NewSMStime = NewSMStime.AddMinutes(5)
+            FMSG.SetTime(NewSMStime)
+            FMSG.UserName = Tel
+            FMSG.Show()
+            FMSG.MessageTextBox.Focus()
+        Catch ex As Exception
+            ErrorToLog(ex, "", False, True)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' The client card's scan buttons: the scan window keeps the picture in the database under the
+    ''' object number in the button's Tag and gives back the number it has then. The window's title
+    ''' takes the client's part of the card's title (CardText, after its first "-").
+    ''' </summary>
+    Friend Sub EditScan(Button As Control, CardText As String)
+        Try
+            Dim FRM As New AddScan
+            FRM.ObjectID = Button.Tag
+            Dim sp() As String = Split(CardText, "-")
+            If sp.Length > 1 Then FRM.Text &= " -" & sp(1)
+            FRM.ShowDialog()
+            Button.Tag = FRM.ObjectID
+            FRM.Dispose()
+        Catch ex As Exception
+            ErrorToLog(ex, "", False, False)
+        End Try
+    End Sub
+
+    ''' <summary>
     ''' The date buttons of the client card: a click moves the date in the box (sender) on by a
     ''' month (left button), an hour (right) or a day (middle). LastManipulate is the card's time of
     ''' the last accepted click.
