@@ -64,7 +64,7 @@ Partial Friend Class MainLogin
                 Threading.Thread.Sleep(10)
             Loop
             If Not SVC_Connector.GoodLogin Then
-                StateLabel.Text = If(IsNothing(SVC_Connector.LoginResult), "TIMEOUT", Join(SVC_Connector.LoginResult, " "))
+                ShowRefusal(SVC_Connector.LoginResult)
                 SVC_Connector.Disposed = True
                 SVC_Connector.Close()
             End If
@@ -73,6 +73,33 @@ Partial Friend Class MainLogin
             ErrorToLog(ex, "", False, False)
         End Try
         ConnectButton.Enabled = True
+    End Sub
+
+    ''' <summary>
+    ''' A logon that did not go through names the box at fault and selects it, as a server text
+    ''' that cannot be read does: the password for an unknown login and password (BAD_LOGIN -1),
+    ''' the login for a cashier who is switched off or may not use this console (BAD_LOGIN 1, 2)
+    ''' or may not connect now or from here (BAD_TIME_TO_CONNECT, BAD_LOGON_IP), the server when
+    ''' it dropped the connection or did not answer.
+    ''' </summary>
+    Private Sub ShowRefusal(Result As String())
+        Dim Box As TextBox = ServerText
+        Dim Lbl As Label = ServerLabel
+        If Not IsNothing(Result) Then
+            Select Case Result(0)
+                Case "BAD_LOGIN"
+                    If Result.Length > 1 AndAlso Result(1) = "-1" Then
+                        Box = PassText : Lbl = PassLabel
+                    Else
+                        Box = LoginText : Lbl = LoginLabel
+                    End If
+                Case "BAD_LOGON_IP", "BAD_TIME_TO_CONNECT"
+                    Box = LoginText : Lbl = LoginLabel
+            End Select
+        End If
+        StateLabel.Text = Lbl.Text
+        Box.Focus()
+        Box.SelectAll()
     End Sub
 
     Private Sub CButton_Click(sender As Object, e As EventArgs) Handles CButton.Click

@@ -109,59 +109,6 @@ Partial Class MainForm
     End Sub
 
     ''' <summary>
-    ''' Adds a header to the client list for each shown column of MyParams.Columns that has none,
-    ''' and removes the headers of hidden ones. Does nothing until ProcessColumns has run once.
-    ''' </summary>
-    Friend Sub InitializeColumns()
-        On Error Resume Next
-        If Not InitializedColumns Then Exit Sub
-        UsersList.BeginUpdate()
-        For i As Integer = 0 To MyParams.Columns.Count - 1
-            If MyParams.Columns.Item(i).ShowColumn Then
-                If FindColIndex2(UsersList, MyParams.Columns.Item(i).ColumnID) < 0 Then
-                    Dim ch As ColumnHeader = UsersList.Columns.Add(MyParams.Columns.Item(i).ColumnName, MyParams.Columns.Item(i).Text, MyParams.Columns.Item(i).Width)
-                    ch.Tag = CObj(MyParams.Columns.Item(i).ColumnID)
-                End If
-            End If
-        Next
-        For i As Integer = UsersList.Columns.Count - 1 To 0 Step -1
-            If Not IsNothing(UsersList.Columns(i).Tag) Then
-                Dim di As Integer = FindColIndex(MyParams.Columns, CByte(UsersList.Columns(i).Tag))
-                If di > -1 AndAlso MyParams.Columns.Item(di).ShowColumn = False Then UsersList.Columns.RemoveAt(i)
-            End If
-        Next
-        UsersList.EndUpdate()
-    End Sub
-
-    ''' <summary>
-    ''' Builds the client list's headers from MyParams.Columns and gives each its stored width and
-    ''' position.
-    ''' </summary>
-    Friend Sub ProcessColumns()
-        On Error Resume Next
-        InitializedColumns = True
-        InitializeColumns()
-        UsersList.BeginUpdate()
-        For i As Integer = 0 To MyParams.Columns.Count - 1
-            Dim c As Integer = FindColIndex2(UsersList, MyParams.Columns.Item(i).ColumnID)
-            If c > -1 Then
-                UsersList.Columns(c).Width = MyParams.Columns.Item(i).Width
-                If MyParams.Columns.Item(i).DisplayIndex < UsersList.Columns.Count Then UsersList.Columns(c).DisplayIndex = MyParams.Columns.Item(i).DisplayIndex
-            End If
-        Next
-        UsersList.EndUpdate()
-    End Sub
-
-    ''' <summary>
-    ''' Puts this text into the client list's filter box.
-    ''' </summary>
-    Friend WriteOnly Property SetFilter As String
-        Set(value As String)
-            Filter_777.Text = value
-        End Set
-    End Property
-
-    ''' <summary>
     ''' The toolbar's synchronisation button: every router connection is marked to be synced.
     ''' </summary>
     Friend Sub ToolStripButton1_Click(sender As Object, e As EventArgs) Handles ToolStripButton1_777.Click
