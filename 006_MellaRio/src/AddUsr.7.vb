@@ -55,16 +55,19 @@ Partial Friend Class AddUsr
     ''' Free-text personal details: a quote character, which the stored records cannot hold, marks
     ''' the box bad.
     ''' </summary>
-    Private Sub PersonalText_TextChanged(sender As Object, e As EventArgs) Handles ADR2.TextChanged, BIK.TextChanged, Bank.TextChanged, BillingAddress.TextChanged,
-            BornIn.TextChanged, Company.TextChanged, INN.TextChanged, InformText.TextChanged, InformText2.TextChanged, KPP.TextChanged, KS.TextChanged,
-            LS.TextChanged, LegalAddress.TextChanged, MailingAddress.TextChanged, OGRN.TextChanged, PassportCode.TextChanged, PassportVidan.TextChanged,
-            Prim2Text.TextChanged, Prim3Text.TextChanged, Prim4Text.TextChanged, PrimText.TextChanged, Principal.TextChanged, RS.TextChanged,
-            Telegram.TextChanged, WhatsApp.TextChanged
+    Private Sub PersonalText_TextChanged(sender As Object, e As EventArgs) Handles ADR2.TextChanged, BIK.TextChanged, Bank.TextChanged, BillingAddress.TextChanged, BornIn.TextChanged, Company.TextChanged, INN.TextChanged, InformText.TextChanged, InformText2.TextChanged, KPP.TextChanged, KS.TextChanged, LS.TextChanged, LegalAddress.TextChanged, MailingAddress.TextChanged, OGRN.TextChanged, PassportCode.TextChanged, PassportVidan.TextChanged, Prim2Text.TextChanged, Prim3Text.TextChanged, Prim4Text.TextChanged, PrimText.TextChanged, Principal.TextChanged, RS.TextChanged, Telegram.TextChanged, WhatsApp.TextChanged
         CheckEtalon(sender, True, 0)
     End Sub
 
     Private Sub REK_TextChanged(sender As Object, e As EventArgs) Handles REK.TextChanged
         CheckEtalon(sender, True, 2)
+    End Sub
+
+    ''' <summary>
+    ''' Up and Down move to the box before or after the second address.
+    ''' </summary>
+    Private Sub ADR2_KeyDown(sender As Object, e As KeyEventArgs) Handles ADR2.KeyDown
+        If e.KeyCode = Keys.Up Or e.KeyCode = Keys.Down Then SelectNextControl(ADR2, e.KeyCode = Keys.Down, True, True, True)
     End Sub
 
     Private Sub Dates_KeyPress(sender As Object, e As KeyPressEventArgs) Handles BornDate.KeyPress, PassportDate.KeyPress
@@ -98,8 +101,7 @@ Partial Friend Class AddUsr
     ''' <summary>
     ''' A label over a list or a box: the Down key opens what its link opens.
     ''' </summary>
-    Private Sub LinkLabels_KeyDown(sender As Object, e As KeyEventArgs) Handles ADR_LBL.KeyDown, ClearPersSPD.KeyDown, GroupLabel.KeyDown, InterfacesLabel.KeyDown,
-            MoneyAccLabel.KeyDown, PersSPD.KeyDown, TariffLabel.KeyDown, WAN_InterfacesLabel.KeyDown
+    Private Sub LinkLabels_KeyDown(sender As Object, e As KeyEventArgs) Handles ADR_LBL.KeyDown, ClearPersSPD.KeyDown, GroupLabel.KeyDown, InterfacesLabel.KeyDown, MoneyAccLabel.KeyDown, PersSPD.KeyDown, TariffLabel.KeyDown, WAN_InterfacesLabel.KeyDown
         If e.KeyCode <> Keys.Down Then Exit Sub
         If sender Is ADR_LBL Then
             ADR_LBL_LinkClicked(sender, Nothing)
@@ -195,6 +197,22 @@ Partial Friend Class AddUsr
     ''' </summary>
     Private Sub Scans_Click(sender As Object, e As EventArgs) Handles Button22.Click, Button23.Click
         EditScan(sender, Me.Text)
+    End Sub
+
+    ''' <summary>
+    ''' The client's files (a new client's go with it when it is saved).
+    ''' </summary>
+    Private Sub FilesAndObjects_Click(sender As Object, e As EventArgs) Handles FilesAndObjects.Click
+        Try
+            Dim FRM As New UserFilesForm
+            If SelectedUsers.Count = 0 Then SelectedUsers.Add(New User)
+            FRM.Usr = SelectedUsers(0)
+            FRM.ShowDialog()
+            FRM.Dispose()
+            AddUsr_Activated(Me, Nothing)
+        Catch ex As Exception
+            ErrorToLog(ex, "", False, False)
+        End Try
     End Sub
 
     Private Sub SMSto_Click(sender As Object, e As EventArgs) Handles SMSto.Click

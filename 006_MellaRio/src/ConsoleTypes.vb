@@ -47,9 +47,6 @@ End Class
 Friend Class DNS_Cache_Info
 End Class
 
-Friend Class FilesToUploadInfo
-End Class
-
 Friend Class ChangedFieldInfo
 End Class
 

@@ -653,9 +653,9 @@ L1:
                                                     pay_f.GUID & ChrW(1) & DateToUNIXtime(pay_f.PayDate) & ChrW(1) & pay_f.PaySize & ChrW(1) & pay_f.Comment & ChrW(1) & pay_f.PeriodType & ChrW(1) &
                                                    0)
                     Next
+                    ' Once queued, the list is emptied so the same payments are not sent twice.
+                    sender.NewUserObj.Billing.ScheduledPaying.Clear()
                 End If
-                ' Once queued, the list is emptied so the same payments are not sent twice.
-                sender.NewUserObj.Billing.ScheduledPaying.Clear()
                 sender.ChangePool()
                 If Not OptionalNoClearAddUserForm Then AddUsr_ClearForm(sender, U)
             Else

@@ -276,6 +276,7 @@ Partial Module Core
 
     Friend MustInherit Class ServiceBG
         Friend MustOverride Sub Send(ConnectedAgent As Settings.ConnectedTerminalInfo, Cmd As String, ParamArray Params() As String)
+        Friend Property NeeedToResend_Templates As Boolean
     End Class
 
     Friend MustInherit Class DevInfo_New

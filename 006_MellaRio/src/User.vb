@@ -841,7 +841,7 @@ Friend Class User
             ''' A blank 16x16 bitmap is kept when no icon is requested or the shell returns none.
             ''' </summary>
             Friend Ico As New Bitmap(16, 16)
-            Public Sub New(_ID As Long, _Comment As String, _FileName As String, _LoadDate As Date, _Parent As Long, LoadICO As Boolean)
+            Public Sub New(_ID As Long, _Comment As String, _FileName As String, _LoadDate As Date, _Parent As Long, Optional LoadICO As Boolean = False)
                 ID = _ID
                 Comment = _Comment
                 FileName = _FileName

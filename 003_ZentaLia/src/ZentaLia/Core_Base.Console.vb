@@ -210,6 +210,20 @@ Partial Module Core
     End Sub
 
     ''' <summary>
+    ''' KeyPress check of an address field: digits, dots and the "/" of a prefix length.
+    ''' </summary>
+    Friend Sub CheckMyIP(sender As Object, e As KeyPressEventArgs)
+        If Not Char.IsDigit(e.KeyChar) And Not Char.IsControl(e.KeyChar) And e.KeyChar <> "." And e.KeyChar <> "/" Then e.Handled = True
+    End Sub
+
+    ''' <summary>
+    ''' KeyPress check of a MAC address field: hex digits and the separators ":" and "-".
+    ''' </summary>
+    Friend Sub CheckMyMAC(sender As Object, e As KeyPressEventArgs)
+        If Not Uri.IsHexDigit(e.KeyChar) And Not Char.IsControl(e.KeyChar) And e.KeyChar <> ":" And e.KeyChar <> "-" Then e.Handled = True
+    End Sub
+
+    ''' <summary>
     ''' Colours a telephone field: good for an optional "+" followed by 5 to 15 digits.
     ''' </summary>
     Friend Sub CheckTel(Box As TextBox, Optional Colorize As Boolean = True)

@@ -152,12 +152,20 @@ Partial Class SQL
     ''' a value is NULL). A statement without rows gives an empty list; a failure gives Nothing.
     ''' </summary>
     Friend Function ReadSQLQuery(SQLtext As String, Optional NoWriteErrors As Boolean = False) As List(Of Object())
+        Return ReadSQLQueryParams(SQLtext, NoWriteErrors)
+    End Function
+
+    ''' <summary>
+    ''' ReadSQLQuery for a statement whose values are given apart: @p0, @p1, … in the text stand for
+    ''' Values(0), Values(1), ….
+    ''' </summary>
+    Friend Function ReadSQLQueryParams(SQLtext As String, NoWriteErrors As Boolean, ParamArray Values() As Object) As List(Of Object())
         Dim Rows As New List(Of Object())
         Dim Ok As Boolean = ReadRows(SQLtext, NoWriteErrors, Sub(Rd As MySqlDataReader)
                                                                  Dim Vals(Rd.FieldCount - 1) As Object
                                                                  Rd.GetValues(Vals)
                                                                  Rows.Add(Vals)
-                                                             End Sub)
+                                                             End Sub, Values)
         Return If(Ok, Rows, Nothing)
     End Function
 
@@ -207,14 +215,20 @@ Partial Class SQL
     End Function
 
     ''' <summary>
-    ''' Runs a query and hands each row to AddRow. With _CheckMemUsage the free physical memory is
-    ''' checked every 10000 rows (MemoryWarning). Returns False when the query failed.
+    ''' Runs a query (with the values of its @p0, @p1, … when given) and hands each row to
+    ''' AddRow. With _CheckMemUsage the free physical memory is checked every 10000 rows
+    ''' (MemoryWarning). Returns False when the query failed.
     ''' </summary>
-    Private Function ReadRows(SQLtext As String, NoWriteErrors As Boolean, AddRow As Action(Of MySqlDataReader)) As Boolean
+    Private Function ReadRows(SQLtext As String, NoWriteErrors As Boolean, AddRow As Action(Of MySqlDataReader), Optional Values() As Object = Nothing) As Boolean
         If Not CheckConnection() Then Return False
         Try
             Using command As New MySqlCommand(SQLtext, con)
                 If Timeout > 0 Then command.CommandTimeout = Timeout
+                If Not IsNothing(Values) Then
+                    For i As Integer = 0 To Values.Length - 1
+                        command.Parameters.AddWithValue("@p" & i, Values(i))
+                    Next
+                End If
                 Using Rd As MySqlDataReader = command.ExecuteReader()
                     Dim n As Integer = 0
                     While Rd.Read()
