@@ -106,12 +106,6 @@ Friend Class GRP_BG_info
 End Class
 
 ''' <summary>
-''' The client-list filter of the settings (Settings.FilterData).
-''' </summary>
-Friend Class FilterInfo
-End Class
-
-''' <summary>
 ''' Fills the UsersList column of the given index on the main window's thread.
 ''' </summary>
 Friend Delegate Sub FillTicketColumn_delg(ColumnIndex As Integer)
