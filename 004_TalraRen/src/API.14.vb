@@ -87,30 +87,30 @@ Partial Public Class API
             If Not IsNothing(Service_Node.Attributes.GetNamedItem("ServiceType")) Then _SType = Service_Node.Attributes.GetNamedItem("ServiceType").Value
             If Not IsNothing(Service_Node.Attributes.GetNamedItem("PayAfterDay2")) Then ShutdownType = Service_Node.Attributes.GetNamedItem("PayAfterDay2").Value
             If Not IsNothing(Service_Node.Attributes.GetNamedItem("ShutdownTime")) Then ShutdownTime = Core.DateFromBinary(Service_Node.Attributes.GetNamedItem("ShutdownTime").Value)
-            If Not IsNothing(Service_Node.Attributes.Item("GetoutAfterPeriod")) Then GetoutAfterPeriod = Service_Node.Attributes.Item("GetoutAfterPeriod").Value
-            If Not IsNothing(Service_Node.Attributes.Item("PaysLimit")) Then PaysLimit = Service_Node.Attributes.Item("PaysLimit").Value
-            If Not IsNothing(Service_Node.Attributes.Item("DisableOnStopClient")) Then DisableOnStopClient = Service_Node.Attributes.Item("DisableOnStopClient").Value
-            If Not IsNothing(Service_Node.Attributes.Item("IsVisible")) Then IsVisible = Service_Node.Attributes.Item("IsVisible").Value
-            If Not IsNothing(Service_Node.Attributes.Item("DayOrMonth2")) Then lDayOrMonth = Service_Node.Attributes.Item("DayOrMonth2").Value
-            If Not IsNothing(Service_Node.Attributes.Item("ServiceFeeDate")) Then _ServiceFeeDay = Service_Node.Attributes.Item("ServiceFeeDate").Value
-            If Not IsNothing(Service_Node.Attributes.Item("PartFee")) Then _PartFee = Service_Node.Attributes.Item("PartFee").Value
-            If Not IsNothing(Service_Node.Attributes.Item("PayTime")) Then _PayTime = Service_Node.Attributes.Item("PayTime").Value
-            If Not IsNothing(Service_Node.Attributes.Item("PayIfClientStoped")) Then _PayIfStopped = Service_Node.Attributes.Item("PayIfClientStoped").Value
-            If Not IsNothing(Service_Node.Attributes.Item("IsTVService")) Then _IsTVService = Service_Node.Attributes.Item("IsTVService").Value
+            If Not IsNothing(Service_Node.Attributes("GetoutAfterPeriod")) Then GetoutAfterPeriod = Service_Node.Attributes("GetoutAfterPeriod").Value
+            If Not IsNothing(Service_Node.Attributes("PaysLimit")) Then PaysLimit = Service_Node.Attributes("PaysLimit").Value
+            If Not IsNothing(Service_Node.Attributes("DisableOnStopClient")) Then DisableOnStopClient = Service_Node.Attributes("DisableOnStopClient").Value
+            If Not IsNothing(Service_Node.Attributes("IsVisible")) Then IsVisible = Service_Node.Attributes("IsVisible").Value
+            If Not IsNothing(Service_Node.Attributes("DayOrMonth2")) Then lDayOrMonth = Service_Node.Attributes("DayOrMonth2").Value
+            If Not IsNothing(Service_Node.Attributes("ServiceFeeDate")) Then _ServiceFeeDay = Service_Node.Attributes("ServiceFeeDate").Value
+            If Not IsNothing(Service_Node.Attributes("PartFee")) Then _PartFee = Service_Node.Attributes("PartFee").Value
+            If Not IsNothing(Service_Node.Attributes("PayTime")) Then _PayTime = Service_Node.Attributes("PayTime").Value
+            If Not IsNothing(Service_Node.Attributes("PayIfClientStoped")) Then _PayIfStopped = Service_Node.Attributes("PayIfClientStoped").Value
+            If Not IsNothing(Service_Node.Attributes("IsTVService")) Then _IsTVService = Service_Node.Attributes("IsTVService").Value
 
-            If Not IsNothing(Service_Node.Attributes.Item("UseTelnet")) Then UseTelnet = Service_Node.Attributes.Item("UseTelnet").Value
-            If Not IsNothing(Service_Node.Attributes.Item("TelnetConnection")) Then TelnetConnection = Service_Node.Attributes.Item("TelnetConnection").Value
-            If Not IsNothing(Service_Node.Attributes.Item("OnCommands")) Then OnCommands = Service_Node.Attributes.Item("OnCommands").Value
-            If Not IsNothing(Service_Node.Attributes.Item("OffCommands")) Then OffCommands = Service_Node.Attributes.Item("OffCommands").Value
-            If Not IsNothing(Service_Node.Attributes.Item("UseScript")) Then UseScript = Service_Node.Attributes.Item("UseScript").Value
-            If Not IsNothing(Service_Node.Attributes.Item("LinkedOnScriptGUID")) Then LinkedOnScriptGUID = Service_Node.Attributes.Item("LinkedOnScriptGUID").Value
-            If Not IsNothing(Service_Node.Attributes.Item("LinkedOffScriptGUID")) Then LinkedOffScriptGUID = Service_Node.Attributes.Item("LinkedOffScriptGUID").Value
+            If Not IsNothing(Service_Node.Attributes("UseTelnet")) Then UseTelnet = Service_Node.Attributes("UseTelnet").Value
+            If Not IsNothing(Service_Node.Attributes("TelnetConnection")) Then TelnetConnection = Service_Node.Attributes("TelnetConnection").Value
+            If Not IsNothing(Service_Node.Attributes("OnCommands")) Then OnCommands = Service_Node.Attributes("OnCommands").Value
+            If Not IsNothing(Service_Node.Attributes("OffCommands")) Then OffCommands = Service_Node.Attributes("OffCommands").Value
+            If Not IsNothing(Service_Node.Attributes("UseScript")) Then UseScript = Service_Node.Attributes("UseScript").Value
+            If Not IsNothing(Service_Node.Attributes("LinkedOnScriptGUID")) Then LinkedOnScriptGUID = Service_Node.Attributes("LinkedOnScriptGUID").Value
+            If Not IsNothing(Service_Node.Attributes("LinkedOffScriptGUID")) Then LinkedOffScriptGUID = Service_Node.Attributes("LinkedOffScriptGUID").Value
 
-            If Not IsNothing(Service_Node.Attributes.Item("UsePools")) Then _UsePools = Service_Node.Attributes.Item("UsePools").Value
-            If Not IsNothing(Service_Node.Attributes.Item("LinkedPoolGUID")) Then _LinkedPoolGUID = Service_Node.Attributes.Item("LinkedPoolGUID").Value
-            If Not IsNothing(Service_Node.Attributes.Item("LinkedPoolGUID2")) Then _LinkedPoolGUID2 = Service_Node.Attributes.Item("LinkedPoolGUID2").Value
+            If Not IsNothing(Service_Node.Attributes("UsePools")) Then _UsePools = Service_Node.Attributes("UsePools").Value
+            If Not IsNothing(Service_Node.Attributes("LinkedPoolGUID")) Then _LinkedPoolGUID = Service_Node.Attributes("LinkedPoolGUID").Value
+            If Not IsNothing(Service_Node.Attributes("LinkedPoolGUID2")) Then _LinkedPoolGUID2 = Service_Node.Attributes("LinkedPoolGUID2").Value
 
-            If Not IsNothing(Service_Node.Attributes.Item("LinkedGUIDs")) Then LinkedGUIDs = Service_Node.Attributes.Item("LinkedGUIDs").Value
+            If Not IsNothing(Service_Node.Attributes("LinkedGUIDs")) Then LinkedGUIDs = Service_Node.Attributes("LinkedGUIDs").Value
             ' Entries are separated by "||" and non-numeric entries are dropped without logging.
             ' For example, "5||x||7" gives 5 and 7, and an empty string gives an empty list.
             For Each lLinkedGUID As String In Split(LinkedGUIDs, "||")
@@ -120,7 +120,7 @@ Partial Public Class API
             Next
             ' LinkedGUIDs is reused here, so the loop below splits whatever it holds after this
             ' line.
-            If Not IsNothing(Service_Node.Attributes.Item("LinkedToTiks")) Then LinkedGUIDs = Service_Node.Attributes.Item("LinkedToTiks").Value
+            If Not IsNothing(Service_Node.Attributes("LinkedToTiks")) Then LinkedGUIDs = Service_Node.Attributes("LinkedToTiks").Value
             For Each lLinkedGUID As String In Split(LinkedGUIDs, "||")
                 If IsNumeric(lLinkedGUID) Then
                     _LinkedToTiksGUIDs.Add(lLinkedGUID)
@@ -185,38 +185,38 @@ Partial Public Class API
             Dim _GatewayIP As String = ""
 
 
-            If Not IsNothing(Interface_Node.Attributes.Item("InterfaceName")) Then
-                Interface_Name = Interface_Node.Attributes.Item("InterfaceName").Value
+            If Not IsNothing(Interface_Node.Attributes("InterfaceName")) Then
+                Interface_Name = Interface_Node.Attributes("InterfaceName").Value
             End If
-            If Not IsNothing(Interface_Node.Attributes.Item("TopRx")) Then
-                TopRx = Interface_Node.Attributes.Item("TopRx").Value
+            If Not IsNothing(Interface_Node.Attributes("TopRx")) Then
+                TopRx = Interface_Node.Attributes("TopRx").Value
             End If
-            If Not IsNothing(Interface_Node.Attributes.Item("TopTx")) Then
-                TopTx = Interface_Node.Attributes.Item("TopTx").Value
+            If Not IsNothing(Interface_Node.Attributes("TopTx")) Then
+                TopTx = Interface_Node.Attributes("TopTx").Value
             End If
-            If Not IsNothing(Interface_Node.Attributes.Item("IsWAN")) Then
-                IsWAN = Interface_Node.Attributes.Item("IsWAN").Value
+            If Not IsNothing(Interface_Node.Attributes("IsWAN")) Then
+                IsWAN = Interface_Node.Attributes("IsWAN").Value
             End If
-            If Not IsNothing(Interface_Node.Attributes.Item("IsVisible")) Then
-                IsVisible = Interface_Node.Attributes.Item("IsVisible").Value
+            If Not IsNothing(Interface_Node.Attributes("IsVisible")) Then
+                IsVisible = Interface_Node.Attributes("IsVisible").Value
             End If
-            If Not IsNothing(Interface_Node.Attributes.Item("TimeBillingData")) Then
-                TmBillData = Interface_Node.Attributes.Item("TimeBillingData").Value
+            If Not IsNothing(Interface_Node.Attributes("TimeBillingData")) Then
+                TmBillData = Interface_Node.Attributes("TimeBillingData").Value
             End If
-            If Not IsNothing(Interface_Node.Attributes.Item("UseTimeBilling")) Then
-                UseTimeBilling = Interface_Node.Attributes.Item("UseTimeBilling").Value
+            If Not IsNothing(Interface_Node.Attributes("UseTimeBilling")) Then
+                UseTimeBilling = Interface_Node.Attributes("UseTimeBilling").Value
             End If
-            If Not IsNothing(Interface_Node.Attributes.Item("GUID")) Then
-                Interface_GUID = Interface_Node.Attributes.Item("GUID").Value
+            If Not IsNothing(Interface_Node.Attributes("GUID")) Then
+                Interface_GUID = Interface_Node.Attributes("GUID").Value
             End If
-            If Not IsNothing(Interface_Node.Attributes.Item("ParentMikroTikGUID")) Then
-                Interface_ParentMikroTikGUID = Interface_Node.Attributes.Item("ParentMikroTikGUID").Value
+            If Not IsNothing(Interface_Node.Attributes("ParentMikroTikGUID")) Then
+                Interface_ParentMikroTikGUID = Interface_Node.Attributes("ParentMikroTikGUID").Value
             End If
-            If Not IsNothing(Interface_Node.Attributes.Item("GatewayIP")) Then
-                _GatewayIP = Interface_Node.Attributes.Item("GatewayIP").Value
+            If Not IsNothing(Interface_Node.Attributes("GatewayIP")) Then
+                _GatewayIP = Interface_Node.Attributes("GatewayIP").Value
             End If
-            If Not IsNothing(Interface_Node.Attributes.Item("GatewayOption")) Then
-                iGatewayOption = Interface_Node.Attributes.Item("GatewayOption").Value
+            If Not IsNothing(Interface_Node.Attributes("GatewayOption")) Then
+                iGatewayOption = Interface_Node.Attributes("GatewayOption").Value
             End If
 
 #Region "TimeBill"
@@ -244,10 +244,10 @@ Partial Public Class API
             Dim _FieldName As String = ""
             Dim _FieldAction As String = ""
             Dim _FieldType As Integer = 0
-            If Not IsNothing(Fields_Node.Attributes.Item("GUID")) Then _FieldTypeGUID = Fields_Node.Attributes.Item("GUID").Value
-            If Not IsNothing(Fields_Node.Attributes.Item("FieldName")) Then _FieldName = Fields_Node.Attributes.Item("FieldName").Value
-            If Not IsNothing(Fields_Node.Attributes.Item("FieldType")) Then _FieldType = Fields_Node.Attributes.Item("FieldType").Value
-            If Not IsNothing(Fields_Node.Attributes.Item("FieldAction")) Then _FieldAction = Fields_Node.Attributes.Item("FieldAction").Value
+            If Not IsNothing(Fields_Node.Attributes("GUID")) Then _FieldTypeGUID = Fields_Node.Attributes("GUID").Value
+            If Not IsNothing(Fields_Node.Attributes("FieldName")) Then _FieldName = Fields_Node.Attributes("FieldName").Value
+            If Not IsNothing(Fields_Node.Attributes("FieldType")) Then _FieldType = Fields_Node.Attributes("FieldType").Value
+            If Not IsNothing(Fields_Node.Attributes("FieldAction")) Then _FieldAction = Fields_Node.Attributes("FieldAction").Value
 
             ' The name, type and action go to the constructor and are then set again through the
             ' properties, so both paths end holding the values read from XML.
@@ -279,19 +279,19 @@ Partial Public Class API
             Dim Days(30) As Boolean
             Dim Hours(23) As Boolean
 
-            If Not IsNothing(ScriptObj.Attributes.Item("GUID")) Then GUID = ScriptObj.Attributes.Item("GUID").Value
-            If Not IsNothing(ScriptObj.Attributes.Item("Name")) Then Name = ScriptObj.Attributes.Item("Name").Value
-            If Not IsNothing(ScriptObj.Attributes.Item("Enabled")) Then Enabled = ScriptObj.Attributes.Item("Enabled").Value
-            If Not IsNothing(ScriptObj.Attributes.Item("Text")) Then ScriptText = ScriptObj.Attributes.Item("Text").Value
+            If Not IsNothing(ScriptObj.Attributes("GUID")) Then GUID = ScriptObj.Attributes("GUID").Value
+            If Not IsNothing(ScriptObj.Attributes("Name")) Then Name = ScriptObj.Attributes("Name").Value
+            If Not IsNothing(ScriptObj.Attributes("Enabled")) Then Enabled = ScriptObj.Attributes("Enabled").Value
+            If Not IsNothing(ScriptObj.Attributes("Text")) Then ScriptText = ScriptObj.Attributes("Text").Value
             ' Without LastRun the date stays at DateTime.MinValue.
-            If Not IsNothing(ScriptObj.Attributes.Item("LastRun")) Then LastRun = Core.DateFromBinary(ScriptObj.Attributes.Item("LastRun").Value)
-            If Not IsNothing(ScriptObj.Attributes.Item("Period")) Then Period = ScriptObj.Attributes.Item("Period").Value
-            If Not IsNothing(ScriptObj.Attributes.Item("RunsCount")) Then RunsCount = ScriptObj.Attributes.Item("RunsCount").Value
-            If Not IsNothing(ScriptObj.Attributes.Item("IgnoreErrors")) Then IgnoreErr = ScriptObj.Attributes.Item("IgnoreErrors").Value
-            If Not IsNothing(ScriptObj.Attributes.Item("Days")) Then
+            If Not IsNothing(ScriptObj.Attributes("LastRun")) Then LastRun = Core.DateFromBinary(ScriptObj.Attributes("LastRun").Value)
+            If Not IsNothing(ScriptObj.Attributes("Period")) Then Period = ScriptObj.Attributes("Period").Value
+            If Not IsNothing(ScriptObj.Attributes("RunsCount")) Then RunsCount = ScriptObj.Attributes("RunsCount").Value
+            If Not IsNothing(ScriptObj.Attributes("IgnoreErrors")) Then IgnoreErr = ScriptObj.Attributes("IgnoreErrors").Value
+            If Not IsNothing(ScriptObj.Attributes("Days")) Then
                 ' An empty attribute still splits into one empty item. That item fails the Boolean
                 ' conversion, so the script is logged and skipped rather than left unscheduled.
-                Dim s() As String = Split(ScriptObj.Attributes.Item("Days").Value, "||")
+                Dim s() As String = Split(ScriptObj.Attributes("Days").Value, "||")
                 If Not IsNothing(s) Then
                     For i As Integer = 0 To s.Length - 1
                         ' Days holds 31 slots (0 to 30) and Hours holds 24. More items than that
@@ -301,8 +301,8 @@ Partial Public Class API
                     Next
                 End If
             End If
-            If Not IsNothing(ScriptObj.Attributes.Item("Hours")) Then
-                Dim s() As String = Split(ScriptObj.Attributes.Item("Hours").Value, "||")
+            If Not IsNothing(ScriptObj.Attributes("Hours")) Then
+                Dim s() As String = Split(ScriptObj.Attributes("Hours").Value, "||")
                 If Not IsNothing(s) Then
                     For i As Integer = 0 To s.Length - 1
                         Hours(i) = s(i)
@@ -336,19 +336,19 @@ Partial Public Class API
             Dim Timeout As Integer = 10
             Dim IsSSH As Boolean = False
 
-            If Not IsNothing(TelnetItem.Attributes.Item("GUID")) Then GUID = TelnetItem.Attributes.Item("GUID").Value
-            If Not IsNothing(TelnetItem.Attributes.Item("Name")) Then Name = TelnetItem.Attributes.Item("Name").Value
-            If Not IsNothing(TelnetItem.Attributes.Item("IP")) Then IP = TelnetItem.Attributes.Item("IP").Value
-            If Not IsNothing(TelnetItem.Attributes.Item("Port")) Then Port = TelnetItem.Attributes.Item("Port").Value
-            If Not IsNothing(TelnetItem.Attributes.Item("Timeout")) Then Timeout = TelnetItem.Attributes.Item("Timeout").Value
-            If Not IsNothing(TelnetItem.Attributes.Item("Login")) Then Login = TelnetItem.Attributes.Item("Login").Value
+            If Not IsNothing(TelnetItem.Attributes("GUID")) Then GUID = TelnetItem.Attributes("GUID").Value
+            If Not IsNothing(TelnetItem.Attributes("Name")) Then Name = TelnetItem.Attributes("Name").Value
+            If Not IsNothing(TelnetItem.Attributes("IP")) Then IP = TelnetItem.Attributes("IP").Value
+            If Not IsNothing(TelnetItem.Attributes("Port")) Then Port = TelnetItem.Attributes("Port").Value
+            If Not IsNothing(TelnetItem.Attributes("Timeout")) Then Timeout = TelnetItem.Attributes("Timeout").Value
+            If Not IsNothing(TelnetItem.Attributes("Login")) Then Login = TelnetItem.Attributes("Login").Value
             ' The password is stored encrypted. If decryption throws, the whole connection is
             ' logged and skipped, not just the password.
-            If Not IsNothing(TelnetItem.Attributes.Item("Pass")) Then Pass = BILL_Crp.Decrypt(TelnetItem.Attributes.Item("Pass").Value, True)
-            If Not IsNothing(TelnetItem.Attributes.Item("IsSSH")) Then IsSSH = TelnetItem.Attributes.Item("IsSSH").Value
-            If Not IsNothing(TelnetItem.Attributes.Item("Comment")) Then Comment = TelnetItem.Attributes.Item("Comment").Value
-            If Not IsNothing(TelnetItem.Attributes.Item("Enabled")) Then Enable = TelnetItem.Attributes.Item("Enabled").Value
-            If Not IsNothing(TelnetItem.Attributes.Item("Connected")) Then Connected = TelnetItem.Attributes.Item("Connected").Value
+            If Not IsNothing(TelnetItem.Attributes("Pass")) Then Pass = BILL_Crp.Decrypt(TelnetItem.Attributes("Pass").Value, True)
+            If Not IsNothing(TelnetItem.Attributes("IsSSH")) Then IsSSH = TelnetItem.Attributes("IsSSH").Value
+            If Not IsNothing(TelnetItem.Attributes("Comment")) Then Comment = TelnetItem.Attributes("Comment").Value
+            If Not IsNothing(TelnetItem.Attributes("Enabled")) Then Enable = TelnetItem.Attributes("Enabled").Value
+            If Not IsNothing(TelnetItem.Attributes("Connected")) Then Connected = TelnetItem.Attributes("Connected").Value
 
             Dim Result As New TelnetConnection(GUID, IP, Port, Login, Pass, Enable, Comment, Name, Connected, API_BG)
             ' The constructor takes neither value, so both are assigned after construction.
@@ -374,12 +374,12 @@ Partial Public Class API
             Dim PoolGUID2 As String = ""
             Dim IsWhite As Boolean = False
 
-            If Not IsNothing(Pool.Attributes.Item("IsWhitePool")) Then IsWhite = Pool.Attributes.Item("IsWhitePool").Value
-            If Not IsNothing(Pool.Attributes.Item("PoolName")) Then PoolName = Pool.Attributes.Item("PoolName").Value
-            If Not IsNothing(Pool.Attributes.Item("IP1")) Then IP1 = Pool.Attributes.Item("IP1").Value
-            If Not IsNothing(Pool.Attributes.Item("IP2")) Then IP2 = Pool.Attributes.Item("IP2").Value
-            If Not IsNothing(Pool.Attributes.Item("GUID")) Then PoolGUID = Pool.Attributes.Item("GUID").Value
-            If Not IsNothing(Pool.Attributes.Item("GUID2")) Then PoolGUID2 = Pool.Attributes.Item("GUID2").Value
+            If Not IsNothing(Pool.Attributes("IsWhitePool")) Then IsWhite = Pool.Attributes("IsWhitePool").Value
+            If Not IsNothing(Pool.Attributes("PoolName")) Then PoolName = Pool.Attributes("PoolName").Value
+            If Not IsNothing(Pool.Attributes("IP1")) Then IP1 = Pool.Attributes("IP1").Value
+            If Not IsNothing(Pool.Attributes("IP2")) Then IP2 = Pool.Attributes("IP2").Value
+            If Not IsNothing(Pool.Attributes("GUID")) Then PoolGUID = Pool.Attributes("GUID").Value
+            If Not IsNothing(Pool.Attributes("GUID2")) Then PoolGUID2 = Pool.Attributes("GUID2").Value
 
             ' The pool is created with an empty range list first because every IPRange is given
             ' the pool as its owner. The read-only list replaces the empty one once all ranges are
@@ -419,10 +419,10 @@ Partial Public Class API
         Try
             Dim BinaryName As String = ""
             Dim BinaryData As String = ""
-            If Not IsNothing(BDs_Node.Attributes.Item("Name")) Then BinaryName = BDs_Node.Attributes.Item("Name").Value
+            If Not IsNothing(BDs_Node.Attributes("Name")) Then BinaryName = BDs_Node.Attributes("Name").Value
             ' Data is Base64 text decoded to a UTF-8 string. Malformed Base64 throws, so the entry
             ' is logged and Nothing is returned.
-            If Not IsNothing(BDs_Node.Attributes.Item("Data")) Then BinaryData = Core.BASE64ToUTF8String(BDs_Node.Attributes.Item("Data").Value)
+            If Not IsNothing(BDs_Node.Attributes("Data")) Then BinaryData = Core.BASE64ToUTF8String(BDs_Node.Attributes("Data").Value)
             Return New BinaryDataInfo(BinaryName, BinaryData)
         Catch ex As Exception
             Core.ErrorToLog(ex)

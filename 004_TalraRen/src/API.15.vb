@@ -10,13 +10,13 @@ Partial Public Class API
             Dim Comment_ As String = ""
             Dim Money_ As Decimal
             Money_ = 0
-            If Not IsNothing(Bonus_Node.Attributes.Item("Name")) Then Name_ = Bonus_Node.Attributes.Item("Name").Value
-            If Not IsNothing(Bonus_Node.Attributes.Item("GUID")) Then GUID_ = CType(Bonus_Node.Attributes.Item("GUID").Value, Long)
-            If Not IsNothing(Bonus_Node.Attributes.Item("Comment")) Then Comment_ = Bonus_Node.Attributes.Item("Comment").Value
+            If Not IsNothing(Bonus_Node.Attributes("Name")) Then Name_ = Bonus_Node.Attributes("Name").Value
+            If Not IsNothing(Bonus_Node.Attributes("GUID")) Then GUID_ = CType(Bonus_Node.Attributes("GUID").Value, Long)
+            If Not IsNothing(Bonus_Node.Attributes("Comment")) Then Comment_ = Bonus_Node.Attributes("Comment").Value
             Try
                 ' A Money value that cannot be parsed is logged and left at 0, and the account is
                 ' still loaded.
-                If Not IsNothing(Bonus_Node.Attributes.Item("Money")) Then Money_ = CType(Bonus_Node.Attributes.Item("Money").Value.Replace(BadDecimalSeparator, GoodDecimalSeparator), Decimal)
+                If Not IsNothing(Bonus_Node.Attributes("Money")) Then Money_ = CType(Bonus_Node.Attributes("Money").Value.Replace(BadDecimalSeparator, GoodDecimalSeparator), Decimal)
             Catch ex As Exception
                 ErrorToLog(ex)
             End Try
@@ -62,28 +62,28 @@ Partial Public Class API
             Dim Enabled As Boolean = True
             ' New Boolean(6, 23) allocates 7 days by 24 hours, with every cell False.
             Dim Access As Boolean(,) = New Boolean(6, 23) {}
-            If Not IsNothing(CashierObj.Attributes.Item("GUID")) Then GUID_ = CType(CashierObj.Attributes.Item("GUID").Value, Long)
+            If Not IsNothing(CashierObj.Attributes("GUID")) Then GUID_ = CType(CashierObj.Attributes("GUID").Value, Long)
             ' Created is stored as a binary Long, and the value is read through DateFromBinary.
             ' Without the attribute the cashier gets the current time.
-            If Not IsNothing(CashierObj.Attributes.Item("Created")) Then Created = DateFromBinary(CType(CashierObj.Attributes.Item("Created").Value, Long))
-            If Not IsNothing(CashierObj.Attributes.Item("CashierLogin")) Then Login_ = CType(CashierObj.Attributes.Item("CashierLogin").Value, String)
+            If Not IsNothing(CashierObj.Attributes("Created")) Then Created = DateFromBinary(CType(CashierObj.Attributes("Created").Value, Long))
+            If Not IsNothing(CashierObj.Attributes("CashierLogin")) Then Login_ = CType(CashierObj.Attributes("CashierLogin").Value, String)
             ' Password, name, phone and e-mail are stored encrypted and are decrypted here. The
             ' other attributes are read as they are.
-            If Not IsNothing(CashierObj.Attributes.Item("CashierPass")) Then Passwd_ = BILL_Crp.Decrypt(CashierObj.Attributes.Item("CashierPass").Value, True)
-            If Not IsNothing(CashierObj.Attributes.Item("CashierFIO")) Then FIO_ = BILL_Crp.Decrypt(CashierObj.Attributes.Item("CashierFIO").Value, True)
-            If Not IsNothing(CashierObj.Attributes.Item("CashierTel")) Then Tel_ = BILL_Crp.Decrypt(CashierObj.Attributes.Item("CashierTel").Value, True)
-            If Not IsNothing(CashierObj.Attributes.Item("CashierEmail")) Then Email_ = BILL_Crp.Decrypt(CashierObj.Attributes.Item("CashierEmail").Value, True)
-            If Not IsNothing(CashierObj.Attributes.Item("UseMikroREMOTE")) Then UseMikroREMOTE_ = CType(CashierObj.Attributes.Item("UseMikroREMOTE").Value, Boolean)
-            If Not IsNothing(CashierObj.Attributes.Item("UseAPI_Engine")) Then UseAPI_Engine_ = CType(CashierObj.Attributes.Item("UseAPI_Engine").Value, Boolean)
-            If Not IsNothing(CashierObj.Attributes.Item("Enabled")) Then Enabled = CType(CashierObj.Attributes.Item("Enabled").Value, Boolean)
-            If Not IsNothing(CashierObj.Attributes.Item("Comment")) Then Comment_ = CType(CashierObj.Attributes.Item("Comment").Value, String)
-            If Not IsNothing(CashierObj.Attributes.Item("InitialColumnsParams")) Then InitialColumnsParams = CType(CashierObj.Attributes.Item("InitialColumnsParams").Value, String)
-            If Not IsNothing(CashierObj.Attributes.Item("PersonalParams")) Then PersonalParams = CType(CashierObj.Attributes.Item("PersonalParams").Value, String)
-            If Not IsNothing(CashierObj.Attributes.Item("CashierPrevilegies")) Then Previlegies_ = CType(CashierObj.Attributes.Item("CashierPrevilegies").Value, String)
-            If Not IsNothing(CashierObj.Attributes.Item("CashierGroups")) Then Groups_.AddRange(Split(CType(CashierObj.Attributes.Item("CashierGroups").Value, String), "||"))
-            If Not IsNothing(CashierObj.Attributes.Item("Access")) Then
+            If Not IsNothing(CashierObj.Attributes("CashierPass")) Then Passwd_ = BILL_Crp.Decrypt(CashierObj.Attributes("CashierPass").Value, True)
+            If Not IsNothing(CashierObj.Attributes("CashierFIO")) Then FIO_ = BILL_Crp.Decrypt(CashierObj.Attributes("CashierFIO").Value, True)
+            If Not IsNothing(CashierObj.Attributes("CashierTel")) Then Tel_ = BILL_Crp.Decrypt(CashierObj.Attributes("CashierTel").Value, True)
+            If Not IsNothing(CashierObj.Attributes("CashierEmail")) Then Email_ = BILL_Crp.Decrypt(CashierObj.Attributes("CashierEmail").Value, True)
+            If Not IsNothing(CashierObj.Attributes("UseMikroREMOTE")) Then UseMikroREMOTE_ = CType(CashierObj.Attributes("UseMikroREMOTE").Value, Boolean)
+            If Not IsNothing(CashierObj.Attributes("UseAPI_Engine")) Then UseAPI_Engine_ = CType(CashierObj.Attributes("UseAPI_Engine").Value, Boolean)
+            If Not IsNothing(CashierObj.Attributes("Enabled")) Then Enabled = CType(CashierObj.Attributes("Enabled").Value, Boolean)
+            If Not IsNothing(CashierObj.Attributes("Comment")) Then Comment_ = CType(CashierObj.Attributes("Comment").Value, String)
+            If Not IsNothing(CashierObj.Attributes("InitialColumnsParams")) Then InitialColumnsParams = CType(CashierObj.Attributes("InitialColumnsParams").Value, String)
+            If Not IsNothing(CashierObj.Attributes("PersonalParams")) Then PersonalParams = CType(CashierObj.Attributes("PersonalParams").Value, String)
+            If Not IsNothing(CashierObj.Attributes("CashierPrevilegies")) Then Previlegies_ = CType(CashierObj.Attributes("CashierPrevilegies").Value, String)
+            If Not IsNothing(CashierObj.Attributes("CashierGroups")) Then Groups_.AddRange(Split(CType(CashierObj.Attributes("CashierGroups").Value, String), "||"))
+            If Not IsNothing(CashierObj.Attributes("Access")) Then
                 Try
-                    Dim Params As String() = CType(CashierObj.Attributes.Item("Access").Value, String).Split(","c)
+                    Dim Params As String() = CType(CashierObj.Attributes("Access").Value, String).Split(","c)
                     For D As Integer = 0 To 6
                         For T As Integer = 0 To 23
                             ' Access is a 7x24 grid stored flat, one day after another, so D * 23

@@ -38,6 +38,7 @@ Partial Public Class API
         FieldsList = New List(Of Fields)
         SVC_Connector = New ServiceConnector(Server, Port, Login, Password, GetType(ServiceConnector_Core)) With {.ConnectionType = "API_Engine", .API_Parent = Me}
         SVC_Connector.Connect()
+        SVC_Connector_Thread = SVC_Connector.Thread
         Dim Till = Now.AddSeconds(30)
         Do Until SVC_Connector.GoodLogin OrElse Not IsNothing(SVC_Connector.LoginResult) OrElse Now > Till
             Threading.Thread.Sleep(10)

@@ -35,9 +35,9 @@ Partial Public Class API
             Dim sb As New StringBuilder()
             Dim requestId As Long = CLng(Core.GetRandomString(16, {0, 1, 2, 3, 4, 5, 6, 7, 8, 9}))
             Core.AddArgsToString(sb, {CStr(requestId), TariffName, CStr(InputTrafficCost), CStr(OutputTrafficCost), CStr(InputSpeedLimit), CStr(OutputSpeedLimit), CStr(Credit), CStr(DefaultBalance), CStr(CInt(DefaultBalanceType)), CStr(SubscriptionFee), CStr(PortFee), CStr(CInt(PaymentType)), CStr(CInt(TarifficationPeriod))})
-            SVC_Connector.Send("ADD_TARIF" & Chr(1) & sb.ToString(), Nothing)
+            SVC_Connector.Send("ADD_TARIFF" & Chr(1) & sb.ToString(), Nothing)
             ' Waiting before GetTariffs keeps the lookup from running before the server has
-            ' handled ADD_TARIF. Failures here give Nothing.
+            ' handled ADD_TARIFF. Failures here give Nothing.
             GetWaiter(requestId, False, False, False)
             Return GetTariffs(TariffName)
         Catch ex As Exception

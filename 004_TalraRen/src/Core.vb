@@ -43,7 +43,7 @@ Friend Module Core
     ''' The library keeps no log file of its own: errors go to the program's trace listeners.
     ''' </summary>
     Friend Sub ErrorToLog(ex As Exception)
-        Trace.WriteLine(Now & " TalraRen: " & ex.Message)
+        Trace.WriteLine(Now & " TalraRen: " & ex.ToString)
     End Sub
 
     ''' <summary>

@@ -9,9 +9,18 @@ Partial Friend Class ServiceConnector
 
     Friend API_Parent As API
 
+    ''' <summary>
+    ''' The library's Close ends the connector's thread (Abort); that is no error.
+    ''' </summary>
     Private Sub LogError(ex As Exception)
-        ErrorToLog(ex)
+        If Not TypeOf ex Is Threading.ThreadAbortException Then ErrorToLog(ex)
     End Sub
+
+    Friend ReadOnly Property Thread As Threading.Thread
+        Get
+            Return ConnectorThread
+        End Get
+    End Property
 
     Partial Friend Class WaiterInfo
         ''' <summary>

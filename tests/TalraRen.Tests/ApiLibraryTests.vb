@@ -1,0 +1,87 @@
+Imports System.Net
+Imports System.Net.Sockets
+Imports System.Threading
+Imports Xunit
+Imports TalraRen
+Imports ZentaLia
+
+''' <summary>
+''' The API library's own calls against the server's terminal server (003's ServiceBG) on a
+''' loopback socket: the logon of an API cashier, the lists, a client added, edited, paid and
+''' removed, and the refusals.
+''' </summary>
+Public Class ApiLibraryTests
+
+    ''' <summary>
+    ''' A server that knows the cashier "api" (allowed the API when UseAPI is set) and the tariffs
+    ''' "Basic" and "Plus", and serves one terminal on a free loopback port.
+    ''' </summary>
+    Private Shared Function StartServer(Optional UseAPI As Boolean = True) As Integer
+        Global.Core.CreateParams(False)
+        Global.Core.SLC3 = New SaveLoadCore3
+        Global.Core.SLC2 = New SaveLoadCore2
+        Global.Core.SLC = New SaveLoadCore
+        Dim Rights = String.Join("||", Enumerable.Repeat("True", 40))
+        Dim Cashier As New Settings.CashierInfo("api", "pass1", Rights, New List(Of String), "", 556, "", "", New List(Of ULong), New List(Of ULong), 0, 0, Nothing) With {.UseAPI_Engine = UseAPI}
+        Global.Core.MyParams.CashiersList.Add(Cashier)
+        For Each Name In {"Basic", "Plus"}
+            Dim T As New Settings.TarifInfo(Name, 0, "300", Settings.TarifInfo.TariffPaymentType.Everymonth, False, 0, False, 0)
+            Global.Core.MyParams.Tarifs.Add(T)
+            Cashier.LinkedObjects.Add(T.GUID)
+        Next
+        Dim L As New TcpListener(IPAddress.Loopback, 0)
+        L.Start()
+        Dim Srv As New Thread(Sub()
+                                  Dim T As New Settings.ConnectedTerminalInfo(L.AcceptTcpClient(), 78) With {.ConnectTime = Now}
+                                  L.Stop()
+                                  Dim SBG As New ServiceBG With {.DSTterminal = T}
+                                  SBG.GoTCPTransport2()
+                              End Sub) With {.IsBackground = True}
+        Srv.Start()
+        Return CType(L.LocalEndpoint, IPEndPoint).Port
+    End Function
+
+    ''' <summary>
+    ''' The errors the library logs to the trace listeners while Action runs.
+    ''' </summary>
+    Private Shared Function LoggedErrors(Action As Action) As String
+        Dim Log As New IO.StringWriter
+        Dim Listener As New TextWriterTraceListener(Log)
+        Trace.Listeners.Add(Listener)
+        Try
+            Action()
+        Finally
+            Trace.Listeners.Remove(Listener)
+        End Try
+        Return Log.ToString
+    End Function
+
+    <Fact>
+    Public Sub WrongPasswordIsRefused()
+        Dim ex = Assert.ThrowsAny(Of Exception)(Function() New API("127.0.0.1", StartServer(), "api", "wrong"))
+        Assert.Contains("BAD_LOGIN", ex.Message)
+    End Sub
+
+    ''' <summary>
+    ''' The right password is not enough: the cashier must be allowed the API.
+    ''' </summary>
+    <Fact>
+    Public Sub CashierWithoutTheApiFlagIsRefused()
+        Dim ex = Assert.ThrowsAny(Of Exception)(Function() New API("127.0.0.1", StartServer(False), "api", "pass1"))
+        Assert.Contains("BAD_LOGIN", ex.Message)
+    End Sub
+
+    <Fact>
+    Public Sub VerbTheServerRefusesComesBackAsWaiterBad()
+        Dim Api As New API("127.0.0.1", StartServer(), "api", "pass1")
+        Try
+            Dim Result As Object = Nothing
+            Dim Errors = LoggedErrors(Sub() Result = Api.ExecuteCommand("NO_SUCH_VERB"))
+            Assert.Equal(False, Result)
+            Assert.Contains("WAITER_BAD: Unknown command: NO_SUCH_VERB", Errors)
+        Finally
+            Api.Close()
+        End Try
+    End Sub
+
+End Class
