@@ -375,7 +375,7 @@ AppAc:
         Agent.TerminateConnection(Nothing)
         DisconnectPPP()
 
-        Application.Exit()
+        Me.Close()
     End Sub
 
 

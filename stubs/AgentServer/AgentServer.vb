@@ -88,7 +88,7 @@ Public Class AgentServer
         Accepting.Start()
         UDP = New UdpClient()
         UDP.Client.SetSocketOption(SocketOptionLevel.Socket, SocketOptionName.ReuseAddress, True)
-        UDP.Client.Bind(New IPEndPoint(IPAddress.Any, DiscoveryPort))
+        UDP.Client.Bind(New IPEndPoint(ListenAddress, DiscoveryPort))
         UDP.EnableBroadcast = True
         Dim Answering As New Thread(AddressOf AnswerDiscovery) With {.IsBackground = True}
         Answering.Start()

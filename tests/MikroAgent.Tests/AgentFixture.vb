@@ -35,7 +35,7 @@ Public Class AgentFixture
                                   SrvPass = "demo123"
                                   SaveCFG()
                                   AddHandler Mform.Shown, Sub() Started.Set()
-                                  Main()
+                                  MikroCore.Main()
                               End Sub)
         UIThread.SetApartmentState(ApartmentState.STA)
         UIThread.IsBackground = True
