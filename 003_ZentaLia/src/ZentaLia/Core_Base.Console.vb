@@ -20,6 +20,196 @@ Partial Module Core
     End Sub
 
     ''' <summary>
+    ''' KeyPress check of a field against a set of allowed characters: others are dropped, control
+    ''' keys pass.
+    ''' </summary>
+    Friend Sub CheckMyEtalon(sender As Object, Etalon() As String, e As KeyPressEventArgs)
+        If Not Char.IsControl(e.KeyChar) AndAlso Array.IndexOf(Etalon, e.KeyChar.ToString) < 0 Then e.Handled = True
+    End Sub
+
+    ''' <summary>
+    ''' Colours a client name field: bad when shorter than 3 characters or when another client
+    ''' (not the one at USRind) has that name.
+    ''' </summary>
+    Friend Sub CheckClient(sender As Object, USRind As Integer)
+        Try
+            Dim T As String = CStr(sender.Text).Trim
+            Dim Other As User = If(T.Length > 0, FindUSRindex(T), Nothing)
+            Dim Taken As Boolean = Not IsNothing(Other) AndAlso UsersArray.IndexOf(Other) <> USRind
+            sender.ForeColor = If(T.Length < 3 Or Taken, Bad_Data_Color, Good_Data_Color)
+        Catch ex As Exception
+            ErrorToLog(ex, "", False, False)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' Colours a login field: bad when empty or when another client (not the one at USRind) has
+    ''' that login.
+    ''' </summary>
+    Friend Sub CheckLogin(sender As Object, USRind As Integer)
+        Try
+            Dim T As String = CStr(sender.Text).Trim
+            Dim Taken As Boolean = False
+            For i As Integer = 0 To UsersArray.Count - 1
+                If i <> USRind AndAlso String.Equals(UsersArray(i).Autorize.Login, T, StringComparison.OrdinalIgnoreCase) Then Taken = True : Exit For
+            Next
+            sender.ForeColor = If(T.Length = 0 Or Taken, Bad_Data_Color, Good_Data_Color)
+        Catch ex As Exception
+            ErrorToLog(ex, "", False, False)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' Colours a contract field: bad when another client has that contract; empty is good, and
+    ''' so is the contract the card's own client has (the box's Tag).
+    ''' </summary>
+    Friend Sub CheckContract(sender As Object)
+        Try
+            Dim T As String = CStr(sender.Text).Trim
+            Dim Taken As Boolean = T.Length > 0 AndAlso T <> CStr(sender.Tag) AndAlso UsersArray.Exists(Function(U) U.PersonalInfo.Contract = T)
+            sender.ForeColor = If(Taken, Bad_Data_Color, Good_Data_Color)
+        Catch ex As Exception
+            ErrorToLog(ex, "", False, False)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' Colours a free-text field of the client card: bad when it holds a quote character, which the
+    ''' stored records and SQL texts cannot hold, or is shorter than MinLength; an empty field is good
+    ''' when AllowEmpty.
+    ''' </summary>
+    Friend Sub CheckEtalon(sender As Object, AllowEmpty As Boolean, MinLength As Integer)
+        Try
+            Dim T As String = CStr(sender.Text)
+            Dim Good As Boolean
+            If T.Trim.Length = 0 Then
+                Good = AllowEmpty
+            Else
+                Good = Not (T.Contains("'") Or T.Contains("""")) AndAlso T.Trim.Length >= MinLength
+            End If
+            sender.ForeColor = If(Good, Good_Data_Color, Bad_Data_Color)
+        Catch ex As Exception
+            ErrorToLog(ex, "", False, False)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' The client card's calendar buttons: a date not later than today for the box, from the
+    ''' calendar (it opens on the box's date, or today).
+    ''' </summary>
+    Friend Sub PickPastDate(Box As TextBox)
+        Dim FRM As New CelendarFRM
+        FRM.ShowTime = False
+        FRM.MonthCalendar1.SetDate(If(IsDate(Box.Text), CDate(Box.Text), Today))
+        FRM.MonthCalendar1.MaxDate = Today
+        If FRM.ShowDialog() = DialogResult.OK Then Box.Text = FRM.MonthCalendar1.SelectionRange.Start
+        FRM.Dispose()
+    End Sub
+
+    ''' <summary>
+    ''' The client card's SMS button: an SMS to the number Tel at the first hour SMS may be sent
+    ''' (rounded down to the hour when none may be sent now; a new client's five minutes later).
+    ''' </summary>
+    Friend Sub ShowSMSWindow(Tel As String, NewClient As Boolean)
+        Try
+            Dim FMSG As New AddSMS
+            FMSG.IWillSend = True
+            FMSG.Text = Strings(979)
+            Dim NewSMStime As Date = Now
+            For I As Integer = 0 To 23
+                If IsSMStime(NewSMStime) Then Exit For
+                NewSMStime = NewSMStime.AddHours(1)
+            Next
+            If Not IsSMStime(Now) Then NewSMStime = NewSMStime.AddMinutes(0 - NewSMStime.Minute)
+            If NewClient Then NewSMStime = NewSMStime.AddMinutes(5)
+            FMSG.SetTime(NewSMStime)
+            FMSG.UserName = Tel
+            FMSG.Show()
+            FMSG.MessageTextBox.Focus()
+        Catch ex As Exception
+            ErrorToLog(ex, "", False, True)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' The client card's scan buttons: the scan window keeps the picture in the database under the
+    ''' object number in the button's Tag and gives back the number it has then. The window's title
+    ''' takes the client's part of the card's title (CardText, after its first "-").
+    ''' </summary>
+    Friend Sub EditScan(Button As Control, CardText As String)
+        Try
+            Dim FRM As New AddScan
+            FRM.ObjectID = Button.Tag
+            Dim sp() As String = Split(CardText, "-")
+            If sp.Length > 1 Then FRM.Text &= " -" & sp(1)
+            FRM.ShowDialog()
+            Button.Tag = FRM.ObjectID
+            FRM.Dispose()
+        Catch ex As Exception
+            ErrorToLog(ex, "", False, False)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' The date buttons of the client card: a click moves the date in the box (sender) on by a
+    ''' month (left button), an hour (right) or a day (middle). LastManipulate is the card's time of
+    ''' the last accepted click.
+    ''' </summary>
+    Friend Sub ManipulateWithDate(sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs, ByRef LastManipulate As DateTime)
+        ' The sender is late-bound and CDate can fail, so any error here ends the step silently
+        ' instead of raising.
+        On Error Resume Next
+        ' Clicks within 0.27 s of the last accepted one are ignored. LastManipulate only moves on
+        ' accepted clicks, so with clicks at 0.00, 0.20 and 0.30 s the second is dropped and the
+        ' third is applied.
+        Dim diff As System.TimeSpan = Now - LastManipulate
+        If diff.TotalSeconds < 0.27 Then Exit Sub
+        LastManipulate = Now
+        If e.Button = Windows.Forms.MouseButtons.Left Then
+            ' The date only shifts when the text is marked valid by Good_Data_Color. Left adds a
+            ' month, right an hour, middle a day. Empty text starts from Today, so a right click
+            ' gives 01:00 of the current day.
+            If sender.ForeColor.ToArgb = Good_Data_Color.ToArgb Then
+                sender.Text = CStr(CDate(sender.Text).AddMonths(1))
+            Else
+                If sender.Text.Length = 0 Then
+                    sender.Text = Today.AddMonths(1)
+                Else
+                    MsgBox(Strings(315), MsgBoxStyle.Exclamation)
+                End If
+                sender.SelectAll()
+                sender.Focus()
+            End If
+        End If
+        If e.Button = Windows.Forms.MouseButtons.Right Then
+            If sender.ForeColor.ToArgb = Good_Data_Color.ToArgb Then
+                sender.Text = CStr(CDate(sender.Text).AddHours(1))
+            Else
+                If sender.Text.Length = 0 Then
+                    sender.Text = Today.AddHours(1)
+                Else
+                    MsgBox(Strings(315), MsgBoxStyle.Exclamation)
+                End If
+                sender.SelectAll()
+                sender.Focus()
+            End If
+        End If
+        If e.Button = Windows.Forms.MouseButtons.Middle Then
+            If sender.ForeColor.ToArgb = Good_Data_Color.ToArgb Then
+                sender.Text = CStr(CDate(sender.Text).AddDays(1))
+            Else
+                If sender.Text.Length = 0 Then
+                    sender.Text = Today.AddDays(1)
+                Else
+                    MsgBox(Strings(315), MsgBoxStyle.Exclamation)
+                End If
+                sender.SelectAll()
+                sender.Focus()
+            End If
+        End If
+    End Sub
+
+    ''' <summary>
     ''' Colours a telephone field: good for an optional "+" followed by 5 to 15 digits.
     ''' </summary>
     Friend Sub CheckTel(Box As TextBox, Optional Colorize As Boolean = True)
@@ -384,4 +574,74 @@ Partial Module Core
     Friend Function ProcessMoneyString2(Value As Decimal) As String
         Return Value.ToString("0.00")
     End Function
+
+    ''' <summary>
+    ''' Shows Msg with the buttons of Style and returns True for OK or Yes. With Counter above 0
+    ''' the box closes by itself after Counter seconds with DefAction; -1 waits for the user.
+    ''' </summary>
+    Friend Function GetYesOrNo(Optional Msg As String = "", Optional Caption As String = "", Optional Style As MsgBoxStyle = MsgBoxStyle.YesNo, Optional Counter As Integer = -1, Optional ShowInTaskbar As Boolean = False, Optional DefAction As DialogResult = DialogResult.OK) As Boolean
+        Using F As New Form With {.Text = If(Caption.Length > 0, Caption, Application.ProductName), .FormBorderStyle = FormBorderStyle.FixedDialog,
+                                  .StartPosition = FormStartPosition.CenterScreen, .MinimizeBox = False, .MaximizeBox = False,
+                                  .ShowInTaskbar = ShowInTaskbar, .AutoSize = True, .AutoSizeMode = AutoSizeMode.GrowAndShrink}
+            Dim L As New Label With {.Text = Msg, .AutoSize = True, .MaximumSize = New Size(480, 0), .Dock = DockStyle.Top, .Padding = New Padding(12)}
+            Dim P As New FlowLayoutPanel With {.FlowDirection = FlowDirection.RightToLeft, .AutoSize = True, .Dock = DockStyle.Bottom, .Padding = New Padding(6)}
+            Dim Results As DialogResult()
+            Select Case Style And 7
+                Case MsgBoxStyle.OkCancel : Results = {DialogResult.Cancel, DialogResult.OK}
+                Case MsgBoxStyle.YesNo : Results = {DialogResult.No, DialogResult.Yes}
+                Case MsgBoxStyle.YesNoCancel : Results = {DialogResult.Cancel, DialogResult.No, DialogResult.Yes}
+                Case MsgBoxStyle.RetryCancel : Results = {DialogResult.Cancel, DialogResult.Retry}
+                Case MsgBoxStyle.AbortRetryIgnore : Results = {DialogResult.Ignore, DialogResult.Retry, DialogResult.Abort}
+                Case Else : Results = {DialogResult.OK}
+            End Select
+            For Each R In Results
+                Dim B As New Button With {.Text = R.ToString, .DialogResult = R}
+                P.Controls.Add(B)
+                If R = DialogResult.Cancel Or R = DialogResult.No Then F.CancelButton = B
+                If R = DialogResult.OK Or R = DialogResult.Yes Then F.AcceptButton = B
+            Next
+            F.Controls.Add(P)
+            F.Controls.Add(L)
+            Dim T As New Timer
+            If Counter > 0 Then
+                T.Interval = Counter * 1000
+                AddHandler T.Tick, Sub()
+                                       T.Stop()
+                                       F.DialogResult = DefAction
+                                   End Sub
+                T.Start()
+            End If
+            Dim Res = F.ShowDialog()
+            T.Dispose()
+            Return Res = DialogResult.OK Or Res = DialogResult.Yes
+        End Using
+    End Function
+
+    ''' <summary>
+    ''' A menu window made ahead, taken by the next menu that opens.
+    ''' </summary>
+    Friend SlowForms_MenuForm As MenuForm
+
+    ''' <summary>
+    ''' The client-list filter: GUIDs of the ticked tariffs, groups, money accounts and services,
+    ''' indices of the ticked connections (routers) and the ticked conditions.
+    ''' </summary>
+    Friend Class FilterInfo
+        Friend Tarifs As New List(Of Long)
+        Friend Groups As New List(Of Long)
+        Friend GroupsAcc As New List(Of Long)
+        Friend Services As New List(Of Long)
+        Friend Connections As New List(Of Integer)
+        Friend Archive As Boolean
+        Friend Reserved As Boolean
+        Friend Stopped As Boolean
+        Friend Masters As Boolean
+        Friend LastUsers As Boolean
+        Friend WithPersonalFee As Boolean
+        Friend WithPersonalCredit As Boolean
+        Friend WithTurbo As Boolean
+        Friend WithDelauedFee As Boolean
+        Friend WithDelauedFeeAuto As Boolean
+        Friend WithPersSpeedLimit As Boolean
+    End Class
 End Module
