@@ -12,6 +12,14 @@ Namespace BrightIdeasSoftware
     End Interface
 
     ''' <summary>
+    ''' The objects a filtering pass of the list leaves shown.
+    ''' </summary>
+    Public Class FilterEventArgs
+        Inherits EventArgs
+        Public Property FilteredObjects As IEnumerable
+    End Class
+
+    ''' <summary>
     ''' A column whose cell text is the AspectName field or property of the row's object.
     ''' </summary>
     Public Class OLVColumn
@@ -99,10 +107,17 @@ Namespace BrightIdeasSoftware
             End Get
         End Property
 
+        ''' <summary>
+        ''' Raised each time the list is filled again, with the objects it shows.
+        ''' </summary>
+        Public Event Filter As EventHandler(Of FilterEventArgs)
+
         Private Sub BuildList()
+            Dim Args As New FilterEventArgs With {.FilteredObjects = FilteredObjects}
+            RaiseEvent Filter(Me, Args)
             BeginUpdate()
             Items.Clear()
-            For Each O In FilteredObjects
+            For Each O In Args.FilteredObjects
                 Dim Item As New OLVListItem(O)
                 For i = 0 To Columns.Count - 1
                     Dim C = TryCast(Columns(i), OLVColumn)

@@ -508,30 +508,4 @@ Partial Module Core
         Return ""
     End Function
 
-    Friend Function CheckDB(ByRef SQLobj As SQL, ByRef NowClosing As Boolean) As Boolean
-        Try
-            ' A live connection is returned as is. Otherwise the caller's reference is replaced
-            ' through ByRef, even when the new connection does not connect, and the user is
-            ' warned.
-            If IsNothing(SQLobj) OrElse Not SQLobj.isConnected Then
-                SQLobj = GetNewSQLConnection(False, Nothing, False, True, False)
-                If IsNothing(SQLobj) Then
-                    GetYesOrNo(Strings(770), "", vbExclamation, 3, False, DialogResult.OK)
-                    Return False
-                Else
-                    If Not SQLobj.isConnected Then
-                        GetYesOrNo(Strings(770), "", vbExclamation, 3, False, DialogResult.OK)
-                        Return False
-                    Else
-                        Return True
-                    End If
-                End If
-            Else
-                Return True
-            End If
-        Catch ex As Exception
-            ErrorToLog(ex, "", False, False)
-        End Try
-        Return False
-    End Function
 End Module

@@ -184,24 +184,6 @@ SendToBILL:
         End Try
     End Sub
 
-    Friend Function GetStockFieldHeader(ByVal StockItem As Settings.StockItemInfo) As String
-        Try
-            Dim StockHeader As String = If(StockItem.Fields.Count > 0, StockItem.Fields(0).FieldValue, "")
-
-            Dim StockNominal As String = ""
-            If Not StockItem.StockType.Countable Then
-                If IsArray(StockItem.Fields(0).FieldValue) Then
-                    StockNominal = " - " & StockItem.Fields(0).FieldValue(0) & " " & StockItem.StockType.MeasureName
-                End If
-            End If
-
-            Return StockHeader & StockNominal
-        Catch ex As Exception
-            ErrorToLog(ex, "", True, False)
-        End Try
-        Return "[]"
-    End Function
-
     Friend Sub AddFieldValue(ByVal Usr As User, ByVal FieldGUID As Long, ByVal Value As String, Optional ByVal UpdateInMikroBILL As Boolean = False)
         Try
             Dim MyField As User.PersonalInfo2.FieldsAndValues = FindIndexCore.FindFieldInUser(Usr, FieldGUID)

@@ -583,12 +583,6 @@ Partial Module Core
     Friend TemporaruStopActions As Boolean 'делаем запрос в Main на Tick WorkerForm.Show()
 
 
-    Friend Enabled_User_color As Color 'Цвет пользователя в базе
-    Friend Disabled_User_color As Color 'Цвет пользователя в базе
-    Friend Stoped_User_color As Color 'Цвет пользователя в базе
-    Friend Credit_User_color As Color 'Цвет пользователя в базе
-    Friend Turbo_User_color As Color 'Цвет пользователя в базе
-
     Friend Good_Data_Color As Color
     Friend Bad_Data_Color As Color
 

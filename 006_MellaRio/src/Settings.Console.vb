@@ -694,11 +694,6 @@ Partial Class Settings
         End Sub
     End Class
 
-    Partial Class Fields
-        Friend Function Clone() As Fields
-            Return DirectCast(MemberwiseClone(), Fields)
-        End Function
-    End Class
 End Class
 
 ''' <summary>

@@ -7,7 +7,7 @@ Partial Friend Class SkladMain
     Private Sub ToolStripButton4_Click(sender As Object, e As EventArgs) Handles ToolStripButton4.Click
         Try
             If CheckDB(SQLobj, NowClosing) Then
-                ReadStock(SQLobj, True, Nothing, NowClosing)
+                ReadStock(SQLobj, True)
                 StockList2.Objects = MyParams.StockItems
                 FillList()
             End If

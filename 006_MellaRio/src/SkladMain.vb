@@ -217,7 +217,7 @@ Partial Friend Class SkladMain
 
                                     For Each Lnk As Settings.StockItemInfo.LinkedInfo In CurStockItems(i).LinkedTo
                                         If Lnk.LinkedToType = Settings.StockItemInfo.LinketToTypeInfo.User Then
-                                            Dim U As User = FindIndexCore.FindUSRindexFromShortGUID(Lnk.LinkedTo, -1, False, False)
+                                            Dim U As User = FindIndexCore.FindUSRindexFromShortGUID(Lnk.LinkedTo, -1)
                                             If Not IsNothing(U) Then
                                                 Dim ID As String = GetStockFieldHeader(StItemInfo)
                                                 Dim SQLval As Object = New Object() {ID, CurStockItems(i).GUID, Lnk.Count}
@@ -279,7 +279,7 @@ Partial Friend Class SkladMain
             ErrorToLog(ex, "", True, False)
         End Try
     End Sub
-    Private Sub NoInStock_Paint(sender As Object, e As System.Windows.Forms.PaintEventArgs)
+    Private Sub NoInStock_Paint(sender As Object, e As System.Windows.Forms.PaintEventArgs) Handles InDisabledColor.Paint
         Try
             e.Graphics.FillRectangle(New SolidBrush(Disabled_User_color), New Rectangle(0, 0, sender.size.width, sender.size.height))
         Catch ex As Exception
@@ -355,7 +355,7 @@ Partial Friend Class SkladMain
         End Try
     End Sub
 
-    Private Sub ClearFilter2_Click(sender As Object, e As EventArgs)
+    Private Sub ClearFilter2_Click(sender As Object, e As EventArgs) Handles ClearFilter2.Click
         Try
             SearchBOX2.Text = ""
             FillList()

@@ -492,6 +492,7 @@ Partial Module FindIndexCore
         Return -1
     End Function
 
+    <Runtime.CompilerServices.Extension>
     Public Function FindFieldInList(Fields As List(Of User.PersonalInfo2.FieldsAndValues), GUID As Long) As User.PersonalInfo2.FieldsAndValues
         Try
             For Ind = Fields.Count - 1 To 0 Step -1

@@ -42,11 +42,4 @@ Partial Module Core
         Return Nothing
     End Function
 
-    ''' <summary>
-    ''' Asks the user to confirm; True for Yes.
-    ''' </summary>
-    Friend Function GetYesOrNo(Optional Msg As String = "", Optional Caption As String = "") As Boolean
-        Return MsgBox(Msg, MsgBoxStyle.YesNo Or MsgBoxStyle.Question, Caption) = MsgBoxResult.Yes
-    End Function
-
 End Module

@@ -413,6 +413,24 @@ Namespace MellaRio.My.Resources
             End Get
         End Property
 
+        Friend ReadOnly Property copy_3678 As System.Drawing.Bitmap
+            Get
+                Return GetImage("copy_3678")
+            End Get
+        End Property
+
+        Friend ReadOnly Property keys As System.Drawing.Bitmap
+            Get
+                Return GetImage("keys")
+            End Get
+        End Property
+
+        Friend ReadOnly Property tag_red_2596 As System.Drawing.Bitmap
+            Get
+                Return GetImage("tag_red_2596")
+            End Get
+        End Property
+
         Friend ReadOnly Property mail_delete As System.Drawing.Bitmap
             Get
                 Return GetImage("mail_delete")

@@ -287,5 +287,11 @@ Partial Class Settings
         End Property
     End Class
 
+    Partial Class Fields
+        Friend Function Clone() As Fields
+            Return DirectCast(MemberwiseClone(), Fields)
+        End Function
+    End Class
+
 End Class
 End Namespace
