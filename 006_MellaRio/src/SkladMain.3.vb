@@ -89,14 +89,6 @@ Partial Friend Class SkladMain
         InDisabledColor.Visible = Show
     End Sub
 
-    Private Sub InEnabledColor_Paint(sender As Object, e As PaintEventArgs) Handles InEnabledColor.Paint
-        Try
-            e.Graphics.FillRectangle(New SolidBrush(Enabled_User_color), New Rectangle(0, 0, sender.size.width, sender.size.height))
-        Catch ex As Exception
-            ErrorToLog(ex, "", False, False)
-        End Try
-    End Sub
-
     ''' <summary>
     ''' The type filter: one checked entry per stock type; the list shows the items of the checked
     ''' types (all when none is checked).

@@ -279,9 +279,9 @@ Partial Friend Class SkladMain
             ErrorToLog(ex, "", True, False)
         End Try
     End Sub
-    Private Sub NoInStock_Paint(sender As Object, e As System.Windows.Forms.PaintEventArgs) Handles InDisabledColor.Paint
+    Private Sub NoInStock_Paint(sender As Object, e As System.Windows.Forms.PaintEventArgs) Handles InDisabledColor.Paint, InEnabledColor.Paint
         Try
-            e.Graphics.FillRectangle(New SolidBrush(Disabled_User_color), New Rectangle(0, 0, sender.size.width, sender.size.height))
+            e.Graphics.FillRectangle(New SolidBrush(If(sender Is InEnabledColor, Enabled_User_color, Disabled_User_color)), New Rectangle(0, 0, sender.size.width, sender.size.height))
         Catch ex As Exception
             ErrorToLog(ex, "", False, False)
         End Try
