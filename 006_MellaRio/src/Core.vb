@@ -583,8 +583,8 @@ Partial Module Core
     Friend TemporaruStopActions As Boolean 'делаем запрос в Main на Tick WorkerForm.Show()
 
 
-    Friend Good_Data_Color As Color
-    Friend Bad_Data_Color As Color
+    Friend Good_Data_Color As Color = Color.Black
+    Friend Bad_Data_Color As Color = Color.Red
 
     Friend Users_SleepGane As Integer 'Статистика «Засыпающих» пользователей — код включается в свойствах «Дополнительные функции»
     Friend DHCP_POOL As List(Of DHCP)
