@@ -11,29 +11,6 @@ Partial Module Core
     Friend Class GRP_BG_info
     End Class
 
-    ''' <summary>
-    ''' The client-list filter: GUIDs of the ticked tariffs, groups, money accounts and services,
-    ''' indices of the ticked connections (routers) and the ticked conditions.
-    ''' </summary>
-    Friend Class FilterInfo
-        Friend Tarifs As New List(Of Long)
-        Friend Groups As New List(Of Long)
-        Friend GroupsAcc As New List(Of Long)
-        Friend Services As New List(Of Long)
-        Friend Connections As New List(Of Integer)
-        Friend Archive As Boolean
-        Friend Reserved As Boolean
-        Friend Stopped As Boolean
-        Friend Masters As Boolean
-        Friend LastUsers As Boolean
-        Friend WithPersonalFee As Boolean
-        Friend WithPersonalCredit As Boolean
-        Friend WithTurbo As Boolean
-        Friend WithDelauedFee As Boolean
-        Friend WithDelauedFeeAuto As Boolean
-        Friend WithPersSpeedLimit As Boolean
-    End Class
-
     <StructLayout(LayoutKind.Sequential)>
     Friend Structure POINTAPI
         Friend x As Integer
