@@ -856,48 +856,6 @@ Partial Module Core
     Friend Credit_User_color As Color 'Цвет пользователя в базе
     Friend Turbo_User_color As Color 'Цвет пользователя в базе
 
-    ''' <summary>
-    ''' Shows Msg with the buttons of Style and returns True for OK or Yes. With Counter above 0
-    ''' the box closes by itself after Counter seconds with DefAction; -1 waits for the user.
-    ''' </summary>
-    Friend Function GetYesOrNo(Optional Msg As String = "", Optional Caption As String = "", Optional Style As MsgBoxStyle = MsgBoxStyle.YesNo, Optional Counter As Integer = -1, Optional ShowInTaskbar As Boolean = False, Optional DefAction As DialogResult = DialogResult.OK) As Boolean
-        Using F As New Form With {.Text = If(Caption.Length > 0, Caption, Application.ProductName), .FormBorderStyle = FormBorderStyle.FixedDialog,
-                                  .StartPosition = FormStartPosition.CenterScreen, .MinimizeBox = False, .MaximizeBox = False,
-                                  .ShowInTaskbar = ShowInTaskbar, .AutoSize = True, .AutoSizeMode = AutoSizeMode.GrowAndShrink}
-            Dim L As New System.Windows.Forms.Label With {.Text = Msg, .AutoSize = True, .MaximumSize = New Size(480, 0), .Dock = DockStyle.Top, .Padding = New Padding(12)}
-            Dim P As New FlowLayoutPanel With {.FlowDirection = FlowDirection.RightToLeft, .AutoSize = True, .Dock = DockStyle.Bottom, .Padding = New Padding(6)}
-            Dim Results As DialogResult()
-            Select Case Style And 7
-                Case MsgBoxStyle.OkCancel : Results = {DialogResult.Cancel, DialogResult.OK}
-                Case MsgBoxStyle.YesNo : Results = {DialogResult.No, DialogResult.Yes}
-                Case MsgBoxStyle.YesNoCancel : Results = {DialogResult.Cancel, DialogResult.No, DialogResult.Yes}
-                Case MsgBoxStyle.RetryCancel : Results = {DialogResult.Cancel, DialogResult.Retry}
-                Case MsgBoxStyle.AbortRetryIgnore : Results = {DialogResult.Ignore, DialogResult.Retry, DialogResult.Abort}
-                Case Else : Results = {DialogResult.OK}
-            End Select
-            For Each R In Results
-                Dim B As New Button With {.Text = R.ToString, .DialogResult = R}
-                P.Controls.Add(B)
-                If R = DialogResult.Cancel Or R = DialogResult.No Then F.CancelButton = B
-                If R = DialogResult.OK Or R = DialogResult.Yes Then F.AcceptButton = B
-            Next
-            F.Controls.Add(P)
-            F.Controls.Add(L)
-            Dim T As New Timer
-            If Counter > 0 Then
-                T.Interval = Counter * 1000
-                AddHandler T.Tick, Sub()
-                                       T.Stop()
-                                       F.DialogResult = DefAction
-                                   End Sub
-                T.Start()
-            End If
-            Dim Res = F.ShowDialog()
-            T.Dispose()
-            Return Res = DialogResult.OK Or Res = DialogResult.Yes
-        End Using
-    End Function
-
     Friend Function CheckDB(ByRef SQLobj As SQL, ByRef NowClosing As Boolean) As Boolean
         Try
             ' A live connection is returned as is. Otherwise the caller's reference is replaced
