@@ -78,13 +78,14 @@ Partial Public Class API
         Return Nothing
     End Function
 
-    Public Function AddTelnetConnection(ConnectionName As String, IP As String, Login As String, Password As String, Optional Port As Short = 23, Optional Comment As String = "", Optional IsEnabled As Boolean = True) As API.TelnetConnection
+    Public Function AddTelnetConnection(ConnectionName As String, IP As String, Login As String, Password As String, Optional Port As Short = 23, Optional Comment As String = "", Optional IsEnabled As Boolean = True, Optional Timeout As Integer = 10) As API.TelnetConnection
         If Not isConnected Then Throw New Exception("MikroBILL is not connected!")
         Try
             Dim sb As New StringBuilder()
             Dim requestId As Long = CLng(Core.GetRandomString(16, {0, 1, 2, 3, 4, 5, 6, 7, 8, 9}))
-            ' The Short port is widened to Integer text, so the default 23 is sent as "23".
-            Core.AddArgsToString(sb, {CStr(requestId), ConnectionName, IP, CStr(CInt(Port)), Login, Password, Comment, CStr(IsEnabled)})
+            ' The Short port is widened to Integer text, so the default 23 is sent as "23". The
+            ' server reads the connection's timeout (seconds) after the enabled flag.
+            Core.AddArgsToString(sb, {CStr(requestId), ConnectionName, IP, CStr(CInt(Port)), Login, Password, Comment, CStr(IsEnabled), CStr(Timeout)})
             SVC_Connector.Send("ADD_TELNET" & Chr(1) & sb.ToString(), Nothing)
             GetWaiter(requestId, False, False, False)
             Return GetTelnets(ConnectionName)

@@ -8,13 +8,14 @@ Imports System.Security.Cryptography
 
 Class Crypto
 
-    ' Placeholder key material; supply the real values.
+    ' The key material of the server's Crypto (006's, which 003 links), so that the fields the
+    ' server sends encrypted (passwords, a cashier's name and contacts) read back.
     Friend Key() As Byte = {0, 0, 0, 0, _
      0, 0, 0, 0, 0, 0, _
      0, 0, 0, 0, 0, 0}
-    Friend IV() As Byte = {0, 0, 0, 0, _
-     0, 0, 0, 0, 0, 0, _
-     0, 0, 0, 0, 0, 0}
+    Friend IV() As Byte = {&H8, &H5, &HB, &H3A, _
+     &H1, &H4C, &HFE, &H3, &H42, &HAB, _
+     &H22, &H11, &H9, &HCB, &H56, &H25}
     Friend FindError As Boolean
 
     Sub New()

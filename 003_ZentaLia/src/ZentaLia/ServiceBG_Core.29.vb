@@ -337,8 +337,8 @@ CalmlyComplete:
                                                                "False||False||False||False||False||", i2, "", 0, "", "", New List(Of ULong), New List(Of ULong), 0, 0, Nothing)
 
                             If Not IsNothing(CI) Then
-                                CI.Comment = MyCommand(3)
-                                CI.Enabled = CBool(MyCommand(4))
+                                CI.Comment = MyCommand(4)
+                                CI.Enabled = CBool(MyCommand(5))
                                 AddStandartTools(CI)
                                 CI.ProcessCashierGroups()
                                 MyParams.CashiersList.Add(CI)

@@ -155,6 +155,22 @@ Partial Module ServiceBG_Core
     End Sub
 
     ''' <summary>
+    ''' GET_FIRST_FREE_IP (started by Service_GET_FIRST_FREE_IP): the NumberOfFree-th free address
+    ''' of a pool (GetFirstFreeIP). A console sends (tag, pool, number, client, group, -1, previous
+    ''' address, routers joined by "||"), the API library (tag, number, pool, tariff, group).
+    ''' </summary>
+    Friend Sub Waiter_GET_FIRST_FREE_IP(ConnectedTerminal As ConnectedTerminalInfo, WBG As Waiter_BG, MyCommand As String())
+        Dim IP As String
+        If ConnectedTerminal.ConnectionType = ConnectedTerminalInfo.ConnectionTypeInfo.API_Engine Then
+            IP = GetFirstFreeIP(True, CLng(MyCommand(3)), CInt(MyCommand(2)), Nothing, Nothing, FindGroupIndexFromGUID(CLng(MyCommand(5))), FindTarifIndexFromGUID(CLng(MyCommand(4))))
+        Else
+            Dim Tiks = If(MyCommand.Length > 8, MyCommand(8).Split({"||"}, StringSplitOptions.RemoveEmptyEntries), New String() {})
+            IP = GetFirstFreeIP(True, CLng(MyCommand(2)), CInt(MyCommand(3)), If(Tiks.Length > 0, Tiks, Nothing), FindUSRindexFromShortGUID(CLng(MyCommand(4))), FindGroupIndexFromGUID(CLng(MyCommand(5))))
+        End If
+        WBG.Send(ConnectedTerminal, "WAITER" & Chr(1) & MyCommand(1) & Chr(1) & IP)
+    End Sub
+
+    ''' <summary>
     ''' GET_CASHIER (tag, cashier GUID): the cashier as the cashier list writes him (CashierItem).
     ''' </summary>
     Friend Sub Service_GET_CASHIER(ConnectedTerminal As ConnectedTerminalInfo, SBG As ServiceBG, MyCommand As String(), CIND As CashierInfo)
