@@ -13,13 +13,6 @@ Partial Class MainForm
     End Class
 
     ''' <summary>
-    ''' An open stock window (the StocksWindows list).
-    ''' </summary>
-    Friend Class SkladMain
-        Inherits Form
-    End Class
-
-    ''' <summary>
     ''' Opens the client card (AddUsr) for the clients at these UsersArray indexes: Tag 1 is the
     ''' edit mode, and several clients are edited together (ManyUsers), where a DarkGray field
     ''' keeps each client's stored value. Indexes outside UsersArray are skipped. Modal opens the
