@@ -125,6 +125,7 @@ Partial Friend Class GroupInfo
         UploadTreeIDs.Add(New IDsAndTiks4(ID, TikName))
     End Sub
     Public Sub New(ByVal Name_ As String, ByVal GUID_ As Long, ByVal DefInterface_ As String, ByVal LinkedPoolGUID_ As Long, ByVal LinkedPoolGUID2_ As Long)
+        Me.New()
         Me.Name = Name_
         ' A GUID below 10000 is replaced by a random 14-digit number. Fourteen digits always fit
         ' in a Long.
@@ -137,9 +138,23 @@ Partial Friend Class GroupInfo
         LinkedPoolGUID = LinkedPoolGUID_
         LinkedPoolGUID2 = LinkedPoolGUID2_
     End Sub
+    ''' <summary>
+    ''' Empty texts, the reader's queue kinds, empty lists and limits: what the group reader and
+    ''' writer, the client's SetGroup and the router sync use without a check.
+    ''' </summary>
     Public Sub New()
-
-
+        Name = ""
+        DefInterface = "" : OutInterface2 = "" : _DHCP_Server = "" : ContractPreffix = "" : Information = ""
+        TelnetOnCommands = "" : TelnetOffCommands = "" : PPPprofile = "" : PPPprofile2 = "" : LinkedQiwiBOX = ""
+        UserManagerCustomer = "" : UserManagerProfile = "" : SQkind = "sfq" : TotalQueueType = "default-small"
+        RADIUS_Attributes = New List(Of RADIUS_Attribute_Info)
+        LinkedTiks = New List(Of Long)
+        AutoAddRanges = New List(Of IPRange)
+        DownloadTreeIDs = New List(Of IDsAndTiks4)
+        UploadTreeIDs = New List(Of IDsAndTiks4)
+        TimeBilling = New User.TimeBillingInfo(New Single() {}, New Single() {}, New Single() {}, New String() {}, New String() {}, New Boolean() {})
+        MonthTrafLimits = New User.MonthLimits(0, Nothing, 0, 0, 0.0!, 0, 0, 8, False, 0, 0)
+        DayTrafLimits = New User.DayLimits(0, Nothing, 0, 0, 0.0!, 0, 0, 8, False, 0, 0)
     End Sub
 End Class
 Partial Friend Class IP_MAC_Info

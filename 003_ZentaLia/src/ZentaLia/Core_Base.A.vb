@@ -3,8 +3,8 @@ Imports System.Threading
 Partial Module Core
 
 #Region "Database: flags and state"
-    ''' <summary>Clients are kept in the database (users_list) besides the XML file.</summary>
-    Friend XML_TO_DB As Boolean
+    ''' <summary>Clients are kept in the database (users_list) besides the XML file: the saves write them there, and the read takes them from there when the file holds none (NO_XML_TO_DB turns that off).</summary>
+    Friend XML_TO_DB As Boolean = True
     ''' <summary>Clients are never read from the database, only from the XML file.</summary>
     Friend NO_XML_TO_DB As Boolean
     ''' <summary>Balances are not synchronised with the database.</summary>

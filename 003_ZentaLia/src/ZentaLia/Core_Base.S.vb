@@ -11,13 +11,14 @@ Partial Module Core
     ''' configuration (which also starts the console/API server, the agents' server and the
     ''' payment readers) and starts BG_Class.GO on its own thread. Runs once; a second call does
     ''' nothing. On the first start of the headless core (no MikroBILL.xml yet) the first-start
-    ''' wizard asks for the database and the administrator, and the configuration is then saved.
+    ''' wizard asks for the database and the administrator and the configuration is saved before
+    ''' it is read, so the read finds the wizard's administrator and adds no default one.
     ''' </summary>
     Friend Sub StartCore(ServiceMode As Boolean)
         If CoreStarted Then Exit Sub
         CoreStarted = True
         BILLstartTime = Now
-        ExecutableFile = Reflection.Assembly.GetEntryAssembly().Location
+        ExecutableFile = Reflection.Assembly.GetExecutingAssembly().Location
         ExecutablePath = GetProcessPath()
         InitStrings()
         CreateParams(ServiceMode)
@@ -35,13 +36,15 @@ Partial Module Core
         SaveCFGcore = New SaveCFG_BG
         BG_Fee = New FeeMonitor
 
-        SLC.ReadCFG()
-        PoolReadEnded = True
         If FirstRun And ServiceMode And Not IsWin() Then
+            Directory.CreateDirectory(ConfPath)
             Dim FS As New FirstStart
             FS.ShowDialog()
-            SaveCFGcore.SaveNow = True
+            MyParams.Initialized = True
+            SaveCFGcore.GO()
         End If
+        SLC.ReadCFG()
+        PoolReadEnded = True
 
         BG_Worker = New BG_Class
         Dim BG_Thread As New Threading.Thread(AddressOf BG_Worker.GO)
@@ -58,6 +61,10 @@ Partial Module Core
         MyParams.CreateLists()
         MyParams.BillParams = New Settings.BillSettings
         MyParams.Activation = New Activation
+        MyParams.TIConnectionInfo = New Settings.TIConnect
+        MyParams.NullReservation = New Settings.ReservingInfo
+        MyParams.GoodQueueTypes = GetSQkind_List()
+        MyParams.GoodTotalQueueTypes = New List(Of String) From {"default", "default-small", "ethernet-default", "hotspot-default", "MikroBILL_PFIFO", "MikroBILL_SFQ", "MikroBILL_CAKE", "MikroBILL_CODEL"}
         MyParams.ServiceMode = ServiceMode
         UsersArray = New List(Of User)
         ConfName = ""

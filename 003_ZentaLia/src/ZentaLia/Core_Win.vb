@@ -230,8 +230,12 @@ Module Core_Win
             ErrorToLog(ex)
         End Try
     End Sub
+    ''' <summary>
+    ''' Lets the console's window draw during a long job; the headless core (ServiceMode) has no
+    ''' window, and may run where there is no display.
+    ''' </summary>
     Friend Sub WinDoEvents()
-        Application.DoEvents()
+        If Not MyParams.ServiceMode Then Application.DoEvents()
     End Sub
 
     ''' <summary>

@@ -211,7 +211,7 @@ ext_file_save:
                 Dim fI3 As New IO.FileInfo(ExecutableFile)
                 ' This records the assembly version plus the executable's last write time as
                 ' "dd.MM.yyyy HH:mm".
-                xml.WriteAttributeString("FileVersion", Reflection.Assembly.GetEntryAssembly().GetName().Version.ToString & "  " & fI3.LastWriteTime.ToString("dd.MM.yyyy HH:mm"))
+                xml.WriteAttributeString("FileVersion", Reflection.Assembly.GetExecutingAssembly().GetName().Version.ToString & "  " & fI3.LastWriteTime.ToString("dd.MM.yyyy HH:mm"))
                 xml.WriteAttributeString("Copyright", "Петров Иван Сергеевич")
                 xml.WriteAttributeString("e-mail", "author@mailhost.example")
                 xml.WriteEndElement()

@@ -364,7 +364,7 @@ Creating_default_tariffs:
                                     If Not IsNothing(ConfFile1.SelectNodes("/MikroBill_config/Config")(0).Attributes("FileVersion")) Then
                                         Dim PrvVers As String = ConfFile1.SelectNodes("/MikroBill_config/Config")(0).Attributes("FileVersion").Value
                                         Dim PrevMBVerStr As String = PrvVers.Split(" "c)(0).Replace(".", "")
-                                        Dim CurMBVerStr As String = System.Reflection.Assembly.GetEntryAssembly.GetName().Version.ToString
+                                        Dim CurMBVerStr As String = System.Reflection.Assembly.GetExecutingAssembly.GetName().Version.ToString
                                         If PrevMBVerStr <> CurMBVerStr Then
                                             Dim PrevP As String() = Split(CINF.PersonalParams, "||")
                                             ' Only lists with at least 134 entries are changed.

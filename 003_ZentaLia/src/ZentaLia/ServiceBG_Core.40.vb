@@ -156,8 +156,8 @@ Partial Module ServiceBG_Core
                                     ProcessInitialBallance(NewUSR, Tarif)
                                 End If
                                 NewUSR.Billing.ChangeTariffInitiator = CIND.GUID
-                                NewUSR.Billing.SetGroup(MyCommand(8), False, True, False)
-                                NewUSR.Billing.SetTarif(MyCommand(7), False, False, False, False, False, False, True, True, False, False, False)
+                                NewUSR.Billing.SetGroup(If(IsNothing(Group), "", Group.Name), False, True, False)
+                                NewUSR.Billing.SetTarif(If(IsNothing(Tarif), "", Tarif.Name), False, False, False, False, False, False, True, True, False, False, False)
                             End If
 
                             If Not IsNothing(U1) Then

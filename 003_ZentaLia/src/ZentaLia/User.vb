@@ -206,10 +206,10 @@ Namespace ZentaLia
                     End Try
                 End Set
             End Property
-            Friend PrevGetTurboAndPromisePay() As String
+            Friend PrevGetTurboAndPromisePay() As String = {}
             Friend NoBalanceThisUser As Boolean
             Friend PaymentMinutes As Integer
-            Friend ServicesWithPersonalFee As List(Of ServicesPersonalFee)
+            Friend ServicesWithPersonalFee As New List(Of ServicesPersonalFee)
             Friend prevPersonalFeePlaneDisable As Boolean
             Friend prevPersonalFee As Single
             Friend prevPersonalFeeAlgoritm As PersonalFeeOrCreditAlgoritmType
@@ -310,9 +310,9 @@ Namespace ZentaLia
             Friend RecomendedPay As Single
             Friend AdrCoords As String
             Friend SetCreditCashierGUID As Int64
-            Friend EarlyActivatedServices As List(Of Int64)
+            Friend EarlyActivatedServices As New List(Of Int64)
             Friend UserSideID As Int64
-            Friend ReservStartsPerYear As List(Of DateTime)
+            Friend ReservStartsPerYear As New List(Of DateTime)
             Friend ZajzevUploaded As Boolean
             Friend _StopedByDates As Boolean
             Friend Property StopedByDates As Boolean
@@ -404,7 +404,7 @@ Namespace ZentaLia
             Friend _RemovedDate As Date = Date.MaxValue
             Friend AgentLastConnectionTime As Date
             Friend PrevMyCredit As Single
-            Friend UserMikrotikTraffic As List(Of TrafficAndTiks)
+            Friend UserMikrotikTraffic As New List(Of TrafficAndTiks)
             Friend DelayedFeeLen As Integer
             Friend _TurboLen As Integer
             Friend _DelayedFeeGUID As Int64
@@ -454,7 +454,7 @@ Namespace ZentaLia
             Friend FriendlyAccessLastStarted As DateTime
             Friend FriendlyAccessPrevPeriod As Integer
             Friend LastFriendlyAccess As Int64
-            Friend FriendlyAccessStartLog As List(Of DateTime)
+            Friend FriendlyAccessStartLog As New List(Of DateTime)
             Friend NoWaitCash As Boolean
             Friend NoMessageAboutBlock As Boolean
 
@@ -490,8 +490,8 @@ Namespace ZentaLia
 
             Friend ProstoTV_UserID As Integer
             Friend ProstoTV_UserPassword As String
-            Friend ProstoPlaylist As List(Of ProstoPlaylistInfo)
-            Friend ProstoUsers As List(Of ProstoUserInfo)
+            Friend ProstoPlaylist As New List(Of ProstoPlaylistInfo)
+            Friend ProstoUsers As New List(Of ProstoUserInfo)
 
 
             Friend MegogoTV_UserID As Integer
@@ -587,7 +587,7 @@ Namespace ZentaLia
 
             '========================
 
-            Friend TimeBilling As TimeBillingInfo
+            Friend TimeBilling As New TimeBillingInfo(New Single() {}, New Single() {}, New Single() {}, New String() {}, New String() {}, New Boolean() {})
             Friend CurServices As New List(Of CurServiceInfo)
             Friend _MinusOnPrevPay As Boolean
             Friend PayDateChangedAfterMinus As Boolean
@@ -615,7 +615,7 @@ Namespace ZentaLia
 
             Friend LocalTriggersStack As List(Of TriggerStackInfo)
             Friend LocalScriptsStack As List(Of TriggerStackInfo)
-            Friend IPandPool As List(Of IPandPoolInfo)
+            Friend IPandPool As New List(Of IPandPoolInfo)
             Friend PersonalCreditChangedDate As Date
             Friend _PersonalCredit As Single
             Private _PersonalCreditAlgoritm As PersonalFeeOrCreditAlgoritmType
@@ -652,7 +652,7 @@ Namespace ZentaLia
             Friend LastCashAdd As Date
             Friend LastPayInCurMonth As Date
             Friend DaysInLastMonthWithNegativeBallance As Integer
-            Friend DaysInLastMonthWithNetActivity As List(Of DateTime)
+            Friend DaysInLastMonthWithNetActivity As New List(Of DateTime)
             Friend DaysInLastMonthWithNegativeBallance2 As New List(Of DateTime)
             Friend DaysInLastMonthWithPositiveBallance2 As New List(Of DateTime)
             Friend DaysInLastMonthWithCurTariff As New List(Of DateTime)

@@ -1,0 +1,124 @@
+Imports System.IO
+Imports MySqlConnector
+Imports Xunit
+Imports ZentaLia
+
+''' <summary>
+''' What the server holds survives a restart: the headless core started in process on a new
+''' database is given tariffs, a group and clients through its own add path, saves, and a fresh
+''' read of the same config and database finds them all.
+''' </summary>
+<Collection("Core state")>
+Public Class RestartTests
+
+    Private Const ConfDir As String = "/var/EldaTor"
+
+    ''' <summary>
+    ''' Drops every table of the local database "billing", so the first start creates them again.
+    ''' </summary>
+    Private Shared Sub EmptyDatabase()
+        Using C As New MySqlConnection("Server=127.0.0.1;Port=3306;Database=billing;User ID=billing;Password=billing")
+            C.Open()
+            Dim Tables As New List(Of String)
+            Using Cmd As New MySqlCommand("SELECT table_name FROM information_schema.tables WHERE table_schema = 'billing'", C)
+                Using R = Cmd.ExecuteReader
+                    While R.Read
+                        Tables.Add(R.GetString(0))
+                    End While
+                End Using
+            End Using
+            For Each T In Tables
+                Using Cmd As New MySqlCommand("DROP TABLE `" & T & "`", C)
+                    Cmd.ExecuteNonQuery()
+                End Using
+            Next
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' An API terminal logged on as the cashier: what the server answers stays in its CMD_Stack.
+    ''' </summary>
+    Private Shared Function ApiTerminal(Cashier As Settings.CashierInfo) As Settings.ConnectedTerminalInfo
+        Return New Settings.ConnectedTerminalInfo(Nothing, Cashier.GUID) With {.HandShake = True, .GoodLogin = True, .ParentCashierGUID = Cashier.GUID, .ConnectionType = Settings.ConnectedTerminalInfo.ConnectionTypeInfo.API_Engine}
+    End Function
+
+    ''' <summary>
+    ''' Stops the console/API server the configuration's read started (its listener, transport and
+    ''' client-state threads), as the end of the process would.
+    ''' </summary>
+    Private Shared Sub StopServer()
+        If IsNothing(ServiceBG_Core.SVCc) Then Exit Sub
+        ServiceBG_Core.SVCc.NeedToRestart = True
+        ServiceBG_Core.SVCc.NeedToRestart2 = True
+        Core.SVC_Connector_Thread.Join(10000)
+        Core.SVC_Connector_Thread2.Join(10000)
+        Core.SVC_States_Thread_Obj.BreakStatesThread = True
+        Core.SVC_States_Thread.Join(10000)
+    End Sub
+
+    ''' <summary>
+    ''' Needs the local MariaDB (README). A first start of the core on an empty database (the
+    ''' wizard's answers given as a silent install; its background workers left off), then two
+    ''' tariffs, a group and three clients added by an API terminal of the wizard's administrator,
+    ''' the server's save, and a fresh read of the config and the database: every client is
+    ''' there with its tariff and group.
+    ''' </summary>
+    <Fact>
+    Public Sub TariffsGroupAndClientsAddedAreThereAfterARestart()
+        Dim Saved As String = Nothing
+        If Directory.Exists(ConfDir) Then
+            Saved = ConfDir & ".saved-" & Now.Ticks
+            Directory.Move(ConfDir, Saved)
+        End If
+        Try
+            EmptyDatabase()
+            Core.SILENT_INSTALL_DICT = New Dictionary(Of Object, Object) From {
+                {"db_ip", "127.0.0.1"}, {"db_port", "3306"}, {"db_name", "billing"}, {"db_login", "billing"},
+                {"db_pass", "billing"}, {"admin_login", "Admin"}, {"admin_pass", "secret1"}}
+            Core.NO_START_BG = True
+            Core.StartCore(True)
+
+            Dim Admin = Core.MyParams.CashiersList.Single(Function(C) C.CashierLogin = "Admin")
+            Dim SBG As New ServiceBG
+            Dim T = ApiTerminal(Admin)
+            SBG.ProcessCommand2({"ADD_TARIFF", "1", "Home", "0", "0", "10240", "10240", "0", "0", "1", "10", "0", "0", "1"}, T)
+            SBG.ProcessCommand2({"ADD_TARIFF", "2", "Office", "0", "0", "20480", "20480", "0", "0", "1", "20", "0", "0", "1"}, T)
+            SBG.ProcessCommand2({"ADD_GROUP", "3", "North"}, T)
+            Dim Home = Core.MyParams.Tarifs.Single(Function(X) X.Name = "Home")
+            Dim Office = Core.MyParams.Tarifs.Single(Function(X) X.Name = "Office")
+            Dim North = Core.MyParams.Groups.Single(Function(X) X.Name = "North")
+            SBG.ProcessCommand2({"ADD_USER", "4", "client1", "login1", "pass1", "10.0.0.1", "00:11:22:33:44:01", CStr(Home.GUID), CStr(North.GUID)}, T)
+            SBG.ProcessCommand2({"ADD_USER", "5", "client2", "login2", "pass2", "10.0.0.2", "00:11:22:33:44:02", CStr(Home.GUID), CStr(North.GUID)}, T)
+            SBG.ProcessCommand2({"ADD_USER", "6", "client3", "login3", "pass3", "10.0.0.3", "00:11:22:33:44:03", CStr(Office.GUID), CStr(North.GUID)}, T)
+            Assert.Equal(3, Core.UsersArray.Count)
+            Core.SLC.SaveCFG(True)
+
+            ' The save keeps the clients in the database (users_list), not in the file: the read
+            ' after the restart takes them from there.
+            Dim Conf As New Xml.XmlDocument
+            Conf.Load(Path.Combine(ConfDir, "MikroBILL.xml"))
+            Assert.Equal(0, Conf.SelectNodes("/MikroBill_config/Users/UserItem").Count)
+
+            StopServer()
+            Core.CreateParams(True)
+            Core.SLC.ReadCFG()
+            Assert.Equal({"Home", "Office"}, Core.MyParams.Tarifs.Select(Function(X) X.Name).Where(Function(N) N = "Home" Or N = "Office").ToArray)
+            Assert.Equal({"North"}, Core.MyParams.Groups.Select(Function(X) X.Name).ToArray)
+            Dim Clients = Core.UsersArray.OrderBy(Function(U) U.Autorize.Client).ToList
+            Assert.Equal({"client1", "client2", "client3"}, Clients.Select(Function(U) U.Autorize.Client).ToArray)
+            Assert.Equal({"Home", "Home", "Office"}, Clients.Select(Function(U) U.Billing.Tarif.Name).ToArray)
+            Assert.Equal({"North", "North", "North"}, Clients.Select(Function(U) U.Billing.Group.Name).ToArray)
+            Assert.Equal({"10.0.0.1", "10.0.0.2", "10.0.0.3"}, Clients.Select(Function(U) U.Autorize.IP_MAC(0).IP).ToArray)
+        Finally
+            StopServer()
+            Core.NO_START_BG = False
+            Core.SILENT_INSTALL_DICT = Nothing
+            Try
+                If Directory.Exists(ConfDir) Then Directory.Delete(ConfDir, True)
+                If Not IsNothing(Saved) Then Directory.Move(Saved, ConfDir)
+            Catch
+            End Try
+        End Try
+    End Sub
+
+End Class
