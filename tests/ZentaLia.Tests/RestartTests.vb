@@ -11,8 +11,6 @@ Imports ZentaLia
 <Collection("Core state")>
 Public Class RestartTests
 
-    Private Const ConfDir As String = "/var/EldaTor"
-
     ''' <summary>
     ''' Drops every table of the local database "billing", so the first start creates them again.
     ''' </summary>
@@ -65,11 +63,7 @@ Public Class RestartTests
     ''' </summary>
     <Fact>
     Public Sub TariffsGroupAndClientsAddedAreThereAfterARestart()
-        Dim Saved As String = Nothing
-        If Directory.Exists(ConfDir) Then
-            Saved = ConfDir & ".saved-" & Now.Ticks
-            Directory.Move(ConfDir, Saved)
-        End If
+        Dim Saved As String = StartSTests.PutConfigAside()
         Try
             EmptyDatabase()
             Core.SILENT_INSTALL_DICT = New Dictionary(Of Object, Object) From {
@@ -96,7 +90,7 @@ Public Class RestartTests
             ' The save keeps the clients in the database (users_list), not in the file: the read
             ' after the restart takes them from there.
             Dim Conf As New Xml.XmlDocument
-            Conf.Load(Path.Combine(ConfDir, "MikroBILL.xml"))
+            Conf.Load(Path.Combine(StartSTests.ConfDir, "MikroBILL.xml"))
             Assert.Equal(0, Conf.SelectNodes("/MikroBill_config/Users/UserItem").Count)
 
             StopServer()
@@ -113,11 +107,7 @@ Public Class RestartTests
             StopServer()
             Core.NO_START_BG = False
             Core.SILENT_INSTALL_DICT = Nothing
-            Try
-                If Directory.Exists(ConfDir) Then Directory.Delete(ConfDir, True)
-                If Not IsNothing(Saved) Then Directory.Move(Saved, ConfDir)
-            Catch
-            End Try
+            StartSTests.RestoreConfig(Saved)
         End Try
     End Sub
 

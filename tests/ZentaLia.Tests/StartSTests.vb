@@ -16,7 +16,29 @@ Public Class StartSTests
     ''' <summary>
     ''' The config folder of the core outside Windows (Core_Unix.GetConfPath).
     ''' </summary>
-    Private Const ConfDir As String = "/var/EldaTor"
+    Friend Const ConfDir As String = "/var/EldaTor"
+
+    ''' <summary>
+    ''' Moves the config folder aside, so the core starts as on a new install; returns where it went
+    ''' (Nothing when there was none).
+    ''' </summary>
+    Friend Shared Function PutConfigAside() As String
+        If Not Directory.Exists(ConfDir) Then Return Nothing
+        Dim Saved As String = ConfDir & ".saved-" & Now.Ticks
+        Directory.Move(ConfDir, Saved)
+        Return Saved
+    End Function
+
+    ''' <summary>
+    ''' Removes the config folder the core wrote and brings back the one put aside.
+    ''' </summary>
+    Friend Shared Sub RestoreConfig(Saved As String)
+        Try
+            If Directory.Exists(ConfDir) Then Directory.Delete(ConfDir, True)
+            If Not IsNothing(Saved) Then Directory.Move(Saved, ConfDir)
+        Catch
+        End Try
+    End Sub
 
     Private Shared Function StartCoreProcess() As Process
         Dim Exe As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "App.exe")
@@ -104,11 +126,7 @@ Public Class StartSTests
     ''' </summary>
     <Fact>
     Public Sub HeadlessCoreFirstStartWritesItsConfigAndTheNextStartListens()
-        Dim Saved As String = Nothing
-        If Directory.Exists(ConfDir) Then
-            Saved = ConfDir & ".saved-" & Now.Ticks
-            Directory.Move(ConfDir, Saved)
-        End If
+        Dim Saved As String = PutConfigAside()
         Dim P As Process = Nothing
         Try
             Dim Conf As String = Path.Combine(ConfDir, "MikroBILL.xml")
@@ -141,11 +159,7 @@ Public Class StartSTests
             Assert.False(P.HasExited)
         Finally
             StopCoreProcess(P)
-            Try
-                If Directory.Exists(ConfDir) Then Directory.Delete(ConfDir, True)
-                If Not IsNothing(Saved) Then Directory.Move(Saved, ConfDir)
-            Catch
-            End Try
+            RestoreConfig(Saved)
         End Try
     End Sub
 
