@@ -200,22 +200,6 @@ Partial Module Core
         End Try
         Return False
     End Function
-    ''' <summary>
-    ''' The clipboard needs an STA thread, so the copy runs on its own STA thread whatever the
-    ''' caller's apartment. It is a foreground thread, so the process does not exit before the copy
-    ''' finishes. The method returns before the copy is done.
-    ''' </summary>
-    Friend Sub CopyToClipboard(ByVal Text As String)
-        Try
-            Dim clipt As ClipboardClass = New ClipboardClass(Text)
-            Dim clipThread As Thread = New Thread(New ThreadStart(AddressOf clipt.Go))
-            clipThread.SetApartmentState(ApartmentState.STA)
-            clipThread.IsBackground = False
-            clipThread.Start()
-        Catch ex As Exception
-            ErrorToLog(ex, "", False, False)
-        End Try
-    End Sub
     Friend Function GetNextFeeDate(ByVal Usr As User) As Date
 
         ' Fallback for any other payment type. It is today shifted back by FeeDivSecs2 when

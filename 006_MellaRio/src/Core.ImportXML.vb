@@ -7,7 +7,7 @@ Partial Module Core
                 Dim XMLImp As XMLImport
                 XMLImp = New XMLImport
                 If XMLImp.ShowDialog = DialogResult.OK Then
-                    SaveLoadCore.ReadCFG(OFD.FileName, XMLImp.ImportType.SelectedIndex = 0, XMLImp.RestoreOptions)
+                    SLC.ReadCFG(OFD.FileName, True, XMLImp.RestoreOptions)
                     GetYesOrNo(Strings(46), "", vbInformation, 3, False, DialogResult.OK)
                 End If
             End If

@@ -9,22 +9,4 @@ Partial Module Core
     ''' </summary>
     Friend QUIET_START As Boolean
 
-    ''' <summary>
-    ''' Puts a text on the clipboard from its own STA thread (CopyToClipboard).
-    ''' </summary>
-    Friend Class ClipboardClass
-        Private ReadOnly Text As String
-
-        Friend Sub New(Text_ As String)
-            Text = Text_
-        End Sub
-
-        Friend Sub Go()
-            Try
-                Clipboard.SetText(Text)
-            Catch ex As Exception
-                ErrorToLog(ex, "", False, False)
-            End Try
-        End Sub
-    End Class
 End Module

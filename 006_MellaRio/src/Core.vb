@@ -533,7 +533,7 @@ Partial Module Core
     Friend ReReadTypesOnMap As Boolean 'Необходимо перечитать всё оборудование
     Friend ReReadTemplate As Boolean 'Необходимо перечитать Шаблоны
     Private Const My_TAB As Char = Chr(9)
-    Private SLC3 As New SaveLoadCore3
+    Friend SLC3 As New SaveLoadCore3
 
     Friend Cashiers_PrivIDs1() As Integer 'Касса - привелегии
     Friend Cashiers_PrivIDs2() As Integer 'Аккаунтс - привелегии

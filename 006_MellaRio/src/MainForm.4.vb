@@ -489,7 +489,7 @@ Partial Friend Class MainForm
         End Try
     End Sub
 
-    Private Sub ПомесячныйОтчётОФинансовыхПоступленияхToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles ПомесячныйОтчётОФинансовыхПоступленияхToolStripMenuItem.Click
+    Private Sub ПомесячныйОтчётОФинансовыхПоступленияхToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles ПомесячныйОтчётОФинансовыхПоступленияхToolStripMenuItem.Click, ПомесячныйОтчётОбАктивностиToolStripMenuItem.Click
         Try
 
             Dim SMR As New StartBG8

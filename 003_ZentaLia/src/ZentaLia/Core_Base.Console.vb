@@ -632,6 +632,95 @@ Partial Module Core
     End Function
 
     ''' <summary>
+    ''' The filter-order window (FilterConf): which filters the client list's filter panel offers
+    ''' (MyParams.FilterConfigArr), and in what order.
+    ''' </summary>
+    Friend Sub ConfigureFilters()
+        Try
+            Dim cfg As New FilterConf
+            ' Each row's original position serves as its filter ID.
+            For i = 0 To cfg.ColumnsList.Items.Count - 1
+                cfg.ColumnsList.Items(i).Tag = i
+            Next
+            For i = 0 To cfg.ColumnsList.Items.Count - 1
+                For m = 0 To MyParams.FilterConfigArr.Count - 1
+                    If MyParams.FilterConfigArr(m).FilterID = cfg.ColumnsList.Items(i).Tag Then
+                        With cfg.ColumnsList
+                            .Items(i).Checked = MyParams.FilterConfigArr(m).FilterEnabled
+                            ' Move the row to its saved position by inserting a copy at that index
+                            ' and removing the original.
+                            If .Items(i).Index <> m Then
+                                Dim LVV As ListViewItem = .Items(i)
+                                .Items.Insert(m, .Items(i).Clone)
+                                LVV.Remove()
+                            End If
+                        End With
+                    End If
+                Next
+            Next
+            If cfg.ShowDialog() = Windows.Forms.DialogResult.OK Then
+                Try
+                    ' On OK, the saved settings are rebuilt in the order shown, keeping each row's
+                    ' ID and checked state.
+                    MyParams.FilterConfigArr.Clear()
+                    For i = 0 To cfg.ColumnsList.Items.Count - 1
+                        MyParams.FilterConfigArr.Add(New Settings.FilterConfInfo(CByte(cfg.ColumnsList.Items(i).Tag), cfg.ColumnsList.Items(i).Checked))
+                    Next
+                Catch ex As Exception
+                    ErrorToLog(ex, "", False, False)
+                End Try
+            End If
+            cfg.Dispose()
+            cfg = Nothing
+        Catch ex As Exception
+            ErrorToLog(ex, "", False, False)
+        End Try
+    End Sub
+
+    Friend CelendarForm As CelendarFRM
+
+    ''' <summary>
+    ''' The standard arrow of SetSystemCursor.
+    ''' </summary>
+    Friend Const OCR_NORMAL As Integer = 32512
+
+    ''' <summary>
+    ''' The clipboard needs an STA thread, so the copy runs on its own STA thread whatever the
+    ''' caller's apartment. It is a foreground thread, so the process does not exit before the copy
+    ''' finishes. The method returns before the copy is done.
+    ''' </summary>
+    Friend Sub CopyToClipboard(ByVal Text As String)
+        Try
+            Dim clipt As ClipboardClass = New ClipboardClass(Text)
+            Dim clipThread As Threading.Thread = New Threading.Thread(New Threading.ThreadStart(AddressOf clipt.Go))
+            clipThread.SetApartmentState(Threading.ApartmentState.STA)
+            clipThread.IsBackground = False
+            clipThread.Start()
+        Catch ex As Exception
+            ErrorToLog(ex, "", False, False)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' Puts a text on the clipboard from its own STA thread (CopyToClipboard).
+    ''' </summary>
+    Friend Class ClipboardClass
+        Private ReadOnly Text As String
+
+        Friend Sub New(Text_ As String)
+            Text = Text_
+        End Sub
+
+        Friend Sub Go()
+            Try
+                Clipboard.SetText(Text)
+            Catch ex As Exception
+                ErrorToLog(ex, "", False, False)
+            End Try
+        End Sub
+    End Class
+
+    ''' <summary>
     ''' A menu window made ahead, taken by the next menu that opens.
     ''' </summary>
     Friend SlowForms_MenuForm As MenuForm

@@ -33,10 +33,6 @@ Partial Module Core
     ''' </summary>
     Friend HFRMStart As Boolean
 
-    ''' <summary>
-    ''' The standard arrow of SetSystemCursor.
-    ''' </summary>
-    Friend Const OCR_NORMAL As Integer = 32512
 
     ''' <summary>
     ''' List-view item states of LVITEM.state and stateMask.

@@ -37,4 +37,34 @@ Partial Module Core
         Next
     End Sub
 
+    ''' <summary>
+    ''' The client's balance corrected by PaySize with no payment, as the server's
+    ''' USERS_SET_CASH_DIFF does.
+    ''' </summary>
+    Friend Sub SetCashDiff(ByVal Usr As User, ByVal PaySize As Decimal)
+        SetCash(Usr, Usr.Billing.Money + PaySize, , MyCashier)
+    End Sub
+
+    ''' <summary>
+    ''' The clients' export columns (MyParams.ColumnsToExport) joined by the export separator.
+    ''' </summary>
+    Friend Function ExportUsrData(IndArr() As User) As String
+        Dim Columns As New List(Of Long)
+        For Each S As String In Split(MyParams.ColumnsToExport, "*")
+            If IsNumeric(S) Then Columns.Add(CLng(S))
+        Next
+        Return ExportUsrData(IndArr, Columns, MyParams.ExportDataSerarationChar)
+    End Function
+
+    ''' <summary>
+    ''' The service of this GUID enabled for the client, as the administrator's.
+    ''' </summary>
+    Friend Sub ProcessServiceEnable(SVC_GUID As Long, Usr As User, Quantity As Decimal)
+        ProcessServiceEnable(FindIndexCore.FindServiceIndexFromGUID(SVC_GUID), Usr, Quantity:=Quantity, InitiatorGUID:=MyCashier.GUID)
+    End Sub
+
+    Friend Sub ProcessServiceDisable(SVC_GUID As Long, Usr As User)
+        ProcessServiceDisable(FindIndexCore.FindServiceIndexFromGUID(SVC_GUID), Usr, InitiatorGUID:=MyCashier.GUID)
+    End Sub
+
 End Module

@@ -102,30 +102,11 @@ Partial Class MainForm
     End Sub
 
     ''' <summary>
-    ''' The toolbar's synchronisation button: every router connection is marked to be synced.
+    ''' The tool strip's settings button (the other windows call it to send the operator to the
+    ''' settings).
     ''' </summary>
     Friend Sub ToolStripButton1_Click(sender As Object, e As EventArgs) Handles ToolStripButton1_777.Click
-        Try
-            For Each MT As Settings.Connection In MyParams.ConnectParams
-                MT.NeedToSync = True
-            Next
-        Catch ex As Exception
-            ErrorToLog(ex, "", False, True)
-        End Try
-    End Sub
-
-    ''' <summary>
-    ''' The activation timer: the toolbar's activation button shows while the program is not
-    ''' activated.
-    ''' </summary>
-    Private Sub ActivationTimer_Tick(sender As Object, e As EventArgs)
-        Try
-            If Not IsHandleCreated Then Exit Sub
-            Dim NotActivated As Boolean = Not MyParams.Activation.NoProblem
-            BeginInvoke(Sub() ActivateProgramBTN_777.Visible = NotActivated)
-        Catch ex As Exception
-            ErrorToLog(ex)
-        End Try
+        ShowSettings()
     End Sub
 
 End Class

@@ -357,45 +357,7 @@ Friend Class MenuForm
     End Sub
 
     Private Sub ConfigureFilter_Click(sender As Object, e As System.EventArgs) Handles ConfigureFilter.Click
-        Try
-            Dim cfg As New FilterConf
-            ' Each row's original position serves as its filter ID.
-            For i = 0 To cfg.ColumnsList.Items.Count - 1
-                cfg.ColumnsList.Items(i).Tag = i
-            Next
-            For i = 0 To cfg.ColumnsList.Items.Count - 1
-                For m = 0 To MyParams.FilterConfigArr.Count - 1
-                    If MyParams.FilterConfigArr(m).FilterID = cfg.ColumnsList.Items(i).Tag Then
-                        With cfg.ColumnsList
-                            .Items(i).Checked = MyParams.FilterConfigArr(m).FilterEnabled
-                            ' Move the row to its saved position by inserting a copy at that index
-                            ' and removing the original.
-                            If .Items(i).Index <> m Then
-                                Dim LVV As ListViewItem = .Items(i)
-                                .Items.Insert(m, .Items(i).Clone)
-                                LVV.Remove()
-                            End If
-                        End With
-                    End If
-                Next
-            Next
-            If cfg.ShowDialog() = Windows.Forms.DialogResult.OK Then
-                Try
-                    ' On OK, the saved settings are rebuilt in the order shown, keeping each row's
-                    ' ID and checked state.
-                    MyParams.FilterConfigArr.Clear()
-                    For i = 0 To cfg.ColumnsList.Items.Count - 1
-                        MyParams.FilterConfigArr.Add(New Settings.FilterConfInfo(CByte(cfg.ColumnsList.Items(i).Tag), cfg.ColumnsList.Items(i).Checked))
-                    Next
-                Catch ex As Exception
-                    ErrorToLog(ex, "", False, False)
-                End Try
-            End If
-            cfg.Dispose()
-            cfg = Nothing
-        Catch ex As Exception
-            ErrorToLog(ex, "", False, False)
-        End Try
+        ConfigureFilters()
     End Sub
 
     Private Sub Button1_Click(sender As System.Object, e As System.EventArgs) Handles Button1.Click
