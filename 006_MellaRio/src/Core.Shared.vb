@@ -805,4 +805,101 @@ Partial Module Core
         End Try
     End Sub
 #End Region
+
+    ''' <summary>
+    ''' Only shortcuts with an icon id and no icon yet are fetched, all in one UNION query. Each row
+    ''' returns the image bytes first and the id second.
+    ''' </summary>
+    Friend Sub LoadShortcutIcons()
+        Try
+            Dim sbStrFind = New System.Text.StringBuilder
+            For Each it In MyParams.Shortcuts
+                If it.IconID > -1 And IsNothing(it.Icon) Then
+                    If sbStrFind.Length > 0 Then sbStrFind.Append("UNION ")
+                    sbStrFind.AppendLine("SELECT `object_data`,`id` FROM `objects` WHERE `id`=" & it.IconID)
+                End If
+            Next
+            If sbStrFind.Length > 0 Then
+                Dim MysqlCON = New SQL("", False, False, False, True, False, False, False, True, False, False)
+                If MysqlCON.isConnected Then
+                    Dim strres = MysqlCON.ReadSQLQuery(sbStrFind.ToString, False)
+                    If Not IsNothing(strres) Then
+                        For i = 0 To strres.Count - 1
+                            Dim IconID = CLng(strres(i)(1))
+                            Dim CurrentShortcut = FindShortcutByIconID(IconID)
+                            If Not IsNothing(CurrentShortcut) Then
+                                ' A bad image is logged and skipped without stopping the remaining
+                                ' icons.
+                                Try
+                                    Dim imgarr = CType(strres(i)(0), Byte())
+                                    ' The stream is not disposed, because GDI+ needs the source
+                                    ' stream for the lifetime of an image made with
+                                    ' Image.FromStream.
+                                    Dim ms = New IO.MemoryStream(imgarr)
+                                    CurrentShortcut.Icon = Image.FromStream(ms)
+                                Catch ex As Exception
+                                    ErrorToLog(ex, "", False, False)
+                                End Try
+                            End If
+                        Next
+                    End If
+                End If
+            End If
+        Catch ex As Exception
+            ErrorToLog(ex, "", False, False)
+        End Try
+    End Sub
+#Region "The stock window and the questions of both consoles"
+    Friend Enabled_User_color As Color 'Цвет пользователя в базе
+    Friend Disabled_User_color As Color 'Цвет пользователя в базе
+    Friend Stoped_User_color As Color 'Цвет пользователя в базе
+    Friend Credit_User_color As Color 'Цвет пользователя в базе
+    Friend Turbo_User_color As Color 'Цвет пользователя в базе
+
+    Friend Function CheckDB(ByRef SQLobj As SQL, ByRef NowClosing As Boolean) As Boolean
+        Try
+            ' A live connection is returned as is. Otherwise the caller's reference is replaced
+            ' through ByRef, even when the new connection does not connect, and the user is
+            ' warned.
+            If IsNothing(SQLobj) OrElse Not SQLobj.isConnected Then
+                SQLobj = GetNewSQLConnection(False, Nothing, False, True)
+                If IsNothing(SQLobj) Then
+                    GetYesOrNo(Strings(770), "", vbExclamation, 3, False, DialogResult.OK)
+                    Return False
+                Else
+                    If Not SQLobj.isConnected Then
+                        GetYesOrNo(Strings(770), "", vbExclamation, 3, False, DialogResult.OK)
+                        Return False
+                    Else
+                        Return True
+                    End If
+                End If
+            Else
+                Return True
+            End If
+        Catch ex As Exception
+            ErrorToLog(ex, "", False, False)
+        End Try
+        Return False
+    End Function
+
+    Friend Function GetStockFieldHeader(ByVal StockItem As Settings.StockItemInfo) As String
+        Try
+            Dim StockHeader As String = If(StockItem.Fields.Count > 0, StockItem.Fields(0).FieldValue, "")
+
+            Dim StockNominal As String = ""
+            If Not StockItem.StockType.Countable Then
+                If IsArray(StockItem.Fields(0).FieldValue) Then
+                    StockNominal = " - " & StockItem.Fields(0).FieldValue(0) & " " & StockItem.StockType.MeasureName
+                End If
+            End If
+
+            Return StockHeader & StockNominal
+        Catch ex As Exception
+            ErrorToLog(ex, "", True, False)
+        End Try
+        Return "[]"
+    End Function
+#End Region
+
 End Module

@@ -105,7 +105,6 @@ Partial Module Core
     Friend HIDE_TICKETS_DATA As Boolean
 
     Friend SlowForms_AddUsr As AddUsr
-    Friend SlowForms_MenuForm As MenuForm
     Friend SlowForms_AddTariff As ADD_Tarif
     Friend SlowForms_AddUserGroup As AddUserGroup
     Friend SlowForms_GRPForm As GRPForm
@@ -534,7 +533,7 @@ Partial Module Core
     Friend ReReadTypesOnMap As Boolean 'Необходимо перечитать всё оборудование
     Friend ReReadTemplate As Boolean 'Необходимо перечитать Шаблоны
     Private Const My_TAB As Char = Chr(9)
-    Private SLC3 As New SaveLoadCore3
+    Friend SLC3 As New SaveLoadCore3
 
     Friend Cashiers_PrivIDs1() As Integer 'Касса - привелегии
     Friend Cashiers_PrivIDs2() As Integer 'Аккаунтс - привелегии
@@ -583,14 +582,8 @@ Partial Module Core
     Friend TemporaruStopActions As Boolean 'делаем запрос в Main на Tick WorkerForm.Show()
 
 
-    Friend Enabled_User_color As Color 'Цвет пользователя в базе
-    Friend Disabled_User_color As Color 'Цвет пользователя в базе
-    Friend Stoped_User_color As Color 'Цвет пользователя в базе
-    Friend Credit_User_color As Color 'Цвет пользователя в базе
-    Friend Turbo_User_color As Color 'Цвет пользователя в базе
-
-    Friend Good_Data_Color As Color
-    Friend Bad_Data_Color As Color
+    Friend Good_Data_Color As Color = Color.Black
+    Friend Bad_Data_Color As Color = Color.Red
 
     Friend Users_SleepGane As Integer 'Статистика «Засыпающих» пользователей — код включается в свойствах «Дополнительные функции»
     Friend DHCP_POOL As List(Of DHCP)
