@@ -322,6 +322,13 @@ Partial Friend Class ServiceConnector
     End Sub
 
     ''' <summary>
+    ''' The program that holds the connector may keep a message (the console keeps the settings
+    ''' the server sends, for its settings dialogs) before it goes to its handler.
+    ''' </summary>
+    Partial Private Sub KeepParams(Verb As String, Parts As String())
+    End Sub
+
+    ''' <summary>
     ''' Calls HandlersType's Service_VERB(Me, Parts); a verb without a handler is skipped.
     ''' </summary>
     Private Sub Dispatch(Verb As String, Parts As String())
