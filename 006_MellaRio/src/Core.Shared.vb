@@ -900,6 +900,40 @@ Partial Module Core
         End Try
         Return "[]"
     End Function
+    ''' <summary>
+    ''' Read by a closing tickets window, which shows the work folders only while it is False.
+    ''' </summary>
+    Friend HFRMStart As Boolean
+
+    ''' <summary>
+    ''' Brings the main window back to the front when a window opened from it closes.
+    ''' </summary>
+    Friend Sub ShowWorkDirs()
+        Try
+            If IsNothing(MainFRM) OrElse MainFRM.IsDisposed Then Exit Sub
+            If MainFRM.InvokeRequired Then
+                MainFRM.BeginInvoke(New MethodInvoker(AddressOf ShowWorkDirs))
+                Exit Sub
+            End If
+            If Not MainFRM.Visible Then Exit Sub
+            If MainFRM.WindowState = FormWindowState.Minimized Then MainFRM.WindowState = FormWindowState.Normal
+            MainFRM.Activate()
+        Catch ex As Exception
+            ErrorToLog(ex)
+        End Try
+    End Sub
+
+    Private _CelendarForm As CelendarFRM
+    ''' <summary>
+    ''' The calendar window the tickets window picks its period's dates in, made on first use.
+    ''' </summary>
+    Friend ReadOnly Property CelendarForm As CelendarFRM
+        Get
+            If IsNothing(_CelendarForm) OrElse _CelendarForm.IsDisposed Then _CelendarForm = New CelendarFRM
+            Return _CelendarForm
+        End Get
+    End Property
+
 #End Region
 
 End Module

@@ -449,6 +449,32 @@ Partial Module FindIndexCore
         Return Res
 
     End Function
+    ''' <summary>
+    ''' The client with this short GUID, searched from StartIndex; Nothing when none.
+    ''' </summary>
+    Friend Function FindUSRindexFromShortGUID3(ShortGUID As Long, Optional StartIndex As Integer = 0) As User
+        Try
+            Return FindUSRindexFromShortGUID(ShortGUID, StartIndex, Nothing)
+        Catch ex As Exception
+            ErrorToLog(ex)
+        End Try
+        Return Nothing
+    End Function
+
+    ''' <summary>
+    ''' Index of the master whose full name matches, ignoring case; -1 when none.
+    ''' </summary>
+    Public Function FindMasterIndex(FIO As String) As Integer
+        Try
+            FIO = FIO.ToUpper
+            For I = MyParams.TicketsMasters.Count - 1 To 0 Step -1
+                If FIO = MyParams.TicketsMasters(I).FIO_UP Then Return I
+            Next
+        Catch ex As Exception
+            ErrorToLog(ex)
+        End Try
+        Return -1
+    End Function
 End Module
 #If Mikrotik Then
 End Namespace

@@ -445,12 +445,6 @@ Partial Class Settings
     End Class
 
     ''' <summary>
-    ''' A ticket as the tickets window reads it.
-    ''' </summary>
-    Friend Class Ticket_DB
-    End Class
-
-    ''' <summary>
     ''' A payment that no client could be found for.
     ''' </summary>
     Friend Class UnknownMoney_DB

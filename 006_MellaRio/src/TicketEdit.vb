@@ -61,8 +61,13 @@ Partial Friend Class TicketEdit
     ''' </summary>
     Private Sub OKButton_Click(sender As Object, e As EventArgs) Handles OKButton.Click
         Try
-            For Each Itm As ListViewItem In BackLink.SelectedItems
-                SQLobj.ExecuteSQLparams("UPDATE `tickets` SET `ticketstatus` = @p0, `closedate` = @p1 WHERE `id` = @p2;", False, If(MeStatus, 1, 0), Now.ToString("yyyy-MM-dd HH:mm:ss"), Itm.Tag(11))
+            Dim NoClosing As Boolean = False
+            If Not CheckDB(SQLobj, NoClosing) Then Exit Sub
+            ' A row's Tag is its ticket's id (the tickets window) or the ticket's values with the id
+            ' at 11 (the client card's list).
+            For Each i As Integer In BackLink.SelectedIndices
+                Dim Itm As ListViewItem = BackLink.Items(i)
+                SQLobj.ExecuteSQLparams("UPDATE `tickets` SET `ticketstatus` = @p0, `closedate` = @p1 WHERE `id` = @p2;", False, If(MeStatus, 1, 0), Now.ToString("yyyy-MM-dd HH:mm:ss"), If(IsArray(Itm.Tag), Itm.Tag(11), Itm.Tag))
             Next
             DialogResult = DialogResult.OK
             Close()

@@ -12,13 +12,13 @@ Partial Friend Class UsrMessages
     ''' throws NullReferenceException.
     ''' </summary>
     Private CtrlDown As Boolean
-    Friend FilterState As Integer
-    Private TicketsLayoutList As List(Of Integer)
-    Private ColSort As Integer
-    Private DirectionSort As Integer
+    Friend FilterState As Integer = 0
+    Private TicketsLayoutList As New List(Of Integer)
+    Private ColSort As Integer = 1
+    Private DirectionSort As Integer = 1
     Private TicketsList As List(Of Settings.Ticket_DB)
-    Private FilterTime As DateTime
-    Friend UsersFilter As List(Of Long)
+    Private FilterTime As DateTime = Date.MaxValue
+    Friend UsersFilter As New List(Of Long)
     Private FirstFilter As Boolean
     Friend AllTime As Boolean
     ''' <summary>
@@ -33,7 +33,7 @@ Partial Friend Class UsrMessages
     Private BreakCreation As Boolean
     Private NeedSelectFilter As Boolean
 #Disable Warning IDE0044 ' Добавить модификатор только для чтения
-    Private WithEvents FilterTimer As Timer
+    Private WithEvents FilterTimer As New Timer
 #Enable Warning IDE0044 ' Добавить модификатор только для чтения
     Friend AddToUser As String
     Friend DstUsr As User
@@ -43,8 +43,8 @@ Partial Friend Class UsrMessages
     ''' The class itself is Friend, so these Public members are still reachable only from inside
     ''' this assembly.
     ''' </summary>
-    Public Usr As List(Of Integer)
-    Public AllClients As Boolean
+    Public Usr As New List(Of Integer)
+    Public AllClients As Boolean = True
     Friend ShowAllTickets As Boolean
 
     ''' <summary>

@@ -29,11 +29,6 @@ Partial Module Core
     Friend Clobal_stop_timer As Boolean
 
     ''' <summary>
-    ''' Read by a closing tickets window, which shows the work folders only while it is False.
-    ''' </summary>
-    Friend HFRMStart As Boolean
-
-    ''' <summary>
     ''' The standard arrow of SetSystemCursor.
     ''' </summary>
     Friend Const OCR_NORMAL As Integer = 32512

@@ -305,22 +305,4 @@ Partial Module Core
     End Function
 #End Region
 
-    ''' <summary>
-    ''' Brings the main window back to the front when a window opened from it closes.
-    ''' </summary>
-    Friend Sub ShowWorkDirs()
-        Try
-            If IsNothing(MainFRM) OrElse MainFRM.IsDisposed Then Exit Sub
-            If MainFRM.InvokeRequired Then
-                MainFRM.BeginInvoke(New MethodInvoker(AddressOf ShowWorkDirs))
-                Exit Sub
-            End If
-            If Not MainFRM.Visible Then Exit Sub
-            If MainFRM.WindowState = FormWindowState.Minimized Then MainFRM.WindowState = FormWindowState.Normal
-            MainFRM.Activate()
-        Catch ex As Exception
-            ErrorToLog(ex)
-        End Try
-    End Sub
-
 End Module

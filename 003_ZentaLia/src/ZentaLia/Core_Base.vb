@@ -27,7 +27,6 @@ Partial Module Core
     Friend NowMB1Presssed_Long As Boolean
     Friend BreakFillClinetsList As Boolean
     Friend TimerToDropDown As Object
-    Friend CelendarForm As CelendarFRM
 #End Region
 
 #Region "Background workers"

@@ -47,20 +47,5 @@ Partial Module FindIndexCore
         Return -1
     End Function
 
-    ''' <summary>
-    ''' Index of the master whose full name matches, ignoring case; -1 when none.
-    ''' </summary>
-    Public Function FindMasterIndex(FIO As String) As Integer
-        Try
-            FIO = FIO.ToUpper
-            For I = MyParams.TicketsMasters.Count - 1 To 0 Step -1
-                If FIO = MyParams.TicketsMasters(I).FIO_UP Then Return I
-            Next
-        Catch ex As Exception
-            ErrorToLog(ex)
-        End Try
-        Return -1
-    End Function
-
 End Module
 End Namespace

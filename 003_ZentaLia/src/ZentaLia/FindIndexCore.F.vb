@@ -4,18 +4,6 @@ Namespace ZentaLia
 Partial Module FindIndexCore
 
     ''' <summary>
-    ''' The client with this short GUID, searched from StartIndex; Nothing when none.
-    ''' </summary>
-    Friend Function FindUSRindexFromShortGUID3(ShortGUID As Long, Optional StartIndex As Integer = 0) As User
-        Try
-            Return FindUSRindexFromShortGUID(ShortGUID, StartIndex, Nothing)
-        Catch ex As Exception
-            ErrorToLog(ex)
-        End Try
-        Return Nothing
-    End Function
-
-    ''' <summary>
     ''' The client's address entry with this accounting index; Nothing when none.
     ''' </summary>
     Friend Function FindAccIndex(USR As User, Acc As Integer) As Settings.IP_MAC_Info

@@ -39,7 +39,7 @@ Partial Class UsrMessages
     ''' it.
     ''' </summary>
     Private CtrlDown As Boolean
-    Private TicketsList As List(Of Object())
+    Private TicketsList As List(Of Settings.Ticket_DB)
     'List of CT for applying filters 
     'Time for applying 2nd filter 
     'Filter tickets by assigned user
@@ -55,28 +55,20 @@ Partial Class UsrMessages
     Private NeedSelectFilter As Boolean
 
 
-#Region "ПЕРЕТАСКИВАНИЕ ФОРМЫ"
-    ''' <summary>
-    ''' dwmapi.dll exists only from Windows Vista on, so on an older system this call throws
-    ''' DllNotFoundException when it is made, not when the form loads, and a caller that may run
-    ''' there has to catch it. The returned Int32 is an HRESULT where zero means success, and
-    ''' pfEnabled is only meaningful in that case.
-    ''' </summary>
-    <Runtime.InteropServices.DllImport("dwmapi.dll", CharSet:=Runtime.InteropServices.CharSet.Auto, SetLastError:=True)> Public Shared Function DwmIsCompositionEnabled(ByRef pfEnabled As Boolean) As Int32
-    End Function
-    ''' <summary>
-    ''' EntryPoint maps this managed name onto the native DwmEnableComposition export. A
-    ''' uCompositionAction of 0 turns desktop composition off and 1 turns it on.
-    ''' </summary>
-    <Runtime.InteropServices.DllImport("dwmapi.dll", EntryPoint:="DwmEnableComposition")>
-    Shared Protected Function Win32DwmEnableComposition(ByVal uCompositionAction As UInteger) As UInteger
-    End Function
-#End Region
+    Friend FilterState As Integer = 0
+    Private TicketsLayoutList As New List(Of Integer)
 
-#Region "MENU BUTTONS"
-    Private MenuButtons As IActiveMenu
-    Private HeaderButton As ActiveButton
-#End Region
+    Private FilterTime As Date = Date.MaxValue
+    Friend UsersFilter As New List(Of Long)
+    Private ColSort As Integer = 1
+    Private DirectionSort As Integer = 1
+    Private FirstFilter As Boolean = False
+    Public BreakCreation As Boolean = False
+    Friend WithEvents FilterTimer As New Timer
+
+    Friend NowClosing As Boolean = False
+    Public Usr As New Generic.List(Of Integer)
+    Public AllClients As Boolean = True
 
 
     Friend ShowAllTickets As Boolean

@@ -1,4 +1,6 @@
+#If Mikrotik Then
 Namespace ZentaLia
+#End If
     Partial Friend Class UsrMessages
         Inherits System.Windows.Forms.Form
 
@@ -94,4 +96,6 @@ Namespace ZentaLia
             End Try
         End Sub
     End Class
+#If Mikrotik Then
 End Namespace
+#End If

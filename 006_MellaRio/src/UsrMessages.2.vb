@@ -1,4 +1,8 @@
+' The tickets window's code, one copy for both consoles: the server program (003_ZentaLia)
+' links these files, where the class stands in the ZentaLia namespace (Mikrotik).
+#If Mikrotik Then
 Namespace ZentaLia
+#End If
 Partial Friend Class UsrMessages
     Inherits System.Windows.Forms.Form
 
@@ -309,4 +313,6 @@ NoSearch:
     End Sub
 
 End Class
+#If Mikrotik Then
 End Namespace
+#End If

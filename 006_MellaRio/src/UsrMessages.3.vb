@@ -1,6 +1,8 @@
 Imports Ionic.Zip
 
+#If Mikrotik Then
 Namespace ZentaLia
+#End If
 Partial Friend Class UsrMessages
     Inherits System.Windows.Forms.Form
 
@@ -68,8 +70,8 @@ Partial Friend Class UsrMessages
             Dim MaxDate1 As String = " '" & Date22.Year & "-" & Date22.Month & "-" & Date22.Day & " " & If(Date22.Hour = 0 And Date22.Minute = 0 And Date22.Second = 0, "23:59:59", Date22.Hour & ":" & Date22.Minute & ":" & Date22.Second) & "' "
             SQLobj1.AddFreeColumn = True
             SQLobj1.NFreeColumns = 5
-            TicketsList = SQLobj1.ReadSQLQuery("SELECT * FROM tickets WHERE  (tickettime BETWEEN " & MinDate1 & "and " & MaxDate1 & ");")
-            If IsNothing(TicketsList) Then TicketsList = New List(Of Object())
+            TicketsList = SQLobj1.ReadTicketsQuery("SELECT * FROM tickets WHERE  (tickettime BETWEEN " & MinDate1 & "and " & MaxDate1 & ");")
+            If IsNothing(TicketsList) Then TicketsList = New List(Of Settings.Ticket_DB)
             MsgsList.VirtualListSize = TicketsList.Count
             FirstFilter = True
             Dim TTT As Date = Now
@@ -365,4 +367,6 @@ Partial Friend Class UsrMessages
     End Sub
 
 End Class
+#If Mikrotik Then
 End Namespace
+#End If

@@ -1,6 +1,8 @@
 Imports System.Threading
 
+#If Mikrotik Then
 Namespace ZentaLia
+#End If
 Partial Class UsrMessages
     Inherits System.Windows.Forms.Form
 
@@ -111,7 +113,7 @@ Partial Class UsrMessages
 
             ' Holds the byte Tag of every column from 11 onward. With 15 columns this is 4
             ' entries, for columns 11 to 14.
-            Dim TempItemsList(MsgsList.Columns.Count - 12) As Byte
+            Dim TempItemsList(MsgsList.Columns.Count - 12) As Long
             For j = 11 To MsgsList.Columns.Count - 1
                 TempItemsList(j - 11) = MsgsList.Columns(j).Tag
             Next
@@ -121,7 +123,7 @@ Partial Class UsrMessages
                 e.Item.SubItems.Add(New ListViewItem.ListViewSubItem(e.Item, ""))
             Next
             If UIndex > -1 AndAlso TempItemsList.Length > 0 Then
-                Dim SubItemsList() As ListViewItem.ListViewSubItem = GetSubitemText(TempItemsList, UsersArray(UIndex), UsersArray(UIndex).Billing.Tarif, False)
+                Dim SubItemsList() As ListViewItem.ListViewSubItem = GetSubitemText(TempItemsList, UsersArray(UIndex), UsersArray(UIndex).Billing.Tarif, False, False)
                 ' Entry 0 belongs to column 11, which keeps its file list. Column j takes entry j
                 ' - 11.
                 For j = 12 To MsgsList.Columns.Count - 1
@@ -321,4 +323,6 @@ Partial Class UsrMessages
 
     End Sub
 End Class
+#If Mikrotik Then
 End Namespace
+#End If

@@ -1,20 +1,34 @@
+Imports TheCodeKing.ActiveButtons.Controls
+#If Mikrotik Then
 Namespace ZentaLia
+#End If
 Partial Class UsrMessages
     Inherits System.Windows.Forms.Form
 
-    Friend FilterState As Integer = 0
-    Private TicketsLayoutList As New List(Of Integer)
+#Region "ПЕРЕТАСКИВАНИЕ ФОРМЫ"
+    ''' <summary>
+    ''' dwmapi.dll exists only from Windows Vista on, so on an older system this call throws
+    ''' DllNotFoundException when it is made, not when the form loads, and a caller that may run
+    ''' there has to catch it. The returned Int32 is an HRESULT where zero means success, and
+    ''' pfEnabled is only meaningful in that case.
+    ''' </summary>
+    <Runtime.InteropServices.DllImport("dwmapi.dll", CharSet:=Runtime.InteropServices.CharSet.Auto, SetLastError:=True)> Public Shared Function DwmIsCompositionEnabled(ByRef pfEnabled As Boolean) As Int32
+    End Function
+    ''' <summary>
+    ''' EntryPoint maps this managed name onto the native DwmEnableComposition export. A
+    ''' uCompositionAction of 0 turns desktop composition off and 1 turns it on.
+    ''' </summary>
+    <Runtime.InteropServices.DllImport("dwmapi.dll", EntryPoint:="DwmEnableComposition")>
+    Shared Protected Function Win32DwmEnableComposition(ByVal uCompositionAction As UInteger) As UInteger
+    End Function
+#End Region
 
-    Private FilterTime As Date = Date.MaxValue
-    Friend UsersFilter As New List(Of Long)
-    Private ColSort As Integer = 1
-    Private DirectionSort As Integer = 1
-    Private FirstFilter As Boolean = False
+#Region "MENU BUTTONS"
+    Private MenuButtons As IActiveMenu
+    Private HeaderButton As ActiveButton
+#End Region
+
     Private TicketType As String() = {Core.Strings(812), Core.Strings(1057), Core.Strings(1058)}
-    Public BreakCreation As Boolean = False
-    Friend WithEvents FilterTimer As New Timer
-
-    Friend NowClosing As Boolean = False
 
     Public Sub New()
         SLC.ReadTranslation(Me)
@@ -59,7 +73,7 @@ Partial Class UsrMessages
                     ' After one showing, the tooltip stays suppressed until NeedToReShowToolTip is
                     ' set back to True.
                     If NeedToReShowToolTip Then
-                        ToolTip2.Show(Core.Strings(363), ButtonForCaptionTool, New Point(x, 20), 3333)
+                        ToolTip1.Show(Core.Strings(363), ButtonForCaptionTool, New Point(x, 20), 3333)
                         ToolTipTimer.Interval = 3330
                         NeedToReShowToolTip = False
                         ToolTipTimer.Enabled = True
@@ -392,9 +406,9 @@ Partial Class UsrMessages
         If Err.Description.Length > 0 Then ErrorToLog(Err.GetException, "", False, False)
     End Sub
 
-    Public Usr As New Generic.List(Of Integer)
-    Public AllClients As Boolean = True
 
 
 End Class
+#If Mikrotik Then
 End Namespace
+#End If

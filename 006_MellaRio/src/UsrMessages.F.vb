@@ -1,4 +1,6 @@
+#If Mikrotik Then
 Namespace ZentaLia
+#End If
 Partial Friend Class UsrMessages
 
     ''' <summary>
@@ -29,4 +31,6 @@ Partial Friend Class UsrMessages
     End Sub
 
 End Class
+#If Mikrotik Then
 End Namespace
+#End If

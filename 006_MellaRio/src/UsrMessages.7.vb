@@ -1,4 +1,6 @@
+#If Mikrotik Then
 Namespace ZentaLia
+#End If
 Partial Friend Class UsrMessages
     Inherits System.Windows.Forms.Form
 
@@ -12,9 +14,7 @@ Partial Friend Class UsrMessages
         ' A technician phone number shorter than 3 characters counts as missing.
         If MyParams.TicketsMasters(i).Tel.Length < 3 Then Exit Sub
         If MsgBox(Strings(1006), MsgBoxStyle.OkCancel) = MsgBoxResult.Ok Then
-            Dim sms As New SMS()
-            sms.SenderName = MyParams.SMSInformer.SMSSenderName
-            If MyParams.SMSCards.Count > 0 Then sms.APIKey = MyParams.SMSCards(0)
+            Dim SMSText As String = ""
             Dim MasterSMS As String = ""
             Dim st As String = SelectedItem.SubItems(10).Text   'адрес
             Dim tl As String = SelectedItem.SubItems(5).Text       'номер телефона из заявки
@@ -45,25 +45,19 @@ Partial Friend Class UsrMessages
                 End If
                 ' This assigns rather than appends, so the login must come before the phone
                 ' numbers and client lines that are added below.
-                sms.SMSText = CType(SelectedItem.SubItems(9).Tag, User).Autorize.Login & vbCrLf
+                SMSText = CType(SelectedItem.SubItems(9).Tag, User).Autorize.Login & vbCrLf
             Else
                 If MyParams.SMS_To_Master_Address And st.Trim.Length > 0 Then MasterSMS &= st & vbCrLf
             End If
-            If tl.Length > 0 Then sms.SMSText &= tl & vbCrLf
-            If tl2.Length > 0 Then sms.SMSText &= tl2 & vbCrLf
-            If MasterSMS.Length > 0 Then sms.SMSText &= MasterSMS & vbCrLf
-            If MyParams.MastersSMStranslit Then sms.SMSText = Translit(sms.SMSText)
+            If tl.Length > 0 Then SMSText &= tl & vbCrLf
+            If tl2.Length > 0 Then SMSText &= tl2 & vbCrLf
+            If MasterSMS.Length > 0 Then SMSText &= MasterSMS & vbCrLf
+            If MyParams.MastersSMStranslit Then SMSText = Translit(SMSText)
             ' This strips only the last line break. For example, "a" & vbCrLf & vbCrLf becomes "a"
             ' & vbCrLf: the first TrimEnd finds a LF and does nothing, the second removes the LF,
             ' and the third removes its CR.
-            sms.SMSText = sms.SMSText.TrimEnd(vbCr).TrimEnd(vbLf).TrimEnd(vbCr)
-            sms.NoShowWindow = True
-            sms.ToAbonent = MyParams.TicketsMasters(i).Tel
-            sms.NoShowWindow = True
-            ' Sending runs on its own thread, so the click returns at once and this form does not
-            ' see the result.
-            Dim T As New System.Threading.Thread(AddressOf sms.SendSMS)
-            T.Start()
+            SMSText = SMSText.TrimEnd(vbCr).TrimEnd(vbLf).TrimEnd(vbCr)
+            SendSMSToMaster(MyParams.TicketsMasters(i), SMSText)
         End If
         ' With On Error Resume Next, a failing line is skipped and the code carries on. The error
         ' is only written to the log here.
@@ -336,4 +330,6 @@ Partial Friend Class UsrMessages
     End Sub
 
 End Class
+#If Mikrotik Then
 End Namespace
+#End If

@@ -1,6 +1,8 @@
 Imports System.Text
 
+#If Mikrotik Then
 Namespace ZentaLia
+#End If
 Partial Friend Class UsrMessages
     Inherits System.Windows.Forms.Form
 
@@ -438,10 +440,7 @@ Partial Friend Class UsrMessages
     End Sub
 
     Private Sub Masters_Click(sender As Object, e As EventArgs) Handles MastersBTN.Click
-        Dim mf As Masters = New Masters
-        mf.ShowDialog()
-        mf.Dispose()
-        mf = Nothing
+        ShowMasters()
     End Sub
 
     Private Sub SearchBox_LostFocus(sender As Object, e As EventArgs) Handles SearchBox.LostFocus
@@ -532,4 +531,6 @@ Partial Friend Class UsrMessages
         SelectTimeInterval.ShowDropDown()
     End Sub
 End Class
+#If Mikrotik Then
 End Namespace
+#End If

@@ -1,0 +1,48 @@
+' The tickets window's jobs as the remote console does them: through the server.
+Partial Module Core
+
+    ''' <summary>
+    ''' Queues an SMS with this text to the technician on the server (ADD_SMS).
+    ''' </summary>
+    Friend Sub SendSMSToMaster(Master As Settings.MasterInfo, Text As String)
+        ' The send time is server time shifted back by the configured hour
+        ' difference.
+        Dim SMS_Info As New Settings.SMS_SEND_INFO(0, Text, FindIndexCore.FindClientLinkedToMasterGUID(Master.GUID), 0, Master.Tel, True, MyParams.ServerTime.AddHours(-MyParams.ServerTimeHoursDiff), True, -1, MyParams.SMS_To_Master_OnlyToMessangers)
+        ' A 15-digit random number always fits in a Long, even with a leading
+        ' zero.
+        Dim SMSIDLong As Long = GetRandomString(15, {0, 1, 2, 3, 4, 5, 6, 7, 8, 9})
+        ' The fields are joined with Chr(1), and the trailing True is sent as
+        ' text.
+        SVC_Connector.CMD_Stack.Add("ADD_SMS" & Chr(1) & SMSIDLong & Chr(1) & SLC3.Get_SMS_STACK_XMLstring(SMS_Info) & Chr(1) & True)
+
+    End Sub
+
+    ''' <summary>
+    ''' CreateTicket of the tickets window: the technician by his name (FIO), the files of NewUsr
+    ''' attached, a visible ticket without an alert time. Readed, Status and NeedRefresh are the
+    ''' server's own (a new ticket is unread and open; the window reads its list again itself).
+    ''' </summary>
+    Friend Function CreateTicket(ClientName As String, Prichina As String, TicketTheme As String, MasterName As String, Creator As String, Address As String, Readed As Boolean, Status As Integer, NewUsr As User, NeedRefresh As Boolean) As String
+        Dim Master As Settings.MasterInfo = MyParams.TicketsMasters.Find(Function(M) M.FIO = MasterName)
+        Dim NowClosing As Boolean = False
+        Return CreateTicket(ClientName, Prichina, TicketTheme, Master, Creator, Address, NewUsr, "", NowClosing, Nothing, False, Nothing, True)
+    End Function
+
+    ''' <summary>
+    ''' The technicians the server keeps (MyParams.TicketsMasters): name, telephone and e-mail.
+    ''' </summary>
+    Friend Sub ShowMasters()
+        Using F As New Form With {.Text = Strings(519), .StartPosition = FormStartPosition.CenterScreen, .Size = New Size(520, 360), .ShowInTaskbar = False}
+            Dim L As New ListView With {.Dock = DockStyle.Fill, .View = View.Details, .FullRowSelect = True}
+            L.Columns.Add("", 200)
+            L.Columns.Add("", 120)
+            L.Columns.Add("", 160)
+            For Each M As Settings.MasterInfo In MyParams.TicketsMasters
+                L.Items.Add(New ListViewItem({M.FIO, M.Tel, M.Email}))
+            Next
+            F.Controls.Add(L)
+            F.ShowDialog()
+        End Using
+    End Sub
+
+End Module
