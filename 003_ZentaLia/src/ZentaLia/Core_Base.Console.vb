@@ -677,8 +677,6 @@ Partial Module Core
         End Try
     End Sub
 
-    Friend CelendarForm As CelendarFRM
-
     ''' <summary>
     ''' The standard arrow of SetSystemCursor.
     ''' </summary>
