@@ -1,104 +1,11 @@
 Namespace My.Resources
-    ' Images the tickets window and the agent message window (003's, linked) name; a name the
-    ' console's resources lack gives Nothing.
     Partial Friend Module Resources
-        Private Function GetImage(Name As String) As System.Drawing.Bitmap
-            Return TryCast(ResourceManager.GetObject(Name, resourceCulture), System.Drawing.Bitmap)
-        End Function
-
+        ''' <summary>
+        ''' The tickets window's mark of an open ticket, under the name the server's console gives it.
+        ''' </summary>
         Friend ReadOnly Property badmark_6326() As System.Drawing.Bitmap
             Get
                 Return badmark
-            End Get
-        End Property
-
-        Friend ReadOnly Property Center As System.Drawing.Bitmap
-            Get
-                Return GetImage("Center")
-            End Get
-        End Property
-
-        Friend ReadOnly Property Center16 As System.Drawing.Bitmap
-            Get
-                Return GetImage("Center16")
-            End Get
-        End Property
-
-        Friend ReadOnly Property Color As System.Drawing.Bitmap
-            Get
-                Return GetImage("Color")
-            End Get
-        End Property
-
-        Friend ReadOnly Property FontBold16 As System.Drawing.Bitmap
-            Get
-                Return GetImage("FontBold16")
-            End Get
-        End Property
-
-        Friend ReadOnly Property FontSlope16 As System.Drawing.Bitmap
-            Get
-                Return GetImage("FontSlope16")
-            End Get
-        End Property
-
-        Friend ReadOnly Property FontUnderline16 As System.Drawing.Bitmap
-            Get
-                Return GetImage("FontUnderline16")
-            End Get
-        End Property
-
-        Friend ReadOnly Property Left As System.Drawing.Bitmap
-            Get
-                Return GetImage("Left")
-            End Get
-        End Property
-
-        Friend ReadOnly Property Left16 As System.Drawing.Bitmap
-            Get
-                Return GetImage("Left16")
-            End Get
-        End Property
-
-        Friend ReadOnly Property Right As System.Drawing.Bitmap
-            Get
-                Return GetImage("Right")
-            End Get
-        End Property
-
-        Friend ReadOnly Property Right16 As System.Drawing.Bitmap
-            Get
-                Return GetImage("Right16")
-            End Get
-        End Property
-
-        Friend ReadOnly Property cut_6573 As System.Drawing.Bitmap
-            Get
-                Return GetImage("cut_6573")
-            End Get
-        End Property
-
-        Friend ReadOnly Property inline_image_9231 As System.Drawing.Bitmap
-            Get
-                Return GetImage("inline_image_9231")
-            End Get
-        End Property
-
-        Friend ReadOnly Property page_2_copy_6168 As System.Drawing.Bitmap
-            Get
-                Return GetImage("page_2_copy_6168")
-            End Get
-        End Property
-
-        Friend ReadOnly Property page_paste_5993 As System.Drawing.Bitmap
-            Get
-                Return GetImage("page_paste_5993")
-            End Get
-        End Property
-
-        Friend ReadOnly Property r16 As System.Drawing.Bitmap
-            Get
-                Return GetImage("r16")
             End Get
         End Property
     End Module
