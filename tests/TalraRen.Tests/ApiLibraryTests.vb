@@ -21,6 +21,7 @@ Public Class ApiLibraryTests
         Global.Core.SLC3 = New SaveLoadCore3
         Global.Core.SLC2 = New SaveLoadCore2
         Global.Core.SLC = New SaveLoadCore
+        Global.Core.BG_Fee = New FeeMonitor
         Dim Rights = String.Join("||", Enumerable.Repeat("True", 40))
         Dim Cashier As New Settings.CashierInfo("api", "pass1", Rights, New List(Of String), "", 556, "", "", New List(Of ULong), New List(Of ULong), 0, 0, Nothing) With {.UseAPI_Engine = UseAPI}
         Global.Core.MyParams.CashiersList.Add(Cashier)

@@ -184,10 +184,16 @@ GoOut:
             If MyCommand.Length > 1 Then
                 If Not IsNothing(CIND) Then
                     If CIND.CheckPermission(CashierPermission.RemoveClients) Then
-                        For i = 2 To MyCommand.Length - 1
+                        ' An API client's command ends with an empty field.
+                        For i = 2 To MyCommand.Length - 1 - If(ConnectedTerminal.ConnectionType = Settings.ConnectedTerminalInfo.ConnectionTypeInfo.API_Engine, 1, 0)
                             Dim UID As Long = CLng(MyCommand(i))
                             Dim ResultU As User = FindUSRindexFromShortGUID(UID, 0, Nothing, -1)
                             If Not IsNothing(ResultU) Then
+                                ResultU.Billing.Tarif.UsersFromTarif.Remove(ResultU)
+                                RemovedUsers.Add(ResultU)
+                                UsersArray.Remove(ResultU)
+                                NeedToRemove_Users.Add(ResultU.Autorize.ShortGUID)
+                                ResultU.Billing.RemovedDate = Now
                                 Dim IT As InitiatorType = If(ConnectedTerminal.ConnectionType = Settings.ConnectedTerminalInfo.ConnectionTypeInfo.API_Engine, InitiatorType.API_Engine, InitiatorType.Cashier)
                                 WriteActionLog(InitiatorAction.ClientRemove, IT, CIND.GUID, ResultU.Autorize.ShortGUID, 0, ResultU.Autorize.Client, "", "")
                                 MyParams.TriggerActions.Add(New Settings.TriggerActionInfo(ResultU, Settings.TriggerAction.Removed, New Object() {False, False, False}))
