@@ -58,6 +58,33 @@ Public Class ApiLibraryTests
     End Function
 
     <Fact>
+    Public Sub ListsTariffsAddsEditsPaysAndRemovesAClient()
+        Dim Api As New API("127.0.0.1", StartServer(), "api", "pass1")
+        Try
+            Dim Tariffs = Api.GetTariffs()
+            Assert.Equal({"Basic", "Plus"}, Tariffs.Select(Function(T) T.Name).ToArray)
+
+            Dim C = Api.AddClient("Ivanov", "ivanov", "pw1", "10.0.0.5", "", Api.GetTariffs("Plus"))
+            Assert.NotNull(C)
+            Assert.Equal("Ivanov", C.Authorize.Name)
+            Assert.Equal("Plus", C.Billing.Tariff.Name)
+            Assert.Contains(Api.GetClients(), Function(X) X.GUID = C.GUID)
+
+            C.Authorize.Name = "Ivanov I."
+            Assert.Equal("Ivanov I.", Api.GetClients(C.GUID).Authorize.Name)
+
+            Dim Before = Api.GetClients(C.GUID).Billing.Money
+            Assert.True(C.Billing.AddCash(150, "payment"))
+            Assert.Equal(Before + 150, Api.GetClients(C.GUID).Billing.Money)
+
+            Assert.True(C.Remove())
+            Assert.DoesNotContain(Api.GetClients(), Function(X) X.Authorize.Name = "Ivanov I.")
+        Finally
+            Api.Close()
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub WrongPasswordIsRefused()
         Dim ex = Assert.ThrowsAny(Of Exception)(Function() New API("127.0.0.1", StartServer(), "api", "wrong"))
         Assert.Contains("BAD_LOGIN", ex.Message)
