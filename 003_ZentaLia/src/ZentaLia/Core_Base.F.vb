@@ -29,12 +29,6 @@ Partial Module Core
     Friend Clobal_stop_timer As Boolean
 
     ''' <summary>
-    ''' Read by a closing tickets window, which shows the work folders only while it is False.
-    ''' </summary>
-    Friend HFRMStart As Boolean
-
-
-    ''' <summary>
     ''' List-view item states of LVITEM.state and stateMask.
     ''' </summary>
     Friend Enum LVIS_Consts As Integer
