@@ -68,7 +68,9 @@ Partial Module Core
         MyParams.ServiceMode = ServiceMode
         UsersArray = New List(Of User)
         ConfName = ""
-        PPP_Auth = New List(Of String)
+        ' The PPP services a client's PPP secret may name, in the order of the API's
+        ' authorization types from PPP_Any on.
+        PPP_Auth = New List(Of String) From {"any", "async", "l2tp", "ovpn", "pppoe", "pptp", "sstp"}
         ActivityWindows = New List(Of ZentaLia.Activity)
         DHCP_POOL2 = New List(Of DHCP)
         GRPForm_BG = New List(Of GRP_BG_info)

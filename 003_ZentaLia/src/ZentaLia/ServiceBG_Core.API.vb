@@ -58,7 +58,7 @@ Partial Module ServiceBG_Core
         preClientEditedNetIdent_Trigger(U)
         U.Autorize.HotSpot = (Kind = 1)
         U.Autorize.DialIn = (Kind >= 2)
-        If Kind >= 2 Then U.Autorize.DialInName = {"any", "async", "l2tp", "ovpn", "pppoe", "pptp", "sstp"}(Kind - 2)
+        If Kind >= 2 Then U.Autorize.DialInName = PPP_Auth(Kind - 2)
         MyParams.TriggerActions.Add(New TriggerActionInfo(U, TriggerAction.NetIdent, Nothing))
         APIClientEdited(ConnectedTerminal, SBG, MyCommand, CIND, U)
     End Sub
