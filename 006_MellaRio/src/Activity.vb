@@ -99,27 +99,26 @@ Partial Class Activity
     ''' Public, so code outside the assembly can change the graph pane this form works with.
     ''' </summary>
     Public myPane As ZedGraph.GraphPane
-    Friend _Text As String
+    Friend _Text As String = ""
     ''' <summary>
     ''' The list holds Object, so every element needs a cast when read. A wrong cast fails only at
     ''' run time.
     ''' </summary>
-    Friend ActivityDATA As List(Of Object)
+    Friend ActivityDATA As New List(Of Object)
     ''' <summary>
-    ''' This one line declares two different shapes. FlowDATA is an array of FlowStruct2, while
-    ''' FlowDATA2 is a List of the same structure. Both stay Nothing until code assigns them, so
-    ''' they must not be read first.
+    ''' FlowDATA holds the flow rows read from the database (Nothing until the first read),
+    ''' FlowDATA2 the rows the filter lets through, which the flow list shows.
     ''' </summary>
-    Public FlowDATA() As FlowStruct2, FlowDATA2 As List(Of FlowStruct2)
+    Public FlowDATA As List(Of FlowStruct2), FlowDATA2 As New List(Of FlowStruct2)
     ''' <summary>
     ''' Each entry is an Object array, one per row. Readers must agree on the position of each value
     ''' inside that array.
     ''' </summary>
-    Friend FastDATA As List(Of Object())
+    Friend FastDATA As List(Of Object)
     ''' <summary>
-    ''' A List(Of Long) that is Nothing until created.
+    ''' The clients (short GUIDs as text) to query when AllClients is False.
     ''' </summary>
-    Private _Usr As List(Of Long)
+    Public Property Usr As New List(Of String)
     ''' <summary>
     ''' Dim at class level makes these fields Private to Activity. All three names share the
     ''' trailing Boolean type, so each starts as False.
@@ -130,10 +129,10 @@ Partial Class Activity
     ''' </summary>
     Public BreakCreation As Boolean
     ''' <summary>
-    ''' Each sort column and direction pair is an Int32 that starts at 0. The Int64 index arrays
-    ''' stay Nothing until filled, so check them before use.
+    ''' Each sort column starts at 0 (the connection list's at 2) and each direction at 1. The
+    ''' Int64 index arrays stay Nothing until filled, so check them before use.
     ''' </summary>
-    Dim ColSort As Int32, DirectionSort As Int32, FlowIndixes() As Int64, FastIndixes() As Int64, ColSort2 As Int32, DirectionSort2 As Int32, ColSort3 As Int32, DirectionSort3 As Int32, ActivityIndixes() As Int64
+    Dim ColSort As Int32, DirectionSort As Int32 = 1, FlowIndixes() As Int64, FastIndixes() As Int64, ColSort2 As Int32 = 2, DirectionSort2 As Int32 = 1, ColSort3 As Int32, DirectionSort3 As Int32 = 1, ActivityIndixes() As Int64
     Public AllClients As Boolean
     ''' <summary>
     ''' In Visual Basic a shared trailing As clause types every name before it. StopAll and all
@@ -141,18 +140,17 @@ Partial Class Activity
     ''' </summary>
     Dim StopAll As Boolean, NowResolving, NowResolving2, NowResolving3 As Boolean
     ''' <summary>
-    ''' FilterListYes and FilterListNo are both List(Of String) and are not created here.
-    ''' UseYesFilter and UseNoFilter are the Booleans beside them. Nothing guarantees the lists
-    ''' exist just because a Use flag is True.
+    ''' FilterListYes and FilterListNo are both List(Of String), created empty.
+    ''' UseYesFilter and UseNoFilter are the Booleans beside them.
     ''' </summary>
-    Friend FilterListYes, FilterListNo As List(Of String), UseYesFilter, UseNoFilter As Boolean
+    Friend FilterListYes As New List(Of String), FilterListNo As New List(Of String), UseYesFilter, UseNoFilter As Boolean
     ''' <summary>
     ''' Public flag that callers outside the form can read or set during shutdown.
     ''' </summary>
     Public NowClosing As Boolean
-    Private MyFiltersList As FilterList
-    Dim Filter As ActivityFilterInfo
-    Friend FirstFilter As Boolean
+    Private MyFiltersList As New FilterList
+    Dim Filter As New ActivityFilterInfo
+    Friend FirstFilter As Boolean = True
     ''' <summary>
     ''' These Double totals start at 0. They are not reset by anything declared here.
     ''' </summary>
@@ -160,7 +158,7 @@ Partial Class Activity
     Friend SQLObj As SQL
     Dim HostResolved As Boolean
     Dim CtrlDown, ReadedLans As Boolean
-    Dim MoreLessTriger As Int32
+    Dim MoreLessTriger As Int32 = 1
     ''' <summary>
     ''' MyTimer also lacks WithEvents, so its Tick handler cannot be wired by a Handles clause the
     ''' way Timer2's can.

@@ -50,9 +50,6 @@ End Class
 Friend Class ChangedFieldInfo
 End Class
 
-Friend Class FilterList
-End Class
-
 Friend Class Toponyms
 End Class
 

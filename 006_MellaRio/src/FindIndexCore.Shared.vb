@@ -475,6 +475,77 @@ Partial Module FindIndexCore
         End Try
         Return -1
     End Function
+    ''' <summary>
+    ''' The scan runs down from StartIndex to 0, then up from StartIndex to the end, so matches near
+    ''' the hint are found first. With MyConnection given, users with this ShortGUID that are not
+    ''' linked to that router are skipped.
+    ''' </summary>
+    Friend Function FindUSRindexFromShortGUID2(ShortGUID As Long, Optional StartIndex As Integer = 0, Optional MyConnection As Settings.Connection = Nothing) As Integer
+        Try
+            Dim UsersCopy As New List(Of User)
+            SyncLock UsersArray
+                UsersCopy.AddRange(UsersArray)
+            End SyncLock
+            If UsersCopy.Count = 0 Then Return -1
+            ' An out-of-range StartIndex is reset to 0 rather than failing.
+            If StartIndex >= UsersCopy.Count Then StartIndex = 0
+            If StartIndex < 0 Then StartIndex = 0
+            For I = StartIndex To 0 Step -1
+                Dim Obj = UsersCopy(I)
+                If IsNothing(Obj) = False Then
+                    If Obj.Autorize.ShortGUID = ShortGUID Then
+                        If IsNothing(MyConnection) = False Then
+                            If Obj.Billing.LinkedToTik3(MyConnection) = True Then Return I
+                        Else
+                            Return I
+                        End If
+                    End If
+                End If
+            Next
+            For I = StartIndex To UsersCopy.Count - 1
+                Dim Obj = UsersCopy(I)
+                If IsNothing(Obj) = False Then
+                    If Obj.Autorize.ShortGUID = ShortGUID Then
+                        If IsNothing(MyConnection) = False Then
+                            If Obj.Billing.LinkedToTik3(MyConnection) = True Then Return I
+                        Else
+                            Return I
+                        End If
+                    End If
+                End If
+            Next
+            UsersCopy.Clear()
+            UsersCopy = Nothing
+        Catch ex As Exception
+            ErrorToLog(ex)
+        End Try
+        Return -1
+    End Function
+    ''' <summary>
+    ''' The scan runs from StartIndex to the end, then wraps over 0..StartIndex-1, so every user is
+    ''' checked once. Example: with 5 users and StartIndex 3, the order is 3,4,0,1,2.
+    ''' </summary>
+    Friend Function FindUSRindexFromShort2GUID2(ShortGUID As Integer, Optional StartIndex As Integer = 0) As User
+        Try
+            Dim UsersCopy As New List(Of User)
+            SyncLock UsersArray
+                UsersCopy.AddRange(UsersArray)
+            End SyncLock
+            If StartIndex >= UsersCopy.Count Then StartIndex = 0
+            If StartIndex < 0 Then StartIndex = 0
+            For I = StartIndex To UsersCopy.Count - 1
+                If UsersCopy(I).Autorize.ShortGUID2 = ShortGUID Then Return UsersCopy(I)
+            Next
+            For I = 0 To StartIndex - 1
+                If UsersCopy(I).Autorize.ShortGUID2 = ShortGUID Then Return UsersCopy(I)
+            Next
+            UsersCopy.Clear()
+            UsersCopy = Nothing
+        Catch ex As Exception
+            ErrorToLog(ex, , True)
+        End Try
+        Return Nothing
+    End Function
 End Module
 #If Mikrotik Then
 End Namespace

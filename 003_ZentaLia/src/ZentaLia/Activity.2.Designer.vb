@@ -33,7 +33,6 @@ Partial Class Activity
     Public WithEvents FlowList As System.Windows.Forms.ListView
     Friend WithEvents ColumnHeader13 As System.Windows.Forms.ColumnHeader
     Friend WithEvents ButtonForCaptionTool As System.Windows.Forms.Button
-    Friend WithEvents ToolTip2 As System.Windows.Forms.ToolTip
     Friend WithEvents TabPage3 As System.Windows.Forms.TabPage
     Public WithEvents FastList As System.Windows.Forms.ListView
     Friend WithEvents ColumnHeader14 As System.Windows.Forms.ColumnHeader

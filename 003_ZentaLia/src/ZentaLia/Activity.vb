@@ -108,7 +108,6 @@ Partial Friend Class Activity
     ''' </summary>
     Private Const MAX_FILTERED_RECORDS As Long = 9999999L
     '**************************************************
-    Friend components_ As System.ComponentModel.IContainer
 
     Friend SQLObj As SQL
 
@@ -124,9 +123,6 @@ Partial Friend Class Activity
     ''' instance is assigned.
     ''' </summary>
     Private MyTimer As System.Windows.Forms.Timer
-    Private MenuButtons As IActiveMenu
-    Private HeaderButton As ActiveButton
-    Private HeaderButton2 As ActiveButton
     Private Processing3 As Boolean
     'ВТОРАЯ ВКЛАДКА
     Friend SQLObj2 As SQL
@@ -137,22 +133,38 @@ Partial Friend Class Activity
     Friend MyDate_2 As Date
     Private MemAlert As Boolean
 
-    ''' <summary>
-    ''' dwmapi.dll exists only from Windows Vista on. It is loaded on the first call, not when the
-    ''' form is created, so a call on an older system throws DllNotFoundException at that point.
-    ''' Pass 0 to turn desktop composition off and 1 to turn it back on. From Windows 8 on, the call
-    ''' no longer changes composition. The returned UInteger is an HRESULT, zero on success.
-    ''' </summary>
-    <DllImport("dwmapi.dll", EntryPoint:="DwmEnableComposition")> _
-    Protected Shared Function Win32DwmEnableComposition(ByVal uCompositionAction As UInteger) As UInteger
-    End Function
+    Friend _Text As String = ""
+    Friend ActivityDATA As New List(Of Object)
+    Public FlowDATA2 As New List(Of FlowStruct2)
+#Region "Declerations"
+    Private CancelResolve As Boolean = False
+    Private Processing As Boolean = False
+    Private Processing2 As Boolean = False
 
+    Private ColSort As Integer = 0
+    Private DirectionSort As Integer = 1
+    Private ColSort2 As Integer = 2
+    Private DirectionSort2 As Integer = 1
+    Private ColSort3 As Integer = 0
+    Private DirectionSort3 As Integer = 1
+
+#End Region
+
+    Friend FilterListYes As New List(Of String)
+    Friend FilterListNo As New List(Of String)
+
+    Private MyFiltersList As New FilterList
+
+    Private Filter As New ActivityFilterInfo
+
+    Private MoreLessTriger As Integer = 1
+
+    Friend FirstFilter As Boolean = True
     ''' <summary>
-    ''' The return value is an HRESULT that is zero on success, and pfEnabled holds a valid answer
-    ''' only then. A ByRef Boolean is marshalled as a four-byte Win32 BOOL by default, which matches
-    ''' the native parameter. Auto changes nothing here, since there are no string arguments.
+    ''' Client names to query when AllClients is False.
     ''' </summary>
-    Declare Auto Function DwmIsCompositionEnabled Lib "dwmapi.dll" (ByRef pfEnabled As Boolean) As Int32
+    Public Property Usr As New List(Of String)
+
 
 End Class
 End Namespace

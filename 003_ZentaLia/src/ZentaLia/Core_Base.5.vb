@@ -87,24 +87,6 @@ Partial Module Core
     ''' </summary>
     Friend ResolveCache As New List(Of HostItem)
 
-    ''' <summary>
-    ''' Finds the host of an address in the cache, or Nothing. The search halves the range
-    ''' MinIndex..MaxIndex around Center; the caller holds the cache's lock.
-    ''' </summary>
-    Friend Function FindInResolveCache(Cache As List(Of HostItem), IP As Integer, Center As Integer, HalfStep As Integer, MaxIndex As Integer, MinIndex As Integer, Depth As Integer) As HostItem
-        Try
-            Dim Lo As Integer = Math.Max(MinIndex, 0), Hi As Integer = Math.Min(MaxIndex, Cache.Count - 1)
-            While Lo <= Hi
-                Dim Mid As Integer = (Lo + Hi) \ 2
-                Dim Item As HostItem = Cache(Mid)
-                If Item.IP = IP Then Return Item
-                If Item.IP < IP Then Lo = Mid + 1 Else Hi = Mid - 1
-            End While
-        Catch ex As Exception
-            ErrorToLog(ex, "", True, False, False)
-        End Try
-        Return Nothing
-    End Function
 #End Region
 
 #Region "Input checks of the windows"

@@ -794,4 +794,59 @@ Partial Module Core
         Friend WithDelauedFeeAuto As Boolean
         Friend WithPersSpeedLimit As Boolean
     End Class
+#Region "Host names of the flows"
+    ''' <summary>
+    ''' The host name of a dotted IPv4 address from ResolveCache; an address not resolved yet is
+    ''' looked up now and kept in the cache, unless OnlyCached, which gives "" then. "" also for
+    ''' a text that is no IPv4 address or an address without a name.
+    ''' </summary>
+    Friend Function GetCachedHost(IPText As String, OnlyCached As Boolean) As String
+        Try
+            Dim Addr As Net.IPAddress = Nothing
+            If Not Net.IPAddress.TryParse(IPText, Addr) OrElse Addr.AddressFamily <> Net.Sockets.AddressFamily.InterNetwork Then Return ""
+            Dim Bytes As Byte() = Addr.GetAddressBytes
+            Array.Reverse(Bytes)
+            Dim IP As Integer = BitConverter.ToInt32(Bytes, 0)
+            Dim Item As HostItem
+            SyncLock ResolveCache
+                Item = FindInResolveCache(ResolveCache, IP, ResolveCache.Count / 2, ResolveCache.Count / 2, ResolveCache.Count - 1, 0, 0)
+                If IsNothing(Item) Then
+                    If OnlyCached Then Return ""
+                    Item = New HostItem(IP, Bytes, Nothing)
+                    Item.InsertInCache(True)
+                End If
+            End SyncLock
+            If Not Item.Finished Then
+                If OnlyCached Then Return ""
+                Item.Host = ReverseIPLookup2(Addr.ToString, Nothing)
+                Item.ResolveTime = Now
+                Item.Finished = True
+            End If
+            Return If(Item.Host, "")
+        Catch ex As Exception
+            ErrorToLog(ex, "", True, False, False)
+        End Try
+        Return ""
+    End Function
+
+    ''' <summary>
+    ''' Finds the host of an address in the cache, or Nothing. The search halves the range
+    ''' MinIndex..MaxIndex around Center; the caller holds the cache's lock.
+    ''' </summary>
+    Friend Function FindInResolveCache(Cache As List(Of HostItem), IP As Integer, Center As Integer, HalfStep As Integer, MaxIndex As Integer, MinIndex As Integer, Depth As Integer) As HostItem
+        Try
+            Dim Lo As Integer = Math.Max(MinIndex, 0), Hi As Integer = Math.Min(MaxIndex, Cache.Count - 1)
+            While Lo <= Hi
+                Dim Mid As Integer = (Lo + Hi) \ 2
+                Dim Item As HostItem = Cache(Mid)
+                If Item.IP = IP Then Return Item
+                If Item.IP < IP Then Lo = Mid + 1 Else Hi = Mid - 1
+            End While
+        Catch ex As Exception
+            ErrorToLog(ex, "", True, False, False)
+        End Try
+        Return Nothing
+    End Function
+#End Region
+
 End Module

@@ -103,7 +103,7 @@ Friend Class NetReport
 
             DATA(X).val_int = CDec(BackLink.FlowDATA2(X).IP)
             DATA(X).val_int2 = CDec(BackLink.FlowDATA2(X).TrafSize)
-            Dim id As Integer = FindIndexCore.FindUSRindexFromShort2GUID(BackLink.FlowDATA2(X).UsrGuid, 0)
+            Dim id As Integer = UsersArray.IndexOf(FindIndexCore.FindUSRindexFromShort2GUID2(BackLink.FlowDATA2(X).UsrGuid, 0))
 
             If id > -1 Then
                 If Not BackLink.AllClients Then

@@ -1,5 +1,14 @@
+' The activity window's code, one copy for both consoles: the server program (003_ZentaLia)
+' links these files, where the class stands in the ZentaLia namespace (Mikrotik).
+#If Mikrotik Then
 Namespace ZentaLia
+#End If
 Partial Class Activity
+
+    ''' <summary>
+    ''' The tip of the window's header button, which the code of both consoles shows.
+    ''' </summary>
+    Friend WithEvents ToolTip2 As System.Windows.Forms.ToolTip
 
     <System.Diagnostics.DebuggerStepThrough()> _
     Private Sub InitializeComponent()
@@ -159,7 +168,9 @@ Partial Class Activity
         Me.КопироватьToolStripMenuItem = New System.Windows.Forms.ToolStripMenuItem()
         Me.КопироватьToolStripMenuItem1 = New System.Windows.Forms.ToolStripMenuItem()
         Me.ColumnHeader17 = New System.Windows.Forms.ColumnHeader()
+#If Mikrotik Then
         Me.Timer1 = New System.Windows.Forms.Timer(Me.components)
+#End If
         Me.Timer2 = New System.Windows.Forms.Timer(Me.components)
         Me.ColumnHeader19 = New System.Windows.Forms.ColumnHeader()
         Me.ToolStripSeparator19 = New System.Windows.Forms.ToolStripSeparator()
@@ -171,6 +182,28 @@ Partial Class Activity
         Me.Period = New System.Windows.Forms.ToolStripDropDownButton()
         Me.ДеньToolStripMenuItem = New System.Windows.Forms.ToolStripMenuItem()
         Me.МесяцToolStripMenuItem = New System.Windows.Forms.ToolStripMenuItem()
+#If Not Mikrotik Then
+        ' The remote console's window holds its tabs in a panel; its other controls (a column, three
+        ' menu items) no code of the window uses, and their place is not known.
+        Me.MainPanel = New System.Windows.Forms.Panel()
+        Me.ColumnHeader21 = New System.Windows.Forms.ColumnHeader()
+        Me.ToolStripMenuItem14 = New System.Windows.Forms.ToolStripMenuItem()
+        Me.ToolStripMenuItem15 = New System.Windows.Forms.ToolStripMenuItem()
+        Me.ToolStripMenuItem16 = New System.Windows.Forms.ToolStripMenuItem()
+        Me.ToolStripSeparator20 = New System.Windows.Forms.ToolStripSeparator()
+        Me.ToolStripSeparator21 = New System.Windows.Forms.ToolStripSeparator()
+        Me.ToolStripSeparator22 = New System.Windows.Forms.ToolStripSeparator()
+        Me.MainPanel.Name = "MainPanel"
+        Me.ColumnHeader21.Name = "ColumnHeader21"
+        Me.ToolStripMenuItem14.Name = "ToolStripMenuItem14"
+        Me.ToolStripMenuItem15.Name = "ToolStripMenuItem15"
+        Me.ToolStripMenuItem16.Name = "ToolStripMenuItem16"
+        Me.ToolStripSeparator20.Name = "ToolStripSeparator20"
+        Me.ToolStripSeparator21.Name = "ToolStripSeparator21"
+        Me.ToolStripSeparator22.Name = "ToolStripSeparator22"
+        Me.MainPanel.Dock = System.Windows.Forms.DockStyle.Fill
+        Me.MainPanel.Controls.Add(Me.TabControl1)
+#End If
         Me.TabControl1.SuspendLayout()
         Me.TabPage1.SuspendLayout()
         Me.TabPage2.SuspendLayout()
@@ -477,13 +510,19 @@ Partial Class Activity
         Me.TabControl1.Controls.Add(Me.TabPage2)
         Me.TabControl1.Controls.Add(Me.TabPage3)
         Me.TabControl1.Dock = System.Windows.Forms.DockStyle.Fill
+#If Mikrotik Then
         Me.Timer1.Interval = 1000
+#End If
         Me.Timer2.Interval = 1000
         Me.ClientSize = New System.Drawing.Size(800, 550)
         Me.Controls.Add(Me.ButtonForCaptionTool)
         Me.Controls.Add(Me.HideBTN)
         Me.Controls.Add(Me.WaitPanel)
+#If Mikrotik Then
         Me.Controls.Add(Me.TabControl1)
+#Else
+        Me.Controls.Add(Me.MainPanel)
+#End If
         Me.Controls.Add(Me.ToolStrip1)
         Me.KeyPreview = True
         Me.Name = "Activity"
@@ -525,4 +564,6 @@ Partial Class Activity
     End Sub
 
 End Class
+#If Mikrotik Then
 End Namespace
+#End If

@@ -4,7 +4,11 @@ Imports OpenPop.Pop3
 Imports ZentaLia.Core
 Imports System.Drawing.Drawing2D
 
+' The activity window's code, one copy for both consoles: the server program (003_ZentaLia)
+' links these files, where the class stands in the ZentaLia namespace (Mikrotik).
+#If Mikrotik Then
 Namespace ZentaLia
+#End If
 Partial Friend Class Activity
     Inherits Form
 
@@ -690,4 +694,6 @@ Partial Friend Class Activity
 #End Region
 
 End Class
+#If Mikrotik Then
 End Namespace
+#End If

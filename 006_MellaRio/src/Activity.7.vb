@@ -1,9 +1,35 @@
 Imports TheCodeKing.ActiveButtons
 Imports TheCodeKing.ActiveButtons.Controls
+Imports System.Runtime.InteropServices
 
+' The activity window's code, one copy for both consoles: the server program (003_ZentaLia)
+' links these files, where the class stands in the ZentaLia namespace (Mikrotik).
+#If Mikrotik Then
 Namespace ZentaLia
+#End If
 Partial Class Activity
     Inherits Form
+
+    Private MenuButtons As IActiveMenu
+    Private HeaderButton As ActiveButton
+    Private HeaderButton2 As ActiveButton
+
+    ''' <summary>
+    ''' dwmapi.dll exists only from Windows Vista on. It is loaded on the first call, not when the
+    ''' form is created, so a call on an older system throws DllNotFoundException at that point.
+    ''' Pass 0 to turn desktop composition off and 1 to turn it back on. From Windows 8 on, the call
+    ''' no longer changes composition. The returned UInteger is an HRESULT, zero on success.
+    ''' </summary>
+    <DllImport("dwmapi.dll", EntryPoint:="DwmEnableComposition")> _
+    Protected Shared Function Win32DwmEnableComposition(ByVal uCompositionAction As UInteger) As UInteger
+    End Function
+
+    ''' <summary>
+    ''' The return value is an HRESULT that is zero on success, and pfEnabled holds a valid answer
+    ''' only then. A ByRef Boolean is marshalled as a four-byte Win32 BOOL by default, which matches
+    ''' the native parameter. Auto changes nothing here, since there are no string arguments.
+    ''' </summary>
+    Declare Auto Function DwmIsCompositionEnabled Lib "dwmapi.dll" (ByRef pfEnabled As Boolean) As Int32
 
 
     'Таймер для вывода тултипа на кнопку
@@ -757,4 +783,6 @@ Partial Class Activity
     End Sub
 End Class
 
+#If Mikrotik Then
 End Namespace
+#End If

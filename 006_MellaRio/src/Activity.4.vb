@@ -1,6 +1,10 @@
 Imports ZedGraph
 
+' The activity window's code, one copy for both consoles: the server program (003_ZentaLia)
+' links these files, where the class stands in the ZentaLia namespace (Mikrotik).
+#If Mikrotik Then
 Namespace ZentaLia
+#End If
 Partial Class Activity
     Inherits System.Windows.Forms.Form
 
@@ -370,7 +374,7 @@ Partial Class Activity
                 SQLObj.AddFreeColumn = True
                 FlowDATA = Nothing
                 ' An empty query leaves FlowDATA as Nothing.
-                If qu.Length > 0 Then FlowDATA = WaitBGsqlFlow2(New SQL_BG_FLOW(SQLObj, qu), False, Me, WaitLBL)
+                If qu.Length > 0 Then FlowDATA = WaitBGsqlFlow2(New SQL_BG_FLOW(SQLObj, qu), False, Me, WaitLBL)?.ToList
 
             End If
 
@@ -416,4 +420,6 @@ Partial Class Activity
 
     End Sub
 End Class
+#If Mikrotik Then
 End Namespace
+#End If

@@ -1,6 +1,10 @@
 Imports System.Globalization
 
+' The activity window's code, one copy for both consoles: the server program (003_ZentaLia)
+' links these files, where the class stands in the ZentaLia namespace (Mikrotik).
+#If Mikrotik Then
 Namespace ZentaLia
+#End If
 Partial Friend Class Activity
     Inherits System.Windows.Forms.Form
 
@@ -383,4 +387,6 @@ SheetFilled:
         Processing2 = False
     End Sub
 End Class
+#If Mikrotik Then
 End Namespace
+#End If

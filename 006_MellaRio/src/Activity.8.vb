@@ -1,6 +1,10 @@
 Imports MySqlHelper = MySql.Data.MySqlClient.MySqlHelper
 
+' The activity window's code, one copy for both consoles: the server program (003_ZentaLia)
+' links these files, where the class stands in the ZentaLia namespace (Mikrotik).
+#If Mikrotik Then
 Namespace ZentaLia
+#End If
 Partial Class Activity
     Inherits System.Windows.Forms.Form
 
@@ -374,4 +378,6 @@ Partial Class Activity
         CleanExcelUp()
     End Sub
 End Class
+#If Mikrotik Then
 End Namespace
+#End If

@@ -1,7 +1,11 @@
 Imports System.Net
 Imports System.Threading
 
+' The activity window's code, one copy for both consoles: the server program (003_ZentaLia)
+' links these files, where the class stands in the ZentaLia namespace (Mikrotik).
+#If Mikrotik Then
 Namespace ZentaLia
+#End If
 Partial Class Activity
 
     ''' <summary>
@@ -73,4 +77,6 @@ Partial Class Activity
     End Sub
 
 End Class
+#If Mikrotik Then
 End Namespace
+#End If

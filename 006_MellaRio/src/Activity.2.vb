@@ -1,4 +1,8 @@
+' The activity window's code, one copy for both consoles: the server program (003_ZentaLia)
+' links these files, where the class stands in the ZentaLia namespace (Mikrotik).
+#If Mikrotik Then
 Namespace ZentaLia
+#End If
 Partial Friend Class Activity
     Inherits System.Windows.Forms.Form
 
@@ -52,4 +56,6 @@ Partial Friend Class Activity
 #End Region
 
 End Class
+#If Mikrotik Then
 End Namespace
+#End If

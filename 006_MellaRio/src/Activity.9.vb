@@ -1,7 +1,11 @@
 Imports System.Threading
 Imports System.Globalization
 
+' The activity window's code, one copy for both consoles: the server program (003_ZentaLia)
+' links these files, where the class stands in the ZentaLia namespace (Mikrotik).
+#If Mikrotik Then
 Namespace ZentaLia
+#End If
 Partial Class Activity
     Inherits System.Windows.Forms.Form
 
@@ -236,7 +240,7 @@ Partial Class Activity
             ' FlowList keeps the short id in the Tag of column 1, not in its text, so it is
             ' converted with CInt before the lookup.
             usershortGUID = FlowList.Items(items(i)).SubItems(1).Tag
-            u = FindIndexCore.FindUSRindexFromShort2GUID(CInt(usershortGUID))
+            u = UsersArray.IndexOf(FindIndexCore.FindUSRindexFromShort2GUID2(CInt(usershortGUID)))
             If u > -1 Then aList.Add(u)
         Next
 
@@ -270,7 +274,7 @@ Partial Class Activity
         For i = 0 To items.Length - 1
             usershortGUID = ""
             usershortGUID = FlowList.Items(items(i)).SubItems(1).Tag
-            u = FindIndexCore.FindUSRindexFromShort2GUID(CInt(usershortGUID))
+            u = UsersArray.IndexOf(FindIndexCore.FindUSRindexFromShort2GUID2(CInt(usershortGUID)))
             If u > -1 Then aList.Add(u)
         Next
 
@@ -386,4 +390,6 @@ Partial Class Activity
         ToolStripButton11_Click(Me, Nothing)
     End Sub
 End Class
+#If Mikrotik Then
 End Namespace
+#End If

@@ -9,43 +9,23 @@ Imports ZentaLia.SecondTokenCore
 Imports ZentaLia.LVItemHelper
 
 
+' The activity window's code, one copy for both consoles: the server program (003_ZentaLia)
+' links these files, where the class stands in the ZentaLia namespace (Mikrotik).
+#If Mikrotik Then
 Namespace ZentaLia
+#End If
 Partial Class Activity
     Inherits System.Windows.Forms.Form
 
     'Требуется для конструктора форм Windows Forms
 
-    Friend _Text As String = ""
-    Friend ActivityDATA As New List(Of Object)
-    Public FlowDATA2 As New List(Of FlowStruct2)
-#Region "Declerations"
-    Private CancelResolve As Boolean = False
-    Private Processing As Boolean = False
-    Private Processing2 As Boolean = False
-
-    Private ColSort As Integer = 0
-    Private DirectionSort As Integer = 1
-    Private ColSort2 As Integer = 2
-    Private DirectionSort2 As Integer = 1
-    Private ColSort3 As Integer = 0
-    Private DirectionSort3 As Integer = 1
-
-#End Region
-
-    Friend FilterListYes As New List(Of String)
-    Friend FilterListNo As New List(Of String)
-
-    Private MyFiltersList As New FilterList
-
-    Private Filter As New ActivityFilterInfo
-
-    Private MoreLessTriger As Integer = 1
     Private _buttState As ButtonState = ButtonState.Normal
     Private _buttPosition As Rectangle = New Rectangle
     Private ToolTipTimer As New System.Windows.Forms.Timer
     Private NeedToReShowToolTip As Boolean = True
 
 #Region "INIT"
+    Friend components_ As System.ComponentModel.IContainer
     Friend Sub New()
         On Error Resume Next
         ' Этот вызов является обязательным для конструктора.
@@ -63,7 +43,6 @@ Partial Class Activity
         Me.Enabled = Not Locked
     End Sub
 
-    Friend FirstFilter As Boolean = True
     Private Sub Activity_FormClosing(sender As Object, e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
         On Error Resume Next
 
@@ -302,10 +281,6 @@ Partial Class Activity
     End Function
 
 
-    ''' <summary>
-    ''' Client names to query when AllClients is False.
-    ''' </summary>
-    Public Property Usr As New List(Of String)
     Private Function GetFlowItem(Ind As Object) As ListViewItem
         On Error Resume Next
         Dim rDate As String
@@ -340,7 +315,7 @@ Partial Class Activity
 
 
         fIP = ""
-        Dim USrIND As Integer = FindUSRindexFromShort2GUID(FlowDATA2(Ind).UsrGuid, 0)
+        Dim USrIND As Integer = UsersArray.IndexOf(FindUSRindexFromShort2GUID2(FlowDATA2(Ind).UsrGuid, 0))
 
         'Intelligence IP
         Dim Usrname As String = ""
@@ -535,11 +510,16 @@ Partial Class Activity
 
 
         Dim ThreadList As New List(Of Thread)
+#If Mikrotik Then
+        ' The connections are read from the routers; the remote console holds no router
+        ' connections, so its list stays empty.
         Dim CurrStat As New List(Of CurrLanStat)
+#End If
 
 
         Dim StartWaitTime As DateTime = Now
 
+#If Mikrotik Then
         For i As Integer = MyParams.ConnectParams.Count - 1 To 0 Step -1
             ' Only routers that are enabled and whose last connection succeeded get a worker
             ' thread.
@@ -553,6 +533,7 @@ Partial Class Activity
                 ThreadList.Add(ThreadLan)
             End If
         Next
+#End If
 
 
 WaitAll:
@@ -584,9 +565,11 @@ WaitAll:
         ActivityDATA.Clear()
 
         ' ThreadList and CurrStat grow together, so their counts and positions match.
+#If Mikrotik Then
         For i As Int32 = 0 To ThreadList.Count - 1
             ActivityDATA.AddRange(CurrStat.Item(i).LanAct)
         Next
+#End If
 
         If TabControl1.SelectedIndex = 0 Then Status0.Text = Strings.Item(93) & ActivityDATA.Count
 
@@ -615,4 +598,6 @@ WaitAll:
 #End Region
 
 End Class
+#If Mikrotik Then
 End Namespace
+#End If

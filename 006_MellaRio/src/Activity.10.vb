@@ -1,7 +1,11 @@
 Imports ZentaLia.ClientDataBase
 Imports ZentaLia.LanguageModule
 
+' The activity window's code, one copy for both consoles: the server program (003_ZentaLia)
+' links these files, where the class stands in the ZentaLia namespace (Mikrotik).
+#If Mikrotik Then
 Namespace ZentaLia
+#End If
 Partial Friend Class Activity
     Inherits System.Windows.Forms.Form
 
@@ -240,4 +244,6 @@ Partial Friend Class Activity
     End Sub
 
 End Class
+#If Mikrotik Then
 End Namespace
+#End If

@@ -1,4 +1,8 @@
+' The activity window's code, one copy for both consoles: the server program (003_ZentaLia)
+' links these files, where the class stands in the ZentaLia namespace (Mikrotik).
+#If Mikrotik Then
 Namespace ZentaLia
+#End If
 Partial Class Activity
 
     ''' <summary>
@@ -9,4 +13,6 @@ Partial Class Activity
     End Function
 
 End Class
+#If Mikrotik Then
 End Namespace
+#End If
