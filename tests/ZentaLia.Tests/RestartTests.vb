@@ -85,6 +85,8 @@ Public Class RestartTests
             SBG.ProcessCommand2({"ADD_USER", "5", "client2", "login2", "pass2", "10.0.0.2", "00:11:22:33:44:02", CStr(Home.GUID), CStr(North.GUID)}, T)
             SBG.ProcessCommand2({"ADD_USER", "6", "client3", "login3", "pass3", "10.0.0.3", "00:11:22:33:44:03", CStr(Office.GUID), CStr(North.GUID)}, T)
             Assert.Equal(3, Core.UsersArray.Count)
+            ' A statement of the SQL queue with values waits in the configuration.
+            Core.SendMoneyOfDay(Core.UsersArray(0))
             Core.SLC.SaveCFG(True)
 
             ' The save keeps the clients in the database (users_list), not in the file: the read
@@ -103,6 +105,25 @@ Public Class RestartTests
             Assert.Equal({"Home", "Home", "Office"}, Clients.Select(Function(U) U.Billing.Tarif.Name).ToArray)
             Assert.Equal({"North", "North", "North"}, Clients.Select(Function(U) U.Billing.Group.Name).ToArray)
             Assert.Equal({"10.0.0.1", "10.0.0.2", "10.0.0.3"}, Clients.Select(Function(U) U.Autorize.IP_MAC(0).IP).ToArray)
+            ' Its values come back with their types (the day a date, as the column takes it).
+            Dim Queued = Core.MyParams.SQL_Delayed_Requests0.Where(Function(R) R.SQLtext.Contains("`moneyofday`")).ToList
+            Assert.NotEmpty(Queued)
+            Assert.All(Queued, Sub(R) Assert.Equal(CObj(Today), R.Values(1)))
+
+            ' The administrator's client list (GET_USERS) holds them: his tariffs reach him through
+            ' his groups.
+            Dim T2 = ApiTerminal(Core.MyParams.CashiersList.Single(Function(C) C.CashierLogin = "Admin"))
+            SBG.ProcessCommand2({"GET_USERS", "7"}, T2)
+            Dim Answer As String = Nothing
+            Dim Till = Now.AddSeconds(10)
+            Do While IsNothing(Answer) And Now < Till
+                Threading.Thread.Sleep(50)
+                SyncLock T2.CMD_Stack
+                    Answer = T2.CMD_Stack.Select(Function(C) C.CMD).FirstOrDefault(Function(C) Not IsNothing(C) AndAlso C.StartsWith("WAITER" & ChrW(1) & "7" & ChrW(1)))
+                End SyncLock
+            Loop
+            Assert.NotNull(Answer)
+            Assert.All({"client1", "client2", "client3"}, Sub(Name) Assert.Contains(Name, Answer))
         Finally
             StopServer()
             Core.NO_START_BG = False

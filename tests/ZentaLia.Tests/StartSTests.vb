@@ -143,6 +143,10 @@ Public Class StartSTests
 
             Dim Port As Integer = FreePort()
             Values(Array.IndexOf(Settings.MainSettingsNames, "MikroREMOTE_Port")) = CStr(Port)
+            ' The internet check asks this machine.
+            Values(Array.IndexOf(Settings.MainSettingsNames, "PingCheckURL")) = "http://127.0.0.1/generate_204"
+            Values(Array.IndexOf(Settings.MainSettingsNames, "PingCheckHost")) = "127.0.0.1"
+            Values(Array.IndexOf(Settings.MainSettingsNames, "PingCheckIP")) = "127.0.0.1"
             Dim Doc As New XmlDocument
             Doc.Load(Conf)
             Doc.SelectSingleNode("/MikroBill_config/Program").Attributes("MainSettings").Value = Join(Values, "||")

@@ -383,7 +383,8 @@ Partial Class Settings
     Friend OnlinePayComm_RNKB As Single
     Friend LineRx As Long
     Friend LineTx As Long
-    Friend Kbit_Size As Integer
+    ''' <summary>Units per kilobit: 1024, or 1000 once Kbit_SizeExt is set.</summary>
+    Friend Kbit_Size As Integer = 1024
     Private _Kbit_SizeExt As Boolean
     Friend DB_Key As String
     Friend DB_IV As String
@@ -1438,7 +1439,7 @@ Partial Class Settings
     Friend HidePasswords As Boolean
     Private _RefreshTime As Long
     Friend _WriteLogs As Boolean
-    Friend MaxLogFileSize As Integer
+    Friend MaxLogFileSize As Integer = 10
     Friend HideStart As Boolean
     Friend LogSuffix As String
     Friend DNSResolve As Boolean

@@ -18,7 +18,7 @@ Partial Class BG_Class
 
                 Try
                     Using client = New WebClient()
-                        Using stream = client.OpenRead("http://google.com/generate_204")
+                        Using stream = client.OpenRead(MyParams.PingCheckURL)
                             LastPingStateSet = True
                             LastPingState = True
 
@@ -31,7 +31,7 @@ Partial Class BG_Class
                 End Try
 
                 Try
-                    LastPingState = PingTo("vendor-site.example", 3333)
+                    LastPingState = PingTo(MyParams.PingCheckHost, 3333)
                     LastPingStateSet = True
                 Catch ex As Exception
                     ErrorToLog(ex, "", True, False, False)
@@ -39,7 +39,7 @@ Partial Class BG_Class
 
                 If LastPingStateSet = False Then
                     Try
-                        LastPingState = PingTo("8.8.8.8", 3333)
+                        LastPingState = PingTo(MyParams.PingCheckIP, 3333)
                     Catch ex As Exception
                         ErrorToLog(ex, "", True, False, False)
                     End Try

@@ -250,7 +250,7 @@ Partial Module Core
                 If T.ConnectionType = Settings.ConnectedTerminalInfo.ConnectionTypeInfo.API_Engine Then Continue For
                 Dim CIND = T.ParentCashier
                 If IsNothing(CIND) Then Continue For
-                If CIND.LinkedObjects.IndexOf(Usr.Billing.Tarif.GUID) < 0 And CIND.LinkedObjects.IndexOf(Usr.Billing.Group.GUID) < 0 Then Continue For
+                If Not Waiter_BG.IsVisible(Usr, CIND) Then Continue For
                 If T.UsrStr.Length > Index Then T.UsrStr(Index) = State.GetHashCode
                 Dim SBG As ServiceBG = If(SVCc, New ServiceBG)
                 SBG.Send(T, "NEW_USERS_LIST" & Chr(1) & Packed, Nothing, False)

@@ -709,10 +709,14 @@ ext_file_save:
                                 ' Int of a Boolean gives -1 for True and 0 for False, and that
                                 ' number is what gets stored.
                                 xml.WriteAttributeString("Infinite", Int(c.InfinityStack))
-                                ' The values of a statement with parameters, in their order.
+                                ' The values of a statement with parameters, in their order, each
+                                ' with its type, so the reader gives the statement the same values.
                                 If Not IsNothing(c.Values) Then
                                     For Each V In c.Values
-                                        xml.WriteElementString("Value", Convert.ToString(V, Globalization.CultureInfo.InvariantCulture))
+                                        xml.WriteStartElement("Value")
+                                        If Not IsNothing(V) Then xml.WriteAttributeString("Type", V.GetType.FullName)
+                                        xml.WriteString(Convert.ToString(V, Globalization.CultureInfo.InvariantCulture))
+                                        xml.WriteEndElement()
                                     Next
                                 End If
                                 xml.WriteEndElement()

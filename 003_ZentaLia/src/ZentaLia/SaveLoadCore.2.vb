@@ -967,7 +967,7 @@ NextReserving:
                                             If Not IsNothing(StackNode.Attributes("Infinite").Value) Then Infinite = CBool(StackNode.Attributes("Infinite").Value)
                                             Dim StackItem As New Settings.SQL_Delayed_RequestsInfo(StackNode.Attributes("Query").Value, False, Infinite, CStr(-1), Settings.PaymentTypeID.Unknown, Nothing, False)
                                             Dim ValueNodes As XmlNodeList = StackNode.SelectNodes("Value")
-                                            If ValueNodes.Count > 0 Then StackItem.Values = (From N As XmlNode In ValueNodes Select CObj(N.InnerText)).ToArray
+                                            If ValueNodes.Count > 0 Then StackItem.Values = (From N As XmlNode In ValueNodes Select If(IsNothing(N.Attributes("Type")), CObj(N.InnerText), Convert.ChangeType(N.InnerText, Type.GetType(N.Attributes("Type").Value), Globalization.CultureInfo.InvariantCulture))).ToArray
                                             If Not IsNothing(StackItem) Then MyParams.SQL_Delayed_Requests0.Add(StackItem)
                                         End If
                                     Catch ex As Exception

@@ -142,7 +142,15 @@ Partial Class Settings
         "WEB_CapPort2", "WEBFolder", "WEBDebug", "WEB_Pass_Restore", "WEB_Pass_Restore_Email", "UserCanChangePassword",
         "SaveChangeOnOfflineStatus", "SaveTrafOfDay", "UserCanChangeTarif", "MyFileDate", "GlobalVAT", "UseInitPRO",
         "AutoResolveHostsInFlow", "FeeTime", "ToArchiveAfter", "ImportBadHosts", "MySQLSrv_NetFlow", "MySQLSrv_RADIUS",
-        "UseFreeRADIUS", "WriteLogs", "WEB_CapIP"}
+        "UseFreeRADIUS", "WriteLogs", "WEB_CapIP", "PingCheckURL", "PingCheckHost", "PingCheckIP"}
+
+    ''' <summary>
+    ''' The internet check of the background loop (BG_Class.CheckPing): the page asked first, then
+    ''' the host pinged, and the address pinged when the host gives no answer.
+    ''' </summary>
+    Friend PingCheckURL As String = "http://google.com/generate_204"
+    Friend PingCheckHost As String = "vendor-site.example"
+    Friend PingCheckIP As String = "8.8.8.8"
 
     ''' <summary>
     ''' The main settings as one string: the values of MainSettingsNames in that order, joined
@@ -203,13 +211,16 @@ Partial Class Settings
     End Sub
     ''' <summary>
     ''' Creates every list and dictionary of the settings that is still Nothing, so the lists the
-    ''' configuration, the workers and the windows fill all exist from the start.
+    ''' configuration, the workers and the windows fill all exist from the start; a text still
+    ''' Nothing becomes empty, as a setting the configuration does not hold reads.
     ''' </summary>
     Friend Sub CreateLists()
         For Each F As FieldInfo In GetType(Settings).GetFields(MainSettingsFlags)
             If F.FieldType.IsGenericType AndAlso IsNothing(F.GetValue(Me)) Then
                 Dim G As Type = F.FieldType.GetGenericTypeDefinition
                 If G Is GetType(List(Of )) Or G Is GetType(Dictionary(Of ,)) Then F.SetValue(Me, Activator.CreateInstance(F.FieldType))
+            ElseIf F.FieldType Is GetType(String) AndAlso IsNothing(F.GetValue(Me)) Then
+                F.SetValue(Me, "")
             End If
         Next
     End Sub

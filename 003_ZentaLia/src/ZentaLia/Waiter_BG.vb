@@ -130,10 +130,22 @@ Friend Class Waiter_BG
         SyncLock Source
             For Each U In Source
                 If IsNothing(U) Then Continue For
-                If CIND.LinkedObjects.IndexOf(U.Billing.Tarif.GUID) >= 0 Or CIND.LinkedObjects.IndexOf(U.Billing.Group.GUID) >= 0 Then Res.Add(U)
+                If IsVisible(U, CIND) Then Res.Add(U)
             Next
         End SyncLock
         Return Res
+    End Function
+
+    ''' <summary>
+    ''' The client's tariff or group is among the cashier's linked objects or the tariffs linked
+    ''' through his groups (an administrator's tariffs, AddTariffToAdminCashiers), as the
+    ''' console's lists take them.
+    ''' </summary>
+    Friend Shared Function IsVisible(U As User, CIND As CashierInfo) As Boolean
+        For Each G In {U.Billing.Tarif.GUID, U.Billing.Group.GUID}
+            If CIND.LinkedObjects.IndexOf(G) >= 0 Or CIND.LinkedTarifsFromGroups.IndexOf(G) >= 0 Then Return True
+        Next
+        Return False
     End Function
 
     ''' <summary>
@@ -296,7 +308,7 @@ Friend Class Waiter_BG
             For i = 0 To Users.Count - 1
                 Dim U = Users(i)
                 If IsNothing(U) Then Continue For
-                If CIND.LinkedObjects.IndexOf(U.Billing.Tarif.GUID) < 0 And CIND.LinkedObjects.IndexOf(U.Billing.Group.GUID) < 0 Then Continue For
+                If Not IsVisible(U, CIND) Then Continue For
                 Dim Full = StateOf(U, i, 1)
                 Dim ShortState = StateOf(U, i, 3)
                 Dim State As String = Nothing
@@ -338,7 +350,7 @@ Friend Class Waiter_BG
             For i = 0 To Users.Count - 1
                 Dim U = Users(i)
                 If IsNothing(U) Or IsNothing(CIND) Then Continue For
-                If CIND.LinkedObjects.IndexOf(U.Billing.Tarif.GUID) < 0 And CIND.LinkedObjects.IndexOf(U.Billing.Group.GUID) < 0 Then Continue For
+                If Not IsVisible(U, CIND) Then Continue For
                 Dim State = StateOf(U, i, 2)
                 If State.Length = 0 Then Continue For
                 SB.Append(Encoding.UTF8.GetByteCount(State).ToString("000000")).Append(State)
