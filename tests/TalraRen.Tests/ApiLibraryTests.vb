@@ -21,6 +21,7 @@ Public Class ApiLibraryTests
         Global.Core.SLC3 = New SaveLoadCore3
         Global.Core.SLC2 = New SaveLoadCore2
         Global.Core.SLC = New SaveLoadCore
+        Global.Core.BG_Fee = New FeeMonitor
         Dim Rights = String.Join("||", Enumerable.Repeat("True", 40))
         Dim Cashier As New Settings.CashierInfo("api", "pass1", Rights, New List(Of String), "", 556, "", "", New List(Of ULong), New List(Of ULong), 0, 0, Nothing) With {.UseAPI_Engine = UseAPI}
         Global.Core.MyParams.CashiersList.Add(Cashier)
@@ -55,6 +56,33 @@ Public Class ApiLibraryTests
         End Try
         Return Log.ToString
     End Function
+
+    <Fact>
+    Public Sub ListsTariffsAddsEditsPaysAndRemovesAClient()
+        Dim Api As New API("127.0.0.1", StartServer(), "api", "pass1")
+        Try
+            Dim Tariffs = Api.GetTariffs()
+            Assert.Equal({"Basic", "Plus"}, Tariffs.Select(Function(T) T.Name).ToArray)
+
+            Dim C = Api.AddClient("Ivanov", "ivanov", "pw1", "10.0.0.5", "", Api.GetTariffs("Plus"))
+            Assert.NotNull(C)
+            Assert.Equal("Ivanov", C.Authorize.Name)
+            Assert.Equal("Plus", C.Billing.Tariff.Name)
+            Assert.Contains(Api.GetClients(), Function(X) X.GUID = C.GUID)
+
+            C.Authorize.Name = "Ivanov I."
+            Assert.Equal("Ivanov I.", Api.GetClients(C.GUID).Authorize.Name)
+
+            Dim Before = Api.GetClients(C.GUID).Billing.Money
+            Assert.True(C.Billing.AddCash(150, "payment"))
+            Assert.Equal(Before + 150, Api.GetClients(C.GUID).Billing.Money)
+
+            Assert.True(C.Remove())
+            Assert.DoesNotContain(Api.GetClients(), Function(X) X.Authorize.Name = "Ivanov I.")
+        Finally
+            Api.Close()
+        End Try
+    End Sub
 
     <Fact>
     Public Sub WrongPasswordIsRefused()
