@@ -1,9 +1,13 @@
 ' Small types of the console that its files declare fields and parameters of.
 
 ''' <summary>
-''' A client the server told this console was edited elsewhere.
+''' A client another console has open for editing (SET_TEMP_USERS): its ShortGUID, since when
+''' (Unix time) and that console's session.
 ''' </summary>
 Friend Class RecentlyUsers
+    Friend GUID As Long
+    Friend TimeVal As Long
+    Friend SessionID As String = ""
 End Class
 
 ''' <summary>

@@ -134,4 +134,12 @@ Class InterfaceBallanceInfo
         GatewayIP = GatewayIP_
         GatewayOption = GatewayOption_
     End Sub
+
+    ''' <summary>
+    ''' The form the server's interface reader (SaveLoadCore2.GetInterfaceFromXML) builds one
+    ''' with: its router is the one whose list the caller puts it in.
+    ''' </summary>
+    Public Sub New(ByVal InterfaceName_ As String, ByVal TopRx_ As Long, ByVal TopTx_ As Long, ByVal TarifGUID_ As Long, ByVal IsWAN_ As Boolean, ByVal IsVisible_ As Boolean, ByVal TimeBilling_ As User.TimeBillingInfo, ByVal UseTimeBilling_ As Boolean, ByVal GUID_ As Long, ByVal GatewayIP_ As String, GatewayOption_ As Integer, ParentConnection As Settings.Connection)
+        Me.New(InterfaceName_, TopRx_, TopTx_, TarifGUID_, IsWAN_, IsVisible_, TimeBilling_, UseTimeBilling_, GUID_, GatewayIP_, GatewayOption_)
+    End Sub
 End Class

@@ -86,7 +86,7 @@ Partial Class MainForm
             For c = 0 To IDs.Length - 1
                 IDs(c) = CLng(UsersList.Columns(c).Tag)
             Next
-            e.Item = New ListViewItem(GetSubitemText(IDs, U, U.Billing.Tarif, False, False), 0) With {.Tag = i, .BackColor = StateColor(U)}
+            e.Item = New ListViewItem(GetSubitemText(IDs, U, U.Billing.Tarif, False, False), -1) With {.Tag = i, .BackColor = StateColor(U)}
         Catch ex As Exception
             ' A virtual list needs an item for every index.
             e.Item = RetGoodItem(UsersList)

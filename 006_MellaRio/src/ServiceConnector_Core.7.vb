@@ -7,40 +7,49 @@ Imports System.Xml
 Partial Module ServiceConnector_Core
 
     ''' <summary>
+    ''' The SMS informer's fields 1 to 25, which SET_SMS_PARAMS and the logon's SMS_PARAMS share.
+    ''' </summary>
+    Private Sub SetSMSInformerParams(MyCommand As String())
+        With MyParams
+            ' Element 0 is not read here. Each field takes the element at a fixed position and
+            ' converts it implicitly, so the sender must keep this exact order.
+            .SMSInformer.UseSMSInformer = MyCommand(1)
+            .SMSInformer.UseDateAlarmCheck = MyCommand(2)
+            .SMSInformer.UseMoneyAlarmCheck = MyCommand(3)
+            .SMSInformer.UseSMSInformerWithAddCash = MyCommand(4)
+            .SMSInformer.SMSSenderName = MyCommand(5)
+            .SMSInformer.SMSSendPeriod = MyCommand(6)
+            .SMSInformer.SMSSendPeriod2 = MyCommand(7)
+            ' A text arrives as one string joined with the literal "/|\" and is split into an
+            ' array. An empty string gives a one-element array holding an empty string.
+            .SMSInformer.SMSInformerTextCash = Split(MyCommand(8), "/|\")
+            .SMSInformer.SMSInformerAddCashText = Split(MyCommand(9), "/|\")
+            .SMSInformer.UseDelayedFeeSMS = MyCommand(10)
+            .SMSInformer.UseDelayedFeeEndSMS = MyCommand(11)
+            .SMSInformer.DelayedFeeSMSText = Split(MyCommand(12), "/|\")
+            .SMSInformer.DelayedFeeEndSMSText = Split(MyCommand(13), "/|\")
+            .SMSInformer.SendStartHour = MyCommand(14)
+            .SMSInformer.SendStopHour = MyCommand(15)
+            .SMSInformer.MinBal = MyCommand(16)
+            .SMSInformer.MinBal2 = MyCommand(17)
+            .SMSInformer.SendInSleepTime = MyCommand(18)
+            .SMSInformer.NoSMSifAgent = MyCommand(19)
+            ' Element 20 is skipped, as is element 24 below, but both still count toward the
+            ' positions that follow.
+            .SMS_ToArchive = MyCommand(21)
+            .AutoSMSservice = MyCommand(22)
+            .AllSMSTranslit = MyCommand(23)
+            .SMSInformer.DelayedFeeEndSMSifNoMoney = MyCommand(25)
+        End With
+    End Sub
+
+    ''' <summary>
     ''' Copies the SMS, e-mail and messenger settings from a positional command into MyParams.
     ''' </summary>
     Friend Sub Service_SET_SMS_PARAMS(ByVal SBG As ServiceConnector, ByVal MyCommand As String())
         Try
             With MyParams
-                ' Element 0 is not read here. Each field takes the element at a fixed position and
-                ' converts it implicitly, so the sender must keep this exact order.
-                .SMSInformer.UseSMSInformer = MyCommand(1)
-                .SMSInformer.UseDateAlarmCheck = MyCommand(2)
-                .SMSInformer.UseMoneyAlarmCheck = MyCommand(3)
-                .SMSInformer.UseSMSInformerWithAddCash = MyCommand(4)
-                .SMSInformer.SMSSenderName = MyCommand(5)
-                .SMSInformer.SMSSendPeriod = MyCommand(6)
-                .SMSInformer.SMSSendPeriod2 = MyCommand(7)
-                ' A text arrives as one string joined with the literal "/|\" and is split into an
-                ' array. An empty string gives a one-element array holding an empty string.
-                .SMSInformer.SMSInformerTextCash = Split(MyCommand(8), "/|\")
-                .SMSInformer.SMSInformerAddCashText = Split(MyCommand(9), "/|\")
-                .SMSInformer.UseDelayedFeeSMS = MyCommand(10)
-                .SMSInformer.UseDelayedFeeEndSMS = MyCommand(11)
-                .SMSInformer.DelayedFeeSMSText = Split(MyCommand(12), "/|\")
-                .SMSInformer.DelayedFeeEndSMSText = Split(MyCommand(13), "/|\")
-                .SMSInformer.SendStartHour = MyCommand(14)
-                .SMSInformer.SendStopHour = MyCommand(15)
-                .SMSInformer.MinBal = MyCommand(16)
-                .SMSInformer.MinBal2 = MyCommand(17)
-                .SMSInformer.SendInSleepTime = MyCommand(18)
-                .SMSInformer.NoSMSifAgent = MyCommand(19)
-                ' Element 20 is skipped, as is element 24 below, but both still count toward the
-                ' positions that follow.
-                .SMS_ToArchive = MyCommand(21)
-                .AutoSMSservice = MyCommand(22)
-                .AllSMSTranslit = MyCommand(23)
-                .SMSInformer.DelayedFeeEndSMSifNoMoney = MyCommand(25)
+                SetSMSInformerParams(MyCommand)
                 .SMSInformer.ChangeTelText = Split(MyCommand(26), "/|\")
                 .AutoEmailService = MyCommand(27)
                 .SMSInformer.Signature = Split(MyCommand(28), "/|\")

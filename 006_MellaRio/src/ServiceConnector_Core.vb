@@ -102,8 +102,8 @@ Partial Module ServiceConnector_Core
         End Try
     End Sub
     ''' <summary>
-    ''' Indices 1 to 23 are read, with the object list at index 17 parsed in between. A failure past
-    ''' that point leaves the flags before it already applied.
+    ''' Indices 1 to 17 are read, as the server's GET_CLIENTS_EXTRA_PARAMS writes them, the object
+    ''' list last. A failure leaves the flags before it already applied.
     ''' </summary>
     Friend Sub Service_SET_CLIENTS_EXTRA_PARAMS(ByVal SBG As ServiceConnector, ByVal MyCommand() As String)
         Try
@@ -139,12 +139,6 @@ Partial Module ServiceConnector_Core
                         End Try
                     End If
                 Next
-                .NoPayWithoutOferta = MyCommand(18)
-                .BlockWithoutTariff = MyCommand(19)
-                .UseAutoRecheckPassports = MyCommand(20)
-                .BlockAccessIfOldPassport = MyCommand(21)
-                .AutoRecheckPassportsStr = MyCommand(22)
-                .WhenPayStartFriendlyAccess = MyCommand(23)
             End With
         Catch ex As Exception
             ErrorToLog(ex, "", True, False)

@@ -12,8 +12,8 @@ Imports Xunit
 Public Class MainLoginTests
 
     ''' <summary>
-    ''' A server with two tariffs and a client on each and an administrator "Admin" whose cashier
-    ''' groups hold the tariffs, listening on a free port; returns the port.
+    ''' A server with two tariffs, a group and a client on each tariff, added as an API terminal of
+    ''' its administrator "Admin" adds them, listening for consoles on a free port; returns the port.
     ''' </summary>
     Private Shared Function StartServer() As Integer
         Global.Core.CreateParams(False)
@@ -22,22 +22,21 @@ Public Class MainLoginTests
         Global.Core.SLC3 = New Global.ZentaLia.SaveLoadCore3
         Global.Core.BG_Fee = New Global.ZentaLia.FeeMonitor
         Global.Core.MyParams.RefreshTime = 1000
-        Dim Groups As New List(Of String)
-        For Each Name In {"Home 100", "Office 200"}
-            Dim T As New Global.ZentaLia.Settings.TarifInfo(Name, 0, "10", Global.ZentaLia.Settings.TarifInfo.TariffPaymentType.Everyday, False, 0, False, 0)
-            T.GUID = 700000 + Global.Core.MyParams.Tarifs.Count
-            Global.Core.MyParams.Tarifs.Add(T)
-            Groups.Add(CStr(T.GUID))
-        Next
-        Global.Core.MyParams.CashiersList.Add(New Global.ZentaLia.Settings.CashierInfo("Admin", "secret1", String.Join("||", Enumerable.Repeat("True", 120)), Groups, "", 555, "", "", New List(Of ULong), New List(Of ULong), 0, 0, Nothing))
-        For Each Name In {"Ivanov", "Petrov"}
-            Dim U As New Global.ZentaLia.User(False)
-            U.Autorize.Client = Name
-            U.Autorize.Login = Name.ToLower
+        Dim Admin As New Global.ZentaLia.Settings.CashierInfo("Admin", "secret1", String.Join("||", Enumerable.Repeat("True", 120)), New List(Of String), "", 74955, "", "", New List(Of ULong), New List(Of ULong), 0, 0, Nothing)
+        Global.Core.MyParams.CashiersList.Add(Admin)
+        Dim T As New Global.ZentaLia.Settings.ConnectedTerminalInfo(Nothing, 74955) With {.HandShake = True, .GoodLogin = True, .ParentCashierGUID = 74955, .ConnectionType = Global.ZentaLia.Settings.ConnectedTerminalInfo.ConnectionTypeInfo.API_Engine}
+        Dim API As New Global.ZentaLia.ServiceBG
+        API.ProcessCommand2({"ADD_TARIFF", "1", "Home", "0", "0", "10240", "10240", "0", "0", "1", "10", "0", "0", "1"}, T)
+        API.ProcessCommand2({"ADD_TARIFF", "2", "Office", "0", "0", "20480", "20480", "0", "0", "1", "20", "0", "0", "1"}, T)
+        API.ProcessCommand2({"ADD_GROUP", "3", "North"}, T)
+        Dim Home = Global.Core.MyParams.Tarifs.Single(Function(X) X.Name = "Home")
+        Dim Office = Global.Core.MyParams.Tarifs.Single(Function(X) X.Name = "Office")
+        Dim North = Global.Core.MyParams.Groups.Single(Function(X) X.Name = "North")
+        API.ProcessCommand2({"ADD_USER", "4", "Ivanov", "ivanov", "pass1", "10.0.0.1", "00:11:22:33:44:01", CStr(Home.GUID), CStr(North.GUID)}, T)
+        API.ProcessCommand2({"ADD_USER", "5", "Petrov", "petrov", "pass2", "10.0.0.2", "00:11:22:33:44:02", CStr(Office.GUID), CStr(North.GUID)}, T)
+        ' Their authorization switched on, as the client card's switch does.
+        For Each U In Global.Core.UsersArray
             U.Autorize.Enabled = True
-            U.Billing.Money = 100
-            U.Billing.SetTarif(Global.Core.MyParams.Tarifs(Global.Core.UsersArray.Count).Name)
-            Global.Core.UsersArray.Add(U)
         Next
         Dim L As New TcpListener(IPAddress.Loopback, 0)
         L.Start()
@@ -81,6 +80,23 @@ Public Class MainLoginTests
         If Not IsNothing(MellaRio.Core.MainFRM) Then MellaRio.Core.MainFRM.Dispose()
         MellaRio.Core.MainFRM = Nothing
         F.Dispose()
+    End Sub
+
+    ''' <summary>
+    ''' The list shows both clients.
+    ''' </summary>
+    <Fact>
+    Public Sub LoginOpensTheMainWindowWithTheServersClients()
+        Dim F = LogIn(StartServer(), "secret1")
+        Try
+            Assert.True(WaitFor(Function() Not IsNothing(MellaRio.Core.MainFRM) AndAlso MellaRio.Core.MainFRM.Visible, 30), "no main window: " & F.StateLabel.Text)
+            Dim MF = MellaRio.Core.MainFRM
+            Assert.True(WaitFor(Function() MF.UsersList.VirtualListSize = 2, 30), "clients in the list: " & MF.UsersList.VirtualListSize)
+            Dim Rows = Enumerable.Range(0, 2).Select(Function(i) MF.UsersList.Items(i)).ToList
+            Assert.Equal({"Ivanov", "Petrov"}, Rows.Select(Function(R) R.Text).OrderBy(Function(S) S).ToArray)
+        Finally
+            Close(F)
+        End Try
     End Sub
 
     ''' <summary>
