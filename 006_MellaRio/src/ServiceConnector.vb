@@ -322,9 +322,17 @@ Partial Friend Class ServiceConnector
     End Sub
 
     ''' <summary>
+    ''' The program that holds the connector may keep a message (the console keeps the settings
+    ''' the server sends, for its settings dialogs) before it goes to its handler.
+    ''' </summary>
+    Partial Private Sub KeepParams(Verb As String, Parts As String())
+    End Sub
+
+    ''' <summary>
     ''' Calls HandlersType's Service_VERB(Me, Parts); a verb without a handler is skipped.
     ''' </summary>
     Private Sub Dispatch(Verb As String, Parts As String())
+        KeepParams(Verb, Parts)
         If IsNothing(HandlersType) Then Return
         Dim M = HandlersType.GetMethod("Service_" & Verb, BindingFlags.Static Or BindingFlags.Public Or BindingFlags.NonPublic Or BindingFlags.IgnoreCase)
         If IsNothing(M) Then Return
