@@ -299,7 +299,7 @@ RestBook:
                                             info.Verb = "runas" ' вот оно - волшебство))
                                             info.FileName = Application.ExecutablePath
                                             Process.Start(info)
-                                            Application.Exit()
+                                            Mform.Invoke(Sub() Mform.Close())
                                         End If
 
                                         Dim entry As RasEntry = Nothing

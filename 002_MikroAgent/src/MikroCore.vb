@@ -78,13 +78,13 @@ Module MikroCore
     Private _NoConnectAgain As Boolean = False
 
     ''' <summary>
-    ''' Start: /DIAGNOSE (the elevated restart asked by ChangeToDHCP) repairs the network first. The server
-    ''' search listener and the network thread (started by the main form when shown) are set up, then the
-    ''' main form runs.
+    ''' Start: the server search listener and the network thread (started by the main form when shown) are set up,
+    ''' then the main form runs. /DIAGNOSE (the elevated restart asked by ChangeToDHCP) repairs the network as the
+    ''' main form loads, where the repair's request to close (after handing over to an elevated copy) ends the start.
     ''' </summary>
     <STAThread()>
     Public Sub Main()
-        If Command.ToUpper.Contains("/DIAGNOSE") Then ChangeToDHCP()
+        If Command.ToUpper.Contains("/DIAGNOSE") Then AddHandler Mform.Load, Sub() ChangeToDHCP()
 
         Dim Reader As New MikroUDP_Receiver
         Dim UDP_Listener As New Threading.Thread(AddressOf Reader.Listen)
@@ -381,7 +381,7 @@ Module MikroCore
             su.Arguments = " /DIAGNOSE"
             su.FileName = Application.ExecutablePath
             System.Diagnostics.Process.Start(su)
-            System.Windows.Forms.Application.Exit()
+            Mform.Close()
         End If
 
 

@@ -39,8 +39,8 @@ Class LNG
                     If IO.File.Exists(f) Then
                         MyPictureBox.Image = Image.FromFile(f)
                         ' The language code is the file name without ".png", so "UK.png" gives the
-                        ' tag "UK".
-                        Dim LNGname As String = IO.Path.GetFileName(f).Replace(".png", "")
+                        ' tag "UK"; the path's "\" is a separator on every system.
+                        Dim LNGname As String = IO.Path.GetFileName(f.Replace("\", IO.Path.DirectorySeparatorChar)).Replace(".png", "")
                         MyPictureBox.Tag = LNGname
                         ' Cnt counts only placed flags, so a missing file leaves no gap. At
                         ' DPI_Scale 1 the second flag sits at 84 and the third at 153 (64 width

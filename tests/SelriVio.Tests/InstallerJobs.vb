@@ -74,7 +74,13 @@ Public Class InstallerJobs
             Assert.Empty(R.ServiceCommands())
             Assert.False(File.Exists(Path.Combine(R.Www, "index.php")))
 
-            Assert.Equal(-1, R.RunWithRobot(InstallerRun.Quote(R.ConfigFile), "LNG=RU;LicenseDialog=OK", 60))
+            ' The English flag beside the program, under the name the program asks for: the install goes on in English.
+            Using B As New Bitmap(64, 64)
+                B.Save(Path.Combine(R.Root, "EN.png"), Imaging.ImageFormat.Png)
+            End Using
+            InstallerRun.Native("cp", InstallerRun.Quote(Path.Combine(R.Root, "EN.png")) & " " & InstallerRun.Quote(Path.Combine(R.Prog, "en\EN.png")))
+            Assert.Equal(-1, R.RunWithRobot(InstallerRun.Quote(R.ConfigFile), "LNG=EN;LicenseDialog=OK", 60))
+            Assert.DoesNotContain("Culture", R.InstallerLog())
             Assert.True(File.Exists(Path.Combine(R.Www, "index.php")))
             Assert.Equal({"NET START MikroBILL", "NET START Apache2.2", "NET START MySQL", "NET START MySQL5"}, R.ServiceCommands())
         End Using

@@ -39,8 +39,9 @@ Class StarterForm
                 MsgBox("Please install .Net!", MsgBoxStyle.Exclamation)
 
                 ' Collapses the doubled backslash left when the executable sits in a drive root
-                ' such as C:\.
-                shellProc = (System.IO.Path.GetDirectoryName(Application.ExecutablePath) & "\Installer\SelriVio.exe /NET_INSTALL").Replace("\\", "\")
+                ' such as C:\; the separators are then the system's, so the installer's folder (its
+                ' libraries and .config) is the one it runs from on every system.
+                shellProc = (System.IO.Path.GetDirectoryName(Application.ExecutablePath) & "\Installer\SelriVio.exe /NET_INSTALL").Replace("\\", "\").Replace("\", IO.Path.DirectorySeparatorChar)
                 Shell(shellProc, AppWinStyle.NormalFocus)
                 End
             End If
