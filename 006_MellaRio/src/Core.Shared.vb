@@ -849,4 +849,57 @@ Partial Module Core
             ErrorToLog(ex, "", False, False)
         End Try
     End Sub
+#Region "The stock window and the questions of both consoles"
+    Friend Enabled_User_color As Color 'Цвет пользователя в базе
+    Friend Disabled_User_color As Color 'Цвет пользователя в базе
+    Friend Stoped_User_color As Color 'Цвет пользователя в базе
+    Friend Credit_User_color As Color 'Цвет пользователя в базе
+    Friend Turbo_User_color As Color 'Цвет пользователя в базе
+
+    Friend Function CheckDB(ByRef SQLobj As SQL, ByRef NowClosing As Boolean) As Boolean
+        Try
+            ' A live connection is returned as is. Otherwise the caller's reference is replaced
+            ' through ByRef, even when the new connection does not connect, and the user is
+            ' warned.
+            If IsNothing(SQLobj) OrElse Not SQLobj.isConnected Then
+                SQLobj = GetNewSQLConnection(False, Nothing, False, True)
+                If IsNothing(SQLobj) Then
+                    GetYesOrNo(Strings(770), "", vbExclamation, 3, False, DialogResult.OK)
+                    Return False
+                Else
+                    If Not SQLobj.isConnected Then
+                        GetYesOrNo(Strings(770), "", vbExclamation, 3, False, DialogResult.OK)
+                        Return False
+                    Else
+                        Return True
+                    End If
+                End If
+            Else
+                Return True
+            End If
+        Catch ex As Exception
+            ErrorToLog(ex, "", False, False)
+        End Try
+        Return False
+    End Function
+
+    Friend Function GetStockFieldHeader(ByVal StockItem As Settings.StockItemInfo) As String
+        Try
+            Dim StockHeader As String = If(StockItem.Fields.Count > 0, StockItem.Fields(0).FieldValue, "")
+
+            Dim StockNominal As String = ""
+            If Not StockItem.StockType.Countable Then
+                If IsArray(StockItem.Fields(0).FieldValue) Then
+                    StockNominal = " - " & StockItem.Fields(0).FieldValue(0) & " " & StockItem.StockType.MeasureName
+                End If
+            End If
+
+            Return StockHeader & StockNominal
+        Catch ex As Exception
+            ErrorToLog(ex, "", True, False)
+        End Try
+        Return "[]"
+    End Function
+#End Region
+
 End Module
