@@ -137,6 +137,50 @@ Public Class TariffPaymentWindowsTests
     End Sub
 
     ''' <summary>
+    ''' The server's tariff, shown in the window, gets a new cost; OK replaces it on the server.
+    ''' </summary>
+    <Fact>
+    Public Sub TariffCostIsChangedOnTheServer()
+        LoggedOn(Sub(C)
+                     Using F As New MellaRio.ADD_Tarif
+                         F.FillFromTariff(MellaRio.Core.MyParams.Tarifs.First(Function(T) T.Name = "Базовый"))
+                         F.Show()
+                         Assert.Equal("300", F.DayCost.Text)
+                         F.DayCost.Text = "350"
+                         F.OkButtonMain.PerformClick()
+                         Assert.True(WaitFor(Function() CSng(ServerTariff("Базовый").DayCost) = 350), "the server's tariff kept its cost")
+                         Assert.Equal(71000000000001L, ServerTariff("Базовый").GUID)
+                         Assert.Equal(1, Global.Core.MyParams.Tarifs.Count)
+                         Assert.Equal(DialogResult.OK, F.DialogResult)
+                     End Using
+                 End Sub)
+    End Sub
+
+    ''' <summary>
+    ''' The tariff's turbo and promised payment, chosen and switched on in the window, reach the
+    ''' server with the tariff.
+    ''' </summary>
+    <Fact>
+    Public Sub TariffTurboAndPromisedPaymentReachTheServer()
+        LoggedOn(Sub(C)
+                     Using F As New MellaRio.ADD_Tarif
+                         F.FillFromTariff(MellaRio.Core.MyParams.Tarifs.First(Function(X) X.Name = "Базовый"))
+                         F.Show()
+                         F.TurbosBOX.SelectedIndex = 0
+                         F.TurboEnabled.Checked = True
+                         F.CreditsBOX.SelectedIndex = 0
+                         F.DelayedFeeEnable.Checked = True
+                         F.OkButtonMain.PerformClick()
+                         Assert.True(WaitFor(Function() ServerTariff("Базовый").TurboEnabled), "the turbo did not reach the server")
+                         Dim T = ServerTariff("Базовый")
+                         Assert.Equal(71000000000002L, T.LinkedTurbo)
+                         Assert.Equal(71000000000003L, T.LinkedDelayedPay)
+                         Assert.True(T.DelayedFeeEnabled)
+                     End Using
+                 End Sub)
+    End Sub
+
+    ''' <summary>
     ''' Works the settings dialog Name that Open brings up, once its fields are shown: the text of
     ''' field Field is returned, replaced by NewText and sent with OK.
     ''' </summary>
