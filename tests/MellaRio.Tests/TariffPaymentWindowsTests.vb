@@ -73,15 +73,16 @@ Public Class TariffPaymentWindowsTests
     End Function
 
     ''' <summary>
-    ''' Closes each message box or dialog other than Keep that comes up while Body runs; returns
-    ''' how many it closed.
+    ''' Closes each message box or dialog other than Keep that comes up while Body runs (the
+    ''' server's logon messages may bring up questions too); returns how many message boxes it
+    ''' closed.
     ''' </summary>
     Private Shared Function CloseDialogs(Keep As Form, Body As Action) As Integer
         Dim Closed As Integer = 0
         Dim Tm As New Timer With {.Interval = 100}
         AddHandler Tm.Tick, Sub()
                                 For Each F In Application.OpenForms.Cast(Of Form).ToList
-                                    If F IsNot Keep AndAlso F.Visible AndAlso F.Modal Then F.Close() : Closed += 1
+                                    If F IsNot Keep AndAlso F.Visible AndAlso F.Modal Then F.Close() : Closed += If(F.GetType.Name = "MessageBoxForm", 1, 0)
                                 Next
                             End Sub
         Tm.Start()
