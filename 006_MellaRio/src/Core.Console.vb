@@ -166,15 +166,6 @@ Partial Module Core
         Box.Text = Box.Text.Replace("'", "").Replace("""", "")
     End Sub
 
-    ''' <summary>
-    ''' Stops a list box from changing its choice when the mouse wheel turns over it. VisibleHeight
-    ''' is the height of the part of the window the list lies in, as the callers pass it; the
-    ''' wheel event is marked handled whatever it is.
-    ''' </summary>
-    Friend Sub StopComboScroll(VisibleHeight As Integer, e As MouseEventArgs)
-        Dim HE As HandledMouseEventArgs = TryCast(e, HandledMouseEventArgs)
-        If Not IsNothing(HE) Then HE.Handled = True
-    End Sub
 
     ''' <summary>
     ''' False when the cashier has hidden the element of this name (MyCashier.HideObjects holds

@@ -8,13 +8,7 @@ Partial Module Core
         ' The send time is server time shifted back by the configured hour
         ' difference.
         Dim SMS_Info As New Settings.SMS_SEND_INFO(0, Text, FindIndexCore.FindClientLinkedToMasterGUID(Master.GUID), 0, Master.Tel, True, MyParams.ServerTime.AddHours(-MyParams.ServerTimeHoursDiff), True, -1, MyParams.SMS_To_Master_OnlyToMessangers)
-        ' A 15-digit random number always fits in a Long, even with a leading
-        ' zero.
-        Dim SMSIDLong As Long = GetRandomString(15, {0, 1, 2, 3, 4, 5, 6, 7, 8, 9})
-        ' The fields are joined with Chr(1), and the trailing True is sent as
-        ' text.
-        SVC_Connector.CMD_Stack.Add("ADD_SMS" & Chr(1) & SMSIDLong & Chr(1) & SLC3.Get_SMS_STACK_XMLstring(SMS_Info) & Chr(1) & True)
-
+        QueueSMS(SMS_Info)
     End Sub
 
     ''' <summary>

@@ -15,11 +15,11 @@ Partial Friend Class SMSConfig
         Try
             ' The bound is computed fresh for each event. For example, a TabControl1 height of 400
             ' gives 470, and a height of 330 gives 400.
-            MellaRio.Core.StopComboScroll(TabControl1.Height + 70, e)
+            Core.StopComboScroll(TabControl1.Height + 70, e)
         Catch ex As Exception
             ' Catching and logging here keeps an exception from leaving the wheel event handler,
             ' so scrolling over a list never raises an error to the user.
-            MellaRio.Core.ErrorToLog(ex, "", False, False)
+            Core.ErrorToLog(ex, "", False, False)
         End Try
     End Sub
 
@@ -33,9 +33,9 @@ Partial Friend Class SMSConfig
     ''' </summary>
     Private Sub StartClientSMSText3_MouseWheel(sender As Object, e As MouseEventArgs)
         Try
-            MellaRio.Core.StopComboScroll(TabControl1.Height + 70, e)
+            Core.StopComboScroll(TabControl1.Height + 70, e)
         Catch ex As Exception
-            MellaRio.Core.ErrorToLog(ex, "", False, False)
+            Core.ErrorToLog(ex, "", False, False)
         End Try
     End Sub
 
@@ -49,9 +49,9 @@ Partial Friend Class SMSConfig
     ''' </summary>
     Private Sub StartClientSMSText3_2_MouseWheel(sender As Object, e As MouseEventArgs) Handles StartClientSMSText3_2.MouseWheel
         Try
-            MellaRio.Core.StopComboScroll(TabControl1.Height + 70, e)
+            Core.StopComboScroll(TabControl1.Height + 70, e)
         Catch ex As Exception
-            MellaRio.Core.ErrorToLog(ex, "", False, False)
+            Core.ErrorToLog(ex, "", False, False)
         End Try
     End Sub
 
@@ -61,9 +61,9 @@ Partial Friend Class SMSConfig
 
     Private Sub StopClientSMSText3_MouseWheel(sender As Object, e As MouseEventArgs)
         Try
-            MellaRio.Core.StopComboScroll(TabControl1.Height + 70, e)
+            Core.StopComboScroll(TabControl1.Height + 70, e)
         Catch ex As Exception
-            MellaRio.Core.ErrorToLog(ex, "", False, False)
+            Core.ErrorToLog(ex, "", False, False)
         End Try
     End Sub
 
@@ -73,9 +73,9 @@ Partial Friend Class SMSConfig
 
     Private Sub StopClientSMSText3_2_MouseWheel(sender As Object, e As MouseEventArgs) Handles StopClientSMSText3_2.MouseWheel
         Try
-            MellaRio.Core.StopComboScroll(TabControl1.Height + 70, e)
+            Core.StopComboScroll(TabControl1.Height + 70, e)
         Catch ex As Exception
-            MellaRio.Core.ErrorToLog(ex, "", False, False)
+            Core.ErrorToLog(ex, "", False, False)
         End Try
     End Sub
 
@@ -85,9 +85,9 @@ Partial Friend Class SMSConfig
 
     Private Sub ChangeTelTextMessageGateway_MouseWheel(sender As Object, e As MouseEventArgs) Handles ChangeTelTextMessageGateway.MouseWheel
         Try
-            MellaRio.Core.StopComboScroll(TabControl1.Height + 70, e)
+            Core.StopComboScroll(TabControl1.Height + 70, e)
         Catch ex As Exception
-            MellaRio.Core.ErrorToLog(ex, "", False, False)
+            Core.ErrorToLog(ex, "", False, False)
         End Try
     End Sub
 
@@ -97,9 +97,9 @@ Partial Friend Class SMSConfig
 
     Private Sub RestorePassSMSText3_MouseWheel(sender As Object, e As MouseEventArgs)
         Try
-            MellaRio.Core.StopComboScroll(TabControl1.Height + 70, e)
+            Core.StopComboScroll(TabControl1.Height + 70, e)
         Catch ex As Exception
-            MellaRio.Core.ErrorToLog(ex, "", False, False)
+            Core.ErrorToLog(ex, "", False, False)
         End Try
     End Sub
 
@@ -109,9 +109,9 @@ Partial Friend Class SMSConfig
 
     Private Sub StopClientSMSTextMessageGateway_MouseWheel(sender As Object, e As MouseEventArgs) Handles StopClientSMSTextMessageGateway.MouseWheel
         Try
-            MellaRio.Core.StopComboScroll(TabControl1.Height + 70, e)
+            Core.StopComboScroll(TabControl1.Height + 70, e)
         Catch ex As Exception
-            MellaRio.Core.ErrorToLog(ex, "", False, False)
+            Core.ErrorToLog(ex, "", False, False)
         End Try
     End Sub
 
@@ -121,9 +121,9 @@ Partial Friend Class SMSConfig
 
     Private Sub StartClientSMSTextMessageGateway_MouseWheel(sender As Object, e As MouseEventArgs)
         Try
-            MellaRio.Core.StopComboScroll(TabControl1.Height + 70, e)
+            Core.StopComboScroll(TabControl1.Height + 70, e)
         Catch ex As Exception
-            MellaRio.Core.ErrorToLog(ex, "", False, False)
+            Core.ErrorToLog(ex, "", False, False)
         End Try
     End Sub
 
@@ -133,9 +133,9 @@ Partial Friend Class SMSConfig
 
     Private Sub DelayedFeeEndSMSTextMessageGateway_MouseWheel(sender As Object, e As MouseEventArgs)
         Try
-            MellaRio.Core.StopComboScroll(TabControl1.Height + 70, e)
+            Core.StopComboScroll(TabControl1.Height + 70, e)
         Catch ex As Exception
-            MellaRio.Core.ErrorToLog(ex, "", False, False)
+            Core.ErrorToLog(ex, "", False, False)
         End Try
     End Sub
 
@@ -145,9 +145,9 @@ Partial Friend Class SMSConfig
 
     Private Sub DelayedFeeSMSTextMessageGateway_MouseWheel(sender As Object, e As MouseEventArgs)
         Try
-            MellaRio.Core.StopComboScroll(TabControl1.Height + 70, e)
+            Core.StopComboScroll(TabControl1.Height + 70, e)
         Catch ex As Exception
-            MellaRio.Core.ErrorToLog(ex, "", False, False)
+            Core.ErrorToLog(ex, "", False, False)
         End Try
     End Sub
 
@@ -165,9 +165,9 @@ Partial Friend Class SMSConfig
 
     Private Sub SMSAlarmTextMessageGateway_MouseWheel(sender As Object, e As MouseEventArgs)
         Try
-            MellaRio.Core.StopComboScroll(TabControl1.Height + 70, e)
+            Core.StopComboScroll(TabControl1.Height + 70, e)
         Catch ex As Exception
-            MellaRio.Core.ErrorToLog(ex, "", False, False)
+            Core.ErrorToLog(ex, "", False, False)
         End Try
     End Sub
 
@@ -177,9 +177,9 @@ Partial Friend Class SMSConfig
 
     Private Sub SMStypeSelect_MouseWheel(sender As Object, e As MouseEventArgs)
         Try
-            MellaRio.Core.StopComboScroll(TabControl1.Height + 70, e)
+            Core.StopComboScroll(TabControl1.Height + 70, e)
         Catch ex As Exception
-            MellaRio.Core.ErrorToLog(ex, "", False, False)
+            Core.ErrorToLog(ex, "", False, False)
         End Try
     End Sub
 

@@ -2,6 +2,7 @@ Imports MellaRio.Clients
 Imports MellaRio.Settings
 Imports MellaRio.User
 Imports MellaRio.User.BillingInfo
+Imports ZentaLia.User.BillingInfo
 Imports MellaRio.Zlib
 
 Partial Class SMSConfig

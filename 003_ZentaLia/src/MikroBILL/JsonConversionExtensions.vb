@@ -548,37 +548,6 @@ Partial Module JsonConversionExtensions
         Return ""
     End Function
 
-    ''' <summary>
-    ''' Joins with "/|\" and no trailing separator: {"a","b"} gives "a/|\b", and an empty array
-    ''' gives "". A Nothing item throws, so the whole result becomes "".
-    ''' </summary>
-    Friend Function ArrToStr(Arr As String()) As String
-        Try
-            Dim RetValue As String = ""
-            For i As Integer = 0 To Arr.Length - 1
-                RetValue = RetValue & Arr(i).ToString & If(i < Arr.Length - 1, "/|\", "")
-            Next
-            Return RetValue
-        Catch ex As Exception
-            ErrorToLog(ex)
-        End Try
-        Return ""
-    End Function
-
-    Friend Function ArrToStr(Arr As Integer()) As String
-        Try
-            Dim RetValue As String = ""
-            For i As Integer = 0 To Arr.Length - 1
-
-                If IsNothing(Arr(i)) Then Arr(i) = ""
-                RetValue = RetValue & Arr(i).ToString & If(i < Arr.Length - 1, "/|\", "")
-            Next
-            Return RetValue
-        Catch ex As Exception
-            ErrorToLog(ex)
-        End Try
-        Return ""
-    End Function
 
     ''' <summary>
     ''' Fills Arr in place and never resizes it. Extra fields are ignored and non-numeric fields

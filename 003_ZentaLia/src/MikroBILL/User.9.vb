@@ -12,6 +12,7 @@ Partial Class User
             End Sub
         End Class
         Friend Enum UserWEBlanguageInfo As Integer
+            Unknown = -1
             RUS = 0
             ENG = 1
             UKR = 2
@@ -19,6 +20,7 @@ Partial Class User
             GREEK = 4
             ROM = 5
             HAY = 6
+            UZ = 7
         End Enum
     End Class
 

@@ -63,7 +63,11 @@ Partial Module Core
     Friend EndLicDate As Date ' - До какого времени режим лицензии мы можем работать без проверки лицензии на сервере
     Friend NO_ALERTS As Boolean
     Friend LastReadCFG As DateTime 'Последнее время сохранения настроек
-    Friend NEW_FLOW_ALGORITM As Boolean
+    ''' <summary>
+    ''' The flows are kept in daily tables (trafflow2_yyyy-MM-dd, FlowWriter), which the activity
+    ''' window reads by this algorithm; the consoles get it in SET_PARAMS.
+    ''' </summary>
+    Friend NEW_FLOW_ALGORITM As Boolean = True
     Friend NeedToShoowLicense As Boolean
     Friend PrevInd As Integer
     Friend PrevInd2 As Integer

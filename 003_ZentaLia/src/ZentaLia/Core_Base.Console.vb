@@ -794,6 +794,60 @@ Partial Module Core
         Friend WithDelauedFeeAuto As Boolean
         Friend WithPersSpeedLimit As Boolean
     End Class
+    ''' <summary>
+    ''' Stops a list box from changing its choice when the mouse wheel turns over it. VisibleHeight
+    ''' is the height of the part of the window the list lies in, as the callers pass it; the
+    ''' wheel event is marked handled whatever it is.
+    ''' </summary>
+    Friend Sub StopComboScroll(VisibleHeight As Integer, e As MouseEventArgs)
+        Dim HE As HandledMouseEventArgs = TryCast(e, HandledMouseEventArgs)
+        If Not IsNothing(HE) Then HE.Handled = True
+    End Sub
+
+    ''' <summary>
+    ''' Joins with "/|\" and no trailing separator: {"a","b"} gives "a/|\b", and an empty array
+    ''' gives "". A Nothing item throws, so the whole result becomes "".
+    ''' </summary>
+    Friend Function ArrToStr(Arr As String()) As String
+        Try
+            Dim RetValue As String = ""
+            For i As Integer = 0 To Arr.Length - 1
+                RetValue = RetValue & Arr(i).ToString & If(i < Arr.Length - 1, "/|\", "")
+            Next
+            Return RetValue
+        Catch ex As Exception
+            ErrorToLog(ex)
+        End Try
+        Return ""
+    End Function
+
+    Friend Function ArrToStr(Arr As Integer()) As String
+        Try
+            Dim RetValue As String = ""
+            For i As Integer = 0 To Arr.Length - 1
+
+                If IsNothing(Arr(i)) Then Arr(i) = ""
+                RetValue = RetValue & Arr(i).ToString & If(i < Arr.Length - 1, "/|\", "")
+            Next
+            Return RetValue
+        Catch ex As Exception
+            ErrorToLog(ex)
+        End Try
+        Return ""
+    End Function
+
+    ''' <summary>
+    ''' The SMS and messenger settings as the fields of SET_SMS_PARAMS (without the verb), joined by
+    ''' Chr(1): what the server sends (GET_SMS_PARAMS) and the SMS settings window sends back.
+    ''' Booleans go out through Int, so True is sent as "-1" and False as "0"; CBool on the
+    ''' receiving side turns "-1" back into True. Position 5 carries SMSSenderName, which the
+    ''' setter does not read. Positions 20 and 24 are always empty, so the positions after them
+    ''' stay aligned with the setter's indexes.
+    ''' </summary>
+    Friend Function SMSParamsText() As String
+        Return Int(MyParams.SMSInformer.UseSMSInformer) & Chr(1) & Int(MyParams.SMSInformer.UseDateAlarmCheck) & Chr(1) & Int(MyParams.SMSInformer.UseMoneyAlarmCheck) & Chr(1) & Int(MyParams.SMSInformer.UseSMSInformerWithAddCash) & Chr(1) & MyParams.SMSInformer.SMSSenderName & Chr(1) & MyParams.SMSInformer.SMSSendPeriod & Chr(1) & MyParams.SMSInformer.SMSSendPeriod2 & Chr(1) & ArrToStr(MyParams.SMSInformer.SMSInformerTextCash) & Chr(1) & ArrToStr(MyParams.SMSInformer.SMSInformerAddCashText) & Chr(1) & Int(MyParams.SMSInformer.UseDelayedFeeSMS) & Chr(1) & Int(MyParams.SMSInformer.UseDelayedFeeEndSMS) & Chr(1) & ArrToStr(MyParams.SMSInformer.DelayedFeeSMSText) & Chr(1) & ArrToStr(MyParams.SMSInformer.DelayedFeeEndSMSText) & Chr(1) & MyParams.SMSInformer.SendStartHour & Chr(1) & MyParams.SMSInformer.SendStopHour & Chr(1) & MyParams.SMSInformer.MinBal & Chr(1) & MyParams.SMSInformer.MinBal2 & Chr(1) & MyParams.SMSInformer.SendInSleepTime & Chr(1) & MyParams.SMSInformer.NoSMSifAgent & Chr(1) & Chr(1) & Int(MyParams.SMS_ToArchive) & Chr(1) & Int(MyParams.AutoSMSservice) & Chr(1) & Int(MyParams.AllSMSTranslit) & Chr(1) & "" & Chr(1) & Int(MyParams.SMSInformer.DelayedFeeEndSMSifNoMoney) & Chr(1) & ArrToStr(MyParams.SMSInformer.ChangeTelText) & Chr(1) & Int(MyParams.AutoEmailService) & Chr(1) & ArrToStr(MyParams.SMSInformer.Signature) & Chr(1) & MyParams.SMS_Tel_RemovePrefix & Chr(1) & MyParams.SMS_Tel_AddPrefix & Chr(1) & MyParams.SMS_Send_Interval & Chr(1) & MyParams.SMSInformer.MinSMSsumm & Chr(1) & Int(MyParams.AutoRecheckUsersMobTel) & Chr(1) & MyParams.AutoRecheckUsersMobTelInterval & Chr(1) & Int(MyParams.UseTelegramMessages) & Chr(1) & MyParams.TelegramHelloMessage & Chr(1) & Int(MyParams.UseMaskedTel) & Chr(1) & MyParams.TelPattern & Chr(1) & MyParams.TelPlaceholder & Chr(1) & MyParams.TelInputSlot & Chr(1) & Int(MyParams.SMSOnlyToMessangers) & Chr(1) & ArrToStr(MyParams.SMSInformer.SMSInformerTextCash2) & Chr(1) & ArrToStr(MyParams.SMSInformer.SMSInformerAddCashText2) & Chr(1) & ArrToStr(MyParams.SMSInformer.DelayedFeeSMSText2) & Chr(1) & ArrToStr(MyParams.SMSInformer.DelayedFeeEndSMSText2) & Chr(1) & ArrToStr(MyParams.SMSInformer.Signature2) & Chr(1) & ArrToStr(MyParams.SMSInformer.SMS_ToArchiveText2) & Chr(1) & ArrToStr(MyParams.SMSInformer.SMS_FromArchiveText2) & Chr(1) & ArrToStr(MyParams.SMSInformer.RestorePassSMSText) & Chr(1) & ArrToStr(MyParams.SMSInformer.RestorePassSMSText2) & Chr(1) & ArrToStr(MyParams.SMSInformer.SMSInformerTextCash3) & Chr(1) & ArrToStr(MyParams.SMSInformer.SMSInformerAddCashText3) & Chr(1) & ArrToStr(MyParams.SMSInformer.SMS_ToArchiveText3) & Chr(1) & ArrToStr(MyParams.SMSInformer.SMS_FromArchiveText3) & Chr(1) & ArrToStr(MyParams.SMSInformer.DelayedFeeSMSText3) & Chr(1) & ArrToStr(MyParams.SMSInformer.DelayedFeeEndSMSText3) & Chr(1) & ArrToStr(MyParams.SMSInformer.RestorePassEmailText3) & Chr(1) & ArrToStr(MyParams.SMSInformer.CreateClientEmailText3)
+    End Function
+
 #Region "Host names of the flows"
     ''' <summary>
     ''' The host name of a dotted IPv4 address from ResolveCache; an address not resolved yet is

@@ -1,5 +1,6 @@
-' The images the SMS log window's designer (006_MellaRio/src/SMSstat.Designer.vb) names as
-' My.Resources.Resources.X, read from this program's own resources by name.
+' The images the SMS log and SMS settings windows' designers (006_MellaRio/src/SMSstat.Designer.vb,
+' SMSConfig.Designer.vb) name as My.Resources.Resources.X, read from this program's own resources
+' by name.
 Namespace My.Resources
 
     Partial Friend Module Resources
@@ -38,6 +39,54 @@ Namespace My.Resources
         Friend ReadOnly Property clock4 As System.Drawing.Bitmap
             Get
                 Return GetImageH("clock4")
+            End Get
+        End Property
+
+        Friend ReadOnly Property rus_s As System.Drawing.Bitmap
+            Get
+                Return GetImageH("rus_s")
+            End Get
+        End Property
+
+        Friend ReadOnly Property eng_s As System.Drawing.Bitmap
+            Get
+                Return GetImageH("eng_s")
+            End Get
+        End Property
+
+        Friend ReadOnly Property ukr_s As System.Drawing.Bitmap
+            Get
+                Return GetImageH("ukr_s")
+            End Get
+        End Property
+
+        Friend ReadOnly Property kaz_s2 As System.Drawing.Bitmap
+            Get
+                Return GetImageH("kaz_s2")
+            End Get
+        End Property
+
+        Friend ReadOnly Property uz_s2 As System.Drawing.Bitmap
+            Get
+                Return GetImageH("uz_s2")
+            End Get
+        End Property
+
+        Friend ReadOnly Property greek_s As System.Drawing.Bitmap
+            Get
+                Return GetImageH("greek_s")
+            End Get
+        End Property
+
+        Friend ReadOnly Property rom_s As System.Drawing.Bitmap
+            Get
+                Return GetImageH("rom_s")
+            End Get
+        End Property
+
+        Friend ReadOnly Property hay_s As System.Drawing.Bitmap
+            Get
+                Return GetImageH("hay_s")
             End Get
         End Property
 
