@@ -32,17 +32,32 @@ Partial Module Core
     ''' The technicians the server keeps (MyParams.TicketsMasters): name, telephone and e-mail.
     ''' </summary>
     Friend Sub ShowMasters()
-        Using F As New Form With {.Text = Strings(519), .StartPosition = FormStartPosition.CenterScreen, .Size = New Size(520, 360), .ShowInTaskbar = False}
+        ShowListWindow(Strings(519), MyParams.TicketsMasters.ConvertAll(Function(M) New String() {M.FIO, M.Tel, M.Email}))
+    End Sub
+
+    ''' <summary>
+    ''' A window listing these rows, one column a value.
+    ''' </summary>
+    Friend Sub ShowListWindow(Title As String, Rows As List(Of String()))
+        Using F As New Form With {.Text = Title, .StartPosition = FormStartPosition.CenterScreen, .Size = New Size(520, 360), .ShowInTaskbar = False}
             Dim L As New ListView With {.Dock = DockStyle.Fill, .View = View.Details, .FullRowSelect = True}
-            L.Columns.Add("", 200)
-            L.Columns.Add("", 120)
-            L.Columns.Add("", 160)
-            For Each M As Settings.MasterInfo In MyParams.TicketsMasters
-                L.Items.Add(New ListViewItem({M.FIO, M.Tel, M.Email}))
+            For i As Integer = 0 To If(Rows.Count > 0, Rows(0).Length, 1) - 1
+                L.Columns.Add("", 160)
+            Next
+            For Each R In Rows
+                L.Items.Add(New ListViewItem(R))
             Next
             F.Controls.Add(L)
             F.ShowDialog()
         End Using
+    End Sub
+
+    ''' <summary>
+    ''' A test message to Tel, which the server sends through its cards (ADD_SMS).
+    ''' </summary>
+    Friend Sub TestSMSCard(Card As AddSMSCard, Tel As String)
+        Dim SMS_Info As New Settings.SMS_SEND_INFO(0, Strings(280), Nothing, 0, Tel, True, MyParams.ServerTime.AddHours(-MyParams.ServerTimeHoursDiff), True, -1, False)
+        SVC_Connector.CMD_Stack.Add("ADD_SMS" & Chr(1) & GetRandomString(15, {0, 1, 2, 3, 4, 5, 6, 7, 8, 9}) & Chr(1) & SLC3.Get_SMS_STACK_XMLstring(SMS_Info) & Chr(1) & True)
     End Sub
 
 End Module

@@ -1,6 +1,6 @@
 Namespace ZentaLia
 Friend Class AddSMSCard
-    Dim CardName As String = ""
+    Friend CardName As String = ""
     Public BackLink As ListView
     Friend components_ As System.ComponentModel.IContainer
     Friend WithEvents Timer2 As New System.Windows.Forms.Timer
@@ -254,25 +254,7 @@ Friend Class AddSMSCard
         ' CheckMobileTel reports validity through ForeColor. ToArgb compares only the colour
         ' value, since Color equality also compares names.
         If tb.ForeColor.ToArgb = Good_Data_Color.ToArgb Then
-            Dim mSms As New SMS
-            mSms.ToAbonent = ftb
-            mSms.CardType = CardType.SelectedIndex
-            mSms.TestLogin = LoginText.Text
-            mSms.TestPass = PassText.Text
-            mSms.TestPass2 = PassText2.Text
-            mSms.TestCardName = CardName
-            mSms.TestPort = PORT.Text
-            mSms.TestPinCode = PinCode.Text
-            mSms.Test_POST_Query = POST_Query.Text
-            Dim indx = FindTikIndex(Tiks.Text, -1, True)
-            If indx > -1 Then
-                mSms.TestTiks = MyParams.ConnectParams(indx).GUID
-            End If
-            mSms.TestModemChannel = ModemChannel.Text
-            ' The test send runs off the UI thread, so the dialog stays responsive while it runs.
-            Dim th As New System.Threading.Thread(AddressOf mSms.TestSMS)
-            th.SetApartmentState(Threading.ApartmentState.STA)
-            th.Start()
+            TestSMSCard(Me, ftb)
         Else
             MsgBox(Strings(284))
         End If

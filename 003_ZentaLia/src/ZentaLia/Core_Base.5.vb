@@ -109,18 +109,6 @@ Partial Module Core
 
 #Region "Input checks of the windows"
     ''' <summary>
-    ''' KeyPress check of a field for a number with decimals and sign: the typed separator
-    ''' becomes this culture's one.
-    ''' </summary>
-    Friend Sub CheckMyInt2(sender As Object, e As KeyPressEventArgs)
-        If e.KeyChar = "." Or e.KeyChar = "," Then
-            e.KeyChar = GoodDecimalSeparator
-            Exit Sub
-        End If
-        If Not Char.IsDigit(e.KeyChar) And Not Char.IsControl(e.KeyChar) And e.KeyChar <> "-" Then e.Handled = True
-    End Sub
-
-    ''' <summary>
     ''' True when the text is a whole number.
     ''' </summary>
     Friend Function CheckNumeric(Value As String) As Boolean

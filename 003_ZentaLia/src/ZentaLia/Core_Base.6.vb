@@ -83,13 +83,6 @@ Partial Module Core
     End Function
 
     ''' <summary>
-    ''' Base64 of the bytes.
-    ''' </summary>
-    Friend Function GenerateBASE64_2byte(SourceBytes As Byte()) As String
-        Return Convert.ToBase64String(SourceBytes)
-    End Function
-
-    ''' <summary>
     ''' Whole days since 01.01.2018, as the balance statistics store dates.
     ''' </summary>
     Friend Function DaysToUNIXtime2018(MyData As Date) As Integer

@@ -6,30 +6,6 @@ Partial Module Core
 
 #Region "Triggers"
     ''' <summary>
-    ''' The kind of a trigger (Settings.TriggerInfo.TriggerType). The trigger editor stores combo
-    ''' index 2 as 14, 3 as 15 and 4 to 15 as 2 to 13.
-    ''' </summary>
-    Friend Enum TriggerTypeInfo
-        TrafficLimit = 0
-        BalanceBelowLimit = 1
-        ClientStoped = 2
-        ClientStarted = 3
-        ClientEdited = 4
-        ClientRemoved = 5
-        NetIdentEdited = 6
-        FeeProcessed = 7
-        MovedToArchive = 8
-        ReturnFromArchive = 9
-        TariffEdited = 10
-        ClientConnected = 11
-        ClientDisconnected = 12
-        ServiceEdited = 13
-        BalanceAboveLimit = 14
-        BalanceChanged = 15
-        MoneyAccReplanish = 16
-    End Enum
-
-    ''' <summary>
     ''' The GUID a trigger's LinkedObjects holds when it is linked to every client.
     ''' </summary>
     Friend Const TRIGGER_ALL_OBJECTS As Long = 12211221122112

@@ -745,4 +745,42 @@ Partial Module Core
         Friend WithDelauedFeeAuto As Boolean
         Friend WithPersSpeedLimit As Boolean
     End Class
+    ''' <summary>
+    ''' Colours an SMS card name field: bad when empty or when a card has that name already.
+    ''' </summary>
+    Friend Sub CheckCardName(sender As Object)
+        Try
+            Dim T As String = CStr(sender.Text).Trim
+            sender.ForeColor = If(T.Length = 0 OrElse MyParams.SMSCards.Exists(Function(C) C.CardName = T), Bad_Data_Color, Good_Data_Color)
+        Catch ex As Exception
+            ErrorToLog(ex, "", False, False)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' Colours an SMS card's login field: bad when empty.
+    ''' </summary>
+    Friend Sub CheckSMSCard(Box As TextBox)
+        Box.ForeColor = If(Box.Text.Trim.Length = 0, Bad_Data_Color, Good_Data_Color)
+    End Sub
+
+    ''' <summary>
+    ''' KeyPress check of a field for a number with decimals and sign: the typed separator
+    ''' becomes this culture's one.
+    ''' </summary>
+    Friend Sub CheckMyInt2(sender As Object, e As KeyPressEventArgs)
+        If e.KeyChar = "." Or e.KeyChar = "," Then
+            e.KeyChar = GoodDecimalSeparator
+            Exit Sub
+        End If
+        If Not Char.IsDigit(e.KeyChar) And Not Char.IsControl(e.KeyChar) And e.KeyChar <> "-" Then e.Handled = True
+    End Sub
+
+    ''' <summary>
+    ''' Base64 of the bytes.
+    ''' </summary>
+    Friend Function GenerateBASE64_2byte(SourceBytes As Byte()) As String
+        Return Convert.ToBase64String(SourceBytes)
+    End Function
+
 End Module

@@ -201,4 +201,28 @@ Partial Module Core
         Speed = 12
     End Enum
 
+    ''' <summary>
+    ''' The kind of a trigger (Settings.TriggerInfo.TriggerType). The trigger editor stores combo
+    ''' index 2 as 14, 3 as 15 and 4 to 15 as 2 to 13.
+    ''' </summary>
+    Friend Enum TriggerTypeInfo
+        TrafficLimit = 0
+        BalanceBelowLimit = 1
+        ClientStoped = 2
+        ClientStarted = 3
+        ClientEdited = 4
+        ClientRemoved = 5
+        NetIdentEdited = 6
+        FeeProcessed = 7
+        MovedToArchive = 8
+        ReturnFromArchive = 9
+        TariffEdited = 10
+        ClientConnected = 11
+        ClientDisconnected = 12
+        ServiceEdited = 13
+        BalanceAboveLimit = 14
+        BalanceChanged = 15
+        MoneyAccReplanish = 16
+    End Enum
+
 End Module

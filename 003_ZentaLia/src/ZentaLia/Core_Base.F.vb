@@ -282,25 +282,6 @@ Partial Module Core
     End Sub
 
     ''' <summary>
-    ''' Colours an SMS card name field: bad when empty or when a card has that name already.
-    ''' </summary>
-    Friend Sub CheckCardName(sender As Object)
-        Try
-            Dim T As String = CStr(sender.Text).Trim
-            sender.ForeColor = If(T.Length = 0 OrElse MyParams.SMSCards.Exists(Function(C) C.CardName = T), Bad_Data_Color, Good_Data_Color)
-        Catch ex As Exception
-            ErrorToLog(ex, "", False, False)
-        End Try
-    End Sub
-
-    ''' <summary>
-    ''' Colours an SMS card's login field: bad when empty.
-    ''' </summary>
-    Friend Sub CheckSMSCard(Box As TextBox)
-        Box.ForeColor = If(Box.Text.Trim.Length = 0, Bad_Data_Color, Good_Data_Color)
-    End Sub
-
-    ''' <summary>
     ''' The MAC address of this IP as this machine's ARP table knows it; "" when unknown.
     ''' </summary>
     Friend Function GetMac(IP As String, USR As User, Optional NoAlert As Boolean = False, Optional Connection As Object = Nothing) As String

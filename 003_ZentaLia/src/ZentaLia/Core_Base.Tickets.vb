@@ -28,4 +28,29 @@ Partial Module Core
         mf = Nothing
     End Sub
 
+    ''' <summary>
+    ''' Sends a test SMS to Tel through the card the SMS card window describes.
+    ''' </summary>
+    Friend Sub TestSMSCard(Card As AddSMSCard, Tel As String)
+        Dim mSms As New SMS
+        mSms.ToAbonent = Tel
+        mSms.CardType = Card.CardType.SelectedIndex
+        mSms.TestLogin = Card.LoginText.Text
+        mSms.TestPass = Card.PassText.Text
+        mSms.TestPass2 = Card.PassText2.Text
+        mSms.TestCardName = Card.CardName
+        mSms.TestPort = Card.PORT.Text
+        mSms.TestPinCode = Card.PinCode.Text
+        mSms.Test_POST_Query = Card.POST_Query.Text
+        Dim indx = FindTikIndex(Card.Tiks.Text, -1, True)
+        If indx > -1 Then
+            mSms.TestTiks = MyParams.ConnectParams(indx).GUID
+        End If
+        mSms.TestModemChannel = Card.ModemChannel.Text
+        ' The test send runs off the UI thread, so the dialog stays responsive while it runs.
+        Dim th As New System.Threading.Thread(AddressOf mSms.TestSMS)
+        th.SetApartmentState(Threading.ApartmentState.STA)
+        th.Start()
+    End Sub
+
 End Module

@@ -138,7 +138,6 @@ Partial Friend Class GRPForm
         Call GRPForm_Activated(Me, Nothing)
     End Sub
 
-
     Private Sub ToolStripButton30_Click(sender As System.Object, e As System.EventArgs) Handles ToolStripButton30.Click
         Dim frm As New TriggersFRM
         frm.ShowDialog()
@@ -148,7 +147,6 @@ Partial Friend Class GRPForm
 
     Private Sub GRPForm_AutoSizeChanged(sender As System.Object, e As System.EventArgs) Handles MyBase.AutoSizeChanged
 
-
     End Sub
 
     Private Sub GRPForm_FormClosing(sender As System.Object, e As System.Windows.Forms.FormClosingEventArgs) Handles MyBase.FormClosing
@@ -156,7 +154,6 @@ Partial Friend Class GRPForm
         e.Cancel = Me.CloseHalt
         Me.CloseHalt = False
     End Sub
-
 
     Private Sub ПримерыСкриптовToolStripMenuItem_Click(sender As System.Object, e As System.EventArgs) Handles ПримерыСкриптовToolStripMenuItem.Click
         Try
@@ -176,10 +173,6 @@ Partial Friend Class GRPForm
         Catch ex As Exception
             MsgBox(ex.Message, MsgBoxStyle.Exclamation)
         End Try
-    End Sub
-
-    Private Sub ToolStripDropDownButton1_Click(sender As System.Object, e As System.EventArgs) Handles ToolStripDropDownButton1.Click
-        ToolStripDropDownButton1.ShowDropDown()
     End Sub
 
     Private Sub ToolStripButton24_Click(sender As System.Object, e As System.EventArgs) Handles ToolStripButton24.Click

@@ -140,7 +140,6 @@ Partial Friend Class GRPForm
         Me.Close()
     End Sub
 
-
     Friend Sub GRPForm_Activated(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Activated
         ' Sizes are read again from MyParams on every activation, so the lists show changes made
         ' while another window was active.
@@ -216,7 +215,6 @@ Partial Friend Class GRPForm
             ' would not be found.
             GroupsList.VirtualListSize = MyParams.Groups.Count
 
-
             If SelectAfeterShow2.Length > 0 Then
                 For s As Integer = 0 To GroupsList.Items.Count - 1
                     If GroupsList.Items(s).Text = SelectAfeterShow2 Then
@@ -276,7 +274,6 @@ Partial Friend Class GRPForm
                     SelectAfeterShow = ""
                 End If
             End If
-
 
             ' The hint is shown only when clients are chosen and at least one client service
             ' exists.
@@ -385,7 +382,6 @@ Partial Friend Class GRPForm
         ToolStripButton16.Enabled = Not NoTik
     End Sub
 
-
     Private Sub Timer1_Tick(ByVal Sender As Object, ByVal e As System.EventArgs) Handles Timer1.Tick
         ' The flag makes double buffering be applied once per request and not on every tick.
         If NeedDoubleBuffer Then
@@ -398,18 +394,6 @@ Partial Friend Class GRPForm
             EnableDoubleBuffer(DenyList)
             EnableDoubleBuffer(ServicesList)
         End If
-    End Sub
-
-    Private Sub УдалитьКарточкуToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles УдалитьКарточкуToolStripMenuItem.Click
-        RemoveTarif()
-    End Sub
-
-    Friend Sub ДобавитьКарточкуToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ДобавитьКарточкуToolStripMenuItem.Click
-        AddTarif()
-    End Sub
-
-    Private Sub ИзменитьToolStripMenuItem_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles ИзменитьToolStripMenuItem.Click
-        EditTarif()
     End Sub
 
     Private Sub RefreshCards()

@@ -2,39 +2,6 @@ Namespace ZentaLia
 Partial Friend Class GRPForm
     Inherits System.Windows.Forms.Form
 
-
-    Public Function GetLanListLVI(ByVal LanList As Settings.LanListInfo)        ' получаем Iтем для ЛАН листов
-        On Error Resume Next
-        Dim item As New System.Windows.Forms.ListViewItem(LanList.Name)
-        item.ImageIndex = 0
-        item.Tag = LanList.LanText
-        item.Name = LanList.Name
-        Dim SI As New System.Windows.Forms.ListViewItem.ListViewSubItem(item, 0)
-        ' Five settings are packed into this subitem's Tag, joined by "||". Whatever splits it
-        ' must use the same order: UseTrafCost, TrafCostCorrectionRx, TrafCostCorrectionTx,
-        ' RxTrafCorrection, TxTrafCorrection.
-        SI.Tag = LanList.UseTrafCost & "||" & LanList.TrafCostCorrectionRx & "||" & LanList.TrafCostCorrectionTx & "||" & LanList.RxTrafCorrection & "||" & LanList.TxTrafCorrection
-        item.SubItems.Add(SI)
-        Return item
-    End Function
-    Private Sub LansList_RetrieveVirtualItem(ByVal sender As System.Object, ByVal e As System.Windows.Forms.RetrieveVirtualItemEventArgs) Handles LansList.RetrieveVirtualItem
-        On Error Resume Next
-        Dim x As Integer = e.ItemIndex
-        ' Items are built on demand from MyParams.LansList by index, so the list's VirtualListSize
-        ' must match that collection's count.
-        e.Item = GetLanListLVI(MyParams.LansList(x))
-    End Sub
-    Private Sub LansList_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles LansList.SelectedIndexChanged
-        On Error Resume Next
-        ' The buttons that act on a rule are usable only while at least one row is selected.
-        If LansList.SelectedIndices.Count > 0 Then
-            ToolStripButton6.Enabled = True
-            ToolStripButton5.Enabled = True
-        Else
-            ToolStripButton6.Enabled = False
-            ToolStripButton5.Enabled = False
-        End If
-    End Sub
     Private Sub DenyList_ColumnClick(ByVal sender As Object, ByVal e As System.Windows.Forms.ColumnClickEventArgs) Handles DenyList.ColumnClick
         ' This only sets the flag; sorting and redraw are not done here.
         NeedDoubleBuffer = True
@@ -81,230 +48,11 @@ Partial Friend Class GRPForm
         Next
         sender.DoDragDrop(New DataObject("System.String", strarr), DragDropEffects.Copy)
     End Sub
-    Private Sub DenyList_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles DenyList.KeyDown
-        ' Enter and Space both open the selected rule for editing.
-        If e.KeyCode = Keys.Enter Then ToolStripMenuItem11_Click(ToolStripMenuItem8, Nothing)
-        If e.KeyCode = Keys.Insert Then ToolStripMenuItem9_Click(Me, Nothing)
-        If e.KeyCode = Keys.Delete Then ToolStripMenuItem10_Click(Me, Nothing)
-        If e.KeyCode = Keys.Space Then ToolStripMenuItem11_Click(Me, Nothing)
-        If e.KeyCode = Keys.ControlKey Then CtrlDown = True
-        ' Left and Right jump by fixed tab index, so reordering TabControl1's pages changes where
-        ' these keys lead.
-        If e.KeyCode = Keys.Left Then TabControl1.SelectTab(2)
-        If e.KeyCode = Keys.Right Then TabControl1.SelectTab(4)
-    End Sub
-    Private Sub DenyList_KeyUp(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles DenyList.KeyUp
-        ' Ctrl+A is caught on the A key-up while the shared CtrlDown flag is set. All three lists
-        ' use this same flag, which KeyUp of Ctrl clears.
-        If e.KeyCode = Keys.A And CtrlDown Then
-            DenyList.BeginUpdate()
-            Dim Item As New LVITEM
-            Item.stateMask = 2
-            Item.state = 2
-            ' Select-all is one native message on the list handle with index -1, so virtual items
-            ' do not have to be walked one by one. BeginUpdate and EndUpdate hold back repaints
-            ' meanwhile.
-            SendMessageLVI(DenyList.Handle, 4139, -1, Item)
-            DenyList.EndUpdate()
-        End If
-        If e.KeyCode = Keys.ControlKey Then CtrlDown = False
-    End Sub
-    Private Sub DenyList_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles DenyList.MouseDown
-        On Error Resume Next
-        Dim rect As New Rectangle
-        GetWindowRect(DenyList.Handle, rect)
-        Dim l As Single = Cursor.Position.X - rect.X
-        Dim t As Single = Cursor.Position.Y - rect.Y
-        Dim item As ListViewItem = DenyList.GetItemAt(l, t)
-        ' A click within 22 pixels of the window's left edge toggles the rule's Enabled flag in
-        ' MyParams. Refresh is needed because virtual items are rebuilt only on redraw.
-        If IsNothing(item) = False Then If l < 22 Then MyParams.DenyList(item.Index).Enabled = Not MyParams.DenyList(item.Index).Enabled : DenyList.Refresh()
-    End Sub
-    Private Sub DenyList_RetrieveVirtualItem(ByVal sender As System.Object, ByVal e As System.Windows.Forms.RetrieveVirtualItemEventArgs) Handles DenyList.RetrieveVirtualItem
-        On Error Resume Next
-        Dim DL As Settings.DenyListInfo = MyParams.DenyList(e.ItemIndex)
-        Dim FromText As String = ""
-        ' Tariffs are shown in [ ] and groups in { }. An address list is shown as typed, and "all
-        ' addresses" uses a localized string. A GUID that no longer resolves leaves the cell
-        ' empty.
-        Select Case DL.AtType
-            Case Settings.DenyListInfo.TargetType.Tarif
-                Dim TT As Settings.TarifInfo = FindTarifIndexFromGUID(DL.AtAddr)
-                If IsNothing(TT) = False Then FromText = "[" & TT.Name & "]"
-            Case Settings.DenyListInfo.TargetType.Group
-                Dim TT As Settings.GroupInfo = FindGroupIndexFromGUID(DL.AtAddr)
-                If IsNothing(TT) = False Then FromText = "{" & TT.Name & "}"
-            Case Settings.DenyListInfo.TargetType.AdrList
-                FromText = DL.AtAddr
-            Case Settings.DenyListInfo.TargetType.AllAdr
-                FromText = Strings(591)
-        End Select
-        Dim ToText As String = ""
-        Select Case DL.ToType
-            Case Settings.DenyListInfo.TargetType.Tarif
-                Dim TT As Settings.TarifInfo = FindTarifIndexFromGUID(DL.ToAddr)
-                If IsNothing(TT) = False Then ToText = "[" & TT.Name & "]"
-            Case Settings.DenyListInfo.TargetType.Group
-                Dim TT As Settings.GroupInfo = FindGroupIndexFromGUID(DL.ToAddr)
-                If IsNothing(TT) = False Then ToText = "{" & TT.Name & "}"
-            Case Settings.DenyListInfo.TargetType.AdrList
-                ToText = DL.ToAddr
-            Case Settings.DenyListInfo.TargetType.AllAdr
-                ToText = Strings(591)
-        End Select
-        Dim lvi As New System.Windows.Forms.ListViewItem(DL.Name)
-        Dim LVSI As New System.Windows.Forms.ListViewItem.ListViewSubItem(lvi, FromText)
-        ' The From subitem carries the whole rule record, while the item Tag carries only its
-        ' GUID.
-        LVSI.Tag = DL
-        lvi.SubItems.Add(LVSI)
-        LVSI = New System.Windows.Forms.ListViewItem.ListViewSubItem(lvi, ToText)
-        lvi.SubItems.Add(LVSI)
-        lvi.Tag = DL.GUID
-        lvi.Checked = True
-        lvi.Checked = DL.Enabled
-        ' VB converts True to -1, so the negation picks image 1 for allow rules and image 0 for
-        ' deny rules.
-        lvi.ImageIndex = -CInt(DL.AllowAction)
-        e.Item = lvi
-    End Sub
-    Private Sub DenyList_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles DenyList.SelectedIndexChanged
-        On Error Resume Next
-        If DenyList.SelectedIndices.Count > 0 Then
-            ToolStripButton9.Enabled = True
-            ToolStripButton8.Enabled = True
-        Else
-            ToolStripButton9.Enabled = False
-            ToolStripButton8.Enabled = False
-        End If
-    End Sub
     Private Sub ToolStripMenuItem11_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ToolStripMenuItem11.Click
         EditDenyList()
     End Sub
-    Private Sub DenyContext_Opening(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles DenyContext.Opening
-        On Error Resume Next
-        If DenyList.SelectedIndices.Count = 0 Then
-            ' Only menu entries 1 to 3 depend on a selection; entry 0 always stays enabled.
-            For a = 1 To 3
-                sender.Items(a).Enabled = False
-            Next
-        Else
-            For a = 1 To 3
-                sender.Items(a).Enabled = True
-            Next
-        End If
-    End Sub
     Private Sub ToolStripButton1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
         ДобавитьКарточкуToolStripMenuItem_Click(Me, Nothing)
-    End Sub
-    Private Sub ToolStripButton3_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ToolStripButton3.Click
-        УдалитьКарточкуToolStripMenuItem_Click(Me, Nothing)
-        ' Forms.Activated is re-run after the delete and edit actions so the lists show the
-        ' changed data.
-        GRPForm_Activated(Me, Nothing)
-    End Sub
-    Private Sub ToolStripButton2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ToolStripButton2.Click
-        ИзменитьToolStripMenuItem_Click(Me, Nothing)
-        GRPForm_Activated(Me, Nothing)
-    End Sub
-    Private Sub ToolStripButton4_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ToolStripButton4.Click
-        ToolStripMenuItem6_Click(Me, Nothing)
-    End Sub
-    Private Sub ToolStripButton6_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ToolStripButton6.Click
-        ToolStripMenuItem7_Click(Me, Nothing)
-    End Sub
-    Private Sub ToolStripButton5_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ToolStripButton5.Click
-        ToolStripMenuItem8_Click(Me, Nothing)
-    End Sub
-    Private Sub ToolStripButton7_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ToolStripButton7.Click
-        ToolStripMenuItem9_Click(Me, Nothing)
-    End Sub
-    Private Sub ToolStripButton9_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ToolStripButton9.Click
-        ToolStripMenuItem10_Click(Me, Nothing)
-    End Sub
-    Private Sub ToolStripButton8_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ToolStripButton8.Click
-        ToolStripMenuItem11_Click(Me, Nothing)
-    End Sub
-    Private Sub ToolStripButton10_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ToolStripButton10.Click
-        ToolStripMenuItem3_Click(Me, Nothing)
-    End Sub
-    Private Sub ToolStripButton12_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ToolStripButton12.Click
-        ToolStripMenuItem4_Click(Me, Nothing)
-    End Sub
-    Private Sub ToolStripButton11_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ToolStripButton11.Click
-        ToolStripMenuItem1_Click(Me, Nothing)
-    End Sub
-    Private Sub ToolStripButton13_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ToolStripButton13.Click
-        ОбновитьБалансToolStripMenuItem_Click(Me, Nothing)
-    End Sub
-    Private Sub CardsList_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles CardsList.KeyDown
-        If e.KeyCode = Keys.Insert Then ToolStripMenuItem3_Click(Me, Nothing)
-        If e.KeyCode = Keys.Delete Then ToolStripMenuItem4_Click(Me, Nothing)
-        If e.KeyCode = Keys.Space Then ToolStripMenuItem1_Click(Me, Nothing)
-        If e.KeyCode = Keys.ControlKey Then CtrlDown = True
-        ' These are fixed tab indexes as well: the cards tab sits between tabs 3 and 5.
-        If e.KeyCode = Keys.Right Then TabControl1.SelectTab(5)
-        If e.KeyCode = Keys.Left Then TabControl1.SelectTab(3)
-    End Sub
-    Private Sub CardsList_KeyUp(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles CardsList.KeyUp
-        If e.KeyCode = Keys.A And CtrlDown Then
-            CardsList.BeginUpdate()
-            Dim Item As New LVITEM
-            Item.stateMask = 2
-            Item.state = 2
-            SendMessageLVI(CardsList.Handle, 4139, -1, Item)
-            CardsList.EndUpdate()
-        End If
-        If e.KeyCode = Keys.ControlKey Then CtrlDown = False
-    End Sub
-    Private Sub CardsList_RetrieveVirtualItem(ByVal sender As System.Object, ByVal e As System.Windows.Forms.RetrieveVirtualItemEventArgs) Handles CardsList.RetrieveVirtualItem
-        On Error Resume Next
-        Dim x As Integer = e.ItemIndex
-        ' This writes back into MyParams, not just the display. Every card that is not smspilot_ru
-        ' is forced to balance 1 and alive, so it always shows green and can get the active
-        ' background.
-        If MyParams.SMSCards(x).CardType <> SMScard.smspilot_ru Then
-            MyParams.SMSCards(x).Ballance = 1
-            MyParams.SMSCards(x).NotAlive = False
-            If MyParams.SMSCards(x).CardType = SMScard.usbmodem Then
-                Dim k As Integer = FindTikIndexFromGUID(MyParams.SMSCards(x).TikID)
-                ' USB modem names are rebuilt from the port and the linked connection's IP:Port on
-                ' every redraw. If the connection GUID is not found (k = -1), the stored name is
-                ' kept.
-                If k > -1 Then MyParams.SMSCards(x).CardName = MyParams.SMSCards(x).USB_PORT & " MODEM - " & MyParams.ConnectParams(k).IP & ":" & MyParams.ConnectParams(k).Port
-            ElseIf MyParams.SMSCards(x).CardType = SMScard.usbmodem2 Then
-                Dim k As Integer = FindTikIndexFromGUID(MyParams.SMSCards(x).TikID)
-                If k > -1 Then MyParams.SMSCards(x).CardName = MyParams.SMSCards(x).USB_PORT & " MODEM"
-            End If
-        End If
-        Dim item As New System.Windows.Forms.ListViewItem(MyParams.SMSCards(x).CardName)
-        ' Only smspilot_ru cards show their real balance; the others show "-".
-        Dim SI As New System.Windows.Forms.ListViewItem.ListViewSubItem(item, If(MyParams.SMSCards(x).CardType = SMScard.smspilot_ru, MyParams.SMSCards(x).Ballance, "-"))
-        item.Name = MyParams.SMSCards(x).CardName
-        item.SubItems.Add(SI)
-        item.ImageIndex = If(MyParams.SMSCards(x).IsDefault = True, 2, 0)
-        item.Tag = MyParams.SMSCards(x).ID
-        Dim a As Color
-        If MyParams.SMSCards(x).Ballance > 0 Then a = Color.Green Else a = Color.Red
-        item.ForeColor = a
-        ' The light-green background needs both Active and a positive balance.
-        If MyParams.SMSCards(x).Active = True And MyParams.SMSCards(x).Ballance > 0 Then item.BackColor = Color.FromArgb(225, 255, 225) Else item.BackColor = Color.Transparent
-        e.Item = item
-    End Sub
-    Private Sub CardsList_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles CardsList.SelectedIndexChanged
-        On Error Resume Next
-        If CardsList.SelectedIndices.Count > 0 Then
-            ' All four card buttons follow the selection together.
-            ToolStripButton13.Enabled = True
-            ToolStripButton12.Enabled = True
-            ToolStripButton11.Enabled = True
-            ToolStripButton25.Enabled = True
-        Else
-            ToolStripButton25.Enabled = False
-            ToolStripButton13.Enabled = False
-            ToolStripButton12.Enabled = False
-            ToolStripButton11.Enabled = False
-        End If
     End Sub
     Private Sub LinkLabel1_LinkClicked(ByVal sender As System.Object, ByVal e As System.Windows.Forms.LinkLabelLinkClickedEventArgs) Handles LinkLabel2.LinkClicked, LinkLabel1.LinkClicked
         On Error Resume Next
@@ -486,6 +234,13 @@ Partial Friend Class GRPForm
     Private Sub LinkLabel3_LinkClicked(ByVal sender As System.Object, ByVal e As System.Windows.Forms.LinkLabelLinkClickedEventArgs) Handles LinkLabel3.LinkClicked
         On Error Resume Next
         Shell(Environ("SystemRoot") & "\System32\cmd.exe /C Start " & sender.text, AppWinStyle.Hide)
+    End Sub
+    ''' <summary>
+    ''' Switches the rule on or off in the settings. Refresh is needed because virtual items are
+    ''' rebuilt only on redraw.
+    ''' </summary>
+    Private Sub SwitchDeny(Index As Integer)
+        MyParams.DenyList(Index).Enabled = Not MyParams.DenyList(Index).Enabled : DenyList.Refresh()
     End Sub
 End Class
 End Namespace

@@ -24,188 +24,21 @@ Partial Friend Class GRPForm
         DenyList.EndUpdate()
     End Sub
 
-    Private Sub FillDeny(ByVal DF As DenyFRM)
-        On Error Resume Next
-        ' The all-addresses entry must be added first. CreateDeny treats index 0 as all addresses.
-        DF.AtAddr.Items.Add(Strings(591))
-        DF.ToAddr.Items.Add(Strings(591))
-
-        For n1 = 0 To MyParams.LansList.Count - 1
-            ' LANs with an empty name are not offered as targets.
-            If MyParams.LansList(n1).Name.Length > 0 Then
-                DF.AtAddr.Items.Add(MyParams.LansList(n1).Name)
-                DF.ToAddr.Items.Add(MyParams.LansList(n1).Name)
-            End If
-        Next
-        ' Tariffs are wrapped in [ ] and groups in { }. CreateDeny and EditDenyList use these
-        ' marks to tell the target types apart.
-        For Each T In MyParams.Tarifs
-            DF.AtAddr.Items.Add("[" & T.Name & "]")
-            DF.ToAddr.Items.Add("[" & T.Name & "]")
-        Next
-        For Each G In MyParams.Groups
-            DF.AtAddr.Items.Add("{" & G.Name & "}")
-            DF.ToAddr.Items.Add("{" & G.Name & "}")
-        Next
-        DF.AtAddr.SelectedIndex = 0
-        DF.ToAddr.SelectedIndex = 0
-        DF.ActionBox.SelectedIndex = 0
-    End Sub
-
-    Private Function CreateDeny(ByVal DF As DenyFRM) As DenyListInfo
-        On Error Resume Next
-        Dim AtAddr As String
-        Dim AtType As DenyListInfo.TargetType = DenyListInfo.TargetType.AdrList
-        Dim ToAddr As String
-        Dim ToType As DenyListInfo.TargetType = DenyListInfo.TargetType.AdrList
-        Dim TempString As String
-        TempString = DF.AtAddr.Text
-        ' Trim removes the bracket characters from both ends of the text. For example, "[Home]"
-        ' becomes "Home", which is then looked up by name.
-        AtAddr = TempString.Trim("[").Trim("{").Trim("]").Trim("}")
-        TempString = DF.ToAddr.Text
-        ToAddr = TempString.Trim("[").Trim("{").Trim("]").Trim("}")
-
-        ' The entry type is taken from the untrimmed text. A name wrapped in [ ] is a tariff and
-        ' one wrapped in { } is a group. These checks run before the index 0 test, so a bracketed
-        ' entry is never read as all addresses.
-        If DF.AtAddr.Text.StartsWith("[") And DF.AtAddr.Text.EndsWith("]") Then
-            AtType = DenyListInfo.TargetType.Tarif
-            Dim TGroup = FindTarifIndex(AtAddr, True, Nothing)
-            ' If no tariff matches the name, AtAddr keeps the trimmed name instead of a GUID.
-            If Not (IsNothing(TGroup)) Then AtAddr = TGroup.GUID
-
-        ElseIf DF.AtAddr.Text.StartsWith("{") And DF.AtAddr.Text.EndsWith("}") Then
-            AtType = DenyListInfo.TargetType.Group
-            Dim TGroup = FindGroupIndex(AtAddr)
-            If Not (IsNothing(TGroup)) Then AtAddr = TGroup.GUID
-
-        ElseIf DF.AtAddr.SelectedIndex = 0 Then
-            AtType = DenyListInfo.TargetType.AllAdr
-            AtAddr = ""
-
-        Else
-            AtType = DenyListInfo.TargetType.AdrList
-        End If
-
-        If DF.ToAddr.Text.StartsWith("[") And DF.ToAddr.Text.EndsWith("]") Then
-            ToType = DenyListInfo.TargetType.Tarif
-            Dim TGroup = FindTarifIndex(ToAddr, True, Nothing)
-            If Not (IsNothing(TGroup)) Then ToAddr = TGroup.GUID
-
-        ElseIf DF.ToAddr.Text.StartsWith("{") And DF.ToAddr.Text.EndsWith("}") Then
-            ToType = DenyListInfo.TargetType.Group
-            Dim TGroup = FindGroupIndex(ToAddr)
-            If Not (IsNothing(TGroup)) Then ToAddr = TGroup.GUID
-
-        ElseIf DF.ToAddr.SelectedIndex = 0 Then
-            ToType = DenyListInfo.TargetType.AllAdr
-            ToAddr = ""
-
-        Else
-            ToType = DenyListInfo.TargetType.AdrList
-        End If
-
-        Dim Ticks As New List(Of Long)
-        For n = 0 To DF.TiksList.CheckedIndices.Count - 1
-            Ticks.Add(DF.TiksList.Items(DF.TiksList.CheckedIndices(n)).Tag)
-        Next
-
-        ' The action comes from the box position. Index 0 gives False and any other index gives
-        ' True, so index 1 gives 0 - 1 = -1, which is not 0, so the value is True.
-        Return New DenyListInfo(AtAddr, AtType, ToAddr, ToType, If(0 - DF.ActionBox.SelectedIndex = 0, False, True), DF.OnOff.Checked, DF.AtPort.Text, DF.ToPort.Text, 0, GetProtocolInd(DF.ProtoBox.Text), Ticks, DF.NameText.Text, 0, False)
-    End Function
-
     Private Sub EditDenyList()
         On Error Resume Next
 
         If DenyList.SelectedIndices.Count = 0 Then Exit Sub
 
-        Dim DF As New DenyFRM
-        DF.Tag = 1
-        FillDeny(DF)
-
         Dim LI As ListViewItem = DenyList.Items(DenyList.SelectedIndices(0))
         Dim INDEX As Integer = FindDenyIndex(LI.Tag)
-        If INDEX > -1 Then DF.ParentDeny = MyParams.DenyList(INDEX)
-        DF.OnOff.Checked = DF.ParentDeny.Enabled
-        DF.NameText.Tag = DF.ParentDeny.Name
-        DF.NameText.Text = DF.ParentDeny.Name
-
-        DF.OKButton.Text = Strings(592)
-        DF.CButton.Text = Strings(87)
-
-        DF.Tag = 1
-
-        Dim AtAdr As String = ""
-        Dim ToAdr As String = ""
-
-        Select Case DF.ParentDeny.AtType
-            Case DenyListInfo.TargetType.AdrList
-                AtAdr = DF.ParentDeny.AtAddr
-            Case DenyListInfo.TargetType.Tarif
-                Dim T = FindTarifIndexFromGUID(DF.ParentDeny.AtAddr)
-                If Not (IsNothing(T)) Then AtAdr = "[" & T.Name & "]"
-            Case DenyListInfo.TargetType.Group
-                Dim G = FindGroupIndexFromGUID(DF.ParentDeny.AtAddr)
-                If Not (IsNothing(G)) Then AtAdr = "{" & G.Name & "}"
-            Case DenyListInfo.TargetType.AllAdr
-                AtAdr = Strings(591)
-        End Select
-
-        Select Case DF.ParentDeny.ToType
-            Case DenyListInfo.TargetType.AdrList
-                ToAdr = DF.ParentDeny.ToAddr
-            Case DenyListInfo.TargetType.Tarif
-                Dim T = FindTarifIndexFromGUID(DF.ParentDeny.ToAddr)
-                If Not (IsNothing(T)) Then ToAdr = "[" & T.Name & "]"
-            Case DenyListInfo.TargetType.Group
-                Dim G = FindGroupIndexFromGUID(DF.ParentDeny.ToAddr)
-                If Not (IsNothing(G)) Then ToAdr = "{" & G.Name & "}"
-            Case DenyListInfo.TargetType.AllAdr
-                ToAdr = Strings(591)
-        End Select
-
-        DF.AtPort.Text = DF.ParentDeny.AtPorts
-        DF.ToPort.Text = DF.ParentDeny.ToPorts
-        DF.ProtoBox.Text = GetProtocolFromIND2(DF.ParentDeny.Proto)
-        ' The row image index doubles as the action box index, so both must list actions in the
-        ' same order.
-        DF.ActionBox.SelectedIndex = LI.ImageIndex
-
-        DF.AtAddr.Text = AtAdr
-        DF.ToAddr.Text = ToAdr
-
-        ' For the rule named BadHosts, only the address boxes and the name are locked.
-        If DF.NameText.Text = "BadHosts" Then
-            DF.GroupBox1.Enabled = False
-            DF.GroupBox2.Enabled = False
-            DF.NameText.Enabled = False
-        End If
-
-        If DF.ShowDialog = System.Windows.Forms.DialogResult.OK Then
-            Dim DI As DenyListInfo = CreateDeny(DF)
-            If Not (IsNothing(DI)) Then
-                ' When this window's Tag is 0 the rule is appended. Otherwise it replaces the
-                ' matching rule and keeps the old GUID, so the stored rule keeps its identity.
-                If Me.Tag = 0 Then
-                    MyParams.DenyList.Add(DI)
-                    Dim SLP As New SaveLoadCore3
-                    SLP = Nothing
-                Else
-                    INDEX = FindDenyIndex(LI.Tag)
-                    If INDEX > -1 Then
-                        Dim GUID As Long = MyParams.DenyList(INDEX).GUID
-                        DI.GUID = GUID
-                        MyParams.DenyList(INDEX) = DI
-                        Dim SLP As New SaveLoadCore3
-                        SLP = Nothing
-                    End If
-                End If
-            End If
-            DenyList.VirtualListSize = MyParams.DenyList.Count
-            If Not (IsNothing(SVCc)) Then SVCc.NeeedToResend_Denys = True
-        End If
+        If INDEX < 0 Then Exit Sub
+        ' The rule replaces the matching rule and keeps the old GUID, so the stored rule keeps its
+        ' identity.
+        Dim DI As DenyListInfo = AskDeny(MyParams.DenyList(INDEX))
+        If IsNothing(DI) Then Exit Sub
+        MyParams.DenyList(INDEX) = DI
+        DenyList.VirtualListSize = MyParams.DenyList.Count
+        If Not (IsNothing(SVCc)) Then SVCc.NeeedToResend_Denys = True
     End Sub
 
     Private Sub AddTarif()

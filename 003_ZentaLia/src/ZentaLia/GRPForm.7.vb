@@ -103,18 +103,6 @@ Partial Friend Class GRPForm
         GRPForm_BG.Remove(BackLink)
     End Sub
 
-    Private Sub ToolStripButton17_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ToolStripButton17.Click
-        AddNewScript()
-    End Sub
-
-    Private Sub ToolStripButton19_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ToolStripButton19.Click
-        RemoveScripts()
-    End Sub
-
-    Private Sub ToolStripButton18_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ToolStripButton18.Click
-        EditScript()
-    End Sub
-
     Private Sub ToolStripButton21_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
         MoveTarif(-1)
     End Sub
@@ -237,49 +225,6 @@ Partial Friend Class GRPForm
         Timer1.Enabled = True
     End Sub
 
-    ''' <summary>
-    ''' Tab order: 0 groups, 1 tariffs, 2 services, 3 networks, 4 SMS cards, 5 scripts.
-    ''' </summary>
-    Friend Sub TabControl1_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles TabControl1.SelectedIndexChanged
-        On Error Resume Next
-        Select Case TabControl1.SelectedIndex
-            Case 0
-                GroupsList.Select()
-            Case 1
-                TarifsList.Select()
-            Case 2
-                ServicesList.Select()
-                ' With exactly one client, each client service that client already has is marked.
-                ' SVC_TMP uses the same indexes as MyParams.ClientServices.
-                If UsrsList.Count = 1 Then
-                    For i = 0 To MyParams.ClientServices.Count - 1
-                        For j = 0 To UsrsList(0).Billing.CurServices.Count - 1
-                            If UsrsList(0).Billing.CurServices(j).DstGUID = MyParams.ClientServices(i).GUID Then
-                                SVC_TMP(i) = True
-                                Exit For
-                            End If
-                        Next
-                    Next
-                    ServicesList.Refresh()
-                End If
-            Case 3
-                LansList.Select()
-            Case 4
-                CardsList.Select()
-                Dim Intr As TimeSpan
-                ' LastRefCards starts as Date.MinValue, so the first visit always refreshes. After
-                ' that, cards refresh at most once every five minutes.
-                Intr = Now - LastRefCards
-                If Intr.TotalMinutes > 5 Then
-                    RefreshCards()
-                End If
-            Case 5
-                ScriptsList.Select()
-        End Select
-        ' Saves the open tab.
-        MyParams.LastGRP_Window = TabControl1.SelectedIndex
-    End Sub
-
     Private Sub ToolStripButton25_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ToolStripButton25.Click
         On Error Resume Next
         If CardsList.SelectedIndices.Count > 0 Then
@@ -346,10 +291,6 @@ Partial Friend Class GRPForm
         End Try
     End Sub
 
-    Private Sub ToolStripButton26_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ToolStripButton26.Click
-        ЗадействоватьСкриптToolStripMenuItem_Click(Me, Nothing)
-    End Sub
-
     Private Sub ОтключитьСкриптToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ОтключитьСкриптToolStripMenuItem.Click
         Try
             If ScriptsList.SelectedIndices.Count < 1 Then Exit Sub
@@ -365,11 +306,6 @@ Partial Friend Class GRPForm
             ErrorToLog(ex, "", False, True)
         End Try
     End Sub
-
-    Private Sub ToolStripButton27_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ToolStripButton27.Click
-        ОтключитьСкриптToolStripMenuItem_Click(Me, Nothing)
-    End Sub
-
 
     ''' <summary>
     ''' With clients given, each selected script runs once per client, and the client's login is
@@ -421,11 +357,6 @@ Partial Friend Class GRPForm
         End Try
     End Sub
 
-    Private Sub ToolStripButton28_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ToolStripButton28.Click
-        ВыполнитьСкпритToolStripMenuItem_Click(Me, Nothing)
-    End Sub
-
-
     Private Sub ToolStripButton29_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ToolStripButton29.Click
         On Error Resume Next
         Dim CurWin As New MenuForm
@@ -434,7 +365,6 @@ Partial Friend Class GRPForm
         Dim _TopWinBorSize As Integer = GetSystemMetrics(33)
         Dim _BotWinBorSize As Integer = GetSystemMetrics(32)
         _TitleSize += (_TopWinBorSize + 2)
-
 
         Dim BufList As New List(Of ListViewItem)
         CurWin.CustomPos = True
@@ -459,7 +389,6 @@ Partial Friend Class GRPForm
         Next
         CurWin.Items.AddRange(BufList.ToArray)
         CurWin.MenuList.EndUpdate()
-
 
         Dim CorrectPos As New Point
         ' CorrectPos holds the menu's size, and CorrectedSize holds its screen position. The

@@ -109,29 +109,7 @@ Partial Friend Class GRPForm
     End Sub
 
     Private Sub GroupsList_RetrieveVirtualItem1(ByVal sender As Object, ByVal e As System.Windows.Forms.RetrieveVirtualItemEventArgs) Handles GroupsList.RetrieveVirtualItem
-        Try
-            Dim Lst As New ListViewItem(MyParams.Groups(e.ItemIndex).Name, 0)
-            Dim li As New ListViewItem.ListViewSubItem(Lst, FindIndexCore.FindUSRsIndexFromGroup(MyParams.Groups(e.ItemIndex).Name, 0 - 1).Count)
-            Lst.SubItems.Add(li)
-            ' Tag holds the row's index into MyParams.Groups. Deleting and dragging read it back
-            ' as that index.
-            Lst.Tag = e.ItemIndex
-            ' Bold marks the group of the single user being edited. With zero or several users, no
-            ' row is bold.
-            If UsrsList.Count = 1 Then
-                If MyParams.Groups(e.ItemIndex).GUID = UsrsList(0).Billing.Group.GUID Then Lst.Font = New Drawing.Font(Lst.Font, FontStyle.Bold)
-            End If
-
-            e.Item = Lst
-        Catch ex As Exception
-            ' In virtual mode every request must get an item, so any failure yields a blank row
-            ' with an empty Tag.
-            Dim Lst As New ListViewItem("", 0)
-            Dim li As New ListViewItem.ListViewSubItem(Lst, "")
-            Lst.SubItems.Add(li)
-            Lst.Tag = ""
-            e.Item = Lst
-        End Try
+        e.Item = GetGroupLVI(e.ItemIndex)
     End Sub
 
     Private Sub GroupsList_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles GroupsList.SelectedIndexChanged
