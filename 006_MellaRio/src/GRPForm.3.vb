@@ -6,7 +6,7 @@ Partial Class GRPForm
     ''' <summary>
     ''' Вертуальный список услуг
     ''' </summary>
-    Private Sub ServicesList_RetrieveVirtualItem(sender As Object, e As Windows.Forms.RetrieveVirtualItemEventArgs)
+    Private Sub ServicesList_RetrieveVirtualItem(sender As Object, e As Windows.Forms.RetrieveVirtualItemEventArgs) Handles ServicesList.RetrieveVirtualItem
         Try
 
             ' Every row gets six columns (text plus five subitems) so later code can write
@@ -249,7 +249,7 @@ Partial Class GRPForm
     ''' Every action button needs at least one selected service. The edit button also needs the
     ''' EditServices permission.
     ''' </summary>
-    Private Sub ServicesList_SelectedIndexChanged(sender As Object, e As EventArgs)
+    Private Sub ServicesList_SelectedIndexChanged(sender As Object, e As EventArgs) Handles ServicesList.SelectedIndexChanged
         Try
             ToolStripButton21.Enabled = ServicesList.SelectedIndices.Count > 0
             ToolStripButton23.Enabled = ServicesList.SelectedIndices.Count > 0

@@ -18,10 +18,29 @@ Partial Class GRPForm
             UsersOnServices(i) = -1
             UsersOnServices2(i) = -1
         Next
+        ' The services the one client the window is for has are checked.
+        NowCheckedServices = New List(Of Long)
+        If UsrsList.Count = 1 Then NowCheckedServices.AddRange(UsrsList(0).Billing.CurServices.ConvertAll(Function(C) C.DstGUID))
+        For Each Box As ToolStripTextBox In {SearchBOX1, SearchBOX2, SearchBOX3}
+            Box.Text = Strings(127)
+            Box.ForeColor = Color.FromKnownColor(KnownColor.ControlDarkDark)
+        Next
+        ' The server sends its lists again when they change: the lists follow within a second.
+        aTimer = New Timer With {.Interval = 1000, .Enabled = True}
+        AddHandler aTimer.Tick, Sub()
+                                    If TarifsLayoutList.Length <> MyParams.Tarifs.Count Or GroupsLayoutList.Length <> MyParams.Groups.Count Or LansList.VirtualListSize <> MyParams.LansList.Count Or DenyList.VirtualListSize <> MyParams.DenyList.Count Or CardsList.VirtualListSize <> MyParams.SMSCards.Count Or ScriptsList.VirtualListSize <> MyParams.ScriptsList.Count Or TriggersList.VirtualListSize <> MyParams.Triggers.Count Then
+                                        If SearchText(SearchBOX1).Length = 0 And SearchText(SearchBOX2).Length = 0 Then FillLists()
+                                    End If
+                                End Sub
+        FillLists()
     End Sub
 
     Private Sub GRPForm_Activated(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Activated
         Me.Enabled = Not Locked
-        ServicesList.Refresh()
+        FillLists()
+    End Sub
+
+    Private Sub GRPForm_FormClosed(sender As Object, e As FormClosedEventArgs) Handles Me.FormClosed
+        If Not IsNothing(aTimer) Then aTimer.Dispose()
     End Sub
 End Class

@@ -589,6 +589,36 @@ Partial Friend Class GRPForm
         Next
     End Sub
 
+    ''' <summary>
+    ''' A new service in the services window (its OK sends it to the server).
+    ''' </summary>
+    Private Sub ToolStripButton40_Click(sender As Object, e As EventArgs) Handles ToolStripButton40.Click
+        Using F As New AddTurboOrCredit
+            F.ShowDialog()
+        End Using
+    End Sub
+
+    Private Sub ToolStripButton42_Click(sender As Object, e As EventArgs) Handles ToolStripButton42.Click
+        If Not CheckPermission(CashierPermission.ProcessServices) Then Exit Sub
+        SendForSelected("REMOVE_SERVICE", SelectedServices().ConvertAll(Function(S) S.GUID))
+    End Sub
+
+    ''' <summary>
+    ''' Copies the selected services on the server, each as a new service with "(copy)" after its
+    ''' name.
+    ''' </summary>
+    Private Sub ToolStripButton43_Click(sender As Object, e As EventArgs) Handles ToolStripButton43.Click
+        For Each S As Settings.CustomServiceInfo In SelectedServices()
+            Dim OldName As String = S.Name, OldGUID As Long = S.GUID
+            S.Name = OldName & " (" & Strings(599) & ")"
+            S.GUID = 0
+            Dim X As String = SLC3.GetServiceXMLstring(S)
+            S.Name = OldName
+            S.GUID = OldGUID
+            SVC_Connector.CMD_Stack.Add("ADD_SERVICE" & Chr(1) & X)
+        Next
+    End Sub
+
     Private Sub ToolStripButton29_Click(sender As Object, e As EventArgs) Handles ToolStripButton29.Click
         ApplyServices()
     End Sub
