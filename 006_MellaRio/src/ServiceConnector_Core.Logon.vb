@@ -806,11 +806,12 @@ Partial Module ServiceConnector_Core
     End Sub
 
     ''' <summary>
-    ''' The stock or its types changed: read again (unless NO_SKLAD_UPDATE), and the open stock
-    ''' windows fill their lists again.
+    ''' The stock or its types changed: read again (unless NO_SKLAD_UPDATE, or the console has not
+    ''' read the stock yet: a window that needs it reads it), and the open stock windows fill their
+    ''' lists again.
     ''' </summary>
     Friend Sub Service_REFRESH_STOCK(SBG As ServiceConnector, MyCommand() As String)
-        If NO_SKLAD_UPDATE Then Exit Sub
+        If NO_SKLAD_UPDATE OrElse Not MyParams.StockInitialized Then Exit Sub
         ReadStock(Nothing, True)
         If IsNothing(MainFRM) OrElse IsNothing(MainFRM.StocksWindows) Then Exit Sub
         For Each W In MainFRM.StocksWindows.ToArray
