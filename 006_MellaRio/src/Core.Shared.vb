@@ -850,11 +850,21 @@ Partial Module Core
         End Try
     End Sub
 #Region "The stock window and the questions of both consoles"
-    Friend Enabled_User_color As Color 'Цвет пользователя в базе
-    Friend Disabled_User_color As Color 'Цвет пользователя в базе
-    Friend Stoped_User_color As Color 'Цвет пользователя в базе
-    Friend Credit_User_color As Color 'Цвет пользователя в базе
-    Friend Turbo_User_color As Color 'Цвет пользователя в базе
+    ''' <summary>
+    ''' The searches' pairs of keys of the Latin and the Cyrillic keyboard (each entry: the Latin
+    ''' character and the Cyrillic one), so a text typed in the wrong layout is found too.
+    ''' </summary>
+    Friend ReplacerArray() As String = {"QЙ", "WЦ", "EУ", "RК", "TЕ", "YН", "UГ", "IШ", "OЩ", "PЗ", "[Х", "]Ъ", "{Х", "}Ъ", "AФ", "SЫ", "DВ", "FА", "GП", "HР", "JО", "KЛ", "LД", ";Ж", "'Э", "ZЯ", "XЧ", "CС", "VМ", "BИ", "NТ", "MЬ", ",Б", ".Ю", "<Б", "<Ю", "/."}
+
+    ''' <summary>
+    ''' The client list's text colours by state (GetIconIndex), which the legend of the status
+    ''' strip shows: working, not allowed, stopped, in credit, turbo.
+    ''' </summary>
+    Friend Enabled_User_color As Color = Color.Black 'Цвет пользователя в базе
+    Friend Disabled_User_color As Color = Color.Gray 'Цвет пользователя в базе
+    Friend Stoped_User_color As Color = Color.Red 'Цвет пользователя в базе
+    Friend Credit_User_color As Color = Color.DarkOrange 'Цвет пользователя в базе
+    Friend Turbo_User_color As Color = Color.Blue 'Цвет пользователя в базе
 
     Friend Function CheckDB(ByRef SQLobj As SQL, ByRef NowClosing As Boolean) As Boolean
         Try

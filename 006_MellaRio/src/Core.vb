@@ -625,11 +625,6 @@ Partial Module Core
     Private _MyCashier As Settings.CashierInfo
 
     Friend GlobalArchiveIndex As Integer
-    ''' <summary>
-    ''' The search's pairs of look-alike characters (each entry: the character and its
-    ''' replacement); their table is not part of this program, so none are applied.
-    ''' </summary>
-    Private ReplacerArray() As String = {}
 
     Friend GoodConnections As List(Of Long) 'Список хороших соединений - что бы не делать проверку много раз
     Friend TiksRecalc As Integer

@@ -3,28 +3,6 @@
 Partial Class MainForm
 
     ''' <summary>
-    ''' The row colours of the client states the status strip's legend names (InEnabledColor,
-    ''' InDisabledColor, InStopedColor, InCreditColor, InTurboColor).
-    ''' </summary>
-    Friend Shared ReadOnly EnabledColor As Color = SystemColors.Window
-    Friend Shared ReadOnly DisabledColor As Color = Color.LightGray
-    Friend Shared ReadOnly StopedColor As Color = Color.MistyRose
-    Friend Shared ReadOnly CreditColor As Color = Color.LightYellow
-    Friend Shared ReadOnly TurboColor As Color = Color.Honeydew
-
-    ''' <summary>
-    ''' The colour of a client's row: disabled (authorization off or blocked), stopped, in turbo,
-    ''' in credit (balance below zero), else enabled.
-    ''' </summary>
-    Friend Shared Function StateColor(U As User) As Color
-        If Not U.Autorize.Enabled Or U.Billing.Locked Then Return DisabledColor
-        If Not U.Billing.StatusON Then Return StopedColor
-        If IsTurbo(U, 0) Then Return TurboColor
-        If U.Billing.Money < 0 Then Return CreditColor
-        Return EnabledColor
-    End Function
-
-    ''' <summary>
     ''' Typing in the filter box: the list is filtered again once a second passes with no key, as
     ''' the other windows' filter boxes do (RefTimer_Tick).
     ''' </summary>
@@ -76,7 +54,8 @@ Partial Class MainForm
 
     ''' <summary>
     ''' The row of a client: one cell per header (its Tag is the column's ColumnID, GetSubitemText),
-    ''' the colour of its state, and its UsersArray index as the Tag the menus read.
+    ''' the icon and colour of its state (GetIconIndex), and its UsersArray index as the Tag the
+    ''' menus read.
     ''' </summary>
     Private Sub UsersList_RetrieveVirtualItem(sender As Object, e As RetrieveVirtualItemEventArgs) Handles UsersList.RetrieveVirtualItem
         Try
@@ -86,7 +65,9 @@ Partial Class MainForm
             For c = 0 To IDs.Length - 1
                 IDs(c) = CLng(UsersList.Columns(c).Tag)
             Next
-            e.Item = New ListViewItem(GetSubitemText(IDs, U, U.Billing.Tarif, False, False), -1) With {.Tag = i, .BackColor = StateColor(U)}
+            Dim Item As New ListViewItem(GetSubitemText(IDs, U, U.Billing.Tarif, False, False), -1) With {.Tag = i}
+            GetIconIndex(U, Item)
+            e.Item = Item
         Catch ex As Exception
             ' A virtual list needs an item for every index.
             e.Item = RetGoodItem(UsersList)

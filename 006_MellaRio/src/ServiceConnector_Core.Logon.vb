@@ -788,30 +788,30 @@ Partial Module ServiceConnector_Core
         If Not IsNothing(MainFRM) Then MainFRM.ForceRefillList = True
     End Sub
 
+    ''' <summary>
+    ''' The LiqPay, Yandex or payment plug-in accounts, the toponyms or the stock changed on the
+    ''' server: the console's copy is read again when next used (as the server marks its own
+    ''' copies), and the open stock windows fill their lists again.
+    ''' </summary>
     Friend Sub Service_UPDATE_LIQPAYS(SBG As ServiceConnector, MyCommand() As String)
-        ReadLiqpays(Nothing, False)
+        MyParams.LiqpaysInitialized = False
     End Sub
 
     Friend Sub Service_UPDATE_YANDEXES(SBG As ServiceConnector, MyCommand() As String)
-        ReadYandexes(Nothing, False)
+        MyParams.YandexesInitialized = False
     End Sub
 
     Friend Sub Service_UPDATE_PAYMENT_PARAMS(SBG As ServiceConnector, MyCommand() As String)
         MyParams.PaymentParamsInitialized = False
-        ReadPaymentParams(Nothing, False)
     End Sub
 
     Friend Sub Service_REFRESH_TOPONYMS(SBG As ServiceConnector, MyCommand() As String)
-        ReadToponyms(Nothing, 0, Nothing, True, False, False, Nothing, False)
+        If Not IsNothing(MyParams.Toponyms) Then MyParams.Toponyms.Clear()
     End Sub
 
-    ''' <summary>
-    ''' The stock or its types changed: read again (unless NO_SKLAD_UPDATE), and the open stock
-    ''' windows fill their lists again.
-    ''' </summary>
     Friend Sub Service_REFRESH_STOCK(SBG As ServiceConnector, MyCommand() As String)
         If NO_SKLAD_UPDATE Then Exit Sub
-        ReadStock(Nothing, True)
+        MyParams.StockInitialized = False
         If IsNothing(MainFRM) OrElse IsNothing(MainFRM.StocksWindows) Then Exit Sub
         For Each W In MainFRM.StocksWindows.ToArray
             W.BeginInvoke(Sub() W.FillList())

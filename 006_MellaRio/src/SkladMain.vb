@@ -26,7 +26,7 @@ Partial Friend Class SkladMain
             UseTextFilter = SearchBOX2.Text <> Strings(127) And SearchBOX2.Text.Length > 0
             If UseTextFilter Then
                 FilterStrings(0) = SearchBOX2.Text.ToUpper
-                Dim RusEng() As String = {"QЙ", "WЦ", "EУ", "RК", "TЕ", "YН", "UГ", "IШ", "OЩ", "PЗ", "[Х", "]Ъ", "{Х", "}Ъ", "AФ", "SЫ", "DВ", "FА", "GП", "HР", "JО", "KЛ", "LД", ";Ж", "'Э", "ZЯ", "XЧ", "CС", "VМ", "BИ", "NТ", "MЬ", ",Б", ".Ю", "<Б", "<Ю", "/."}
+                Dim RusEng() As String = ReplacerArray
                 FilterStrings(1) = FilterStrings(0)
                 For i = 0 To RusEng.Length - 1
                     FilterStrings(1) = FilterStrings(1).Replace(RusEng(i)(1), RusEng(i)(0))

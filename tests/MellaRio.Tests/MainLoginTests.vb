@@ -44,7 +44,9 @@ Public Class MainLoginTests
         L.Stop()
         Dim SBG As New Global.ZentaLia.ServiceBG
         Call New Thread(AddressOf SBG.GoConector) With {.IsBackground = True}.Start()
-        Return Global.Core.MyParams.MikroREMOTE_Port
+        Dim Port = Global.Core.MyParams.MikroREMOTE_Port
+        WaitFor(Function() NetworkInformation.IPGlobalProperties.GetIPGlobalProperties.GetActiveTcpListeners.Any(Function(E) E.Port = Port), 10)
+        Return Port
     End Function
 
     ''' <summary>
@@ -83,7 +85,8 @@ Public Class MainLoginTests
     End Sub
 
     ''' <summary>
-    ''' The list shows both clients.
+    ''' The list shows both clients, and a client switched off on the server turns to the stopped
+    ''' colour from the state records the server pushes.
     ''' </summary>
     <Fact>
     Public Sub LoginOpensTheMainWindowWithTheServersClients()
@@ -94,6 +97,12 @@ Public Class MainLoginTests
             Assert.True(WaitFor(Function() MF.UsersList.VirtualListSize = 2, 30), "clients in the list: " & MF.UsersList.VirtualListSize)
             Dim Rows = Enumerable.Range(0, 2).Select(Function(i) MF.UsersList.Items(i)).ToList
             Assert.Equal({"Ivanov", "Petrov"}, Rows.Select(Function(R) R.Text).OrderBy(Function(S) S).ToArray)
+            ' A client switched off on the server shows so within a refresh: the state records
+            ' the server pushes every RefreshTime give the row the stopped colour.
+            Dim Petrov As Integer = Rows.FindIndex(Function(R) R.Text = "Petrov")
+            Assert.NotEqual(MellaRio.Core.Stoped_User_color, Rows(Petrov).ForeColor)
+            Global.Core.UsersArray.Single(Function(U) U.Autorize.Client = "Petrov").Autorize.Enabled = False
+            Assert.True(WaitFor(Function() MF.UsersList.Items(Petrov).ForeColor = MellaRio.Core.Stoped_User_color, 20), "the switched-off client's row")
         Finally
             Close(F)
         End Try

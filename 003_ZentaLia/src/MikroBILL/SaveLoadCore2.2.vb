@@ -88,15 +88,10 @@ Partial Class SaveLoadCore2
                 sb.Append(DvD)
                 sb.Append(.Billing.Group.GUID)
                 sb.Append(DvD)
-                Dim lanstr As String = ""
-                Dim lst As New List(Of User.BillingInfo.LansAndTiks)
-                lst.AddRange(USR.Billing.LanFromBallance)
-                For Each i In lst
-                    ' Each entry keeps its own "/\" terminator, so unlike the ticks field this one
-                    ' ends with a separator.
-                    lanstr &= i.ParentTik & "*" & i.DstInterface & "/\"
-                Next
-                sb.Append(lanstr)
+                ' The client's balancing interface is one name for all routers (ParentTik -1);
+                ' the entry keeps its own "/\" terminator, so unlike the ticks field this one ends
+                ' with a separator.
+                If Not String.IsNullOrEmpty(USR.Billing.LanFromBallance) Then sb.Append("-1*" & USR.Billing.LanFromBallance & "/\")
                 sb.Append(DvD)
                 sb.Append(.Billing.MasterGUID)
                 sb.Append(DvD)

@@ -344,7 +344,10 @@ Partial Module ServiceBG_Core
                                                                     .PortPay = MyCommand(11).Replace(BadDecimalSeparator, GoodDecimalSeparator),
                                                                     .PayTime = CType(MyCommand(12), PayTimeInfo),
                                                                     .DayOrMonthCost = CType(MyCommand(13), TarifInfo.TariffPaymentType)}
-                                    CIND.LinkedObjects.Add(TarifIndex.GUID)
+                                    ' The tariff joins the cashier's groups, as the console's add does, so the
+                                    ' link is saved and the cashier's consoles are sent it.
+                                    CIND.CashierGroups.Add(TarifIndex.GUID)
+                                    CIND.ProcessCashierGroups()
                                     WriteActionLog(InitiatorAction.TariffAdd, InitiatorType.CashierAPI, CIND.GUID, TarifIndex.GUID, 0, TarifIndex.Name)
                                     MyParams.Tarifs.Add(TarifIndex)
 

@@ -274,7 +274,10 @@ Partial Module ServiceBG_Core
                                 'add group
                                 WriteActionLog(InitiatorAction.GroupAdd, InitiatorType.CashierAPI, CIND.GUID, NewGroup.GUID, 0, NewGroup.Name)
 
-                                CIND.LinkedObjects.Add(NewGroup.GUID)
+                                ' The group joins the cashier's groups, as the console's add does, so the
+                                ' link is saved and the cashier's consoles are sent it.
+                                CIND.CashierGroups.Add(NewGroup.GUID)
+                                CIND.ProcessCashierGroups()
                                 MyParams.Groups.Add(NewGroup)
                                 SBG.SendPermissions(ConnectedTerminal)
                                 SBG.Send(ConnectedTerminal, "WAITER", New String() {MyCommand(1), True})
