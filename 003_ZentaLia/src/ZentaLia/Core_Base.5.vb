@@ -90,7 +90,6 @@ Partial Module Core
 #End Region
 
 #Region "Input checks of the windows"
-
     ''' <summary>
     ''' True when the text is a whole number.
     ''' </summary>
