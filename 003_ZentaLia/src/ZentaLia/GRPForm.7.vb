@@ -439,25 +439,6 @@ Partial Friend Class GRPForm
         SetMail.Dispose() : SetMail = Nothing
     End Sub
 
-    Private Sub ToolStripButton38_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ToolStripButton38.Click
-        On Error Resume Next
-        Dim SMS_stat As New SMSstat()
-        ' ShowDialog runs on its own STA thread, so this window stays usable while the statistics
-        ' window is open.
-        Dim staThread As New Thread(AddressOf SMS_stat.ShowDialog)
-        staThread.SetApartmentState(ApartmentState.STA)
-        staThread.Start()
-        AppActivate(SMS_stat.Text)
-    End Sub
-
-    Private Sub ToolStripButton39_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ToolStripButton39.Click
-        On Error Resume Next
-        Dim SMSCard As New SMSConfig()
-        Dim staThread As New Thread(AddressOf SMSCard.ShowDialog)
-        staThread.SetApartmentState(ApartmentState.STA)
-        staThread.Start()
-    End Sub
-
     Private Sub ToolStripButton14_Click_1(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ToolStripButton14.Click
         On Error Resume Next
         Dim SheduleSMS As New SMS_Sheduler
