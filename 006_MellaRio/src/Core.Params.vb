@@ -8,6 +8,10 @@ Partial Module Core
         MyParams.CreateColumnsList()
         MyParams.BillParams = New Settings.BillSettings
         MyParams.Activation = New Activation
+        ' The informer's default texts are entries of the message table, which the start fills first.
+        If IsNothing(Strings) Then InitStrings()
+        MyParams.SMSInformer = New Settings.SMSInformerInfo
+        MyParams.MailInfo = New Settings.MailAcc
         UsersArray = New List(Of User)
         ConfName = ""
         PPP_Auth = New List(Of String)

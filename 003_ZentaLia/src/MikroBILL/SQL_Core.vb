@@ -151,7 +151,6 @@ do1:
 
 
             End If
-            ConnectionClose()
             NowReadFlowTables = False
 
 

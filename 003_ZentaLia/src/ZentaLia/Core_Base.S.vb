@@ -61,6 +61,8 @@ Partial Module Core
         MyParams.CreateLists()
         MyParams.BillParams = New Settings.BillSettings
         MyParams.Activation = New Activation
+        MyParams.SMSInformer = New Settings.SMSInformerInfo
+        MyParams.MailInfo = New Settings.MailAcc
         MyParams.TIConnectionInfo = New Settings.TIConnect
         MyParams.NullReservation = New Settings.ReservingInfo
         MyParams.GoodQueueTypes = GetSQkind_List()
