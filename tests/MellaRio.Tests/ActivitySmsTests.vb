@@ -47,35 +47,6 @@ Public Class ActivitySmsTests
     End Sub
 
     ''' <summary>
-    ''' Runs Body on a window thread; what it throws fails the test.
-    ''' </summary>
-    Private Shared Sub OnWindowThread(Body As Action)
-        Dim Err As Exception = Nothing
-        Dim T As New Threading.Thread(Sub()
-                                          Try
-                                              Body()
-                                          Catch ex As Exception
-                                              Err = ex
-                                          End Try
-                                      End Sub)
-        T.SetApartmentState(Threading.ApartmentState.STA)
-        T.IsBackground = True
-        T.Start()
-        Assert.True(T.Join(180000), "the windows did not finish within three minutes")
-        If Not IsNothing(Err) Then Throw New Exception("window", Err)
-    End Sub
-
-    Private Shared Function WaitFor(Done As Func(Of Boolean), Optional Seconds As Integer = 20) As Boolean
-        Dim Deadline As Date = Now.AddSeconds(Seconds)
-        Do Until Done()
-            If Now > Deadline Then Return False
-            Application.DoEvents()
-            Threading.Thread.Sleep(10)
-        Loop
-        Return True
-    End Function
-
-    ''' <summary>
     ''' A control of the window (its fields are the project's own, not public).
     ''' </summary>
     Private Shared Function Ctl(F As Form, Name As String) As Object
@@ -91,8 +62,8 @@ Public Class ActivitySmsTests
 
     ''' <summary>
     ''' Today's flow table (as the flow writer makes it) holds three flows of the last minutes, two
-    ''' to 10.1.1.1 and one to 10.2.2.2. In each console's activity window the flows page lists the
-    ''' three; the IP filter 10.2.2.2 leaves one; an address that is no IP is shown bad, its letter
+    ''' to 10.1.1.1 and one to 10.2.2.2. In each console's activity window (the remote console logged
+    ''' on, the server's console beside it) the flows page lists the three; the IP filter 10.2.2.2 leaves one; an address that is no IP is shown bad, its letter
     ''' refused, and the filter then lets all through again.
     ''' </summary>
     <Fact>
@@ -104,13 +75,8 @@ Public Class ActivitySmsTests
         For Each IP In {"10.1.1.1", "10.1.1.1", "10.2.2.2"}
             Exec("INSERT INTO `" & Table & "` VALUES (0, @p0, @p1, @p2, 134, 1500, 0, NULL)", Time, BitConverter.ToInt32(Net.IPAddress.Parse(IP).GetAddressBytes, 0), 443 - 32768)
         Next
-        OnWindowThread(Sub()
-                           MellaRio.Core.CreateParams()
-                           MellaRio.Core.InitStrings()
+        TariffPaymentWindowsTests.LoggedOn(Sub(C)
                            MellaRio.Core.NEW_FLOW_ALGORITM = True
-                           Global.Core.CreateParams(False)
-                           Global.Core.InitStrings()
-                           Global.Core.SLC = New Global.ZentaLia.SaveLoadCore
                            Databases()
                            CheckActivity(New MellaRio.Activity With {.AllClients = True}, MellaRio.Core.Bad_Data_Color)
                            CheckActivity(New Global.ZentaLia.Activity With {.AllClients = True}, Global.Core.Bad_Data_Color)
@@ -123,7 +89,7 @@ Public Class ActivitySmsTests
             Application.DoEvents()
             Dim Flows As ListView = Ctl(F, "FlowList"), IPText As ToolStripTextBox = Ctl(F, "IPText"), Apply As ToolStripButton = Ctl(F, "ToolStripButton4")
             CType(Ctl(F, "TabControl1"), TabControl).SelectedIndex = 1
-            Assert.True(WaitFor(Function() Flows.VirtualListSize = 3), "the flows page shows " & Flows.VirtualListSize & " flows")
+            Assert.True(TariffPaymentWindowsTests.WaitFor(Function() Flows.VirtualListSize = 3), "the flows page shows " & Flows.VirtualListSize & " flows")
             CType(Ctl(F, "FilterButton"), ToolStripButton).PerformClick()
             IPText.Text = "10.2.2.2"
             Assert.NotEqual(Bad, IPText.ForeColor)
@@ -143,23 +109,6 @@ Public Class ActivitySmsTests
         End Try
     End Sub
 
-
-    ''' <summary>
-    ''' Logs the remote console on to a server of the test (as LoginTests) as a cashier with every right.
-    ''' </summary>
-    Private Shared Function LogOn() As MellaRio.ServiceConnector
-        Dim Port = LoginTests.StartServer(String.Join("||", Enumerable.Repeat("True", 60)))
-        Global.Core.SLC = New Global.ZentaLia.SaveLoadCore
-        Global.Core.SLC2 = New Global.ZentaLia.SaveLoadCore2
-        Global.Core.NW = New Global.ZentaLia.NewWeb
-        Global.Core.Ver = 999
-        Dim C = LoginTests.Connect(Port, "pass1")
-        Assert.True(C.GoodLogin)
-        MellaRio.Core.InitStrings()
-        MellaRio.Core.SVC_Connector = C
-        Return C
-    End Function
-
     ''' <summary>
     ''' The server's SMS settings (alert text, send hours, minimum sum) shown in the remote console's
     ''' window, changed and sent by its OK, are the server's then and come back on the next opening
@@ -167,42 +116,37 @@ Public Class ActivitySmsTests
     ''' </summary>
     <Fact>
     Public Sub SMSSettingsAreSavedOnTheServerAndReadBack()
-        OnWindowThread(Sub()
-                           Dim C = LogOn()
-                           Try
-                               Dim Server = Global.Core.MyParams.SMSInformer
-                               Server.SendStartHour = 9 : Server.SendStopHour = 21 : Server.MinSMSsumm = 5 : Server.SMSInformerTextCash(0) = "Баланс #CASH#"
-                               Using F As New MellaRio.SMSConfig
-                                   F.Show()
-                                   Assert.Equal({"21", "9", "5", "Баланс #CASH#"}, {F.NoSendSMSHour1.Text, F.NoSendSMSHour2.Text, F.MinSMSsumm.Text, F.SMSAlarmText.Text})
-                                   F.NoSendSMSHour1.Text = "20" : F.NoSendSMSHour2.Text = "8" : F.MinSMSsumm.Text = "15" : F.SMSAlarmText.Text = "Пополните счёт"
-                                   F.OkButtonMain.PerformClick()
-                               End Using
-                               Assert.True(WaitFor(Function() Server.SendStartHour = 8), "the server did not take the settings")
-                               Assert.Equal(20, Server.SendStopHour)
-                               Assert.Equal(15.0F, Server.MinSMSsumm)
-                               Assert.Equal("Пополните счёт", Server.SMSInformerTextCash(0))
-                               With MellaRio.Core.MyParams.SMSInformer
-                                   .SendStartHour = 0 : .SendStopHour = 0 : .MinSMSsumm = 0 : .SMSInformerTextCash(0) = ""
-                               End With
-                               Using F As New MellaRio.SMSConfig
-                                   F.Show()
-                                   Assert.Equal({"20", "8", "15", "Пополните счёт"}, {F.NoSendSMSHour1.Text, F.NoSendSMSHour2.Text, F.MinSMSsumm.Text, F.SMSAlarmText.Text})
-                               End Using
-                               Using G As New Global.SMSConfig
-                                   G.Show()
-                                   Assert.Equal({"20", "8", "15", "Пополните счёт"}, {G.NoSendSMSHour1.Text, G.NoSendSMSHour2.Text, G.MinSMSsumm.Text, G.SMSAlarmText.Text})
-                                   G.NoSendSMSHour2.Text = "7" : G.MinSMSsumm.Text = "25" : G.SMSAlarmText.Text = "Оплатите"
-                                   G.OkButtonMain.PerformClick()
-                               End Using
-                               Assert.Equal({7, 25}, {Server.SendStartHour, CInt(Server.MinSMSsumm)})
-                               Using G As New Global.SMSConfig
-                                   G.Show()
-                                   Assert.Equal({"7", "25", "Оплатите"}, {G.NoSendSMSHour2.Text, G.MinSMSsumm.Text, G.SMSAlarmText.Text})
-                               End Using
-                           Finally
-                               C.Disposed = True : C.Close()
-                           End Try
+        TariffPaymentWindowsTests.LoggedOn(Sub(C)
+                           Dim Server = Global.Core.MyParams.SMSInformer
+                           Server.SendStartHour = 9 : Server.SendStopHour = 21 : Server.MinSMSsumm = 5 : Server.SMSInformerTextCash(0) = "Баланс #CASH#"
+                           Using F As New MellaRio.SMSConfig
+                               F.Show()
+                               Assert.Equal({"21", "9", "5", "Баланс #CASH#"}, {F.NoSendSMSHour1.Text, F.NoSendSMSHour2.Text, F.MinSMSsumm.Text, F.SMSAlarmText.Text})
+                               F.NoSendSMSHour1.Text = "20" : F.NoSendSMSHour2.Text = "8" : F.MinSMSsumm.Text = "15" : F.SMSAlarmText.Text = "Пополните счёт"
+                               F.OkButtonMain.PerformClick()
+                           End Using
+                           Assert.True(TariffPaymentWindowsTests.WaitFor(Function() Server.SendStartHour = 8), "the server did not take the settings")
+                           Assert.Equal(20, Server.SendStopHour)
+                           Assert.Equal(15.0F, Server.MinSMSsumm)
+                           Assert.Equal("Пополните счёт", Server.SMSInformerTextCash(0))
+                           With MellaRio.Core.MyParams.SMSInformer
+                               .SendStartHour = 0 : .SendStopHour = 0 : .MinSMSsumm = 0 : .SMSInformerTextCash(0) = ""
+                           End With
+                           Using F As New MellaRio.SMSConfig
+                               F.Show()
+                               Assert.Equal({"20", "8", "15", "Пополните счёт"}, {F.NoSendSMSHour1.Text, F.NoSendSMSHour2.Text, F.MinSMSsumm.Text, F.SMSAlarmText.Text})
+                           End Using
+                           Using G As New Global.SMSConfig
+                               G.Show()
+                               Assert.Equal({"20", "8", "15", "Пополните счёт"}, {G.NoSendSMSHour1.Text, G.NoSendSMSHour2.Text, G.MinSMSsumm.Text, G.SMSAlarmText.Text})
+                               G.NoSendSMSHour2.Text = "7" : G.MinSMSsumm.Text = "25" : G.SMSAlarmText.Text = "Оплатите"
+                               G.OkButtonMain.PerformClick()
+                           End Using
+                           Assert.Equal({7, 25}, {Server.SendStartHour, CInt(Server.MinSMSsumm)})
+                           Using G As New Global.SMSConfig
+                               G.Show()
+                               Assert.Equal({"7", "25", "Оплатите"}, {G.NoSendSMSHour2.Text, G.MinSMSsumm.Text, G.SMSAlarmText.Text})
+                           End Using
                        End Sub)
     End Sub
 
@@ -231,37 +175,32 @@ Public Class ActivitySmsTests
     Public Sub SMSLogShowsTheSentMessagesResendsOneAndDeletesOne()
         Exec("CREATE TABLE IF NOT EXISTS `sms` (`user_name` tinytext NULL, `tel` tinytext NULL, `smstime` datetime NULL, `smstext` mediumtext NULL, `srvret` tinytext NULL, `user_guid` bigint(20) NULL, `id` int UNSIGNED NOT NULL AUTO_INCREMENT, `message_type` smallint UNSIGNED NOT NULL DEFAULT 0, `provider_type` smallint NOT NULL DEFAULT 0, PRIMARY KEY (`id`)) ENGINE = MyISAM CHARACTER SET = utf8")
         Exec("DELETE FROM `sms`")
-        OnWindowThread(Sub()
-                           Dim C = LogOn()
-                           Try
-                               For Each M In {"+79990000001|Первое", "+79990000002|Второе", "+79990000003|Давнее"}
-                                   Dim Sender As New Global.ZentaLia.SMS With {.ToAbonent = M.Split("|"c)(0), .SMSText = M.Split("|"c)(1)}
-                                   Sender.WriteToSMSLog("OK")
-                               Next
-                               For Each R In Global.Core.MyParams.SQL_Delayed_Requests0.ToList
-                                   Exec(R.SQLtext)
-                               Next
-                               Exec("UPDATE `sms` SET `smstime` = @p0 WHERE `smstext` = 'Давнее'", Now.AddDays(-20))
-                               Databases()
-                               Using F As New MellaRio.SMSstat
-                                   F.Show()
-                                   Assert.True(WaitFor(Function() F.SMSlist.VirtualListSize = 3), "the log shows " & F.SMSlist.VirtualListSize & " SMS")
-                                   F.ЗаСуткиToolStripMenuItem.PerformClick()
-                                   Assert.Equal(2, F.SMSlist.VirtualListSize)
-                                   Assert.Equal("Второе", F.SMSlist.Items(0).SubItems(3).Text)
-                                   Assert.Equal("+79990000002", F.SMSlist.Items(0).SubItems(2).Text)
-                                   F.SMSlist.SelectedIndices.Add(0)
-                                   F.ОтправитьПовторноToolStripMenuItem.PerformClick()
-                                   Assert.True(WaitFor(Function() Global.Core.MyParams.SMS_Stack.Exists(Function(S) S.Text = "Второе" And S.Tel = "+79990000002")), "the resent SMS is not in the server's queue")
-                                   F.SMSlist.SelectedIndices.Clear()
-                                   F.SMSlist.SelectedIndices.Add(1)
-                                   AnswerOK(Sub() F.УдалитьЗаписиToolStripMenuItem.PerformClick())
-                                   Assert.Equal(1, F.SMSlist.VirtualListSize)
-                                   Assert.Equal(0L, Count("SELECT COUNT(*) FROM `sms` WHERE `smstext` = 'Первое'"))
-                               End Using
-                           Finally
-                               C.Disposed = True : C.Close()
-                           End Try
+        TariffPaymentWindowsTests.LoggedOn(Sub(C)
+                           For Each M In {"+79990000001|Первое", "+79990000002|Второе", "+79990000003|Давнее"}
+                               Dim Sender As New Global.ZentaLia.SMS With {.ToAbonent = M.Split("|"c)(0), .SMSText = M.Split("|"c)(1)}
+                               Sender.WriteToSMSLog("OK")
+                           Next
+                           For Each R In Global.Core.MyParams.SQL_Delayed_Requests0.ToList
+                               Exec(R.SQLtext)
+                           Next
+                           Exec("UPDATE `sms` SET `smstime` = @p0 WHERE `smstext` = 'Давнее'", Now.AddDays(-20))
+                           Databases()
+                           Using F As New MellaRio.SMSstat
+                               F.Show()
+                               Assert.True(TariffPaymentWindowsTests.WaitFor(Function() F.SMSlist.VirtualListSize = 3), "the log shows " & F.SMSlist.VirtualListSize & " SMS")
+                               F.ЗаСуткиToolStripMenuItem.PerformClick()
+                               Assert.Equal(2, F.SMSlist.VirtualListSize)
+                               Assert.Equal("Второе", F.SMSlist.Items(0).SubItems(3).Text)
+                               Assert.Equal("+79990000002", F.SMSlist.Items(0).SubItems(2).Text)
+                               F.SMSlist.SelectedIndices.Add(0)
+                               F.ОтправитьПовторноToolStripMenuItem.PerformClick()
+                               Assert.True(TariffPaymentWindowsTests.WaitFor(Function() Global.Core.MyParams.SMS_Stack.Exists(Function(S) S.Text = "Второе" And S.Tel = "+79990000002")), "the resent SMS is not in the server's queue")
+                               F.SMSlist.SelectedIndices.Clear()
+                               F.SMSlist.SelectedIndices.Add(1)
+                               AnswerOK(Sub() F.УдалитьЗаписиToolStripMenuItem.PerformClick())
+                               Assert.Equal(1, F.SMSlist.VirtualListSize)
+                               Assert.Equal(0L, Count("SELECT COUNT(*) FROM `sms` WHERE `smstext` = 'Первое'"))
+                           End Using
                        End Sub)
     End Sub
 

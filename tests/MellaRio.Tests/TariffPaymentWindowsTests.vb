@@ -23,7 +23,7 @@ Public Class TariffPaymentWindowsTests
     ''' Runs Body on a window thread logged on as an administrator, and closes the connection
     ''' after it; what Body throws fails the test.
     ''' </summary>
-    Private Shared Sub LoggedOn(Body As Action(Of MellaRio.ServiceConnector))
+    Friend Shared Sub LoggedOn(Body As Action(Of MellaRio.ServiceConnector))
         Dim Err As Exception = Nothing
         Dim T As New Threading.Thread(Sub()
                                           Dim C As MellaRio.ServiceConnector = Nothing
@@ -56,7 +56,7 @@ Public Class TariffPaymentWindowsTests
     ''' <summary>
     ''' Lets the window's messages run until Done holds, for at most Seconds.
     ''' </summary>
-    Private Shared Function WaitFor(Done As Func(Of Boolean), Optional Seconds As Integer = 20) As Boolean
+    Friend Shared Function WaitFor(Done As Func(Of Boolean), Optional Seconds As Integer = 20) As Boolean
         Dim Deadline As Date = Now.AddSeconds(Seconds)
         Do Until Done()
             If Now > Deadline Then Return False
