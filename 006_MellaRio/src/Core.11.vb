@@ -173,8 +173,10 @@ restartDLG:
                     MainLoginForm.LoadCommandStack(value)
                 End If
                 _MyCashier = value
-                ' The permission flags are refreshed on every non-empty assignment.
+                ' The permission flags are refreshed on every non-empty assignment, and MyGUID
+                ' (which the cashier's lists are looked up by) follows the cashier.
                 If Not IsNothing(MyCashier) Then
+                    MyGUID = MyCashier.GUID
                     ShowPersonalInfo = CheckPermission(CashierPermission.ShowPersonalInfo)
                     ShowMoneyStat = CheckPermission(CashierPermission.ShowMoneyStat)
                 End If

@@ -224,6 +224,15 @@ Partial Module Core
     End Sub
 
     ''' <summary>
+    ''' Colours a group name field: bad when empty or when a group has that name already, unless it
+    ''' is the name of the group the window edits (the box's Tag).
+    ''' </summary>
+    Friend Sub CheckGroup(Box As TextBox)
+        Dim T As String = Box.Text.Trim
+        Box.ForeColor = If(T.Length = 0 OrElse (T <> CStr(Box.Tag) AndAlso Not IsNothing(FindGroupIndex(T))), Bad_Data_Color, Good_Data_Color)
+    End Sub
+
+    ''' <summary>
     ''' Colours a telephone field: good for an optional "+" followed by 5 to 15 digits.
     ''' </summary>
     Friend Sub CheckTel(Box As TextBox, Optional Colorize As Boolean = True)

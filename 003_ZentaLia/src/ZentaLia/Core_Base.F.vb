@@ -235,14 +235,6 @@ Partial Module Core
     End Sub
 
     ''' <summary>
-    ''' Colours a group name field: bad when empty or when a group has that name already.
-    ''' </summary>
-    Friend Sub CheckGroup(Box As TextBox)
-        Dim T As String = Box.Text.Trim
-        Box.ForeColor = If(T.Length = 0 OrElse Not IsNothing(FindGroupIndex(T)), Bad_Data_Color, Good_Data_Color)
-    End Sub
-
-    ''' <summary>
     ''' Colours a pool name field: bad when empty or when a pool has that name already.
     ''' </summary>
     Friend Sub CheckPoolName(Box As TextBox)
