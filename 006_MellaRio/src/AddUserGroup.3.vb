@@ -55,8 +55,8 @@ Partial Friend Class AddUserGroup
 
     ''' <summary>
     ''' The lists the window chooses from: the routers' interfaces, WAN interfaces, PPP profiles and
-    ''' DHCP servers, the address pools, telnet connections, scripts, SMS cards, masters, UserManager
-    ''' owners and payment systems.
+    ''' DHCP servers, the address pools, telnet connections, scripts, SMS cards, masters and
+    ''' UserManager owners (the payment systems' lists are filled with the group shown).
     ''' </summary>
     Private Sub FillLists()
         Try
@@ -99,9 +99,6 @@ Partial Friend Class AddUserGroup
                 MastersList.Items.Add(If(M.FIO2.Trim.Length = 0, M.Login, M.FIO2))
                 MastersGUIDs.Add(M.GUID)
             Next
-            For Each Box In PaymentBoxes().Keys
-                ShowPayment(Box, 0)
-            Next
         Catch ex As Exception
             ErrorToLog(ex, "", False, False)
         End Try
@@ -120,6 +117,9 @@ Partial Friend Class AddUserGroup
             Text = Strings(409)
             TotalQueueType.Text = "default-small"
             SQkind.Text = "sfq"
+            For Each Box In PaymentBoxes().Keys
+                ShowPayment(Box, 0)
+            Next
             Exit Sub
         End If
         Text = Strings(408) & " - " & G.Name
@@ -356,6 +356,25 @@ Partial Friend Class AddUserGroup
     ''' </summary>
     Private Sub IPsList_RetrieveVirtualItem(sender As Object, e As RetrieveVirtualItemEventArgs) Handles IPsList.RetrieveVirtualItem
         e.Item = New ListViewItem(New String() {MyIPRanges(e.ItemIndex).StartIP, MyIPRanges(e.ItemIndex).StopIP}) With {.Tag = MyIPRanges(e.ItemIndex).GUID}
+    End Sub
+
+    Private Sub RADIUS_Attributes_List_RetrieveVirtualItem(sender As Object, e As RetrieveVirtualItemEventArgs) Handles RADIUS_Attributes_List.RetrieveVirtualItem
+        e.Item = RadiusAttrItem(RADIUS_Attributes, e.ItemIndex)
+    End Sub
+
+    ''' <summary>
+    ''' Add, edit and remove, from the tool strip or the list's menu.
+    ''' </summary>
+    Private Sub RadiusAttr_Click(sender As Object, e As EventArgs) Handles ToolStripButton10.Click, ToolStripMenuItem3.Click, ToolStripButton11.Click, ToolStripMenuItem4.Click, ToolStripButton12.Click, ToolStripMenuItem5.Click
+        RadiusAttrCommand(RADIUS_Attributes, RADIUS_Attributes_List, Array.IndexOf({ToolStripButton10, ToolStripMenuItem3, ToolStripButton11, ToolStripMenuItem4, ToolStripButton12, ToolStripMenuItem5}, sender) \ 2)
+    End Sub
+
+    Private Sub RADIUS_Attributes_List_KeyDown(sender As Object, e As KeyEventArgs) Handles RADIUS_Attributes_List.KeyDown
+        RadiusAttrKeys(RADIUS_Attributes, RADIUS_Attributes_List, e)
+    End Sub
+
+    Private Sub RADIUS_Attributes_List_SelectedIndexChanged(sender As Object, e As EventArgs) Handles RADIUS_Attributes_List.SelectedIndexChanged, RADIUS_Attributes_List.KeyUp, ContextMenuStrip3.Opening
+        RadiusAttrButtons(RADIUS_Attributes_List, ToolStripButton11, ToolStripButton12, ToolStripMenuItem4, ToolStripMenuItem5)
     End Sub
 
 End Class

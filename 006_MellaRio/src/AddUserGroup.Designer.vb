@@ -1786,7 +1786,7 @@ Partial Class AddUserGroup
         Me.TimeList.ForeColor = System.Drawing.Color.Black
         Me.TimeList.FullRowSelect = True
         Me.TimeList.GridLines = True
-        Me.TimeList.Groups.AddRange(New System.Windows.Forms.ListViewGroup() {CType(resources.GetObject("TimeList.Groups"), System.Windows.Forms.ListViewGroup), CType(resources.GetObject("TimeList.Groups1"), System.Windows.Forms.ListViewGroup), CType(resources.GetObject("TimeList.Groups2"), System.Windows.Forms.ListViewGroup), CType(resources.GetObject("TimeList.Groups3"), System.Windows.Forms.ListViewGroup), CType(resources.GetObject("TimeList.Groups4"), System.Windows.Forms.ListViewGroup), CType(resources.GetObject("TimeList.Groups5"), System.Windows.Forms.ListViewGroup), CType(resources.GetObject("TimeList.Groups6"), System.Windows.Forms.ListViewGroup)})
+        Me.TimeList.Groups.AddRange(New System.Windows.Forms.ListViewGroup() {New System.Windows.Forms.ListViewGroup(""), New System.Windows.Forms.ListViewGroup(""), New System.Windows.Forms.ListViewGroup(""), New System.Windows.Forms.ListViewGroup(""), New System.Windows.Forms.ListViewGroup(""), New System.Windows.Forms.ListViewGroup(""), New System.Windows.Forms.ListViewGroup("")})
         Me.TimeList.HideSelection = False
         Me.TimeList.Name = "TimeList"
         Me.TimeList.Sorting = System.Windows.Forms.SortOrder.Ascending

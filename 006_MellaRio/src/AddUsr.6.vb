@@ -62,6 +62,7 @@ Partial Friend Class AddUsr
     End Function
 
     Private Sub OkButtonMain_Click(sender As Object, e As EventArgs) Handles OkButtonMain.Click
+        TakeTypedAddress()
         AddUsr_Button1_Click(Me, e)
     End Sub
 
@@ -177,7 +178,7 @@ Partial Friend Class AddUsr
     Friend Sub ChangePool()
         Try
             If Not IsNothing(DHCP_POOL) Then
-                Dim i = FindIndexCore.FindPoolIndex(IpText.Tag)
+                Dim i = FindIndexCore.FindPoolIndex(CStr(IpText.Tag))
                 If i > -1 Then DHCP_POOL.Item(i).Status = False
                 i = FindIndexCore.FindPoolIndex(IpText.Text)
                 If i > -1 Then DHCP_POOL.Item(i).Status = True

@@ -14,8 +14,8 @@ Partial Friend Class AddUsr
     ''' <summary>
     ''' Fills the card's lists for client U (Nothing for a new client): the tariffs, groups and
     ''' money accounts the cashier may use (U's own always among them), the routers' interfaces,
-    ''' the extra fields (stock fields apart), and U's speeds, priority and burst, which the save
-    ''' reads as numbers (a new client: none, priority 8, burst time 1).
+    ''' the extra fields (stock fields apart), the queue priorities, and U's speeds, priority and
+    ''' burst, which the save reads as numbers (a new client: none, priority 8, burst time 1).
     ''' </summary>
     Friend Sub FillLists(Optional U As User = Nothing)
         Try
@@ -41,6 +41,9 @@ Partial Friend Class AddUsr
                 End If
             Next
             FieldsList.VirtualListSize = MyFieldsList.Count
+            ' The queue priorities of the router, 1 (highest) to 8.
+            PriorityBOX.Items.Clear()
+            PriorityBOX.Items.AddRange(Enumerable.Range(1, 8).Select(Function(P) CObj(CStr(P))).ToArray)
             RxText.Text = If(IsNothing(U), "0", CStr(U.Billing.TopRx))
             TxText.Text = If(IsNothing(U), "0", CStr(U.Billing.TopTx))
             PriorityBOX.Text = If(IsNothing(U), "8", CStr(U.Billing.Priority))
@@ -49,6 +52,26 @@ Partial Friend Class AddUsr
         Catch ex As Exception
             ErrorToLog(ex, "", False, False)
         End Try
+    End Sub
+
+    ''' <summary>
+    ''' The index of the client the card edits in UsersArray (-1 for a new client or several), which
+    ''' the name and login checks leave out.
+    ''' </summary>
+    Private Function OwnIndex() As Integer
+        Return If(Tag = 1 AndAlso SelectedUsers.Count = 1, UsersArray.IndexOf(SelectedUsers(0)), -1)
+    End Function
+
+    ''' <summary>
+    ''' A name shorter than 3 characters or another client's is bad, and so is a login that is
+    ''' empty or another client's: the save refuses them (CheckInput).
+    ''' </summary>
+    Private Sub NameText_TextChanged(sender As Object, e As EventArgs) Handles NameText.TextChanged
+        If Not CreatingMany Then CheckClient(sender, OwnIndex())
+    End Sub
+
+    Private Sub LoginText_TextChanged(sender As Object, e As EventArgs) Handles LoginText.TextChanged
+        If Not CreatingMany Then CheckLogin(sender, OwnIndex())
     End Sub
 
     ''' <summary>

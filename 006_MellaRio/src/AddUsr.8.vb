@@ -251,6 +251,19 @@ Partial Friend Class AddUsr
     End Function
 
     ''' <summary>
+    ''' An address typed in ADR (parts separated by commas, as the card shows addresses) becomes
+    ''' the client's address parts (ADR_LBL.Tag), found among the toponyms or added to them, which
+    ''' the save takes; an address left as the card showed it keeps its parts.
+    ''' </summary>
+    Friend Sub TakeTypedAddress()
+        If Trim(ADR.Text) = Trim(CStr(ADR.Tag)) OrElse Not CardSQL() Then Exit Sub
+        Dim T As New User
+        SetAddressComponents(T, ADR.Text.Trim, False, SQLobj, ",")
+        ADR_LBL.Tag = T.PersonalInfo.AddressComponents
+        ADR_LBL.Text = ADR.Text.Trim
+    End Sub
+
+    ''' <summary>
     ''' Reads the client's tickets, newest first, in the order of the columns the ticket editor
     ''' reads: time, master, type, text, second comment, alert time, alert on, status, read,
     ''' comment, working address, id, files, client. A new client has none.
