@@ -244,7 +244,15 @@ Partial Class ServiceBG
             ms.Position = 0
             ' Unlike the other lists, this payload starts with an XML declaration. It goes out
             ' with two extra values after it, and API callers receive it too.
-            Send(ConnectedTerminal, "CASHIERS_LIST", {sr.ReadToEnd(), Int(MyParams.BillParams.EnableKassa), Int(MyParams.CashiersPreemptiveAuthorization)}, False)
+            ' The cashier groups follow, as the console reads them (CashierGroups/CashierGroupItem).
+            Dim Groups As New StringBuilder("<CashierGroups>")
+            SyncLock MyParams.CashierGroups
+                For Each G In MyParams.CashierGroups
+                    Groups.Append(SLC3.GetCashierGroupXMLstring(G))
+                Next
+            End SyncLock
+            Groups.Append("</CashierGroups>")
+            Send(ConnectedTerminal, "CASHIERS_LIST", {sr.ReadToEnd(), Int(MyParams.BillParams.EnableKassa), Int(MyParams.CashiersPreemptiveAuthorization), Groups.ToString}, False)
             If ConnectedTerminal.ConnectionType = ConnectedTerminalInfo.ConnectionTypeInfo.API_Engine Then
                 If MyCommand.Length > 1 Then
                     If IsNumeric(MyCommand(1)) Then
