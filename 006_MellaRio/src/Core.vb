@@ -533,7 +533,7 @@ Partial Module Core
     Friend ReReadTypesOnMap As Boolean 'Необходимо перечитать всё оборудование
     Friend ReReadTemplate As Boolean 'Необходимо перечитать Шаблоны
     Private Const My_TAB As Char = Chr(9)
-    Private SLC3 As New SaveLoadCore3
+    Friend SLC3 As New SaveLoadCore3
 
     Friend Cashiers_PrivIDs1() As Integer 'Касса - привелегии
     Friend Cashiers_PrivIDs2() As Integer 'Аккаунтс - привелегии
@@ -625,7 +625,6 @@ Partial Module Core
     Private _MyCashier As Settings.CashierInfo
 
     Friend GlobalArchiveIndex As Integer
-    Private ReplacerArray() As String
 
     Friend GoodConnections As List(Of Long) 'Список хороших соединений - что бы не делать проверку много раз
     Friend TiksRecalc As Integer

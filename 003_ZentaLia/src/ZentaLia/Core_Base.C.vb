@@ -6,30 +6,6 @@ Partial Module Core
 
 #Region "Triggers"
     ''' <summary>
-    ''' The kind of a trigger (Settings.TriggerInfo.TriggerType). The trigger editor stores combo
-    ''' index 2 as 14, 3 as 15 and 4 to 15 as 2 to 13.
-    ''' </summary>
-    Friend Enum TriggerTypeInfo
-        TrafficLimit = 0
-        BalanceBelowLimit = 1
-        ClientStoped = 2
-        ClientStarted = 3
-        ClientEdited = 4
-        ClientRemoved = 5
-        NetIdentEdited = 6
-        FeeProcessed = 7
-        MovedToArchive = 8
-        ReturnFromArchive = 9
-        TariffEdited = 10
-        ClientConnected = 11
-        ClientDisconnected = 12
-        ServiceEdited = 13
-        BalanceAboveLimit = 14
-        BalanceChanged = 15
-        MoneyAccReplanish = 16
-    End Enum
-
-    ''' <summary>
     ''' The GUID a trigger's LinkedObjects holds when it is linked to every client.
     ''' </summary>
     Friend Const TRIGGER_ALL_OBJECTS As Long = 12211221122112
@@ -250,7 +226,7 @@ Partial Module Core
                 If T.ConnectionType = Settings.ConnectedTerminalInfo.ConnectionTypeInfo.API_Engine Then Continue For
                 Dim CIND = T.ParentCashier
                 If IsNothing(CIND) Then Continue For
-                If CIND.LinkedObjects.IndexOf(Usr.Billing.Tarif.GUID) < 0 And CIND.LinkedObjects.IndexOf(Usr.Billing.Group.GUID) < 0 Then Continue For
+                If Not Waiter_BG.IsVisible(Usr, CIND) Then Continue For
                 If T.UsrStr.Length > Index Then T.UsrStr(Index) = State.GetHashCode
                 Dim SBG As ServiceBG = If(SVCc, New ServiceBG)
                 SBG.Send(T, "NEW_USERS_LIST" & Chr(1) & Packed, Nothing, False)
@@ -336,20 +312,6 @@ Partial Module Core
     ''' The characters an address field may hold (digits, dots and the "/" of a prefix).
     ''' </summary>
     Friend Const IPGoods As String = "0123456789./"
-
-    ''' <summary>
-    ''' Colours an address-list name field: bad when shorter than 2 characters or one of the
-    ''' lists the billing keeps on the routers itself.
-    ''' </summary>
-    Friend Sub CheckLanName(sender As Object)
-        Try
-            Dim T As String = CStr(sender.Text).Trim
-            Dim Reserved As Boolean = T = "MikroBill_All_Drop" Or T = "MikroBill_OFF_Users" Or T = "MikroBill_Users"
-            sender.ForeColor = If(T.Length < 2 Or Reserved, Bad_Data_Color, Good_Data_Color)
-        Catch ex As Exception
-            ErrorToLog(ex, "", False, False)
-        End Try
-    End Sub
 
     ''' <summary>
     ''' The entries of an address list, one a line ("||" or a line break between them): an

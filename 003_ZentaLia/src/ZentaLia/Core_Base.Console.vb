@@ -12,6 +12,55 @@ Partial Module Core
     End Sub
 
     ''' <summary>
+    ''' KeyPress check of a field for a number with decimals and sign: the typed separator
+    ''' becomes this culture's one.
+    ''' </summary>
+    Friend Sub CheckMyInt2(sender As Object, e As KeyPressEventArgs)
+        If e.KeyChar = "." Or e.KeyChar = "," Then
+            e.KeyChar = GoodDecimalSeparator
+            Exit Sub
+        End If
+        If Not Char.IsDigit(e.KeyChar) And Not Char.IsControl(e.KeyChar) And e.KeyChar <> "-" Then e.Handled = True
+    End Sub
+
+    ''' <summary>
+    ''' Colours an address-list name field: bad when shorter than 2 characters or one of the
+    ''' lists the billing keeps on the routers itself.
+    ''' </summary>
+    Friend Sub CheckLanName(sender As Object)
+        Try
+            Dim T As String = CStr(sender.Text).Trim
+            Dim Reserved As Boolean = T = "MikroBill_All_Drop" Or T = "MikroBill_OFF_Users" Or T = "MikroBill_Users"
+            sender.ForeColor = If(T.Length < 2 Or Reserved, Bad_Data_Color, Good_Data_Color)
+        Catch ex As Exception
+            ErrorToLog(ex, "", False, False)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' A side button of a window with pages: checked, it opens the page its Tag names and is drawn
+    ''' bold, set in to 18 px; the others go back to regular at 12 px.
+    ''' </summary>
+    Friend Sub MarkSideTab(sender As Object, Pages As TabControl)
+        Try
+            If sender.checked = True Then
+                Dim pg As Integer = sender.tag
+                Pages.SelectTab(pg)
+                sender.backcolor = Color.FromKnownColor(KnownColor.LightGray)
+                sender.font = New Font(CType(sender.font, Font).FontFamily, CType(sender.font, Font).Size, FontStyle.Bold)
+                sender.usevisualstylebackcolor = True
+                sender.left = 18
+            Else
+                sender.backcolor = Color.FromKnownColor(KnownColor.Control)
+                sender.font = New Font(CType(sender.font, Font).FontFamily, CType(sender.font, Font).Size, FontStyle.Regular)
+                sender.usevisualstylebackcolor = True
+                sender.left = 12
+            End If
+        Catch ex As Exception
+        End Try
+    End Sub
+
+    ''' <summary>
     ''' KeyPress check of a name field: the quote characters, which the stored records and SQL
     ''' texts cannot hold, are dropped.
     ''' </summary>
@@ -641,6 +690,93 @@ Partial Module Core
     End Function
 
     ''' <summary>
+    ''' The filter-order window (FilterConf): which filters the client list's filter panel offers
+    ''' (MyParams.FilterConfigArr), and in what order.
+    ''' </summary>
+    Friend Sub ConfigureFilters()
+        Try
+            Dim cfg As New FilterConf
+            ' Each row's original position serves as its filter ID.
+            For i = 0 To cfg.ColumnsList.Items.Count - 1
+                cfg.ColumnsList.Items(i).Tag = i
+            Next
+            For i = 0 To cfg.ColumnsList.Items.Count - 1
+                For m = 0 To MyParams.FilterConfigArr.Count - 1
+                    If MyParams.FilterConfigArr(m).FilterID = cfg.ColumnsList.Items(i).Tag Then
+                        With cfg.ColumnsList
+                            .Items(i).Checked = MyParams.FilterConfigArr(m).FilterEnabled
+                            ' Move the row to its saved position by inserting a copy at that index
+                            ' and removing the original.
+                            If .Items(i).Index <> m Then
+                                Dim LVV As ListViewItem = .Items(i)
+                                .Items.Insert(m, .Items(i).Clone)
+                                LVV.Remove()
+                            End If
+                        End With
+                    End If
+                Next
+            Next
+            If cfg.ShowDialog() = Windows.Forms.DialogResult.OK Then
+                Try
+                    ' On OK, the saved settings are rebuilt in the order shown, keeping each row's
+                    ' ID and checked state.
+                    MyParams.FilterConfigArr.Clear()
+                    For i = 0 To cfg.ColumnsList.Items.Count - 1
+                        MyParams.FilterConfigArr.Add(New Settings.FilterConfInfo(CByte(cfg.ColumnsList.Items(i).Tag), cfg.ColumnsList.Items(i).Checked))
+                    Next
+                Catch ex As Exception
+                    ErrorToLog(ex, "", False, False)
+                End Try
+            End If
+            cfg.Dispose()
+            cfg = Nothing
+        Catch ex As Exception
+            ErrorToLog(ex, "", False, False)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' The standard arrow of SetSystemCursor.
+    ''' </summary>
+    Friend Const OCR_NORMAL As Integer = 32512
+
+    ''' <summary>
+    ''' The clipboard needs an STA thread, so the copy runs on its own STA thread whatever the
+    ''' caller's apartment. It is a foreground thread, so the process does not exit before the copy
+    ''' finishes. The method returns before the copy is done.
+    ''' </summary>
+    Friend Sub CopyToClipboard(ByVal Text As String)
+        Try
+            Dim clipt As ClipboardClass = New ClipboardClass(Text)
+            Dim clipThread As Threading.Thread = New Threading.Thread(New Threading.ThreadStart(AddressOf clipt.Go))
+            clipThread.SetApartmentState(Threading.ApartmentState.STA)
+            clipThread.IsBackground = False
+            clipThread.Start()
+        Catch ex As Exception
+            ErrorToLog(ex, "", False, False)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' Puts a text on the clipboard from its own STA thread (CopyToClipboard).
+    ''' </summary>
+    Friend Class ClipboardClass
+        Private ReadOnly Text As String
+
+        Friend Sub New(Text_ As String)
+            Text = Text_
+        End Sub
+
+        Friend Sub Go()
+            Try
+                Clipboard.SetText(Text)
+            Catch ex As Exception
+                ErrorToLog(ex, "", False, False)
+            End Try
+        End Sub
+    End Class
+
+    ''' <summary>
     ''' A menu window made ahead, taken by the next menu that opens.
     ''' </summary>
     Friend SlowForms_MenuForm As MenuForm
@@ -667,4 +803,30 @@ Partial Module Core
         Friend WithDelauedFeeAuto As Boolean
         Friend WithPersSpeedLimit As Boolean
     End Class
+    ''' <summary>
+    ''' Colours an SMS card name field: bad when empty or when a card has that name already.
+    ''' </summary>
+    Friend Sub CheckCardName(sender As Object)
+        Try
+            Dim T As String = CStr(sender.Text).Trim
+            sender.ForeColor = If(T.Length = 0 OrElse MyParams.SMSCards.Exists(Function(C) C.CardName = T), Bad_Data_Color, Good_Data_Color)
+        Catch ex As Exception
+            ErrorToLog(ex, "", False, False)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' Colours an SMS card's login field: bad when empty.
+    ''' </summary>
+    Friend Sub CheckSMSCard(Box As TextBox)
+        Box.ForeColor = If(Box.Text.Trim.Length = 0, Bad_Data_Color, Good_Data_Color)
+    End Sub
+
+    ''' <summary>
+    ''' Base64 of the bytes.
+    ''' </summary>
+    Friend Function GenerateBASE64_2byte(SourceBytes As Byte()) As String
+        Return Convert.ToBase64String(SourceBytes)
+    End Function
+
 End Module

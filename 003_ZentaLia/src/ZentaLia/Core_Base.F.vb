@@ -29,16 +29,6 @@ Partial Module Core
     Friend Clobal_stop_timer As Boolean
 
     ''' <summary>
-    ''' Read by a closing tickets window, which shows the work folders only while it is False.
-    ''' </summary>
-    Friend HFRMStart As Boolean
-
-    ''' <summary>
-    ''' The standard arrow of SetSystemCursor.
-    ''' </summary>
-    Friend Const OCR_NORMAL As Integer = 32512
-
-    ''' <summary>
     ''' List-view item states of LVITEM.state and stateMask.
     ''' </summary>
     Friend Enum LVIS_Consts As Integer
@@ -281,25 +271,6 @@ Partial Module Core
         Catch ex As Exception
             ErrorToLog(ex, "", False, False)
         End Try
-    End Sub
-
-    ''' <summary>
-    ''' Colours an SMS card name field: bad when empty or when a card has that name already.
-    ''' </summary>
-    Friend Sub CheckCardName(sender As Object)
-        Try
-            Dim T As String = CStr(sender.Text).Trim
-            sender.ForeColor = If(T.Length = 0 OrElse MyParams.SMSCards.Exists(Function(C) C.CardName = T), Bad_Data_Color, Good_Data_Color)
-        Catch ex As Exception
-            ErrorToLog(ex, "", False, False)
-        End Try
-    End Sub
-
-    ''' <summary>
-    ''' Colours an SMS card's login field: bad when empty.
-    ''' </summary>
-    Friend Sub CheckSMSCard(Box As TextBox)
-        Box.ForeColor = If(Box.Text.Trim.Length = 0, Bad_Data_Color, Good_Data_Color)
     End Sub
 
     ''' <summary>
