@@ -1,25 +1,15 @@
 ''' <summary>
-''' The lists window's page of client groups: the groups the server sent, with their client counts;
-''' add and edit open the group window (AddUserGroup), whose OK sends the group to the server.
+''' The lists window's groups page in the remote console: add and edit open the group window
+''' (AddUserGroup), whose OK sends the group to the server, which sends the groups back.
 ''' </summary>
 Partial Class GRPForm
-
-    Private Sub GroupsList_RetrieveVirtualItem(sender As Object, e As RetrieveVirtualItemEventArgs) Handles GroupsList.RetrieveVirtualItem
-        Dim G As Settings.GroupInfo = MyParams.Groups(e.ItemIndex)
-        e.Item = New ListViewItem(New String() {G.Name, CStr(G.UsersCount)}, 0) With {.Tag = e.ItemIndex}
-        If UsrsList.Count = 1 AndAlso G.GUID = UsrsList(0).Billing.Group.GUID Then e.Item.Font = New Font(GroupsList.Font, FontStyle.Bold)
-    End Sub
-
-    Private Sub GroupsList_VisibleChanged(sender As Object, e As EventArgs) Handles GroupsList.VisibleChanged
-        GroupsList.VirtualListSize = MyParams.Groups.Count
-    End Sub
 
     Private Sub ToolStripButton15_Click(sender As Object, e As EventArgs) Handles ToolStripButton15.Click
         ShowGroup(Nothing)
     End Sub
 
     Private Sub ToolStripButton32_Click(sender As Object, e As EventArgs) Handles ToolStripButton32.Click, GroupsList.DoubleClick
-        If GroupsList.SelectedIndices.Count > 0 Then ShowGroup(MyParams.Groups(GroupsList.SelectedIndices(0)))
+        If GroupsList.SelectedIndices.Count > 0 Then ShowGroup(MyParams.Groups(GroupsLayoutList(GroupsList.SelectedIndices(0))))
     End Sub
 
     ''' <summary>
@@ -30,8 +20,7 @@ Partial Class GRPForm
             Frm.FillFromGroup(G)
             Frm.ShowDialog()
         End Using
-        GroupsList.VirtualListSize = MyParams.Groups.Count
-        GroupsList.Invalidate()
+        FillLists()
     End Sub
 
 End Class

@@ -52,6 +52,23 @@ Public Class ClientCardTests
         Return CType(L.LocalEndpoint, IPEndPoint).Port
     End Function
 
+    Private Const DB As String = "server=127.0.0.1;Port=3306;DATABASE=billing;user=billing;PASSWORD=billing"
+
+    ''' <summary>
+    ''' The tables the card and the server read and write here (addresses, payments, tickets),
+    ''' made from the schema files beside the program when the database lacks them.
+    ''' </summary>
+    Private Shared Sub EnsureTables()
+        Using Con As New MySqlConnection(DB)
+            Con.Open()
+            For Each Table In {"toponyms", "moneys", "tickets"}
+                Dim Schema = IO.File.ReadAllText(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "sql", If(Table = "moneys", "base_tables.sql", "tables_from_code.sql")))
+                Dim Start = Schema.IndexOf("CREATE TABLE IF NOT EXISTS `" & Table & "`")
+                Call New MySqlCommand(Schema.Substring(Start, Schema.IndexOf(";", Start) - Start), Con).ExecuteNonQuery()
+            Next
+        End Using
+    End Sub
+
     ''' <summary>
     ''' Pumps the window messages until Done holds or Seconds have passed.
     ''' </summary>
@@ -70,6 +87,7 @@ Public Class ClientCardTests
     ''' the server's cashier list names the cashier, with the server's tariffs and groups.
     ''' </summary>
     Private Shared Sub Logon()
+        EnsureTables()
         Dim Port = StartServer()
         MellaRio.Core.CreateParams()
         MellaRio.Core.InitStrings()
@@ -219,13 +237,8 @@ Public Class ClientCardTests
             AddThroughCard("Pavel Lebedev", "pavel").Dispose()
             Assert.True(WaitFor(Function() Not IsNothing(ServerClient("pavel"))))
             Dim GUID As Long = ServerClient("pavel").Autorize.ShortGUID
-            Using Con As New MySqlConnection("server=127.0.0.1;Port=3306;DATABASE=billing;user=billing;PASSWORD=billing")
+            Using Con As New MySqlConnection(DB)
                 Con.Open()
-                For Each Table In {"moneys", "tickets"}
-                    Dim Schema = IO.File.ReadAllText(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "sql", If(Table = "moneys", "base_tables.sql", "tables_from_code.sql")))
-                    Dim Start = Schema.IndexOf("CREATE TABLE IF NOT EXISTS `" & Table & "`")
-                    Call New MySqlCommand(Schema.Substring(Start, Schema.IndexOf(";", Start) - Start), Con).ExecuteNonQuery()
-                Next
                 Dim Cmd As New MySqlCommand("INSERT INTO `moneys` (`user_name`,`moneytime`,`cash`,`cash_name`,`value1`,`actball`,`client_login`,`actionid`,`actionsubid`,`corrected`,`basevalue`,`actionsubsubid`,`moneytype`) VALUES (@u, @t, 250, '', '', 250, 'pavel', 1, '557', 0, 250, 'cash', 0);" &
                                             "INSERT INTO `tickets` (`user_name`,`tickettime`,`tickettext`,`ticketstatus`,`tickettype`,`ticketcomment`,`ticketmaster`,`ticketreaded`,`user_login`,`ticketcreator`,`ticketcomment2`,`working_address`,`filename`) VALUES (@u, NOW(), 'No link', 0, 0, 'call first', '0', 0, 'pavel', '557', '', '', '');", Con)
                 Cmd.Parameters.AddWithValue("@u", GUID)
