@@ -124,6 +124,16 @@ Public Class RestartTests
             Loop
             Assert.NotNull(Answer)
             Assert.All({"client1", "client2", "client3"}, Sub(Name) Assert.Contains(Name, Answer))
+
+            ' A console's logon gets the server's settings, plugins, SMS settings and the clients
+            ' open in other consoles.
+            Dim Console = New Settings.ConnectedTerminalInfo(Nothing, T2.ParentCashierGUID) With {.HandShake = True, .ParentCashierGUID = T2.ParentCashierGUID, .ConnectionType = Settings.ConnectedTerminalInfo.ConnectionTypeInfo.MikroREMOTE}
+            SBG.SendInit(Console, True, Console.ParentCashier)
+            Dim Sent As List(Of String)
+            SyncLock Console.CMD_Stack
+                Sent = Console.CMD_Stack.Select(Function(C) Split(C.CMD, ChrW(1))(0)).ToList
+            End SyncLock
+            Assert.All({"SET_PARAMS", "GOOD_LOGIN", "PLUGINS_LIST", "SMS_PARAMS", "SET_TEMP_USERS"}, Sub(Verb) Assert.Contains(Verb, Sent))
         Finally
             StopServer()
             Core.NO_START_BG = False

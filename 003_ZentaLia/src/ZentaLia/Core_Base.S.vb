@@ -9,10 +9,11 @@ Partial Module Core
     ''' <summary>
     ''' Creates the settings, the clients list and the background workers, loads the
     ''' configuration (which also starts the console/API server, the agents' server and the
-    ''' payment readers) and starts BG_Class.GO on its own thread. Runs once; a second call does
-    ''' nothing. On the first start of the headless core (no MikroBILL.xml yet) the first-start
-    ''' wizard asks for the database and the administrator and the configuration is saved before
-    ''' it is read, so the read finds the wizard's administrator and adds no default one.
+    ''' payment readers) and the plugins, and starts BG_Class.GO on its own thread. Runs once; a
+    ''' second call does nothing. On the first start of the headless core (no MikroBILL.xml yet)
+    ''' the first-start wizard asks for the database and the administrator and the configuration
+    ''' is saved before it is read, so the read finds the wizard's administrator and adds no
+    ''' default one.
     ''' </summary>
     Friend Sub StartCore(ServiceMode As Boolean)
         If CoreStarted Then Exit Sub
@@ -45,6 +46,7 @@ Partial Module Core
         End If
         SLC.ReadCFG()
         PoolReadEnded = True
+        ReadPlugins()
 
         BG_Worker = New BG_Class
         Dim BG_Thread As New Threading.Thread(AddressOf BG_Worker.GO)
@@ -63,10 +65,14 @@ Partial Module Core
         MyParams.Activation = New Activation
         MyParams.TIConnectionInfo = New Settings.TIConnect
         MyParams.NullReservation = New Settings.ReservingInfo
+        MyParams.SMSInformer = New Settings.SMSInformerInfo
+        MyParams.MailInfo = New Settings.MailAcc
+        MyParams.OldTicketsVisible = New Boolean(2) {}
         MyParams.GoodQueueTypes = GetSQkind_List()
         MyParams.GoodTotalQueueTypes = New List(Of String) From {"default", "default-small", "ethernet-default", "hotspot-default", "MikroBILL_PFIFO", "MikroBILL_SFQ", "MikroBILL_CAKE", "MikroBILL_CODEL"}
         MyParams.ServiceMode = ServiceMode
         UsersArray = New List(Of User)
+        RecentlyEditedUsers = New List(Of RecentlyUsers)
         ConfName = ""
         ' The PPP services a client's PPP secret may name, in the order of the API's
         ' authorization types from PPP_Any on.
