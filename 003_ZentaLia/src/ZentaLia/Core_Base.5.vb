@@ -108,7 +108,6 @@ Partial Module Core
 #End Region
 
 #Region "Input checks of the windows"
-
     ''' <summary>
     ''' True when the text is a whole number.
     ''' </summary>
