@@ -141,6 +141,15 @@ Public Class ClientCardTests
     End Function
 
     ''' <summary>
+    ''' A client added through the card (the card closed after), as the server holds it.
+    ''' </summary>
+    Private Shared Function AddedClient(Name As String, Login As String) As Global.ZentaLia.User
+        AddThroughCard(Name, Login).Dispose()
+        Assert.True(WaitFor(Function() Not IsNothing(ServerClient(Login))))
+        Return ServerClient(Login)
+    End Function
+
+    ''' <summary>
     ''' The card the main window opens for the console's client of this login (edit mode).
     ''' </summary>
     Private Shared Function OpenCard(Login As String) As MellaRio.AddUsr
@@ -175,8 +184,7 @@ Public Class ClientCardTests
     Public Sub ClientEditedThroughTheCardIsSavedOnTheServer()
         Logon()
         Try
-            AddThroughCard("Anna Orlova", "anna").Dispose()
-            Assert.True(WaitFor(Function() Not IsNothing(ServerClient("anna"))))
+            AddedClient("Anna Orlova", "anna")
             Dim Card = OpenCard("anna")
             Assert.Equal("anna", Card.LoginText.Text)
             Assert.Equal("Home", Card.TarifsBOX.Text)
@@ -202,8 +210,7 @@ Public Class ClientCardTests
     Public Sub EmptyOrUsedLoginIsRefused()
         Logon()
         Try
-            AddThroughCard("Oleg Sidorov", "oleg").Dispose()
-            Assert.True(WaitFor(Function() Not IsNothing(ServerClient("oleg"))))
+            AddedClient("Oleg Sidorov", "oleg")
             Dim Count As Integer = Global.Core.UsersArray.Count
 
             Dim Card As New MellaRio.AddUsr With {.Tag = 0}
@@ -234,9 +241,7 @@ Public Class ClientCardTests
     Public Sub PaymentsAndTicketsTabsShowTheClientsRows()
         Logon()
         Try
-            AddThroughCard("Pavel Lebedev", "pavel").Dispose()
-            Assert.True(WaitFor(Function() Not IsNothing(ServerClient("pavel"))))
-            Dim GUID As Long = ServerClient("pavel").Autorize.ShortGUID
+            Dim GUID As Long = AddedClient("Pavel Lebedev", "pavel").Autorize.ShortGUID
             Using Con As New MySqlConnection(DB)
                 Con.Open()
                 Dim Cmd As New MySqlCommand("INSERT INTO `moneys` (`user_name`,`moneytime`,`cash`,`cash_name`,`value1`,`actball`,`client_login`,`actionid`,`actionsubid`,`corrected`,`basevalue`,`actionsubsubid`,`moneytype`) VALUES (@u, @t, 250, '', '', 250, 'pavel', 1, '557', 0, 250, 'cash', 0);" &
