@@ -791,7 +791,7 @@ Partial Module ServiceConnector_Core
     ''' <summary>
     ''' The LiqPay, Yandex or payment plug-in accounts, the toponyms or the stock changed on the
     ''' server: the console's copy is read again when next used (as the server marks its own
-    ''' copies), and the open stock windows fill their lists again.
+    ''' copies); an open stock window reads the stock again at once, on the window's thread.
     ''' </summary>
     Friend Sub Service_UPDATE_LIQPAYS(SBG As ServiceConnector, MyCommand() As String)
         MyParams.LiqpaysInitialized = False
@@ -814,7 +814,7 @@ Partial Module ServiceConnector_Core
         MyParams.StockInitialized = False
         If IsNothing(MainFRM) OrElse IsNothing(MainFRM.StocksWindows) Then Exit Sub
         For Each W In MainFRM.StocksWindows.ToArray
-            W.BeginInvoke(Sub() W.FillList())
+            W.BeginInvoke(Sub() W.ReloadStock())
         Next
     End Sub
 

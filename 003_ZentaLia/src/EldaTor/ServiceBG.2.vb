@@ -496,7 +496,8 @@ Again:
                                     SendDirectMessages(Terminal, Terminal.ParentCashier)
                                 End If
                                 Try
-                                    If Not IsNothing(ConnectedTerminals(I1).Tclient) Then
+                                    ' A socket the console has closed has no stream to ask.
+                                    If Not IsNothing(ConnectedTerminals(I1).Tclient) AndAlso ConnectedTerminals(I1).Tclient.Connected Then
                                         ' Pending input or stacked commands on any terminal set
                                         ' NoWork, which skips the 1 ms sleep below.
                                         If ConnectedTerminals(I1).Tclient.GetStream.DataAvailable Or
