@@ -436,13 +436,21 @@ Partial Class Activity
         Me.ToolStrip1.GripStyle = System.Windows.Forms.ToolStripGripStyle.Hidden
         Me.ToolStrip1.Dock = System.Windows.Forms.DockStyle.Bottom
         Me.ToolStrip3.AllowDrop = True
+        Me.DataText1.AutoSize = False
         Me.DataText1.Size = New System.Drawing.Size(100, 25)
+        Me.DataText2.AutoSize = False
         Me.DataText2.Size = New System.Drawing.Size(100, 25)
+        Me.IPText.AutoSize = False
         Me.IPText.Size = New System.Drawing.Size(100, 25)
+        Me.PortText.AutoSize = False
         Me.PortText.Size = New System.Drawing.Size(100, 25)
+        Me.SizeText.AutoSize = False
         Me.SizeText.Size = New System.Drawing.Size(100, 25)
+        Me.HostText.AutoSize = False
         Me.HostText.Size = New System.Drawing.Size(100, 25)
+        Me.MyDate1.AutoSize = False
         Me.MyDate1.Size = New System.Drawing.Size(100, 25)
+        Me.MyDate2.AutoSize = False
         Me.MyDate2.Size = New System.Drawing.Size(100, 25)
         Me.ProtocolText.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
         Me.ProtocolText.Items.AddRange(New Object() {"-", "ICMP", "IGMP", "GGP", "IP-ENCAP", "ST", "TCP", "EGP", "PUP", "UDP", "HMP", "XNS-IDP", "RDP", "ISO-TP4", "XTP", "DDP", "IDPR-CMTP", "GRE", "IPSEC-ESP", "IPSEC-AH", "RSPF", "VMTP", "OSPF", "IPIP", "ENCAP", "IPX-IN-IP", "VRRP", "SM"})
