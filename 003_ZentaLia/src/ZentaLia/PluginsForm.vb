@@ -16,7 +16,7 @@ Public Class PluginsForm
             ImageList1.Images.Clear()
             ' If this folder is missing, the handler below catches the error and the list stays
             ' empty.
-            For Each plugfold As String In IO.Directory.GetDirectories(Environ("allusersprofile") & "\MikroBILL\Plugins\")
+            For Each plugfold As String In IO.Directory.GetDirectories(PreparePath(Interaction.Environ("allusersprofile") & "\MikroBILL\Plugins\"))
                 If IO.File.Exists(plugfold & "\Plugin.cfg") Then
                     Dim piCfg As String() = IO.File.ReadAllLines(plugfold & "\Plugin.cfg", System.Text.Encoding.Default)
 

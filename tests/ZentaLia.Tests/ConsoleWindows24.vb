@@ -1,0 +1,151 @@
+Imports System.Windows.Forms
+Imports Xunit
+Imports ZentaLia
+
+''' <summary>
+''' The local console's main window as the jobs of routers, scripts, web cabinet, backups,
+''' settings, agents, TV, licence and the blocked-sites register start from it: the window on a
+''' thread of its own, its menus clicked, and the dialogs they open worked as a user would.
+''' </summary>
+Friend Class ConsoleWindows24
+
+    ''' <summary>
+    ''' Runs Body on a window thread of its own and waits for it at most two minutes; what it
+    ''' throws fails the test.
+    ''' </summary>
+    Friend Shared Sub OnWindowThread(Body As Action)
+        Dim Err As Exception = Nothing
+        Dim T As New Threading.Thread(Sub()
+                                          Try
+                                              Body()
+                                          Catch ex As Exception
+                                              Err = ex
+                                          Finally
+                                              For Each F As Form In Application.OpenForms.Cast(Of Form).ToList
+                                                  Try : F.Dispose() : Catch : End Try
+                                              Next
+                                          End Try
+                                      End Sub)
+        T.SetApartmentState(Threading.ApartmentState.STA)
+        T.IsBackground = True
+        T.Start()
+        Assert.True(T.Join(120000), "the console's windows did not finish within two minutes")
+        If Not IsNothing(Err) Then Throw New Exception("console window", Err)
+    End Sub
+
+    ''' <summary>
+    ''' Lets the windows' messages run until Done holds, for at most Seconds.
+    ''' </summary>
+    Friend Shared Function PumpUntil(Done As Func(Of Boolean), Optional Seconds As Integer = 20) As Boolean
+        Dim Deadline As Date = Now.AddSeconds(Seconds)
+        Do Until Done()
+            If Now > Deadline Then Return False
+            Application.DoEvents()
+            Threading.Thread.Sleep(10)
+        Loop
+        Return True
+    End Function
+
+    ''' <summary>
+    ''' The main window, shown.
+    ''' </summary>
+    Friend Shared Function MainWindow() As MainForm
+        Dim M As New MainForm
+        M.Show()
+        Application.DoEvents()
+        Return M
+    End Function
+
+    ''' <summary>
+    ''' A button clicked as a user clicks it: the tab pages it stands on are brought to the front
+    ''' first (a button on a hidden page takes no click).
+    ''' </summary>
+    Friend Shared Sub Press(B As Button)
+        Dim P As Control = B.Parent
+        Do Until IsNothing(P)
+            If TypeOf P Is TabPage AndAlso TypeOf P.Parent Is TabControl Then CType(P.Parent, TabControl).SelectedTab = CType(P, TabPage)
+            P = P.Parent
+        Loop
+        Application.DoEvents()
+        Assert.True(B.CanSelect, B.Name & " cannot be clicked")
+        B.PerformClick()
+    End Sub
+
+    ''' <summary>
+    ''' The first visible open window of type T once it is there (Nothing after the wait).
+    ''' </summary>
+    Friend Shared Function Opened(Of T As Form)(Optional Seconds As Integer = 20) As T
+        Dim W As T = Nothing
+        PumpUntil(Function()
+                      W = Application.OpenForms.OfType(Of T)().FirstOrDefault(Function(o) o.Visible)
+                      Return Not IsNothing(W)
+                  End Function, Seconds)
+        Return W
+    End Function
+
+    ''' <summary>
+    ''' The settings window, opened from the main window's settings menu and filled (OK is enabled
+    ''' as the last step of the fill).
+    ''' </summary>
+    Friend Shared Function SettingsWindow(M As MainForm) As MyConfig
+        M.НастройкиToolStripMenuItem.PerformClick()
+        Dim F = Opened(Of MyConfig)()
+        Assert.NotNull(F)
+        Assert.True(PumpUntil(Function() F.Button1.Enabled), "the settings window was not filled")
+        Return F
+    End Function
+
+    ''' <summary>
+    ''' Works the modal window of type T that Open brings up: Work gets it once it is on the
+    ''' screen (and closes it, as a user would with OK or Cancel). A window still open after Work
+    ''' or after the time limit is cancelled, so the test never waits on it. False when no such
+    ''' window came up.
+    ''' </summary>
+    Friend Shared Function Dialog(Of T As Form)(Open As Action, Work As Action(Of T), Optional Seconds As Integer = 20) As Boolean
+        Dim Worked As Boolean = False
+        Dim Failure As Exception = Nothing
+        Dim Deadline As Date = Now.AddSeconds(Seconds)
+        Dim Tm As New Timer With {.Interval = 100}
+        AddHandler Tm.Tick, Sub()
+                                Dim W As T = Application.OpenForms.OfType(Of T)().FirstOrDefault(Function(o) o.Visible)
+                                If IsNothing(W) Then Return
+                                If Worked Or Now > Deadline Then
+                                    W.DialogResult = DialogResult.Cancel
+                                    Return
+                                End If
+                                Worked = True
+                                Try
+                                    Work(W)
+                                Catch ex As Exception
+                                    Failure = ex
+                                    W.DialogResult = DialogResult.Cancel
+                                End Try
+                            End Sub
+        Tm.Start()
+        Try
+            Open()
+        Finally
+            Tm.Stop()
+            Tm.Dispose()
+        End Try
+        If Not IsNothing(Failure) Then Throw New Exception(GetType(T).Name, Failure)
+        Return Worked
+    End Function
+
+    ''' <summary>
+    ''' A message box the window shows (Mono's MessageBox form) closed with its first button; the
+    ''' text it showed, Nothing when none came within Seconds.
+    ''' </summary>
+    Friend Shared Function AnswerMessageBox(Optional Seconds As Integer = 10) As String
+        Dim Box As Form = Nothing
+        PumpUntil(Function()
+                      Box = Application.OpenForms.Cast(Of Form).FirstOrDefault(Function(o) o.Visible AndAlso o.GetType.Name = "MessageBoxForm")
+                      Return Not IsNothing(Box)
+                  End Function, Seconds)
+        If IsNothing(Box) Then Return Nothing
+        Dim Text As String = String.Join(" ", Box.Controls.Cast(Of Control).Select(Function(c) c.Text))
+        Box.Close()
+        Return Text
+    End Function
+
+End Class
