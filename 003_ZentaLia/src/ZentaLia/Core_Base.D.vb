@@ -106,6 +106,11 @@ Partial Module Core
                 MyParams.MTikObjects.Clear()
                 MyParams.MTikObjects.AddRange(NewList)
                 If MyParams.MTikObjects.Count > 0 Then MyParams.MTikObjects(0).MTik.IamaFirstTik = True
+                ' Each router's controller gets its helpers (delayed actions, state sync) before
+                ' a router thread runs its Go.
+                For Each Obj In MyParams.MTikObjects
+                    Obj.Mikro.INIT()
+                Next
             End SyncLock
             ' Each enabled router not served by a thread joins the least loaded one, or gets a new
             ' thread while there are fewer threads than Get_THREADS_CPU_COUNT.
