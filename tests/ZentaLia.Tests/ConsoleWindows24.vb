@@ -10,40 +10,30 @@ Imports ZentaLia
 Friend Class ConsoleWindows24
 
     ''' <summary>
-    ''' Runs Body on a window thread of its own and waits for it at most two minutes; what it
-    ''' throws fails the test.
+    ''' Runs Body on a window thread of its own (MyConfigTests.OnWindowThread); the windows it
+    ''' left open are disposed at its end.
     ''' </summary>
     Friend Shared Sub OnWindowThread(Body As Action)
-        Dim Err As Exception = Nothing
-        Dim T As New Threading.Thread(Sub()
-                                          Try
-                                              Body()
-                                          Catch ex As Exception
-                                              Err = ex
-                                          Finally
-                                              For Each F As Form In Application.OpenForms.Cast(Of Form).ToList
-                                                  Try : F.Dispose() : Catch : End Try
-                                              Next
-                                          End Try
-                                      End Sub)
-        T.SetApartmentState(Threading.ApartmentState.STA)
-        T.IsBackground = True
-        T.Start()
-        Assert.True(T.Join(120000), "the console's windows did not finish within two minutes")
-        If Not IsNothing(Err) Then Throw New Exception("console window", Err)
+        MyConfigTests.OnWindowThread(Sub()
+                                         ' An exception a window's handler lets out ends the program's message loop
+                                         ' (Application.Exit under Mono): it fails the test.
+                                         Dim Unhandled As Exception = Nothing
+                                         Dim OnException As Threading.ThreadExceptionEventHandler = Sub(o, e) If IsNothing(Unhandled) Then Unhandled = e.Exception
+                                         AddHandler Application.ThreadException, OnException
+                                         Try
+                                             Body()
+                                             If Not IsNothing(Unhandled) Then Throw New Exception("a window's handler", Unhandled)
+                                         Finally
+                                             RemoveHandler Application.ThreadException, OnException
+                                             For Each F As Form In Application.OpenForms.Cast(Of Form).ToList
+                                                 Try : F.Dispose() : Catch : End Try
+                                             Next
+                                         End Try
+                                     End Sub)
     End Sub
 
-    ''' <summary>
-    ''' Lets the windows' messages run until Done holds, for at most Seconds.
-    ''' </summary>
     Friend Shared Function PumpUntil(Done As Func(Of Boolean), Optional Seconds As Integer = 20) As Boolean
-        Dim Deadline As Date = Now.AddSeconds(Seconds)
-        Do Until Done()
-            If Now > Deadline Then Return False
-            Application.DoEvents()
-            Threading.Thread.Sleep(10)
-        Loop
-        Return True
+        Return MyConfigTests.PumpUntil(Done, Seconds)
     End Function
 
     ''' <summary>
@@ -129,23 +119,31 @@ Friend Class ConsoleWindows24
             Tm.Dispose()
         End Try
         If Not IsNothing(Failure) Then Throw New Exception(GetType(T).Name, Failure)
+        If Not Worked Then Assert.Fail(GetType(T).Name & " did not open")
         Return Worked
     End Function
 
     ''' <summary>
-    ''' A message box the window shows (Mono's MessageBox form) closed with its first button; the
-    ''' text it showed, Nothing when none came within Seconds.
+    ''' The text of the message box (Mono's MessageBoxForm) that Open shows, closed as its reader
+    ''' closes it; Nothing when none comes up.
     ''' </summary>
-    Friend Shared Function AnswerMessageBox(Optional Seconds As Integer = 10) As String
-        Dim Box As Form = Nothing
-        PumpUntil(Function()
-                      Box = Application.OpenForms.Cast(Of Form).FirstOrDefault(Function(o) o.Visible AndAlso o.GetType.Name = "MessageBoxForm")
-                      Return Not IsNothing(Box)
-                  End Function, Seconds)
-        If IsNothing(Box) Then Return Nothing
-        Dim Text As String = String.Join(" ", Box.Controls.Cast(Of Control).Select(Function(c) c.Text))
-        Box.Close()
-        Return Text
+    Friend Shared Function MessageShown(Open As Action) As String
+        Dim Shown As String = Nothing
+        Dim Tm As New Timer With {.Interval = 100}
+        AddHandler Tm.Tick, Sub()
+                                Dim Box As Form = Application.OpenForms.Cast(Of Form).FirstOrDefault(Function(o) o.Visible AndAlso o.GetType.Name = "MessageBoxForm")
+                                If IsNothing(Box) Then Return
+                                Shown = CStr(Box.GetType.GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(Box))
+                                Box.Close()
+                            End Sub
+        Tm.Start()
+        Try
+            Open()
+        Finally
+            Tm.Stop()
+            Tm.Dispose()
+        End Try
+        Return Shown
     End Function
 
 End Class

@@ -18,7 +18,7 @@ Public Class MyConfigTests
     ''' Runs Body on a window thread of its own and waits for it at most a minute; what it throws
     ''' fails the test.
     ''' </summary>
-    Private Shared Sub OnWindowThread(Body As Action)
+    Friend Shared Sub OnWindowThread(Body As Action)
         Dim Err As Exception = Nothing
         Dim T As New Threading.Thread(Sub()
                                           Try
@@ -37,7 +37,7 @@ Public Class MyConfigTests
     ''' <summary>
     ''' Lets the window's messages run until Done holds, for at most Seconds.
     ''' </summary>
-    Private Shared Function PumpUntil(Done As Func(Of Boolean), Optional Seconds As Integer = 15) As Boolean
+    Friend Shared Function PumpUntil(Done As Func(Of Boolean), Optional Seconds As Integer = 15) As Boolean
         Dim Deadline As Date = Now.AddSeconds(Seconds)
         Do Until Done()
             If Now > Deadline Then Return False

@@ -679,8 +679,12 @@ Partial Class Settings
     Friend HTTP_Puny As String
     Friend WebCapNew As Boolean
     Friend BlockMoneySize As Single
-    Friend ScriptWindowDefSizeW As Integer
-    Friend ScriptWindowDefSizeH As Integer
+    ''' <summary>
+    ''' The script window's size, kept from its last closing; until then the size of its layout
+    ''' (the window opens with it, and a window of no height cannot be painted).
+    ''' </summary>
+    Friend ScriptWindowDefSizeW As Integer = 750
+    Friend ScriptWindowDefSizeH As Integer = 352
     Friend CardsDesignerInfo As String = ""
     Friend ArchiveWEBLogin As Boolean
     Friend ShowActivityRx As Boolean

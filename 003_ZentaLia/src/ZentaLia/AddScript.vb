@@ -317,6 +317,9 @@ Partial Class AddScript
     End Sub
 
     Private Sub p_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles NumbersBox.Paint
+        ' With fewer than two lines the second line's position is asked for a missing line: -1 is
+        ' no position on Windows (nothing drawn), Mono's text box throws; the margin stays empty.
+        On Error Resume Next
         DrawRichTextBoxLineNumbers(e.Graphics)
     End Sub
     Sub SetBlue(ByVal P As Integer, ByVal P2 As Integer, ByVal Col As Color, FS As Font)

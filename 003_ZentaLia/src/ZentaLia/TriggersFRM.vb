@@ -49,6 +49,10 @@ Friend Class TriggersFRM
         Try
             Dim TRIG As Settings.TriggerInfo = AskTrigger(Nothing)
             If Not IsNothing(TRIG) Then
+                ' This window links a trigger to no tariff, group or service: its triggers apply
+                ' to all of them, as triggers of configurations before the links are read
+                ' (SaveLoadCore2's trigger reader).
+                TRIG.LinkedObjects.Add(TRIGGER_ALL_OBJECTS)
                 MyParams.Triggers.Add(TRIG)
                 TriggersList.VirtualListSize = MyParams.Triggers.Count
             End If
