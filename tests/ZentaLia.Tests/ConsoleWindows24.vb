@@ -95,8 +95,7 @@ Friend Class ConsoleWindows24
         Dim Worked As Boolean = False
         Dim Failure As Exception = Nothing
         Dim Deadline As Date = Now.AddSeconds(Seconds)
-        Dim Tm As New Timer With {.Interval = 100}
-        AddHandler Tm.Tick, Sub()
+        WhileOpen(Open, Sub()
                                 Dim W As T = Application.OpenForms.OfType(Of T)().FirstOrDefault(Function(o) o.Visible)
                                 If IsNothing(W) Then Return
                                 If Worked Or Now > Deadline Then
@@ -110,14 +109,7 @@ Friend Class ConsoleWindows24
                                     Failure = ex
                                     W.DialogResult = DialogResult.Cancel
                                 End Try
-                            End Sub
-        Tm.Start()
-        Try
-            Open()
-        Finally
-            Tm.Stop()
-            Tm.Dispose()
-        End Try
+                            End Sub)
         If Not IsNothing(Failure) Then Throw New Exception(GetType(T).Name, Failure)
         If Not Worked Then Assert.Fail(GetType(T).Name & " did not open")
         Return Worked
@@ -129,13 +121,21 @@ Friend Class ConsoleWindows24
     ''' </summary>
     Friend Shared Function MessageShown(Open As Action) As String
         Dim Shown As String = Nothing
-        Dim Tm As New Timer With {.Interval = 100}
-        AddHandler Tm.Tick, Sub()
+        WhileOpen(Open, Sub()
                                 Dim Box As Form = Application.OpenForms.Cast(Of Form).FirstOrDefault(Function(o) o.Visible AndAlso o.GetType.Name = "MessageBoxForm")
                                 If IsNothing(Box) Then Return
                                 Shown = CStr(Box.GetType.GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(Box))
                                 Box.Close()
-                            End Sub
+                            End Sub)
+        Return Shown
+    End Function
+
+    ''' <summary>
+    ''' Runs Open (which shows a modal window) with Tick called every 100 ms meanwhile.
+    ''' </summary>
+    Private Shared Sub WhileOpen(Open As Action, Tick As Action)
+        Dim Tm As New Timer With {.Interval = 100}
+        AddHandler Tm.Tick, Sub() Tick()
         Tm.Start()
         Try
             Open()
@@ -143,7 +143,6 @@ Friend Class ConsoleWindows24
             Tm.Stop()
             Tm.Dispose()
         End Try
-        Return Shown
-    End Function
+    End Sub
 
 End Class
