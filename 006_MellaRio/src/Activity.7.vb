@@ -325,7 +325,10 @@ Partial Class Activity
         ResolveHosts(ind)
     End Sub
 
-    Private Sub РаспознатьХостToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles РаспознатьХостToolStripMenuItem.Click
+    ''' <summary>
+    ''' Resolves the host names of the flow list's selected rows (the flows menu's item, joined in each console's piece).
+    ''' </summary>
+    Private Sub ResolveSelectedFlows()
         On Error Resume Next
         ' The flow list's rows map to FlowDATA2 through FlowIndixes.
         Dim Rows As New List(Of FlowStruct2)

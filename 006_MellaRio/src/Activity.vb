@@ -173,4 +173,7 @@ Partial Class Activity
     Friend MyDate_1, MyDate_2 As Date
     Dim MemAlert As Boolean
 
+    Private Sub РаспознатьХостToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles РаспознатьХостToolStripMenuItem.Click
+        ResolveSelectedFlows()
+    End Sub
 End Class

@@ -165,6 +165,8 @@ Partial Friend Class Activity
     ''' </summary>
     Public Property Usr As New List(Of String)
 
-
+    Private Sub РаспознатьХостToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles РаспознатьХостToolStripMenuItem.Click
+        ResolveSelectedFlows()
+    End Sub
 End Class
 End Namespace
