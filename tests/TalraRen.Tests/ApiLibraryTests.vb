@@ -73,6 +73,17 @@ Public Class ApiLibraryTests
             C.Authorize.Name = "Ivanov I."
             Assert.Equal("Ivanov I.", Api.GetClients(C.GUID).Authorize.Name)
 
+            ' Blocked switches the client off and on (SET_USERS_STATE), journalled as on a
+            ' running server.
+            Dim U = Global.Core.UsersArray.First(Function(X) X.Autorize.ShortGUID = C.GUID)
+            Global.Core.MyParams.Initialized = True
+            For Each Blocked In {False, True}
+                C.Status.Blocked = Blocked
+                Assert.Equal(Blocked, C.Status.Blocked)
+                Assert.Equal(Not Blocked, U.Autorize.Enabled)
+            Next
+            Global.Core.MyParams.Initialized = False
+
             Dim Before = Api.GetClients(C.GUID).Billing.Money
             Assert.True(C.Billing.AddCash(150, "payment"))
             Assert.Equal(Before + 150, Api.GetClients(C.GUID).Billing.Money)

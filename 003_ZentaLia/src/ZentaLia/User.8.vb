@@ -441,7 +441,7 @@ Partial Class User
         Friend _Date2 As String
         Friend LastDaysAddInitiator As Long
         Friend ChangeEnabledParentGUID As Long
-        Friend EnabledComment As String
+        Friend EnabledComment As String = ""
         Friend _Enabled As Boolean
         Friend PrevIP As String
         Private _HotSpot As Boolean
