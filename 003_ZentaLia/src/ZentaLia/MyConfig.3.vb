@@ -578,6 +578,19 @@ FoundSVC:
         Button31.Visible = FTP.Checked
     End Sub
 
+    ''' <summary>
+    ''' The FTP box: the web folder is reached over FTP (WEB_FTP and the web writer's path type; a
+    ''' folder set to SFTP from a remote console stays SFTP), or directly when it is clear.
+    ''' </summary>
+    Private Sub TakeWebFTP()
+        MyParams.WEB_FTP = FTP.Checked
+        If Not FTP.Checked Then
+            MyParams.ConfigPathType = ConfigPathTypeInfo.Direct
+        ElseIf MyParams.ConfigPathType = ConfigPathTypeInfo.Direct Then
+            MyParams.ConfigPathType = ConfigPathTypeInfo.FTP
+        End If
+    End Sub
+
     Private Sub FTP_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles FTP.Click
         ' The credentials dialog opens on every click, including when FTP is turned off.
         ' Cancelling keeps the stored login and password.

@@ -121,7 +121,7 @@ Partial Class MyConfig
         ' The current path and FTP choice are stored before the dialog opens, so the dialog sees
         ' what is on screen now.
         MyParams.WEBFolder = WEBPath.Text
-        MyParams.WEB_FTP = FTP.Checked
+        TakeWebFTP()
 
         dlg.ShowDialog()
     End Sub
@@ -241,7 +241,7 @@ Partial Class MyConfig
         ' The path and FTP choice are copied into MyParams before the writer thread starts, so the
         ' writer works with what is on screen now, not with the last saved values.
         MyParams.WEBFolder = WEBPath.Text
-        MyParams.WEB_FTP = FTP.Checked
+        TakeWebFTP()
 
         Dim writer As New WebConfig_Writer
         Dim thread1 As New Thread(AddressOf writer.Go)

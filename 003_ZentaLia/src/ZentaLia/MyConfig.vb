@@ -176,7 +176,7 @@ Partial Class MyConfig
         MyParams.UserCanChangeWEBlanguage = UserCanChangeWEBlanguage.Checked
         MyParams.BillParams.EnableKassa = EnableKass.Checked
         MyParams.WEBFolder = WEBPath.Text
-        MyParams.WEB_FTP = FTP.Checked
+        TakeWebFTP()
         MyParams.SavePPP_IPs = SavePPP_IPs.Checked
         MyParams.EnableUseServices = EnableUseServices.Checked
         MyParams.SaveTrafOfDay = SaveTrafOfDay.Checked

@@ -16,8 +16,9 @@ Partial Class WebConfig_Writer
 	Friend Test_WEB_FTP_Login As String = ""
 	Friend Test_WEB_FTP_Pass As String = ""
 	''' <summary>
-	''' Starts as Direct, so the configuration is written directly unless another path type is set.
+	''' How the web folder is reached (direct, FTP or SFTP): the settings' path type when the writer is
+	''' made.
 	''' </summary>
-	Friend ConfigPathType As Settings.ConfigPathTypeInfo = Settings.ConfigPathTypeInfo.Direct
+	Friend ConfigPathType As Settings.ConfigPathTypeInfo = MyParams.ConfigPathType
 End Class
 End Namespace
