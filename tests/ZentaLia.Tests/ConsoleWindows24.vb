@@ -116,15 +116,16 @@ Friend Class ConsoleWindows24
     End Function
 
     ''' <summary>
-    ''' The text of the message box (Mono's MessageBoxForm) that Open shows, closed as its reader
-    ''' closes it; Nothing when none comes up.
+    ''' The texts of the message boxes (Mono's MessageBoxForm) that Open shows, each closed as its
+    ''' reader closes it, joined by " | "; Nothing when none comes up.
     ''' </summary>
     Friend Shared Function MessageShown(Open As Action) As String
         Dim Shown As String = Nothing
         WhileOpen(Open, Sub()
                                 Dim Box As Form = Application.OpenForms.Cast(Of Form).FirstOrDefault(Function(o) o.Visible AndAlso o.GetType.Name = "MessageBoxForm")
                                 If IsNothing(Box) Then Return
-                                Shown = CStr(Box.GetType.GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(Box))
+                                Dim Text As String = CStr(Box.GetType.GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(Box))
+                                Shown = If(IsNothing(Shown), Text, Shown & " | " & Text)
                                 Box.Close()
                             End Sub)
         Return Shown

@@ -43,7 +43,7 @@ Friend Class AddBug
         ' Clear the error text so that, under On Error Resume Next, a non-empty Err.Description
         ' after the download can only come from the request failing.
         Err.Description = ""
-        DownRes = WC.DownloadString("http://reports.example/addbug.php?bugtext=" & Uri.EscapeDataString(Mess & _
+        DownRes = WC.DownloadString(MyParams.BugReportURL & "?bugtext=" & Uri.EscapeDataString(Mess & _
                                     Me.BugText.Text) & _
                                     "&mail=" & Uri.EscapeDataString(Me.Email.Text) & _
                                     "&fio=" & Uri.EscapeDataString(Me.FIO.Text))

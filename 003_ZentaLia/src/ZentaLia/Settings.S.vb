@@ -142,7 +142,7 @@ Partial Class Settings
         "WEB_CapPort2", "WEBFolder", "WEBDebug", "WEB_Pass_Restore", "WEB_Pass_Restore_Email", "UserCanChangePassword",
         "SaveChangeOnOfflineStatus", "SaveTrafOfDay", "UserCanChangeTarif", "MyFileDate", "GlobalVAT", "UseInitPRO",
         "AutoResolveHostsInFlow", "FeeTime", "ToArchiveAfter", "ImportBadHosts", "MySQLSrv_NetFlow", "MySQLSrv_RADIUS",
-        "UseFreeRADIUS", "WriteLogs", "WEB_CapIP", "PingCheckURL", "PingCheckHost", "PingCheckIP"}
+        "UseFreeRADIUS", "WriteLogs", "WEB_CapIP", "PingCheckURL", "PingCheckHost", "PingCheckIP", "BugReportURL"}
 
     ''' <summary>
     ''' The internet check of the background loop (BG_Class.CheckPing): the page asked first, then
@@ -151,6 +151,10 @@ Partial Class Settings
     Friend PingCheckURL As String = "http://google.com/generate_204"
     Friend PingCheckHost As String = "vendor-site.example"
     Friend PingCheckIP As String = "8.8.8.8"
+    ''' <summary>
+    ''' The page the bug report window (AddBug) sends its report to.
+    ''' </summary>
+    Friend BugReportURL As String = "http://reports.example/addbug.php"
 
     ''' <summary>
     ''' The main settings as one string: the values of MainSettingsNames in that order, joined
