@@ -53,10 +53,7 @@ Public Class ConsoleLicenceTTests
     ''' </summary>
     <Fact>
     Public Sub BugReportGoesToTheReportPage()
-        Dim Probe As New Sockets.TcpListener(IPAddress.Loopback, 0)
-        Probe.Start()
-        Dim Port As Integer = CType(Probe.LocalEndpoint, IPEndPoint).Port
-        Probe.Stop()
+        Dim Port As Integer = FreePort()
         Dim Page As New HttpListener
         Page.Prefixes.Add("http://127.0.0.1:" & Port & "/")
         Page.Start()

@@ -119,12 +119,4 @@ Public Class ConsoleWebMTests
         F.GetType.GetMethod(Handler, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(F, {Sender, EventArgs.Empty})
     End Sub
 
-    Private Shared Function FreePort() As Integer
-        Dim L As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
-        L.Start()
-        Dim P As Integer = CType(L.LocalEndpoint, Net.IPEndPoint).Port
-        L.Stop()
-        Return P
-    End Function
-
 End Class

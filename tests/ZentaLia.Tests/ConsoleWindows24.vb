@@ -132,6 +132,17 @@ Friend Class ConsoleWindows24
     End Function
 
     ''' <summary>
+    ''' A TCP port free on 127.0.0.1 now.
+    ''' </summary>
+    Friend Shared Function FreePort() As Integer
+        Dim L As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
+        L.Start()
+        Dim P As Integer = CType(L.LocalEndpoint, Net.IPEndPoint).Port
+        L.Stop()
+        Return P
+    End Function
+
+    ''' <summary>
     ''' Runs Open (which shows a modal window) with Tick called every 100 ms meanwhile.
     ''' </summary>
     Private Shared Sub WhileOpen(Open As Action, Tick As Action)

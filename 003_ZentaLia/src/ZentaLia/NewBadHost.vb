@@ -9,7 +9,7 @@ Namespace ZentaLia
 ''' list and deny rule.
 ''' </summary>
 Class NewBadHost
-  Private VigruzkaURL As String = "http://vigruzki.rkn.gov.ru/services/OperatorRequest/"
+  Private VigruzkaURL As String = MyParams.BadHostsServiceURL
   Friend BadHostFile As String = ""
 
   Friend Function GeneratingRequest() As String

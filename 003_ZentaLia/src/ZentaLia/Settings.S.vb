@@ -142,7 +142,7 @@ Partial Class Settings
         "WEB_CapPort2", "WEBFolder", "WEBDebug", "WEB_Pass_Restore", "WEB_Pass_Restore_Email", "UserCanChangePassword",
         "SaveChangeOnOfflineStatus", "SaveTrafOfDay", "UserCanChangeTarif", "MyFileDate", "GlobalVAT", "UseInitPRO",
         "AutoResolveHostsInFlow", "FeeTime", "ToArchiveAfter", "ImportBadHosts", "MySQLSrv_NetFlow", "MySQLSrv_RADIUS",
-        "UseFreeRADIUS", "WriteLogs", "WEB_CapIP", "PingCheckURL", "PingCheckHost", "PingCheckIP", "BugReportURL"}
+        "UseFreeRADIUS", "WriteLogs", "WEB_CapIP", "PingCheckURL", "PingCheckHost", "PingCheckIP", "BugReportURL", "BadHostsServiceURL"}
 
     ''' <summary>
     ''' The internet check of the background loop (BG_Class.CheckPing): the page asked first, then
@@ -155,6 +155,10 @@ Partial Class Settings
     ''' The page the bug report window (AddBug) sends its report to.
     ''' </summary>
     Friend BugReportURL As String = "http://reports.example/addbug.php"
+    ''' <summary>
+    ''' The register operator's service the blocked-sites register is requested from (NewBadHost).
+    ''' </summary>
+    Friend BadHostsServiceURL As String = "http://vigruzki.rkn.gov.ru/services/OperatorRequest/"
 
     ''' <summary>
     ''' The main settings as one string: the values of MainSettingsNames in that order, joined
