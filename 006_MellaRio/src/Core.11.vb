@@ -168,8 +168,9 @@ restartDLG:
         End Get
         Set(value As Settings.CashierInfo)
             Try
-                ' The command stack is loaded only on the first assignment.
-                If IsNothing(_MyCashier) Then
+                ' The command stack is loaded only on the first assignment (by the login form; a
+                ' console connected without it has none to load).
+                If IsNothing(_MyCashier) AndAlso Not IsNothing(MainLoginForm) Then
                     MainLoginForm.LoadCommandStack(value)
                 End If
                 _MyCashier = value

@@ -165,6 +165,13 @@ Partial Module Core
         End Try
         Return res
     End Function
+    ''' <summary>
+    ''' The stock window's refresh: the stock types, their fields and the items read again.
+    ''' </summary>
+    Friend Function ReadStockAgain(SQLobj As SQL) As Boolean
+        Return ReadStock(SQLobj, True)
+    End Function
+
     Public Function ReadStock(SQLobj As SQL, Optional Forced As Boolean = False, Optional ByVal Opt As Object = Nothing, Optional ByRef NowClosing As Boolean = False) As Boolean
         Dim StartT = [DateTime].Now
         Dim func_time As Single
@@ -197,7 +204,7 @@ Partial Module Core
                     Dim FieldsInfo As New List(Of Settings.Fields)
                     If Not IsNothing(StockFieldsRes) Then
                         For i As Integer = 0 To StockFieldsRes.Count - 1
-                            FieldsInfo.Add(New Settings.Fields(StockFieldsRes(i).item(0), StockFieldsRes(i).item(1), CType(CInt(StockFieldsRes(i).item(2)), FieldTypeInfo), Split(StockFieldsRes(i).item(3), "||")))
+                            FieldsInfo.Add(New Settings.Fields(StockFieldsRes(i)(0), StockFieldsRes(i)(1), CType(CInt(StockFieldsRes(i)(2)), FieldTypeInfo), Split(StockFieldsRes(i)(3), "||")))
                         Next
                     End If
                     For i2 As Integer = 0 To StockTypesRes.Count - 1
@@ -206,7 +213,7 @@ Partial Module Core
                         ' Column 3 of a type row is a comma list of field GUIDs. Unknown or
                         ' non-numeric GUIDs are skipped, and list order is kept, so Fields(0) is
                         ' the first listed field used for labels.
-                        Dim fif = StockTypesRes(i2).item(3).ToString.Split(","c)
+                        Dim fif = StockTypesRes(i2)(3).ToString.Split(","c)
                         For i3 = 0 To fif.Length - 1
                             Dim fieldstr = fif(i3)
                             Dim fld As Long
@@ -222,16 +229,16 @@ Partial Module Core
                         Next
 
                         Dim TypeIcon As Image = My.Resources.tag_red_2596
-                        If StockTypesRes(i2).item(7).length > 0 Then
+                        If StockTypesRes(i2)(7).length > 0 Then
                             Try
                                 ' Only blobs longer than User_BandwidthDef (30) bytes are decoded.
                                 ' Shorter or undecodable blobs keep the default tag icon.
-                                If StockTypesRes(i2).item(7).length > User_BandwidthDef Then TypeIcon = Image.FromStream(New IO.MemoryStream(CType(StockTypesRes(i2).item(7), Byte())))
+                                If StockTypesRes(i2)(7).length > User_BandwidthDef Then TypeIcon = Image.FromStream(New IO.MemoryStream(CType(StockTypesRes(i2)(7), Byte())))
                             Catch ex As Exception
                             End Try
                         End If
 
-                        Dim TypeRec = New Settings.StockTypeInfo(StockTypesRes(i2).item(0), StockTypesRes(i2).item(1), StockTypesRes(i2).item(2), StockTypesRes(i2).item(5), StockTypesRes(i2).item(6), TypeIcon, fields)
+                        Dim TypeRec = New Settings.StockTypeInfo(StockTypesRes(i2)(0), StockTypesRes(i2)(1), StockTypesRes(i2)(2), StockTypesRes(i2)(5), StockTypesRes(i2)(6), TypeIcon, fields)
                         MyParams.StockTypes.Add(TypeRec)
                     Next
                     func_time = ([DateTime].Now - StartT).TotalSeconds

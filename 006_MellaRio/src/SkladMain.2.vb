@@ -15,7 +15,7 @@ Partial Friend Class SkladMain
     Friend Sub ReloadStock()
         Try
             If CheckDB(SQLobj, NowClosing) Then
-                ReadStock(SQLobj, True)
+                ReadStockAgain(SQLobj)
                 StockList2.Objects = MyParams.StockItems
                 FillList()
             End If

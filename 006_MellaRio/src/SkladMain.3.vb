@@ -29,19 +29,28 @@ Partial Friend Class SkladMain
     End Sub
 
     ''' <summary>
-    ''' Adds an item of the stock type chosen in the type picker: a new item of that type goes
-    ''' through the item window as a copy does, and is written as a new row.
+    ''' Adds an item of the stock type chosen in the type picker (a virtual list of the types whose
+    ''' names hold its search text, the first one selected): a new item of that type goes through
+    ''' the item window as a copy does, and is written as a new row.
     ''' </summary>
     Private Sub ToolStripButton1_Click(sender As Object, e As EventArgs) Handles ToolStripButton1.Click
         Try
             If Not CheckPermission(CashierPermission.ProcessStock) Then Exit Sub
             Dim Picker As New SkladTypeMenu
-            For Each T As Settings.StockTypeInfo In MyParams.StockTypes
-                Picker.StockList.Items.Add(New ListViewItem(T.Name) With {.Tag = T})
-            Next
-            If Picker.StockList.Items.Count > 0 Then Picker.StockList.Items(0).Selected = True
-            If Picker.ShowDialog(Me) = DialogResult.OK AndAlso Picker.StockList.SelectedItems.Count > 0 Then
-                Dim T As Settings.StockTypeInfo = Picker.StockList.SelectedItems(0).Tag
+            Dim Shown As New List(Of Settings.StockTypeInfo)
+            Dim Fill = Sub()
+                           Dim Q As String = Picker.SearchText.Text.Trim.ToUpper
+                           Shown = MyParams.StockTypes.FindAll(Function(T) Q.Length = 0 OrElse T.Name.ToUpper.Contains(Q))
+                           Picker.StockList.SelectedIndices.Clear()
+                           Picker.StockList.VirtualListSize = Shown.Count
+                           If Shown.Count > 0 Then Picker.StockList.SelectedIndices.Add(0)
+                           Picker.StockList.Invalidate()
+                       End Sub
+            AddHandler Picker.StockList.RetrieveVirtualItem, Sub(s As Object, a As RetrieveVirtualItemEventArgs) a.Item = New ListViewItem(Shown(a.ItemIndex).Name) With {.Tag = Shown(a.ItemIndex)}
+            AddHandler Picker.SearchText.TextChanged, Sub(s As Object, a As EventArgs) Fill()
+            Fill()
+            If Picker.ShowDialog(Me) = DialogResult.OK AndAlso Picker.StockList.SelectedIndices.Count > 0 Then
+                Dim T As Settings.StockTypeInfo = Shown(Picker.StockList.SelectedIndices(0))
                 EditItem({New Settings.StockItemInfo(0, T, Now, MyCashier.GUID, 1, 1, New List(Of User.PersonalInfo2.FieldsAndValues), New List(Of Settings.StockItemInfo.LinkedInfo), 0)}, True)
             End If
             Picker.Dispose()

@@ -1,8 +1,9 @@
 ''' <summary>
 ''' The stock window's filter (SkladMain.FillList): an item passes when its type is one of the chosen
-''' types (FilterGUIDs, unless NoFilter), its name holds one of the search strings (FilterStrings2, as
-''' a Like pattern where UseLike2 allows it) and, when states are chosen, it has one of them: free (a
-''' balance left), in work (linked to something), out of stock (no balance left) or reserved.
+''' types (FilterGUIDs, unless NoFilter), its name or field values (ParamsData) hold one of the
+''' search strings (FilterStrings2, as a Like pattern where UseLike2 allows it) and, when states are
+''' chosen, it has one of them: free (a balance left), in work (linked to something), out of stock
+''' (no balance left) or reserved.
 ''' </summary>
 Friend Class StockFilter
     Implements BrightIdeasSoftware.IModelFilter
@@ -22,7 +23,7 @@ Friend Class StockFilter
                     If IsNothing(Item.StockType) OrElse .FilterGUIDs.IndexOf(Item.StockType.GUID) < 0 Then Return False
                 End If
                 If .UseTextFilter Then
-                    Dim ItemName As String = Item.Name.ToUpper
+                    Dim ItemName As String = (Item.Name & " " & Item.ParamsData).ToUpper
                     Dim Found As Boolean = False
                     For i As Integer = 0 To .FilterStrings2.Count - 1
                         If If(.UseLike2(i), ItemName Like .FilterStrings2(i), ItemName.Contains(.FilterStrings2(i))) Then

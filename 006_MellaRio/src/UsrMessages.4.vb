@@ -15,6 +15,17 @@ Partial Class UsrMessages
     '===========================================================================================
     '=== Отображение таблицы
     '===========================================================================================
+    ''' <summary>
+    ''' The name of a ticket's type as the tickets table keeps it: 0 to 2 the three own types, a
+    ''' custom type by its ID + 2, nothing for an unknown type (-1, a ticket made without one).
+    ''' </summary>
+    Private Function TicketTypeName(Type As Object) As String
+        Dim T As Integer = CInt(Type)
+        If T >= 0 AndAlso T < TicketType.Length Then Return TicketType(T)
+        Dim Custom As Settings.TicketsTypeInfo = MyParams.TicketsTypes.Find(Function(X) X.ID = T - 2)
+        Return If(IsNothing(Custom), "", Custom.Name)
+    End Function
+
     Private Sub MsgsList_RetrieveVirtualItem(ByVal sender As Object, ByVal e As System.Windows.Forms.RetrieveVirtualItemEventArgs) Handles MsgsList.RetrieveVirtualItem
         Try
             ' Rows are requested by display index; TicketsLayoutList maps each display index to a
@@ -52,7 +63,7 @@ Partial Class UsrMessages
             ClientName = New ListViewItem.ListViewSubItem(DateTimeToDisplay, CStr(withMethod(7)))
             DateTimeToDisplay.SubItems.Add(ClientName)
 
-            ClientName = New ListViewItem.ListViewSubItem(DateTimeToDisplay, TicketType(withMethod(5)))
+            ClientName = New ListViewItem.ListViewSubItem(DateTimeToDisplay, TicketTypeName(withMethod(5)))
             DateTimeToDisplay.SubItems.Add(ClientName)
 
             ClientName = New ListViewItem.ListViewSubItem(DateTimeToDisplay, withMethod(3).ToString.Replace(vbCrLf, " "))
@@ -138,6 +149,7 @@ Partial Class UsrMessages
         Catch ex As Exception
             ' Any failure still hands the virtual list an item, since it needs one for every index
             ' it requests.
+            ErrorToLog(ex, "", True, False)
             e.Item = RetGoodItem(MsgsList)
         End Try
     End Sub

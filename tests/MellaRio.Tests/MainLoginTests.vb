@@ -82,6 +82,8 @@ Public Class MainLoginTests
         If Not IsNothing(MellaRio.Core.MainFRM) Then MellaRio.Core.MainFRM.Dispose()
         MellaRio.Core.MainFRM = Nothing
         F.Dispose()
+        ' The next logon's first cashier opens its main window again.
+        MellaRio.Core.MyCashier = Nothing
     End Sub
 
     ''' <summary>

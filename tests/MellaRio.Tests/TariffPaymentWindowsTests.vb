@@ -21,9 +21,10 @@ Public Class TariffPaymentWindowsTests
 
     ''' <summary>
     ''' Runs Body on a window thread logged on as an administrator, and closes the connection
-    ''' after it; what Body throws fails the test.
+    ''' after it; what Body throws fails the test. MoreLists adds to the server's lists before the
+    ''' logon.
     ''' </summary>
-    Private Shared Sub LoggedOn(Body As Action(Of MellaRio.ServiceConnector))
+    Friend Shared Sub LoggedOn(Body As Action(Of MellaRio.ServiceConnector), Optional MoreLists As Action = Nothing)
         Dim Err As Exception = Nothing
         Dim T As New Threading.Thread(Sub()
                                           Dim C As MellaRio.ServiceConnector = Nothing
@@ -34,6 +35,7 @@ Public Class TariffPaymentWindowsTests
                                               Global.Core.NW = New Global.ZentaLia.NewWeb
                                               Global.Core.Ver = 999
                                               ServerLists()
+                                              If Not IsNothing(MoreLists) Then MoreLists()
                                               C = LoginTests.Connect(Port, "pass1")
                                               Assert.True(C.GoodLogin)
                                               MellaRio.Core.InitStrings()
@@ -56,7 +58,7 @@ Public Class TariffPaymentWindowsTests
     ''' <summary>
     ''' Lets the window's messages run until Done holds, for at most Seconds.
     ''' </summary>
-    Private Shared Function WaitFor(Done As Func(Of Boolean), Optional Seconds As Integer = 20) As Boolean
+    Friend Shared Function WaitFor(Done As Func(Of Boolean), Optional Seconds As Integer = 20) As Boolean
         Dim Deadline As Date = Now.AddSeconds(Seconds)
         Do Until Done()
             If Now > Deadline Then Return False
@@ -77,7 +79,7 @@ Public Class TariffPaymentWindowsTests
     ''' server's logon messages may bring up questions too); returns how many message boxes it
     ''' closed.
     ''' </summary>
-    Private Shared Function CloseDialogs(Keep As Form, Body As Action) As Integer
+    Friend Shared Function CloseDialogs(Keep As Form, Body As Action) As Integer
         Dim Closed As Integer = 0
         Dim Tm As New Timer With {.Interval = 100}
         AddHandler Tm.Tick, Sub()

@@ -148,6 +148,27 @@ Partial Class Settings
                     Return StockType.Name
                 End Get
             End Property
+
+            ''' <summary>
+            ''' The item's field values as the stock window's parameters column shows them: in the
+            ''' order of its type's fields, "field: value" joined by "; " (a value of several parts,
+            ''' a file or a linked object, by its first part; empty values left out).
+            ''' </summary>
+            Public ReadOnly Property ParamsData As String
+                Get
+                    Dim Parts As New List(Of String)
+                    Try
+                        For Each F As Fields In StockType.Fields
+                            Dim V = Me.Fields.Find(Function(X) X.FieldGUID = F.GUID)
+                            If IsNothing(V) OrElse IsNothing(V.FieldValue) Then Continue For
+                            Dim Text As String = If(IsArray(V.FieldValue), CStr(V.FieldValue(0)), If(TypeOf V.FieldValue Is Date, CDate(V.FieldValue).ToShortDateString, CStr(V.FieldValue)))
+                            If Text.Length > 0 Then Parts.Add(F.FieldName & ": " & Text)
+                        Next
+                    Catch ex As Exception
+                    End Try
+                    Return String.Join("; ", Parts)
+                End Get
+            End Property
             Public ReadOnly Property Creator As String
                 Get
                     ' The cashier name is looked up once and cached, so later changes to _Creator
@@ -203,11 +224,6 @@ Partial Class Settings
                 End Get
             End Property
 
-            Public ReadOnly Property ParamsData As String
-                Get
-                    Return ""
-                End Get
-            End Property
             Public Sub New(GUID_ As Long, StockType_ As StockTypeInfo, AddedDate_ As Date, Creator_ As Long, Balance_ As Decimal, BaseBalance_ As Decimal, Fields_ As List(Of User.PersonalInfo2.FieldsAndValues), LinkedTo_ As List(Of LinkedInfo), Reserved_ As Decimal)
                 GUID = GUID_
                 StockType = StockType_

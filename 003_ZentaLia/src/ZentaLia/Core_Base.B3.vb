@@ -391,6 +391,15 @@ Partial Module Core
     End Function
 
     ''' <summary>
+    ''' The stock window's refresh: the types and items (ReadStock), then their fields, links and
+    ''' field values (ReadStock2_BGclass), both read again at once.
+    ''' </summary>
+    Friend Function ReadStockAgain(SQLobj As SQL) As Boolean
+        Call New ReadStock2_BGclass(SQLobj, True).Go()
+        Return MyParams.StockInitialized
+    End Function
+
+    ''' <summary>
     ''' Forgets what was last written to the web tables, so the next pass writes every client,
     ''' tariff and group again.
     ''' </summary>

@@ -5,7 +5,8 @@ Partial Class Settings
     ''' (id, user_name, tickettime, tickettext, ticketstatus, tickettype, ticketcomment,
     ''' ticketmaster, ticketreaded, user_login, ticketcreator, ticketcomment2, closedate,
     ''' working_address, filename), by their index, then the free slots the window keeps its own
-    ''' values in (each "" until it sets them).
+    ''' values in (each "" until it sets them). The indexer is Public: the window's rows read it
+    ''' late-bound, which sees public members only.
     ''' </summary>
     Friend Class Ticket_DB
         Private ReadOnly Values() As Object
@@ -16,7 +17,7 @@ Partial Class Settings
                 Values(i) = ""
             Next
         End Sub
-        Default Friend Property Item(Index As Integer) As Object
+        Default Public Property Item(Index As Integer) As Object
             Get
                 Return Values(Index)
             End Get
