@@ -85,6 +85,16 @@ Public Class RestartTests
             SBG.ProcessCommand2({"ADD_USER", "5", "client2", "login2", "pass2", "10.0.0.2", "00:11:22:33:44:02", CStr(Home.GUID), CStr(North.GUID)}, T)
             SBG.ProcessCommand2({"ADD_USER", "6", "client3", "login3", "pass3", "10.0.0.3", "00:11:22:33:44:03", CStr(Office.GUID), CStr(North.GUID)}, T)
             Assert.Equal(3, Core.UsersArray.Count)
+            ' The SMS settings as the settings window sends them (an alert text, the send hours,
+            ' the minimum sum, a prefix, one text for all languages off, a start text), and a
+            ' cashier group edited.
+            Dim SMS = Split("SET_SMS_PARAMS" & ChrW(1) & Core.SMSParamsText(), ChrW(1))
+            SMS(8) = "Pay soon" & vbCrLf & "%SUMM%" & SMS(8).Substring(SMS(8).IndexOf("/|\")) : SMS(14) = "9" : SMS(15) = "21" : SMS(32) = CStr(2.5) : SMS(29) = "+7" : SMS(68) = "0"
+            SMS(61) = "Welcome" & SMS(61).Substring(SMS(61).IndexOf("/|\"))
+            SBG.ProcessCommand2(SMS, T)
+            Dim CGroup As New Settings.CashierGroupInfo With {.GUID = 4242, .Name = "Operators", .Comment = "night shift", .UseAPI_Engine = True}
+            CGroup.LinkedObjects.Add(Home.GUID)
+            SBG.ProcessCommand2({"EDIT_CASHIER_GROUP", Core.SLC3.GetCashierGroupXMLstring(CGroup).Trim}, T)
             ' A statement of the SQL queue with values waits in the configuration.
             Core.SendMoneyOfDay(Core.UsersArray(0))
             Core.SLC.SaveCFG(True)
@@ -109,6 +119,15 @@ Public Class RestartTests
             Dim Queued = Core.MyParams.SQL_Delayed_Requests0.Where(Function(R) R.SQLtext.Contains("`moneyofday`")).ToList
             Assert.NotEmpty(Queued)
             Assert.All(Queued, Sub(R) Assert.Equal(CObj(Today), R.Values(1)))
+            With Core.MyParams.SMSInformer
+                Assert.Equal("Pay soon" & vbCrLf & "%SUMM%", .SMSInformerTextCash(0))
+                Assert.Equal({9, 21, 2.5F}, {.SendStartHour, .SendStopHour, .MinSMSsumm})
+                Assert.Equal({"Welcome", False}, {.StartClientSMSText(0), .AllLanguagesOneText})
+            End With
+            Assert.Equal("+7", Core.MyParams.SMS_Tel_RemovePrefix)
+            Dim KeptGroup = Core.MyParams.CashierGroups.Single
+            Assert.Equal({"4242", "Operators", "night shift", "True"}, {CStr(KeptGroup.GUID), KeptGroup.Name, KeptGroup.Comment, CStr(KeptGroup.UseAPI_Engine)})
+            Assert.Equal({Home.GUID}, KeptGroup.LinkedObjects)
 
             ' The administrator's client list (GET_USERS) holds them: his tariffs reach him through
             ' his groups.

@@ -284,6 +284,14 @@ ext_file_save:
                 End Try
 
                 xml.WriteRaw("  </Cashiers>" & NewLineConst)
+                ' The cashier groups (EDIT_CASHIER_GROUP) follow the cashiers.
+                SyncLock MyParams.CashierGroups
+                    xml.WriteRaw("  <CashierGroups>" & If(MyParams.CashierGroups.Count > 0, NewLineConst, ""))
+                    For Each G In MyParams.CashierGroups
+                        xml.WriteRaw(SLC3.GetCashierGroupXMLstring(G) & NewLineConst)
+                    Next
+                End SyncLock
+                xml.WriteRaw("  </CashierGroups>" & NewLineConst)
             Catch ex As Exception
                 SaveCFG_Error = True
                 WriteToLog("[dbg]  SaveCFG_Error 9 = True: " + GetStackTrace)

@@ -383,6 +383,16 @@ Creating_default_tariffs:
                 Catch ex As Exception
                     ErrorToLog(ex, "", False, False, False)
                 End Try
+                ' The cashier groups, written after the cashiers (SaveCFG_BG).
+                Try
+                    If Not IsImport AndAlso Opt.IndexOf(ImportOptions.Cashiers) > -1 Then MyParams.CashierGroups.Clear()
+                    For Each xnode As XmlNode In ConfFile1.SelectNodes("/MikroBill_config/CashierGroups/CashierGroupItem")
+                        Dim CGroup = SLC2.GetCashierGroupFromXML(xnode, IsImport, Prg_ver)
+                        If Not IsNothing(CGroup) Then MyParams.CashierGroups.Add(CGroup)
+                    Next
+                Catch ex As Exception
+                    ErrorToLog(ex, "", False, False, False)
+                End Try
                 ' OnlyParams stops after settings and cashiers. It still starts the flow threads,
                 ' the DHCP filler and the remote server.
                 If OnlyParams Then

@@ -54,7 +54,7 @@ Partial Module ServiceBG_Core
 
     ''' <summary>
     ''' Field indexes mirror the layout built by Service_GET_SMS_PARAMS. Indexes 5, 20 and 24 are
-    ''' not read. The guard only requires three fields, but indexes up to 58 are read.
+    ''' not read. The guard only requires three fields, but indexes up to 69 are read.
     ''' </summary>
     Friend Sub Service_SET_SMS_PARAMS(ByVal ConnectedTerminal As Settings.ConnectedTerminalInfo, ByVal SBG As ServiceBG, ByVal MyCommand() As String, ByVal CIND As Settings.CashierInfo)
         Try
@@ -63,7 +63,7 @@ Partial Module ServiceBG_Core
                     If CIND.CheckPermission(CashierPermission.Administration) Then
                         Dim cc = MyParams
                         Try
-                            ' If the command has fewer than 59 fields, or a value does not
+                            ' If the command has fewer than 70 fields, or a value does not
                             ' convert, the exception stops the assignments. Fields set before that
                             ' point keep their new values, WriteWEBConfig is not reached, and the
                             ' change is not saved.
@@ -126,6 +126,17 @@ Partial Module ServiceBG_Core
                             FillIntegerArr(cc.SMSInformer.DelayedFeeEndSMSText3, MyCommand(56))
                             FillIntegerArr(cc.SMSInformer.RestorePassEmailText3, MyCommand(57))
                             FillIntegerArr(cc.SMSInformer.CreateClientEmailText3, MyCommand(58))
+                            cc.SmsErrorThreshold = MyCommand(59)
+                            cc.SMSInformer.UseStartClientSMS = CBool(MyCommand(60))
+                            cc.SMSInformer.StartClientSMSText = Split(MyCommand(61), "/|\")
+                            cc.SMSInformer.StartClientSMSText2 = Split(MyCommand(62), "/|\")
+                            FillIntegerArr(cc.SMSInformer.StartClientSMSText3, MyCommand(63))
+                            cc.SMSInformer.UseStopClientSMS = CBool(MyCommand(64))
+                            cc.SMSInformer.StopClientSMSText = Split(MyCommand(65), "/|\")
+                            cc.SMSInformer.StopClientSMSText2 = Split(MyCommand(66), "/|\")
+                            FillIntegerArr(cc.SMSInformer.StopClientSMSText3, MyCommand(67))
+                            cc.SMSInformer.AllLanguagesOneText = CBool(MyCommand(68))
+                            cc.AlwaysSMS = CBool(MyCommand(69))
 
 
                             ' Saves only after every field has been assigned without error.

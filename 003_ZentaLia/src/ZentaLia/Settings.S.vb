@@ -142,7 +142,28 @@ Partial Class Settings
         "WEB_CapPort2", "WEBFolder", "WEBDebug", "WEB_Pass_Restore", "WEB_Pass_Restore_Email", "UserCanChangePassword",
         "SaveChangeOnOfflineStatus", "SaveTrafOfDay", "UserCanChangeTarif", "MyFileDate", "GlobalVAT", "UseInitPRO",
         "AutoResolveHostsInFlow", "FeeTime", "ToArchiveAfter", "ImportBadHosts", "MySQLSrv_NetFlow", "MySQLSrv_RADIUS",
-        "UseFreeRADIUS", "WriteLogs", "WEB_CapIP", "PingCheckURL", "PingCheckHost", "PingCheckIP", "BugReportURL", "BadHostsServiceURL"}
+        "UseFreeRADIUS", "WriteLogs", "WEB_CapIP", "PingCheckURL", "PingCheckHost", "PingCheckIP", "BugReportURL", "BadHostsServiceURL",
+        "SMS_ToArchive", "AutoSMSservice", "AllSMSTranslit", "AutoEmailService", "SMS_Tel_RemovePrefix",
+        "SMS_Tel_AddPrefix", "SMS_Send_Interval", "AutoRecheckUsersMobTel", "AutoRecheckUsersMobTelInterval",
+        "UseTelegramMessages", "TelegramHelloMessage", "UseMaskedTel", "TelPattern", "TelPlaceholder", "TelInputSlot",
+        "SMSOnlyToMessangers", "SmsErrorThreshold", "SMSInformer.UseSMSInformer", "SMSInformer.UseDateAlarmCheck",
+        "SMSInformer.UseMoneyAlarmCheck", "SMSInformer.UseSMSInformerWithAddCash", "SMSInformer.UseDelayedFeeSMS",
+        "SMSInformer.UseDelayedFeeEndSMS", "SMSInformer.NoSMSifAgent", "SMSInformer.SendInSleepTime",
+        "SMSInformer.DelayedFeeEndSMSifNoMoney", "SMSInformer.AllLanguagesOneText", "SMSInformer.SMSInformerTextCash",
+        "SMSInformer.SMSInformerTextCash2", "SMSInformer.SMSInformerTextCash3", "SMSInformer.SMSInformerAddCashText",
+        "SMSInformer.SMSInformerAddCashText2", "SMSInformer.SMSInformerAddCashText3", "SMSInformer.SMS_ToArchiveText",
+        "SMSInformer.SMS_ToArchiveText2", "SMSInformer.SMS_ToArchiveText3", "SMSInformer.SMS_FromArchiveText",
+        "SMSInformer.SMS_FromArchiveText2", "SMSInformer.SMS_FromArchiveText3", "SMSInformer.DelayedFeeSMSText",
+        "SMSInformer.DelayedFeeSMSText2", "SMSInformer.DelayedFeeSMSText3", "SMSInformer.DelayedFeeEndSMSText",
+        "SMSInformer.DelayedFeeEndSMSText2", "SMSInformer.DelayedFeeEndSMSText3", "SMSInformer.ChangeTelText",
+        "SMSInformer.RestorePassSMSText", "SMSInformer.RestorePassSMSText2", "SMSInformer.RestorePassEmailText",
+        "SMSInformer.RestorePassEmailText3", "SMSInformer.CreateClientSMSText", "SMSInformer.CreateClientEmailText",
+        "SMSInformer.CreateClientEmailText3", "SMSInformer.StopClientSMSText", "SMSInformer.StopClientSMSText2",
+        "SMSInformer.StopClientSMSText3", "SMSInformer.UseStopClientSMS", "SMSInformer.StartClientSMSText",
+        "SMSInformer.StartClientSMSText2", "SMSInformer.StartClientSMSText3", "SMSInformer.UseStartClientSMS",
+        "SMSInformer.Signature", "SMSInformer.Signature2", "SMSInformer.SMSSenderName", "SMSInformer.SMSSendPeriod",
+        "SMSInformer.SMSSendPeriod2", "SMSInformer.SendStartHour", "SMSInformer.SendStopHour", "SMSInformer.MinBal",
+        "SMSInformer.MinBal2", "SMSInformer.MinSMSsumm"}
 
     ''' <summary>
     ''' The internet check of the background loop (BG_Class.CheckPing): the page asked first, then
@@ -172,6 +193,8 @@ Partial Class Settings
             Dim Value As Object = GetMainSetting(MainSettingsNames(i))
             If TypeOf Value Is Boolean Then
                 xInfo.Append(Int(CBool(Value)))
+            ElseIf TypeOf Value Is Array Then
+                xInfo.Append(String.Join("/|\", CType(Value, Array).Cast(Of Object)))
             ElseIf Not IsNothing(Value) Then
                 xInfo.Append(Convert.ToString(Value, CultureInfo.InvariantCulture))
             End If
@@ -181,24 +204,36 @@ Partial Class Settings
 
     Private Const MainSettingsFlags As BindingFlags = BindingFlags.Instance Or BindingFlags.Public Or BindingFlags.NonPublic
 
+    ''' <summary>
+    ''' The object that holds a main setting: the settings, or for a name "Owner.Field" the
+    ''' settings' object Owner (SMSInformer); Name becomes the field's own name.
+    ''' </summary>
+    Private Function MainSettingOwner(ByRef Name As String) As Object
+        Dim Parts() As String = Name.Split("."c)
+        Name = Parts(Parts.Length - 1)
+        Return If(Parts.Length = 1, Me, GetType(Settings).GetField(Parts(0), MainSettingsFlags).GetValue(Me))
+    End Function
+
     Private Function GetMainSetting(Name As String) As Object
-        Dim F As FieldInfo = GetType(Settings).GetField(Name, MainSettingsFlags)
-        If Not IsNothing(F) Then Return F.GetValue(Me)
-        Return GetType(Settings).GetProperty(Name, MainSettingsFlags).GetValue(Me, Nothing)
+        Dim Owner As Object = MainSettingOwner(Name)
+        Dim F As FieldInfo = Owner.GetType.GetField(Name, MainSettingsFlags)
+        If Not IsNothing(F) Then Return F.GetValue(Owner)
+        Return Owner.GetType.GetProperty(Name, MainSettingsFlags).GetValue(Owner, Nothing)
     End Function
 
     ''' <summary>
-    ''' Sets one main setting from its stored text. An empty text leaves a number, flag or date
-    ''' as it is.
+    ''' Sets one main setting from its stored text. An empty text leaves a number, flag, date or
+    ''' list as it is; a list (the informer's texts of each language) is stored joined by "/|\".
     ''' </summary>
     Friend Sub SetMainSetting(Name As String, Value As String)
-        Dim F As FieldInfo = GetType(Settings).GetField(Name, MainSettingsFlags)
+        Dim Owner As Object = MainSettingOwner(Name)
+        Dim F As FieldInfo = Owner.GetType.GetField(Name, MainSettingsFlags)
         Dim P As PropertyInfo = Nothing
         Dim T As Type
         If Not IsNothing(F) Then
             T = F.FieldType
         Else
-            P = GetType(Settings).GetProperty(Name, MainSettingsFlags)
+            P = Owner.GetType.GetProperty(Name, MainSettingsFlags)
             T = P.PropertyType
         End If
         Dim NewValue As Object
@@ -208,13 +243,20 @@ Partial Class Settings
             Exit Sub
         ElseIf T Is GetType(Boolean) Then
             NewValue = (CInt(Value) <> 0)
+        ElseIf T.IsArray Then
+            Dim Items() As String = Split(Value, "/|\")
+            Dim Arr As Array = Array.CreateInstance(T.GetElementType, Items.Length)
+            For i As Integer = 0 To Items.Length - 1
+                Arr.SetValue(Convert.ChangeType(Items(i), T.GetElementType, CultureInfo.InvariantCulture), i)
+            Next
+            NewValue = Arr
         Else
             NewValue = Convert.ChangeType(Value, T, CultureInfo.InvariantCulture)
         End If
         If Not IsNothing(F) Then
-            F.SetValue(Me, NewValue)
+            F.SetValue(Owner, NewValue)
         Else
-            P.SetValue(Me, NewValue, Nothing)
+            P.SetValue(Owner, NewValue, Nothing)
         End If
     End Sub
     ''' <summary>
