@@ -425,6 +425,13 @@ Partial Class ADD_Tarif
     End Sub
 #End Region
 
+    ''' <summary>
+    ''' A range of the addresses whose clients join the tariff: its first and last address.
+    ''' </summary>
+    Private Sub IPsList_RetrieveVirtualItem(sender As Object, e As RetrieveVirtualItemEventArgs) Handles IPsList.RetrieveVirtualItem
+        e.Item = New ListViewItem(New String() {MyIPRanges(e.ItemIndex).StartIP, MyIPRanges(e.ItemIndex).StopIP}) With {.Tag = MyIPRanges(e.ItemIndex).GUID}
+    End Sub
+
 #Region "RADIUS attributes"
     Private Sub RADIUS_Attributes_List_RetrieveVirtualItem(sender As Object, e As RetrieveVirtualItemEventArgs) Handles RADIUS_Attributes_List.RetrieveVirtualItem
         e.Item = RadiusAttrItem(RADIUS_Attributes, e.ItemIndex)
