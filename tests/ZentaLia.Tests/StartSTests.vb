@@ -183,6 +183,7 @@ Public Class StartSTests
             If IsNothing(Core.SLC3) Then Core.SLC3 = New SaveLoadCore3
             Core.MyParams = New Settings
             Core.MyParams.CreateLists()
+            Core.MyParams.SMSInformer = New Settings.SMSInformerInfo
             With Core.MyParams
                 .MySQLSrv = "127.0.0.1"
                 .MySQL_Port = 3306
@@ -200,6 +201,7 @@ Public Class StartSTests
 
             Core.MyParams = New Settings
             Core.MyParams.CreateLists()
+            Core.MyParams.SMSInformer = New Settings.SMSInformerInfo
             Core.SLC2.GetParamsFromXML(Doc, False, 999)
 
             With Core.MyParams
