@@ -87,7 +87,7 @@ Public Class Timer2
         ' The engine is started only when neither program runs; if just one of them runs, nothing
         ' is launched.
         If (BillConsole = False) And (BillCore = False) Then
-            WinDir = Environ("windir") & "\"
+            WinDir = Environ("windir") & IO.Path.DirectorySeparatorChar
             If IsNothing(WinDir) = True Then WinDir = "c:\windows\"
 
             If (IO.File.Exists(WinDir & "EldaTor_core.exe") = True) Then

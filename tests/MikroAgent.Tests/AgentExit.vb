@@ -29,15 +29,16 @@ Partial Public Class AgentJobs
 End Class
 
 ''' <summary>
-''' The entry point of MikroAgent.Tests.exe: starts the agent as the program does and, once it is logged in, chooses
-''' «Выход» in its menu.
+''' The entry point of MikroAgent.Tests.exe: starts the agent as the program does and, once it is logged in (or has played
+''' the jobs of AgentCoreDriver when MIKROAGENT_JOBS is set), chooses «Выход» in its menu.
 ''' </summary>
 Public Module ExitDriver
     <STAThread>
     Sub Main()
+        Dim Jobs As String = Environment.GetEnvironmentVariable("MIKROAGENT_JOBS")
         AddHandler Mform.Shown, Sub()
                                     Dim Choose As New Thread(Sub()
-                                                                 AgentFixture.WaitFor(Function() LoginState, 20000)
+                                                                 If String.IsNullOrEmpty(Jobs) Then AgentFixture.WaitFor(Function() LoginState, 20000) Else AgentCoreDriver.Play(Jobs.Split(":"c))
                                                                  Mform.Invoke(Sub() Mform.ВыходToolStripMenuItem.PerformClick())
                                                              End Sub) With {.IsBackground = True}
                                     Choose.Start()

@@ -14,7 +14,7 @@ Public Class RestartTests
     ''' <summary>
     ''' Drops every table of the local database "billing", so the first start creates them again.
     ''' </summary>
-    Private Shared Sub EmptyDatabase()
+    Friend Shared Sub EmptyDatabase()
         Using C As New MySqlConnection("Server=127.0.0.1;Port=3306;Database=billing;User ID=billing;Password=billing")
             C.Open()
             Dim Tables As New List(Of String)
@@ -36,7 +36,7 @@ Public Class RestartTests
     ''' <summary>
     ''' An API terminal logged on as the cashier: what the server answers stays in its CMD_Stack.
     ''' </summary>
-    Private Shared Function ApiTerminal(Cashier As Settings.CashierInfo) As Settings.ConnectedTerminalInfo
+    Friend Shared Function ApiTerminal(Cashier As Settings.CashierInfo) As Settings.ConnectedTerminalInfo
         Return New Settings.ConnectedTerminalInfo(Nothing, Cashier.GUID) With {.HandShake = True, .GoodLogin = True, .ParentCashierGUID = Cashier.GUID, .ConnectionType = Settings.ConnectedTerminalInfo.ConnectionTypeInfo.API_Engine}
     End Function
 
@@ -44,7 +44,7 @@ Public Class RestartTests
     ''' Stops the console/API server the configuration's read started (its listener, transport and
     ''' client-state threads), as the end of the process would.
     ''' </summary>
-    Private Shared Sub StopServer()
+    Friend Shared Sub StopServer()
         If IsNothing(ServiceBG_Core.SVCc) Then Exit Sub
         ServiceBG_Core.SVCc.NeedToRestart = True
         ServiceBG_Core.SVCc.NeedToRestart2 = True

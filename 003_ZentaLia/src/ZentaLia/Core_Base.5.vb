@@ -303,10 +303,11 @@ Partial Module Core
     End Function
 
     ''' <summary>
-    ''' Base64 of the text's UTF-8 bytes.
+    ''' Base64 of the text's bytes as GetByteArrayFromString gives them (one byte a character), the form
+    ''' BASE64ToString reads back and the agent (002) and the remote console (006) use.
     ''' </summary>
     Friend Function GenerateBASE64_2(SourceText As String) As String
-        Return Convert.ToBase64String(Encoding.UTF8.GetBytes(SourceText))
+        Return Convert.ToBase64String(GetByteArrayFromString(SourceText))
     End Function
 
     ''' <summary>

@@ -5,7 +5,8 @@ Partial Module Core
     ''' <summary>
     ''' What a client may start now and what runs, read by index:
     ''' 0 turbo may start, 1 turbo runs, 2 promised payment may start, 3 promised payment runs,
-    ''' 4 turbo length (minutes), 5 the turbo pause since the last turbo has passed, 6 turbo end,
+    ''' 4 turbo length (minutes), 5 the turbo pause since the last turbo has passed, 6 turbo end (a date:
+    ''' Date.MinValue while none runs; the agent's balance reads it as one),
     ''' 7 promised payment end, 8 turbo name, 9 turbo cost, 10 turbo Rx percent, 11 turbo Tx
     ''' percent, 12 reservation may start, 13 reservation runs, 14 friendly access runs,
     ''' 15 friendly access may start, 16 promised payment sum, 17 promised payment cost;
@@ -13,7 +14,7 @@ Partial Module Core
     ''' IgnoreDisableInTarif ignores a switched-off option of the tariff.
     ''' </summary>
     Friend Function GetTurboAndPromisePay(USR As User, Optional IamAdmin As Boolean = False, Optional IgnoreDisableInTarif As Boolean = False, Optional NoLoop As Boolean = False) As String()
-        Dim R() As String = {False, False, False, False, 0, False, "", "", "", "", "", "", False, False, False, False, 0, 0, "", "", "", ""}
+        Dim R() As String = {False, False, False, False, 0, False, Date.MinValue, "", "", "", "", "", False, False, False, False, 0, 0, "", "", "", ""}
         Try
             If IsNothing(USR) Then Return R
             With USR.Billing
