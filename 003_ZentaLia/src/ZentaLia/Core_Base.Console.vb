@@ -273,6 +273,15 @@ Partial Module Core
     End Sub
 
     ''' <summary>
+    ''' Colours a group name field: bad when empty or when a group has that name already, unless it
+    ''' is the name of the group the window edits (the box's Tag).
+    ''' </summary>
+    Friend Sub CheckGroup(Box As TextBox)
+        Dim T As String = Box.Text.Trim
+        Box.ForeColor = If(T.Length = 0 OrElse (T <> CStr(Box.Tag) AndAlso Not IsNothing(FindGroupIndex(T))), Bad_Data_Color, Good_Data_Color)
+    End Sub
+
+    ''' <summary>
     ''' Colours a telephone field: good for an optional "+" followed by 5 to 15 digits.
     ''' </summary>
     Friend Sub CheckTel(Box As TextBox, Optional Colorize As Boolean = True)
@@ -794,4 +803,30 @@ Partial Module Core
         Friend WithDelauedFeeAuto As Boolean
         Friend WithPersSpeedLimit As Boolean
     End Class
+    ''' <summary>
+    ''' Colours an SMS card name field: bad when empty or when a card has that name already.
+    ''' </summary>
+    Friend Sub CheckCardName(sender As Object)
+        Try
+            Dim T As String = CStr(sender.Text).Trim
+            sender.ForeColor = If(T.Length = 0 OrElse MyParams.SMSCards.Exists(Function(C) C.CardName = T), Bad_Data_Color, Good_Data_Color)
+        Catch ex As Exception
+            ErrorToLog(ex, "", False, False)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' Colours an SMS card's login field: bad when empty.
+    ''' </summary>
+    Friend Sub CheckSMSCard(Box As TextBox)
+        Box.ForeColor = If(Box.Text.Trim.Length = 0, Bad_Data_Color, Good_Data_Color)
+    End Sub
+
+    ''' <summary>
+    ''' Base64 of the bytes.
+    ''' </summary>
+    Friend Function GenerateBASE64_2byte(SourceBytes As Byte()) As String
+        Return Convert.ToBase64String(SourceBytes)
+    End Function
+
 End Module

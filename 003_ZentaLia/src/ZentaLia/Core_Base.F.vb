@@ -225,14 +225,6 @@ Partial Module Core
     End Sub
 
     ''' <summary>
-    ''' Colours a group name field: bad when empty or when a group has that name already.
-    ''' </summary>
-    Friend Sub CheckGroup(Box As TextBox)
-        Dim T As String = Box.Text.Trim
-        Box.ForeColor = If(T.Length = 0 OrElse Not IsNothing(FindGroupIndex(T)), Bad_Data_Color, Good_Data_Color)
-    End Sub
-
-    ''' <summary>
     ''' Colours a pool name field: bad when empty or when a pool has that name already.
     ''' </summary>
     Friend Sub CheckPoolName(Box As TextBox)
@@ -279,25 +271,6 @@ Partial Module Core
         Catch ex As Exception
             ErrorToLog(ex, "", False, False)
         End Try
-    End Sub
-
-    ''' <summary>
-    ''' Colours an SMS card name field: bad when empty or when a card has that name already.
-    ''' </summary>
-    Friend Sub CheckCardName(sender As Object)
-        Try
-            Dim T As String = CStr(sender.Text).Trim
-            sender.ForeColor = If(T.Length = 0 OrElse MyParams.SMSCards.Exists(Function(C) C.CardName = T), Bad_Data_Color, Good_Data_Color)
-        Catch ex As Exception
-            ErrorToLog(ex, "", False, False)
-        End Try
-    End Sub
-
-    ''' <summary>
-    ''' Colours an SMS card's login field: bad when empty.
-    ''' </summary>
-    Friend Sub CheckSMSCard(Box As TextBox)
-        Box.ForeColor = If(Box.Text.Trim.Length = 0, Bad_Data_Color, Good_Data_Color)
     End Sub
 
     ''' <summary>
