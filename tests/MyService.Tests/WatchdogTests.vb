@@ -34,7 +34,14 @@ Public Class WatchdogTests
 
     Public Sub Dispose() Implements IDisposable.Dispose
         For Each Id As Integer In Pids(Root.ToUpper)
-            Try : Process.GetProcessById(Id).Kill() : Catch : End Try
+            ' Waited for, so the next test's check sees none of them.
+            Try
+                Using P As Process = Process.GetProcessById(Id)
+                    P.Kill()
+                    P.WaitForExit(10000)
+                End Using
+            Catch
+            End Try
         Next
         ' Under MONO_IOMAP the link's name maps onto the folder, so only rm can remove it.
         Process.Start(New ProcessStartInfo("rm", "-rf '" & Root & "'") With {.UseShellExecute = False}).WaitForExit(10000)

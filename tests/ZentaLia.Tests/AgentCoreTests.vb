@@ -5,12 +5,15 @@ Imports Xunit
 Imports ZentaLia
 
 ''' <summary>
-''' 002's agent against this server's own core (App.exe /svc). The core's agent side (UseAgent) answers the agents' search by
-''' broadcast, so the core and the agent run in a network namespace that holds only loopback (unshare -n); the core reaches
-''' the database through MariaDB's socket.
+''' 002's agent against this server's own core (App.exe /svc). The core's agent side (UseAgent) answers
+''' the agents' search by broadcast, so the core runs in a network namespace that holds only loopback (unshare -n) and
+''' reaches the database through MariaDB's socket. The cores have a database and a config folder of their own: the other
+''' test projects' servers use "billing" and /var/EldaTor meanwhile.
 ''' </summary>
 <Collection("Core state")>
 Public Class AgentCoreTests
+
+    Friend Const DatabaseName As String = "billing_core"
 
     ''' <summary>MariaDB's socket: the one the mysql client is pointed at, else Debian's.</summary>
     Friend Shared ReadOnly Property DatabaseSocket As String
@@ -20,14 +23,25 @@ Public Class AgentCoreTests
     End Property
 
     ''' <summary>
-    ''' A core on an empty database, set up as RestartTests does, with UseAgent on (or off): the tariff "Home", the client
-    ''' client1 (login1/pass1, a message for his agent waiting) and the card 1001/5555 worth 100;
-    ''' then the config written for a core that reaches the database through its socket and takes consoles on 7400.
+    ''' A core on an empty database of its own, set up as RestartTests does, with UseAgent on: the tariff "Home",
+    ''' the client client1 (login1/pass1, a message for his agent waiting) and the card 1001/5555 worth 100. Its config,
+    ''' for a core that reaches the database through the socket and takes consoles on 7400, goes to the folder Conf; the
+    ''' config folder is given back at once.
     ''' </summary>
-    Private Shared Sub PrepareCore(Optional UseAgent As Boolean = True)
-        RestartTests.EmptyDatabase()
+    Private Shared Sub PrepareCore(Conf As String)
+        Dim Create As String = "DROP DATABASE IF EXISTS {0}; CREATE DATABASE {0} CHARACTER SET utf8 COLLATE utf8_general_ci; " &
+                               "GRANT ALL ON {0}.* TO 'billing'@'localhost', 'billing'@'127.0.0.1';"
+        Using P As Process = Process.Start(New ProcessStartInfo("mysql", "-uroot --socket=" & DatabaseSocket & " -e """ & String.Format(Create, DatabaseName) & """") With {.UseShellExecute = False})
+            P.WaitForExit()
+        End Using
+        Dim Saved As String = StartSTests.PutConfigAside()
+        ' The core starts once in a process and keeps its clients' database connection (RestartTests starts it on
+        ' "billing" too): this start is a first one again.
+        Dim Started As FieldInfo = GetType(Core).GetField("CoreStarted", BindingFlags.NonPublic Or BindingFlags.Static)
+        Started.SetValue(Nothing, False)
+        GetType(Core).GetField("UsersDB", BindingFlags.NonPublic Or BindingFlags.Static).SetValue(Nothing, Nothing)
         Core.SILENT_INSTALL_DICT = New Dictionary(Of Object, Object) From {
-            {"db_ip", "127.0.0.1"}, {"db_port", "3306"}, {"db_name", "billing"}, {"db_login", "billing"},
+            {"db_ip", "127.0.0.1"}, {"db_port", "3306"}, {"db_name", DatabaseName}, {"db_login", "billing"},
             {"db_pass", "billing"}, {"admin_login", "Admin"}, {"admin_pass", "secret1"}}
         Core.NO_START_BG = True
         Try
@@ -42,27 +56,29 @@ Public Class AgentCoreTests
             ' His agent was there before: the read drops the messages of an agent unseen for 60 days.
             Client.Billing.AgentLastConnectionTime = Now
             Core.SendMessageToAgent(Client, "{\rtf1\ansi\deff0{\fonttbl{\f0 Arial;}}\f0\fs20 Payment {\b 500} received\par}")
-            Core.MyParams.UseAgent = UseAgent
+            Core.MyParams.UseAgent = True
             Core.SLC.SaveCFG(True)
             SQL("INSERT INTO `cards` (`cardlogin`,`cardpassword`,`cardpar`,`createdate`,`moneytype`,`activator`,`params`,`cardno`,`cardpar2`,`isenabled`) VALUES ('1001','5555',100,NOW(),'0','','',1,0,1)")
+            Directory.CreateDirectory(Conf)
+            Dim Doc As New Xml.XmlDocument
+            Doc.Load(Path.Combine(StartSTests.ConfDir, "MikroBILL.xml"))
+            Dim Main = Doc.SelectSingleNode("/MikroBill_config/Program").Attributes("MainSettings")
+            Dim Values() As String = Split(Main.Value, "||")
+            Values(Array.IndexOf(Settings.MainSettingsNames, "MySQLSrv")) = DatabaseSocket
+            Values(Array.IndexOf(Settings.MainSettingsNames, "MikroREMOTE_Port")) = "7400"
+            Main.Value = Join(Values, "||")
+            Doc.Save(Path.Combine(Conf, "MikroBILL.xml"))
         Finally
             RestartTests.StopServer()
+            Started.SetValue(Nothing, False)
             Core.NO_START_BG = False
             Core.SILENT_INSTALL_DICT = Nothing
+            StartSTests.RestoreConfig(Saved)
         End Try
-        Dim Conf As String = Path.Combine(StartSTests.ConfDir, "MikroBILL.xml")
-        Dim Doc As New Xml.XmlDocument
-        Doc.Load(Conf)
-        Dim Main = Doc.SelectSingleNode("/MikroBill_config/Program").Attributes("MainSettings")
-        Dim Values() As String = Split(Main.Value, "||")
-        Values(Array.IndexOf(Settings.MainSettingsNames, "MySQLSrv")) = DatabaseSocket
-        Values(Array.IndexOf(Settings.MainSettingsNames, "MikroREMOTE_Port")) = "7400"
-        Main.Value = Join(Values, "||")
-        Doc.Save(Conf)
     End Sub
 
     Friend Shared Function SQL(Query As String) As Object
-        Using C As New MySqlConnection("Server=127.0.0.1;Port=3306;Database=billing;User ID=billing;Password=billing")
+        Using C As New MySqlConnection("Server=127.0.0.1;Port=3306;Database=" & DatabaseName & ";User ID=billing;Password=billing")
             C.Open()
             Using Cmd As New MySqlCommand(Query, C)
                 Return Cmd.ExecuteScalar()
@@ -71,11 +87,12 @@ Public Class AgentCoreTests
     End Function
 
     ''' <summary>
-    ''' Runs the script with bash in a network namespace of loopback only (and the Other namespaces unshare is asked
-    ''' for); returns what it printed.
+    ''' Runs the script with bash in a network namespace of loopback only, with a /var of its own that holds the config
+    ''' folder Conf as /var/EldaTor; returns what it printed.
     ''' </summary>
-    Friend Shared Function InLoopbackNamespace(Script As String, Seconds As Integer, Optional Other As String = "") As String
-        Dim Run As New ProcessStartInfo("unshare", Other & "-n bash -c ""ip link set lo up; " & Script.Replace("""", "\""") & """") With {
+    Friend Shared Function InLoopbackNamespace(Conf As String, Script As String, Seconds As Integer) As String
+        Dim Run As New ProcessStartInfo("unshare", "-m -n bash -c ""ip link set lo up; mount -t tmpfs tmpfs /var; mkdir /var/tmp; cp -r " & Conf &
+                                        " /var/EldaTor; " & Script.Replace("""", "\""") & """") With {
             .UseShellExecute = False, .RedirectStandardOutput = True, .WorkingDirectory = AppDomain.CurrentDomain.BaseDirectory}
         Using P As Process = Process.Start(Run)
             Dim Output = P.StandardOutput.ReadToEndAsync()
@@ -91,15 +108,15 @@ Public Class AgentCoreTests
     ''' </summary>
     <Fact>
     Public Sub AgentWorksAgainstTheCore()
-        Dim Saved As String = StartSTests.PutConfigAside()
         Dim Home As String = Path.Combine(Path.GetTempPath(), "AgentCoreTests_" & Process.GetCurrentProcess().Id)
         Try
-            PrepareCore()
+            PrepareCore(Path.Combine(Home, "conf"))
             Dim Values As String = Path.Combine(Home, ".mono", "registry", "CurrentUser", "software", "mikroagent", "values.xml")
             Directory.CreateDirectory(Path.GetDirectoryName(Values))
             File.WriteAllText(Values, "<values><value name=""Config"" type=""string"">127.0.0.1||login1||pass1||0||Internet||Internet||1||0</value></values>")
             Dim Agent As String = GetType(AgentCoreTests).Assembly.GetCustomAttributes(Of AssemblyMetadataAttribute)().First(Function(a) a.Key = "MikroAgentTests").Value
-            Dim Shown As String = InLoopbackNamespace("mono App.exe /svc </dev/null >/dev/null 2>&1 & CORE=$!; HOME=" & Home & " MIKROAGENT_JOBS=1001:5555 mono " & Agent & " 2>/dev/null; kill $CORE", 400)
+            Dim Shown As String = InLoopbackNamespace(Path.Combine(Home, "conf"), "mono App.exe /svc </dev/null >/dev/null 2>&1 & CORE=$!; HOME=" & Home &
+                                                      " MIKROAGENT_JOBS=1001:5555 mono " & Agent & " 2>/dev/null; kill $CORE", 400)
 
             Dim Lines() As String = Shown.Split({vbLf}, StringSplitOptions.RemoveEmptyEntries)
             Assert.True(Lines.Length = 8, Shown)
@@ -111,42 +128,8 @@ Public Class AgentCoreTests
             Assert.Equal("login1", SQL("SELECT `activator` FROM `cards` WHERE `cardlogin` = '1001'"))
             Assert.Equal(1L, CLng(SQL("SELECT COUNT(*) FROM `tickets`")))
         Finally
-            StartSTests.RestoreConfig(Saved)
             Try
                 Directory.Delete(Home, True)
-            Catch
-            End Try
-        End Try
-    End Sub
-
-    ''' <summary>
-    ''' Needs the local MariaDB (README) and root (unshare). 001's watchdog (MyService.exe /console), with a copy of App.exe
-    ''' as %windir%\EldaTor_core.exe, starts this core (/svc), which takes consoles on its port; a second core started
-    ''' beside it is killed. Watchdog and cores run in namespaces of their own (network: loopback only; processes: the
-    ''' watchdog sees only them).
-    ''' </summary>
-    <Fact>
-    Public Sub WatchdogStartsTheCore()
-        Dim Saved As String = StartSTests.PutConfigAside()
-        Dim Root As String = Path.Combine(Path.GetTempPath(), "WatchdogCoreTests_" & Process.GetCurrentProcess().Id)
-        Dim Win As String = Path.Combine(Root, "windows")
-        Try
-            PrepareCore(False)
-            Directory.CreateDirectory(Win)
-            For Each F In Directory.GetFiles(AppDomain.CurrentDomain.BaseDirectory)
-                File.Copy(F, Path.Combine(Win, Path.GetFileName(F).Replace("App.exe", "EldaTor_core.exe")), True)
-            Next
-            Dim Watchdog As String = GetType(AgentCoreTests).Assembly.GetCustomAttributes(Of AssemblyMetadataAttribute)().First(Function(a) a.Key = "MyService").Value
-            Dim Shown As String = InLoopbackNamespace("export windir=" & Win & " MONO_REGISTRY_PATH=" & Root & "/registry; " &
-                "mono " & Watchdog & " /console >/dev/null 2>&1 & " &
-                "for i in $(seq 90); do sleep 1; ss -ltn | grep -q ':7400 ' && break; done; ss -ltn | grep -q ':7400 ' && echo listening; " &
-                "mono $windir/EldaTor_core.exe /svc </dev/null >/dev/null 2>&1 & sleep 4; echo cores $(pgrep -c -f '^[^ ]*mono[^ ]* [^ ]*EldaTor_core.exe')",
-                150, "-p -f --mount-proc -m ")
-            Assert.Equal({"listening", "cores 1"}, Shown.Split({vbLf}, StringSplitOptions.RemoveEmptyEntries))
-        Finally
-            StartSTests.RestoreConfig(Saved)
-            Try
-                Directory.Delete(Root, True)
             Catch
             End Try
         End Try
