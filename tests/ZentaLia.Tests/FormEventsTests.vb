@@ -25,7 +25,7 @@ Public Class FormEventsTests
     ''' Runs Body on a new STA thread and waits at most a minute for it; a window that waits
     ''' for a click (a message box) fails the test instead of hanging it.
     ''' </summary>
-    Private Shared Sub OnWindowThread(Body As Action)
+    Friend Shared Sub OnWindowThread(Body As Action)
         Dim Failure As Exception = Nothing
         Dim T As New Thread(Sub()
                                 Try
@@ -45,7 +45,7 @@ Public Class FormEventsTests
     ''' Raises the window's Activated event, as the desktop does when the window comes to the
     ''' front (Xvfb has no window manager to do it).
     ''' </summary>
-    Private Shared Sub Activate(F As Form)
+    Friend Shared Sub Activate(F As Form)
         GetType(Form).GetMethod("OnActivated", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(F, {EventArgs.Empty})
     End Sub
 

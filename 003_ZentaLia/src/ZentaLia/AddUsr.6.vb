@@ -285,6 +285,9 @@ Partial Friend Class AddUsr
         ContractN = 0
         InitializeComponent()
         components_ = components
+        ' The tariff and group lists, so that the openers can choose the client's ones by name.
+        FillTarifs(TarifsBOX)
+        FillGroups(GroupsBOX)
         ' Translation runs after InitializeComponent so that the controls it renames already
         ' exist.
         SLC.ReadTranslation(Me)

@@ -59,5 +59,14 @@ Partial Module InputCore
         Return Good_Data_Color
     End Function
 
+    ''' <summary>
+    ''' The input boxes' form of CheckMAC (the windows call it with the box): checks the box's
+    ''' text, shows the result as the box's text colour and returns it.
+    ''' </summary>
+    Public Function CheckMAC(Box As Control, USR As Integer, Optional TikInd As Integer = -1, Optional NoCheckCollisions As Boolean = False) As Color
+        Box.ForeColor = CheckMAC(Box.Text, USR, TikInd, NoCheckCollisions)
+        Return Box.ForeColor
+    End Function
+
 End Module
 End Namespace
