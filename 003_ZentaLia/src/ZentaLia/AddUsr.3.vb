@@ -265,7 +265,7 @@ Partial Class AddUsr
     Private Sub ChangePool()
         Try
             If Not IsNothing(DHCP_POOL) Then
-                Dim i = FindIndexCore.FindPoolIndex(IpText.Tag)
+                Dim i = FindIndexCore.FindPoolIndex(CStr(IpText.Tag))
                 If i > -1 Then
                     DHCP_POOL.Item(i).Status = False
                 End If
