@@ -185,6 +185,56 @@ Public Class LocalConsoleJobsTests
     End Sub
 
     ''' <summary>
+    ''' Groups, LANs and deny rules (D): the lists window of the main menu on its groups; two
+    ''' groups added in the group window; a LAN in the LAN window; a deny rule from the LAN to a
+    ''' tariff in the rule window, once refused while both ends are "all addresses".
+    ''' </summary>
+    <Fact>
+    Public Sub GroupsLansAndDenyRulesAreAddedInTheListsWindow()
+        WithMainWindow(
+            Sub(F)
+                F.ГруппыToolStripMenuItem1.PerformClick()
+                Dim Lists = Opened(Of GRPForm)()
+                Assert.Equal(0, Lists.TabControl1.SelectedIndex)
+                For Each Name In {"South", "East"}
+                    Answer(Of AddUserGroup)(Sub(G)
+                                                G.NameText.Text = Name
+                                                G.OKButton.PerformClick()
+                                            End Sub)
+                    Lists.ToolStripButton15.PerformClick()
+                Next
+                Assert.Equal({"North", "South", "East"}, Core.MyParams.Groups.Select(Function(G) G.Name).ToArray)
+                Assert.Equal(3, Lists.GroupsList.VirtualListSize)
+
+                Answer(Of LanFRM)(Sub(L)
+                                      L.NameText.Text = "Office"
+                                      L.LansList.Text = "192.168.5.0/24"
+                                      L.OKButton.PerformClick()
+                                      L.CButton.PerformClick()
+                                  End Sub)
+                Lists.ToolStripMenuItem6.PerformClick()
+                Assert.Equal("Office", Core.MyParams.LansList.Single.Name)
+
+                Dim Refused As List(Of Form) = Nothing
+                Answer(Of DenyFRM)(Sub(D)
+                                       Refused = ConfirmMessage()
+                                       D.OKButton.PerformClick()
+                                       D.NameText.Text = "No office to Home"
+                                       D.AtAddr.SelectedItem = "Office"
+                                       D.ToAddr.SelectedItem = "[Home]"
+                                       D.OKButton.PerformClick()
+                                   End Sub)
+                Lists.ToolStripMenuItem9.PerformClick()
+                Assert.Single(Refused)
+                Dim Rule = Core.MyParams.DenyList.Single
+                Assert.Equal("No office to Home", Rule.Name)
+                Assert.Equal(Settings.DenyListInfo.TargetType.AdrList, Rule.AtType)
+                Assert.Equal(Settings.DenyListInfo.TargetType.Tarif, Rule.ToType)
+                Assert.Equal(CStr(Core.MyParams.Tarifs(0).GUID), CStr(Rule.ToAddr))
+            End Sub)
+    End Sub
+
+    ''' <summary>
     ''' Tariffs (C): the lists window of the main menu on its tariffs; two tariffs added in the
     ''' tariff window (a name too short refused), the first with a turbo, a promised payment and
     ''' day and month limits from its limit windows; then its fee changed in the same window.
