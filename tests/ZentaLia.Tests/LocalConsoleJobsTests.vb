@@ -89,23 +89,10 @@ Public Class LocalConsoleJobsTests
     End Sub
 
     ''' <summary>
-    ''' Lets the window thread's messages run until Done holds, for at most 15 seconds.
-    ''' </summary>
-    Private Shared Function PumpUntil(Done As Func(Of Boolean)) As Boolean
-        Dim Deadline As Date = Now.AddSeconds(15)
-        Do Until Done()
-            If Now > Deadline Then Return False
-            Application.DoEvents()
-            Threading.Thread.Sleep(10)
-        Loop
-        Return True
-    End Function
-
-    ''' <summary>
     ''' The open window of type T (waited for while the messages run).
     ''' </summary>
     Private Shared Function Opened(Of T As Form)() As T
-        Assert.True(PumpUntil(Function() Application.OpenForms.OfType(Of T).Any(Function(W) W.Visible)), GetType(T).Name & " did not open")
+        Assert.True(MyConfigTests.PumpUntil(Function() Application.OpenForms.OfType(Of T).Any(Function(W) W.Visible)), GetType(T).Name & " did not open")
         Return Application.OpenForms.OfType(Of T).Last(Function(W) W.Visible)
     End Function
 
