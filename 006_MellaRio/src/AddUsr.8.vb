@@ -7,7 +7,7 @@ Partial Friend Class AddUsr
     Inherits System.Windows.Forms.Form
 
     ''' <summary>
-    ''' The client's payments as read (moneytime, actball, actionid, actionsubid, actionsubsubid),
+    ''' The client's payments as read (moneytime, cash, actionid, actionsubid, actionsubsubid),
     ''' newest first; Nothing until the payments tab is shown.
     ''' </summary>
     Friend Payments As List(Of Object())
@@ -383,7 +383,7 @@ Partial Friend Class AddUsr
         Payments = New List(Of Object())
         If SelectedUsers.Count > 0 AndAlso Tag = 1 AndAlso CardSQL() Then
             Dim U As User = SelectedUsers(0)
-            Dim Rows As List(Of Object()) = SQLobj.ReadSQLQueryParams("SELECT `moneytime`, `actball`, `actionid`, `actionsubid`, `actionsubsubid` FROM `moneys` WHERE `user_name` = @p0 ORDER BY `moneytime` DESC;", False,
+            Dim Rows As List(Of Object()) = SQLobj.ReadSQLQueryParams("SELECT `moneytime`, `cash`, `actionid`, `actionsubid`, `actionsubsubid` FROM `moneys` WHERE `user_name` = @p0 ORDER BY `moneytime` DESC;", False,
                                                                       If(IsNothing(U.Billing.MoneyAccountObj), U.Autorize.ShortGUID, U.Billing.MoneyAccount))
             If Not IsNothing(Rows) Then Payments.AddRange(Rows)
         End If

@@ -131,6 +131,8 @@ Partial Module ServiceBG_Core
                                     CIND.LinkedObjects.Add(CT.GUID)
                                     CIND.CashierGroups.Add(CT.GUID)
                                     CIND.ProcessCashierGroups()
+                                    ' The consoles learn the cashier's new tariff with the cashiers.
+                                    NeedToResend_Cashiers = True
                                     WriteActionLog(InitiatorAction.TariffAdd, InitiatorType.Cashier, CIND.GUID, CT.GUID, 0, CT.Name)
                                     MyParams.Tarifs.Add(CT)
                                     SBG.SendPermissions(ConnectedTerminal)

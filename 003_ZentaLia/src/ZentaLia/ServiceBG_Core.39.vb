@@ -162,6 +162,8 @@ Partial Module ServiceBG_Core
                                     'add group
                                     CIND.CashierGroups.Add(NewGroup.GUID)
                                     CIND.ProcessCashierGroups()
+                                    ' The consoles learn the cashier's new group with the cashiers.
+                                    NeedToResend_Cashiers = True
                                     WriteActionLog(InitiatorAction.GroupAdd, InitiatorType.Cashier, CIND.GUID, NewGroup.GUID, 0, NewGroup.Name)
 
                                     MyParams.Groups.Add(NewGroup)
