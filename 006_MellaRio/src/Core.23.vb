@@ -634,6 +634,8 @@ L1:
                 End If
                 InitNewSearchUser(U)
                 UsersArray.Add(U)
+                ' The main list is filled again, so the new client shows there.
+                If Not IsNothing(MainFRM) Then MainFRM.ForceRefillList = True
                 ' gg tags this command and is what GetWaiter waits on. Assigning a 15-digit string
                 ' to Long drops leading zeros, e.g. "000000000000042" becomes 42. Fifteen digits
                 ' stay far below Long.MaxValue (about 9.2e18).

@@ -45,6 +45,11 @@ Public Class ClientCardTests
         Dim Srv As New Thread(Sub()
                                   Dim T As New Global.ZentaLia.Settings.ConnectedTerminalInfo(L.AcceptTcpClient(), 79) With {.ConnectTime = Now}
                                   L.Stop()
+                                  ' the terminals the server's pushes (CheckResend) go to
+                                  SyncLock Global.ZentaLia.ServiceBG_Core.ConnectedTerminals
+                                      Global.ZentaLia.ServiceBG_Core.ConnectedTerminals.Clear()
+                                      Global.ZentaLia.ServiceBG_Core.ConnectedTerminals.Add(T)
+                                  End SyncLock
                                   Dim SBG As New Global.ZentaLia.ServiceBG With {.DSTterminal = T}
                                   SBG.GoTCPTransport2()
                               End Sub) With {.IsBackground = True}
@@ -173,6 +178,8 @@ Public Class ClientCardTests
             Assert.Equal("10.1.1.5", U.Autorize.IP_MAC(0).IP)
             Assert.Equal("+79001234567", U.PersonalInfo.MobileTel)
             Assert.Contains(MellaRio.Core.UsersArray, Function(C) C.Autorize.ShortGUID = U.Autorize.ShortGUID)
+            ' the main window's list shows the new client
+            Assert.True(WaitFor(Function() Not IsNothing(MellaRio.Core.MainFRM.UsersIndixes) AndAlso MellaRio.Core.MainFRM.UsersIndixes.Exists(Function(i) MellaRio.Core.UsersArray(i).Autorize.Login = "ivan")))
             Assert.Equal("", Card.NameText.Text)
             Card.Dispose()
         Finally
@@ -297,6 +304,33 @@ Public Class ClientCardTests
             Assert.True(WaitFor(Function() ServerGroup.Name = "Villa 2"))
             Assert.Equal("gated", ServerGroup.Information)
             Assert.Equal(2, Global.Core.MyParams.Groups.Count)
+        Finally
+            Logoff()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub GroupAddedInTheGroupWindowIsOfferedByTheNextCard()
+        Logon()
+        Try
+            Using W As New MellaRio.AddUserGroup
+                W.FillFromGroup(Nothing)
+                W.Show()
+                W.NameText.Text = "Tower"
+                W.OkButtonMain.PerformClick()
+            End Using
+            Assert.True(WaitFor(Function() Global.Core.MyParams.Groups.Exists(Function(G) G.Name = "Tower")))
+            ' the server's transport loop pushes the cashiers to the consoles; the console asks
+            ' for the groups
+            Global.ZentaLia.ServiceBG_Core.SVCc.CheckResend()
+            MellaRio.Core.SVC_Connector.Send("GET_GROUPS")
+            Assert.True(WaitFor(Function() MellaRio.Core.MyParams.Groups.Exists(Function(G) G.Name = "Tower")))
+            Dim GroupGUID = MellaRio.Core.MyParams.Groups.Find(Function(G) G.Name = "Tower").GUID
+            Assert.True(WaitFor(Function() MellaRio.Core.MyCashier.LinkedObjects.Contains(GroupGUID)))
+            Using Card As New MellaRio.AddUsr With {.Tag = 0}
+                Card.Show()
+                Assert.Contains("Tower", Card.GroupsBOX.Items.Cast(Of String))
+            End Using
         Finally
             Logoff()
         End Try

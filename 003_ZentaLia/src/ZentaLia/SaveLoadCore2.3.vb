@@ -445,6 +445,8 @@ Partial Class SaveLoadCore2
                 ' afterwards.
                 TargetCashIndex.CashierGroups.Clear()
                 TargetCashIndex.CashierGroups = CashierGroups
+                ' The linked groups and tariffs follow the new list.
+                TargetCashIndex.ProcessCashierGroups()
                 TargetCashIndex.CashierFIO = CashierFIO
                 TargetCashIndex.CashierTel = CashierTel
                 TargetCashIndex.CashierEmail = CashierEmail
