@@ -50,4 +50,69 @@ Public Class ConsoleRoutersKTests
         End Try
     End Sub
 
+    ''' <summary>
+    ''' The NetFlow settings go back through OK; a router added with NetFlow as the source of its
+    ''' clients' traffic gets a listener on its flow port, and a NetFlow v5 packet sent there is
+    ''' counted for the client whose address it carries.
+    ''' </summary>
+    <Fact>
+    Public Sub NetFlowPacketToTheRoutersFlowPortIsCounted()
+        Dim T As New Settings.TarifInfo With {.Name = "home", .GUID = 7524100001}
+        Core.MyParams.Tarifs.Add(T)
+        Core.MyParams.Tarifs.Add(New Settings.TarifInfo With {.Name = "archive", .GUID = 7524100002})
+        Dim U As New User
+        U.Billing.Tarif = T
+        Dim IP As New Settings.IP_MAC_Info("10.24.0.5", "", Core.ConvertIPtoINT("10.24.0.5"), "", 0, U)
+        U.Autorize.IP_MAC.Clear()
+        U.Autorize.IP_MAC.Add(IP)
+        Core.UsersArray.Add(U)
+        Core.MyParams.FlowPort = FreePort()
+        Dim C As Settings.Connection = Nothing
+        Try
+            OnWindowThread(Sub()
+                               Dim F = SettingsWindow(MainWindow())
+                               Dialog(Of NetFlowConfig)(Sub() Press(F.FlowButton),
+                                                        Sub(W)
+                                                            W.CleanStatTime.Text = "45"
+                                                            W.Button1.PerformClick()
+                                                        End Sub)
+                               Dialog(Of AddTik)(Sub() F.ToolStripButton4.PerformClick(),
+                                                 Sub(W)
+                                                     W.MTSrvText.Text = "127.0.0.1"
+                                                     W.MTSrvPort.Text = CStr(FreePort())
+                                                     W.TrafficAndSpeedOption2.Checked = True
+                                                     W.UseNetFlow.Checked = True
+                                                     W.TarifsList.Items(0).Checked = True
+                                                     W.OKButton.PerformClick()
+                                                 End Sub)
+                               C = Assert.Single(Core.MyParams.ConnectParams)
+                           End Sub)
+            Assert.Equal(45, CInt(Core.MyParams.CleanStatTime))
+            Assert.Equal(Core.MyParams.FlowPort, C.FlowPort)
+            Assert.Contains(T.GUID, C.LinkedTarifs)
+            Assert.Single(Core.FlowListeners.States)
+
+            ' One v5 flow of 1500 bytes from the client's address.
+            Dim Packet(24 + 48 - 1) As Byte
+            Packet(1) = 5
+            Packet(3) = 1
+            Array.Copy({CByte(10), CByte(24), CByte(0), CByte(5)}, 0, Packet, 24, 4)
+            Array.Copy({CByte(198), CByte(51), CByte(100), CByte(9)}, 0, Packet, 28, 4)
+            Array.Copy({CByte(0), CByte(0), CByte(5), CByte(220)}, 0, Packet, 44, 4)
+            Packet(24 + 38) = 6
+            Using Sender As New Net.Sockets.UdpClient
+                Sender.Send(Packet, Packet.Length, "127.0.0.1", C.FlowPort)
+            End Using
+            Assert.True(PumpUntil(Function() IP.FlowTrafficTx = 1500, 10), "the flow was not counted")
+            Assert.True((Now - Core.LastFlowRecieved).TotalSeconds < 30)
+        Finally
+            If Not IsNothing(C) Then
+                C.Enabled = False
+                Core.MyParams.ConnectParams.Remove(C)
+                Core.ReFillMikroTiks(C.GUID, Core.TikActionInfo.Remove)
+            End If
+            Core.UsersArray.Remove(U)
+        End Try
+    End Sub
+
 End Class

@@ -71,7 +71,8 @@ Partial Module Core
 
     ''' <summary>
     ''' Brings MyParams.MTikObjects in line with MyParams.ConnectParams (one object per
-    ''' connection, in the same order) and hands each enabled router to a router thread.
+    ''' connection, in the same order), hands each enabled router to a router thread and
+    ''' starts or stops the routers' NetFlow listeners.
     ''' Remove drops the objects whose connection is gone; Edit reconnects the router with this
     ''' GUID (0: all routers) with its current settings; Add creates the missing objects.
     ''' </summary>
@@ -136,6 +137,9 @@ Partial Module Core
                     End SyncLock
                 End If
             Next
+            ' Each router taking NetFlow gets its listener on its flow port (and a removed one
+            ' loses it).
+            CheckFlowThreads()
         Catch ex As Exception
             ErrorToLog(ex, "", True)
         End Try
