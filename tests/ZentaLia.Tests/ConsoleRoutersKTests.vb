@@ -115,4 +115,54 @@ Public Class ConsoleRoutersKTests
         End Try
     End Sub
 
+    ''' <summary>
+    ''' A telnet device (Debian's telnetd on 127.0.0.1, through socat, with the local account
+    ''' tikdev) added from a tariff's device list: the device window's connection test logs in
+    ''' and says so, OK lists the device. A wrong password is reported by the test.
+    ''' </summary>
+    <Fact>
+    Public Sub TelnetDeviceIsTestedAndListedFromTheTariffWindow()
+        Dim Port As Integer = FreePort()
+        Dim Telnetd As Process = Process.Start(New ProcessStartInfo("socat", "TCP-LISTEN:" & Port & ",bind=127.0.0.1,reuseaddr,fork EXEC:/usr/sbin/telnetd") With {.UseShellExecute = False})
+        Dim Good As String = Nothing, Bad As String = Nothing
+        Try
+            Threading.Thread.Sleep(500)
+            OnWindowThread(Sub()
+                               Dim M = MainWindow()
+                               M.ГруппыToolStripMenuItem.PerformClick()
+                               Dim G = Opened(Of GRPForm)()
+                               Dialog(Of ADD_Tarif)(Sub() G.ToolStripButton1.PerformClick(),
+                                                    Sub(T)
+                                                        Dialog(Of TelnetsForm)(Sub() Press(T.PersButton),
+                                                                               Sub(L)
+                                                                                   Dialog(Of AddTelnet)(Sub() L.ToolStripButton1.PerformClick(),
+                                                                                                        Sub(W)
+                                                                                                            W.NameText.Text = "switch-1"
+                                                                                                            W.IPText.Text = "127.0.0.1"
+                                                                                                            W.PortText.Text = CStr(Port)
+                                                                                                            W.LoginText.Text = "tikdev"
+                                                                                                            W.PassText.Text = "wrong"
+                                                                                                            Bad = MessageShown(Sub() W.Button3.PerformClick())
+                                                                                                            W.PassText.Text = "tikdev1"
+                                                                                                            Good = MessageShown(Sub() W.Button3.PerformClick())
+                                                                                                            W.OnOff.Checked = True
+                                                                                                            W.OKButton.PerformClick()
+                                                                                                        End Sub)
+                                                                                   Assert.Equal(1, L.TelnetsList.VirtualListSize)
+                                                                                   L.Close()
+                                                                               End Sub)
+                                                        T.CButton.PerformClick()
+                                                    End Sub)
+                           End Sub)
+        Finally
+            Telnetd.Kill()
+        End Try
+        Assert.Equal("Strings(286)", Good)
+        Assert.NotEqual("Strings(286)", Bad)
+        Dim D = Assert.Single(Core.MyParams.MyTelnetConnections)
+        Assert.Equal("127.0.0.1", D.IP)
+        Assert.Equal(Port, D.Port)
+        Assert.Equal("tikdev", D.Login)
+    End Sub
+
 End Class
