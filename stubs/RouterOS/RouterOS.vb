@@ -16,6 +16,7 @@ Imports System.Text
 Imports System.Threading
 
 Public Class RouterOSApi
+    Inherits LoopbackServer
 
     ''' <summary>
     ''' The menus ("/queue/simple") and their items (property → value, ".id" among them).
@@ -27,7 +28,6 @@ Public Class RouterOSApi
     Public ReadOnly Sentences As New List(Of String)
     Public ReadOnly UserName As String
     Public ReadOnly Password As String
-    Private Listener As TcpListener
     Private NextID As Integer = 1
     Private Shared ReadOnly Enc As Encoding = Encoding.GetEncoding(1251)
 
@@ -71,32 +71,10 @@ Public Class RouterOSApi
     ''' Listens on 127.0.0.1 (Port 0: one the system picks); returns the port.
     ''' </summary>
     Public Function Start(Optional Port As Integer = 0) As Integer
-        Listener = New TcpListener(IPAddress.Loopback, Port)
-        Listener.Start()
-        Dim T As New Thread(AddressOf AcceptLoop) With {.IsBackground = True}
-        T.Start()
-        Return CType(Listener.LocalEndpoint, IPEndPoint).Port
+        Return Listen(Port)
     End Function
 
-    Public Sub [Stop]()
-        Try
-            Listener.Stop()
-        Catch
-        End Try
-    End Sub
-
-    Private Sub AcceptLoop()
-        Try
-            Do
-                Dim C As TcpClient = Listener.AcceptTcpClient()
-                Dim T As New Thread(Sub() Serve(C)) With {.IsBackground = True}
-                T.Start()
-            Loop
-        Catch
-        End Try
-    End Sub
-
-    Private Sub Serve(C As TcpClient)
+    Protected Overrides Sub Serve(C As TcpClient)
         Dim Logged As Boolean = False
         Dim Challenge As String = ""
         Try

@@ -10,6 +10,7 @@ Imports System.Text
 Imports System.Threading
 
 Public Class TVProviderProxy
+    Inherits LoopbackServer
 
     ''' <summary>
     ''' The packages: id, name and its channels' names.
@@ -19,38 +20,15 @@ Public Class TVProviderProxy
     ''' The addresses asked, as the request line names them.
     ''' </summary>
     Public ReadOnly Asked As New List(Of String)
-    Private Listener As TcpListener
 
     ''' <summary>
     ''' Listens on 127.0.0.1 (Port 0: one the system picks); returns the proxy's address.
     ''' </summary>
     Public Function Start(Optional Port As Integer = 0) As String
-        Listener = New TcpListener(IPAddress.Loopback, Port)
-        Listener.Start()
-        Dim T As New Thread(AddressOf AcceptLoop) With {.IsBackground = True}
-        T.Start()
-        Return "http://127.0.0.1:" & CType(Listener.LocalEndpoint, IPEndPoint).Port & "/"
+        Return "http://127.0.0.1:" & Listen(Port) & "/"
     End Function
 
-    Public Sub [Stop]()
-        Try
-            Listener.Stop()
-        Catch
-        End Try
-    End Sub
-
-    Private Sub AcceptLoop()
-        Try
-            Do
-                Dim C As TcpClient = Listener.AcceptTcpClient()
-                Dim T As New Thread(Sub() Serve(C)) With {.IsBackground = True}
-                T.Start()
-            Loop
-        Catch
-        End Try
-    End Sub
-
-    Private Sub Serve(C As TcpClient)
+    Protected Overrides Sub Serve(C As TcpClient)
         Try
             Using C
                 Dim S As NetworkStream = C.GetStream

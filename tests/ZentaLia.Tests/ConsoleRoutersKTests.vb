@@ -15,6 +15,16 @@ Public Class ConsoleRoutersKTests
         Core.SLC = New SaveLoadCore
     End Sub
 
+    ''' <summary>
+    ''' The router taken out again, its thread and listener stopped.
+    ''' </summary>
+    Private Shared Sub RemoveRouter(C As Settings.Connection)
+        If IsNothing(C) Then Exit Sub
+        C.Enabled = False
+        Core.MyParams.ConnectParams.Remove(C)
+        Core.ReFillMikroTiks(C.GUID, Core.TikActionInfo.Remove)
+    End Sub
+
     <Fact>
     Public Sub RouterAddedInTheSettingsIsSynced()
         Dim Api As New RouterOSApi("billing", "tik-secret")
@@ -41,11 +51,7 @@ Public Class ConsoleRoutersKTests
             Assert.Contains(Api.Items("/queue/type"), Function(I) I.ContainsKey("name") AndAlso I("name") = "MikroBILL_PCQ")
             Assert.Contains(Api.Items("/ip/firewall/nat"), Function(I) I("comment") = "MikroBILL Users NAT" And I("action") = "masquerade")
         Finally
-            If Not IsNothing(C) Then
-                C.Enabled = False
-                Core.MyParams.ConnectParams.Remove(C)
-                Core.ReFillMikroTiks(C.GUID, Core.TikActionInfo.Remove)
-            End If
+            RemoveRouter(C)
             Api.Stop()
         End Try
     End Sub
@@ -106,11 +112,7 @@ Public Class ConsoleRoutersKTests
             Assert.True(PumpUntil(Function() IP.FlowTrafficTx = 1500, 10), "the flow was not counted")
             Assert.True((Now - Core.LastFlowRecieved).TotalSeconds < 30)
         Finally
-            If Not IsNothing(C) Then
-                C.Enabled = False
-                Core.MyParams.ConnectParams.Remove(C)
-                Core.ReFillMikroTiks(C.GUID, Core.TikActionInfo.Remove)
-            End If
+            RemoveRouter(C)
             Core.UsersArray.Remove(U)
         End Try
     End Sub
