@@ -498,7 +498,7 @@ Partial Module Core
                         ' list lookup is skipped.
                         Dim CurIP As Int64 = ConvertIPtoINT2(FilterUsers.Trim("*"))
                         If Not CurIP = 0 Then
-                            Dim Second As List(Of Int64) = FindIndexCore.GetIpList3(USR.Autorize.IP_MAC(i).IP)
+                            Dim Second As List(Of Int64) = GetIpList3(USR.Autorize.IP_MAC(i).IP)
                             If Second.IndexOf(CurIP) > -1 Then
                                 Return True
                             End If
@@ -700,7 +700,7 @@ Partial Module Core
                             If USR.Autorize.IP_MAC(i).IP Like FilterUsers Then Return True
                             Dim CurIP As Int64 = ConvertIPtoINT2(FilterUsers.Trim("*"))
                             If Not CurIP = 0 Then
-                                Dim Second As List(Of Int64) = FindIndexCore.GetIpList3(USR.Autorize.IP_MAC(i).IP)
+                                Dim Second As List(Of Int64) = GetIpList3(USR.Autorize.IP_MAC(i).IP)
                                 If Second.IndexOf(CurIP) > -1 Then
                                     Return True
                                 End If

@@ -35,13 +35,15 @@ Partial Module Core
 
     ''' <summary>
     ''' Fills the message table. Its texts are not part of this program, so every entry is a
-    ''' placeholder that names its index, e.g. Strings(1280) = "Strings(1280)".
+    ''' placeholder that names its index, e.g. Strings(1280) = "Strings(1280)"; the file
+    ''' dialogs' filters get their pattern (AddDialogFilters).
     ''' </summary>
     Friend Sub InitStrings()
         Dim S As New List(Of String)(StringsCount)
         For i As Integer = 0 To StringsCount - 1
             S.Add("Strings(" & i & ")")
         Next
+        AddDialogFilters(S)
         Strings = S
     End Sub
 

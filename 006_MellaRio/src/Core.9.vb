@@ -139,66 +139,6 @@ Partial Module Core
         End Try
     End Sub
 
-    Public Sub GetIconIndex(ByVal Usr As User, ByRef LVI As ListViewItem)
-        Try
-            Dim bAsColor As System.Drawing.Color
-            Dim BlockedWithoutIA As Boolean = False
-            If Usr.Billing.Group.Name.Length > 0 Then
-                BlockedWithoutIA = Usr.Billing.Group.BlockWithoutAgent
-            ElseIf Usr.Billing.Tarif.Name.Length > 0 Then
-                BlockedWithoutIA = Usr.Billing.Tarif.BlockWithoutAgent
-            End If
-            ' The group's BlockWithoutAgent setting wins over the tariff's, and the tariff's is
-            ' used only when no group name is set.
-            Dim bAsAllowed As Boolean = If(BlockedWithoutIA, Usr.Billing.StatusON2, Usr.Billing.StatusON)
-            Dim bAsConnected As Boolean = Usr.ActiveState.Connected
-            ' When TISyncDirection is off, TI users take their allowed state from TIStatusON
-            ' instead.
-            If Usr.Billing.TIUser And Not MyParams.BillParams.TISyncDirection Then bAsAllowed = Usr.Billing.TIStatusON
-            If bAsAllowed Then
-                Dim CreditMoney As Single = Usr.Billing.MyCredit
-                Dim myMoney As Single = Math.Round(Usr.Billing.Money, 2, MidpointRounding.AwayFromZero)
-                ' Money is rounded to 2 places before the test. With a credit of 100, -50 gets the
-                ' credit colour, but -100 or below gets the enabled colour, because the bound is
-                ' strict.
-                If myMoney < 0 And myMoney > -CreditMoney Then
-                    bAsColor = Credit_User_color
-                Else
-                    bAsColor = Enabled_User_color
-                End If
-                ' Later colour checks override earlier ones. Promised payment or courtesy access
-                ' wins over turbo, and turbo wins over the credit/enabled colour.
-                If MyParams.UsersListProperties.ShowWhoIsTurbo Then
-                    If IsTurbo(Usr, 0) Then
-                        bAsColor = Turbo_User_color
-                    End If
-                End If
-                If MyParams.UsersListProperties.ShowWhoInDelayedPay Then
-                    If IsPromisedPay(Usr, 0) Or Usr.Billing.IsFriendlyAccess Then
-                        bAsColor = Credit_User_color
-                    End If
-                End If
-                If bAsConnected Then
-                    If Usr.ActiveState.ConnectedAgent Then
-                        LVI.ImageIndex = 3 'ConnectedAgent
-                    Else
-                        LVI.ImageIndex = 0 'Connceted
-                    End If
-                Else
-                    LVI.ImageIndex = 1 'Enabled
-                End If
-            Else
-                ' The disabled colour is used only for non-TI users whose Autorize is enabled. All
-                ' others get the stopped colour.
-                bAsColor = If(Usr.Autorize.Enabled And Not Usr.Billing.TIUser, Disabled_User_color, Stoped_User_color)
-                LVI.ImageIndex = 2 'ACLisDisabled
-            End If
-            LVI.ForeColor = bAsColor
-        Catch ex As Exception
-            ErrorToLog(ex)
-        End Try
-    End Sub
-
     Friend Function GetAddressesRangeFromLanList(ByVal LanListText As String) As List(Of IPRange)
         GetAddressesRangeFromLanList = New List(Of IPRange)
         Try

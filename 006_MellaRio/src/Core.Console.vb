@@ -391,4 +391,13 @@ Partial Module Core
         End Try
     End Sub
 
+    ''' <summary>
+    ''' A message to the client's agent, sent by the server (MSG_TO_AGENT: tag, client, the
+    ''' message as RTF).
+    ''' </summary>
+    Friend Sub SendMessageToAgent(ByVal Usr As User, ByVal MsgRTF As String)
+        Dim G As Long = GetRandomString(15, {"1", "2", "3", "4", "5", "6", "7", "8", "9"})
+        SVC_Connector.CMD_Stack2.Add(New ServiceConnector.CMD_Stack_info(String.Join(ChrW(1), {"MSG_TO_AGENT", CStr(G), CStr(Usr.Autorize.ShortGUID), MsgRTF}), G))
+    End Sub
+
 End Module

@@ -4,6 +4,20 @@ Imports ZedGraph
 
 ' The console's Core functions that the server program (003_ZentaLia) links too.
 Partial Module Core
+    ''' <summary>
+    ''' Gives a file dialog's form to the message-table entries the programs give a dialog as
+    ''' its Filter: the table's texts are placeholders, and a dialog takes a filter only as
+    ''' "description|pattern", so each of these entries gets "|" and its dialog's file pattern.
+    ''' </summary>
+    Friend Sub AddDialogFilters(Table As List(Of String))
+        Dim Patterns As New Dictionary(Of Integer, String) From {
+            {185, "*.txt"}, {190, "*.bmp;*.png;*.jpg;*.jpeg;*.gif"}, {573, "*.*"}, {653, "*.xml"},
+            {698, "*.xls;*.xlsx"}, {957, "*.pem"}, {1061, "*.*"}}
+        For Each F In Patterns
+            If F.Key < Table.Count Then Table(F.Key) &= "|" & F.Value
+        Next
+    End Sub
+
 #Region "Size of a client's personal fee and of a service's charge when it is switched on"
     ''' <summary>
     ''' Returns {day cost, port charge}, each passed through TrimDigit(…, 2). After a caught error
@@ -786,25 +800,6 @@ Partial Module Core
     End Function
 #End Region
 
-#Region "Messages to the subscriber's agent"
-    Friend Sub SendMessageToAgent(ByVal Usr As User, ByVal MsgRTF As String)
-        Try
-            Dim MsgGUID As Long = GetRandomString(15, {0, 1, 2, 3, 4, 5, 6, 7, 8, 9})
-            Usr.ActiveState.MSGtoSend.Add(CStr(MsgGUID) & "/*\" & MsgRTF)
-            Dim PlainText As String = MsgRTF
-            Dim RTFconv As New System.Windows.Forms.RichTextBox
-            ' The RichTextBox only converts RTF to plain text for the stored summary.
-            RTFconv.Rtf = MsgRTF
-            PlainText = RTFconv.Text
-            RTFconv.Dispose()
-            RTFconv = Nothing
-            ' Mid is 1-based, so the plain-text column gets at most the first 254 characters.
-            AddToSQLStack(String.Format("INSERT INTO `agent_msgs` VALUES('{0}','{1}','{2}','{3}','{4}','{5}', '{6}')", Usr.Autorize.Client, Usr.Autorize.ShortGUID, Now.ToString("yyyy-MM-dd HH:mm:ss"), EscapeString(MsgRTF), EscapeString(Mid(PlainText, 1, 254)), MsgGUID, 0), False)
-        Catch ex As Exception
-            ErrorToLog(ex)
-        End Try
-    End Sub
-#End Region
 
     ''' <summary>
     ''' Only shortcuts with an icon id and no icon yet are fetched, all in one UNION query. Each row
@@ -865,6 +860,70 @@ Partial Module Core
     Friend Stoped_User_color As Color = Color.Red 'Цвет пользователя в базе
     Friend Credit_User_color As Color = Color.DarkOrange 'Цвет пользователя в базе
     Friend Turbo_User_color As Color = Color.Blue 'Цвет пользователя в базе
+
+    ''' <summary>
+    ''' A client row's state icon (connected, connected with the agent, allowed, stopped) and
+    ''' text colour (the colours above); both consoles' client lists use it.
+    ''' </summary>
+    Public Sub GetIconIndex(ByVal Usr As User, ByRef LVI As ListViewItem)
+        Try
+            Dim bAsColor As System.Drawing.Color
+            Dim BlockedWithoutIA As Boolean = False
+            If Usr.Billing.Group.Name.Length > 0 Then
+                BlockedWithoutIA = Usr.Billing.Group.BlockWithoutAgent
+            ElseIf Usr.Billing.Tarif.Name.Length > 0 Then
+                BlockedWithoutIA = Usr.Billing.Tarif.BlockWithoutAgent
+            End If
+            ' The group's BlockWithoutAgent setting wins over the tariff's, and the tariff's is
+            ' used only when no group name is set.
+            Dim bAsAllowed As Boolean = If(BlockedWithoutIA, Usr.Billing.StatusON2, Usr.Billing.StatusON)
+            Dim bAsConnected As Boolean = Usr.ActiveState.Connected
+            ' When TISyncDirection is off, TI users take their allowed state from TIStatusON
+            ' instead.
+            If Usr.Billing.TIUser And Not MyParams.BillParams.TISyncDirection Then bAsAllowed = Usr.Billing.TIStatusON
+            If bAsAllowed Then
+                Dim CreditMoney As Single = Usr.Billing.MyCredit
+                Dim myMoney As Single = Math.Round(Usr.Billing.Money, 2, MidpointRounding.AwayFromZero)
+                ' Money is rounded to 2 places before the test. With a credit of 100, -50 gets the
+                ' credit colour, but -100 or below gets the enabled colour, because the bound is
+                ' strict.
+                If myMoney < 0 And myMoney > -CreditMoney Then
+                    bAsColor = Credit_User_color
+                Else
+                    bAsColor = Enabled_User_color
+                End If
+                ' Later colour checks override earlier ones. Promised payment or courtesy access
+                ' wins over turbo, and turbo wins over the credit/enabled colour.
+                If MyParams.UsersListProperties.ShowWhoIsTurbo Then
+                    If IsTurbo(Usr, 0) Then
+                        bAsColor = Turbo_User_color
+                    End If
+                End If
+                If MyParams.UsersListProperties.ShowWhoInDelayedPay Then
+                    If IsPromisedPay(Usr, 0) Or Usr.Billing.IsFriendlyAccess Then
+                        bAsColor = Credit_User_color
+                    End If
+                End If
+                If bAsConnected Then
+                    If Usr.ActiveState.ConnectedAgent Then
+                        LVI.ImageIndex = 3 'ConnectedAgent
+                    Else
+                        LVI.ImageIndex = 0 'Connceted
+                    End If
+                Else
+                    LVI.ImageIndex = 1 'Enabled
+                End If
+            Else
+                ' The disabled colour is used only for non-TI users whose Autorize is enabled. All
+                ' others get the stopped colour.
+                bAsColor = If(Usr.Autorize.Enabled And Not Usr.Billing.TIUser, Disabled_User_color, Stoped_User_color)
+                LVI.ImageIndex = 2 'ACLisDisabled
+            End If
+            LVI.ForeColor = bAsColor
+        Catch ex As Exception
+            ErrorToLog(ex)
+        End Try
+    End Sub
 
     Friend Function CheckDB(ByRef SQLobj As SQL, ByRef NowClosing As Boolean) As Boolean
         Try

@@ -53,7 +53,6 @@ Partial Module Core
     Friend ULOCKED_p500_LIC As Boolean 'Выключен ключ пополнения на пользователя
     Friend GlobalLanguageChange As String 'Глобальная информация о смене языка в сеансах
     Friend DHCP_POOL2 As List(Of DHCP) 'Глобальная информация о сетевом окружении, открытом в DHCPForm
-    Friend LastUsers As List(Of Long) 'Последние операторы
     Friend NoUseWaiterPack As Boolean 'Не использовать таблицу ожидания обработки
     Friend ChangedServiceGUID As Boolean 'Был ли изменен GUID Сервиса
     Friend NowImport As Boolean 'Сейчас идет импорт

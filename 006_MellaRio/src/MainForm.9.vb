@@ -2,18 +2,6 @@ Partial Friend Class MainForm
     Inherits Form
 
     ''' <summary>
-    ''' When the client list was last filtered; the server's new client list sets it a minute back.
-    ''' </summary>
-    Friend Property FilterTime As Date
-        Get
-            Return _FilterTime
-        End Get
-        Set(value As Date)
-            _FilterTime = value
-        End Set
-    End Property
-
-    ''' <summary>
     ''' The tool strip's settings button.
     ''' </summary>
     Friend Sub ToolStripButton1_Click(sender As Object, e As EventArgs) Handles ToolStripButton1_777.Click
@@ -52,6 +40,8 @@ Partial Friend Class MainForm
                 SVC_Connector.Disposed = True
                 SVC_Connector.Close()
             End If
+            ' The next logon's cashier opens this window again (MyCashier's first assignment).
+            MyCashier = Nothing
             Hide()
             If Not IsNothing(MainLoginForm) AndAlso Not MainLoginForm.IsDisposed Then MainLoginForm.Show()
         Catch ex As Exception

@@ -100,14 +100,10 @@ Partial Friend Class MainForm
     End Sub
 
     ''' <summary>
-    ''' The payments window, searching for the selected clients.
+    ''' The payments window of the selected clients.
     ''' </summary>
     Private Sub PaymentsMenu_Click(sender As Object, e As EventArgs) Handles PaymentsMenu.Click, PaymentsMenuTop.ButtonClick, ToolStripMenuItem79.Click
-        OpenWindow(Function()
-                       Dim F As New MoneyBilling
-                       F.SearchBOX.Text = String.Join(";", GetSelectedUsers().Select(Function(U) U.Autorize.Client))
-                       Return F
-                   End Function, MoneysWindows)
+        ShowPayments(GetSelectedUsers())
     End Sub
 
     ''' <summary>

@@ -73,7 +73,7 @@ Partial Friend Class MainForm
     ''' Payments no client was found for, and the payments that went astray: the payments window.
     ''' </summary>
     Private Sub НеопознанныеПлатежиToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles НеопознанныеПлатежиToolStripMenuItem.Click, LostPayments_777.Click
-        OpenWindow(New MoneyBilling, MoneysWindows)
+        ShowPayments(New List(Of User))
     End Sub
 
     ''' <summary>
@@ -88,8 +88,15 @@ Partial Friend Class MainForm
     ''' <summary>
     ''' The log of sent SMS, e-mails and agent messages.
     ''' </summary>
-    Private Sub ЭToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles ЭToolStripMenuItem.Click, ЛогОтправленныхСообщенийToolStripMenuItem.Click, SendSMSmenuTop.ButtonClick
+    Private Sub ЭToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles ЭToolStripMenuItem.Click, ЛогОтправленныхСообщенийToolStripMenuItem.Click
         Call New SMSstat().Show()
+    End Sub
+
+    ''' <summary>
+    ''' The SMS tool button itself: the SMS settings (gateways, texts, sending hours).
+    ''' </summary>
+    Private Sub SendSMSmenuTop_ButtonClick(sender As Object, e As EventArgs) Handles SendSMSmenuTop.ButtonClick
+        Call New SMSConfig().Show()
     End Sub
 #End Region
 
@@ -297,6 +304,22 @@ Partial Friend Class MainForm
     End Sub
 
     ''' <summary>
+    ''' The legend's colour marks, each painted in the row colour of its client state.
+    ''' </summary>
+    Private Sub LegendColor_Paint(sender As Object, e As PaintEventArgs) Handles InEnabledColor.Paint, InDisabledColor.Paint, InStopedColor.Paint, InCreditColor.Paint, InTurboColor.Paint
+        Dim C As Color = Enabled_User_color
+        Select Case True
+            Case sender Is InDisabledColor : C = Disabled_User_color
+            Case sender Is InStopedColor : C = Stoped_User_color
+            Case sender Is InCreditColor : C = Credit_User_color
+            Case sender Is InTurboColor : C = Turbo_User_color
+        End Select
+        Using B As New SolidBrush(C)
+            e.Graphics.FillRectangle(B, 2, 2, CType(sender, ToolStripItem).Width - 4, CType(sender, ToolStripItem).Height - 4)
+        End Using
+    End Sub
+
+    ''' <summary>
     ''' The clients with a promised payment (the legend's credit label).
     ''' </summary>
     Private Sub InCreditLabel_Click(sender As Object, e As EventArgs) Handles InCreditLabel.Click
@@ -343,6 +366,18 @@ Partial Friend Class MainForm
 #End Region
 
 #Region "The filter panel and the list's view"
+    ''' <summary>
+    ''' When the client list was last filtered; the server's new client list sets it a minute back.
+    ''' </summary>
+    Friend Property FilterTime As Date
+        Get
+            Return _FilterTime
+        End Get
+        Set(value As Date)
+            _FilterTime = value
+        End Set
+    End Property
+
     ''' <summary>
     ''' The list is filled again at the next tick of the window's timer.
     ''' </summary>

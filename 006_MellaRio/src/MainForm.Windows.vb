@@ -109,7 +109,7 @@ Partial Friend Class MainForm
     ''' again is the server's).
     ''' </summary>
     Private Sub PayLog_Click(sender As Object, e As EventArgs) Handles ЛогПополненийЧерезEmailToolStripMenuItem.Click, ЛогПополненийЧерезSMSToolStripMenuItem.Click
-        OpenWindow(New MoneyBilling, MoneysWindows)
+        ShowPayments(New List(Of User))
     End Sub
 
     ''' <summary>
@@ -117,6 +117,18 @@ Partial Friend Class MainForm
     ''' </summary>
     Private Sub ContextMenuStrip2_MouseWheel(sender As Object, e As MouseEventArgs) Handles ContextMenuStrip2.MouseWheel
         ScroolStripMenu(ContextMenuStrip2, e)
+    End Sub
+
+    ''' <summary>
+    ''' The payments window of these clients (all clients when there are none).
+    ''' </summary>
+    Friend Sub ShowPayments(Users As List(Of User))
+        OpenWindow(Function()
+                       Dim F As New MoneyBilling
+                       F.ClientsList = Users.Cast(Of Object).ToList
+                       F.AllClients.Checked = Users.Count = 0
+                       Return F
+                   End Function, MoneysWindows)
     End Sub
 
 End Class

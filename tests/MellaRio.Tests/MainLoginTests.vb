@@ -15,7 +15,7 @@ Public Class MainLoginTests
     ''' A server with two tariffs, a group and a client on each tariff, added as an API terminal of
     ''' its administrator "Admin" adds them, listening for consoles on a free port; returns the port.
     ''' </summary>
-    Private Shared Function StartServer() As Integer
+    Friend Shared Function StartServer() As Integer
         Global.Core.CreateParams(False)
         Global.Core.SLC = New Global.ZentaLia.SaveLoadCore
         Global.Core.SLC2 = New Global.ZentaLia.SaveLoadCore2
@@ -52,7 +52,7 @@ Public Class MainLoginTests
     ''' <summary>
     ''' The console as its start makes it, its login form shown and OK pressed with these values.
     ''' </summary>
-    Private Shared Function LogIn(Port As Integer, Password As String) As MellaRio.MainLogin
+    Friend Shared Function LogIn(Port As Integer, Password As String) As MellaRio.MainLogin
         MellaRio.Core.InitStrings()
         MellaRio.Core.CreateParams()
         Dim F As New MellaRio.MainLogin
@@ -64,7 +64,7 @@ Public Class MainLoginTests
         Return F
     End Function
 
-    Private Shared Function WaitFor(Cond As Func(Of Boolean), Seconds As Integer) As Boolean
+    Friend Shared Function WaitFor(Cond As Func(Of Boolean), Seconds As Integer) As Boolean
         Dim Till = Now.AddSeconds(Seconds)
         Do
             Application.DoEvents()
@@ -74,7 +74,7 @@ Public Class MainLoginTests
         Return False
     End Function
 
-    Private Shared Sub Close(F As MellaRio.MainLogin)
+    Friend Shared Sub Close(F As MellaRio.MainLogin)
         If Not IsNothing(MellaRio.Core.SVC_Connector) Then
             MellaRio.Core.SVC_Connector.Disposed = True
             MellaRio.Core.SVC_Connector.Close()

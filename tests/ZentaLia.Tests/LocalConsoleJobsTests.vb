@@ -70,7 +70,7 @@ Public Class LocalConsoleJobsTests
     ''' <summary>
     ''' The main window shown on its own thread; Body runs there. No job logs an error.
     ''' </summary>
-    Private Shared Sub WithMainWindow(Body As Action(Of MainForm))
+    Friend Shared Sub WithMainWindow(Body As Action(Of MainForm))
         FormEventsTests.OnWindowThread(
             Sub()
                 Dim F As New MainForm
@@ -94,26 +94,6 @@ Public Class LocalConsoleJobsTests
     Private Shared Function Opened(Of T As Form)() As T
         Assert.True(MyConfigTests.PumpUntil(Function() Application.OpenForms.OfType(Of T).Any(Function(W) W.Visible)), GetType(T).Name & " did not open")
         Return Application.OpenForms.OfType(Of T).Last(Function(W) W.Visible)
-    End Function
-
-    ''' <summary>
-    ''' Answers the next dialog that opens over the window thread (a window the handler shows
-    ''' modally, or a message box when TypeName is "MessageBoxForm"): Act runs on it from a timer
-    ''' of the window thread while the dialog waits. Returns what was seen, for the asserts.
-    ''' </summary>
-    Private Shared Function Answer(Of T As Form)(Act As Action(Of T), Optional TypeName As String = Nothing) As List(Of T)
-        Dim Seen As New List(Of T)
-        Dim Known As New HashSet(Of Form)(Application.OpenForms.Cast(Of Form))
-        Dim Tm As New Timer With {.Interval = 100}
-        AddHandler Tm.Tick, Sub()
-                                Dim W As T = Application.OpenForms.OfType(Of T).FirstOrDefault(Function(X) X.Visible And Not Known.Contains(X) And (TypeName Is Nothing OrElse X.GetType.Name = TypeName))
-                                If IsNothing(W) Then Exit Sub
-                                Tm.Stop()
-                                Seen.Add(W)
-                                Act(W)
-                            End Sub
-        Tm.Start()
-        Return Seen
     End Function
 
     ''' <summary>

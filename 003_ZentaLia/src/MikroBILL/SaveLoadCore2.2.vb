@@ -15,8 +15,8 @@ Partial Class SaveLoadCore2
     ''' is its meaning. Every field is always written, even when empty, so that later positions do
     ''' not shift. With IsMikroREMOTE set, the connection block, the last activity time, the PPP
     ''' uptimes, the Speed and Traffic custom fields and the friendly-access seconds are left out.
-    ''' With SafeAction set, the turbo/promise field is left empty. The result is "" on shutdown or
-    ''' on any exception.
+    ''' With SafeAction set, the turbo/promise field is the cached one. The result is "" on shutdown
+    ''' or on any exception.
     ''' </summary>
     Friend Function GetUsersStates(USR As User, NumID As Integer, IsMikroREMOTE As Boolean, Optional SafeAction As Boolean = True) As String
         Try
@@ -309,13 +309,13 @@ Partial Class SaveLoadCore2
                 ' The value is recomputed only when NeedToUpdateRecomendations is set or the
                 ' cached array is empty. The result is stored back into PrevGetTurboAndPromisePay
                 ' and joined with "*". When SafeAction is set, GetTurboAndPromisePay is never
-                ' called.
+                ' called: the cached array is written as it is (empty before a first computation).
+                ' The console reads from this field what a client may start (its menus' promised
+                ' payment, turbo and reservation checks).
                 If Not SafeAction Then
                     If .Billing.NeedToUpdateRecomendations Or .Billing.PrevGetTurboAndPromisePay.Length = 0 Then .Billing.PrevGetTurboAndPromisePay = Core_Base.GetTurboAndPromisePay(USR, True, False, False)
-                    sb.Append(Join(.Billing.PrevGetTurboAndPromisePay, "*"))
-                Else
-                    sb.Append("")
                 End If
+                sb.Append(Join(.Billing.PrevGetTurboAndPromisePay, "*"))
                 sb.Append(DvD)
                 sb.Append(DateToBinary(.Billing.WebAuthStarted))
                 sb.Append(DvD)

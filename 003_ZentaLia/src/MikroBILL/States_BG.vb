@@ -665,8 +665,10 @@ BadState_Skip:
                     End If
                     '#############################################################################################################################################
                     If ServerWithOpenConnection Then
-                        usr.ActiveState.MikroExport = SLC2.GetUsersStates(usr, i11, True)
+                        ' The API record first: it computes the turbo/promise field the
+                        ' console's record takes from the cache.
                         usr.ActiveState.MikroExport2 = SLC2.GetUsersStates(usr, i11)
+                        usr.ActiveState.MikroExport = SLC2.GetUsersStates(usr, i11, True)
                         usr.ActiveState.MikroExport3 = SLC2.GetUsersStates3(usr, i11)
                         LastUpdateMikro = Now
                     Else

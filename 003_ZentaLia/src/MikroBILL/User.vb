@@ -6,7 +6,7 @@ Partial Friend Class User
     ''' Personal details of one subscriber. The name setters keep the transliterated copies in step,
     ''' and the address setters keep the upper-case copies in step.
     ''' </summary>
-    Friend Class PersonalInfo2
+    Partial Friend Class PersonalInfo2
         Implements ICloneable
 
 

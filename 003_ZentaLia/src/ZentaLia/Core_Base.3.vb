@@ -57,7 +57,7 @@ Partial Module Core
     ''' <summary>
     ''' The user interface messages, by index.
     ''' </summary>
-    Friend Property Strings As List(Of String) = PlaceholderTable("Strings")
+    Friend Property Strings As List(Of String) = StringsTable()
     ''' <summary>
     ''' The messages of the web cabinet, by index.
     ''' </summary>
@@ -65,12 +65,23 @@ Partial Module Core
 
     ''' <summary>
     ''' Fills both message tables. Their texts are not part of this program, so every entry is a
-    ''' placeholder that names its index, e.g. Strings(1280) = "Strings(1280)".
+    ''' placeholder that names its index, e.g. Strings(1280) = "Strings(1280)"; the file
+    ''' dialogs' filters get their pattern (AddDialogFilters).
     ''' </summary>
     Friend Sub InitStrings()
-        Strings = PlaceholderTable("Strings")
+        Strings = StringsTable()
         Strings_WEB = PlaceholderTable("Strings_WEB")
     End Sub
+
+    ''' <summary>
+    ''' The interface messages' placeholders, the file dialogs' filters among them in a dialog's
+    ''' form (AddDialogFilters).
+    ''' </summary>
+    Private Function StringsTable() As List(Of String)
+        Dim S As List(Of String) = PlaceholderTable("Strings")
+        AddDialogFilters(S)
+        Return S
+    End Function
 
     Private Function PlaceholderTable(Name As String) As List(Of String)
         Dim S As New List(Of String)(StringsCount)

@@ -67,4 +67,26 @@ Partial Module Core
         ProcessServiceDisable(FindIndexCore.FindServiceIndexFromGUID(SVC_GUID), Usr, InitiatorGUID:=MyCashier.GUID)
     End Sub
 
+    ''' <summary>
+    ''' A message to the client's agent: queued for the agent's next connection and kept in
+    ''' agent_msgs.
+    ''' </summary>
+    Friend Sub SendMessageToAgent(ByVal Usr As User, ByVal MsgRTF As String)
+        Try
+            Dim MsgGUID As Long = GetRandomString(15, {0, 1, 2, 3, 4, 5, 6, 7, 8, 9})
+            Usr.ActiveState.MSGtoSend.Add(CStr(MsgGUID) & "/*\" & MsgRTF)
+            Dim PlainText As String = MsgRTF
+            Dim RTFconv As New System.Windows.Forms.RichTextBox
+            ' The RichTextBox only converts RTF to plain text for the stored summary.
+            RTFconv.Rtf = MsgRTF
+            PlainText = RTFconv.Text
+            RTFconv.Dispose()
+            RTFconv = Nothing
+            ' Mid is 1-based, so the plain-text column gets at most the first 254 characters.
+            AddToSQLStack(String.Format("INSERT INTO `agent_msgs` VALUES('{0}','{1}','{2}','{3}','{4}','{5}', '{6}')", Usr.Autorize.Client, Usr.Autorize.ShortGUID, Now.ToString("yyyy-MM-dd HH:mm:ss"), EscapeString(MsgRTF), EscapeString(Mid(PlainText, 1, 254)), MsgGUID, 0), False)
+        Catch ex As Exception
+            ErrorToLog(ex)
+        End Try
+    End Sub
+
 End Module

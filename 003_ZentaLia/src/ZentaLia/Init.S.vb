@@ -15,6 +15,9 @@ Public Class Init
 
     Private Sub Init_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         StartCore(False)
+        ' The client list's columns, as the remote console makes them at its start, where the
+        ' configuration holds none.
+        If MyParams.Columns.Count = 0 Then MyParams.CreateColumnsList()
         MainFRM = New MainForm
         AddHandler MainFRM.FormClosed, Sub() Close()
         MainFRM.Show()

@@ -107,4 +107,16 @@ Partial Class MainForm
         F.Show()
     End Sub
 
+    ''' <summary>
+    ''' The payments window of these clients (all clients when there are none).
+    ''' </summary>
+    Friend Sub ShowPayments(Users As List(Of User))
+        OpenWindow(Function()
+                       Dim F As New MoneyBilling
+                       F.ClientsList = Users
+                       F.AllClients.Checked = Users.Count = 0
+                       Return F
+                   End Function, MoneysWindows)
+    End Sub
+
 End Class

@@ -319,7 +319,7 @@ Friend Class MenuForm
                 ' On no match, retry once with each Latin key replaced by the Cyrillic letter on
                 ' the same key, e.g. typed "RFP" becomes "КАЗ". Text is uppercased first because
                 ' the pairs hold uppercase letters only.
-                Dim layout() As String = {"QЙ", "WЦ", "EУ", "RК", "TЕ", "YН", "UГ", "IШ", "OЩ", "PЗ", "[Х", "]Ъ", "AФ", "SЫ", "DВ", "FА", "GП", "HР", "JО", "KЛ", "LД", ";Ж", "'Э", "ZЯ", "XЧ", "CС", "VМ", "BИ", "NТ", "MЬ", ",Б", ".Ю", "/."}
+                Dim layout() As String = ReplacerArray
                 If ct < 2 Then
                     ' Pairs apply in order, so ".Ю" runs before "/." and a typed "/" ends as "."
                     ' rather than "Ю".

@@ -126,14 +126,31 @@ Partial Module ServiceBG_Core
     End Sub
 
     ''' <summary>
-    ''' START_TURBO (tag, client, turbo GUID; 0 the tariff's turbo) and STOP_TURBO (tag, client).
+    ''' START_TURBO (tag, client, turbo GUID; 0 the tariff's turbo) and STOP_TURBO (tag, client); from
+    ''' a console START_TURBO (turbo GUID, client) and STOP_TURBO (client).
     ''' </summary>
     Friend Sub Service_START_TURBO(ConnectedTerminal As ConnectedTerminalInfo, SBG As ServiceBG, MyCommand As String(), CIND As CashierInfo)
+        If ConnectedTerminal.ConnectionType <> ConnectedTerminalInfo.ConnectionTypeInfo.API_Engine Then
+            ' A console's form: turbo GUID, client; no answer.
+            If Not IsNothing(CIND) AndAlso CIND.CheckPermission(CashierPermission.ProcessServices) Then
+                Dim C As User = FindUSRindexFromShortGUID(CLng(MyCommand(2)))
+                If Not IsNothing(C) Then StartTurbo(C, "*", CLng(Val(MyCommand(1))), CIND.GUID, InitiatorType.Cashier)
+            End If
+            Exit Sub
+        End If
         Dim U = APIClient(ConnectedTerminal, SBG, MyCommand, CIND, CashierPermission.ProcessServices)
         If Not IsNothing(U) Then SBG.Send(ConnectedTerminal, "WAITER", MyCommand(1), CStr(StartTurbo(U, "*", CLng(Val(MyCommand(3))), CIND.GUID, InitiatorType.CashierAPI)))
     End Sub
 
     Friend Sub Service_STOP_TURBO(ConnectedTerminal As ConnectedTerminalInfo, SBG As ServiceBG, MyCommand As String(), CIND As CashierInfo)
+        If ConnectedTerminal.ConnectionType <> ConnectedTerminalInfo.ConnectionTypeInfo.API_Engine Then
+            ' A console's form: the client; no answer.
+            If Not IsNothing(CIND) AndAlso CIND.CheckPermission(CashierPermission.ProcessServices) Then
+                Dim C As User = FindUSRindexFromShortGUID(CLng(MyCommand(1)))
+                If Not IsNothing(C) Then StopTurbo(C, CIND.GUID, InitiatorType.Cashier)
+            End If
+            Exit Sub
+        End If
         Dim U = APIClient(ConnectedTerminal, SBG, MyCommand, CIND, CashierPermission.ProcessServices)
         If Not IsNothing(U) Then SBG.Send(ConnectedTerminal, "WAITER", MyCommand(1), CStr(StopTurbo(U, CIND.GUID, InitiatorType.CashierAPI)))
     End Sub

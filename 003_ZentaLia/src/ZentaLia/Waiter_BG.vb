@@ -276,7 +276,7 @@ Friend Class Waiter_BG
         With U.ActiveState
             Select Case Kind
                 Case 1
-                    Return If(.MikroExportHash <> -1, .MikroExport, SLC2.GetUsersStates(U, Index, True))
+                    Return If(.MikroExportHash <> -1, .MikroExport, SLC2.GetUsersStates(U, Index, True, False))
                 Case 2
                     Return If(.MikroExportHash2 <> -1, .MikroExport2, SLC2.GetUsersStates(U, Index))
                 Case Else
