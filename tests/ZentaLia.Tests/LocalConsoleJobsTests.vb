@@ -222,6 +222,55 @@ Public Class LocalConsoleJobsTests
     End Sub
 
     ''' <summary>
+    ''' Cards (I): the cards window of the main window; a batch of three cards of 100 made in the
+    ''' batch window (a bad count refused first) and listed; a selling point added in the selling
+    ''' window and given to two of the cards.
+    ''' </summary>
+    <Fact>
+    Public Sub CardsAreMadeListedAndGivenToASellingPoint()
+        Sql("DELETE FROM `cards`")
+        WithMainWindow(
+            Sub(F)
+                F.КартыОплатыToolStripMenuItem.PerformClick()
+                Dim Cards = Opened(Of CardsFRM)()
+                Dim Refused As List(Of Form) = Nothing
+                Answer(Of CreateCards)(Sub(C)
+                                           FormEventsTests.Activate(C)
+                                           C.CardsN.Text = "x"
+                                           Refused = ConfirmMessage()
+                                           C.Button1.PerformClick()
+                                           C.CardsN.Text = "3"
+                                           C.ParN.Text = "100"
+                                           C.Button1.PerformClick()
+                                       End Sub)
+                Cards.NewCard.PerformClick()
+                Assert.Single(Refused)
+                Assert.Equal({"100", "100", "100"}, Column("SELECT `cardpar` FROM `cards`"))
+                Assert.True(MyConfigTests.PumpUntil(Function() Cards.CardsList.VirtualListSize = 3), "the list shows no 3 cards")
+
+                Cards.ToolStripButton8.PerformClick()
+                Dim Points = Opened(Of SellCards)()
+                Answer(Of AddSellCard)(Sub(A)
+                                           A.NameText.Text = "Kiosk"
+                                           A.Button1.PerformClick()
+                                       End Sub)
+                Points.ToolStripButton15.PerformClick()
+                Dim Kiosk = Core.MyParams.SellingPoints.Single
+                Assert.Equal("Kiosk", Kiosk.Name)
+                Points.Close()
+
+                Cards.CardsList.SelectedIndices.Add(0)
+                Cards.CardsList.SelectedIndices.Add(1)
+                Answer(Of SelectSellingPoint)(Sub(S)
+                                                  S.SellPointsBOX.Text = "Kiosk"
+                                                  S.Button1.PerformClick()
+                                              End Sub)
+                Cards.ВыбратьПунктПродажиToolStripMenuItem.PerformClick()
+                Assert.Equal(2, Column("SELECT `cardno` FROM `cards` WHERE `selling_point` = " & Kiosk.GUID).Count)
+            End Sub)
+    End Sub
+
+    ''' <summary>
     ''' Tariffs (C): the lists window of the main menu on its tariffs; two tariffs added in the
     ''' tariff window (a name too short refused), the first with a turbo, a promised payment and
     ''' day and month limits from its limit windows; then its fee changed in the same window.

@@ -89,5 +89,6 @@ Partial Module Core
         MyParams.EtalonChars = Split("0 1 2 3 4 5 6 7 8 9 A B C D E F G H I J K L M N O P Q R S T U V W X Y Z a b c d e f g h i j k l m n o p q r s t u v w x y z")
         MyParams.CharsToLogin = MyParams.EtalonChars
         MyParams.CharsToLogin0 = MyParams.EtalonChars
+        MyParams.CharsToLogin2 = MyParams.EtalonChars
     End Sub
 End Module
