@@ -271,6 +271,57 @@ Public Class LocalConsoleJobsTests
     End Sub
 
     ''' <summary>
+    ''' Two clients of the Home tariff, as the server holds them.
+    ''' </summary>
+    Private Shared Sub AddClients()
+        For Each N In {1, 2}
+            Dim U As New User(False)
+            U.Autorize.Client = "client" & N
+            U.Autorize.Login = "login" & N
+            U.Autorize.Enabled = True
+            U.Billing.SetTarif("Home")
+            Core.UsersArray.Add(U)
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' Tickets (J): the tickets window of the main window; two tickets made in its new-ticket
+    ''' window, listed; the first one's comment changed and the ticket closed through its
+    ''' ticket window and the closing window.
+    ''' </summary>
+    <Fact>
+    Public Sub TicketsAreMadeEditedAndClosedInTheTicketsWindow()
+        Sql("DELETE FROM `tickets`")
+        AddClients()
+        WithMainWindow(
+            Sub(F)
+                F.TicketsMenu.PerformClick()
+                Dim Tickets = Opened(Of UsrMessages)()
+                For Each N In {1, 2}
+                    Answer(Of AddTicketFRM)(Sub(A)
+                                                A.ClientsBOX.Text = "client" & N
+                                                A.prichina.Text = "No link " & N
+                                                A.Button1.PerformClick()
+                                            End Sub)
+                    Tickets.ToolStripButton5.PerformClick()
+                Next
+                Assert.Equal({"No link 1", "No link 2"}, Column("SELECT `tickettext` FROM `tickets` ORDER BY `id`"))
+                Assert.Equal(2, Tickets.MsgsList.VirtualListSize)
+
+                Dim First As Integer = Enumerable.Range(0, 2).Single(Function(i) Tickets.MsgsList.Items(i).SubItems(6).Tag = "No link 1")
+                Tickets.MsgsList.SelectedIndices.Add(First)
+                Answer(Of TicketEdit)(Sub(T)
+                                          T.Comment.Text = "cable changed"
+                                          Answer(Of CloseTicket)(Sub(C) C.OKButton.PerformClick())
+                                          T.OKButton.PerformClick()
+                                      End Sub)
+                Tickets.РедактироватьToolStripMenuItem.PerformClick()
+                Assert.Equal({"cable changed", ""}, Column("SELECT `ticketcomment` FROM `tickets` ORDER BY `id`"))
+                Assert.Equal({"1", "0"}, Column("SELECT `ticketstatus` FROM `tickets` ORDER BY `id`"))
+            End Sub)
+    End Sub
+
+    ''' <summary>
     ''' Tariffs (C): the lists window of the main menu on its tariffs; two tariffs added in the
     ''' tariff window (a name too short refused), the first with a turbo, a promised payment and
     ''' day and month limits from its limit windows; then its fee changed in the same window.
