@@ -271,6 +271,81 @@ Public Class LocalConsoleJobsTests
     End Sub
 
     ''' <summary>
+    ''' A local SMTP server (Debian's python3-aiosmtpd, .ci/run installs it) on a free port of
+    ''' this machine that keeps each mail as a file in the new maildir Box (its "new" folder).
+    ''' </summary>
+    Private Shared Function StartSmtp(Box As String, ByRef Port As Integer) As Process
+        Dim L As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
+        L.Start()
+        Port = CType(L.LocalEndpoint, Net.IPEndPoint).Port
+        L.Stop()
+        If IO.Directory.Exists(Box) Then IO.Directory.Delete(Box, True)
+        Dim P = Process.Start(New ProcessStartInfo("/usr/bin/python3", "-m aiosmtpd -n -l 127.0.0.1:" & Port & " -c aiosmtpd.handlers.Mailbox " & Box) With {.UseShellExecute = False})
+        Dim PortCopy As Integer = Port
+        Assert.True(MyConfigTests.PumpUntil(Function()
+                                                 Try
+                                                     Using C As New Net.Sockets.TcpClient("127.0.0.1", PortCopy)
+                                                         Return True
+                                                     End Using
+                                                 Catch
+                                                     Return False
+                                                 End Try
+                                             End Function), "the SMTP server did not start")
+        Return P
+    End Function
+
+    ''' <summary>
+    ''' The mails the SMTP server of StartSmtp kept in Box, once Count of them are there.
+    ''' </summary>
+    Private Shared Function Mails(Box As String, Count As Integer) As String()
+        Dim Found As String() = {}
+        MyConfigTests.PumpUntil(Function()
+                                    Found = If(IO.Directory.Exists(Box & "/new"), IO.Directory.GetFiles(Box & "/new").Select(Function(N) IO.File.ReadAllText(N)).ToArray, {})
+                                    Return Found.Length >= Count
+                                End Function)
+        Return Found
+    End Function
+
+    ''' <summary>
+    ''' Mail (H): the mail settings of the lists window (its SMS cards page) pointed at a local SMTP
+    ''' server; their test mail reaches the account.
+    ''' </summary>
+    <Fact>
+    Public Sub MailSettingsSendTheirTestMailToTheLocalServer()
+        Dim Box As String = "/tmp/zentalia-mail-" & Process.GetCurrentProcess.Id
+        Dim Port As Integer
+        Dim Smtp = StartSmtp(Box, Port)
+        Try
+            WithMainWindow(
+                Sub(F)
+                    F.SMSкартыToolStripMenuItem.PerformClick()
+                    Dim Lists = Opened(Of GRPForm)()
+                    Reveal(Lists.Button3)
+                    Dim Sent As List(Of Form) = Nothing
+                    Answer(Of MailConfig)(Sub(M)
+                                              M.smtpText.Text = "127.0.0.1"
+                                              M.PortText.Text = CStr(Port)
+                                              M.NameText.Text = "billing@localhost"
+                                              M.SenderName.Text = "Billing"
+                                              Sent = ConfirmMessage()
+                                              M.Button1.PerformClick()
+                                              M.OKButton.PerformClick()
+                                          End Sub)
+                    Lists.Button3.PerformClick()
+                    Assert.Single(Sent)
+                    Assert.Equal("127.0.0.1", Core.MyParams.MailInfo.SrvAdr)
+                    Assert.Equal(CStr(Port), CStr(Core.MyParams.MailInfo.SrvPort))
+                    Dim Got = Mails(Box, 1)
+                    Assert.Single(Got)
+                    Assert.Contains("To: billing@localhost", Got(0))
+                End Sub)
+        Finally
+            Smtp.Kill()
+            Smtp.WaitForExit()
+        End Try
+    End Sub
+
+    ''' <summary>
     ''' Two clients of the Home tariff, as the server holds them.
     ''' </summary>
     Private Shared Sub AddClients()
@@ -285,40 +360,70 @@ Public Class LocalConsoleJobsTests
     End Sub
 
     ''' <summary>
-    ''' Tickets (J): the tickets window of the main window; two tickets made in its new-ticket
-    ''' window, listed; the first one's comment changed and the ticket closed through its
-    ''' ticket window and the closing window.
+    ''' Tickets (J) and a mail to a client (H): the tickets window of the main window; two tickets
+    ''' made in its new-ticket window and listed; the first one's comment changed in its ticket
+    ''' window and the ticket closed in the closing window, which mails the client through the
+    ''' mail settings' SMTP server (the closing refused once while no way to tell him is ticked).
     ''' </summary>
     <Fact>
-    Public Sub TicketsAreMadeEditedAndClosedInTheTicketsWindow()
+    Public Sub TicketsAreMadeEditedAndClosedWithAMailToTheClient()
         Sql("DELETE FROM `tickets`")
         AddClients()
-        WithMainWindow(
-            Sub(F)
-                F.TicketsMenu.PerformClick()
-                Dim Tickets = Opened(Of UsrMessages)()
-                For Each N In {1, 2}
-                    Answer(Of AddTicketFRM)(Sub(A)
-                                                A.ClientsBOX.Text = "client" & N
-                                                A.prichina.Text = "No link " & N
-                                                A.Button1.PerformClick()
-                                            End Sub)
-                    Tickets.ToolStripButton5.PerformClick()
-                Next
-                Assert.Equal({"No link 1", "No link 2"}, Column("SELECT `tickettext` FROM `tickets` ORDER BY `id`"))
-                Assert.Equal(2, Tickets.MsgsList.VirtualListSize)
+        Core.UsersArray(0).PersonalInfo.Mail = "client1@localhost"
+        Dim Box As String = "/tmp/zentalia-mail-" & Process.GetCurrentProcess.Id
+        Dim Port As Integer
+        Dim Smtp = StartSmtp(Box, Port)
+        With Core.MyParams.MailInfo
+            .SrvAdr = "127.0.0.1" : .SrvPort = Port : .SrvAcc = "billing@localhost"
+        End With
+        Try
+            WithMainWindow(
+                Sub(F)
+                    F.TicketsMenu.PerformClick()
+                    Dim Tickets = Opened(Of UsrMessages)()
+                    For Each N In {1, 2}
+                        Answer(Of AddTicketFRM)(Sub(A)
+                                                    A.ClientsBOX.Text = "client" & N
+                                                    A.prichina.Text = "No link " & N
+                                                    A.Button1.PerformClick()
+                                                End Sub)
+                        Tickets.ToolStripButton5.PerformClick()
+                    Next
+                    Assert.Equal({"No link 1", "No link 2"}, Column("SELECT `tickettext` FROM `tickets` ORDER BY `id`"))
+                    Assert.Equal(Core.UsersArray.Select(Function(U) CStr(U.Autorize.ShortGUID)), Column("SELECT `user_name` FROM `tickets` ORDER BY `id`"))
+                    Assert.Equal(2, Tickets.MsgsList.VirtualListSize)
 
-                Dim First As Integer = Enumerable.Range(0, 2).Single(Function(i) Tickets.MsgsList.Items(i).SubItems(6).Tag = "No link 1")
-                Tickets.MsgsList.SelectedIndices.Add(First)
-                Answer(Of TicketEdit)(Sub(T)
-                                          T.Comment.Text = "cable changed"
-                                          Answer(Of CloseTicket)(Sub(C) C.OKButton.PerformClick())
-                                          T.OKButton.PerformClick()
-                                      End Sub)
-                Tickets.РедактироватьToolStripMenuItem.PerformClick()
-                Assert.Equal({"cable changed", ""}, Column("SELECT `ticketcomment` FROM `tickets` ORDER BY `id`"))
-                Assert.Equal({"1", "0"}, Column("SELECT `ticketstatus` FROM `tickets` ORDER BY `id`"))
-            End Sub)
+                    Dim First As Integer = Enumerable.Range(0, 2).Single(Function(i) Tickets.MsgsList.Items(i).SubItems(6).Tag = "No link 1")
+                    Tickets.MsgsList.SelectedIndices.Add(First)
+                    Dim Refused As List(Of Form) = Nothing
+                    Answer(Of TicketEdit)(Sub(T)
+                                              T.Comment.Text = "cable changed"
+                                              Answer(Of CloseTicket)(Sub(C)
+                                                                         C.CheckBox2.Checked = True
+                                                                         C.Mail_Trigger.Checked = False
+                                                                         C.SMS_Trigger.Checked = False
+                                                                         C.Agent_Trigger.Checked = False
+                                                                         Refused = ConfirmMessage()
+                                                                         C.OKButton.PerformClick()
+                                                                         C.Mail_Trigger.Checked = True
+                                                                         C.SMStext.Text = "Your line works again"
+                                                                         C.OKButton.PerformClick()
+                                                                     End Sub)
+                                              T.OKButton.PerformClick()
+                                          End Sub)
+                    Tickets.РедактироватьToolStripMenuItem.PerformClick()
+                    Assert.Single(Refused)
+                    Assert.Equal({"cable changed", ""}, Column("SELECT `ticketcomment` FROM `tickets` ORDER BY `id`"))
+                    Assert.Equal({"1", "0"}, Column("SELECT `ticketstatus` FROM `tickets` ORDER BY `id`"))
+                    Dim Got = Mails(Box, 1)
+                    Assert.Single(Got)
+                    Assert.Contains("To: client1@localhost", Got(0))
+                    Assert.Contains("Your line works again", Got(0))
+                End Sub)
+        Finally
+            Smtp.Kill()
+            Smtp.WaitForExit()
+        End Try
     End Sub
 
     ''' <summary>

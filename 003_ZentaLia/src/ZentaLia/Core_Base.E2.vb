@@ -397,7 +397,7 @@ Partial Module Core
     Friend Function CreateTicket(ClientName As String, Prichina As String, TicketTheme As String, Master As Settings.MasterInfo, Creator As String, Address As String, Comment As String, Prichina2 As String, AlertTime As Date, UseAlertTime As Boolean, Readed As Boolean, Status As Integer, FromUsr As User, NeedRefresh As Boolean, Visible As Boolean, Optional Files As String = "") As String
         Dim SQLobj As SQL = Nothing
         Try
-            Dim BaseUsr As User = If(FromUsr, FindIndexCore.FindUSRindex2(ClientName))
+            Dim BaseUsr As User = If(FromUsr, FindIndexCore.FindUSRindex(ClientName, False, -1, False))
             Dim TicketType As Integer = New List(Of String) From {Strings(812), Strings(1057), Strings(1058)}.IndexOf(TicketTheme)
             If TicketType < 0 AndAlso Not IsNothing(MyParams.TicketsTypes) Then
                 Dim TT = MyParams.TicketsTypes.Find(Function(T) T.Name = TicketTheme)
