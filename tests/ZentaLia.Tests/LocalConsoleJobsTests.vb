@@ -15,7 +15,8 @@ Public Class LocalConsoleJobsTests
 
     ''' <summary>
     ''' The core's settings and lists pointed at the local database (its tables made where
-    ''' missing), the administrator the local console works as, and a tariff and a group.
+    ''' missing), a tariff and a group, and the administrator the local console works as (who
+    ''' sees the tariff's clients).
     ''' </summary>
     Public Sub New()
         Core.CreateParams(False)
@@ -30,11 +31,11 @@ Public Class LocalConsoleJobsTests
             .MySQLSrv = "127.0.0.1" : .MySQL_Port = 3306 : .MySQL_DB_Name = "billing" : .MySQL_Login = "billing" : .MySQL_Pass = "billing"
         End With
         Core.CheckMySQLSchema(Core.GetNewSQLConnection())
+        Core.MyParams.Tarifs.Add(New Settings.TarifInfo("Home", 0, "10", Settings.TarifInfo.TariffPaymentType.Everyday, False, 0, False, 0))
+        Core.MyParams.Groups.Add(New Settings.GroupInfo("North", 0, "", 0, 0))
         Core.AddAdminCashier()
         Core.ReadPlugins()
         Core.MyParams.CreateColumnsList()
-        Core.MyParams.Tarifs.Add(New Settings.TarifInfo("Home", 0, "10", Settings.TarifInfo.TariffPaymentType.Everyday, False, 0, False, 0))
-        Core.MyParams.Groups.Add(New Settings.GroupInfo("North", 0, "", 0, 0))
     End Sub
 
     ''' <summary>
@@ -114,11 +115,12 @@ Public Class LocalConsoleJobsTests
     End Function
 
     ''' <summary>
-    ''' Clients (A, B): two clients added in the card (AddUsr) the main window's add item opens;
-    ''' a used login refused.
+    ''' Clients (A, B): two clients added in the card (AddUsr) the main window's add item opens (a
+    ''' used login refused), listed; one found by the search box and renamed in its card; the
+    ''' other removed through the remove item and restored in the removed clients' window.
     ''' </summary>
     <Fact>
-    Public Sub ClientsAreAddedInTheCardOfTheMainWindow()
+    Public Sub ClientsAreAddedFoundEditedRemovedAndRestoredFromTheMainWindow()
         WithMainWindow(
             Sub(F)
                 F.AddClientMenu.PerformClick()
@@ -147,6 +149,41 @@ Public Class LocalConsoleJobsTests
                 Assert.Equal(Core.Bad_Data_Color, Card.LoginText.ForeColor)
                 Assert.Equal(2, Core.UsersArray.Count)
                 Card.Close()
+
+                ' The list shows both; the search box finds the second, whose card gets a new name.
+                F.ProcessColumns()
+                F.FillUsersList()
+                Assert.Equal(2, F.UsersList.VirtualListSize)
+                F.Filter_777.Text = "client2"
+                F.FillUsersList()
+                Assert.Equal(1, F.UsersList.VirtualListSize)
+                F.UsersList.SelectedIndices.Add(0)
+                F.EditClientMenu.PerformClick()
+                Card = Opened(Of AddUsr)()
+                Assert.Equal("client2", Card.NameText.Text)
+                Card.NameText.Text = "client2b"
+                Card.Button1.PerformClick()
+                Assert.Equal("client2b", Core.UsersArray(1).Autorize.Client)
+
+                ' Removed from the list, then restored in the removed clients' window.
+                F.Filter_777.Text = ""
+                F.FillUsersList()
+                F.UsersList.SelectedIndices.Clear()
+                Dim Removed = Core.UsersArray(0)
+                F.UsersList.SelectedIndices.Add(Enumerable.Range(0, 2).Single(Function(i) F.UsersList.Items(i).Text = "client1"))
+                ConfirmMessage()
+                F.RemoveClientMenu.PerformClick()
+                Assert.DoesNotContain(Removed, Core.UsersArray)
+                Assert.Contains(Removed, Core.MyParams.RemovedUsers)
+                F.УдалённыйКлиентыToolStripMenuItem.PerformClick()
+                Dim Bin = Opened(Of RemovedClients)()
+                FormEventsTests.Activate(Bin)
+                Assert.Equal(1, Bin.UsersList.VirtualListSize)
+                Bin.UsersList.SelectedIndices.Add(0)
+                ConfirmMessage()
+                Bin.ВосстановитьКлиентаToolStripMenuItem.PerformClick()
+                Assert.Contains(Removed, Core.UsersArray)
+                Assert.Empty(Core.MyParams.RemovedUsers)
 
             End Sub)
     End Sub

@@ -93,12 +93,13 @@ Partial Module Core
 
     ''' <summary>
     ''' Colours a login field: bad when empty or when another client (not the one at USRind) has
-    ''' that login.
+    ''' that login; the login the card's own client has (the box's Tag) is good.
     ''' </summary>
     Friend Sub CheckLogin(sender As Object, USRind As Integer)
         Try
             Dim T As String = CStr(sender.Text).Trim
             Dim Taken As Boolean = False
+            If T = CStr(sender.Tag) Then USRind = UsersArray.FindIndex(Function(U) U.Autorize.Login = T)
             For i As Integer = 0 To UsersArray.Count - 1
                 If i <> USRind AndAlso String.Equals(UsersArray(i).Autorize.Login, T, StringComparison.OrdinalIgnoreCase) Then Taken = True : Exit For
             Next

@@ -40,6 +40,7 @@ Partial Class MainForm
                 FRM.OnOff.ForeColor = Color.DarkGray
             Else
                 FRM.NameText.Text = U.Autorize.Client
+                FRM.LoginText.Tag = U.Autorize.Login
                 FRM.LoginText.Text = U.Autorize.Login
                 FRM.PassText.Text = U.Autorize.Pass
                 If U.Autorize.IP_MAC.Count > 0 Then

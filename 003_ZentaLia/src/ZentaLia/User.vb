@@ -479,7 +479,7 @@ Namespace ZentaLia
             Friend LastFeeSize2 As Single
 
             Friend SmotreshkaUserID_INT As Integer
-            Dim _SmotreshkaUserID As String
+            Dim _SmotreshkaUserID As String = ""
             Friend SmotreshkaLogin As String
             Friend SmotreshkaPass As String
 
