@@ -117,16 +117,20 @@ Friend Class ConsoleWindows24
 
     ''' <summary>
     ''' The texts of the message boxes (Mono's MessageBoxForm) that Open shows, each closed as its
-    ''' reader closes it, joined by " | "; Nothing when none comes up.
+    ''' reader closes it (or with the button of Answer), joined by " | "; Nothing when none comes
+    ''' up.
     ''' </summary>
-    Friend Shared Function MessageShown(Open As Action) As String
+    Friend Shared Function MessageShown(Open As Action, Optional Answer As DialogResult = DialogResult.None) As String
         Dim Shown As String = Nothing
         WhileOpen(Open, Sub()
                                 Dim Box As Form = Application.OpenForms.Cast(Of Form).FirstOrDefault(Function(o) o.Visible AndAlso o.GetType.Name = "MessageBoxForm")
                                 If IsNothing(Box) Then Return
                                 Dim Text As String = CStr(Box.GetType.GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(Box))
                                 Shown = If(IsNothing(Shown), Text, Shown & " | " & Text)
-                                Box.Close()
+                                ' Mono's box names its buttons Yes, No, OK, Cancel… (its Yes button has no
+                                ' DialogResult of its own).
+                                Dim Choice As Button = Box.Controls.OfType(Of Button).FirstOrDefault(Function(B) B.Text = Answer.ToString)
+                                If Answer <> DialogResult.None And Not IsNothing(Choice) Then Choice.PerformClick() Else Box.Close()
                             End Sub)
         Return Shown
     End Function

@@ -63,9 +63,10 @@ Friend Class RestoreChoise
         Dim DelimetedRestoreName As String = ""
         Dim RestorePathOnly As String = ""
         Dim RestorePosition As Integer
-        ' For "C:\bk\set", RestorePathOnly is "C:\bk\" and DelimetedRestoreName is "set". Without
-        ' a backslash, the path is empty and the name is the whole string.
-        RestorePosition = InStrRev(RestoreName, "\")
+        ' For "C:\bk\set", RestorePathOnly is "C:\bk\" and DelimetedRestoreName is "set" (the
+        ' system's separator: "/tmp/bk/set" gives "/tmp/bk/"). Without one, the path is empty and
+        ' the name is the whole string.
+        RestorePosition = InStrRev(RestoreName, PathDelemiter)
         DelimetedRestoreName = Mid(RestoreName, RestorePosition + 1, RestoreName.Length - RestorePosition)
         RestorePathOnly = Mid(RestoreName, 1, RestorePosition)
         ' This is the default client XML. An .xml entry in the archive replaces it.
