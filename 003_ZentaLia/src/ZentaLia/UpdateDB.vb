@@ -47,7 +47,8 @@ Class UpdateDB
         MyParams.DB_UnknownColumError = False
         If NoQuestionWithStartUpdate OrElse MsgBox(Strings(661), MsgBoxStyle.OkCancel) = MsgBoxResult.Ok Then
             Dim t As System.Threading.Thread
-            Dim BGW = New UpdateDBWorker
+            ' The update runs from the version chosen in the window.
+            Dim BGW = New UpdateDBWorker With {.StartVer = StartVer.Text}
             t = New System.Threading.Thread(AddressOf BGW.Go)
             t.Name = "BG_Upd"
             t.Start()
