@@ -1216,4 +1216,6 @@ CREATE TABLE IF NOT EXISTS `yandex_params` (
 -- The schema above is the one the upgrade steps end at (DB_VER 300). This is the code's own
 -- statement that records it (DBExport.6.vb:9, UpdateDBWorker.4.vb:247); with it, DBExport.Go0
 -- (DBExport.vb:194-208) finds the version current, runs no upgrade step and clears CheckDBVer.
-INSERT INTO `workparams` (`param_name`, `param_value`) VALUES ('DB_VER', '300') ON DUPLICATE KEY UPDATE `param_name` = 'DB_VER', `param_value` = '300';
+-- Recorded only where none is: the file run again (a connection's first missing-table error runs
+-- it) never lowers the version a database update step has recorded.
+INSERT IGNORE INTO `workparams` (`param_name`, `param_value`) VALUES ('DB_VER', '300');
