@@ -1,0 +1,106 @@
+Imports System.IO
+Imports System.Windows.Forms
+Imports Xunit
+Imports ZentaLia
+Imports ZentaLia.Tests.ConsoleWindows24
+
+''' <summary>
+''' Import and export from the main window's import/export menu: the clients to an XML file and
+''' back through the XML import (XMLImport), a text file's balances through the text import's
+''' columns (TXTDataExportParams).
+''' </summary>
+<Collection("Core state")>
+Public Class ConsoleImportNTests
+    Implements IDisposable
+
+    Private ReadOnly FileName As String = Path.Combine(Path.GetTempPath(), "import-n-" & Now.Ticks & ".xml")
+    Private ReadOnly PrevConfPath As String = Core.ConfPath
+
+    Public Sub New()
+        Core.CreateParams(False)
+        Core.SLC = New SaveLoadCore
+        Core.SLC2 = New SaveLoadCore2
+        Core.SLC3 = New SaveLoadCore3
+        Core.AddAdminCashier()
+        Core.MyParams.CreateColumnsList()
+        Core.ConfPath = Path.GetTempPath()
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Core.ConfPath = PrevConfPath
+        If File.Exists(FileName) Then File.Delete(FileName)
+    End Sub
+
+    ''' <summary>
+    ''' Answers the next open dialog with FileName; Then runs once it is answered.
+    ''' </summary>
+    Private Sub AnswerOpenDialog(Optional [Then] As Action = Nothing)
+        Answer(Of Form)(Sub(D)
+                            D.Controls.OfType(Of ComboBox).First(Function(X) X.DropDownStyle = ComboBoxStyle.DropDown).Text = FileName
+                            If Not IsNothing([Then]) Then [Then]()
+                            D.AcceptButton.PerformClick()
+                        End Sub, "DialogForm")
+    End Sub
+
+    <Fact>
+    Public Sub ClientsExportedToXMLComeBackThroughTheImport()
+        Dim U As New User
+        U.Autorize.Login = "xml24"
+        U.PersonalInfo.Contract = "2403"
+        U.Billing.Tarif = Core.NullTarif
+        U.Billing.Group = Core.NullGroup
+        Core.UsersArray.Add(U)
+        Dim Told As String = Nothing
+        OnWindowThread(Sub()
+                           Dim M = MainWindow()
+                           AnswerSaveDialog(FileName)
+                           M.ЭкспортироватьПользователейВXMLФайлMikroBILLToolStripMenuItem.PerformClick()
+                           Core.UsersArray.Clear()
+                           AnswerOpenDialog(Sub() Answer(Of XMLImport)(Sub(W)
+                                                                           W.ConfigImport.Checked = False
+                                                                           W.ClientsImport.Checked = True
+                                                                           Answer(Of Form)(Sub(B)
+                                                                                               Told = B.Controls.OfType(Of Label).First.Text
+                                                                                               B.Close()
+                                                                                           End Sub, "Form")
+                                                                           W.Button1.PerformClick()
+                                                                       End Sub))
+                           M.ИмпортироватьПользователейИзXMLФайлаMikroBILLToolStripMenuItem.PerformClick()
+                       End Sub)
+        Assert.Equal("Strings(46)", Told)
+        Dim Back = Assert.Single(Core.UsersArray)
+        Assert.Equal("xml24", Back.Autorize.Login)
+        Assert.Equal("2403", Back.PersonalInfo.Contract)
+    End Sub
+
+    ''' <summary>
+    ''' The text import with the login and balance columns (as saved before): each line's client
+    ''' found by the login gets the balance of the line; a line of an unknown login is passed over.
+    ''' </summary>
+    <Fact>
+    Public Sub BalancesFromATextFileThroughTheImportColumns()
+        Dim U As New User
+        U.Autorize.Login = "txt24"
+        U.Billing.Tarif = Core.NullTarif
+        U.Billing.Group = Core.NullGroup
+        Core.UsersArray.Add(U)
+        Core.MyParams.ColumnsToImport = "7*4"
+        File.WriteAllLines(FileName, {"txt24" & vbTab & "150", "nobody24" & vbTab & "70"})
+        Dim Columns As String() = Nothing
+        OnWindowThread(Sub()
+                           Dim M = MainWindow()
+                           Answer(Of TXTDataExportParams)(Sub(W)
+                                                              Columns = W.ColumnsData.Where(Function(C) C.Checked).Select(Function(C) CStr(C.ColumnID)).ToArray
+                                                              W.BallanceOption1.Checked = True
+                                                              AnswerOpenDialog()
+                                                              W.OKButton.PerformClick()
+                                                          End Sub)
+                           M.ИмпортДанныхИзТекстовогоФайлаToolStripMenuItem.PerformClick()
+                       End Sub)
+        Assert.Equal({"7", "4"}, Columns)
+        Assert.False(Core.MyParams.BallanceImportType)
+        Assert.Equal(150D, CDec(U.Billing.Money))
+        Assert.Single(Core.UsersArray)
+    End Sub
+
+End Class
