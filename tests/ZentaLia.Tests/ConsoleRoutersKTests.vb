@@ -167,4 +167,39 @@ Public Class ConsoleRoutersKTests
         Assert.Equal("tikdev", D.Login)
     End Sub
 
+    ''' <summary>
+    ''' An SSH device (Debian's sshd on 127.0.0.1, the local account tikdev) driven by a script run
+    ''' in the script window: the connection opened with the device's login, a command run on it and
+    ''' the first line it answered written to a file.
+    ''' </summary>
+    <Fact>
+    Public Sub ScriptRunsACommandOnAnSSHDevice()
+        Dim Port As Integer = FreePort()
+        Dim Answered As String = IO.Path.Combine(IO.Path.GetTempPath(), "ssh-device-" & Now.Ticks & ".txt")
+        IO.Directory.CreateDirectory("/run/sshd")
+        Dim Sshd As Process = Process.Start(New ProcessStartInfo("/usr/sbin/sshd", "-D -e -p " & Port & " -o ListenAddress=127.0.0.1 -o PidFile=none") With {.UseShellExecute = False})
+        Try
+            Threading.Thread.Sleep(500)
+            OnWindowThread(Sub()
+                               Dim M = MainWindow()
+                               M.СкриптыToolStripMenuItem.PerformClick()
+                               Dim G = Opened(Of GRPForm)()
+                               Dialog(Of AddScript)(Sub() G.ToolStripButton17.PerformClick(),
+                                                    Sub(W)
+                                                        W.NameText.Text = "device"
+                                                        W.ScriptText.Text = "VAR s = CreateSSHConnection(""127.0.0.1"", " & Port & ", ""tikdev"", ""tikdev1"")" & vbLf &
+                                                                            "VAR r = SSHSendSync(s, ""whoami"")" & vbLf &
+                                                                            "WriteToFile(""" & Answered & """, r)"
+                                                        W.RunScript.PerformClick()
+                                                        Assert.True(PumpUntil(Function() W.RunScript.Enabled, 60), "the script did not end")
+                                                        Assert.True(W.UsrLbl.Visible, "the script ended with an error")
+                                                    End Sub)
+                           End Sub)
+            Assert.Equal("tikdev", IO.File.ReadAllText(Answered).Trim)
+        Finally
+            Sshd.Kill()
+            IO.File.Delete(Answered)
+        End Try
+    End Sub
+
 End Class
