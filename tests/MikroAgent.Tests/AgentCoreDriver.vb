@@ -24,14 +24,7 @@ Module AgentCoreDriver
         AgentFixture.WaitFor(Function() Ballance <> Before, 10000)
         Report("balance " & Ballance)
 
-        ' The server hands a waiting message to the agent's connection once a minute; the agent asks on each ping.
-        Dim Viewer As MikroRTFmsg = Nothing
-        AgentFixture.WaitFor(Function()
-                                 LastPingTime = Now.AddMinutes(-1)
-                                 Viewer = UI(Function() Application.OpenForms.OfType(Of MikroRTFmsg).FirstOrDefault(Function(W) W.Visible))
-                                 Return Not IsNothing(Viewer)
-                             End Function, 100000)
-        Report("message " & If(IsNothing(Viewer), "", UI(Function() Viewer.RTFBox.Text.Trim)))
+        Report("message " & AgentMessageDriver.MessageShown())
 
         Mform.BeginInvoke(Sub() Mform.СлужбаПоддержкиToolStripMenuItem.PerformClick())
         Dim Help = Opened(Of MikroHelpMe)()

@@ -30,7 +30,7 @@ End Class
 
 ''' <summary>
 ''' The entry point of MikroAgent.Tests.exe: starts the agent as the program does and, once it is logged in (or has played
-''' the jobs of AgentCoreDriver when MIKROAGENT_JOBS is set), chooses «Выход» in its menu.
+''' the jobs of AgentCoreDriver when MIKROAGENT_JOBS is set, or those of AgentMessageDriver when it is "message"), chooses «Выход» in its menu.
 ''' </summary>
 Public Module ExitDriver
     <STAThread>
@@ -38,7 +38,13 @@ Public Module ExitDriver
         Dim Jobs As String = Environment.GetEnvironmentVariable("MIKROAGENT_JOBS")
         AddHandler Mform.Shown, Sub()
                                     Dim Choose As New Thread(Sub()
-                                                                 If String.IsNullOrEmpty(Jobs) Then AgentFixture.WaitFor(Function() LoginState, 20000) Else AgentCoreDriver.Play(Jobs.Split(":"c))
+                                                                 If String.IsNullOrEmpty(Jobs) Then
+                                                                     AgentFixture.WaitFor(Function() LoginState, 20000)
+                                                                 ElseIf Jobs = "message" Then
+                                                                     AgentMessageDriver.Play()
+                                                                 Else
+                                                                     AgentCoreDriver.Play(Jobs.Split(":"c))
+                                                                 End If
                                                                  Mform.Invoke(Sub() Mform.ВыходToolStripMenuItem.PerformClick())
                                                              End Sub) With {.IsBackground = True}
                                     Choose.Start()

@@ -25,6 +25,7 @@ Friend Class ConsoleWindows24
                                              If Not IsNothing(Unhandled) Then Throw New Exception("a window's handler", Unhandled)
                                          Finally
                                              RemoveHandler Application.ThreadException, OnException
+                                             Core.MainFRM = Nothing
                                              For Each F As Form In Application.OpenForms.Cast(Of Form).ToList
                                                  Try : F.Dispose() : Catch : End Try
                                              Next
@@ -37,10 +38,11 @@ Friend Class ConsoleWindows24
     End Function
 
     ''' <summary>
-    ''' The main window, shown.
+    ''' The main window, shown (the start's MainFRM).
     ''' </summary>
     Friend Shared Function MainWindow() As MainForm
         Dim M As New MainForm
+        Core.MainFRM = M
         M.Show()
         Application.DoEvents()
         Return M

@@ -250,7 +250,9 @@ Class AgentBG
                                                 For Each vAgentMsg As String In ConnectedAgent.MSGtoSend
                                                     Dim VProps = Split(vAgentMsg, "/*\")
                                                     AddToSQLStack("UPDATE agent_msgs SET isreaded=1 WHERE msg_guid='" & VProps(0) & "';", False, "-1", PaymentTypeID.BusinessRU, Nothing, False)
-                                                    Send(ConnectedAgent, "RTFMSG" & CH1 & VProps(1), ConnectedAgent.Crypted)
+                                                    ' The agent reads one line a message: the RTF's line breaks, which RTF
+                                                    ' ignores, go as spaces.
+                                                    Send(ConnectedAgent, "RTFMSG" & CH1 & VProps(1).Replace(vbCrLf, " ").Replace(vbLf, " "), ConnectedAgent.Crypted)
                                                 Next
                                                 ConnectedAgent.MSGtoSend.Clear()
                                             End If
