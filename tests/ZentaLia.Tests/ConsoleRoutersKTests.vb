@@ -29,6 +29,18 @@ Public Class ConsoleRoutersKTests
     Public Sub RouterAddedInTheSettingsIsSynced()
         Dim Api As New RouterOSApi("billing", "tik-secret")
         Dim Port As Integer = Api.Start()
+        Dim T As New Settings.TarifInfo With {.Name = "home", .GUID = 7524100011}
+        Core.MyParams.Tarifs.Add(T)
+        Core.MyParams.Tarifs.Add(New Settings.TarifInfo With {.Name = "archive", .GUID = 7524100012})
+        Dim U As New User
+        U.Autorize.Login = "tik24"
+        U.Autorize.Enabled = True
+        U.Billing.Tarif = T
+        U.Billing.Group = Core.NullGroup
+        U.Billing.Money = 100
+        U.Autorize.IP_MAC.Clear()
+        U.Autorize.IP_MAC.Add(New Settings.IP_MAC_Info("10.24.0.7", "", Core.ConvertIPtoINT("10.24.0.7"), "", 0, U))
+        Core.UsersArray.Add(U)
         Core.MyParams.Initialized = True
         Dim C As Settings.Connection = Nothing
         Try
@@ -40,19 +52,27 @@ Public Class ConsoleRoutersKTests
                                                                  W.MTSrvPort.Text = CStr(Port)
                                                                  W.MTSrvLogin.Text = "billing"
                                                                  W.MTSrvPass.Text = "tik-secret"
+                                                                 W.TarifsList.Items(0).Checked = True
                                                                  W.OKButton.PerformClick()
                                                              End Sub))
                                C = Assert.Single(Core.MyParams.ConnectParams)
                                Assert.True(PumpUntil(Function() Api.Items("/ip/firewall/nat").Count >= 4, 60), "the router sync made no NAT rules")
+                               Assert.True(PumpUntil(Function() Api.Items("/ip/firewall/address-list").Exists(Function(I) I("list").EndsWith("_Tarif_home")), 60), "the client is in no address list")
                            End Sub)
             ' Logged in with the router's login, the sync read the router and made the billing's
             ' queue types and NAT rules on it.
             Assert.Contains("/system/resource/print", Api.Sentences)
             Assert.Contains(Api.Items("/queue/type"), Function(I) I.ContainsKey("name") AndAlso I("name") = "MikroBILL_PCQ")
             Assert.Contains(Api.Items("/ip/firewall/nat"), Function(I) I("comment") = "MikroBILL Users NAT" And I("action") = "masquerade")
+            ' The client of the router's tariff: his address in the router's lists, his PPP account.
+            Assert.All(Api.Items("/ip/firewall/address-list"), Sub(I) Assert.Equal("10.24.0.7", I("address")))
+            Dim Secret = Assert.Single(Api.Items("/ppp/secret"))
+            Assert.Equal("tik24", Secret("name"))
+            Assert.Equal("10.24.0.7", Secret("remote-address"))
         Finally
             RemoveRouter(C)
             Api.Stop()
+            Core.UsersArray.Remove(U)
         End Try
     End Sub
 
