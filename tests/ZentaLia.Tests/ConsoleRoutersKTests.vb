@@ -5,7 +5,8 @@ Imports ZentaLia.Tests.ConsoleWindows24
 
 ''' <summary>
 ''' Routers and devices from the console: a router added in the settings window's router list and
-''' the router sync run against the RouterOS API stand-in (stubs/RouterOS), the NetFlow settings.
+''' the router sync run against the RouterOS API stand-in (stubs/RouterOS), the NetFlow settings,
+''' telnet and SSH devices.
 ''' </summary>
 <Collection("Core state")>
 Public Class ConsoleRoutersKTests
@@ -196,10 +197,8 @@ Public Class ConsoleRoutersKTests
     Public Sub ScriptRunsACommandOnAnSSHDevice()
         Dim Port As Integer = FreePort()
         Dim Answered As String = IO.Path.Combine(IO.Path.GetTempPath(), "ssh-device-" & Now.Ticks & ".txt")
-        IO.Directory.CreateDirectory("/run/sshd")
-        Dim Sshd As Process = Process.Start(New ProcessStartInfo("/usr/sbin/sshd", "-D -e -p " & Port & " -o ListenAddress=127.0.0.1 -o PidFile=none") With {.UseShellExecute = False})
+        Dim Sshd As Process = StartSshd(Port)
         Try
-            Threading.Thread.Sleep(500)
             OnWindowThread(Sub()
                                Dim M = MainWindow()
                                M.СкриптыToolStripMenuItem.PerformClick()
@@ -217,6 +216,60 @@ Public Class ConsoleRoutersKTests
                            End Sub)
             Assert.Equal("tikdev", IO.File.ReadAllText(Answered).Trim)
         Finally
+            Sshd.Kill()
+            IO.File.Delete(Answered)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' Debian's sshd on 127.0.0.1 and Port as installed: the SSH device of the tests.
+    ''' </summary>
+    Private Shared Function StartSshd(Port As Integer) As Process
+        IO.Directory.CreateDirectory("/run/sshd")
+        Dim Sshd As Process = Process.Start(New ProcessStartInfo("/usr/sbin/sshd", "-D -e -p " & Port & " -o ListenAddress=127.0.0.1 -o PidFile=none") With {.UseShellExecute = False})
+        Threading.Thread.Sleep(500)
+        Return Sshd
+    End Function
+
+    ''' <summary>
+    ''' A trigger made in the triggers window with commands for an SSH device (the account tikdev of
+    ''' Debian's sshd on 127.0.0.1, an SSH device as the configuration marks it): its event has the
+    ''' device's worker run them on the device over SSH.
+    ''' </summary>
+    <Fact>
+    Public Sub TriggerRunsItsCommandsOnAnSSHDevice()
+        Dim Port As Integer = FreePort()
+        Dim Answered As String = IO.Path.Combine(IO.Path.GetTempPath(), "ssh-trigger-" & Now.Ticks & ".txt")
+        Dim Device As New Settings.TelnetConnectionInfo("127.0.0.1", Port, "tikdev", "tikdev1", 7524100021, "", True, "ssh-1", True, True, 10)
+        Core.MyParams.MyTelnetConnections.Add(Device)
+        Dim Sshd As Process = StartSshd(Port)
+        Try
+            OnWindowThread(Sub()
+                               Dim M = MainWindow()
+                               M.СкриптыToolStripMenuItem.PerformClick()
+                               Dim G = Opened(Of GRPForm)()
+                               Dialog(Of TriggersFRM)(Sub() G.ToolStripButton30.PerformClick(),
+                                                      Sub(W)
+                                                          Dialog(Of AddTrigger)(Sub() W.ToolStripButton1.PerformClick(),
+                                                                                Sub(A)
+                                                                                    A.NameText.Text = "tariff to device"
+                                                                                    A.TypeText.SelectedIndex = 12
+                                                                                    A.TriggerEnabled2.Checked = True
+                                                                                    A.UseTelnet.Checked = True
+                                                                                    A.TelnetConnectionsList2.SelectedIndex = 2
+                                                                                    A.TelnetCommands2.Text = "whoami > " & Answered
+                                                                                    Press(A.OKButton)
+                                                                                End Sub)
+                                                          W.OKButton.PerformClick()
+                                                      End Sub)
+                           End Sub)
+            Dim T = Assert.Single(Core.MyParams.Triggers)
+            Assert.Equal(Device.GUID, T.TelnetGUID)
+            Core.Trigger_TariffEdited(New Settings.TarifInfo)
+            Assert.True(PumpUntil(Function() IO.File.Exists(Answered) AndAlso IO.File.ReadAllText(Answered).Length > 0, 30), "the device ran nothing")
+            Assert.Equal("tikdev", IO.File.ReadAllText(Answered).Trim)
+        Finally
+            Core.MyParams.MyTelnetConnections.Remove(Device)
             Sshd.Kill()
             IO.File.Delete(Answered)
         End Try
