@@ -444,6 +444,45 @@ Public Class LocalConsoleJobsTests
     End Sub
 
     ''' <summary>
+    ''' Payments (E): the payments window of the main window over all clients, on three payments
+    ''' of two clients (two this month, one two years ago); the month and all-time periods; the
+    ''' first payment corrected in the correction window; the window's monthly report opens.
+    ''' </summary>
+    <Fact>
+    Public Sub PaymentsWindowFiltersByPeriodCorrectsAPaymentAndReports()
+        Sql("DELETE FROM `moneys`")
+        AddClients()
+        Dim Rows = {(Core.UsersArray(0), Now.AddMinutes(-5), 100), (Core.UsersArray(1), Now.AddMinutes(-4), 200), (Core.UsersArray(1), Now.AddYears(-2), 300)}
+        For Each R In Rows
+            Sql("INSERT INTO `moneys` (`user_name`,`moneytime`,`cash`,`cash_name`,`value1`,`actball`,`client_login`,`actionid`,`actionsubid`,`corrected`,`basevalue`,`actionsubsubid`,`moneytype`) VALUES (" &
+                R.Item1.Autorize.ShortGUID & "," & Core.DateToUNIXtime2(R.Item2) & "," & R.Item3 & ",'RUB','cash'," & R.Item3 & ",'" & R.Item1.Autorize.ShortGUID & "',1,'0',0," & R.Item3 & ",'',0)")
+        Next
+        WithMainWindow(
+            Sub(F)
+                F.PaymentsMenu.PerformClick()
+                Dim Pays = Opened(Of MoneyBilling)()
+                Dim Shown = Function() Enumerable.Range(0, Pays.BillingList.VirtualListSize).Select(Function(i) Pays.BillingList.Items(i)).Where(Function(I) I.SubItems.Count > 2 AndAlso IsDate(I.Text)).Select(Function(I) I.SubItems(1).Text & "=" & I.SubItems(2).Text).ToArray
+                Pays.ЗаМесяцToolStripMenuItem.PerformClick()
+                Assert.Equal({"client1=100", "client2=200"}, Shown())
+                Pays.ЗаВсёВремяToolStripMenuItem.PerformClick()
+                Assert.Equal({"client2=300", "client1=100", "client2=200"}, Shown())
+
+                Pays.BillingList.SelectedIndices.Add(1)
+                Answer(Of EditMoneyStat)(Sub(M)
+                                             M.Summ.Text = "150"
+                                             M.OKButton.PerformClick()
+                                         End Sub)
+                Pays.ToolStripMenuItem1.PerformClick()
+                Assert.Equal({"300", "150", "200"}, Column("SELECT `cash` FROM `moneys` ORDER BY `moneytime`"))
+                Assert.Equal({"client2=300", "client1=150", "client2=200"}, Shown())
+
+                Pays.ToolStripButton4.PerformClick()
+                Dim Report = Opened(Of MoneyReport)()
+                Assert.True(Report.AllClients)
+            End Sub)
+    End Sub
+
+    ''' <summary>
     ''' Tariffs (C): the lists window of the main menu on its tariffs; two tariffs added in the
     ''' tariff window (a name too short refused), the first with a turbo, a promised payment and
     ''' day and month limits from its limit windows; then its fee changed in the same window.

@@ -243,7 +243,7 @@ Partial Public Class MoneyBilling
                 ' Mid cuts the last four characters, the trailing " or " of the client list, so
                 ' "user_name=5 or user_name=7 or " becomes "user_name=5 or user_name=7". Times are
                 ' compared as Unix time, with the start inclusive and the stop exclusive.
-                TotalQuery.Append("SELECT `user_name`, `moneytime`, `cash`, `cash_name`, `value1`, `actball`, `client_login`, `uid`, `actionid`, `actionsubid`, `corrected`, `basevalue`, `actionsubsubid`, `moneytype` FROM `moneys` WHERE " & If(ClientGUIDSQL.ToString.Length > 0, "( " & Mid(ClientGUIDSQL.ToString, 1, ClientGUIDSQL.ToString.Length - 4) & ") and ", "") & " (`moneytime` >=" & Core.DateToUNIXtime(RangeStartF) & " and " & "`moneytime` < " & Core.DateToUNIXtime(RangeStopF) & ") ")
+                TotalQuery.Append("SELECT `user_name`, `moneytime`, `cash`, `cash_name`, `value1`, `actball`, `client_login`, `uid`, `actionid`, `actionsubid`, `corrected`, `basevalue`, `actionsubsubid`, `moneytype` FROM `moneys` WHERE " & If(ClientGUIDSQL.ToString.Length > 0, "( " & Mid(ClientGUIDSQL.ToString, 1, ClientGUIDSQL.ToString.Length - 4) & ") and ", "") & " (`moneytime` >=" & Core.DateToUNIXtime2(RangeStartF) & " and " & "`moneytime` < " & Core.DateToUNIXtime2(RangeStopF) & ") ")
 
                 Dim ActionFilter As New Text.StringBuilder
                 Dim ActionFilterB As Boolean = False
@@ -490,7 +490,7 @@ Partial Public Class MoneyBilling
                                             OrElse TarifsList.IndexOf(UsersArray.Item(ClInd).Billing.Tarif.GUID) >= 0 _
                                             OrElse GroupsList.IndexOf(UsersArray.Item(ClInd).Billing.Group.GUID) >= 0 Then
 
-                                            Dim MyItem As New ListViewItem(Core.DateFromUNIXtime(MyTransaction.Item(i)(1)))
+                                            Dim MyItem As New ListViewItem(Core.DateFromUNIXtime2(MyTransaction.Item(i)(1)))
                                             Dim CashiersComment As String = ""
                                             Dim RecordAvtor As String = "-"
                                             Dim ShortGuid As Long = 0

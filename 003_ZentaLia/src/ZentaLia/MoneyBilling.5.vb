@@ -276,7 +276,7 @@ sQlok:
                                 Dim moneytime = CDate(item.SubItems(0).Text)
                                 ' A zero amount changes no later balances, so no statement is
                                 ' queued.
-                                If SummStr <> "0.00" Then TABLE1.Add("UPDATE moneys SET actball = round(actball + " & SummStr & ",2) WHERE user_name = " & curUser.Autorize.ShortGUID & " and moneytime > " & DateToUNIXtime(moneytime) & ";")
+                                If SummStr <> "0.00" Then TABLE1.Add("UPDATE moneys SET actball = round(actball + " & SummStr & ",2) WHERE user_name = " & curUser.Autorize.ShortGUID & " and moneytime > " & DateToUNIXtime2(moneytime) & ";")
                             End If
                         Case "moneyofday"
                             ' Daily charges have no uid here. They are matched by user and the

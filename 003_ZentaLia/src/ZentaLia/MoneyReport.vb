@@ -151,7 +151,7 @@ Friend Class MoneyReport
 
             ' The Mid call drops the trailing " or " (4 characters), so "user_name=5 or
             ' user_name=9 or " becomes "user_name=5 or user_name=9".
-            Dim MySQLString As String = "SELECT `user_name`, `moneytime`, `cash`, `cash_name`, `value1`, `actball`, `client_login`, `uid`, `actionid`, `actionsubid`, `corrected`, `basevalue`, `actionsubsubid`, `moneytype` FROM moneys WHERE " & If(Client_string.ToString.Length > 0, "( " & Mid(Client_string.ToString, 1, Client_string.ToString.Length - 4) & ") and ", "") & " (moneytime >= " & DateToUNIXtime(StartDate) & " and moneytime <" & DateToUNIXtime(nowTime) & ")"
+            Dim MySQLString As String = "SELECT `user_name`, `moneytime`, `cash`, `cash_name`, `value1`, `actball`, `client_login`, `uid`, `actionid`, `actionsubid`, `corrected`, `basevalue`, `actionsubsubid`, `moneytype` FROM moneys WHERE " & If(Client_string.ToString.Length > 0, "( " & Mid(Client_string.ToString, 1, Client_string.ToString.Length - 4) & ") and ", "") & " (moneytime >= " & DateToUNIXtime2(StartDate) & " and moneytime <" & DateToUNIXtime2(nowTime) & ")"
 
             GC.Collect(GC.MaxGeneration)
 
@@ -237,7 +237,7 @@ Friend Class MoneyReport
                             If LineMoneys(QM)(13) = 0 AndAlso (LineMoneys(QM)(8) <> 8 And LineMoneys(QM)(8) <> 16 And LineMoneys(QM)(8) <> 20 And LineMoneys(QM)(8) <> 21 And LineMoneys(QM)(8) <> 23 And LineMoneys(QM)(8) <> 5 And LineMoneys(QM)(8) <> 7) Then
 
                                 Dim MonthFromNow As Integer
-                                Dim nowdate As Date = DateFromUNIXtime(LineMoneys(QM)(1))
+                                Dim nowdate As Date = DateFromUNIXtime2(LineMoneys(QM)(1))
                                 ' Months are counted from the current calendar month, so column 0
                                 ' is this month, as in MakeHeaders. For example, December of year
                                 ' Y seen in February of Y+1 gives ((Y+1)*12+2)-(Y*12+12) = 2, the
