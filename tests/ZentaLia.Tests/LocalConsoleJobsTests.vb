@@ -483,6 +483,37 @@ Public Class LocalConsoleJobsTests
     End Sub
 
     ''' <summary>
+    ''' Reports (L): the connection log and the address log of the main menu for the two clients
+    ''' selected in the list, on two rows of each that their sessions and addresses left in the
+    ''' tables.
+    ''' </summary>
+    <Fact>
+    Public Sub ConnectionAndAddressLogsShowTheirRows()
+        Sql("DELETE FROM `onoffline`")
+        Sql("DELETE FROM `users_ip`")
+        AddClients()
+        For Each U In Core.UsersArray
+            Sql("INSERT INTO `onoffline` (`user_name`,`actiontime`,`value1`,`user_login`,`duration`) VALUES (" & U.Autorize.ShortGUID & ",'" & Now.AddHours(-1).ToString("yyyy-MM-dd HH:mm:ss") & "',1,'" & U.Autorize.Login & "',600)")
+            Sql("INSERT INTO `users_ip` (`user_id`,`actiondate`,`ip`,`pool`) VALUES (" & U.Autorize.ShortGUID & "," & Core.DateToUNIXtime(Now.AddHours(-1)) & "," & Core.ConvertIPtoINT("10.0.0." & (Core.UsersArray.IndexOf(U) + 1)) & ",0)")
+        Next
+        WithMainWindow(
+            Sub(F)
+                F.ProcessColumns()
+                F.FillUsersList()
+                F.UsersList.SelectedIndices.Add(0)
+                F.UsersList.SelectedIndices.Add(1)
+                F.ЛогВыходаКлиентовОнлайнToolStripMenuItem.PerformClick()
+                Dim Sessions = Opened(Of ConnectionLog)()
+                Assert.True(MyConfigTests.PumpUntil(Function() Sessions.ConnectionList.VirtualListSize = 2), "the connection log shows no 2 rows")
+                Assert.Equal({"client1", "client2"}, Enumerable.Range(0, 2).Select(Function(i) Sessions.ConnectionList.Items(i).SubItems.Cast(Of ListViewItem.ListViewSubItem).Select(Function(S) S.Text).First(Function(T) T.StartsWith("client"))).OrderBy(Function(T) T).ToArray)
+                F.ЛогВыданныхКлиентуIPToolStripMenuItem.PerformClick()
+                Dim Addresses = Opened(Of IPLog)()
+                Assert.True(MyConfigTests.PumpUntil(Function() Addresses.IPList.VirtualListSize = 2), "the address log shows no 2 rows")
+                Assert.Equal({"10.0.0.1", "10.0.0.2"}, Enumerable.Range(0, 2).Select(Function(i) Addresses.IPList.Items(i).SubItems.Cast(Of ListViewItem.ListViewSubItem).Select(Function(S) S.Text).First(Function(T) T.StartsWith("10.0.0."))).OrderBy(Function(T) T).ToArray)
+            End Sub)
+    End Sub
+
+    ''' <summary>
     ''' Tariffs (C): the lists window of the main menu on its tariffs; two tariffs added in the
     ''' tariff window (a name too short refused), the first with a turbo, a promised payment and
     ''' day and month limits from its limit windows; then its fee changed in the same window.
