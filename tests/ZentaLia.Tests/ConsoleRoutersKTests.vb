@@ -200,9 +200,7 @@ Public Class ConsoleRoutersKTests
         Dim Sshd As Process = StartSshd(Port)
         Try
             OnWindowThread(Sub()
-                               Dim M = MainWindow()
-                               M.СкриптыToolStripMenuItem.PerformClick()
-                               Dim G = Opened(Of GRPForm)()
+                               Dim G = ListsWindow(MainWindow())
                                Dialog(Of AddScript)(Sub() G.ToolStripButton17.PerformClick(),
                                                     Sub(W)
                                                         W.NameText.Text = "device"
@@ -245,9 +243,7 @@ Public Class ConsoleRoutersKTests
         Dim Sshd As Process = StartSshd(Port)
         Try
             OnWindowThread(Sub()
-                               Dim M = MainWindow()
-                               M.СкриптыToolStripMenuItem.PerformClick()
-                               Dim G = Opened(Of GRPForm)()
+                               Dim G = ListsWindow(MainWindow())
                                Dialog(Of TriggersFRM)(Sub() G.ToolStripButton30.PerformClick(),
                                                       Sub(W)
                                                           Dialog(Of AddTrigger)(Sub() W.ToolStripButton1.PerformClick(),

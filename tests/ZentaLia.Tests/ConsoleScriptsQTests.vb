@@ -20,14 +20,6 @@ Public Class ConsoleScriptsQTests
         Target.GetType.GetMethod(Handler, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(Target, {Target, New MouseEventArgs(Buttons, 1, X, 5, 0)})
     End Sub
 
-    Private Shared Function ListsWindow(M As MainForm) As GRPForm
-        M.СкриптыToolStripMenuItem.PerformClick()
-        Dim G = Opened(Of GRPForm)()
-        Assert.NotNull(G)
-        Assert.Equal(5, G.TabControl1.SelectedIndex)
-        Return G
-    End Function
-
     ''' <summary>
     ''' The script runs in its window without error, gets the current day and hour marked in its
     ''' schedule with a 1-minute period, and is saved; the monitor's pass runs it once and not

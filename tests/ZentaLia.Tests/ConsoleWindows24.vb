@@ -49,6 +49,17 @@ Friend Class ConsoleWindows24
     End Function
 
     ''' <summary>
+    ''' The lists window, opened from the main window's scripts item on its scripts page.
+    ''' </summary>
+    Friend Shared Function ListsWindow(M As MainForm) As GRPForm
+        M.СкриптыToolStripMenuItem.PerformClick()
+        Dim G = Opened(Of GRPForm)()
+        Assert.NotNull(G)
+        Assert.Equal(5, G.TabControl1.SelectedIndex)
+        Return G
+    End Function
+
+    ''' <summary>
     ''' A button clicked as a user clicks it: the tab pages it stands on are brought to the front
     ''' first (a button on a hidden page takes no click).
     ''' </summary>
