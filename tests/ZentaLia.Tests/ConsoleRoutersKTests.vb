@@ -265,7 +265,9 @@ Public Class ConsoleRoutersKTests
             Assert.True(PumpUntil(Function() IO.File.Exists(Answered) AndAlso IO.File.ReadAllText(Answered).Length > 0, 30), "the device ran nothing")
             Assert.Equal("tikdev", IO.File.ReadAllText(Answered).Trim)
         Finally
+            ' The device taken out again: its worker leaves an SSH session open.
             Core.MyParams.MyTelnetConnections.Remove(Device)
+            If Not IsNothing(Device.TelnetBG.MySSH) Then Device.TelnetBG.MySSH.Dispose()
             Sshd.Kill()
             IO.File.Delete(Answered)
         End Try
