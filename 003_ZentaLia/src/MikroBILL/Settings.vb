@@ -1346,7 +1346,7 @@ Partial Class Settings
     Friend TriggerActions As List(Of TriggerActionInfo)
     Friend TriggerStack As List(Of TriggerStackInfo)
     Friend ScriptsStack As List(Of TriggerStackInfo)
-    Friend WebPersonalize As WebPersonalizeInfo
+    Friend WebPersonalize As New WebPersonalizeInfo
 
     Friend SMS_Stack As List(Of SMS_SEND_INFO)
 

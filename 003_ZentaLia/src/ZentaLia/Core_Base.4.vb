@@ -39,7 +39,11 @@ Partial Module Core
     Friend NowCleanFlow As Boolean
     Friend GLOBAL_NO_SAVE As Boolean
     Friend ActualConfigPath As String
-    Friend NEW_NEWS As Boolean
+    ''' <summary>
+    ''' A news item is written in the web cabinet's news editor (its row made first, News/Add_News);
+    ''' the consoles get it in SET_PARAMS.
+    ''' </summary>
+    Friend NEW_NEWS As Boolean = True
     Friend NowF5Presssed_Long As Boolean
     Friend LastDBconnectionTime As DateTime 'Время последнего коннекта БД
     Friend Agent_Connector As Thread 'Поток соединения с сервером агентов

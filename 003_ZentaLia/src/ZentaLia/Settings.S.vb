@@ -163,7 +163,9 @@ Partial Class Settings
         "SMSInformer.StartClientSMSText2", "SMSInformer.StartClientSMSText3", "SMSInformer.UseStartClientSMS",
         "SMSInformer.Signature", "SMSInformer.Signature2", "SMSInformer.SMSSenderName", "SMSInformer.SMSSendPeriod",
         "SMSInformer.SMSSendPeriod2", "SMSInformer.SendStartHour", "SMSInformer.SendStopHour", "SMSInformer.MinBal",
-        "SMSInformer.MinBal2", "SMSInformer.MinSMSsumm"}
+        "SMSInformer.MinBal2", "SMSInformer.MinSMSsumm", "WebPersonalize.UseWebPersonalize", "WebPersonalize.MainImg",
+        "WebPersonalize.LogonImg", "WebPersonalize.Favicon", "WebPersonalize.StyleFile", "WebPersonalize.TemplateDef",
+        "WebPersonalize.TemplateClear", "WebPersonalize.StaticPages", "WebPersonalize.OtherPath"}
 
     ''' <summary>
     ''' The internet check of the background loop (BG_Class.CheckPing): the page asked first, then
@@ -206,7 +208,7 @@ Partial Class Settings
 
     ''' <summary>
     ''' The object that holds a main setting: the settings, or for a name "Owner.Field" the
-    ''' settings' object Owner (SMSInformer); Name becomes the field's own name.
+    ''' settings' object Owner (SMSInformer, WebPersonalize); Name becomes the field's own name.
     ''' </summary>
     Private Function MainSettingOwner(ByRef Name As String) As Object
         Dim Parts() As String = Name.Split("."c)
