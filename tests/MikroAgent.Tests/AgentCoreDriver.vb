@@ -24,14 +24,12 @@ Module AgentCoreDriver
         AgentFixture.WaitFor(Function() Ballance <> Before, 10000)
         Report("balance " & Ballance)
 
-        ' The server hands a waiting message to the agent's connection once a minute; the agent asks on each ping.
-        Dim Viewer As MikroRTFmsg = Nothing
-        AgentFixture.WaitFor(Function()
-                                 LastPingTime = Now.AddMinutes(-1)
-                                 Viewer = UI(Function() Application.OpenForms.OfType(Of MikroRTFmsg).FirstOrDefault(Function(W) W.Visible))
-                                 Return Not IsNothing(Viewer)
-                             End Function, 100000)
-        Report("message " & If(IsNothing(Viewer), "", UI(Function() Viewer.RTFBox.Text.Trim)))
+        Report("turbo " & Order(Mform.TurboBTN, Function() TurboVisible))
+        Report("balance " & Ballance)
+        Report("promised payment " & Order(Mform.PromisePayBTN, Function() PromisePayVisible))
+        Report("balance " & Ballance)
+
+        Report("message " & AgentMessageDriver.MessageShown())
 
         Mform.BeginInvoke(Sub() Mform.СлужбаПоддержкиToolStripMenuItem.PerformClick())
         Dim Help = Opened(Of MikroHelpMe)()
@@ -71,6 +69,24 @@ Module AgentCoreDriver
                                  Return Not IsNothing(Found)
                              End Function, 20000)
         Return Found
+    End Function
+
+    ''' <summary>
+    ''' Orders the service the balance offers through its menu item and answers yes to the cost the agent asks about;
+    ''' returns that cost once the server's balance (on the agent's ping) no longer offers the service.
+    ''' </summary>
+    Private Function Order(ByVal Item As ToolStripMenuItem, ByVal Offered As Func(Of Boolean)) As String
+        If Not AgentFixture.WaitFor(Offered, 10000) Then Return "not offered"
+        Mform.BeginInvoke(Sub() Item.PerformClick())
+        Dim Ask = Opened(Of MikroScriptMSG)()
+        If IsNothing(Ask) Then Return "not asked"
+        Dim Cost As String = UI(Function() Ask.LblMsg.Text.Substring(Ask.LblMsg.Text.LastIndexOf(": ") + 2))
+        UI(Sub() Ask.OKButton.PerformClick())
+        AgentFixture.WaitFor(Function()
+                                 LastPingTime = Now.AddMinutes(-1)
+                                 Return Not Offered()
+                             End Function, 20000)
+        Return Cost
     End Function
 
     ''' <summary>Prints the text of the message box the server's answer opens and closes it.</summary>

@@ -23,10 +23,10 @@ Public Class AgentCoreTests
     End Property
 
     ''' <summary>
-    ''' A core on an empty database of its own, set up as RestartTests does, with UseAgent on: the tariff "Home",
-    ''' the client client1 (login1/pass1, a message for his agent waiting) and the card 1001/5555 worth 100. Its config,
-    ''' for a core that reaches the database through the socket and takes consoles on 7400, goes to the folder Conf; the
-    ''' config folder is given back at once.
+    ''' A core on an empty database of its own, set up as RestartTests does, with UseAgent on: the tariff "Home" with
+    ''' its turbo and promised payment, the client client1 (login1/pass1, switched on, paid 150.5, a message for his agent
+    ''' waiting) and the card 1001/5555 worth 100. Its config, for a core that reaches the database through the socket
+    ''' and takes consoles on 7400, goes to the folder Conf; the config folder is given back at once.
     ''' </summary>
     Private Shared Sub PrepareCore(Conf As String)
         Dim Create As String = "DROP DATABASE IF EXISTS {0}; CREATE DATABASE {0} CHARACTER SET utf8 COLLATE utf8_general_ci; " &
@@ -49,10 +49,26 @@ Public Class AgentCoreTests
             Dim T = RestartTests.ApiTerminal(Core.MyParams.CashiersList.Single(Function(C) C.CashierLogin = "Admin"))
             Dim SBG As New ServiceBG
             SBG.ProcessCommand2({"ADD_TARIFF", "1", "Home", "0", "0", "10240", "10240", "0", "0", "1", "10", "0", "0", "1"}, T)
+            ' The tariff's turbo (cost 20) and promised payment (300 added, cost 5): the services' lists take them, the
+            ' lists window sets the promised payment's sum and cost and links both to the tariff.
+            SBG.ProcessCommand2({"ADD_SERVICE", "4", "3", "Турбо"}, T)
+            SBG.ProcessCommand2({"SET_TURBO_DATA", "5", CStr(Core.MyParams.Turbos.Single.GUID), "14", "20"}, T)
+            SBG.ProcessCommand2({"ADD_SERVICE", "6", "5", "Обещанный"}, T)
+            Dim Promised = Core.MyParams.DelayedPays.Single
+            Promised.DelayedFeeAddMoney = 300
+            Promised.DelayedFeeCost = 5
+            With Core.MyParams.Tarifs.Single(Function(X) X.Name = "Home")
+                .LinkedTurbo = Core.MyParams.Turbos.Single.GUID
+                .TurboEnabled = True
+                .LinkedDelayedPay = Promised.GUID
+                .DelayedFeeEnabled = True
+            End With
             SBG.ProcessCommand2({"ADD_GROUP", "2", "North"}, T)
             SBG.ProcessCommand2({"ADD_USER", "3", "client1", "login1", "pass1", "10.0.0.1", "00:11:22:33:44:01",
                                  CStr(Core.MyParams.Tarifs.Single(Function(X) X.Name = "Home").GUID), CStr(Core.MyParams.Groups.Single.GUID)}, T)
             Dim Client = Core.UsersArray.Single
+            Core.AddCash(Client, 150.5D, False, False, "")
+            SBG.ProcessCommand2({"SET_USERS_STATE", "7", "True", CStr(Client.Autorize.ShortGUID)}, T)
             ' His agent was there before: the read drops the messages of an agent unseen for 60 days.
             Client.Billing.AgentLastConnectionTime = Now
             Core.SendMessageToAgent(Client, "{\rtf1\ansi\deff0{\fonttbl{\f0 Arial;}}\f0\fs20 Payment {\b 500} received\par}")
@@ -103,8 +119,9 @@ Public Class AgentCoreTests
 
     ''' <summary>
     ''' Needs the local MariaDB (README) and root (unshare). The agent logs in as client1 and shows his balance, activates
-    ''' the card (the server adds its value), shows the message waiting for him, sends a help request (a ticket) and is
-    ''' refused with a wrong password (AgentCoreDriver in MikroAgent.Tests plays the user).
+    ''' the card (the server adds its value), orders the turbo and the promised payment at the costs it shows, shows the
+    ''' message waiting for him, sends a help request (a ticket) and is refused with a wrong password (AgentCoreDriver in
+    ''' MikroAgent.Tests plays the user).
     ''' </summary>
     <Fact>
     Public Sub AgentWorksAgainstTheCore()
@@ -119,12 +136,17 @@ Public Class AgentCoreTests
                                                       " MIKROAGENT_JOBS=1001:5555 mono " & Agent & " 2>/dev/null; kill $CORE", 400)
 
             Dim Lines() As String = Shown.Split({vbLf}, StringSplitOptions.RemoveEmptyEntries)
-            Assert.True(Lines.Length = 8, Shown)
-            Dim Balance As Decimal = CDec(Lines(1).Substring(8))
-            Assert.Equal({"login True", "balance " & Balance, "answer Strings(810)", "balance " & (Balance + 100), "message Payment 500 received",
+            Assert.True(Lines.Length = 12, Shown)
+            ' The new core reads the money paid before the restart.
+            Dim Balance As Decimal = 150.5D
+            Assert.Equal({"login True", "balance " & Balance, "answer Strings(810)", "balance " & (Balance + 100), "turbo 20", "balance " & (Balance + 80),
+                          "promised payment 5", "balance " & (Balance + 375), "message Payment 500 received",
                           "answer Strings(1042)", "answer Неправильный логин или пароль!", "login False"}, Lines)
-            ' The balance the agent shows is the one the server keeps.
+            ' The balance the agent shows is the one the server keeps; the turbo's cost was taken, the promised payment's sum
+            ' given less its cost.
             Assert.Equal(Balance + 100, CDec(SQL("SELECT `actball` FROM `moneys` WHERE `actionid` = 2")))
+            Assert.Equal(-20D, CDec(SQL("SELECT SUM(`cash`) FROM `moneys` WHERE `value1` = 'Турбо'")))
+            Assert.Equal(295D, CDec(SQL("SELECT SUM(`cash`) FROM `moneys` WHERE `value1` = 'Обещанный'")))
             Assert.Equal("login1", SQL("SELECT `activator` FROM `cards` WHERE `cardlogin` = '1001'"))
             Assert.Equal(1L, CLng(SQL("SELECT COUNT(*) FROM `tickets`")))
         Finally

@@ -7,9 +7,10 @@ Partial Module Core
     ''' 0 turbo may start, 1 turbo runs, 2 promised payment may start, 3 promised payment runs,
     ''' 4 turbo length (minutes), 5 the turbo pause since the last turbo has passed, 6 turbo end (a date:
     ''' Date.MinValue while none runs; the agent's balance reads it as one),
-    ''' 7 promised payment end, 8 turbo name, 9 turbo cost, 10 turbo Rx percent, 11 turbo Tx
-    ''' percent, 12 reservation may start, 13 reservation runs, 14 friendly access runs,
-    ''' 15 friendly access may start, 16 promised payment sum, 17 promised payment cost;
+    ''' 7 promised payment end, 8 promised payment cost, 9 turbo Tx percent, 10 turbo Rx percent,
+    ''' 11 turbo cost (the agent's balance carries 8 and 11 as the two costs), 12 reservation may
+    ''' start, 13 reservation runs, 14 friendly access runs, 15 friendly access may start,
+    ''' 16 promised payment sum, 17 turbo name;
     ''' 18 to 21 are empty. IamAdmin lets a cashier start what the one-per-month rules hold back;
     ''' IgnoreDisableInTarif ignores a switched-off option of the tariff.
     ''' </summary>
@@ -28,10 +29,10 @@ Partial Module Core
                 R(4) = CInt(Trb.TurboLen)
                 R(5) = PausePassed
                 If TurboOn Then R(6) = .TurboStartIn.AddMinutes(.TurboLen).ToString
-                R(8) = Trb.Name
-                R(9) = Trb.TurboCost
+                R(17) = Trb.Name
+                R(11) = Trb.TurboCost
                 R(10) = Trb.TurboProzRx
-                R(11) = Trb.TurboProzTx
+                R(9) = Trb.TurboProzTx
                 'Promised payment
                 Dim DF As Settings.DelayedFeeInfo = .Tarif.DelayedFee
                 Dim PromiseOn As Boolean = IsPromisedPay(USR)
@@ -40,7 +41,7 @@ Partial Module Core
                 R(3) = PromiseOn
                 If PromiseOn Then R(7) = .DelayedPayStartIn.AddMinutes(.DelayedFeeLen).ToString
                 R(16) = Math.Round(If(DF.CashFromDays, GetAutoPromisePaySum(USR, 0, False, 0, .BlockedWithNoMoney), CDec(DF.DelayedFeeAddMoney)), 2, MidpointRounding.AwayFromZero)
-                R(17) = DF.DelayedFeeCost
+                R(8) = DF.DelayedFeeCost
                 'Reservation
                 Dim Rsv As Settings.ReservingInfo = .Tarif.Reserving
                 Dim ReservOn As Boolean = IsReserving(USR)
