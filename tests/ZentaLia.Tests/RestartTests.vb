@@ -85,6 +85,9 @@ Public Class RestartTests
             SBG.ProcessCommand2({"ADD_USER", "5", "client2", "login2", "pass2", "10.0.0.2", "00:11:22:33:44:02", CStr(Home.GUID), CStr(North.GUID)}, T)
             SBG.ProcessCommand2({"ADD_USER", "6", "client3", "login3", "pass3", "10.0.0.3", "00:11:22:33:44:03", CStr(Office.GUID), CStr(North.GUID)}, T)
             Assert.Equal(3, Core.UsersArray.Count)
+            ' A payment to client1, and a router as the routers window sends it (switched off: no connection is tried).
+            Core.AddCash(Core.UsersArray.Single(Function(U) U.Autorize.Client = "client1"), 150.5D, False, False, "")
+            SBG.ProcessCommand2({"ADD_MIKROTIK", "<MikroTikItem GUID=""424242"" Comment=""Core router"" IP=""127.0.0.1"" Port=""8728"" Login=""admin"" Enabled=""False"" />"}, T)
             ' The SMS settings as the settings window sends them (an alert text, the send hours,
             ' the minimum sum, a prefix, one text for all languages off, a start text), and a
             ' cashier group edited.
@@ -104,11 +107,14 @@ Public Class RestartTests
             Dim Conf As New Xml.XmlDocument
             Conf.Load(Path.Combine(StartSTests.ConfDir, "MikroBILL.xml"))
             Assert.Equal(0, Conf.SelectNodes("/MikroBill_config/Users/UserItem").Count)
+            ' A tariff added after that save, just before the stop.
+            SBG.ProcessCommand2({"ADD_TARIFF", "8", "Late", "0", "0", "10240", "10240", "0", "0", "1", "10", "0", "0", "1"}, T)
 
             StopServer()
             Core.CreateParams(True)
             Core.SLC.ReadCFG()
-            Assert.Equal({"Home", "Office"}, Core.MyParams.Tarifs.Select(Function(X) X.Name).Where(Function(N) N = "Home" Or N = "Office").ToArray)
+            Assert.Equal({"Home", "Office", "Late"}, Core.MyParams.Tarifs.Select(Function(X) X.Name).Where(Function(N) N = "Home" Or N = "Office" Or N = "Late").ToArray)
+            Assert.Equal({"Core router 127.0.0.1:8728"}, Core.MyParams.ConnectParams.Select(Function(C) C.Comment & " " & C.IP & ":" & C.Port).ToArray)
             Assert.Equal({"North"}, Core.MyParams.Groups.Select(Function(X) X.Name).ToArray)
             Dim Clients = Core.UsersArray.OrderBy(Function(U) U.Autorize.Client).ToList
             Assert.Equal({"client1", "client2", "client3"}, Clients.Select(Function(U) U.Autorize.Client).ToArray)
@@ -119,6 +125,14 @@ Public Class RestartTests
             Dim Queued = Core.MyParams.SQL_Delayed_Requests0.Where(Function(R) R.SQLtext.Contains("`moneyofday`")).ToList
             Assert.NotEmpty(Queued)
             Assert.All(Queued, Sub(R) Assert.Equal(CObj(Today), R.Values(1)))
+            ' The core's first balance read (a pass of its SQL worker: the queue, then the balances) takes each
+            ' client's balance from his latest moneys row.
+            Dim Worker As New SQL_BG2
+            Dim DB As New SQL("", , , , True, , , , True, , 0)
+            Worker.Action2(DB)
+            GetType(SQL_BG2).GetMethod("Action", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(Worker, {DB})
+            DB.ConnectionClose()
+            Assert.Equal({150.5F, 0F, 0F}, Clients.Select(Function(U) U.Billing.Money).ToArray)
             With Core.MyParams.SMSInformer
                 Assert.Equal("Pay soon" & vbCrLf & "%SUMM%", .SMSInformerTextCash(0))
                 Assert.Equal({9, 21, 2.5F}, {.SendStartHour, .SendStopHour, .MinSMSsumm})

@@ -105,78 +105,78 @@ Partial Class SaveLoadCore2
             ' Attribute values are strings assigned to typed locals, so VB converts them
             ' implicitly. Text that does not convert, such as a non-numeric GUID or Port or a
             ' Boolean that is not "True" or "False", throws, and the whole load returns Nothing.
-            If Not IsNothing(MikroTik_Node.Attributes.Item("GUID")) Then GUID = MikroTik_Node.Attributes.Item("GUID").Value
-            If Not IsNothing(MikroTik_Node.Attributes.Item("ConnectionName")) Then ConnectionName = MikroTik_Node.Attributes.Item("ConnectionName").Value
-            If Not IsNothing(MikroTik_Node.Attributes.Item("IP")) Then IP = MikroTik_Node.Attributes.Item("IP").Value
-            If Not IsNothing(MikroTik_Node.Attributes.Item("Port")) Then Port = MikroTik_Node.Attributes.Item("Port").Value
-            If Not IsNothing(MikroTik_Node.Attributes.Item("Login")) Then Login = MikroTik_Node.Attributes.Item("Login").Value
+            If Not IsNothing(MikroTik_Node.Attributes("GUID")) Then GUID = MikroTik_Node.Attributes("GUID").Value
+            If Not IsNothing(MikroTik_Node.Attributes("ConnectionName")) Then ConnectionName = MikroTik_Node.Attributes("ConnectionName").Value
+            If Not IsNothing(MikroTik_Node.Attributes("IP")) Then IP = MikroTik_Node.Attributes("IP").Value
+            If Not IsNothing(MikroTik_Node.Attributes("Port")) Then Port = MikroTik_Node.Attributes("Port").Value
+            If Not IsNothing(MikroTik_Node.Attributes("Login")) Then Login = MikroTik_Node.Attributes("Login").Value
             ' The stored password is passed through Crp.Decrypt before it is kept.
-            If Not IsNothing(MikroTik_Node.Attributes.Item("Pass")) Then Pass = Crp.Decrypt(MikroTik_Node.Attributes.Item("Pass").Value, False)
-            If Not IsNothing(MikroTik_Node.Attributes.Item("Comment")) Then Name = MikroTik_Node.Attributes.Item("Comment").Value
-            If Not IsNothing(MikroTik_Node.Attributes.Item("Enabled")) Then Enabled = MikroTik_Node.Attributes.Item("Enabled").Value
-            If Not IsNothing(MikroTik_Node.Attributes.Item("ApiVer")) Then ApiVer = MikroTik_Node.Attributes.Item("ApiVer").Value
+            If Not IsNothing(MikroTik_Node.Attributes("Pass")) Then Pass = Crp.Decrypt(MikroTik_Node.Attributes("Pass").Value, False)
+            If Not IsNothing(MikroTik_Node.Attributes("Comment")) Then Name = MikroTik_Node.Attributes("Comment").Value
+            If Not IsNothing(MikroTik_Node.Attributes("Enabled")) Then Enabled = MikroTik_Node.Attributes("Enabled").Value
+            If Not IsNothing(MikroTik_Node.Attributes("ApiVer")) Then ApiVer = MikroTik_Node.Attributes("ApiVer").Value
             ' Lists here use "**" as the separator. An attribute that is present but empty still
             ' adds one empty string to the list, because Split of "" returns a single empty
             ' element.
-            If Not IsNothing(MikroTik_Node.Attributes.Item("InterfacesList")) Then InterfacesList.AddRange(Split(MikroTik_Node.Attributes.Item("InterfacesList").Value, "**"))
-            If Not IsNothing(MikroTik_Node.Attributes.Item("NoBillSimpleQueue")) Then NoBillSimpleQueue.AddRange(Split(MikroTik_Node.Attributes.Item("NoBillSimpleQueue").Value, "**"))
-            If Not IsNothing(MikroTik_Node.Attributes.Item("DHCP_Servers")) Then DHCP_Servers.AddRange(Split(MikroTik_Node.Attributes.Item("DHCP_Servers").Value, "**"))
-            If Not IsNothing(MikroTik_Node.Attributes.Item("PPPprofiles")) Then PPPprofiles.AddRange(Split(MikroTik_Node.Attributes.Item("PPPprofiles").Value, "**"))
-            If Not IsNothing(MikroTik_Node.Attributes.Item("LinkedTarifs")) Then LinkedTarifs.AddRange(Split(MikroTik_Node.Attributes.Item("LinkedTarifs").Value, "**"))
-            If Not IsNothing(MikroTik_Node.Attributes.Item("BlockTarifGUID")) Then BlockTarifGUID = MikroTik_Node.Attributes.Item("BlockTarifGUID").Value
-            If Not IsNothing(MikroTik_Node.Attributes.Item("GetTrafficAndSpeedFrom")) Then GetTrafficAndSpeedFrom = MikroTik_Node.Attributes.Item("GetTrafficAndSpeedFrom").Value
+            If Not IsNothing(MikroTik_Node.Attributes("InterfacesList")) Then InterfacesList.AddRange(Split(MikroTik_Node.Attributes("InterfacesList").Value, "**"))
+            If Not IsNothing(MikroTik_Node.Attributes("NoBillSimpleQueue")) Then NoBillSimpleQueue.AddRange(Split(MikroTik_Node.Attributes("NoBillSimpleQueue").Value, "**"))
+            If Not IsNothing(MikroTik_Node.Attributes("DHCP_Servers")) Then DHCP_Servers.AddRange(Split(MikroTik_Node.Attributes("DHCP_Servers").Value, "**"))
+            If Not IsNothing(MikroTik_Node.Attributes("PPPprofiles")) Then PPPprofiles.AddRange(Split(MikroTik_Node.Attributes("PPPprofiles").Value, "**"))
+            If Not IsNothing(MikroTik_Node.Attributes("LinkedTarifs")) Then LinkedTarifs.AddRange(Split(MikroTik_Node.Attributes("LinkedTarifs").Value, "**"))
+            If Not IsNothing(MikroTik_Node.Attributes("BlockTarifGUID")) Then BlockTarifGUID = MikroTik_Node.Attributes("BlockTarifGUID").Value
+            If Not IsNothing(MikroTik_Node.Attributes("GetTrafficAndSpeedFrom")) Then GetTrafficAndSpeedFrom = MikroTik_Node.Attributes("GetTrafficAndSpeedFrom").Value
             ' 0 means "not set"; the value is resolved further down.
             Dim FlowPort = 0
-            If Not IsNothing(MikroTik_Node.Attributes.Item("FlowPort")) Then FlowPort = MikroTik_Node.Attributes.Item("FlowPort").Value
-            If Not IsNothing(MikroTik_Node.Attributes.Item("OnlyStaticPortNetFlow")) Then OnlyStaticPortNetFlow = MikroTik_Node.Attributes.Item("OnlyStaticPortNetFlow").Value
-            If Not IsNothing(MikroTik_Node.Attributes.Item("ProcessUserManager")) Then ProcessUserManager = MikroTik_Node.Attributes.Item("ProcessUserManager").Value
+            If Not IsNothing(MikroTik_Node.Attributes("FlowPort")) Then FlowPort = MikroTik_Node.Attributes("FlowPort").Value
+            If Not IsNothing(MikroTik_Node.Attributes("OnlyStaticPortNetFlow")) Then OnlyStaticPortNetFlow = MikroTik_Node.Attributes("OnlyStaticPortNetFlow").Value
+            If Not IsNothing(MikroTik_Node.Attributes("ProcessUserManager")) Then ProcessUserManager = MikroTik_Node.Attributes("ProcessUserManager").Value
             ' User Manager lists use "|+|" as the separator, not "**".
-            If Not IsNothing(MikroTik_Node.Attributes.Item("UserManagerCustomers")) Then UserManagerCustomers.AddRange(Split(MikroTik_Node.Attributes.Item("UserManagerCustomers").Value, "|+|"))
-            If Not IsNothing(MikroTik_Node.Attributes.Item("UserManagerProfiles")) Then UserManagerProfiles.AddRange(Split(MikroTik_Node.Attributes.Item("UserManagerProfiles").Value, "|+|"))
-            If Not IsNothing(MikroTik_Node.Attributes.Item("LocationInfo")) Then LocationInfo = MikroTik_Node.Attributes.Item("LocationInfo").Value
-            If Not IsNothing(MikroTik_Node.Attributes.Item("UseSimpleQueues")) Then UseSimpleQueues = MikroTik_Node.Attributes.Item("UseSimpleQueues").Value
-            If Not IsNothing(MikroTik_Node.Attributes.Item("UsePCQforSimpleQueues")) Then UsePCQforSimpleQueues = MikroTik_Node.Attributes.Item("UsePCQforSimpleQueues").Value
+            If Not IsNothing(MikroTik_Node.Attributes("UserManagerCustomers")) Then UserManagerCustomers.AddRange(Split(MikroTik_Node.Attributes("UserManagerCustomers").Value, "|+|"))
+            If Not IsNothing(MikroTik_Node.Attributes("UserManagerProfiles")) Then UserManagerProfiles.AddRange(Split(MikroTik_Node.Attributes("UserManagerProfiles").Value, "|+|"))
+            If Not IsNothing(MikroTik_Node.Attributes("LocationInfo")) Then LocationInfo = MikroTik_Node.Attributes("LocationInfo").Value
+            If Not IsNothing(MikroTik_Node.Attributes("UseSimpleQueues")) Then UseSimpleQueues = MikroTik_Node.Attributes("UseSimpleQueues").Value
+            If Not IsNothing(MikroTik_Node.Attributes("UsePCQforSimpleQueues")) Then UsePCQforSimpleQueues = MikroTik_Node.Attributes("UsePCQforSimpleQueues").Value
 
-            If Not IsNothing(MikroTik_Node.Attributes.Item("SimpleQueuesWithOnlyConnectedUsers")) Then SimpleQueuesWithOnlyConnectedUsers = MikroTik_Node.Attributes.Item("SimpleQueuesWithOnlyConnectedUsers").Value
-            If Not IsNothing(MikroTik_Node.Attributes.Item("ProcessPPP")) Then ProcessPPP = MikroTik_Node.Attributes.Item("ProcessPPP").Value
-            If Not IsNothing(MikroTik_Node.Attributes.Item("ProcessPPP2")) Then ProcessPPP2 = MikroTik_Node.Attributes.Item("ProcessPPP2").Value
+            If Not IsNothing(MikroTik_Node.Attributes("SimpleQueuesWithOnlyConnectedUsers")) Then SimpleQueuesWithOnlyConnectedUsers = MikroTik_Node.Attributes("SimpleQueuesWithOnlyConnectedUsers").Value
+            If Not IsNothing(MikroTik_Node.Attributes("ProcessPPP")) Then ProcessPPP = MikroTik_Node.Attributes("ProcessPPP").Value
+            If Not IsNothing(MikroTik_Node.Attributes("ProcessPPP2")) Then ProcessPPP2 = MikroTik_Node.Attributes("ProcessPPP2").Value
 
-            If Not IsNothing(MikroTik_Node.Attributes.Item("RemoveArchivePPP")) Then RemoveArchivePPP = MikroTik_Node.Attributes.Item("RemoveArchivePPP").Value
+            If Not IsNothing(MikroTik_Node.Attributes("RemoveArchivePPP")) Then RemoveArchivePPP = MikroTik_Node.Attributes("RemoveArchivePPP").Value
 
-            If Not IsNothing(MikroTik_Node.Attributes.Item("NoSendOthersLimitsDown")) Then NoSendOthersLimitsDown = MikroTik_Node.Attributes.Item("NoSendOthersLimitsDown").Value
-            If Not IsNothing(MikroTik_Node.Attributes.Item("CreateNATrules")) Then CreateNATrules = MikroTik_Node.Attributes.Item("CreateNATrules").Value
-            If Not IsNothing(MikroTik_Node.Attributes.Item("OtherNAT")) Then OtherNAT = MikroTik_Node.Attributes.Item("OtherNAT").Value
-            If Not IsNothing(MikroTik_Node.Attributes.Item("OtherMangle")) Then OtherMangle = MikroTik_Node.Attributes.Item("OtherMangle").Value
-            If Not IsNothing(MikroTik_Node.Attributes.Item("OtherFirewall")) Then OtherFirewall = MikroTik_Node.Attributes.Item("OtherFirewall").Value
-            If Not IsNothing(MikroTik_Node.Attributes.Item("ProcessRoutes")) Then ProcessRoutes = MikroTik_Node.Attributes.Item("ProcessRoutes").Value
-            If Not IsNothing(MikroTik_Node.Attributes.Item("ProcessMangle")) Then ProcessMangle = MikroTik_Node.Attributes.Item("ProcessMangle").Value
-            If Not IsNothing(MikroTik_Node.Attributes.Item("CreatePPPserv")) Then CreatePPPserv = MikroTik_Node.Attributes.Item("CreatePPPserv").Value
-            If Not IsNothing(MikroTik_Node.Attributes.Item("WriteMACtoHotSpot")) Then WriteMACtoHotSpot = MikroTik_Node.Attributes.Item("WriteMACtoHotSpot").Value
-            If Not IsNothing(MikroTik_Node.Attributes.Item("PoolsInMikroTik")) Then PoolsInMikroTik = MikroTik_Node.Attributes.Item("PoolsInMikroTik").Value
+            If Not IsNothing(MikroTik_Node.Attributes("NoSendOthersLimitsDown")) Then NoSendOthersLimitsDown = MikroTik_Node.Attributes("NoSendOthersLimitsDown").Value
+            If Not IsNothing(MikroTik_Node.Attributes("CreateNATrules")) Then CreateNATrules = MikroTik_Node.Attributes("CreateNATrules").Value
+            If Not IsNothing(MikroTik_Node.Attributes("OtherNAT")) Then OtherNAT = MikroTik_Node.Attributes("OtherNAT").Value
+            If Not IsNothing(MikroTik_Node.Attributes("OtherMangle")) Then OtherMangle = MikroTik_Node.Attributes("OtherMangle").Value
+            If Not IsNothing(MikroTik_Node.Attributes("OtherFirewall")) Then OtherFirewall = MikroTik_Node.Attributes("OtherFirewall").Value
+            If Not IsNothing(MikroTik_Node.Attributes("ProcessRoutes")) Then ProcessRoutes = MikroTik_Node.Attributes("ProcessRoutes").Value
+            If Not IsNothing(MikroTik_Node.Attributes("ProcessMangle")) Then ProcessMangle = MikroTik_Node.Attributes("ProcessMangle").Value
+            If Not IsNothing(MikroTik_Node.Attributes("CreatePPPserv")) Then CreatePPPserv = MikroTik_Node.Attributes("CreatePPPserv").Value
+            If Not IsNothing(MikroTik_Node.Attributes("WriteMACtoHotSpot")) Then WriteMACtoHotSpot = MikroTik_Node.Attributes("WriteMACtoHotSpot").Value
+            If Not IsNothing(MikroTik_Node.Attributes("PoolsInMikroTik")) Then PoolsInMikroTik = MikroTik_Node.Attributes("PoolsInMikroTik").Value
 
-            If Not IsNothing(MikroTik_Node.Attributes.Item("ReadHotspot")) Then ReadHotspot = MikroTik_Node.Attributes.Item("ReadHotspot").Value
-            If Not IsNothing(MikroTik_Node.Attributes.Item("HotSpotIP")) Then HotSpotIP = MikroTik_Node.Attributes.Item("HotSpotIP").Value
+            If Not IsNothing(MikroTik_Node.Attributes("ReadHotspot")) Then ReadHotspot = MikroTik_Node.Attributes("ReadHotspot").Value
+            If Not IsNothing(MikroTik_Node.Attributes("HotSpotIP")) Then HotSpotIP = MikroTik_Node.Attributes("HotSpotIP").Value
 
-            If Not IsNothing(MikroTik_Node.Attributes.Item("UseHotSpotRedirect")) Then UseHotSpotRedirect = MikroTik_Node.Attributes.Item("UseHotSpotRedirect").Value
-            If Not IsNothing(MikroTik_Node.Attributes.Item("PingPacketSize")) Then PingPacketSize = MikroTik_Node.Attributes.Item("PingPacketSize").Value
-            If Not IsNothing(MikroTik_Node.Attributes.Item("PingHosts")) Then PingHosts = MikroTik_Node.Attributes.Item("PingHosts").Value
-            If Not IsNothing(MikroTik_Node.Attributes.Item("MaxPing")) Then MaxPing = MikroTik_Node.Attributes.Item("MaxPing").Value
-            If Not IsNothing(MikroTik_Node.Attributes.Item("PingCheckInterval")) Then CheckInterval = MikroTik_Node.Attributes.Item("PingCheckInterval").Value
+            If Not IsNothing(MikroTik_Node.Attributes("UseHotSpotRedirect")) Then UseHotSpotRedirect = MikroTik_Node.Attributes("UseHotSpotRedirect").Value
+            If Not IsNothing(MikroTik_Node.Attributes("PingPacketSize")) Then PingPacketSize = MikroTik_Node.Attributes("PingPacketSize").Value
+            If Not IsNothing(MikroTik_Node.Attributes("PingHosts")) Then PingHosts = MikroTik_Node.Attributes("PingHosts").Value
+            If Not IsNothing(MikroTik_Node.Attributes("MaxPing")) Then MaxPing = MikroTik_Node.Attributes("MaxPing").Value
+            If Not IsNothing(MikroTik_Node.Attributes("PingCheckInterval")) Then CheckInterval = MikroTik_Node.Attributes("PingCheckInterval").Value
 
-            If Not IsNothing(MikroTik_Node.Attributes.Item("UseOthersFirewall")) Then UseOthersFirewall = MikroTik_Node.Attributes.Item("UseOthersFirewall").Value
-            If Not IsNothing(MikroTik_Node.Attributes.Item("ReadIPFromDHCP")) Then ReadIPFromDHCP = MikroTik_Node.Attributes.Item("ReadIPFromDHCP").Value
-            If Not IsNothing(MikroTik_Node.Attributes.Item("ReadARPFromList")) Then ReadARPFromList = MikroTik_Node.Attributes.Item("ReadARPFromList").Value
-            If Not IsNothing(MikroTik_Node.Attributes.Item("AfterPayGetOutFromBlockTariff")) Then AfterPayGetOutFromBlockTariff = MikroTik_Node.Attributes.Item("AfterPayGetOutFromBlockTariff").Value
-            If Not IsNothing(MikroTik_Node.Attributes.Item("AlertWhenWANdown")) Then AlertWhenWANdown = MikroTik_Node.Attributes.Item("AlertWhenWANdown").Value
-            If Not IsNothing(MikroTik_Node.Attributes.Item("NotificationToMaster")) Then NotificationToMaster = MikroTik_Node.Attributes.Item("NotificationToMaster").Value
-            If Not IsNothing(MikroTik_Node.Attributes.Item("UseNetFlow")) Then UseNetFlow = MikroTik_Node.Attributes.Item("UseNetFlow").Value
-            If Not IsNothing(MikroTik_Node.Attributes.Item("NetFlowStatMode")) Then NetFlowStatMode = MikroTik_Node.Attributes.Item("NetFlowStatMode").Value
-            If Not IsNothing(MikroTik_Node.Attributes.Item("NoCreateNetFlowTarget")) Then NoCreateNetFlowTarget = MikroTik_Node.Attributes.Item("NoCreateNetFlowTarget").Value
-            If Not IsNothing(MikroTik_Node.Attributes.Item("NetFlowInterface")) Then
-                NetFlowInterfaceSTR = MikroTik_Node.Attributes.Item("NetFlowInterface").Value
+            If Not IsNothing(MikroTik_Node.Attributes("UseOthersFirewall")) Then UseOthersFirewall = MikroTik_Node.Attributes("UseOthersFirewall").Value
+            If Not IsNothing(MikroTik_Node.Attributes("ReadIPFromDHCP")) Then ReadIPFromDHCP = MikroTik_Node.Attributes("ReadIPFromDHCP").Value
+            If Not IsNothing(MikroTik_Node.Attributes("ReadARPFromList")) Then ReadARPFromList = MikroTik_Node.Attributes("ReadARPFromList").Value
+            If Not IsNothing(MikroTik_Node.Attributes("AfterPayGetOutFromBlockTariff")) Then AfterPayGetOutFromBlockTariff = MikroTik_Node.Attributes("AfterPayGetOutFromBlockTariff").Value
+            If Not IsNothing(MikroTik_Node.Attributes("AlertWhenWANdown")) Then AlertWhenWANdown = MikroTik_Node.Attributes("AlertWhenWANdown").Value
+            If Not IsNothing(MikroTik_Node.Attributes("NotificationToMaster")) Then NotificationToMaster = MikroTik_Node.Attributes("NotificationToMaster").Value
+            If Not IsNothing(MikroTik_Node.Attributes("UseNetFlow")) Then UseNetFlow = MikroTik_Node.Attributes("UseNetFlow").Value
+            If Not IsNothing(MikroTik_Node.Attributes("NetFlowStatMode")) Then NetFlowStatMode = MikroTik_Node.Attributes("NetFlowStatMode").Value
+            If Not IsNothing(MikroTik_Node.Attributes("NoCreateNetFlowTarget")) Then NoCreateNetFlowTarget = MikroTik_Node.Attributes("NoCreateNetFlowTarget").Value
+            If Not IsNothing(MikroTik_Node.Attributes("NetFlowInterface")) Then
+                NetFlowInterfaceSTR = MikroTik_Node.Attributes("NetFlowInterface").Value
                 ' Interfaces are separated by ";", and empty pieces are dropped, so
                 ' "ether1;;ether2;" gives two entries.
-                For Each s In MikroTik_Node.Attributes.Item("NetFlowInterface").Value.Split(";")
+                For Each s In MikroTik_Node.Attributes("NetFlowInterface").Value.Split(";")
                     If s.Length > 0 Then NetFlowInterface.Add(s)
                 Next
             End If
@@ -184,33 +184,33 @@ Partial Class SaveLoadCore2
             ' When nothing is listed, NetFlow falls back to the single entry "all".
             If NetFlowInterface.Count = 0 Then NetFlowInterface.Add("all")
 
-            If Not IsNothing(MikroTik_Node.Attributes.Item("NoWriteGetway")) Then NoWriteGetway = MikroTik_Node.Attributes.Item("NoWriteGetway").Value
-            If Not IsNothing(MikroTik_Node.Attributes.Item("UseQueueTree")) Then UseQueueTree = MikroTik_Node.Attributes.Item("UseQueueTree").Value
-            If Not IsNothing(MikroTik_Node.Attributes.Item("UseOutBalance")) Then UseOutBalance = MikroTik_Node.Attributes.Item("UseOutBalance").Value
-            If Not IsNothing(MikroTik_Node.Attributes.Item("ObjectsForBallancing")) Then
+            If Not IsNothing(MikroTik_Node.Attributes("NoWriteGetway")) Then NoWriteGetway = MikroTik_Node.Attributes("NoWriteGetway").Value
+            If Not IsNothing(MikroTik_Node.Attributes("UseQueueTree")) Then UseQueueTree = MikroTik_Node.Attributes("UseQueueTree").Value
+            If Not IsNothing(MikroTik_Node.Attributes("UseOutBalance")) Then UseOutBalance = MikroTik_Node.Attributes("UseOutBalance").Value
+            If Not IsNothing(MikroTik_Node.Attributes("ObjectsForBallancing")) Then
                 ' Only numeric pieces are kept, each converted to Long. Anything else is dropped
                 ' without an error.
-                For Each s In Split(MikroTik_Node.Attributes.Item("ObjectsForBallancing").Value, "**")
+                For Each s In Split(MikroTik_Node.Attributes("ObjectsForBallancing").Value, "**")
                     If IsNumeric(s) Then ObjectsForBallancing.Add(s)
                 Next
             End If
 
-            If Not IsNothing(MikroTik_Node.Attributes.Item("CheckAliveOnBallance")) Then CheckAliveOnBallance = MikroTik_Node.Attributes.Item("CheckAliveOnBallance").Value
-            If Not IsNothing(MikroTik_Node.Attributes.Item("Address_Lists_CreateFor_Tarifs")) Then Address_Lists_CreateFor_Tarifs = MikroTik_Node.Attributes.Item("Address_Lists_CreateFor_Tarifs").Value
-            If Not IsNothing(MikroTik_Node.Attributes.Item("Address_Lists_CreateFor_Tarifs_OFF")) Then Address_Lists_CreateFor_Tarifs_OFF = MikroTik_Node.Attributes.Item("Address_Lists_CreateFor_Tarifs_OFF").Value
-            If Not IsNothing(MikroTik_Node.Attributes.Item("Address_Lists_CreateFor_Tarifs_Credit")) Then Address_Lists_CreateFor_Tarifs_Credit = MikroTik_Node.Attributes.Item("Address_Lists_CreateFor_Tarifs_Credit").Value
-            If Not IsNothing(MikroTik_Node.Attributes.Item("Address_Lists_CreateFor_Groups")) Then Address_Lists_CreateFor_Groups = MikroTik_Node.Attributes.Item("Address_Lists_CreateFor_Groups").Value
-            If Not IsNothing(MikroTik_Node.Attributes.Item("Address_Lists_CreateFor_Services")) Then Address_Lists_CreateFor_Services = MikroTik_Node.Attributes.Item("Address_Lists_CreateFor_Services").Value
+            If Not IsNothing(MikroTik_Node.Attributes("CheckAliveOnBallance")) Then CheckAliveOnBallance = MikroTik_Node.Attributes("CheckAliveOnBallance").Value
+            If Not IsNothing(MikroTik_Node.Attributes("Address_Lists_CreateFor_Tarifs")) Then Address_Lists_CreateFor_Tarifs = MikroTik_Node.Attributes("Address_Lists_CreateFor_Tarifs").Value
+            If Not IsNothing(MikroTik_Node.Attributes("Address_Lists_CreateFor_Tarifs_OFF")) Then Address_Lists_CreateFor_Tarifs_OFF = MikroTik_Node.Attributes("Address_Lists_CreateFor_Tarifs_OFF").Value
+            If Not IsNothing(MikroTik_Node.Attributes("Address_Lists_CreateFor_Tarifs_Credit")) Then Address_Lists_CreateFor_Tarifs_Credit = MikroTik_Node.Attributes("Address_Lists_CreateFor_Tarifs_Credit").Value
+            If Not IsNothing(MikroTik_Node.Attributes("Address_Lists_CreateFor_Groups")) Then Address_Lists_CreateFor_Groups = MikroTik_Node.Attributes("Address_Lists_CreateFor_Groups").Value
+            If Not IsNothing(MikroTik_Node.Attributes("Address_Lists_CreateFor_Services")) Then Address_Lists_CreateFor_Services = MikroTik_Node.Attributes("Address_Lists_CreateFor_Services").Value
 
-            If Not IsNothing(MikroTik_Node.Attributes.Item("Address_Lists_CreateFor_Turbo")) Then Address_Lists_CreateFor_Turbo = MikroTik_Node.Attributes.Item("Address_Lists_CreateFor_Turbo").Value
-            If Not IsNothing(MikroTik_Node.Attributes.Item("Address_Lists_CreateFor_DelayedFee")) Then Address_Lists_CreateFor_DelayedFee = MikroTik_Node.Attributes.Item("Address_Lists_CreateFor_DelayedFee").Value
-            If Not IsNothing(MikroTik_Node.Attributes.Item("Address_Lists_CreateFor_OFFClients")) Then Address_Lists_CreateFor_OFFClients = MikroTik_Node.Attributes.Item("Address_Lists_CreateFor_OFFClients").Value
+            If Not IsNothing(MikroTik_Node.Attributes("Address_Lists_CreateFor_Turbo")) Then Address_Lists_CreateFor_Turbo = MikroTik_Node.Attributes("Address_Lists_CreateFor_Turbo").Value
+            If Not IsNothing(MikroTik_Node.Attributes("Address_Lists_CreateFor_DelayedFee")) Then Address_Lists_CreateFor_DelayedFee = MikroTik_Node.Attributes("Address_Lists_CreateFor_DelayedFee").Value
+            If Not IsNothing(MikroTik_Node.Attributes("Address_Lists_CreateFor_OFFClients")) Then Address_Lists_CreateFor_OFFClients = MikroTik_Node.Attributes("Address_Lists_CreateFor_OFFClients").Value
 
-            If Not IsNothing(MikroTik_Node.Attributes.Item("SlowMode")) Then SlowMode = MikroTik_Node.Attributes.Item("SlowMode").Value
-            If Not IsNothing(MikroTik_Node.Attributes.Item("CycleIntervals")) Then
+            If Not IsNothing(MikroTik_Node.Attributes("SlowMode")) Then SlowMode = MikroTik_Node.Attributes("SlowMode").Value
+            If Not IsNothing(MikroTik_Node.Attributes("CycleIntervals")) Then
                 ' CycleIntervals uses a single "*" as its separator, unlike the "**" lists.
                 ' Non-numeric pieces are skipped.
-                For Each s In MikroTik_Node.Attributes.Item("CycleIntervals").Value.Split("*")
+                For Each s In MikroTik_Node.Attributes("CycleIntervals").Value.Split("*")
                     If IsNumeric(s) Then CycleIntervals.Add(s)
                 Next
             End If

@@ -369,6 +369,9 @@ Partial Module ServiceBG_Core
                                 End If
                             End If
                         End If
+                        ' Tariffs are kept in the configuration only: it is saved at once, as a change of
+                        ' the settings is, so a tariff outlives a stop that comes before the next timed save.
+                        SLC.SaveCFG(True)
                     Else
                         ' A missing permission is reported only to API terminals. Other terminals
                         ' get no reply.
