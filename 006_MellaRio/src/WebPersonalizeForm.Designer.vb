@@ -797,7 +797,7 @@ Partial Class WebPersonalizeForm
         Me.MenuList.ContextMenuStrip = Me.MenuContext
         Me.MenuList.FullRowSelect = True
         Me.MenuList.GridLines = True
-        Me.MenuList.Groups.AddRange(New System.Windows.Forms.ListViewGroup() {CType(resources.GetObject("MenuList.Groups"), System.Windows.Forms.ListViewGroup), CType(resources.GetObject("MenuList.Groups1"), System.Windows.Forms.ListViewGroup), CType(resources.GetObject("MenuList.Groups2"), System.Windows.Forms.ListViewGroup), CType(resources.GetObject("MenuList.Groups3"), System.Windows.Forms.ListViewGroup)})
+        Me.MenuList.Groups.AddRange(New System.Windows.Forms.ListViewGroup() {New System.Windows.Forms.ListViewGroup(""), New System.Windows.Forms.ListViewGroup(""), New System.Windows.Forms.ListViewGroup(""), New System.Windows.Forms.ListViewGroup("")})
         Me.MenuList.HeaderStyle = System.Windows.Forms.ColumnHeaderStyle.Nonclickable
         Me.MenuList.HideSelection = False
         Me.MenuList.Name = "MenuList"
