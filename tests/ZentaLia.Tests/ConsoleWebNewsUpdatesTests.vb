@@ -19,18 +19,12 @@ Public Class ConsoleWebNewsUpdatesTests
     Public Sub New()
         Core.CreateParams(False)
         Core.SLC = New SaveLoadCore
+        Directory.CreateDirectory(Dir)
         With Core.MyParams
             .MySQLSrv = "127.0.0.1" : .MySQL_Port = 3306 : .MySQL_DB_Name = "billing" : .MySQL_Login = "billing" : .MySQL_Pass = "billing"
         End With
-        Directory.CreateDirectory(Dir)
-        ' The news table as the server's start makes it from the shipped schema.
-        Core.Make_Create_DB_Array()
-        Using C As New MySqlConnection(Db)
-            C.Open()
-            Using Q As New MySqlCommand(Core.CREATE_DB_Q.First(Function(S) S.StartsWith("CREATE TABLE IF NOT EXISTS `news`")), C)
-                Q.ExecuteNonQuery()
-            End Using
-        End Using
+        ' The tables the server's start makes from the shipped schema (news among them).
+        Core.CheckMySQLSchema(Core.GetNewSQLConnection())
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
