@@ -9,7 +9,7 @@ Imports ZentaLia
 ''' database "billing" (README) and the clients, tariffs and groups of this process's server.
 ''' </summary>
 <Collection("Core state")>
-Public Class LocalConsoleJobsTests
+Partial Public Class LocalConsoleJobsTests
 
     Private Const Db As String = "Server=127.0.0.1;Port=3306;Database=billing;User ID=billing;Password=billing"
 
