@@ -5,6 +5,19 @@ Imports ZentaLia
 Partial Public Class LocalConsoleJobsTests
 
     ''' <summary>
+    ''' The main window (WithMainWindow) with its list filled and the two clients of AddClients selected.
+    ''' </summary>
+    Private Shared Sub WithBothClientsSelected(Body As Action(Of MainForm))
+        WithMainWindow(Sub(F)
+                           F.ProcessColumns()
+                           F.FillUsersList()
+                           F.UsersList.SelectedIndices.Add(0)
+                           F.UsersList.SelectedIndices.Add(1)
+                           Body(F)
+                       End Sub)
+    End Sub
+
+    ''' <summary>
     ''' Reports (L): today's flow table holds three flows of the two clients selected in the list
     ''' (two of client1 to 10.1.1.1, one of client2 to 10.2.2.2); the activity window of the main
     ''' menu reads them and its report window ranks the addresses by traffic and by flows and
@@ -24,12 +37,8 @@ Partial Public Class LocalConsoleJobsTests
             Sql("INSERT INTO `" & Table & "` VALUES (" & Core.UsersArray(Flow.Item1).Autorize.ShortGUID2 & "," & Time & "," & BitConverter.ToInt32(Net.IPAddress.Parse(Flow.Item2).GetAddressBytes, 0) & "," & (443 - 32768) & ",134," & Flow.Item3 & ",0,NULL)")
         Next
         Core.MyParams.NetReportSize1 = 10 : Core.MyParams.NetReportSize2 = 10
-        WithMainWindow(
+        WithBothClientsSelected(
             Sub(F)
-                F.ProcessColumns()
-                F.FillUsersList()
-                F.UsersList.SelectedIndices.Add(0)
-                F.UsersList.SelectedIndices.Add(1)
                 F.NetActivity.PerformClick()
                 Dim Act = Opened(Of Activity)()
                 Act.TabControl1.SelectedIndex = 1

@@ -496,12 +496,8 @@ Partial Public Class LocalConsoleJobsTests
             Sql("INSERT INTO `onoffline` (`user_name`,`actiontime`,`value1`,`user_login`,`duration`) VALUES (" & U.Autorize.ShortGUID & ",'" & Now.AddHours(-1).ToString("yyyy-MM-dd HH:mm:ss") & "',1,'" & U.Autorize.Login & "',600)")
             Sql("INSERT INTO `users_ip` (`user_id`,`actiondate`,`ip`,`pool`) VALUES (" & U.Autorize.ShortGUID & "," & Core.DateToUNIXtime(Now.AddHours(-1)) & "," & Core.ConvertIPtoINT("10.0.0." & (Core.UsersArray.IndexOf(U) + 1)) & ",0)")
         Next
-        WithMainWindow(
+        WithBothClientsSelected(
             Sub(F)
-                F.ProcessColumns()
-                F.FillUsersList()
-                F.UsersList.SelectedIndices.Add(0)
-                F.UsersList.SelectedIndices.Add(1)
                 F.ЛогВыходаКлиентовОнлайнToolStripMenuItem.PerformClick()
                 Dim Sessions = Opened(Of ConnectionLog)()
                 Assert.True(MyConfigTests.PumpUntil(Function() Sessions.ConnectionList.VirtualListSize = 2), "the connection log shows no 2 rows")
