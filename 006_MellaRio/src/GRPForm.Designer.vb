@@ -327,9 +327,9 @@ Partial Class GRPForm
         '
         'TabPage5
         '
+        Me.TabPage5.Controls.Add(Me.GroupsList)
         Me.TabPage5.Controls.Add(Me.ClearFilter1)
         Me.TabPage5.Controls.Add(Me.ToolStrip7)
-        Me.TabPage5.Controls.Add(Me.GroupsList)
         resources.ApplyResources(Me.TabPage5, "TabPage5")
         Me.TabPage5.Name = "TabPage5"
         Me.TabPage5.UseVisualStyleBackColor = True
@@ -479,9 +479,9 @@ Partial Class GRPForm
         '
         'TabPage1
         '
+        Me.TabPage1.Controls.Add(Me.TarifsList)
         Me.TabPage1.Controls.Add(Me.ClearFilter2)
         Me.TabPage1.Controls.Add(Me.ToolStrip1)
-        Me.TabPage1.Controls.Add(Me.TarifsList)
         resources.ApplyResources(Me.TabPage1, "TabPage1")
         Me.TabPage1.Name = "TabPage1"
         Me.TabPage1.UseVisualStyleBackColor = True
@@ -602,11 +602,11 @@ Partial Class GRPForm
         '
         'TabPage6
         '
+        Me.TabPage6.Controls.Add(Me.ServicesList)
         Me.TabPage6.Controls.Add(Me.ClearFilter3)
-        Me.TabPage6.Controls.Add(Me.ToolStrip10)
         Me.TabPage6.Controls.Add(Me.InfoLabel)
         Me.TabPage6.Controls.Add(Me.ToolStrip8)
-        Me.TabPage6.Controls.Add(Me.ServicesList)
+        Me.TabPage6.Controls.Add(Me.ToolStrip10)
         resources.ApplyResources(Me.TabPage6, "TabPage6")
         Me.TabPage6.Name = "TabPage6"
         Me.TabPage6.UseVisualStyleBackColor = True
@@ -884,9 +884,9 @@ Partial Class GRPForm
         '
         'TabPage2
         '
-        Me.TabPage2.Controls.Add(Me.ToolStrip3)
         Me.TabPage2.Controls.Add(Me.GroupBox3)
         Me.TabPage2.Controls.Add(Me.GroupBox2)
+        Me.TabPage2.Controls.Add(Me.ToolStrip3)
         resources.ApplyResources(Me.TabPage2, "TabPage2")
         Me.TabPage2.Name = "TabPage2"
         Me.TabPage2.UseVisualStyleBackColor = True
@@ -922,8 +922,8 @@ Partial Class GRPForm
         'GroupBox3
         '
         resources.ApplyResources(Me.GroupBox3, "GroupBox3")
-        Me.GroupBox3.Controls.Add(Me.FirewallPanel)
         Me.GroupBox3.Controls.Add(Me.DenyList)
+        Me.GroupBox3.Controls.Add(Me.FirewallPanel)
         Me.GroupBox3.Name = "GroupBox3"
         Me.GroupBox3.TabStop = False
         '
@@ -1024,8 +1024,8 @@ Partial Class GRPForm
         'GroupBox2
         '
         resources.ApplyResources(Me.GroupBox2, "GroupBox2")
-        Me.GroupBox2.Controls.Add(Me.ToolStrip2)
         Me.GroupBox2.Controls.Add(Me.LansList)
+        Me.GroupBox2.Controls.Add(Me.ToolStrip2)
         Me.GroupBox2.Name = "GroupBox2"
         Me.GroupBox2.TabStop = False
         '
@@ -1136,9 +1136,9 @@ Partial Class GRPForm
         '
         'TabPage3
         '
-        Me.TabPage3.Controls.Add(Me.ToolStrip6)
-        Me.TabPage3.Controls.Add(Me.Button3)
         Me.TabPage3.Controls.Add(Me.CardsList)
+        Me.TabPage3.Controls.Add(Me.Button3)
+        Me.TabPage3.Controls.Add(Me.ToolStrip6)
         Me.TabPage3.Controls.Add(Me.ToolStrip4)
         resources.ApplyResources(Me.TabPage3, "TabPage3")
         Me.TabPage3.Name = "TabPage3"
@@ -1344,8 +1344,8 @@ Partial Class GRPForm
         '
         'TabPage4
         '
-        Me.TabPage4.Controls.Add(Me.GroupBox4)
         Me.TabPage4.Controls.Add(Me.GroupBox1)
+        Me.TabPage4.Controls.Add(Me.GroupBox4)
         resources.ApplyResources(Me.TabPage4, "TabPage4")
         Me.TabPage4.Name = "TabPage4"
         Me.TabPage4.UseVisualStyleBackColor = True
@@ -1353,8 +1353,8 @@ Partial Class GRPForm
         'GroupBox4
         '
         resources.ApplyResources(Me.GroupBox4, "GroupBox4")
-        Me.GroupBox4.Controls.Add(Me.ToolStrip9)
         Me.GroupBox4.Controls.Add(Me.TriggersList)
+        Me.GroupBox4.Controls.Add(Me.ToolStrip9)
         Me.GroupBox4.Name = "GroupBox4"
         Me.GroupBox4.TabStop = False
         '
@@ -1809,11 +1809,11 @@ Partial Class GRPForm
         resources.ApplyResources(Me, "$this")
         Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Dpi
         Me.CancelButton = Me.CButton
+        Me.Controls.Add(Me.MainPanel)
         Me.Controls.Add(Me.InfoPanel)
         Me.Controls.Add(Me.HideLabel)
         Me.Controls.Add(Me.CButton)
         Me.Controls.Add(Me.OkButtonMain)
-        Me.Controls.Add(Me.MainPanel)
         Me.Name = "GRPForm"
         Me.TarifsContext.ResumeLayout(False)
         Me.TabControl1.ResumeLayout(False)

@@ -48,6 +48,8 @@ Partial Friend Class SkladMain
                        End Sub
             AddHandler Picker.StockList.RetrieveVirtualItem, Sub(s As Object, a As RetrieveVirtualItemEventArgs) a.Item = New ListViewItem(Shown(a.ItemIndex).Name) With {.Tag = Shown(a.ItemIndex)}
             AddHandler Picker.SearchText.TextChanged, Sub(s As Object, a As EventArgs) Fill()
+            ' Filled again once shown: a selection made before the list has its handle is lost.
+            AddHandler Picker.Shown, Sub(s As Object, a As EventArgs) Fill()
             Fill()
             If Picker.ShowDialog(Me) = DialogResult.OK AndAlso Picker.StockList.SelectedIndices.Count > 0 Then
                 Dim T As Settings.StockTypeInfo = Shown(Picker.StockList.SelectedIndices(0))

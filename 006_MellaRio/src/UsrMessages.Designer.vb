@@ -690,10 +690,10 @@ Partial Class UsrMessages
         'MainPanel
         '
         resources.ApplyResources(Me.MainPanel, "MainPanel")
-        Me.MainPanel.Controls.Add(Me.ToolStrip2)
+        Me.MainPanel.Controls.Add(Me.MsgsList)
         Me.MainPanel.Controls.Add(Me.ClearFilter2)
         Me.MainPanel.Controls.Add(Me.ToolStrip1)
-        Me.MainPanel.Controls.Add(Me.MsgsList)
+        Me.MainPanel.Controls.Add(Me.ToolStrip2)
         Me.MainPanel.Name = "MainPanel"
         '
         'UsrMessages

@@ -654,9 +654,9 @@ Partial Module Core
     Friend Function GetYesOrNo(Optional Msg As String = "", Optional Caption As String = "", Optional Style As MsgBoxStyle = MsgBoxStyle.YesNo, Optional Counter As Integer = -1, Optional ShowInTaskbar As Boolean = False, Optional DefAction As DialogResult = DialogResult.OK) As Boolean
         Using F As New Form With {.Text = If(Caption.Length > 0, Caption, Application.ProductName), .FormBorderStyle = FormBorderStyle.FixedDialog,
                                   .StartPosition = FormStartPosition.CenterScreen, .MinimizeBox = False, .MaximizeBox = False,
-                                  .ShowInTaskbar = ShowInTaskbar, .AutoSize = True, .AutoSizeMode = AutoSizeMode.GrowAndShrink}
-            Dim L As New Label With {.Text = Msg, .AutoSize = True, .MaximumSize = New Size(480, 0), .Dock = DockStyle.Top, .Padding = New Padding(12)}
-            Dim P As New FlowLayoutPanel With {.FlowDirection = FlowDirection.RightToLeft, .AutoSize = True, .Dock = DockStyle.Bottom, .Padding = New Padding(6)}
+                                  .ShowInTaskbar = ShowInTaskbar}
+            Dim L As New Label With {.Text = Msg, .Dock = DockStyle.Fill, .Padding = New Padding(12)}
+            Dim P As New FlowLayoutPanel With {.FlowDirection = FlowDirection.RightToLeft, .Height = 40, .Dock = DockStyle.Bottom, .Padding = New Padding(6)}
             Dim Results As DialogResult()
             Select Case Style And 7
                 Case MsgBoxStyle.OkCancel : Results = {DialogResult.Cancel, DialogResult.OK}
@@ -672,8 +672,12 @@ Partial Module Core
                 If R = DialogResult.Cancel Or R = DialogResult.No Then F.CancelButton = B
                 If R = DialogResult.OK Or R = DialogResult.Yes Then F.AcceptButton = B
             Next
-            F.Controls.Add(P)
             F.Controls.Add(L)
+            F.Controls.Add(P)
+            ' Sized from the text wrapped at 480 points, the buttons' row below (a form sized by
+            ' AutoSize shrinks to nothing under Mono).
+            Dim TextSize As Size = L.GetPreferredSize(New Size(480, 0))
+            F.ClientSize = New Size(Math.Max(Math.Min(TextSize.Width, 504), 90 * Results.Length + 24), TextSize.Height + P.Height)
             Dim T As New Timer
             If Counter > 0 Then
                 T.Interval = Counter * 1000

@@ -51,9 +51,6 @@ Partial Friend Class GRPForm
     Private Sub ToolStripMenuItem11_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ToolStripMenuItem11.Click
         EditDenyList()
     End Sub
-    Private Sub ToolStripButton1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
-        ДобавитьКарточкуToolStripMenuItem_Click(Me, Nothing)
-    End Sub
     Private Sub LinkLabel1_LinkClicked(ByVal sender As System.Object, ByVal e As System.Windows.Forms.LinkLabelLinkClickedEventArgs) Handles LinkLabel2.LinkClicked, LinkLabel1.LinkClicked
         On Error Resume Next
         ' The label's own text is passed to cmd's start command with a hidden window, so it opens
