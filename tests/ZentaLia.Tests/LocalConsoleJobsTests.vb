@@ -15,7 +15,8 @@ Public Class LocalConsoleJobsTests
 
     ''' <summary>
     ''' The core's settings and lists pointed at the local database (its tables made where
-    ''' missing), the administrator the local console works as, and a tariff and a group.
+    ''' missing), a tariff and a group, and the administrator the local console works as (who
+    ''' sees the tariff's clients).
     ''' </summary>
     Public Sub New()
         Core.CreateParams(False)
@@ -30,11 +31,11 @@ Public Class LocalConsoleJobsTests
             .MySQLSrv = "127.0.0.1" : .MySQL_Port = 3306 : .MySQL_DB_Name = "billing" : .MySQL_Login = "billing" : .MySQL_Pass = "billing"
         End With
         Core.CheckMySQLSchema(Core.GetNewSQLConnection())
+        Core.MyParams.Tarifs.Add(New Settings.TarifInfo("Home", 0, "10", Settings.TarifInfo.TariffPaymentType.Everyday, False, 0, False, 0))
+        Core.MyParams.Groups.Add(New Settings.GroupInfo("North", 0, "", 0, 0))
         Core.AddAdminCashier()
         Core.ReadPlugins()
         Core.MyParams.CreateColumnsList()
-        Core.MyParams.Tarifs.Add(New Settings.TarifInfo("Home", 0, "10", Settings.TarifInfo.TariffPaymentType.Everyday, False, 0, False, 0))
-        Core.MyParams.Groups.Add(New Settings.GroupInfo("North", 0, "", 0, 0))
     End Sub
 
     ''' <summary>
@@ -114,11 +115,12 @@ Public Class LocalConsoleJobsTests
     End Function
 
     ''' <summary>
-    ''' Clients (A, B): two clients added in the card (AddUsr) the main window's add item opens;
-    ''' a used login refused.
+    ''' Clients (A, B): two clients added in the card (AddUsr) the main window's add item opens (a
+    ''' used login refused), listed; one found by the search box and renamed in its card; the
+    ''' other removed through the remove item and restored in the removed clients' window.
     ''' </summary>
     <Fact>
-    Public Sub ClientsAreAddedInTheCardOfTheMainWindow()
+    Public Sub ClientsAreAddedFoundEditedRemovedAndRestoredFromTheMainWindow()
         WithMainWindow(
             Sub(F)
                 F.AddClientMenu.PerformClick()
@@ -147,6 +149,41 @@ Public Class LocalConsoleJobsTests
                 Assert.Equal(Core.Bad_Data_Color, Card.LoginText.ForeColor)
                 Assert.Equal(2, Core.UsersArray.Count)
                 Card.Close()
+
+                ' The list shows both; the search box finds the second, whose card gets a new name.
+                F.ProcessColumns()
+                F.FillUsersList()
+                Assert.Equal(2, F.UsersList.VirtualListSize)
+                F.Filter_777.Text = "client2"
+                F.FillUsersList()
+                Assert.Equal(1, F.UsersList.VirtualListSize)
+                F.UsersList.SelectedIndices.Add(0)
+                F.EditClientMenu.PerformClick()
+                Card = Opened(Of AddUsr)()
+                Assert.Equal("client2", Card.NameText.Text)
+                Card.NameText.Text = "client2b"
+                Card.Button1.PerformClick()
+                Assert.Equal("client2b", Core.UsersArray(1).Autorize.Client)
+
+                ' Removed from the list, then restored in the removed clients' window.
+                F.Filter_777.Text = ""
+                F.FillUsersList()
+                F.UsersList.SelectedIndices.Clear()
+                Dim Removed = Core.UsersArray(0)
+                F.UsersList.SelectedIndices.Add(Enumerable.Range(0, 2).Single(Function(i) F.UsersList.Items(i).Text = "client1"))
+                ConfirmMessage()
+                F.RemoveClientMenu.PerformClick()
+                Assert.DoesNotContain(Removed, Core.UsersArray)
+                Assert.Contains(Removed, Core.MyParams.RemovedUsers)
+                F.УдалённыйКлиентыToolStripMenuItem.PerformClick()
+                Dim Bin = Opened(Of RemovedClients)()
+                FormEventsTests.Activate(Bin)
+                Assert.Equal(1, Bin.UsersList.VirtualListSize)
+                Bin.UsersList.SelectedIndices.Add(0)
+                ConfirmMessage()
+                Bin.ВосстановитьКлиентаToolStripMenuItem.PerformClick()
+                Assert.Contains(Removed, Core.UsersArray)
+                Assert.Empty(Core.MyParams.RemovedUsers)
 
             End Sub)
     End Sub
@@ -199,6 +236,211 @@ Public Class LocalConsoleJobsTests
                 Assert.Equal(Settings.DenyListInfo.TargetType.Tarif, Rule.ToType)
                 Assert.Equal(CStr(Core.MyParams.Tarifs(0).GUID), CStr(Rule.ToAddr))
             End Sub)
+    End Sub
+
+    ''' <summary>
+    ''' Cards (I): the cards window of the main window; a batch of three cards of 100 made in the
+    ''' batch window (a bad count refused first) and listed; a selling point added in the selling
+    ''' window and given to two of the cards.
+    ''' </summary>
+    <Fact>
+    Public Sub CardsAreMadeListedAndGivenToASellingPoint()
+        Sql("DELETE FROM `cards`")
+        WithMainWindow(
+            Sub(F)
+                F.КартыОплатыToolStripMenuItem.PerformClick()
+                Dim Cards = Opened(Of CardsFRM)()
+                Dim Refused As List(Of Form) = Nothing
+                Answer(Of CreateCards)(Sub(C)
+                                           FormEventsTests.Activate(C)
+                                           C.CardsN.Text = "x"
+                                           Refused = ConfirmMessage()
+                                           C.Button1.PerformClick()
+                                           C.CardsN.Text = "3"
+                                           C.ParN.Text = "100"
+                                           C.Button1.PerformClick()
+                                       End Sub)
+                Cards.NewCard.PerformClick()
+                Assert.Single(Refused)
+                Assert.Equal({"100", "100", "100"}, Column("SELECT `cardpar` FROM `cards`"))
+                Assert.True(MyConfigTests.PumpUntil(Function() Cards.CardsList.VirtualListSize = 3), "the list shows no 3 cards")
+
+                Cards.ToolStripButton8.PerformClick()
+                Dim Points = Opened(Of SellCards)()
+                Answer(Of AddSellCard)(Sub(A)
+                                           A.NameText.Text = "Kiosk"
+                                           A.Button1.PerformClick()
+                                       End Sub)
+                Points.ToolStripButton15.PerformClick()
+                Dim Kiosk = Core.MyParams.SellingPoints.Single
+                Assert.Equal("Kiosk", Kiosk.Name)
+                Points.Close()
+
+                Cards.CardsList.SelectedIndices.Add(0)
+                Cards.CardsList.SelectedIndices.Add(1)
+                Answer(Of SelectSellingPoint)(Sub(S)
+                                                  S.SellPointsBOX.Text = "Kiosk"
+                                                  S.Button1.PerformClick()
+                                              End Sub)
+                Cards.ВыбратьПунктПродажиToolStripMenuItem.PerformClick()
+                Assert.Equal(2, Column("SELECT `cardno` FROM `cards` WHERE `selling_point` = " & Kiosk.GUID).Count)
+            End Sub)
+    End Sub
+
+    ''' <summary>
+    ''' A local SMTP server (Debian's python3-aiosmtpd, .ci/run installs it) on a free port of
+    ''' this machine that keeps each mail as a file in the new maildir Box (its "new" folder).
+    ''' </summary>
+    Private Shared Function StartSmtp(Box As String, ByRef Port As Integer) As Process
+        Dim L As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
+        L.Start()
+        Port = CType(L.LocalEndpoint, Net.IPEndPoint).Port
+        L.Stop()
+        If IO.Directory.Exists(Box) Then IO.Directory.Delete(Box, True)
+        Dim P = Process.Start(New ProcessStartInfo("/usr/bin/python3", "-m aiosmtpd -n -l 127.0.0.1:" & Port & " -c aiosmtpd.handlers.Mailbox " & Box) With {.UseShellExecute = False})
+        Dim PortCopy As Integer = Port
+        Assert.True(MyConfigTests.PumpUntil(Function()
+                                                 Try
+                                                     Using C As New Net.Sockets.TcpClient("127.0.0.1", PortCopy)
+                                                         Return True
+                                                     End Using
+                                                 Catch
+                                                     Return False
+                                                 End Try
+                                             End Function), "the SMTP server did not start")
+        Return P
+    End Function
+
+    ''' <summary>
+    ''' The mails the SMTP server of StartSmtp kept in Box, once Count of them are there.
+    ''' </summary>
+    Private Shared Function Mails(Box As String, Count As Integer) As String()
+        Dim Found As String() = {}
+        MyConfigTests.PumpUntil(Function()
+                                    Found = If(IO.Directory.Exists(Box & "/new"), IO.Directory.GetFiles(Box & "/new").Select(Function(N) IO.File.ReadAllText(N)).ToArray, {})
+                                    Return Found.Length >= Count
+                                End Function)
+        Return Found
+    End Function
+
+    ''' <summary>
+    ''' Mail (H): the mail settings of the lists window (its SMS cards page) pointed at a local SMTP
+    ''' server; their test mail reaches the account.
+    ''' </summary>
+    <Fact>
+    Public Sub MailSettingsSendTheirTestMailToTheLocalServer()
+        Dim Box As String = "/tmp/zentalia-mail-" & Process.GetCurrentProcess.Id
+        Dim Port As Integer
+        Dim Smtp = StartSmtp(Box, Port)
+        Try
+            WithMainWindow(
+                Sub(F)
+                    F.SMSкартыToolStripMenuItem.PerformClick()
+                    Dim Lists = Opened(Of GRPForm)()
+                    Reveal(Lists.Button3)
+                    Dim Sent As List(Of Form) = Nothing
+                    Answer(Of MailConfig)(Sub(M)
+                                              M.smtpText.Text = "127.0.0.1"
+                                              M.PortText.Text = CStr(Port)
+                                              M.NameText.Text = "billing@localhost"
+                                              M.SenderName.Text = "Billing"
+                                              Sent = ConfirmMessage()
+                                              M.Button1.PerformClick()
+                                              M.OKButton.PerformClick()
+                                          End Sub)
+                    Lists.Button3.PerformClick()
+                    Assert.Single(Sent)
+                    Assert.Equal("127.0.0.1", Core.MyParams.MailInfo.SrvAdr)
+                    Assert.Equal(CStr(Port), CStr(Core.MyParams.MailInfo.SrvPort))
+                    Dim Got = Mails(Box, 1)
+                    Assert.Single(Got)
+                    Assert.Contains("To: billing@localhost", Got(0))
+                End Sub)
+        Finally
+            Smtp.Kill()
+            Smtp.WaitForExit()
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' Two clients of the Home tariff, as the server holds them.
+    ''' </summary>
+    Private Shared Sub AddClients()
+        For Each N In {1, 2}
+            Dim U As New User(False)
+            U.Autorize.Client = "client" & N
+            U.Autorize.Login = "login" & N
+            U.Autorize.Enabled = True
+            U.Billing.SetTarif("Home")
+            Core.UsersArray.Add(U)
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' Tickets (J) and a mail to a client (H): the tickets window of the main window; two tickets
+    ''' made in its new-ticket window and listed; the first one's comment changed in its ticket
+    ''' window and the ticket closed in the closing window, which mails the client through the
+    ''' mail settings' SMTP server (the closing refused once while no way to tell him is ticked).
+    ''' </summary>
+    <Fact>
+    Public Sub TicketsAreMadeEditedAndClosedWithAMailToTheClient()
+        Sql("DELETE FROM `tickets`")
+        AddClients()
+        Core.UsersArray(0).PersonalInfo.Mail = "client1@localhost"
+        Dim Box As String = "/tmp/zentalia-mail-" & Process.GetCurrentProcess.Id
+        Dim Port As Integer
+        Dim Smtp = StartSmtp(Box, Port)
+        With Core.MyParams.MailInfo
+            .SrvAdr = "127.0.0.1" : .SrvPort = Port : .SrvAcc = "billing@localhost"
+        End With
+        Try
+            WithMainWindow(
+                Sub(F)
+                    F.TicketsMenu.PerformClick()
+                    Dim Tickets = Opened(Of UsrMessages)()
+                    For Each N In {1, 2}
+                        Answer(Of AddTicketFRM)(Sub(A)
+                                                    A.ClientsBOX.Text = "client" & N
+                                                    A.prichina.Text = "No link " & N
+                                                    A.Button1.PerformClick()
+                                                End Sub)
+                        Tickets.ToolStripButton5.PerformClick()
+                    Next
+                    Assert.Equal({"No link 1", "No link 2"}, Column("SELECT `tickettext` FROM `tickets` ORDER BY `id`"))
+                    Assert.Equal(Core.UsersArray.Select(Function(U) CStr(U.Autorize.ShortGUID)), Column("SELECT `user_name` FROM `tickets` ORDER BY `id`"))
+                    Assert.Equal(2, Tickets.MsgsList.VirtualListSize)
+
+                    Dim First As Integer = Enumerable.Range(0, 2).Single(Function(i) Tickets.MsgsList.Items(i).SubItems(6).Tag = "No link 1")
+                    Tickets.MsgsList.SelectedIndices.Add(First)
+                    Dim Refused As List(Of Form) = Nothing
+                    Answer(Of TicketEdit)(Sub(T)
+                                              T.Comment.Text = "cable changed"
+                                              Answer(Of CloseTicket)(Sub(C)
+                                                                         C.CheckBox2.Checked = True
+                                                                         C.Mail_Trigger.Checked = False
+                                                                         C.SMS_Trigger.Checked = False
+                                                                         C.Agent_Trigger.Checked = False
+                                                                         Refused = ConfirmMessage()
+                                                                         C.OKButton.PerformClick()
+                                                                         C.Mail_Trigger.Checked = True
+                                                                         C.SMStext.Text = "Your line works again"
+                                                                         C.OKButton.PerformClick()
+                                                                     End Sub)
+                                              T.OKButton.PerformClick()
+                                          End Sub)
+                    Tickets.РедактироватьToolStripMenuItem.PerformClick()
+                    Assert.Single(Refused)
+                    Assert.Equal({"cable changed", ""}, Column("SELECT `ticketcomment` FROM `tickets` ORDER BY `id`"))
+                    Assert.Equal({"1", "0"}, Column("SELECT `ticketstatus` FROM `tickets` ORDER BY `id`"))
+                    Dim Got = Mails(Box, 1)
+                    Assert.Single(Got)
+                    Assert.Contains("To: client1@localhost", Got(0))
+                    Assert.Contains("Your line works again", Got(0))
+                End Sub)
+        Finally
+            Smtp.Kill()
+            Smtp.WaitForExit()
+        End Try
     End Sub
 
     ''' <summary>
