@@ -598,6 +598,26 @@ Partial Friend Class GRPForm
         End Using
     End Sub
 
+    ''' <summary>
+    ''' The tariffs' add button: a new tariff, as the list's menu adds it (the server's console has
+    ''' its own, GRPFORM.13.vb).
+    ''' </summary>
+    Private Sub ToolStripButton1_Click(sender As Object, e As EventArgs) Handles ToolStripButton1.Click
+        ДобавитьКарточкуToolStripMenuItem_Click(Me, Nothing)
+    End Sub
+
+    ''' <summary>
+    ''' The first selected client service in the services window (its OK sends it to the server).
+    ''' </summary>
+    Private Sub ToolStripButton41_Click(sender As Object, e As EventArgs) Handles ToolStripButton41.Click
+        Dim L = SelectedServices()
+        If L.Count = 0 Then Exit Sub
+        Using F As New AddTurboOrCredit
+            F.FillFromService(L(0))
+            F.ShowDialog()
+        End Using
+    End Sub
+
     Private Sub ToolStripButton42_Click(sender As Object, e As EventArgs) Handles ToolStripButton42.Click
         If Not CheckPermission(CashierPermission.ProcessServices) Then Exit Sub
         SendForSelected("REMOVE_SERVICE", SelectedServices().ConvertAll(Function(S) S.GUID))

@@ -426,14 +426,6 @@ Partial Friend Class GRPForm
         GRPForm_Activated(Me, Nothing)
     End Sub
 
-    ''' <summary>
-    ''' The tariffs' add button: a new tariff, as the list's menu adds it.
-    ''' </summary>
-    Private Sub ToolStripButton1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ToolStripButton1.Click
-        ДобавитьКарточкуToolStripMenuItem_Click(Me, Nothing)
-        GRPForm_Activated(Me, Nothing)
-    End Sub
-
     Private Sub ToolStripButton2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ToolStripButton2.Click
         ИзменитьToolStripMenuItem_Click(Me, Nothing)
         GRPForm_Activated(Me, Nothing)

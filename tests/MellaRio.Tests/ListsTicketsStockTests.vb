@@ -151,6 +151,40 @@ Public Class ListsTicketsStockTests
     End Sub
 
     ''' <summary>
+    ''' A client service of the server, chosen on the services tab: its edit button shows it in the
+    ''' extra-service window, whose OK changes it on the server.
+    ''' </summary>
+    <Fact>
+    Public Sub ServiceIsEditedFromTheServicesTab()
+        TariffPaymentWindowsTests.LoggedOn(
+            Sub(C)
+                Assert.True(TariffPaymentWindowsTests.WaitFor(Function() MellaRio.Core.MyParams.ClientServices.Exists(Function(S) S.Name = "Антенна")), "the console has no service")
+                Using F As New MellaRio.GRPForm
+                    F.Show()
+                    F.TabControl1.SelectedIndex = 2
+                    Assert.True(TariffPaymentWindowsTests.WaitFor(Function() Rows(F.ServicesList).Contains("Антенна")), "services: " & String.Join(",", Rows(F.ServicesList)))
+                    F.ServicesList.SelectedIndices.Add(Array.IndexOf(Rows(F.ServicesList), "Антенна"))
+                    Dim Shown As String = Nothing
+                    Answering(Sub() F.ToolStripButton41.PerformClick(),
+                              Function(D)
+                                  If TypeOf D IsNot MellaRio.AddTurboOrCredit Then Return False
+                                  Dim A = CType(D, MellaRio.AddTurboOrCredit)
+                                  Shown = A.NameText.Text & "/" & A.PaySize.Text
+                                  A.PaySize.Text = "75"
+                                  A.OkButtonMain.PerformClick()
+                                  Return True
+                              End Function)
+                    Assert.Equal("Антенна/50", Shown)
+                    Assert.True(TariffPaymentWindowsTests.WaitFor(Function() Global.Core.MyParams.ClientServices.Single(Function(S) S.Name = "Антенна").PaySize = 75), "the server's service is unchanged")
+                End Using
+            End Sub,
+            Sub()
+                ServerLists()
+                Global.Core.MyParams.ClientServices.Add(New Global.ZentaLia.Settings.CustomServiceInfo("Антенна", 50, False, 71000000000015, 0, True, 0, False, 0, "", "", False, False, 0, 0, New List(Of Long), False))
+            End Sub)
+    End Sub
+
+    ''' <summary>
     ''' A ticket made for a client through the window's new-ticket button is listed with the
     ''' client's name; its edit window writes a comment; the close menu closes it; the period
     ''' menu shows a two-year-old ticket for all time but not for the day or the year.
