@@ -468,7 +468,7 @@ Partial Module FindIndexCore
         Try
             FIO = FIO.ToUpper
             For I = MyParams.TicketsMasters.Count - 1 To 0 Step -1
-                If FIO = MyParams.TicketsMasters(I).FIO_UP Then Return I
+                If FIO = MyParams.TicketsMasters(I).FIO_UP.Trim.ToUpper Then Return I
             Next
         Catch ex As Exception
             ErrorToLog(ex)
