@@ -20,6 +20,7 @@ Partial Public Class LocalConsoleJobsTests
     ''' </summary>
     Public Sub New()
         Core.CreateParams(False)
+        Core.RemovedUsers.Clear()
         Core.SLC = New SaveLoadCore
         Core.SLC2 = New SaveLoadCore2
         Core.SLC3 = New SaveLoadCore3
@@ -241,7 +242,7 @@ Partial Public Class LocalConsoleJobsTests
     ''' <summary>
     ''' Cards (I): the cards window of the main window; a batch of three cards of 100 made in the
     ''' batch window (a bad count refused first) and listed; a selling point added in the selling
-    ''' window and given to two of the cards.
+    ''' window and given to two of the cards; one used by an agent, the used and the unused listed.
     ''' </summary>
     <Fact>
     Public Sub CardsAreMadeListedAndGivenToASellingPoint()
@@ -284,6 +285,13 @@ Partial Public Class LocalConsoleJobsTests
                                               End Sub)
                 Cards.ВыбратьПунктПродажиToolStripMenuItem.PerformClick()
                 Assert.Equal(2, Column("SELECT `cardno` FROM `cards` WHERE `selling_point` = " & Kiosk.GUID).Count)
+
+                ' A card used by a client's agent (the agent's card job writes it so), then the used and unused ones.
+                Sql("UPDATE `cards` SET `cardpar` = '0', `activatedate` = NOW(), `activator` = 'login1' WHERE `cardno` = " & Column("SELECT MIN(`cardno`) FROM `cards`")(0))
+                Cards.ИспользованныеToolStripMenuItem.PerformClick()
+                Assert.True(MyConfigTests.PumpUntil(Function() Cards.CardsList.VirtualListSize = 1), "the used cards are not 1")
+                Cards.НеиспользованныеToolStripMenuItem.PerformClick()
+                Assert.True(MyConfigTests.PumpUntil(Function() Cards.CardsList.VirtualListSize = 2), "the unused cards are not 2")
             End Sub)
     End Sub
 
