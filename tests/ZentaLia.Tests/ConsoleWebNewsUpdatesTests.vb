@@ -6,8 +6,9 @@ Imports ZentaLia
 Imports ZentaLia.Tests.ConsoleWindows24
 
 ''' <summary>
-''' The web cabinet's look (WebPersonalizeForm) and news (News, Add_News) from the console's main
-''' window, on the local MariaDB (database, user and password "billing").
+''' The web cabinet's look (WebPersonalizeForm) and news (News, Add_News), and the update check
+''' (UPD, UpdInfo), from the console's main window, on the local MariaDB (database, user and
+''' password "billing").
 ''' </summary>
 <Collection("Core state")>
 Public Class ConsoleWebNewsUpdatesTests
@@ -89,6 +90,36 @@ Public Class ConsoleWebNewsUpdatesTests
         Assert.Equal(0, CInt(Made))
         Assert.Equal("Strings(232)", Said)
         Assert.Null(NewsRow(Page.Substring(Page.LastIndexOf("=") + 1)))
+    End Sub
+
+    ''' <summary>
+    ''' The update check of the other options (settings window) shows its outcome when it ends. The
+    ''' check reads the program's version from the entry assembly, which an xunit application domain
+    ''' does not have under Mono: here it fails before it asks the update server of the settings, and
+    ''' says so (Strings(908); in App.exe a newer version's notes open in UpdInfo).
+    ''' </summary>
+    <Fact>
+    Public Sub UpdateChecksOutcomeIsShown()
+        Dim Said As String = Nothing
+        OnWindowThread(Sub()
+                           Dim F = SettingsWindow(MainWindow())
+                           Dialog(Of MikroBILL_OtherParams)(Sub() Press(F.Button21),
+                                                            Sub(W)
+                                                                Press(W.CheckUPD)
+                                                                ' The box of the check's thread (GetYesOrNo's window).
+                                                                Dim Box As Form = Nothing
+                                                                Assert.True(PumpUntil(Function()
+                                                                                          Box = Application.OpenForms.Cast(Of Form).FirstOrDefault(Function(o) o.Visible AndAlso o.GetType Is GetType(Form))
+                                                                                          Return Not IsNothing(Box)
+                                                                                      End Function), "the check showed nothing")
+                                                                Box.Invoke(Sub()
+                                                                               Said = Box.Controls.OfType(Of Label).First.Text
+                                                                               Box.DialogResult = DialogResult.OK
+                                                                           End Sub)
+                                                                W.Button2.PerformClick()
+                                                            End Sub)
+                       End Sub)
+        Assert.Equal("Strings(908)", Said)
     End Sub
 
     ''' <summary>

@@ -14,6 +14,7 @@ Class UPD
     ''' </summary>
     Friend Sub Go()
         CheckUpdates()
+        If ShowUpdateStatus Then ShowStatus()
     End Sub
 
     ''' <summary>
@@ -50,7 +51,7 @@ Class UPD
             Try
                 ' The first "||"-separated field is a number that decides below whether news text
                 ' is fetched.
-                LArr = Split(Up.DownloadMyString("https://updates.example/files/main.upd", 10000), "||")
+                LArr = Split(Up.DownloadMyString(MyParams.UpdateServerURL & "files/main.upd", 10000), "||")
             Catch ex As Exception
                 ErrorToLog(ex, "", True, False, False)
             End Try
@@ -61,7 +62,7 @@ Class UPD
                 Dim GetedVars As Integer = 0
 
                 If MyParams.EverydayUpdates Then
-                    Dim UrlToget_ As String = "https://updates.example/updates2.php?channel=" & CURR_VER & "&iswin=" & Int(IsWin)
+                    Dim UrlToget_ As String = MyParams.UpdateServerURL & "updates2.php?channel=" & CURR_VER & "&iswin=" & Int(IsWin)
                     ' CInt throws on a non-numeric reply. The catch then keeps whatever
                     ' LastBetaBuild already holds.
                     GetedVars = CInt(Up.DownloadMyString(UrlToget_, 10000))
@@ -71,13 +72,13 @@ Class UPD
                 'Beta updates
                 If MyParams.BetaUpdate Then
                     GetedVars = 0
-                    GetedVars = CInt(Up.DownloadMyString("https://updates.example/updates2.php?ver=beta&channel=" & CURR_VER & "&iswin=" & Int(IsWin), 10000))
+                    GetedVars = CInt(Up.DownloadMyString(MyParams.UpdateServerURL & "updates2.php?ver=beta&channel=" & CURR_VER & "&iswin=" & Int(IsWin), 10000))
 
                     If IsNumeric(GetedVars) And MyParams.EverydayUpdates Then
                         ' A zero beta reply falls back to the regular channel's number.
                         If GetedVars = 0 Then
                             '##NOUPDATE##
-                            GetedVars = CInt(Up.DownloadMyString("https://updates.example/updates2.php?channel=" & CURR_VER & "&iswin=" & Int(IsWin), 10000))
+                            GetedVars = CInt(Up.DownloadMyString(MyParams.UpdateServerURL & "updates2.php?channel=" & CURR_VER & "&iswin=" & Int(IsWin), 10000))
                             LastBetaBuild = GetedVars
                         Else
                             If GetedVars > LastBetaBuild Then
@@ -128,9 +129,9 @@ Class UPD
                     ' Russian text only for "Русский" or "RUS"; every other language gets the
                     ' English file.
                     If MyParams.Language = "Русский" Or MyParams.Language = "RUS" Then
-                        UpdateText = Up.DownloadMyString("https://updates.example/files/news.upd", 10000)
+                        UpdateText = Up.DownloadMyString(MyParams.UpdateServerURL & "files/news.upd", 10000)
                     Else
-                        UpdateText = Up.DownloadMyString("https://updates.example/files/news_en.upd", 10000)
+                        UpdateText = Up.DownloadMyString(MyParams.UpdateServerURL & "files/news_en.upd", 10000)
                     End If
                     UpdateStatus = 0
                     Exit Sub

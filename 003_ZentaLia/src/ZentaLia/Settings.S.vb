@@ -165,7 +165,7 @@ Partial Class Settings
         "SMSInformer.SMSSendPeriod2", "SMSInformer.SendStartHour", "SMSInformer.SendStopHour", "SMSInformer.MinBal",
         "SMSInformer.MinBal2", "SMSInformer.MinSMSsumm", "WebPersonalize.UseWebPersonalize", "WebPersonalize.MainImg",
         "WebPersonalize.LogonImg", "WebPersonalize.Favicon", "WebPersonalize.StyleFile", "WebPersonalize.TemplateDef",
-        "WebPersonalize.TemplateClear", "WebPersonalize.StaticPages", "WebPersonalize.OtherPath"}
+        "WebPersonalize.TemplateClear", "WebPersonalize.StaticPages", "WebPersonalize.OtherPath", "UpdateServerURL"}
 
     ''' <summary>
     ''' The internet check of the background loop (BG_Class.CheckPing): the page asked first, then
@@ -182,6 +182,11 @@ Partial Class Settings
     ''' The register operator's service the blocked-sites register is requested from (NewBadHost).
     ''' </summary>
     Friend BadHostsServiceURL As String = "http://vigruzki.rkn.gov.ru/services/OperatorRequest/"
+    ''' <summary>
+    ''' The update server the update check asks (UPD: files/main.upd, the notes files/news*.upd,
+    ''' updates2.php).
+    ''' </summary>
+    Friend UpdateServerURL As String = "https://updates.example/"
 
     ''' <summary>
     ''' The main settings as one string: the values of MainSettingsNames in that order, joined
