@@ -30,12 +30,10 @@ Partial Class UPD
                     End If
                 Case 1, 2
                     If GetYesOrNo(Strings(If(UpdateStatus = 1, 906, 1032)), "", vbOKCancel, -1, False, DialogResult.OK) Then SVC_Connector.CMD_Stack.Add("START_UPDATE" & Chr(1) & UpdateStatus)
-                Case 3
-                    GetYesOrNo(Strings(907), "", vbInformation, 3, False, DialogResult.OK)
                 Case 5
                     If GetYesOrNo(Strings(1397), "", vbOKCancel, -1, False, DialogResult.OK) Then Core_Win.BuyUpdates()
                 Case Else
-                    GetYesOrNo(Strings(908), "", vbInformation, 3, False, DialogResult.OK)
+                    GetYesOrNo(Strings(If(UpdateStatus = 3, 907, 908)), "", vbInformation, 3, False, DialogResult.OK)
             End Select
         Catch ex As Exception
             ErrorToLog(ex, "", False, False)
