@@ -60,13 +60,13 @@ Public Class ClientCardTests
     Private Const DB As String = "server=127.0.0.1;Port=3306;DATABASE=billing;user=billing;PASSWORD=billing"
 
     ''' <summary>
-    ''' The tables the card and the server read and write here (addresses, payments, tickets),
+    ''' The tables a test reads and writes (the card's and the server's unless named: addresses, payments, tickets),
     ''' made from the schema files beside the program when the database lacks them.
     ''' </summary>
-    Private Shared Sub EnsureTables()
+    Friend Shared Sub EnsureTables(ParamArray Tables As String())
         Using Con As New MySqlConnection(DB)
             Con.Open()
-            For Each Table In {"toponyms", "moneys", "tickets"}
+            For Each Table In If(Tables.Length > 0, Tables, {"toponyms", "moneys", "tickets"})
                 Dim Schema = IO.File.ReadAllText(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "sql", If(Table = "moneys", "base_tables.sql", "tables_from_code.sql")))
                 Dim Start = Schema.IndexOf("CREATE TABLE IF NOT EXISTS `" & Table & "`")
                 Call New MySqlCommand(Schema.Substring(Start, Schema.IndexOf(";", Start) - Start), Con).ExecuteNonQuery()

@@ -46,6 +46,7 @@ Public Class ListsTicketsStockTests
     ''' the database, the server's settings given to it. MyCashier is cleared after.
     ''' </summary>
     Private Shared Sub LoggedOnWithDatabase(Body As Action(Of MellaRio.ZentaLia.SQL))
+        ClientCardTests.EnsureTables("tickets", "stock", "stock_types", "fields")
         TariffPaymentWindowsTests.LoggedOn(
             Sub(C)
                 Dim Kassa As MellaRio.ZentaLia.Settings.CashierInfo = Nothing
