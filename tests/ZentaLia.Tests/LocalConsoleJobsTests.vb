@@ -484,9 +484,14 @@ Partial Public Class LocalConsoleJobsTests
                 Assert.Equal({"300", "150", "200"}, Column("SELECT `cash` FROM `moneys` ORDER BY `moneytime`"))
                 Assert.Equal({"client2=300", "client1=150", "client2=200"}, Shown())
 
+                ' The report opens on a thread of its own: waited for without pumping this thread's
+                ' messages, which under Mono can lock against the other thread's window creation.
                 Pays.ToolStripButton4.PerformClick()
-                Dim Report = Opened(Of MoneyReport)()
-                Assert.True(Report.AllClients)
+                Dim Till As Date = Now.AddSeconds(20)
+                Do Until Application.OpenForms.OfType(Of MoneyReport).Any(Function(W) W.Visible) Or Now > Till
+                    Threading.Thread.Sleep(10)
+                Loop
+                Assert.True(Application.OpenForms.OfType(Of MoneyReport).Single.AllClients)
             End Sub)
     End Sub
 
