@@ -116,7 +116,9 @@ Public Class ClientCardTests
         MellaRio.Core.SVC_Connector.Disposed = True
         MellaRio.Core.SVC_Connector.Close()
         MellaRio.Core.MainFRM.Dispose()
+        MellaRio.Core.MainFRM = Nothing
         MellaRio.Core.MainLoginForm.Dispose()
+        MellaRio.Core.MainLoginForm = Nothing
         MellaRio.Core.MyCashier = Nothing
     End Sub
 

@@ -32,6 +32,8 @@ Public Class LoginTests
 
     Friend Shared Function Connect(Port As Integer, Password As String) As MellaRio.ServiceConnector
         MellaRio.Core.CreateParams()
+        ' A connector of its own: no login form (an earlier test's) opens a main window for it.
+        MellaRio.Core.MainLoginForm = Nothing
         Dim C As New MellaRio.ServiceConnector("127.0.0.1", Port, "kassa", Password, GetType(MellaRio.ServiceConnector_Core))
         C.Connect()
         Dim Till = Now.AddSeconds(20)
@@ -40,6 +42,16 @@ Public Class LoginTests
         Loop
         Return C
     End Function
+
+    ''' <summary>
+    ''' Closes the connector, and the console's cashier the server's cashier list named goes with
+    ''' it: the next logon's first cashier opens its main window.
+    ''' </summary>
+    Friend Shared Sub Close(C As MellaRio.ServiceConnector)
+        C.Disposed = True
+        C.Close()
+        MellaRio.Core.MyCashier = Nothing
+    End Sub
 
     Private Shared Function ConsoleKnowsCashier(Seconds As Integer) As Boolean
         Dim Till = Now.AddSeconds(Seconds)
@@ -66,8 +78,7 @@ Public Class LoginTests
             C.Send("GET_CASHIERS")
             Assert.True(ConsoleKnowsCashier(20))
         Finally
-            C.Disposed = True
-            C.Close()
+            Close(C)
         End Try
     End Sub
 
@@ -78,8 +89,7 @@ Public Class LoginTests
             Assert.False(C.GoodLogin)
             Assert.Equal("BAD_LOGIN", C.LoginResult(0))
         Finally
-            C.Disposed = True
-            C.Close()
+            Close(C)
         End Try
     End Sub
 End Class

@@ -82,7 +82,9 @@ Public Class MainLoginTests
         If Not IsNothing(MellaRio.Core.MainFRM) Then MellaRio.Core.MainFRM.Dispose()
         MellaRio.Core.MainFRM = Nothing
         F.Dispose()
-        ' The next logon's first cashier opens its main window again.
+        ' The next logon's first cashier opens its main window again (and clearing a cashier
+        ' never named opens none through the closed form).
+        MellaRio.Core.MainLoginForm = Nothing
         MellaRio.Core.MyCashier = Nothing
     End Sub
 

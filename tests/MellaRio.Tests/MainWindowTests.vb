@@ -13,7 +13,7 @@ Public Class MainWindowTests
     ''' (Ivanov's), the console logged on to it; Body gets the main window once it lists both
     ''' clients, and the row of Ivanov selected.
     ''' </summary>
-    Private Shared Sub WithWindow(Body As Action(Of MellaRio.MainForm))
+    Friend Shared Sub WithWindow(Body As Action(Of MellaRio.MainForm))
         Dim Port As Integer = MainLoginTests.StartServer()
         With Global.Core.MyParams
             Dim Turbo As New Global.ZentaLia.Settings.TurboInfo With {.GUID = 71000000000002, .Name = "Turbo"}
@@ -49,7 +49,7 @@ Public Class MainWindowTests
         End Try
     End Sub
 
-    Private Shared Function Row(F As MellaRio.MainForm, Name As String) As Integer
+    Friend Shared Function Row(F As MellaRio.MainForm, Name As String) As Integer
         Return Enumerable.Range(0, F.UsersList.VirtualListSize).First(Function(i) F.UsersList.Items(i).Text = Name)
     End Function
 

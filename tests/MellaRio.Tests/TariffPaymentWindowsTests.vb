@@ -45,7 +45,7 @@ Public Class TariffPaymentWindowsTests
                                           Catch ex As Exception
                                               Err = ex
                                           Finally
-                                              If Not IsNothing(C) Then C.Disposed = True : C.Close()
+                                              If Not IsNothing(C) Then LoginTests.Close(C)
                                           End Try
                                       End Sub)
         T.SetApartmentState(Threading.ApartmentState.STA)

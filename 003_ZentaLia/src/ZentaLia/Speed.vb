@@ -641,7 +641,6 @@ NotConnected:
         ' separator instead.
         Me.Text = Mid(Me.Text, 1, Me.Text.Length - 2)
 
-        UsrList2.VirtualListSize = ClientsList.Count
         If IsNothing(myPaneRx) Then
             myPaneRx = zg_Rx.GraphPane
             myPaneRx.XAxis.Title.Text = Strings(410)
@@ -667,7 +666,7 @@ NotConnected:
         Next
 
 
-        For n = ClientsList.Count - 1 To 0 Step -1
+        For n = 0 To ClientsList.Count - 1
             For z = myPaneRx.CurveList.Count - 1 To 0 Step -1
                 If Not IsNothing(myPaneRx.CurveList(z).Tag) Then
                     If ClientsList(n) = myPaneRx.CurveList(z).Tag Then GoTo CurveExists
@@ -694,6 +693,9 @@ CurveExists2:
             myPaneTx.CurveList(z).Color = GetRNDColor(z)
             myPaneRx.CurveList(z).Color = GetRNDColor(z)
         Next
+        ' The rows are read with the Rx curve of the same index, so the list is sized once the
+        ' curves exist.
+        UsrList2.VirtualListSize = ClientsList.Count
 
         zg_Rx.AxisChange()
         zg_Rx.Refresh()
