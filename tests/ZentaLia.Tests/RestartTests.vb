@@ -110,9 +110,14 @@ Public Class RestartTests
             ' A tariff added after that save, just before the stop.
             SBG.ProcessCommand2({"ADD_TARIFF", "8", "Late", "0", "0", "10240", "10240", "0", "0", "1", "10", "0", "0", "1"}, T)
 
+            ' The key of the database's encrypted objects, made at the first start.
+            Dim ObjectsKey As String = Core.MyParams.DB_Key
+            Assert.Equal(16, Convert.FromBase64String(ObjectsKey).Length)
+
             StopServer()
             Core.CreateParams(True)
             Core.SLC.ReadCFG()
+            Assert.Equal(ObjectsKey, Core.MyParams.DB_Key)
             Assert.Equal({"Home", "Office", "Late"}, Core.MyParams.Tarifs.Select(Function(X) X.Name).Where(Function(N) N = "Home" Or N = "Office" Or N = "Late").ToArray)
             Assert.Equal({"Core router 127.0.0.1:8728"}, Core.MyParams.ConnectParams.Select(Function(C) C.Comment & " " & C.IP & ":" & C.Port).ToArray)
             Assert.Equal({"North"}, Core.MyParams.Groups.Select(Function(X) X.Name).ToArray)

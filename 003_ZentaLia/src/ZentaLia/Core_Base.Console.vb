@@ -78,12 +78,14 @@ Partial Module Core
 
     ''' <summary>
     ''' Colours a client name field: bad when shorter than 3 characters or when another client
-    ''' (not the one at USRind) has that name.
+    ''' (not the one at USRind) has that name; the name the card's own client has (the box's Tag)
+    ''' is good.
     ''' </summary>
     Friend Sub CheckClient(sender As Object, USRind As Integer)
         Try
             Dim T As String = CStr(sender.Text).Trim
             Dim Other As User = If(T.Length > 0, FindUSRindex(T), Nothing)
+            If T = CStr(sender.Tag) Then USRind = UsersArray.IndexOf(Other)
             Dim Taken As Boolean = Not IsNothing(Other) AndAlso UsersArray.IndexOf(Other) <> USRind
             sender.ForeColor = If(T.Length < 3 Or Taken, Bad_Data_Color, Good_Data_Color)
         Catch ex As Exception

@@ -45,6 +45,15 @@ Partial Module Core
             SaveCFGcore.GO()
         End If
         SLC.ReadCFG()
+        ' The key and vector of the database's encrypted objects (the clients' files), sent to the
+        ' consoles and the web cabinet: made once when the configuration holds none, and saved.
+        If String.IsNullOrEmpty(MyParams.DB_Key) Then
+            Using R As New Security.Cryptography.RijndaelManaged With {.KeySize = 128}
+                MyParams.DB_Key = Convert.ToBase64String(R.Key)
+                MyParams.DB_IV = Convert.ToBase64String(R.IV)
+            End Using
+            SaveCFGcore.SaveNow = True
+        End If
         PoolReadEnded = True
         ReadPlugins()
 

@@ -39,15 +39,31 @@ Partial Class MainForm
                 FRM.DialIn_.ForeColor = Color.DarkGray
                 FRM.OnOff.ForeColor = Color.DarkGray
             Else
+                FRM.NameText.Tag = U.Autorize.Client
                 FRM.NameText.Text = U.Autorize.Client
                 FRM.LoginText.Tag = U.Autorize.Login
                 FRM.LoginText.Text = U.Autorize.Login
                 FRM.PassText.Text = U.Autorize.Pass
-                If U.Autorize.IP_MAC.Count > 0 Then
-                    FRM.IpText.Text = U.Autorize.IP_MAC(0).IP
-                    FRM.IpText.Tag = FRM.IpText.Text
-                    FRM.MacText.Text = U.Autorize.IP_MAC(0).MAC
-                End If
+                ' The first address is in the card's own boxes, the others in its Addintional lists.
+                For N As Integer = 0 To U.Autorize.IP_MAC.Count - 1
+                    Dim IPM As Settings.IP_MAC_Info = U.Autorize.IP_MAC(N)
+                    If N = 0 Then
+                        FRM.IpText.Text = IPM.IP
+                        FRM.IpText.Tag = FRM.IpText.Text
+                        FRM.MacText.Text = IPM.MAC
+                        FRM.IP_Comment = IPM.Comment
+                    Else
+                        FRM.AddintionalIP.Add(IPM.IP)
+                        FRM.AddintionalMAC.Add(IPM.MAC)
+                        FRM.AddintionalComments.Add(IPM.Comment)
+                        FRM.AddintionalCreationDate.Add(IPM.CreationDate)
+                        FRM.AddintionalLastactivityDate.Add(IPM.LastActiveTime)
+                        FRM.AddintionalLogins.Add(IPM.AdditionalCrendential.Login)
+                        FRM.AddintionalPasss.Add(IPM.AdditionalCrendential.Pass)
+                        FRM.Acc_Indixes.Add(IPM.Acc_index)
+                        FRM.AdditionalGUIDs.Add(IPM.GUID)
+                    End If
+                Next
                 FRM.DataText1.Text = U.Autorize.Date1
                 FRM.DataText2.Text = U.Autorize.Date2
                 FRM.OnOff.Checked = U.Autorize.Enabled

@@ -222,7 +222,7 @@ Public Class UserFilesForm
                 Dim FName As String = IO.Path.GetFileName(CType(I.Tag, User.PersonalInfo2.UserFilesInfo).FileName)
                 Dim Ext As String = IO.Path.GetExtension(FName)
                 FName = Mid(FName, 1, FName.Length - Ext.Length)
-                Dim Save As String = Environ("temp") & "\" & FName & "_" & Rnd & Ext
+                Dim Save As String = IO.Path.GetTempPath & FName & "_" & Rnd & Ext
                 Dim FileData() As Byte = Crp.DecryptBinary2(CType(b(0)(0), Byte()), System.Security.Cryptography.PaddingMode.None)
                 Try
                     ' Decryption runs without padding removal, so the result can be longer than
