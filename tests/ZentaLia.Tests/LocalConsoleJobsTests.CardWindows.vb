@@ -5,24 +5,32 @@ Imports ZentaLia
 Partial Public Class LocalConsoleJobsTests
 
     ''' <summary>
-    ''' Two clients made in the card of the main window's add item (10.0.0.1 and 10.0.0.2); the
-    ''' first one's card opened again from the list for Body.
+    ''' The card of the main window's add item, where two clients of the Home tariff and the North
+    ''' group were added (client1 10.0.0.1, client2 10.0.0.2).
+    ''' </summary>
+    Private Shared Function CardOfTwoNewClients(F As MainForm) As AddUsr
+        F.AddClientMenu.PerformClick()
+        Dim Card = Opened(Of AddUsr)()
+        For Each N In {1, 2}
+            Card.NameText.Text = "client" & N
+            Card.LoginText.Text = "login" & N
+            Card.PassText.Text = "pass" & N
+            Card.TarifsBOX.Text = "Home"
+            Card.GroupsBOX.Text = "North"
+            Card.IpText.Text = "10.0.0." & N
+            Card.Button1.PerformClick()
+        Next
+        Return Card
+    End Function
+
+    ''' <summary>
+    ''' Two clients made in the card of the main window's add item; the first one's card opened
+    ''' again from the list for Body.
     ''' </summary>
     Private Shared Sub WithFirstClientsCard(Body As Action(Of MainForm, AddUsr))
         WithMainWindow(
             Sub(F)
-                F.AddClientMenu.PerformClick()
-                Dim Card = Opened(Of AddUsr)()
-                For Each N In {1, 2}
-                    Card.NameText.Text = "client" & N
-                    Card.LoginText.Text = "login" & N
-                    Card.PassText.Text = "pass" & N
-                    Card.TarifsBOX.Text = "Home"
-                    Card.GroupsBOX.Text = "North"
-                    Card.IpText.Text = "10.0.0." & N
-                    Card.Button1.PerformClick()
-                Next
-                Card.Close()
+                CardOfTwoNewClients(F).Close()
                 F.ProcessColumns()
                 F.FillUsersList()
                 F.UsersList.SelectedIndices.Add(Enumerable.Range(0, 2).Single(Function(i) F.UsersList.Items(i).Text = "client1"))

@@ -124,17 +124,7 @@ Partial Public Class LocalConsoleJobsTests
     Public Sub ClientsAreAddedFoundEditedRemovedAndRestoredFromTheMainWindow()
         WithMainWindow(
             Sub(F)
-                F.AddClientMenu.PerformClick()
-                Dim Card = Opened(Of AddUsr)()
-                For Each N In {1, 2}
-                    Card.NameText.Text = "client" & N
-                    Card.LoginText.Text = "login" & N
-                    Card.PassText.Text = "pass" & N
-                    Card.TarifsBOX.Text = "Home"
-                    Card.GroupsBOX.Text = "North"
-                    Card.IpText.Text = "10.0.0." & N
-                    Card.Button1.PerformClick()
-                Next
+                Dim Card = CardOfTwoNewClients(F)
                 Assert.Equal({"client1", "client2"}, Core.UsersArray.Select(Function(U) U.Autorize.Client).ToArray)
                 Assert.All(Core.UsersArray, Sub(U) Assert.Equal("Home", U.Billing.Tarif.Name))
                 Assert.All(Core.UsersArray, Sub(U) Assert.Equal("North", U.Billing.Group.Name))
