@@ -65,11 +65,7 @@ restartDLG:
         End Get
         Set(value As Settings.CashierInfo)
             Try
-                ' The command stack is loaded only on the first assignment (by the login form; a
-                ' console connected without it has none to load).
-                If IsNothing(_MyCashier) AndAlso Not IsNothing(MainLoginForm) Then
-                    MainLoginForm.LoadCommandStack(value)
-                End If
+                Dim First As Boolean = IsNothing(_MyCashier)
                 _MyCashier = value
                 ' The permission flags are refreshed on every non-empty assignment, and MyGUID
                 ' (which the cashier's lists are looked up by) follows the cashier.
@@ -77,6 +73,12 @@ restartDLG:
                     MyGUID = MyCashier.GUID
                     ShowPersonalInfo = CheckPermission(CashierPermission.ShowPersonalInfo)
                     ShowMoneyStat = CheckPermission(CashierPermission.ShowMoneyStat)
+                End If
+                ' The command stack is loaded only on the first assignment (by the login form; a
+                ' console connected without it has none to load), once the cashier is set: the
+                ' main window it opens lists the clients this cashier may see.
+                If First AndAlso Not IsNothing(MainLoginForm) Then
+                    MainLoginForm.LoadCommandStack(value)
                 End If
             Catch ex As Exception
                 Call ErrorToLog(ex, "", False, False)
