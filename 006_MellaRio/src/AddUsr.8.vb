@@ -432,16 +432,25 @@ Partial Friend Class AddUsr
             FRM.ShowDialog()
             FRM.Dispose()
             If U Is NewUserObj Then Exit Sub
-            For Each P As User.BillingInfo.ScheduledPayingInfo In Before
-                If Not U.Billing.ScheduledPaying.Contains(P) Then SVC_Connector.CMD_Stack.Add("REMOVE_SCHEDULED_PAY" & ChrW(1) & U.Autorize.ShortGUID & ChrW(1) & P.GUID & ChrW(1) & 0)
-            Next
-            For Each P As User.BillingInfo.ScheduledPayingInfo In U.Billing.ScheduledPaying
-                SVC_Connector.CMD_Stack.Add("ADD_SCHEDULED_PAY" & ChrW(1) & U.Autorize.ShortGUID & ChrW(1) & P.GUID & ChrW(1) & DateToUNIXtime(P.PayDate) & ChrW(1) &
-                                            P.PaySize & ChrW(1) & P.Comment & ChrW(1) & P.PeriodType & ChrW(1) & 0)
-            Next
+            SendScheduledPays(U, Before)
         Catch ex As Exception
             ErrorToLog(ex, "", False, True)
         End Try
+    End Sub
+
+    ''' <summary>
+    ''' The client's scheduled payments as a ScheduledPaying window left them, to the server:
+    ''' REMOVE_SCHEDULED_PAY for each of Before that is gone, ADD_SCHEDULED_PAY (which edits the one
+    ''' of the same id) for each that stands.
+    ''' </summary>
+    Friend Shared Sub SendScheduledPays(U As User, Before As List(Of User.BillingInfo.ScheduledPayingInfo))
+        For Each P As User.BillingInfo.ScheduledPayingInfo In Before
+            If Not U.Billing.ScheduledPaying.Contains(P) Then SVC_Connector.CMD_Stack.Add("REMOVE_SCHEDULED_PAY" & ChrW(1) & U.Autorize.ShortGUID & ChrW(1) & P.GUID & ChrW(1) & 0)
+        Next
+        For Each P As User.BillingInfo.ScheduledPayingInfo In U.Billing.ScheduledPaying
+            SVC_Connector.CMD_Stack.Add("ADD_SCHEDULED_PAY" & ChrW(1) & U.Autorize.ShortGUID & ChrW(1) & P.GUID & ChrW(1) & DateToUNIXtime(P.PayDate) & ChrW(1) &
+                                        P.PaySize & ChrW(1) & P.Comment & ChrW(1) & P.PeriodType & ChrW(1) & 0)
+        Next
     End Sub
 
 End Class

@@ -141,6 +141,14 @@ Partial Friend Class MainForm
         OpenWindow(Function()
                        Dim F As New ScheduledPaying
                        F.BaseUsers.AddRange(GetSelectedUsers())
+#If Not Mikrotik Then
+                       ' The window changes the console's copies: once it closes, the changes go
+                       ' to the server as from the client card.
+                       For Each U As User In F.BaseUsers
+                           Dim Before As New List(Of User.BillingInfo.ScheduledPayingInfo)(U.Billing.ScheduledPaying)
+                           AddHandler F.FormClosed, Sub() AddUsr.SendScheduledPays(U, Before)
+                       Next
+#End If
                        Return F
                    End Function)
     End Sub

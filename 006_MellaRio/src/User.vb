@@ -945,7 +945,7 @@ Friend Class User
             Friend PrevGUID As Long = 0
             Friend SystemPayAction As ScheduledPayingServiceAction = ScheduledPayingServiceAction.ProcessFee
             Friend ThisIsPersonalFee As Boolean = False
-            Friend Property Parent As Object
+            Friend Property Parent As User
             Friend Part As Boolean = False
             Friend Changed As Boolean = False
             Friend Locked As Boolean = False
