@@ -42,6 +42,7 @@ Public Class MainWindowTests
             F.UsersList.SelectedIndices.Add(Row(F, "Ivanov"))
             Body(F)
         Finally
+            StopAnswers()
             For Each W As Form In Application.OpenForms.Cast(Of Form).ToList
                 If W IsNot Login AndAlso W IsNot MellaRio.Core.MainFRM Then W.Dispose()
             Next

@@ -16,6 +16,7 @@ Friend Module WindowAnswers
         Dim Seen As New List(Of T)
         Dim Known As New HashSet(Of Form)(Application.OpenForms.Cast(Of Form))
         Dim Tm As New Timer With {.Interval = 100}
+        Waiting.Add(Tm)
         AddHandler Tm.Tick, Sub()
                                 Dim W As T = Application.OpenForms.OfType(Of T).FirstOrDefault(Function(X) X.Visible And Not Known.Contains(X) And (TypeName Is Nothing OrElse X.GetType.Name = TypeName))
                                 If IsNothing(W) Then Exit Sub
@@ -26,6 +27,18 @@ Friend Module WindowAnswers
         Tm.Start()
         Return Seen
     End Function
+
+    Private ReadOnly Waiting As New List(Of Timer)
+
+    ''' <summary>
+    ''' Stops the answers whose dialog never opened, so that none answers a later test's dialog.
+    ''' </summary>
+    Friend Sub StopAnswers()
+        For Each Tm As Timer In Waiting
+            Tm.Dispose()
+        Next
+        Waiting.Clear()
+    End Sub
 
     ''' <summary>
     ''' Answers the next save dialog (Mono's file dialog form) with FileName, and closes the
