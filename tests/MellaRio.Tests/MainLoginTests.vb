@@ -52,13 +52,13 @@ Public Class MainLoginTests
     ''' <summary>
     ''' The console as its start makes it, its login form shown and OK pressed with these values.
     ''' </summary>
-    Friend Shared Function LogIn(Port As Integer, Password As String) As MellaRio.MainLogin
+    Friend Shared Function LogIn(Port As Integer, Password As String, Optional Cashier As String = "Admin") As MellaRio.MainLogin
         MellaRio.Core.InitStrings()
         MellaRio.Core.CreateParams()
         Dim F As New MellaRio.MainLogin
         F.Show()
         F.ServerText.Text = "127.0.0.1:" & Port
-        F.LoginText.Text = "Admin"
+        F.LoginText.Text = Cashier
         F.PassText.Text = Password
         F.ConnectButton.PerformClick()
         Return F

@@ -24,6 +24,7 @@ Partial Class Kassirs
         Me.CashiersList = New System.Windows.Forms.ListView()
         Me.ColumnHeader1 = New System.Windows.Forms.ColumnHeader()
         Me.ColumnHeader2 = New System.Windows.Forms.ColumnHeader()
+        Me.AddButton = New System.Windows.Forms.Button()
         Me.SuspendLayout()
         '
         'CashiersList
@@ -46,12 +47,19 @@ Partial Class Kassirs
         '
         Me.ColumnHeader2.Width = 260
         '
+        'AddButton
+        '
+        Me.AddButton.Dock = System.Windows.Forms.DockStyle.Bottom
+        Me.AddButton.Name = "AddButton"
+        Me.AddButton.TabIndex = 1
+        '
         'Kassirs
         '
         Me.AutoScaleDimensions = New System.Drawing.SizeF(6.0!, 13.0!)
         Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
         Me.ClientSize = New System.Drawing.Size(444, 301)
         Me.Controls.Add(Me.CashiersList)
+        Me.Controls.Add(Me.AddButton)
         Me.MinimizeBox = False
         Me.Name = "Kassirs"
         Me.StartPosition = System.Windows.Forms.FormStartPosition.CenterParent
@@ -61,5 +69,6 @@ Partial Class Kassirs
     Friend WithEvents CashiersList As System.Windows.Forms.ListView
     Friend WithEvents ColumnHeader1 As System.Windows.Forms.ColumnHeader
     Friend WithEvents ColumnHeader2 As System.Windows.Forms.ColumnHeader
+    Friend WithEvents AddButton As System.Windows.Forms.Button
 End Class
 End Namespace

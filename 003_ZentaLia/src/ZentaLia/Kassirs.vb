@@ -1,8 +1,9 @@
 Namespace ZentaLia
 ''' <summary>
-''' The cashiers of the cash desk (MyParams.CashiersList): login and name. A double click opens
-''' AddKassir with the cashier's fields; OK writes them back to the cashier, and the web export
-''' (NewWeb's cashier export, which compares each cashier's values) carries the change.
+''' The cashiers of the cash desk (MyParams.CashiersList): login and name. The add button and a
+''' double click open AddKassir (a new cashier, or the cashier's fields, groups and tariffs); OK
+''' hands the cashier to the server's own add path (ADD_CASHIER, or EDIT_CASHIER for an edit), run
+''' in process by the local console's SVC_Connector.
 ''' </summary>
 Friend Class Kassirs
 
@@ -27,11 +28,24 @@ Friend Class Kassirs
         CashiersList.EndUpdate()
     End Sub
 
+    ''' <summary>
+    ''' A new cashier has the class's defaults and the permissions the server's add path gives a
+    ''' cashier it makes without a console's list (every one False): AddKassir's permission rows
+    ''' name no permission.
+    ''' </summary>
+    Private Sub AddButton_Click(sender As Object, e As EventArgs) Handles AddButton.Click
+        EditCashier(New CashierInfo("", "", String.Join("||", Enumerable.Repeat("False", 44)), New List(Of String), "", 0, "", "", New List(Of ULong), New List(Of ULong), 0, 0, Nothing), "ADD_CASHIER")
+    End Sub
+
     Private Sub CashiersList_DoubleClick(sender As Object, e As EventArgs) Handles CashiersList.DoubleClick
         If CashiersList.SelectedItems.Count = 0 Then Exit Sub
-        Dim C As CashierInfo = CType(CashiersList.SelectedItems(0).Tag, CashierInfo)
+        EditCashier(CType(CashiersList.SelectedItems(0).Tag, CashierInfo), "EDIT_CASHIER")
+    End Sub
+
+    Private Sub EditCashier(C As CashierInfo, Verb As String)
         Dim Frm As New AddKassir
         Try
+            Frm.SelectedGroups.AddRange(C.CashierGroups)
             Frm.ChaiserLogin.Text = C.CashierLogin
             Frm.ChaiserPassword.Text = C.CashierPassword
             Frm.ChaiserFIO.Text = C.CashierFIO
@@ -51,6 +65,9 @@ Friend Class Kassirs
                 C.Enabled = Frm.OnOff.Checked
                 C.UseMikroREMOTE = Frm.MikroRemoteCashier.Checked
                 C.UseAPI_Engine = Frm.API_EngineCashier.Checked
+                ' The checked tariffs' GUIDs and groups' entries ("groupGUID**tarifGUID...").
+                C.CashierGroups = Frm.TarifsList.CheckedItems.Cast(Of ListViewItem).Concat(Frm.GroupsList.CheckedItems.Cast(Of ListViewItem)).Select(Function(L) CStr(L.Tag)).ToList
+                SVC_Connector.CMD_Stack.Add(Verb & Chr(1) & SLC3.GetCashierXMLstring(C))
                 FillCashiers()
             End If
         Catch ex As Exception

@@ -189,6 +189,12 @@ Friend Class Waiter_BG
             If IsNothing(ConnectedTerminal) Then Exit Sub
             Dim CIND = ConnectedTerminal.ParentCashier
             If IsNothing(CIND) Then Exit Sub
+            ' The lists the logon queued (tariffs, groups) go out first: Send puts a later command
+            ' ahead of those queued, and the console finds a client's tariff and group as it reads him.
+            Dim Till = Now.AddSeconds(30)
+            Do While ConnectedTerminal.CMD_Stack.Count > 0 And Now < Till
+                Thread.Sleep(50)
+            Loop
             ConnectedTerminal.NowSendingUsers = True
             Try
                 Dim Users = VisibleUsers(UsersArray, CIND)
