@@ -71,10 +71,11 @@ restartDLG:
                     MainLoginForm.LoadCommandStack(value)
                 End If
                 _MyCashier = value
-                ' The permission flags are refreshed on every non-empty assignment, and MyGUID
-                ' (which the cashier's lists are looked up by) follows the cashier.
+                ' MyGUID (which the cashier's lists are looked up by) follows the cashier, 0 after a
+                ' logout, so the next logon's cashier is found by his login. The permission flags
+                ' are refreshed on every non-empty assignment.
+                MyGUID = If(IsNothing(value), 0L, value.GUID)
                 If Not IsNothing(MyCashier) Then
-                    MyGUID = MyCashier.GUID
                     ShowPersonalInfo = CheckPermission(CashierPermission.ShowPersonalInfo)
                     ShowMoneyStat = CheckPermission(CashierPermission.ShowMoneyStat)
                 End If

@@ -11,7 +11,7 @@ Public Class CashierAddedInTheServersConsoleTests
     ''' The server of MainLoginTests (group North: Ivanov, Petrov) with a second group, South, and
     ''' its client Sidorov. In the settings window's cashiers an OK with no login is refused
     ''' (Strings(248)) and adds no one; "kassa2" with group South then sees only Sidorov from the
-    ''' remote console. Switched off in the same window (his group kept), his logon is refused as
+    ''' remote console, logged in after the administrator's logout there. Switched off in the same window (his group kept), his logon is refused as
     ''' switched off.
     ''' </summary>
     <Fact>
@@ -56,7 +56,12 @@ Public Class CashierAddedInTheServersConsoleTests
         Dim Kassa2 = Global.Core.MyParams.CashiersList.Single(Function(C) C.CashierLogin = "kassa2")
         Assert.Equal({South.GUID}, Kassa2.LinkedObjects.ToArray)
 
-        Dim F = MainLoginTests.LogIn(Port, "kpass2", "kassa2")
+        ' The administrator logs in first, then out (the console's lock); kassa2 logs in next.
+        Dim F = MainLoginTests.LogIn(Port, "secret1")
+        Assert.True(MainLoginTests.WaitFor(Function() Not IsNothing(MellaRio.Core.MainFRM) AndAlso MellaRio.Core.MainFRM.Visible, 30), "no main window for the administrator")
+        MellaRio.Core.MainFRM.Logout()
+        MainLoginTests.Close(F)
+        F = MainLoginTests.LogIn(Port, "kpass2", "kassa2")
         Try
             Assert.True(MainLoginTests.WaitFor(Function() Not IsNothing(MellaRio.Core.MainFRM) AndAlso MellaRio.Core.MainFRM.Visible, 30), "no main window: " & F.StateLabel.Text)
             Dim MF = MellaRio.Core.MainFRM
