@@ -32,11 +32,19 @@ Public Class CashierAddedInTheServersConsoleTests
                       ' setter runs the closing check before Close runs it again.)
                       WindowAnswers.Answer(Of Global.ZentaLia.AddKassir)(
                           Sub(A)
-                              WindowAnswers.Answer(Of Form)(Sub(M)
-                                                                Refused = CStr(M.GetType.GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(M))
-                                                                M.Close()
-                                                            End Sub, "MessageBoxForm")
+                              ' The box is read at once (in full runs something else closed it
+                              ' within a tenth of a second).
+                              Dim Watch As New Timer With {.Interval = 10}
+                              AddHandler Watch.Tick, Sub()
+                                                         Dim M = Application.OpenForms.Cast(Of Form).FirstOrDefault(Function(X) X.Visible AndAlso X.GetType.Name = "MessageBoxForm")
+                                                         If IsNothing(M) Then Exit Sub
+                                                         Watch.Stop()
+                                                         Refused = CStr(M.GetType.GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(M))
+                                                         M.Close()
+                                                     End Sub
+                              Watch.Start()
                               A.Button1.PerformClick()
+                              Watch.Dispose()
                               A.Button2.PerformClick()
                           End Sub)
                       K.AddButton.PerformClick()
