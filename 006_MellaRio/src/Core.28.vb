@@ -406,7 +406,9 @@ Skip3:
                                             For Each t In data(4).Split("*")
                                                 If IsNumeric(t) Then .ActiveState.LastActivityTiksGUID.Add(t)
                                             Next
-                                            .ActiveState.LastActiveTime = DateFromBinary(data(5))
+                                            ' A remote console's record leaves the time empty: the
+                                            ' previous time stays.
+                                            If data(5).Length > 0 Then .ActiveState.LastActiveTime = DateFromBinary(data(5))
 
                                             .ActiveState.HostName = data(6)
                                             .ActiveState.ConnectedAgent = data(7)
@@ -1199,7 +1201,9 @@ Skip4:
                                             .Billing.IsPromisedPay = data(174)
                                             ' Same conversion as in the short format: the
                                             ' remaining seconds become a local time at processing.
-                                            .Billing.FriendlyAccessEndTime = Now.AddSeconds(data(175))
+                                            ' A remote console's record leaves them empty: the
+                                            ' previous end time stays.
+                                            If data(175).Length > 0 Then .Billing.FriendlyAccessEndTime = Now.AddSeconds(data(175))
                                             .Billing.IPTVPORTAL_UserID = data(176)
                                         Catch ex As Exception
                                             ErrorToLog(ex, "", True, False)
