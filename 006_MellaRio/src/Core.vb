@@ -338,7 +338,7 @@ Partial Module Core
     ''' therefore receive the right and bottom screen coordinates, not sizes. Subtract X and Y to
     ''' get the size.
     ''' </summary>
-    <DllImport("user32.dll", EntryPoint:="GetWindowRect")> Friend Function GetWindowRect(ByVal hWnd As IntPtr, ByRef lpRect As Rectangle) As Integer
+    <DllImport("user32.dll", EntryPoint:="GetWindowRect")> Private Function GetWindowRectWin(ByVal hWnd As IntPtr, ByRef lpRect As Rectangle) As Integer
     End Function
 
     ''' <summary>
@@ -399,7 +399,7 @@ Partial Module Core
     Friend Declare Function GetSystemMetrics Lib "user32" (ByVal nIndex As Integer) As Integer
 
     Friend Declare Function LockWindowUpdate Lib "user32.dll" (ByVal ByValhWndLock As Long) As Boolean
-    Friend Declare Function GetForegroundWindow Lib "user32.dll" () As IntPtr
+    Private Declare Function GetForegroundWindowWin Lib "user32.dll" Alias "GetForegroundWindow" () As IntPtr
 
     Private Declare Function GetWindowLong Lib "user32" Alias "GetWindowLongA" (ByVal hwnd As IntPtr, ByVal nIndex As Integer) As Integer
     <DllImport("user32.dll", EntryPoint:="SetWindowLong")> Private Function SetWindowLong(ByVal hWnd As IntPtr, ByVal nIndex As Integer, ByVal dwNewLong As Integer) As Integer

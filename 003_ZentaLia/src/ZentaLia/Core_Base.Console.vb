@@ -945,4 +945,26 @@ Partial Module Core
         Return Convert.ToBase64String(SourceBytes)
     End Function
 
+    ''' <summary>
+    ''' A tool strip's text box keeps the width its form's resources give it: Mono's tool strip lays
+    ''' a text box out at its text's width (nothing while it is empty).
+    ''' </summary>
+    Friend Sub KeepResourceWidth(Box As ToolStripTextBox, FormType As Type)
+        Box.TextBox.MinimumSize = CType(New ComponentModel.ComponentResourceManager(FormType).GetObject(Box.Name & ".Size"), Size)
+    End Sub
+
+    ''' <summary>
+    ''' The foreground window (user32); outside Windows the program's active form (Core_Unix).
+    ''' </summary>
+    Friend Function GetForegroundWindow() As IntPtr
+        Return If(IsWin(), GetForegroundWindowWin(), Core_Unix.ActiveFormHandle())
+    End Function
+
+    ''' <summary>
+    ''' The window's screen rectangle (user32); outside Windows the control's own (Core_Unix).
+    ''' </summary>
+    Friend Function GetWindowRect(ByVal hWnd As IntPtr, ByRef lpRect As Rectangle) As Integer
+        Return If(IsWin(), GetWindowRectWin(hWnd, lpRect), Core_Unix.WindowRect(hWnd, lpRect))
+    End Function
+
 End Module

@@ -70,7 +70,7 @@ Partial Module Core
 
 #Region "Win32"
     Friend Declare Function LockWindowUpdate Lib "user32" (ByVal hWnd As Integer) As Integer
-    Friend Declare Function GetForegroundWindow Lib "user32.dll" () As IntPtr
+    Private Declare Function GetForegroundWindowWin Lib "user32.dll" Alias "GetForegroundWindow" () As IntPtr
     Friend Declare Function SetSystemCursor Lib "user32.dll" (ByVal hCursor As IntPtr, ByVal id As Integer) As Boolean
     Friend Declare Function SendMessageLVI Lib "user32.dll" Alias "SendMessageA" (ByVal hWnd As Integer, ByVal msg As Integer, ByVal wParam As Integer, ByRef lvi As LVITEM) As Integer
     <DllImport("user32.dll", EntryPoint:="GetWindowDC")> Friend Function GetWindowDC(ByVal hWnd As IntPtr) As IntPtr
@@ -81,7 +81,7 @@ Partial Module Core
     ''' The native RECT is left, top, right, bottom: Width and Height receive the right and bottom
     ''' coordinates.
     ''' </summary>
-    <DllImport("user32.dll", EntryPoint:="GetWindowRect")> Friend Function GetWindowRect(ByVal hWnd As IntPtr, ByRef lpRect As Rectangle) As Integer
+    <DllImport("user32.dll", EntryPoint:="GetWindowRect")> Private Function GetWindowRectWin(ByVal hWnd As IntPtr, ByRef lpRect As Rectangle) As Integer
     End Function
 #End Region
 

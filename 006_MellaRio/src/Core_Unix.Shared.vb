@@ -1,0 +1,29 @@
+' The Windows calls (user32) of the windows both consoles share, answered outside Windows from the
+' program's own forms; the server program (003_ZentaLia) links this piece, where (Mikrotik) the
+' module stands in the ZentaLia namespace.
+#If Mikrotik Then
+Namespace ZentaLia
+#End If
+Partial Module Core_Unix
+    ''' <summary>
+    ''' The foreground window: the handle of the program's active form, zero when none is active.
+    ''' </summary>
+    Friend Function ActiveFormHandle() As IntPtr
+        Return If(IsNothing(Form.ActiveForm), IntPtr.Zero, Form.ActiveForm.Handle)
+    End Function
+
+    ''' <summary>
+    ''' The screen rectangle of the control or form of this handle as user32 gives it: left and top
+    ''' in X and Y, right and bottom in Width and Height; 0 for a handle of no control.
+    ''' </summary>
+    Friend Function WindowRect(ByVal hWnd As IntPtr, ByRef lpRect As Rectangle) As Integer
+        Dim C As Control = Control.FromHandle(hWnd)
+        If IsNothing(C) Then Return 0
+        Dim R As Rectangle = If(IsNothing(C.Parent), C.Bounds, C.Parent.RectangleToScreen(C.Bounds))
+        lpRect = New Rectangle(R.Left, R.Top, R.Right, R.Bottom)
+        Return 1
+    End Function
+End Module
+#If Mikrotik Then
+End Namespace
+#End If
