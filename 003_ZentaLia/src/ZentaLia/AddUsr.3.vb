@@ -249,6 +249,8 @@ Partial Class AddUsr
             End If
 
             If Not TemporaruStopActions Then MyParams.LastRefStates = Nothing
+            ' The main list is filled again, so the new or edited client shows there at once.
+            If Not IsNothing(MainFRM) Then MainFRM.ForceRefillList = True
             UsrLbl.Visible = True : Timer1.Enabled = True
             If Me.Tag = 1 Then Me.Close()
         Catch ex As Exception

@@ -61,6 +61,8 @@ Partial Friend Class GRPForm
         ADDTarifF.BackLink = TarifsList
         ADDTarifF.ParentTarifGUID = GetRandomString(14, 0, 1, 2, 3, 4, 5, 6, 7, 8, 9)
         ADDTarifF.FillLinkedTarifs()
+        ' A new tariff is the console's cashier's, as the server's ADD_TARIFF gives it to the cashier who adds it.
+        ADDTarifF.LinkedCashiers.Add(MyCashier.GUID)
 
         ADDTarifF.ShowDialog()
 

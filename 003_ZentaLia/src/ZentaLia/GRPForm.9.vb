@@ -131,6 +131,8 @@ Partial Friend Class GRPForm
         MyForm.FillYandexes()
         MyForm.TotalQueueType.Text = "default-small"
         FillUserManagerOwners(MyForm.UserManagerCustomer)
+        ' A new group is the console's cashier's, as the server's ADD_GROUP gives it to the cashier who adds it.
+        MyForm.LinkedCashiers.Add(MyCashier.GUID)
         If MyForm.ShowDialog() = DialogResult.OK Then
 
 
