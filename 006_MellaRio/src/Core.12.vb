@@ -318,11 +318,12 @@ Partial Module Core
                 End If
 
 3:
+                ' A filter with no condition (an empty panel) is no filter: it hides no one.
+                If CountConds = 0 Then Return AcceptFilter(USR, FilterUsers22, FilterGroups, FilterVariant, AlternateSearch, Nothing, FullFilter, OnlyAlternativeSearch, FilterVariant2, OnlyGUID, FromVariant, FindInMasters, IsIP)
                 ' This is reached when no condition matched in OR mode, and always in AND mode.
                 ' Without inversion, AND mode returns its result here, so the hiding rules and
                 ' text search after label 4 never run for it. With inversion, an unmatched user
-                ' goes on to label 4. In AND mode that needs at least one enabled condition: with
-                ' none, GoodConds equals CountConds (0 = 0) and the user is rejected.
+                ' goes on to label 4.
                 If MainFRM.NotEq.Checked Then
                     '===== Инверсия
 

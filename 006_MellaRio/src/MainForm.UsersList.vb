@@ -3,6 +3,13 @@
 Partial Class MainForm
 
     ''' <summary>
+    ''' The filter box keeps the width of its resources (KeepResourceWidth).
+    ''' </summary>
+    Private Sub MainForm_Load(sender As Object, e As EventArgs) Handles Me.Load
+        KeepResourceWidth(Filter_777, GetType(MainForm))
+    End Sub
+
+    ''' <summary>
     ''' Typing in the filter box: the list is filtered again once a second passes with no key, as
     ''' the other windows' filter boxes do (RefTimer_Tick).
     ''' </summary>

@@ -64,7 +64,7 @@ Partial Friend Class MainForm
     Dim MikroTikVerAlarm As Boolean
     Dim ShowColorLegend As Boolean
     Dim ShownAccessDBAlert As Boolean
-    Friend FilterData As Core.FilterInfo
+    Friend FilterData As New Core.FilterInfo
     Friend NoFilter As Boolean
     Friend LactActivityTime As Date
     Friend LastCheckSmotreshla As Date
