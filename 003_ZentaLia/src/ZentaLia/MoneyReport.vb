@@ -494,7 +494,9 @@ Friend Class MoneyReport
     End Sub
 
     Private Sub MoneyReport_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
-        ReportSize.Text = MyParams.LastMoneyReportSize
+        ' The last report's month count; before the first one the box keeps its own (its resources).
+        If MyParams.LastMoneyReportSize > 0 Then ReportSize.Text = MyParams.LastMoneyReportSize
+        KeepResourceWidth(ReportSize, GetType(MoneyReport))
 
     End Sub
 
