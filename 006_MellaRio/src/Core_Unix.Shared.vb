@@ -6,10 +6,15 @@ Namespace ZentaLia
 #End If
 Partial Module Core_Unix
     ''' <summary>
-    ''' The foreground window: the handle of the program's active form, zero when none is active.
+    ''' The foreground window: the handle of the program's active form, the one that holds the
+    ''' keyboard focus (Mono's Form.ActiveForm waits for the window manager, which leaves a borderless
+    ''' menu window just shown out); zero when none of its forms has it.
     ''' </summary>
     Friend Function ActiveFormHandle() As IntPtr
-        Return If(IsNothing(Form.ActiveForm), IntPtr.Zero, Form.ActiveForm.Handle)
+        For Each F As Form In Application.OpenForms
+            If F.ContainsFocus Then Return F.Handle
+        Next
+        Return IntPtr.Zero
     End Function
 
     ''' <summary>

@@ -17,9 +17,9 @@ Friend Class MenuForm
         End If
     End Sub
 
-    Private Sub MenuForm_Activated(sender As Object, e As System.EventArgs) Handles Me.Activated
+    Private Sub MenuForm_Activated(sender As Object, e As System.EventArgs) Handles Me.Activated, Me.Shown
         ' The virtual list size must match the item count, or rows past the count are never
-        ' requested.
+        ' requested. Shown too: a window manager may not activate the borderless menu (Mono).
         MenuList.VirtualListSize = Items.Count
     End Sub
 
