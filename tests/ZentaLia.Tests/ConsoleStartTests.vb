@@ -1,0 +1,201 @@
+Imports System.Reflection
+Imports System.Windows.Forms
+Imports Xunit
+Imports ZentaLia
+
+''' <summary>
+''' The local console as the program starts it: the start form Init starts the core on the
+''' configuration of a first start (the local database "billing", emptied) and opens the main
+''' window; each job is then done in the main window and the windows it opens.
+''' </summary>
+<Collection("Core state")>
+Public Class ConsoleStartTests
+
+    ''' <summary>
+    ''' Body runs on the window thread with the main window Init opened.
+    ''' </summary>
+    Private Shared Sub WithStartedConsole(Body As Action(Of MainForm))
+        Dim Saved As String = StartSTests.PutConfigAside()
+        Dim Started As FieldInfo = GetType(Core).GetField("CoreStarted", BindingFlags.NonPublic Or BindingFlags.Static)
+        Try
+            RestartTests.EmptyDatabase()
+            Core.SILENT_INSTALL_DICT = New Dictionary(Of Object, Object) From {
+                {"db_ip", "127.0.0.1"}, {"db_port", "3306"}, {"db_name", "billing"}, {"db_login", "billing"},
+                {"db_pass", "billing"}, {"admin_login", "Admin"}, {"admin_pass", "secret1"}}
+            Core.NO_START_BG = True
+            Started.SetValue(Nothing, False)
+            Core.StartCore(True)
+            RestartTests.StopServer()
+            Started.SetValue(Nothing, False)
+            Core.SILENT_INSTALL_DICT = Nothing
+            FormEventsTests.OnWindowThread(
+                Sub()
+                    Try
+                        Call New Init().Show()
+                        Body(Core.MainFRM)
+                    Finally
+                        StopAnswers()
+                        For Each W As Form In Application.OpenForms.Cast(Of Form).ToList
+                            W.Dispose()
+                        Next
+                        Core.MainFRM = Nothing
+                    End Try
+                End Sub)
+        Finally
+            RestartTests.StopServer()
+            Started.SetValue(Nothing, False)
+            Core.NO_START_BG = False
+            StartSTests.RestoreConfig(Saved)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' A tariff linked to the console's cashier (as the lists window makes one) and clients on it.
+    ''' </summary>
+    Private Shared Function ClientsOn(TarifName As String, ParamArray Names As String()) As Settings.TarifInfo
+        Dim T As New Settings.TarifInfo(TarifName, 0, "10", Settings.TarifInfo.TariffPaymentType.Everyday, False, 0, False, 0)
+        Core.MyParams.Tarifs.Insert(0, T)
+        Core.MyCashier.CashierGroups.Add(CStr(T.GUID))
+        Core.MyCashier.ProcessCashierGroups()
+        For Each Name In Names
+            Dim U As New User(False)
+            U.Autorize.Client = Name
+            U.Autorize.Login = Name
+            U.Billing.SetTarif(T.Name)
+            Core.UsersArray.Add(U)
+        Next
+        Return T
+    End Function
+
+    ''' <summary>
+    ''' The list once the window's timer has filled it again.
+    ''' </summary>
+    Private Shared Function Rows(F As MainForm, Count As Integer) As Boolean
+        Return MyConfigTests.PumpUntil(Function() F.UsersList.VirtualListSize = Count, 5)
+    End Function
+
+    <Fact>
+    Public Sub TariffAndGroupMadeInTheListsWindowShowTheirClients()
+        WithStartedConsole(
+            Sub(F)
+                F.ГруппыToolStripMenuItem1.PerformClick()
+                Dim Lists As GRPForm = Application.OpenForms.OfType(Of GRPForm).Single
+                Answer(Of AddUserGroup)(Sub(G)
+                                            G.NameText.Text = "Group2"
+                                            G.OKButton.PerformClick()
+                                        End Sub)
+                Lists.ToolStripButton15.PerformClick()
+                Answer(Of ADD_Tarif)(Sub(T)
+                                         T.NameText.Text = "Tarif100"
+                                         T.OKButton.PerformClick()
+                                         T.CButton.PerformClick()
+                                     End Sub)
+                Lists.ДобавитьКарточкуToolStripMenuItem.PerformClick()
+                Dim Ivanov As New User(False), Sidorov As New User(False)
+                Ivanov.Autorize.Client = "Ivanov"
+                Ivanov.Billing.SetTarif("Tarif100")
+                Sidorov.Autorize.Client = "Sidorov"
+                Sidorov.Billing.Group = Core.MyParams.Groups.Single(Function(G) G.Name = "Group2")
+                Core.UsersArray.AddRange({Ivanov, Sidorov})
+                F.FillUsersList()
+                Assert.Equal(2, F.UsersList.VirtualListSize)
+            End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub ClientMadeInTheCardShowsInTheListAtOnce()
+        WithStartedConsole(
+            Sub(F)
+                ClientsOn("Tarif100")
+                Assert.True(Rows(F, 0))
+                F.AddClientMenu.PerformClick()
+                Dim Card As AddUsr = Application.OpenForms.OfType(Of AddUsr).Single
+                Card.NameText.Text = "Kuznetsov"
+                Card.LoginText.Text = "kuznetsov"
+                Card.TarifsBOX.Text = "Tarif100"
+                Card.Button1.PerformClick()
+                Assert.True(Rows(F, 1))
+            End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub TextTypedInTheSearchBoxNarrowsTheList()
+        WithStartedConsole(
+            Sub(F)
+                ClientsOn("Tarif100", "Ivanov", "Sidorov", "Kuznetsov")
+                Assert.True(F.Filter_777.Width >= 100)
+                Assert.True(Rows(F, 3))
+                F.Filter_777.Text = "Sid"
+                Assert.True(Rows(F, 1))
+                Assert.Equal("Sidorov", F.UsersList.Items(0).Text)
+            End Sub)
+    End Sub
+
+    ''' <summary>
+    ''' The filter panel's list (OR mode) offers the console's tariff; with nothing ticked it hides
+    ''' no one.
+    ''' </summary>
+    <Fact>
+    Public Sub FilterPanelOffersItsConditionsAndEmptyHidesNoOne()
+        WithStartedConsole(
+            Sub(F)
+                ClientsOn("Tarif100", "Ivanov", "Sidorov")
+                F.CondOr.PerformClick()
+                Dim Items As List(Of ListViewItem) = F.GetFilterElements(False, New MenuForm)
+                Assert.Contains("Tarif100", Items.Select(Function(I) I.Text))
+                F.SetFilterData(Items)
+                Assert.True(Rows(F, 2))
+            End Sub)
+    End Sub
+
+    ''' <summary>
+    ''' The window in front is the one that holds the focus (the filter panel's timer asks for it and
+    ''' hides the panel otherwise: under Mono the user32 call failed and the panel hid itself at once);
+    ''' a tariff ticked in the panel narrows the list.
+    ''' </summary>
+    <Fact>
+    Public Sub FilterPanelStaysInFrontAndItsConditionNarrowsTheList()
+        WithStartedConsole(
+            Sub(F)
+                ClientsOn("Tarif100", "Ivanov")
+                ClientsOn("Tarif200", "Sidorov")
+                Dim Panel As New MenuForm
+                Panel.Items.AddRange(F.GetFilterElements(False, Panel))
+                Panel.Show()
+                Panel.MenuList.Focus()
+                Assert.Equal(Panel.Handle, Core.GetForegroundWindow())
+                Panel.Items.Single(Function(I) I.Text = "Tarif200").Checked = True
+                F.SetFilterData(Panel.Items)
+                Assert.True(Rows(F, 1))
+                Assert.Equal("Sidorov", F.UsersList.Items(0).Text)
+            End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub PaymentMadeThroughTheClientMenuIsInThePaymentsReport()
+        WithStartedConsole(
+            Sub(F)
+                ClientsOn("Tarif100", "Ivanov")
+                Assert.True(Rows(F, 1))
+                F.UsersList.SelectedIndices.Add(0)
+                Answer(Of MoneyOrDays)(Sub(M)
+                                           M.MoneyBox.Checked = True
+                                           M.AddBall.Text = "100"
+                                           M.Button1.PerformClick()
+                                       End Sub)
+                F.AddCashMenu.PerformClick()
+                ' The server's SQL worker writes the payment's moneys row.
+                Dim Db As New SQL("", , , , True, , , , True, , 0)
+                Core.BG_SQL_Worker.Action2(Db)
+                Db.ConnectionClose()
+                F.ПомесячныйОтчётОФинансовыхПоступленияхToolStripMenuItem.PerformClick()
+                ' The client's row and the total's, this month's column first.
+                Assert.True(MyConfigTests.PumpUntil(Function() Application.OpenForms.OfType(Of MoneyReport).Any(Function(R) R.ResultList.VirtualListSize = 2)))
+                Dim Report As MoneyReport = Application.OpenForms.OfType(Of MoneyReport).Single
+                Dim Row As ListViewItem = Report.ResultList.Items(0)
+                Report.Invoke(Sub() Report.Close())
+                Assert.Equal({"Ivanov", "100"}, {Row.Text, Row.SubItems(1).Text})
+            End Sub)
+    End Sub
+
+End Class
