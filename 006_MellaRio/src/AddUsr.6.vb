@@ -66,6 +66,21 @@ Partial Friend Class AddUsr
         AddUsr_Button1_Click(Me, e)
     End Sub
 
+    ''' <summary>
+    ''' Cancel closes the card and sends nothing.
+    ''' </summary>
+    Private Sub Button2_Click(sender As Object, e As EventArgs) Handles Button2.Click
+        DialogResult = DialogResult.Cancel
+        Close()
+    End Sub
+
+    ''' <summary>
+    ''' An address typed in the box stays: the tariff's change no longer fills in a free one.
+    ''' </summary>
+    Private Sub IpText_KeyDown(sender As Object, e As KeyEventArgs) Handles IpText.KeyDown
+        ManualIPChanged = True
+    End Sub
+
     Private Sub SetFieldDate_Click(sender As Object, e As EventArgs) Handles SetFieldDate.Click
         AddUsr_SetFieldDate_Click(Me, e)
     End Sub
