@@ -157,10 +157,15 @@ Partial Public Class MyConfig_new
     End Sub
 
     ''' <summary>
-    ''' The map button: its menu of outside services (the map, company data).
+    ''' The buttons of the window's menus show their menu under them: the map button its outside
+    ''' services (the map, company data), the coins the finance menu, the payment button the payment
+    ''' systems and fiscal devices, the button beside it the TV services, the package the sync with
+    ''' other programs, the people the clients' settings.
     ''' </summary>
-    Private Sub Button16_Click(sender As Object, e As EventArgs) Handles Button16.Click
-        ContextMenuStrip2.Show(Button16, New Point(0, Button16.Height))
+    Private Sub MenuButtons_Click(sender As Object, e As EventArgs) Handles Button16.Click, FinanceButton.Click, Button4.Click, Button5.Click, Button12.Click, Button6.Click
+        Dim Menus As New Dictionary(Of Control, ContextMenuStrip) From {{Button16, ContextMenuStrip2}, {FinanceButton, FinanceContext}, {Button4, OnlinePaymentContext},
+                                                                        {Button5, TVContext}, {Button12, SyncContext}, {Button6, ClientsContext}}
+        Menus(sender).Show(sender, New Point(0, sender.Height))
     End Sub
 
     ''' <summary>

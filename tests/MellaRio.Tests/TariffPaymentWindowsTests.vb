@@ -206,14 +206,19 @@ Public Class TariffPaymentWindowsTests
     End Function
 
     ''' <summary>
-    ''' A payment system's settings from the settings window's menu: the server's values are
-    ''' shown, one is changed and sent back, and asked for again the server answers the new one.
+    ''' A payment system's settings from the settings window's menu, which its payment button shows:
+    ''' the server's values are shown, one is changed and sent back, and asked for again the server
+    ''' answers the new one.
     ''' </summary>
     <Fact>
     Public Sub PaymentSystemSettingsGoToTheServerAndBack()
         LoggedOn(Sub(C)
                      Global.Core.MyParams.Gorod74Login = "shop74"
                      Using F As New MellaRio.MyConfig_new
+                         F.Show()
+                         F.TabControl1.SelectedTab = F.TabPage3
+                         F.Button4.PerformClick()
+                         Assert.True(WaitFor(Function() F.OnlinePaymentContext.Visible), "the payment systems' menu did not open")
                          Assert.Equal("shop74", WorkParamsDialog(Sub() F.Gorod74_Menu.PerformClick(), "ONLINE_PAYMENT_GOROD74", 2, "shop75"))
                          Assert.True(WaitFor(Function() Global.Core.MyParams.Gorod74Login = "shop75"), "the server kept the old login")
                          SyncLock C.LastParams
