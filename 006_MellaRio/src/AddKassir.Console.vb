@@ -41,13 +41,13 @@ Partial Friend Class AddKassir
     End Sub
 
     ''' <summary>
-    ''' Puts the console's controls in a panel on the right of the window's own ones and fills the
-    ''' elements list.
+    ''' Puts the console's controls in a panel on the right of the window's own ones (which scroll
+    ''' in theirs as they did in the window) and fills the elements list.
     ''' </summary>
     Private Sub AddKassir_Console_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         Try
             SuspendLayout()
-            Dim Body As New Panel With {.Size = ClientSize}
+            Dim Body As New Panel With {.Size = ClientSize, .AutoScroll = AutoScroll}
             Dim Own(Controls.Count - 1) As Control
             Controls.CopyTo(Own, 0)
             Body.Controls.AddRange(Own)
@@ -102,7 +102,7 @@ Partial Friend Class AddKassir
         If Not IsNothing(MainFRM) Then
             Dim AddMenu As Action(Of ToolStripMenuItem) = Nothing
             AddMenu = Sub(M As ToolStripMenuItem)
-                          AddElement(M.Text.Trim, M.Name & "_MenuMain")
+                          AddElement(Trim(M.Text), M.Name & "_MenuMain")
                           For Each Sub_M As ToolStripItem In M.DropDownItems
                               If TypeOf Sub_M Is ToolStripMenuItem Then AddMenu(Sub_M)
                           Next

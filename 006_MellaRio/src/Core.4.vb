@@ -159,16 +159,16 @@ Partial Module Core
                 Next
                 Dim IDs1() As Integer = {29}
 
-                ' VB sizes arrays by upper bound, so Perms has one slot more than both lists
-                ' together: 20 plus 10 rows give 31 slots, indices 0 to 30. Every ID in
-                ' Cashiers_PrivIDs1/2 must be below that length. Otherwise the write below throws,
-                ' the outer catch logs it, the row stays half-updated and nothing is queued.
-                Dim Perms(SetForm.PermissionsList.Items.Count + SetForm.PermissionsList2.Items.Count) As Boolean
+                ' Perms holds a slot for each row of both lists and each privilege the cashier
+                ' had (the row's Tag, read above), so every ID of Cashiers_PrivIDs1/2 and ID 29
+                ' fit.
+                Dim OwnPerms() As String = Split(LVI.Tag, Splitter(0))
+                Dim Perms(Math.Max(SetForm.PermissionsList.Items.Count + SetForm.PermissionsList2.Items.Count, OwnPerms.Length - 1)) As Boolean
 
-                ' Every privilege starts True and the checkbox loops below can only clear flags,
-                ' so an ID that maps to no list row stays True.
+                ' A checked row keeps its privilege and the checkbox loops below clear the others;
+                ' a privilege no row shows stays as the cashier had it (True past his list).
                 For I As Integer = 0 To Perms.Length - 1
-                    Perms(I) = True
+                    Perms(I) = I >= OwnPerms.Length OrElse OwnPerms(I) <> CStr(False)
                 Next
 
                 ' ID 29 is always cleared, and no checkbox can set it again.

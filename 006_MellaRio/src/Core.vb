@@ -534,8 +534,10 @@ Partial Module Core
     Private Const My_TAB As Char = Chr(9)
     Friend SLC3 As New SaveLoadCore3
 
-    Friend Cashiers_PrivIDs1() As Integer 'Касса - привелегии
-    Friend Cashiers_PrivIDs2() As Integer 'Аккаунтс - привелегии
+    ' The privilege of each row of the cashier window's two permission lists (AddKassir), in
+    ' the order of the privileges' IDs.
+    Friend Cashiers_PrivIDs1() As Integer = Enumerable.Range(0, 14).ToArray 'Касса - привелегии
+    Friend Cashiers_PrivIDs2() As Integer = Enumerable.Range(14, 13).ToArray 'Аккаунтс - привелегии
 
     Friend HostIPCache As List(Of HostCacheItem)
     Friend BadHostsToResolve As List(Of Long)

@@ -169,6 +169,15 @@ Partial Public Class MyConfig_new
     End Sub
 
     ''' <summary>
+    ''' The cash desk: the server's cashiers as the console holds them (Kassirs).
+    ''' </summary>
+    Private Sub KashiersButton_Click(sender As Object, e As EventArgs) Handles KashiersButton.Click
+        Using F As New Kassirs
+            F.ShowDialog(Me)
+        End Using
+    End Sub
+
+    ''' <summary>
     ''' The permitted-hosts settings (the main window's permitted-hosts alert has the same picture).
     ''' </summary>
     Private Sub Button17_Click(sender As Object, e As EventArgs) Handles Button17.Click

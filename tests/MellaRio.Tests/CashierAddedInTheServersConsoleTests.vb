@@ -2,20 +2,21 @@ Imports System.Windows.Forms
 Imports Xunit
 
 ''' <summary>
-''' A cashier added in the server's own console (settings window, cash desk button, Kassirs,
-''' AddKassir) logs in from the remote console with what he was given.
+''' A cashier added in a console's cashier window (the settings window's cash desk button,
+''' Kassirs, AddKassir) — the server's own console or the remote one — logs in from the remote
+''' console with what he was given.
 ''' </summary>
 Public Class CashierAddedInTheServersConsoleTests
 
     ''' <summary>
     ''' The server of MainLoginTests (group North: Ivanov, Petrov) with a second group, South, and
-    ''' its client Sidorov. In the settings window's cashiers an OK with no login is refused
-    ''' (Strings(248)) and adds no one; "kassa2" with group South then sees only Sidorov from the
-    ''' remote console, logged in after the administrator's logout there. Switched off in the same window (his group kept), his logon is refused as
-    ''' switched off.
+    ''' its client Sidorov; the administrator is logged on from the remote console. In the cashier
+    ''' window that InKassirs opens an OK with no login is refused (Strings(248)) and adds no one;
+    ''' "kassa2" with group South then sees only Sidorov from the remote console, logged in after
+    ''' the administrator's logout there. Switched off in the same window (his group kept), his
+    ''' logon is refused as switched off.
     ''' </summary>
-    <Fact>
-    Public Sub CashierAddedInTheServersConsoleLogsInWithHisGroup()
+    Private Shared Sub CashierLogsInWithHisGroup(InKassirs As Action(Of Action(Of Form)))
         Dim Port = MainLoginTests.StartServer()
         Dim Admin = Global.Core.MyParams.CashiersList(0)
         Dim T As New Global.ZentaLia.Settings.ConnectedTerminalInfo(Nothing, Admin.GUID) With {.HandShake = True, .GoodLogin = True, .ParentCashierGUID = Admin.GUID, .ConnectionType = Global.ZentaLia.Settings.ConnectedTerminalInfo.ConnectionTypeInfo.API_Engine}
@@ -26,47 +27,39 @@ Public Class CashierAddedInTheServersConsoleTests
         Global.Core.SLC3 = New Global.ZentaLia.SaveLoadCore3
         Global.Core.InitStrings()
 
+        Dim F = AdminLogIn(Port)
         Dim Refused As String = Nothing, AfterRefusal As Integer
         InKassirs(Sub(K)
                       ' (Under Mono the refused window closes as cancelled: its DialogResult
                       ' setter runs the closing check before Close runs it again.)
-                      WindowAnswers.Answer(Of Global.ZentaLia.AddKassir)(
+                      WindowAnswers.Answer(Of Form)(
                           Sub(A)
-                              ' The box is read at once (in full runs something else closed it
-                              ' within a tenth of a second).
-                              Dim Watch As New Timer With {.Interval = 10}
-                              AddHandler Watch.Tick, Sub()
-                                                         Dim M = Application.OpenForms.Cast(Of Form).FirstOrDefault(Function(X) X.Visible AndAlso X.GetType.Name = "MessageBoxForm")
-                                                         If IsNothing(M) Then Exit Sub
-                                                         Watch.Stop()
-                                                         Refused = CStr(M.GetType.GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(M))
-                                                         M.Close()
-                                                     End Sub
-                              Watch.Start()
-                              A.Button1.PerformClick()
-                              Watch.Dispose()
-                              A.Button2.PerformClick()
-                          End Sub)
-                      K.AddButton.PerformClick()
+                              WindowAnswers.Answer(Of Form)(Sub(M)
+                                                                Refused = CStr(M.GetType.GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(M))
+                                                                M.Close()
+                                                            End Sub, "MessageBoxForm")
+                              Find(Of Button)(A, "Button1").PerformClick()
+                              Find(Of Button)(A, "Button2").PerformClick()
+                          End Sub, "AddKassir")
+                      Find(Of Button)(K, "AddButton").PerformClick()
                       AfterRefusal = Global.Core.MyParams.CashiersList.Count
-                      WindowAnswers.Answer(Of Global.ZentaLia.AddKassir)(
+                      WindowAnswers.Answer(Of Form)(
                           Sub(A)
-                              A.ChaiserLogin.Text = "kassa2"
-                              A.ChaiserPassword.Text = "kpass2"
-                              A.ChaiserFIO.Text = "Кассир Второй"
-                              A.GroupsList.Items.Cast(Of ListViewItem).Single(Function(I) I.Text = "South").Checked = True
-                              A.Button1.PerformClick()
-                          End Sub)
-                      K.AddButton.PerformClick()
+                              Find(Of TextBox)(A, "ChaiserLogin").Text = "kassa2"
+                              Find(Of TextBox)(A, "ChaiserPassword").Text = "kpass2"
+                              Find(Of TextBox)(A, "ChaiserFIO").Text = "Кассир Второй"
+                              Find(Of ListView)(A, "GroupsList").Items.Cast(Of ListViewItem).Single(Function(I) I.Text = "South").Checked = True
+                              Find(Of Button)(A, "Button1").PerformClick()
+                          End Sub, "AddKassir")
+                      Find(Of Button)(K, "AddButton").PerformClick()
                   End Sub)
         Assert.Equal(Global.Core.Strings(248), Refused)
         Assert.Equal(1, AfterRefusal)
+        Assert.True(MainLoginTests.WaitFor(Function() Global.Core.MyParams.CashiersList.Exists(Function(C) C.CashierLogin = "kassa2"), 10), "no kassa2 on the server")
         Dim Kassa2 = Global.Core.MyParams.CashiersList.Single(Function(C) C.CashierLogin = "kassa2")
         Assert.Equal({South.GUID}, Kassa2.LinkedObjects.ToArray)
 
-        ' The administrator logs in first, then out (the console's lock); kassa2 logs in next.
-        Dim F = MainLoginTests.LogIn(Port, "secret1")
-        Assert.True(MainLoginTests.WaitFor(Function() Not IsNothing(MellaRio.Core.MainFRM) AndAlso MellaRio.Core.MainFRM.Visible, 30), "no main window for the administrator")
+        ' The administrator logs out (the console's lock); kassa2 logs in next.
         MellaRio.Core.MainFRM.Logout()
         MainLoginTests.Close(F)
         F = MainLoginTests.LogIn(Port, "kpass2", "kassa2")
@@ -81,17 +74,21 @@ Public Class CashierAddedInTheServersConsoleTests
         End Try
 
         ' Switched off by a double click in the cashiers' list and OK.
+        F = AdminLogIn(Port)
         InKassirs(Sub(K)
-                      WindowAnswers.Answer(Of Global.ZentaLia.AddKassir)(
+                      WindowAnswers.Answer(Of Form)(
                           Sub(A)
-                              A.OnOff.Checked = False
-                              A.Button1.PerformClick()
-                          End Sub)
-                      K.CashiersList.Items.Cast(Of ListViewItem).Single(Function(I) I.Text = "kassa2").Selected = True
-                      GetType(Control).GetMethod("OnDoubleClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(K.CashiersList, {EventArgs.Empty})
+                              Find(Of CheckBox)(A, "OnOff").Checked = False
+                              Find(Of Button)(A, "Button1").PerformClick()
+                          End Sub, "AddKassir")
+                      Dim List = Find(Of ListView)(K, "CashiersList")
+                      List.Items.Cast(Of ListViewItem).Single(Function(I) I.Text = "kassa2").Selected = True
+                      GetType(Control).GetMethod("OnDoubleClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(List, {EventArgs.Empty})
                   End Sub)
-        Assert.False(Kassa2.Enabled)
+        Assert.True(MainLoginTests.WaitFor(Function() Not Global.Core.MyParams.CashiersList.Single(Function(C) C.CashierLogin = "kassa2").Enabled, 10), "kassa2 is still switched on")
+        Kassa2 = Global.Core.MyParams.CashiersList.Single(Function(C) C.CashierLogin = "kassa2")
         Assert.Equal({South.GUID}, Kassa2.LinkedObjects.ToArray)
+        MainLoginTests.Close(F)
         F = MainLoginTests.LogIn(Port, "kpass2", "kassa2")
         Try
             Assert.Null(MellaRio.Core.MainFRM)
@@ -102,24 +99,62 @@ Public Class CashierAddedInTheServersConsoleTests
     End Sub
 
     ''' <summary>
-    ''' The server's settings window, shown and filled; its cash desk button (its tab brought to the
-    ''' front) opens Kassirs, where Act runs and which is then closed.
+    ''' The control of this name in the window (the cashier windows of the two consoles have the
+    ''' same names).
     ''' </summary>
-    Private Shared Sub InKassirs(Act As Action(Of Global.ZentaLia.Kassirs))
-        Using Cfg As New Global.ZentaLia.MyConfig
-            Cfg.Show()
-            Assert.True(MainLoginTests.WaitFor(Function() Cfg.Button1.Enabled, 15), "the settings window was not filled")
-            Dim Page As Control = Cfg.Button12
-            Do Until IsNothing(Page)
-                If TypeOf Page Is TabPage Then CType(Page.Parent, TabControl).SelectedTab = CType(Page, TabPage)
-                Page = Page.Parent
-            Loop
-            Application.DoEvents()
-            WindowAnswers.Answer(Of Global.ZentaLia.Kassirs)(Sub(K)
-                                                                 Act(K)
-                                                                 K.Close()
-                                                             End Sub)
-            Cfg.Button12.PerformClick()
-        End Using
+    Private Shared Function Find(Of T As Control)(Window As Form, Name As String) As T
+        Return CType(Window.Controls.Find(Name, True).First, T)
+    End Function
+
+    ''' <summary>
+    ''' The administrator logged on from the remote console, its main window open.
+    ''' </summary>
+    Private Shared Function AdminLogIn(Port As Integer) As MellaRio.MainLogin
+        Dim F = MainLoginTests.LogIn(Port, "secret1")
+        Assert.True(MainLoginTests.WaitFor(Function() Not IsNothing(MellaRio.Core.MainFRM) AndAlso MellaRio.Core.MainFRM.Visible, 30), "no main window for the administrator")
+        Return F
+    End Function
+
+    ''' <summary>
+    ''' Shows Cfg with the tab of its cash desk button in front; that button opens Kassirs, where
+    ''' Act runs and which is then closed.
+    ''' </summary>
+    Private Shared Sub InKassirs(Cfg As Form, Button As Button, Act As Action(Of Form))
+        Cfg.Show()
+        Dim Page As Control = Button
+        Do Until IsNothing(Page)
+            If TypeOf Page Is TabPage Then CType(Page.Parent, TabControl).SelectedTab = CType(Page, TabPage)
+            Page = Page.Parent
+        Loop
+        Application.DoEvents()
+        WindowAnswers.Answer(Of Form)(Sub(K)
+                                          Act(K)
+                                          K.Close()
+                                      End Sub, "Kassirs")
+        Button.PerformClick()
+    End Sub
+
+    <Fact>
+    Public Sub CashierAddedInTheServersConsoleLogsInWithHisGroup()
+        CashierLogsInWithHisGroup(Sub(Act)
+                                      Using Cfg As New Global.ZentaLia.MyConfig
+                                          Cfg.Show()
+                                          Assert.True(MainLoginTests.WaitFor(Function() Cfg.Button1.Enabled, 15), "the settings window was not filled")
+                                          InKassirs(Cfg, Cfg.Button12, Act)
+                                      End Using
+                                  End Sub)
+    End Sub
+
+    ''' <summary>
+    ''' The same from the remote console's settings window: its cashier window lists the cashiers
+    ''' the server sent, adds with ADD_CASHIER and edits through EditCashierFromLVI.
+    ''' </summary>
+    <Fact>
+    Public Sub CashierAddedInTheRemoteConsoleLogsInWithHisGroup()
+        CashierLogsInWithHisGroup(Sub(Act)
+                                      Using Cfg As New MellaRio.MyConfig_new
+                                          InKassirs(Cfg, Cfg.KashiersButton, Act)
+                                      End Using
+                                  End Sub)
     End Sub
 End Class

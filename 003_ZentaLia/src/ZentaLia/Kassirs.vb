@@ -3,7 +3,8 @@ Namespace ZentaLia
 ''' The cashiers of the cash desk (MyParams.CashiersList): login and name. The add button and a
 ''' double click open AddKassir (a new cashier, or the cashier's fields, groups and tariffs); OK
 ''' hands the cashier to the server's own add path (ADD_CASHIER, or EDIT_CASHIER for an edit), run
-''' in process by the local console's SVC_Connector.
+''' in process by the local console's SVC_Connector. The remote console links this window (its
+''' settings window's cash desk button): its SVC_Connector sends the commands to the server.
 ''' </summary>
 Friend Class Kassirs
 
@@ -20,13 +21,19 @@ Friend Class Kassirs
         CashiersList.BeginUpdate()
         CashiersList.Items.Clear()
         For Each C As CashierInfo In MyParams.CashiersList.ToArray
-            Dim Item As New ListViewItem(C.CashierLogin)
-            Item.SubItems.Add(C.CashierFIO)
-            Item.Tag = C
-            CashiersList.Items.Add(Item)
+            CashiersList.Items.Add(CashierRow(C))
         Next
         CashiersList.EndUpdate()
     End Sub
+
+#If Mikrotik Then
+    Private Function CashierRow(C As CashierInfo) As ListViewItem
+        Dim Item As New ListViewItem(C.CashierLogin)
+        Item.SubItems.Add(C.CashierFIO)
+        Item.Tag = C
+        Return Item
+    End Function
+#End If
 
     ''' <summary>
     ''' A new cashier has the class's defaults and the permissions the server's add path gives a
@@ -37,10 +44,27 @@ Friend Class Kassirs
         EditCashier(New CashierInfo("", "", String.Join("||", Enumerable.Repeat("False", 44)), New List(Of String), "", 0, "", "", New List(Of ULong), New List(Of ULong), 0, 0, Nothing), "ADD_CASHIER")
     End Sub
 
+#If Mikrotik Then
     Private Sub CashiersList_DoubleClick(sender As Object, e As EventArgs) Handles CashiersList.DoubleClick
         If CashiersList.SelectedItems.Count = 0 Then Exit Sub
         EditCashier(CType(CashiersList.SelectedItems(0).Tag, CashierInfo), "EDIT_CASHIER")
     End Sub
+#Else
+    ''' <summary>
+    ''' The remote console's rows are those its cashier editor reads (GetCashierLVI, the cashier's
+    ''' GUID in the third cell's Tag); a double click edits the row's cashier through it
+    ''' (EditCashierFromLVI sends EDIT_CASHIER).
+    ''' </summary>
+    Private Function CashierRow(C As CashierInfo) As ListViewItem
+        Return GetCashierLVI(C)
+    End Function
+
+    Private Sub CashiersList_DoubleClick(sender As Object, e As EventArgs) Handles CashiersList.DoubleClick
+        If CashiersList.SelectedItems.Count = 0 Then Exit Sub
+        Dim Row As ListViewItem = CashiersList.SelectedItems(0)
+        EditCashierFromLVI(Row, FindIndexCore.FindCashierIndexFromGUID(CLng(Row.SubItems(2).Tag)), Nothing, Nothing)
+    End Sub
+#End If
 
     Private Sub EditCashier(C As CashierInfo, Verb As String)
         Dim Frm As New AddKassir
