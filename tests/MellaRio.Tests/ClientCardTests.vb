@@ -212,6 +212,55 @@ Public Class ClientCardTests
     End Sub
 
     ''' <summary>
+    ''' With addresses given out to new clients, an address typed in the card stays when the
+    ''' tariff is chosen after it, and the server's client has it.
+    ''' </summary>
+    <Fact>
+    Public Sub TypedAddressStaysWhenTheTariffIsChosen()
+        Logon()
+        Try
+            MellaRio.Core.MyParams.BillParams.GenCrendalsIP = True
+            Using Card As New MellaRio.AddUsr With {.Tag = 0}
+                Card.Show()
+                Card.NameText.Text = "Test Four"
+                Card.LoginText.Text = "client4"
+                GetType(Control).GetMethod("OnKeyDown", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(Card.IpText, {New KeyEventArgs(Keys.D4)})
+                Card.IpText.Text = "10.0.0.14"
+                Card.TarifsBOX.Text = "Office"
+                Card.GroupsBOX.Text = "Flat"
+                Assert.Equal("10.0.0.14", Card.IpText.Text)
+                Card.OkButtonMain.PerformClick()
+            End Using
+            Assert.True(WaitFor(Function() Not IsNothing(ServerClient("client4"))))
+            Assert.Equal("10.0.0.14", ServerClient("client4").Autorize.IP_MAC(0).IP)
+        Finally
+            Logoff()
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' Cancel closes a card with changes and sends nothing: the server's client is as it was.
+    ''' </summary>
+    <Fact>
+    Public Sub CancelClosesTheCardAndSendsNothing()
+        Logon()
+        Try
+            Dim U = AddedClient("Test Three", "client3")
+            Dim Card = OpenCard("client3")
+            Card.NameText.Text = "Test Three X"
+            Card.GroupsBOX.Text = ""
+            Card.Button2.PerformClick()
+            Assert.True(Card.IsDisposed)
+            Thread.Sleep(1000)
+            Application.DoEvents()
+            Assert.Equal("Test Three", U.Autorize.Client)
+            Assert.Equal("Flat", U.Billing.Group.Name)
+        Finally
+            Logoff()
+        End Try
+    End Sub
+
+    ''' <summary>
     ''' With neither a name nor a login the card says so and saves nothing; a login another client
     ''' has is marked bad and refused.
     ''' </summary>
