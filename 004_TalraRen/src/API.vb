@@ -253,7 +253,8 @@ Partial Public Class API
             Dim RandomSID As Long = GetRandomString(16, 0, 1, 2, 3, 4, 5, 6, 7, 8, 9)
             ' Summ is a Single, good to about 7 significant digits. For example, 123456.78 is
             ' stored as 123456.78125.
-            AddArgsToString(SB, RandomSID, ClientGUID, Summ, ZeroBalance, StartOn1st, Comment, NoSendSMS, Fiscalize)
+            ' The six fields a payment has on the server (Waiter_USERS_ADD_CASH), as the console sends them.
+            AddArgsToString(SB, RandomSID, ClientGUID, Summ, ZeroBalance, StartOn1st, Comment, NoSendSMS)
             SVC_Connector.Send("USERS_ADD_CASH" & ASCII.SOH & SB.ToString, Nothing)
             Return GetWaiter(RandomSID, False, False, False)(2)
         Catch ex As Exception

@@ -194,6 +194,8 @@ GoOut:
                                 UsersArray.Remove(ResultU)
                                 NeedToRemove_Users.Add(ResultU.Autorize.ShortGUID)
                                 ResultU.Billing.RemovedDate = Now
+                                ' Kept as the add is: his row becomes a removed client's at once.
+                                UpdateUserInDB(ResultU, False, Nothing, False, True)
                                 Dim IT As InitiatorType = If(ConnectedTerminal.ConnectionType = Settings.ConnectedTerminalInfo.ConnectionTypeInfo.API_Engine, InitiatorType.API_Engine, InitiatorType.Cashier)
                                 WriteActionLog(InitiatorAction.ClientRemove, IT, CIND.GUID, ResultU.Autorize.ShortGUID, 0, ResultU.Autorize.Client, "", "")
                                 MyParams.TriggerActions.Add(New Settings.TriggerActionInfo(ResultU, Settings.TriggerAction.Removed, New Object() {False, False, False}))

@@ -258,6 +258,7 @@ Partial Friend Class ADD_Tarif
                     'Замещаем старую группу новой
                     stif = tif
                     If IsNothing(SVCc) = False Then SVCc.NeeedToResend_Tarifs = True
+                    Trigger_TariffEdited(tif)
                 End If
 
                 'Заполняем лимиты клиента на пользовательском уровне.

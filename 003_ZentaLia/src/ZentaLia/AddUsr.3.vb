@@ -99,6 +99,7 @@ Partial Class AddUsr
 
                 RefreshWorkparams(client.Billing.Tarif, client.Billing.Group)
                 ChangePool()
+                UpdateUserInDB(client, False, Nothing, False, True)
 
 
                 ' Fields are cleared only after the client is built from them, and before new
@@ -232,6 +233,7 @@ Partial Class AddUsr
                                 ClientEdited_Trigger(UsersArray.Item(T), False)
                             End If
                             RefreshTiks(client, True)
+                            UpdateUserInDB(UsersArray(T), False, Nothing, False, True)
                         End If
                     Next
 

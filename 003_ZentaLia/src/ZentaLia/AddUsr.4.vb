@@ -180,7 +180,7 @@ Partial Class AddUsr
                 DialInName = "any"
             End If
 
-            Dim NewAutorize As New User.AutorizeSettings(NameText.Text.Trim(" "c), LoginText.Text.Trim(" "c), PassText.Text, IpMacList, If(MacText.Enabled, MacText.Text, ""), dat1, dat2, DialInEN, DialInName, If(IND > -1, UsersArray(IND).Autorize.ShortGUID, 0L), U)
+            Dim NewAutorize As New User.AutorizeSettings(NameText.Text.Trim(" "c), LoginText.Text.Trim(" "c), PassText.Text, IpMacList, If(MacText.Enabled, MacText.Text, ""), dat1, dat2, DialInEN, DialInName, If(IND > -1, UsersArray(IND).Autorize.ShortGUID, U.Autorize.ShortGUID), U)
 
             NewAutorize.ShortGUID2 = If(IND > -1, UsersArray(IND).Autorize.ShortGUID2, 0)
             If DialIn_.SelectedIndex = 1 Then NewAutorize.HotSpot = True
@@ -232,7 +232,7 @@ Partial Class AddUsr
                 DialInName = "any"
             End If
 
-            Dim NewAutorize As New User.AutorizeSettings(U.Autorize.Client.Trim(" "c), U.Autorize.Login.Trim(" "c), U.Autorize.Pass, IpMacList, IpMacList(0).MAC, dat1, dat2, DialInEN, DialInName, If(IND > -1, UsersArray(IND).Autorize.ShortGUID, 0L), U)
+            Dim NewAutorize As New User.AutorizeSettings(U.Autorize.Client.Trim(" "c), U.Autorize.Login.Trim(" "c), U.Autorize.Pass, IpMacList, IpMacList(0).MAC, dat1, dat2, DialInEN, DialInName, If(IND > -1, UsersArray(IND).Autorize.ShortGUID, U.Autorize.ShortGUID), U)
 
             NewAutorize.ShortGUID2 = If(IND > -1, UsersArray(IND).Autorize.ShortGUID2, 0)
             If DialIn_.SelectedIndex = 1 Then NewAutorize.HotSpot = True

@@ -87,11 +87,12 @@ Partial Module Core
     End Function
 
     ''' <summary>
-    ''' A Unix time for the unsigned int columns of the web tables: 0 to 4294967295.
+    ''' A Unix time for the int columns of the web tables (search_tags' days_to_stop2 is signed):
+    ''' 0 to 2147483647.
     ''' </summary>
     Friend Function CheckCorrerctUNIXTIME(Value As Long) As Long
         If Value < 0 Then Return 0
-        If Value > UInteger.MaxValue Then Return UInteger.MaxValue
+        If Value > Integer.MaxValue Then Return Integer.MaxValue
         Return Value
     End Function
 

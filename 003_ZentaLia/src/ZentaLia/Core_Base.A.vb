@@ -163,11 +163,10 @@ Partial Module Core
 
 #Region "Config file and restarts"
     ''' <summary>
-    ''' The config file: the one the last load or save was pointed at (SLC.Global_Conf), else
-    ''' ConfName in the config folder, else MikroBILL.xml there.
+    ''' The config file: ConfName in the config folder, else MikroBILL.xml there. A file a restore
+    ''' or an import was read from (SLC.Global_Conf) is not it: the saves after them go on here.
     ''' </summary>
     Friend Function GetConfigName() As String
-        If Not IsNothing(SLC) AndAlso Not String.IsNullOrEmpty(SLC.Global_Conf) AndAlso SLC.Global_Conf.Length > 3 Then Return SLC.Global_Conf
         If Not String.IsNullOrEmpty(ConfName) Then Return PreparePath(ConfPath & "\" & ConfName)
         Return PreparePath(ConfPath & "\MikroBILL.xml")
     End Function

@@ -57,6 +57,8 @@ Friend Class RestoreChoise
         ' recreated in their place.
         SQLConnector.ExecuteSQL("RENAME TABLE `users_list` TO `users_list_old_" & Now.ToString("dd-MM-yyyy_HH-mm-ss") & "`;", False)
         SQLConnector.ExecuteSQL(UsersTableCreateQuery, False)
+        ' The new users_list is empty: the next save writes every client into it.
+        FullWriteDBusers = True
         SQLConnector.ExecuteSQL("RENAME TABLE `stat` TO `stat_old_" & Now.ToString("dd-MM-yyyy_HH-mm-ss") & "`;", False)
         SQLConnector.ExecuteSQL(StatTableCreateQuery, False)
         Dim File_Name As String = RestoreName & ".zip"

@@ -2038,16 +2038,9 @@ EmailServiceCreated:
 
 
                 Try
-                    ' If a connector thread already exists, the old agent is told to restart and a
-                    ' new AgentBG replaces it. The new Agent must be assigned before its methods
-                    ' are handed to the new threads.
-                    If MyParams.UseAgent And NO_AGENT = False Then
-                        If Not IsNothing(Agent_Connector) Then
-                            Agent.NeedToRestart = True
-                            Agent.NeedToRestart2 = True
-                            Agent = New AgentBG
-                        End If
-
+                    ' The agents' server starts once: a later read (an import, a restore) leaves the
+                    ' running one, whose listener holds the agents' port.
+                    If MyParams.UseAgent And NO_AGENT = False And IsNothing(Agent_Connector) Then
                         Agent_Connector = New Thread(AddressOf Agent.GoConector)
                         Try
                             Agent_Connector.Name = "Agent_connector"

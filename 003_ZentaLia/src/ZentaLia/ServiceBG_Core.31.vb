@@ -227,6 +227,7 @@ Partial Module ServiceBG_Core
                                             ErrorToLog(ass)
                                         End Try
                                     End If
+                                    Trigger_TariffEdited(CT)
                                     ' This runs for both added and replaced tariffs and covers
                                     ' every user whose tariff GUID equals CT's.
                                     For i As Integer = UsersArray.Count - 1 To 0 Step -1

@@ -136,6 +136,9 @@ Partial Module ServiceBG_Core
                                         NewUSR.Billing.NeedToUpdateSpeedLimits = True
 
                                         InitUser(NewUSR, True, False, ConnectedTerminal)
+                                        ' The row is written whole once the client is made (a block
+                                        ' for no money on the way wrote it before his fields were set).
+                                        UpdateUserInDB(NewUSR, False, Nothing, False, True)
                                         WriteActionLog(InitiatorAction.ClientAdded, InitiatorType.Cashier, CIND.GUID, NewUSR.Autorize.ShortGUID, 0, NewUSR.Autorize.Client, "", "")
                                         SBG.Send(ConnectedTerminal, "WAITER", {MyCommand(1), True}, False)
                                     Else
@@ -206,6 +209,7 @@ Partial Module ServiceBG_Core
 
                             InitUser(NewUSR, True, False, ConnectedTerminal)
                             CheckUnblock(NewUSR, NewUSR.Billing.DaysInLastMonthWithNegativeBallance2, NewUSR.Billing.DaysInLastMonthWithPositiveBallance2)
+                            UpdateUserInDB(NewUSR, False, Nothing, False, True)
                             WriteActionLog(InitiatorAction.ClientAdded, InitiatorType.CashierAPI, CIND.GUID, NewUSR.Autorize.ShortGUID, 0, NewUSR.Autorize.Client, "", "")
 
                             Dim WBG As New Waiter_BG(ConnectedTerminal, MyCommand, Nothing)
