@@ -110,6 +110,23 @@ Public Class ApiLibraryTests
         Assert.Contains("BAD_LOGIN", ex.Message)
     End Sub
 
+    ''' <summary>
+    ''' A client's payment goes in the fields the server reads a payment from (as the console sends
+    ''' it): the server takes it without an error, and the balance read back holds it.
+    ''' </summary>
+    <Fact>
+    Public Sub PaymentIsTakenInTheServersFormat()
+        Dim Api As New API("127.0.0.1", StartServer(), "api", "pass1")
+        Try
+            Dim C = Api.AddClient("Petrov", "petrov", "pw2", "10.0.0.6", "", Api.GetTariffs("Basic"))
+            Assert.True(C.Billing.AddCash(150, "payment"))
+            Assert.Equal(150.0F, Api.GetClients(C.GUID).Billing.Money)
+            Assert.DoesNotContain(Global.Core.MyParams.ErrorsStack, Function(E) E.Contains("USERS_ADD_CASH"))
+        Finally
+            Api.Close()
+        End Try
+    End Sub
+
     <Fact>
     Public Sub VerbTheServerRefusesComesBackAsWaiterBad()
         Dim Api As New API("127.0.0.1", StartServer(), "api", "pass1")

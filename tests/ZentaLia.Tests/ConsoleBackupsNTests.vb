@@ -37,6 +37,20 @@ Public Class ConsoleBackupsNTests
         U.Autorize.Login = "backup24"
         U.PersonalInfo.Contract = "2401"
         Core.UsersArray.Add(U)
+        BackUp()
+
+        ' The client is lost, then restored from the backup.
+        Core.UsersArray.Clear()
+        Dim Asked As String = Restore(True, False, False)
+        Assert.StartsWith("Strings(651)", Asked)
+        Assert.True(PumpUntil(Function() Core.UsersArray.Exists(Function(X) X.Autorize.Login = "backup24"), 20), "the client was not restored")
+    End Sub
+
+    ''' <summary>
+    ''' The automatic backup set to the folder "copies" in the settings window (other options),
+    ''' then made by the configuration saver's next pass (of the started server).
+    ''' </summary>
+    Private Sub BackUp()
         OnWindowThread(Sub()
                            Dim F = SettingsWindow(MainWindow())
                            Dialog(Of MikroBILL_OtherParams)(Sub() Press(F.Button21),
@@ -60,9 +74,13 @@ Public Class ConsoleBackupsNTests
         Dim ZipName As String = Today.ToString("dd.MM.yyyy") & ".zip"
         Assert.True(PumpUntil(Function() File.Exists(Path.Combine(Dir, "copies", ZipName)), 30), "no backup in the folder")
         Assert.True(File.Exists(Path.Combine(Dir, "Backup", ZipName)))
+    End Sub
 
-        ' The client is lost, then restored from the backup.
-        Core.UsersArray.Clear()
+    ''' <summary>
+    ''' Today's backup restored from the settings window (other options) with the parts checked;
+    ''' returns the question asked before (answered Yes).
+    ''' </summary>
+    Private Shared Function Restore(Clients As Boolean, DB As Boolean, Config As Boolean) As String
         Dim Asked As String = Nothing
         OnWindowThread(Sub()
                            Dim F = SettingsWindow(MainWindow())
@@ -74,17 +92,46 @@ Public Class ConsoleBackupsNTests
                                                                                            Item.Selected = True
                                                                                            Dialog(Of RestoreChoise)(Sub() R.RestoreButton.PerformClick(),
                                                                                                                     Sub(C)
-                                                                                                                        C.RestoreClients.Checked = True
-                                                                                                                        C.RestoreDB.Checked = False
-                                                                                                                        C.RestoreConfig.Checked = False
+                                                                                                                        C.RestoreClients.Checked = Clients
+                                                                                                                        C.RestoreDB.Checked = DB
+                                                                                                                        C.RestoreConfig.Checked = Config
                                                                                                                         Asked = MessageShown(Sub() C.Button1.PerformClick(), DialogResult.Yes)
                                                                                                                     End Sub)
                                                                                        End Sub)
                                                                 W.Button2.PerformClick()
                                                             End Sub)
                        End Sub)
-        Assert.StartsWith("Strings(651)", Asked)
-        Assert.True(PumpUntil(Function() Core.UsersArray.Exists(Function(X) X.Autorize.Login = "backup24"), 20), "the client was not restored")
+        Return Asked
+    End Function
+
+    ''' <summary>
+    ''' A client restored with the clients, the database and the configuration (all three parts)
+    ''' is written into the new `users_list` by the next save, and the saves go on in the
+    ''' configuration file, not in the backup's file the restore read.
+    ''' </summary>
+    <Fact>
+    Public Sub RestoredClientsAreInUsersListAndTheSavesGoOn()
+        With Core.MyParams
+            .MySQLSrv = "127.0.0.1" : .MySQL_Port = 3306 : .MySQL_DB_Name = "billing" : .MySQL_Login = "billing" : .MySQL_Pass = "billing"
+        End With
+        Core.CheckMySQLSchema(Core.GetNewSQLConnection())
+        Dim U As New User
+        U.Autorize.Login = "restore24"
+        Core.UsersArray.Add(U)
+        BackUp()
+        Core.UsersArray.Clear()
+        Try
+            Restore(True, True, True)
+            Assert.True(PumpUntil(Function() Core.UsersArray.Exists(Function(X) X.Autorize.Login = "restore24"), 20), "the client was not restored")
+            ' The saver's next two passes: the day's backup again (the restored configuration has
+            ' none made), then the clients to the database.
+            Core.SaveCFGcore.GO()
+            Core.SaveCFGcore.GO()
+            Assert.Equal(Core.PreparePath(Dir & "\MikroBILL.xml"), Core.MyParams.ConfFile)
+            Assert.Contains(CStr(U.Autorize.ShortGUID), LocalConsoleJobsTests.Column("SELECT `shortguid` FROM `users_list`"))
+        Finally
+            RestartTests.StopServer()
+        End Try
     End Sub
 
 End Class

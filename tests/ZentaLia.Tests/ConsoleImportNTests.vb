@@ -50,6 +50,18 @@ Public Class ConsoleImportNTests
         U.Billing.Tarif = Core.NullTarif
         U.Billing.Group = Core.NullGroup
         Core.UsersArray.Add(U)
+        Dim Told As String = ExportedAndImported()
+        Assert.Equal("Strings(46)", Told)
+        Dim Back = Assert.Single(Core.UsersArray)
+        Assert.Equal("xml24", Back.Autorize.Login)
+        Assert.Equal("2403", Back.PersonalInfo.Contract)
+    End Sub
+
+    ''' <summary>
+    ''' The clients exported from the main window's menu to FileName, the list emptied, and the
+    ''' file's clients imported through the same menu; returns the message the import showed.
+    ''' </summary>
+    Private Function ExportedAndImported() As String
         Dim Told As String = Nothing
         OnWindowThread(Sub()
                            Dim M = MainWindow()
@@ -67,10 +79,30 @@ Public Class ConsoleImportNTests
                                                                        End Sub))
                            M.ИмпортироватьПользователейИзXMLФайлаMikroBILLToolStripMenuItem.PerformClick()
                        End Sub)
-        Assert.Equal("Strings(46)", Told)
-        Dim Back = Assert.Single(Core.UsersArray)
-        Assert.Equal("xml24", Back.Autorize.Login)
-        Assert.Equal("2403", Back.PersonalInfo.Contract)
+        Return Told
+    End Function
+
+    ''' <summary>
+    ''' An XML import on a server whose agents' server runs (UseAgent) leaves that server: the
+    ''' configuration's read starts no second one on the agents' port.
+    ''' </summary>
+    <Fact>
+    Public Sub ImportLeavesTheRunningAgentsServer()
+        Dim U As New User
+        U.Billing.Tarif = Core.NullTarif
+        U.Billing.Group = Core.NullGroup
+        Core.UsersArray.Add(U)
+        Dim Running As New Threading.Thread(Sub()
+                                            End Sub)
+        Core.MyParams.UseAgent = True
+        Core.Agent = New AgentBG
+        Core.Agent_Connector = Running
+        Try
+            ExportedAndImported()
+            Assert.Same(Running, Core.Agent_Connector)
+        Finally
+            Core.Agent_Connector = Nothing
+        End Try
     End Sub
 
     ''' <summary>

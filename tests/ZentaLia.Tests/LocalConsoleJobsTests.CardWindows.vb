@@ -46,6 +46,13 @@ Partial Public Class LocalConsoleJobsTests
     Private Shared Function SavedAndReadBack(U As User) As User
         Sql("DELETE FROM `users_list`")
         Core.UpdateUserInDB(U, True, "", False, True)
+        Return ReadFromDatabase().Single
+    End Function
+
+    ''' <summary>
+    ''' The clients a new start reads from `users_list`; the removed ones go to RemovedUsers.
+    ''' </summary>
+    Private Shared Function ReadFromDatabase() As List(Of User)
         Dim Read As New List(Of User)
         Dim Kept = Core.UsersArray
         Core.UsersArray = Read
@@ -57,7 +64,7 @@ Partial Public Class LocalConsoleJobsTests
             Core.UsersArray = Kept
             Core.Ver = 0
         End Try
-        Return Read.Single
+        Return Read
     End Function
 
     ''' <summary>

@@ -54,7 +54,7 @@ Partial Public Class LocalConsoleJobsTests
     ''' <summary>
     ''' The first column of a query's rows.
     ''' </summary>
-    Private Shared Function Column(Text As String) As List(Of String)
+    Friend Shared Function Column(Text As String) As List(Of String)
         Dim Rows As New List(Of String)
         Using C As New MySqlConnection(Db)
             C.Open()
