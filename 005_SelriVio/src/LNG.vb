@@ -31,7 +31,7 @@ Class LNG
             Catch ex As Exception
             End Try
             Dim Cnt As Integer = 1
-            Dim PictureFiles() As String = {ExecutablePath & "uk\UK.png", ExecutablePath & "en\EN.png"}
+            Dim PictureFiles() As String = {PreparePath(ExecutablePath & "uk\UK.png"), PreparePath(ExecutablePath & "en\EN.png")}
             Dim LastPictureControl As PictureBox = Nothing
             For Each f As String In PictureFiles
                 MyPictureBox = New PictureBox

@@ -38,13 +38,11 @@ Public Class InstallerForms
     <Fact>
     Public Sub LanguageChoice_ShowsTheBuiltInAndTheShippedFlags_ClickSetsTheLanguage()
         Using R As New InstallerRun
-            ' The program asks File.Exists for "uk\UK.png" and then opens it; under MONO_IOMAP the open goes to uk/UK.png,
-            ' so the flag is there under both names.
+            ' The program asks for "uk\UK.png", which is uk/UK.png here.
             Directory.CreateDirectory(Path.Combine(R.Prog, "uk"))
             Using B As New Bitmap(64, 64)
                 B.Save(Path.Combine(R.Prog, "uk", "UK.png"), Imaging.ImageFormat.Png)
             End Using
-            InstallerRun.Native("cp", InstallerRun.Quote(Path.Combine(R.Prog, "uk", "UK.png")) & " " & InstallerRun.Quote(Path.Combine(R.Prog, "uk\UK.png")))
             ExecutablePath = R.Prog & "/"
             ConfPath = R.Conf
             ' Without QUIET_START a failed check of the bundled parts would end this process.

@@ -74,11 +74,9 @@ Public Class InstallerJobs
             Assert.Empty(R.ServiceCommands())
             Assert.False(File.Exists(Path.Combine(R.Www, "index.php")))
 
-            ' The English flag beside the program, under the name the program asks for: the install goes on in English.
-            Using B As New Bitmap(64, 64)
-                B.Save(Path.Combine(R.Root, "EN.png"), Imaging.ImageFormat.Png)
-            End Using
-            InstallerRun.Native("cp", InstallerRun.Quote(Path.Combine(R.Root, "EN.png")) & " " & InstallerRun.Quote(Path.Combine(R.Prog, "en\EN.png")))
+            ' The build's English flag in the program's folder, as the README's first start lays it: the install goes on in English.
+            Directory.CreateDirectory(Path.Combine(R.Prog, "en"))
+            File.Copy(Path.Combine(InstallerRun.Built, "en", "EN.png"), Path.Combine(R.Prog, "en", "EN.png"))
             Assert.Equal(-1, R.RunWithRobot(InstallerRun.Quote(R.ConfigFile), "LNG=EN;LicenseDialog=OK", 60))
             Assert.DoesNotContain("Culture", R.InstallerLog())
             Assert.True(File.Exists(Path.Combine(R.Www, "index.php")))

@@ -16,6 +16,7 @@ Public Class InstallerRun
     Implements IDisposable
 
     Public Shared ReadOnly RepoRoot As String = FindRepoRoot()
+    Public Shared ReadOnly Built As String = Path.Combine(RepoRoot, "005_SelriVio", "src", "bin", Configuration(), "net48")
     Public ReadOnly Root As String = Path.Combine(Path.GetTempPath(), "SelriVioTests_" & Guid.NewGuid().ToString("N").Substring(0, 10))
     Public ReadOnly Inst As String = Path.Combine(Root, "inst")
     Public ReadOnly Prog As String = Path.Combine(Root, "prog")
@@ -32,7 +33,6 @@ Public Class InstallerRun
         For Each d In {Inst, Prog, Path.Combine(Prog, "web"), Conf}
             Directory.CreateDirectory(d)
         Next
-        Dim Built As String = Path.Combine(RepoRoot, "005_SelriVio", "src", "bin", Configuration(), "net48")
         For Each f In Directory.GetFiles(Built).Where(Function(n) Not n.EndsWith(".log"))
             File.Copy(f, Path.Combine(Inst, Path.GetFileName(f)))
         Next
