@@ -38,6 +38,22 @@ Public MustInherit Class LoopbackServer
     End Sub
 
     ''' <summary>
+    ''' A stand-in run as a program: prints the lines as the server adds them, until the process is killed.
+    ''' </summary>
+    Public Shared Sub PrintForever(Lines As List(Of String))
+        Dim Shown As Integer = 0
+        Do
+            Thread.Sleep(500)
+            SyncLock Lines
+                For i = Shown To Lines.Count - 1
+                    Console.WriteLine(Lines(i))
+                Next
+                Shown = Lines.Count
+            End SyncLock
+        Loop
+    End Sub
+
+    ''' <summary>
     ''' One connection, until its end.
     ''' </summary>
     Protected MustOverride Sub Serve(C As TcpClient)
