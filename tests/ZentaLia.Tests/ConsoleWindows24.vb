@@ -134,12 +134,16 @@ Friend Class ConsoleWindows24
     ''' up.
     ''' </summary>
     Friend Shared Function MessageShown(Open As Action, Optional Answer As DialogResult = DialogResult.None) As String
-        Dim Shown As String = Nothing
+        Dim Shown As String = Nothing, Seen As New List(Of Form)
         WhileOpen(Open, Sub()
                                 Dim Box As Form = Application.OpenForms.Cast(Of Form).FirstOrDefault(Function(o) o.Visible AndAlso o.GetType.Name = "MessageBoxForm")
                                 If IsNothing(Box) Then Return
-                                Dim Text As String = CStr(Box.GetType.GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(Box))
-                                Shown = If(IsNothing(Shown), Text, Shown & " | " & Text)
+                                ' Under a window manager a box may need a second close: its text counts once.
+                                If Not Seen.Contains(Box) Then
+                                    Seen.Add(Box)
+                                    Dim Text As String = CStr(Box.GetType.GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(Box))
+                                    Shown = If(IsNothing(Shown), Text, Shown & " | " & Text)
+                                End If
                                 ' Mono's box names its buttons Yes, No, OK, Cancel… (its Yes button has no
                                 ' DialogResult of its own).
                                 Dim Choice As Button = Box.Controls.OfType(Of Button).FirstOrDefault(Function(B) B.Text = Answer.ToString)
