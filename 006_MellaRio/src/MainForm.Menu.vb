@@ -123,9 +123,11 @@ Partial Friend Class MainForm
     Private Sub TicketsMenu_Click(sender As Object, e As EventArgs) Handles TicketsMenu.Click, TicketsMenuTop.ButtonClick
         OpenWindow(Function()
                        Dim F As New UsrMessages
-                       For Each U As User In GetSelectedUsers()
-                           F.UsersFilter.Add(U.Autorize.ShortGUID)
+                       For Each i In GetSelectedIndexes()
+                           F.Usr.Add(i)
+                           F.UsersFilter.Add(UsersArray(i).Autorize.ShortGUID)
                        Next
+                       F.AllClients = F.Usr.Count = 0
                        Return F
                    End Function, TicketsWindows)
     End Sub

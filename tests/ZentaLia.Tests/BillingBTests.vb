@@ -69,4 +69,45 @@ Public Class BillingBTests
         Assert.Equal(6000.0, IP.CurMonthTrafficOut)
     End Sub
 
+    ''' <summary>
+    ''' Two NetFlow v5 flows of a router's collector (1.5 MB from the client to 8.8.8.8, 0.7 MB
+    ''' from 1.1.1.1 to the client) cost nothing on a tariff without traffic cost; on 2 per MB in
+    ''' and 1 out, with 1.1.1.1 in a LAN list whose traffic cost is on at 50 %, they cost 1.5 +
+    ''' 0.7 × 2 × 0.5.
+    ''' </summary>
+    <Fact>
+    Public Sub NetFlowTrafficIsChargedAtTheTariffsCostForTheFarAddress()
+        Dim T As New Settings.TarifInfo With {.Name = "home", .GUID = 7524100011}
+        Core.MyParams.Tarifs.Add(T)
+        Core.MyParams.LansList.Add(New Settings.LanListInfo("peering", "1.1.1.1", True, 50, 100, 100, 100, 0, New List(Of Long), 0, 0, 0, 0, 0, 0))
+        Dim U As New User
+        U.Billing.Tarif = T
+        U.Billing.Money = 100
+        U.Autorize.IP_MAC.Clear()
+        U.Autorize.IP_MAC.Add(New Settings.IP_MAC_Info("10.24.0.5", "", Core.ConvertIPtoINT("10.24.0.5"), "", 0, U))
+        Core.UsersArray.Add(U)
+        Dim C As New Settings.Connection(0) With {.GetTrafficAndSpeedFrom = 2}
+        C.LinkedTarifs.Add(T.GUID)
+        Dim M As New FlowMonitor With {.Parent = New MikroTikObjects(C)}
+        M.FillIPRange()
+        Dim Packet(24 + 2 * 48 - 1) As Byte
+        Packet(1) = 5
+        Dim Flow = Sub(At As Integer, Ends As Byte(), Size As UInteger)
+                       Array.Copy(Ends, 0, Packet, At, 8)
+                       Array.Copy(BitConverter.GetBytes(Size).Reverse.ToArray, 0, Packet, At + 20, 4)
+                       Packet(At + 38) = 6
+                   End Sub
+        Flow(24, {10, 24, 0, 5, 8, 8, 8, 8}, 1572864)
+        Flow(72, {1, 1, 1, 1, 10, 24, 0, 5}, 734003)
+        Try
+            M.ProcessPacket(Packet.Clone)
+            Assert.Equal(100.0F, U.Billing.Money)
+            T.TrafficCost = 2 : T.TrafficCostOut = 1
+            M.ProcessPacket(Packet.Clone)
+            Assert.Equal(100 - 1.5 - 0.7, U.Billing.Money, 3)
+        Finally
+            Core.UsersArray.Remove(U)
+        End Try
+    End Sub
+
 End Class

@@ -286,6 +286,35 @@ Partial Public Class LocalConsoleJobsTests
     End Sub
 
     ''' <summary>
+    ''' Cards (I): two batches of three cards of 100 made in the cards window's batch window as it
+    ''' opens (its pay type on the first, its enable tick on) come out of that pay type, enabled,
+    ''' and listed; the cards window then closes with its list focused, and the main window stays.
+    ''' </summary>
+    <Fact>
+    Public Sub CardBatchesAreListedAndTheCardsWindowCloses()
+        Sql("DELETE FROM `cards`")
+        WithMainWindow(
+            Sub(F)
+                F.КартыОплатыToolStripMenuItem.PerformClick()
+                Dim Cards = Opened(Of CardsFRM)()
+                For Each Batch In {1, 2}
+                    Answer(Of CreateCards)(Sub(C)
+                                               C.CardsN.Text = "3"
+                                               C.ParN.Text = "100"
+                                               C.Button1.PerformClick()
+                                           End Sub)
+                    Cards.NewCard.PerformClick()
+                Next
+                Assert.Equal(Enumerable.Repeat("0 1", 6), Column("SELECT CONCAT(`moneytype`, ' ', `isenabled`) FROM `cards`"))
+                Assert.True(MyConfigTests.PumpUntil(Function() Cards.CardsList.VirtualListSize = 6), "the list shows no 6 cards")
+                Cards.CardsList.Focus()
+                Cards.Close()
+                Assert.True(MyConfigTests.PumpUntil(Function() Cards.IsDisposed))
+                Assert.True(F.Visible)
+            End Sub)
+    End Sub
+
+    ''' <summary>
     ''' A local SMTP server (Debian's python3-aiosmtpd, .ci/run installs it) on a free port of
     ''' this machine that keeps each mail as a file in the new maildir Box (its "new" folder).
     ''' </summary>
@@ -333,21 +362,7 @@ Partial Public Class LocalConsoleJobsTests
         Try
             WithMainWindow(
                 Sub(F)
-                    F.SMSкартыToolStripMenuItem.PerformClick()
-                    Dim Lists = Opened(Of GRPForm)()
-                    Reveal(Lists.Button3)
-                    Dim Sent As List(Of Form) = Nothing
-                    Answer(Of MailConfig)(Sub(M)
-                                              M.smtpText.Text = "127.0.0.1"
-                                              M.PortText.Text = CStr(Port)
-                                              M.NameText.Text = "billing@localhost"
-                                              M.SenderName.Text = "Billing"
-                                              Sent = ConfirmMessage()
-                                              M.Button1.PerformClick()
-                                              M.OKButton.PerformClick()
-                                          End Sub)
-                    Lists.Button3.PerformClick()
-                    Assert.Single(Sent)
+                    Assert.Single(SendTestMail(F, Port))
                     Assert.Equal("127.0.0.1", Core.MyParams.MailInfo.SrvAdr)
                     Assert.Equal(CStr(Port), CStr(Core.MyParams.MailInfo.SrvPort))
                     Dim Got = Mails(Box, 1)
@@ -359,6 +374,38 @@ Partial Public Class LocalConsoleJobsTests
             Smtp.WaitForExit()
         End Try
     End Sub
+
+    ''' <summary>
+    ''' Mail (H): the mail settings' test mail to a port where nothing listens says its failure in a
+    ''' box.
+    ''' </summary>
+    <Fact>
+    Public Sub MailSettingsTestMailSaysItsFailure()
+        WithMainWindow(
+            Sub(F) Assert.Single(SendTestMail(F, ConsoleWindows24.FreePort)))
+    End Sub
+
+    ''' <summary>
+    ''' The mail settings of the lists window (its SMS cards page) pointed at Port of this
+    ''' machine, their test mail sent and the settings kept: the message boxes it showed.
+    ''' </summary>
+    Private Shared Function SendTestMail(F As MainForm, Port As Integer) As List(Of Form)
+        F.SMSкартыToolStripMenuItem.PerformClick()
+        Dim Lists = Opened(Of GRPForm)()
+        Reveal(Lists.Button3)
+        Dim Boxes As List(Of Form) = Nothing
+        Answer(Of MailConfig)(Sub(M)
+                                  M.smtpText.Text = "127.0.0.1"
+                                  M.PortText.Text = CStr(Port)
+                                  M.NameText.Text = "billing@localhost"
+                                  M.SenderName.Text = "Billing"
+                                  Boxes = ConfirmMessage()
+                                  M.Button1.PerformClick()
+                                  M.OKButton.PerformClick()
+                              End Sub)
+        Lists.Button3.PerformClick()
+        Return Boxes
+    End Function
 
     ''' <summary>
     ''' Two clients of the Home tariff, as the server holds them.
@@ -439,6 +486,30 @@ Partial Public Class LocalConsoleJobsTests
             Smtp.Kill()
             Smtp.WaitForExit()
         End Try
+    End Sub
+
+    ''' <summary>
+    ''' Tickets (J): the tickets item of a client's menu in the main window lists that client's
+    ''' tickets only, of the tickets of two clients.
+    ''' </summary>
+    <Fact>
+    Public Sub TicketsOfAClientsMenuAreHisOnly()
+        Sql("DELETE FROM `tickets`")
+        AddClients()
+        For Each U In Core.UsersArray
+            Sql("INSERT INTO `tickets` (`user_name`, `tickettime`, `tickettext`, `tickettype`, `ticketcomment`, `ticketmaster`, `user_login`, `ticketcreator`, `ticketcomment2`, `working_address`, `filename`) VALUES (" & U.Autorize.ShortGUID & ", NOW(), 'No link', 0, '', '', '', '', '', '', '')")
+        Next
+        WithMainWindow(
+            Sub(F)
+                F.ProcessColumns()
+                F.FillUsersList()
+                F.UsersList.SelectedIndices.Add(1)
+                F.TicketsMenu.PerformClick()
+                Dim Tickets = Opened(Of UsrMessages)()
+                Assert.True(MyConfigTests.PumpUntil(Function() Tickets.MsgsList.VirtualListSize > 0), "no tickets listed")
+                Assert.Equal(1, Tickets.MsgsList.VirtualListSize)
+                Assert.Equal(CInt(F.UsersList.Items(1).Tag), CInt(Tickets.MsgsList.Items(0).SubItems(8).Tag))
+            End Sub)
     End Sub
 
     ''' <summary>

@@ -263,7 +263,7 @@ Class Mail
             ' ErrDetected is never cleared, so an error stays on this object for later calls.
             ErrDetected = True
             ErrorText = ex.Message
-            ErrorToLog(ex, "", True, False, False)
+            ErrorToLog(ex, "", True, Yell, False)
         End Try
 
         Try

@@ -111,9 +111,11 @@ Partial Friend Class CardsFRM
     ''' Builds a row of the virtual list from Cards (in the order of the SELECT in CardsFRM_Shown)
     ''' through CardsIndixes. The parameter column keeps the card type in its Tag and the next
     ''' column the stored parameter, as ИзменитьToolStripMenuItem_Click reads them back; a disabled
-    ''' card is shown grey.
+    ''' card is shown grey. A closing window (Cards dropped) still asks its focused row as the
+    ''' list loses the focus: it gets an empty one.
     ''' </summary>
     Private Sub CardsList_RetrieveVirtualItem(sender As Object, e As RetrieveVirtualItemEventArgs) Handles CardsList.RetrieveVirtualItem
+        If IsNothing(Cards) Then e.Item = New ListViewItem("") : Exit Sub
         Dim Card As Object() = Cards(CardsIndixes(e.ItemIndex))
         Dim CardType As Integer = CInt(Card(5))
         Dim TarifObj As Settings.TarifInfo = FindTarifIndexFromGUID(CLng(Val(Card(9))))
@@ -121,7 +123,7 @@ Partial Friend Class CardsFRM
         Dim PointObj As Settings.SellingPointInfo = FindSellingPointIndexFromGUID2(CLng(Val(Card(11))))
         Dim LI As New ListViewItem(New String() {CStr(Card(0)), CStr(Card(1)), CStr(Card(2)),
                                                  If(CardType = 1, SpanDate(CSng(Val(Card(3)))), CStr(Card(3))), CStr(Card(4)),
-                                                 If(CardType < NewCardFRM.CashNameCombo.Items.Count, CStr(NewCardFRM.CashNameCombo.Items(CardType)), ""),
+                                                 If(CardType > -1 And CardType < NewCardFRM.CashNameCombo.Items.Count, CStr(NewCardFRM.CashNameCombo.Items(CardType)), ""),
                                                  CStr(Card(6)), CStr(Card(7)), CStr(Card(8)),
                                                  If(IsNothing(TarifObj), "", TarifObj.Name), If(IsNothing(GroupObj), "", GroupObj.Name),
                                                  If(IsNothing(PointObj), "", PointObj.Name), CStr(Card(12))}, 0)

@@ -107,15 +107,24 @@ Partial Module Core
     End Sub
 
     ''' <summary>
-    ''' Charges a client's traffic: bytes in and out at the tariff's traffic cost per megabyte.
-    ''' Free traffic is not charged. PriceIn/PriceOut above -1 replace the tariff's prices.
+    ''' Charges a client's traffic: bytes in and out at the tariff's traffic cost per megabyte. IP
+    ''' (ConvertIPtoINT2's form) and IP_INT (the address's bytes read as an Integer) are the far
+    ''' end of a flow, -1 for a router's counters: traffic with an address of a LAN list whose
+    ''' traffic cost is on is charged at the list's share of the cost (TrafCostCorrectionRx/Tx)
+    ''' for its share of the bytes (RxTrafCorrection/TxTrafCorrection).
     ''' </summary>
-    Friend Sub ProcessMoney2(Usr As User, BytesIn As Decimal, BytesOut As Decimal, PriceIn As Single, PriceOut As Single, Source As Object, Acc As Settings.IP_MAC_Info, Quiet As Boolean)
+    Friend Sub ProcessMoney2(Usr As User, BytesIn As Decimal, BytesOut As Decimal, IP As Long, IP_INT As Integer, Source As Object, Acc As Settings.IP_MAC_Info, Quiet As Boolean)
         Try
             Dim Trf = Usr.Billing.Tarif
-            Dim CostIn As Decimal = CDec(If(PriceIn > -1, PriceIn, Trf.TrafficCost))
-            Dim CostOut As Decimal = CDec(If(PriceOut > -1, PriceOut, Trf.TrafficCostOut))
+            Dim CostIn As Decimal = CDec(Trf.TrafficCost)
+            Dim CostOut As Decimal = CDec(Trf.TrafficCostOut)
             If CostIn = 0 And CostOut = 0 Then Exit Sub
+            Dim Lan = If(IP < 0, Nothing, MyParams.LansList.Find(Function(L) L.UseTrafCost AndAlso Not IsNothing(L.IpRanges) AndAlso
+                L.IpRanges.Exists(Function(R) If(R.IsHost, R.HostAddresses3.Contains(IP_INT), IP >= R.IP1 And IP <= R.IP2))))
+            If Not IsNothing(Lan) Then
+                CostIn *= CDec(Lan.TrafCostCorrectionRxVal * Lan.RxTrafCorrectionVal)
+                CostOut *= CDec(Lan.TrafCostCorrectionTxVal * Lan.TxTrafCorrectionVal)
+            End If
             Dim MB As Decimal = 1048576D
             Dim Summ As Decimal = BytesIn / MB * CostIn + BytesOut / MB * CostOut
             If Summ <= 0 Then Exit Sub

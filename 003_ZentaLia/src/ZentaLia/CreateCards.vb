@@ -53,7 +53,7 @@ Class CreateCards
         Tag = DialogResult.OK
         Me.Close()
     End Sub
-    Private Sub CreateCards_Activated(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Activated
+    Private Sub CreateCards_Activated(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Activated, Me.Shown
         Enabled = Not Locked
         On Error Resume Next
         ' Starts with the first cash option when none is chosen yet.
