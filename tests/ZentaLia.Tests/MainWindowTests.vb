@@ -131,6 +131,24 @@ Public Class MainWindowTests
     End Sub
 
     ''' <summary>
+    ''' The agent message window starts on Times New Roman as the system draws it (Debian's
+    ''' fonts-liberation: Liberation Serif), not on the first font of its list (a symbol font).
+    ''' </summary>
+    <Fact>
+    Public Sub MessageWindowStartsOnTheSystemsTimesNewRoman()
+        WithWindow({1}, Sub(F)
+                            Dim Font As String = Nothing
+                            Answer(Of MsgToAgent)(Sub(M)
+                                                      Font = M.FontsBOX.Text
+                                                      M.Close()
+                                                  End Sub)
+                            F.SendAgentMessageMenu.PerformClick()
+                            Assert.True(MyConfigTests.PumpUntil(Function() Font IsNot Nothing))
+                            Assert.Equal("Liberation Serif", Font)
+                        End Sub)
+    End Sub
+
+    ''' <summary>
     ''' The menu items and buttons that open a window: the payments, the tariffs and groups, the
     ''' tickets, the stock, the SMS settings and log, the network activity and the settings.
     ''' </summary>

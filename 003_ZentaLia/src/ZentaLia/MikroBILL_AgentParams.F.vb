@@ -5,7 +5,7 @@ Partial Class MikroBILL_AgentParams
     ''' OK: the agent options go back into the settings they were shown from, and the window
     ''' closes.
     ''' </summary>
-    Private Sub Button1_Click(sender As System.Object, e As System.EventArgs)
+    Private Sub Button1_Click(sender As System.Object, e As System.EventArgs) Handles Button1.Click
         MyParams.AgentNoChangeIP = AgentNoChangeIP.Checked
         MyParams.UseAgent = AgentCheck.Checked
         MyParams.BlockWithoutAgent = BlockWithoutAgent.Checked

@@ -187,7 +187,9 @@ Friend Class MsgToAgent
         Fsize.Text = 12
 
         FontsBOX.DataSource = MyFonts
-        FontsBOX.Text = "Times New Roman"
+        ' The list holds the families the system has; Times New Roman is picked as the family the
+        ' system draws it with (fontconfig gives a substitute under Mono: Liberation Serif).
+        FontsBOX.Text = New Font("Times New Roman", 12).FontFamily.Name
     End Sub
 
     Private Sub Panel1_Paint(sender As Object, e As PaintEventArgs) Handles Panel1.Paint
