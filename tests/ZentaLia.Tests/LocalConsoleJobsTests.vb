@@ -552,7 +552,12 @@ Partial Public Class LocalConsoleJobsTests
                 Do Until Application.OpenForms.OfType(Of MoneyReport).Any(Function(W) W.Visible) Or Now > Till
                     Threading.Thread.Sleep(10)
                 Loop
-                Assert.True(Application.OpenForms.OfType(Of MoneyReport).Single.AllClients)
+                Dim Report As MoneyReport = Application.OpenForms.OfType(Of MoneyReport).Single
+                Assert.True(Report.AllClients)
+                ' It builds at once: waited for, so that it is done before the next test resets the core.
+                Do Until Report.ResultList.VirtualListSize > 0 Or Now > Till
+                    Threading.Thread.Sleep(10)
+                Loop
             End Sub)
     End Sub
 
