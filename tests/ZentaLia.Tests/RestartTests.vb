@@ -55,6 +55,29 @@ Public Class RestartTests
     End Sub
 
     ''' <summary>
+    ''' The first start of the core on an empty database (the wizard's answers given as a silent
+    ''' install; its background workers left off).
+    ''' </summary>
+    Friend Shared Sub NewInstall()
+        EmptyDatabase()
+        Core.SILENT_INSTALL_DICT = New Dictionary(Of Object, Object) From {
+            {"db_ip", "127.0.0.1"}, {"db_port", "3306"}, {"db_name", "billing"}, {"db_login", "billing"},
+            {"db_pass", "billing"}, {"admin_login", "Admin"}, {"admin_pass", "secret1"}}
+        Core.NO_START_BG = True
+        Core.StartCore(True)
+    End Sub
+
+    ''' <summary>
+    ''' The end of NewInstall's core: its server stopped, the config folder put aside brought back.
+    ''' </summary>
+    Friend Shared Sub EndNewInstall(Saved As String)
+        StopServer()
+        Core.NO_START_BG = False
+        Core.SILENT_INSTALL_DICT = Nothing
+        StartSTests.RestoreConfig(Saved)
+    End Sub
+
+    ''' <summary>
     ''' Needs the local MariaDB (README). A first start of the core on an empty database (the
     ''' wizard's answers given as a silent install; its background workers left off), then two
     ''' tariffs, a group and three clients added by an API terminal of the wizard's administrator,
@@ -65,12 +88,7 @@ Public Class RestartTests
     Public Sub TariffsGroupAndClientsAddedAreThereAfterARestart()
         Dim Saved As String = StartSTests.PutConfigAside()
         Try
-            EmptyDatabase()
-            Core.SILENT_INSTALL_DICT = New Dictionary(Of Object, Object) From {
-                {"db_ip", "127.0.0.1"}, {"db_port", "3306"}, {"db_name", "billing"}, {"db_login", "billing"},
-                {"db_pass", "billing"}, {"admin_login", "Admin"}, {"admin_pass", "secret1"}}
-            Core.NO_START_BG = True
-            Core.StartCore(True)
+            NewInstall()
 
             Dim Admin = Core.MyParams.CashiersList.Single(Function(C) C.CashierLogin = "Admin")
             Dim SBG As New ServiceBG
@@ -173,10 +191,7 @@ Public Class RestartTests
             End SyncLock
             Assert.All({"SET_PARAMS", "GOOD_LOGIN", "PLUGINS_LIST", "SMS_PARAMS", "SET_TEMP_USERS"}, Sub(Verb) Assert.Contains(Verb, Sent))
         Finally
-            StopServer()
-            Core.NO_START_BG = False
-            Core.SILENT_INSTALL_DICT = Nothing
-            StartSTests.RestoreConfig(Saved)
+            EndNewInstall(Saved)
         End Try
     End Sub
 

@@ -695,7 +695,7 @@ Partial Class Settings
     Friend ImportDataSerarationChar As String
     Friend ExportDataSerarationChar As String
     Friend FilterConfigArr As List(Of FilterConfInfo)
-    Friend FlowCollectorTime As Integer
+    Friend FlowCollectorTime As Integer = 1
     Friend BadMikroREMOTE As Boolean
     Friend WEB_Language As String
     Friend NewClientsOnTXTImport As Boolean

@@ -137,13 +137,13 @@ Friend Class AddTik
     Private Sub AddTik_Shown(ByVal sender As Object, ByVal e As EventArgs) Handles Me.Shown
         Try
             FillTarifs()
-            ' A router index past the end means a new router, which is offered the port after the
-            ' last router's: a last FlowPort of 3 gives 1238. An existing router is shown 1234
-            ' plus its own FlowPort.
-            If MyParams.ConnectParams.Count <= TikInd And MyParams.ConnectParams.Count > 0 Then
-                FlowPort.Text = (1235 + MyParams.ConnectParams(MyParams.ConnectParams.Count - 1).FlowPort)
+            ' A router index past the end means a new router, which is offered the first free
+            ' port (the one it gets on OK). An existing router is shown its own FlowPort, the port
+            ' its listener takes.
+            If MyParams.ConnectParams.Count <= TikInd Then
+                FlowPort.Text = GetFirstFreeFlowPort()
             Else
-                FlowPort.Text = (1234 + MyParams.ConnectParams(TikInd).FlowPort)
+                FlowPort.Text = MyParams.ConnectParams(TikInd).FlowPort
             End If
             ' This is re-run so the PCQ box is enabled or disabled to match the queue choice as it
             ' stands when the form is shown.

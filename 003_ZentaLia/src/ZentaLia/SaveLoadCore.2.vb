@@ -1509,10 +1509,10 @@ NextShortcut:
                 Try
                     If IsNothing(SQLD) Then SQLD = New SQL("", False, False, False, True, False, False, False, True, False, 15) With {.Timeout = 15}
                     If SQLD.isConnected Then
-                        ' One traffic table per day, named "trafflow_" followed by yyyy-MM-dd. It
+                        ' One traffic table per day, named "trafflow2_" followed by yyyy-MM-dd. It
                         ' is created here if missing, on the separate NetFlow database when
                         ' UseOhterMySQL_NetFlow is set.
-                        Core_Base.MyParams.CurTable = "trafflow_" & Today.ToString("yyyy-MM-dd")
+                        Core_Base.MyParams.CurTable = "trafflow2_" & Today.ToString("yyyy-MM-dd")
                         Try
                             If Core_Base.MyParams.UseOhterMySQL_NetFlow Then
                                 Dim SQ As New SQL("", False, False, False, True, False, True, False, True, False, 15) With {.Timeout = 15}

@@ -1,0 +1,82 @@
+Imports System.Windows.Forms
+Imports Xunit
+Imports ZentaLia
+
+''' <summary>
+''' The flows of a new install: NetFlow packets of a router's client written by the server's flow
+''' writer, then shown and filtered in the activity window.
+''' </summary>
+<Collection("Core state")>
+Public Class NetFlowActivityTests
+
+    ''' <summary>
+    ''' Needs the local MariaDB (README). A new install (its settings as the first start leaves
+    ''' them), a router sending NetFlow and its client Flowov 10.0.0.21; a v5 packet of two flows
+    ''' (1.5 MB to 8.8.8.8, 0.7 MB from 1.1.1.1) sent to the router's flow port is written by the
+    ''' flow writer into today's table; the activity window lists both with their addresses and
+    ''' sizes, and the IP filter 8.8.8.8 (typed, then Enter) keeps that flow alone.
+    ''' </summary>
+    <Fact>
+    Public Sub NewInstallWritesTheFlowsTheActivityWindowShowsAndFilters()
+        Dim Saved As String = StartSTests.PutConfigAside()
+        Dim Writer As Threading.Thread = Nothing
+        Try
+            RestartTests.NewInstall()
+            Dim SBG As New ServiceBG
+            Dim T = RestartTests.ApiTerminal(Core.MyParams.CashiersList.Single(Function(C) C.CashierLogin = "Admin"))
+            SBG.ProcessCommand2({"ADD_TARIFF", "1", "Flows", "0", "0", "10240", "10240", "0", "0", "1", "10", "0", "0", "1"}, T)
+            Dim Home = Core.MyParams.Tarifs.Single(Function(X) X.Name = "Flows")
+            SBG.ProcessCommand2({"ADD_USER", "2", "Flowov", "flowov", "pass1", "10.0.0.21", "00:11:22:33:44:21", CStr(Home.GUID), "0"}, T)
+            SBG.ProcessCommand2({"ADD_MIKROTIK", "<MikroTikItem GUID=""353535"" IP=""127.0.0.1"" Port=""8728"" Login=""admin"" Enabled=""False"" UseNetFlow=""True"" GetTrafficAndSpeedFrom=""2"" LinkedTarifs=""" & Home.GUID & """ />"}, T)
+            Dim Router = Core.MyParams.ConnectParams.Single(Function(C) C.GUID = 353535)
+            Core.CheckFlowThreads()
+            Writer = New Threading.Thread(AddressOf Core.BG_Worker.FlowWriterObj.Go) With {.IsBackground = True}
+            Writer.Start()
+
+            Dim Packet(24 + 2 * 48 - 1) As Byte
+            Packet(1) = 5
+            Packet(3) = 2
+            For Each Flow In {(24, "10.0.0.21", "8.8.8.8", 1500000, 50000, 443), (72, "1.1.1.1", "10.0.0.21", 700000, 443, 50001)}
+                Array.Copy(Net.IPAddress.Parse(Flow.Item2).GetAddressBytes, 0, Packet, Flow.Item1, 4)
+                Array.Copy(Net.IPAddress.Parse(Flow.Item3).GetAddressBytes, 0, Packet, Flow.Item1 + 4, 4)
+                Array.Copy(BitConverter.GetBytes(Net.IPAddress.HostToNetworkOrder(Flow.Item4)), 0, Packet, Flow.Item1 + 20, 4)
+                Array.Copy({CByte(Flow.Item5 \ 256), CByte(Flow.Item5 Mod 256), CByte(Flow.Item6 \ 256), CByte(Flow.Item6 Mod 256)}, 0, Packet, Flow.Item1 + 32, 4)
+                Packet(Flow.Item1 + 38) = 6
+            Next
+            Using Sender As New Net.Sockets.UdpClient
+                Sender.Send(Packet, Packet.Length, "127.0.0.1", Router.FlowPort)
+            End Using
+            ' Both flows wait for the writer's minute (FlowCollectorTime minutes); the minute is
+            ' taken as passed.
+            Dim Flowov = Core.UsersArray.Single(Function(U) U.Autorize.Client = "Flowov")
+            Dim IP = Flowov.Autorize.IP_MAC(0)
+            Assert.True(ConsoleWindows24.PumpUntil(Function() IP.LastMinuteFlow2.Count = 2, 10), "the flows were not collected")
+            Flowov.ActiveState.LastFlowMinuteStart = Now.AddMinutes(-1)
+            Core.BG_Worker.FlowWriterObj.LastWriteMinuteFlow = Now.AddMinutes(-1)
+            Dim Table As String = "trafflow2_" & Today.ToString("yyyy-MM-dd")
+            Assert.True(ConsoleWindows24.PumpUntil(Function() New SQL("", , , , True, , , , True, , 0).ReadSQLQuery("SELECT COUNT(*) FROM `" & Table & "`", False)?(0)(0) = 2, 20), "the flows were not written")
+
+            ConsoleWindows24.OnWindowThread(
+                Sub()
+                    Dim F As New Activity With {.AllClients = True}
+                    F.Show()
+                    F.TabControl1.SelectedIndex = 1
+                    Assert.True(ConsoleWindows24.PumpUntil(Function() F.FlowList.VirtualListSize = 2), "the flows page shows " & F.FlowList.VirtualListSize & " flows")
+                    Dim Shown = Enumerable.Range(0, 2).Select(Function(i) String.Join(" ", F.FlowList.Items(i).SubItems.Cast(Of ListViewItem.ListViewSubItem).Select(Function(S) S.Text))).ToList
+                    Assert.True(Shown.Exists(Function(S) S.Contains("8.8.8.8:443") And S.Contains("1 500 000")) And Shown.Exists(Function(S) S.Contains("1.1.1.1:443") And S.Contains("700 000")), String.Join(" | ", Shown))
+                    F.FilterButton.PerformClick()
+                    F.IPText.Text = "8.8.8.8"
+                    GetType(Control).GetMethod("OnKeyDown", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(F.IPText.Control, {New KeyEventArgs(Keys.Enter)})
+                    Assert.True(ConsoleWindows24.PumpUntil(Function() F.FlowList.VirtualListSize = 1, 5), "the IP filter left " & F.FlowList.VirtualListSize & " flows")
+                    Assert.Contains("8.8.8.8:443", F.FlowList.Items(0).SubItems(3).Text)
+                End Sub)
+        Finally
+            If Not IsNothing(Writer) Then Writer.Abort()
+            Core.FlowListeners.States.ForEach(Sub(S) S.UDP.Close())
+            Core.FlowListeners.States.Clear()
+            Core.MyParams.ConnectParams.RemoveAll(Function(C) C.GUID = 353535)
+            RestartTests.EndNewInstall(Saved)
+        End Try
+    End Sub
+
+End Class
