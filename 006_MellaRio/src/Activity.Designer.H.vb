@@ -442,12 +442,16 @@ Partial Class Activity
         Me.DataText2.Size = New System.Drawing.Size(100, 25)
         Me.IPText.AutoSize = False
         Me.IPText.Size = New System.Drawing.Size(100, 25)
+        Me.IPText.TextBox.MinimumSize = New System.Drawing.Size(100, 0)
         Me.PortText.AutoSize = False
         Me.PortText.Size = New System.Drawing.Size(100, 25)
+        Me.PortText.TextBox.MinimumSize = New System.Drawing.Size(100, 0)
         Me.SizeText.AutoSize = False
         Me.SizeText.Size = New System.Drawing.Size(100, 25)
+        Me.SizeText.TextBox.MinimumSize = New System.Drawing.Size(100, 0)
         Me.HostText.AutoSize = False
         Me.HostText.Size = New System.Drawing.Size(100, 25)
+        Me.HostText.TextBox.MinimumSize = New System.Drawing.Size(100, 0)
         Me.MyDate1.AutoSize = False
         Me.MyDate1.Size = New System.Drawing.Size(100, 25)
         Me.MyDate2.AutoSize = False
