@@ -1,14 +1,15 @@
 ' Stand-in for a RouterOS router's API service (TCP, port 8728 by default), for 003_ZentaLia's
 ' router sync (MikroBILL/MikroTik.vb and the MT_Controller/SyncStates code that drives it).
 ' Written from that client: each word is a length prefix (1 to 5 bytes) and its bytes (code page
-' 1251), a sentence ends with an empty word; replies are !re sentences and one !done (or !trap).
+' 1251), a sentence ends with an empty word; replies are !re sentences and one !done.
 ' Login: "/login =name= =password=" (plain), or a bare "/login" that gets a challenge (=ret=) and
 ' then "/login =name= =response=00<md5 of 0, password, challenge>". Menus are kept in memory:
 ' "<menu>/add" makes an item (=.id=*N, answered with =ret=*N), "set", "enable", "disable" and
 ' "remove" change items by =.id= or =numbers= (several separated by commas), "print"/"getall"
 ' list them (?name=value queries must all match; =count-only= answers =ret=count). Other commands
-' are answered with !done. Seeded: the user and its group (full rights), the system resource
-' (version), the clock and connection tracking.
+' are answered with !done; a refused one (a wrong login too) with !trap and then !done, as a router
+' ends every reply. Seeded: the user and its group (full rights), the system resource (version),
+' the clock and connection tracking.
 Imports System.Net
 Imports System.Net.Sockets
 Imports System.Security.Cryptography
@@ -111,9 +112,11 @@ Public Class RouterOSApi
                             Send(S, Reply, Tag)
                             Continue Do
                         End If
-                        Reply.Add(If(Logged, New List(Of String) From {"!done"}, New List(Of String) From {"!trap", "=message=invalid user name or password (6)"}))
+                        If Not Logged Then Reply.Add(New List(Of String) From {"!trap", "=message=invalid user name or password (6)"})
+                        Reply.Add(New List(Of String) From {"!done"})
                     ElseIf Not Logged Then
                         Reply.Add(New List(Of String) From {"!trap", "=message=not logged in"})
+                        Reply.Add(New List(Of String) From {"!done"})
                     ElseIf Cmd = "/quit" Then
                         Reply.Add(New List(Of String) From {"!fatal", "=message=session terminated on request"})
                         Send(S, Reply, Tag)

@@ -13,7 +13,7 @@ Friend Class ConsoleWindows24
     ''' Runs Body on a window thread of its own (MyConfigTests.OnWindowThread); the windows it
     ''' left open are disposed at its end.
     ''' </summary>
-    Friend Shared Sub OnWindowThread(Body As Action)
+    Friend Shared Sub OnWindowThread(Body As Action, Optional Seconds As Integer = 60)
         MyConfigTests.OnWindowThread(Sub()
                                          ' An exception a window's handler lets out ends the program's message loop
                                          ' (Application.Exit under Mono): it fails the test.
@@ -30,7 +30,7 @@ Friend Class ConsoleWindows24
                                                  Try : F.Dispose() : Catch : End Try
                                              Next
                                          End Try
-                                     End Sub)
+                                     End Sub, Seconds)
     End Sub
 
     Friend Shared Function PumpUntil(Done As Func(Of Boolean), Optional Seconds As Integer = 20) As Boolean

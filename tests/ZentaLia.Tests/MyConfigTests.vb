@@ -15,10 +15,10 @@ Public Class MyConfigTests
     End Sub
 
     ''' <summary>
-    ''' Runs Body on a window thread of its own and waits for it at most a minute; what it throws
+    ''' Runs Body on a window thread of its own and waits for it at most Seconds; what it throws
     ''' fails the test.
     ''' </summary>
-    Friend Shared Sub OnWindowThread(Body As Action)
+    Friend Shared Sub OnWindowThread(Body As Action, Optional Seconds As Integer = 60)
         Dim Err As Exception = Nothing
         Dim T As New Threading.Thread(Sub()
                                           Try
@@ -30,7 +30,7 @@ Public Class MyConfigTests
         T.SetApartmentState(Threading.ApartmentState.STA)
         T.IsBackground = True
         T.Start()
-        Assert.True(T.Join(60000), "the settings window did not finish within a minute")
+        Assert.True(T.Join(Seconds * 1000), "the settings window did not finish in time")
         If Not IsNothing(Err) Then Throw New Exception("settings window", Err)
     End Sub
 

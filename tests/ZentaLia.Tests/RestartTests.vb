@@ -14,7 +14,7 @@ Public Class RestartTests
     ''' <summary>
     ''' Drops every table of the local database "billing", so the first start creates them again.
     ''' </summary>
-    Private Shared Sub EmptyDatabase()
+    Friend Shared Sub EmptyDatabase()
         Using C As New MySqlConnection("Server=127.0.0.1;Port=3306;Database=billing;User ID=billing;Password=billing")
             C.Open()
             Dim Tables As New List(Of String)

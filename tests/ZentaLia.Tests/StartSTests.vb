@@ -40,7 +40,7 @@ Public Class StartSTests
         End Try
     End Sub
 
-    Private Shared Function StartCoreProcess() As Process
+    Friend Shared Function StartCoreProcess() As Process
         Dim Exe As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "App.exe")
         Dim PSI As New ProcessStartInfo
         If IsNothing(Type.GetType("Mono.Runtime")) Then
@@ -82,7 +82,7 @@ Public Class StartSTests
         End SyncLock
     End Function
 
-    Private Shared Sub StopCoreProcess(P As Process)
+    Friend Shared Sub StopCoreProcess(P As Process)
         If IsNothing(P) Then Exit Sub
         Try
             If Not P.HasExited Then P.Kill()

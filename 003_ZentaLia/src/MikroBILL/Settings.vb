@@ -123,7 +123,7 @@ Partial Class Settings
     ''' threshold, so such a check fires on first use.
     ''' </summary>
     Friend UpdatesLastDate As Date
-    Friend TrafficMoneySaveInterval As Integer
+    Friend TrafficMoneySaveInterval As Integer = 5
     Friend LastWinACMErefresh As Date
     Friend TikForActivation As Long
     Friend MinSpaceForLogs As Integer
@@ -836,7 +836,7 @@ Partial Class Settings
     ''' Short holds -32768 to 32767. Converting a larger value, such as 40000, into this field
     ''' throws OverflowException.
     ''' </summary>
-    Friend CMDsPerTick As Short
+    Friend CMDsPerTick As Short = 10
     Friend ManyRunsAlarm As Boolean
     Friend UseAgent As Boolean
     Friend AdminsTel As String
@@ -1541,7 +1541,7 @@ Partial Class Settings
     Friend DSN
     Friend DSN_Login
     Friend DSN_Pass
-    Friend DBsyncTime As Integer
+    Friend DBsyncTime As Integer = 10
     Friend NoMoneyToWEB As Boolean
     Friend Server_IP As String
     Friend WEB_CapPort As Integer

@@ -199,7 +199,7 @@ Friend Class AddTik
             ' and the group offsets below depend on that.
             For i As Integer = 0 To MyParams.Tarifs.Count - 2
                 sItem = New ListViewItem(MyParams.Tarifs(i).Name, 0)
-                If TikInd > -1 And TikInd < MyParams.ConnectParams.Count - 1 Then
+                If TikInd > -1 And TikInd < MyParams.ConnectParams.Count Then
                     If MyParams.ConnectParams.Count > TikInd Then
                         sItem.Checked = (MyParams.ConnectParams(TikInd).LinkedTarifs.IndexOf(MyParams.Tarifs(i).GUID) > -1)
                     Else

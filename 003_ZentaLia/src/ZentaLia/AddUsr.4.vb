@@ -139,7 +139,7 @@ Partial Class AddUsr
                         IpMacList(InfoInd).MAC = MACs(x)
                         IpMacList(InfoInd).Comment = Comments(x)
                     Else
-                        Dim NewInfo As New Settings.IP_MAC_Info(IPs(x), MACs(x), 0, Comments(x), 0L, U)
+                        Dim NewInfo As New Settings.IP_MAC_Info(IPs(x), MACs(x), ConvertIPtoINT(IPs(x)), Comments(x), 0L, U)
                         NewInfo.Acc_index = AccIndexes(x)
                         If Logins.Count > x Then
                             NewInfo.AdditionalCrendential.Login = Logins(x)
@@ -155,7 +155,7 @@ Partial Class AddUsr
                 IpMacList = New List(Of Settings.IP_MAC_Info)
 
                 For x As Integer = 0 To IPs.Count - 1
-                    Dim NewInfo As New Settings.IP_MAC_Info(IPs(x), MACs(x), 0, Comments(x), 0L, U)
+                    Dim NewInfo As New Settings.IP_MAC_Info(IPs(x), MACs(x), ConvertIPtoINT(IPs(x)), Comments(x), 0L, U)
                     NewInfo.Acc_index = AccIndexes(x)
                     If Logins.Count > x Then
                         NewInfo.AdditionalCrendential.Login = Logins(x)

@@ -93,8 +93,13 @@ Partial Module Core
                     End If
                     NewList.Add(Obj)
                 Next
-                ' Objects whose connection is gone leave their threads and close.
-                For Each Obj In MyParams.MTikObjects
+                ' Objects whose connection is gone (or that a configuration read replaced) leave
+                ' their threads and close.
+                Dim Gone As New List(Of MikroTikObjects)(MyParams.MTikObjects)
+                For Each TC In MT_ThreadController
+                    Gone.AddRange(TC.MT_Base_Obj.MT_Objs)
+                Next
+                For Each Obj In Gone
                     If NewList.IndexOf(Obj) < 0 Then
                         For Each TC In MT_ThreadController
                             SyncLock TC.MT_Base_Obj.MT_Objs

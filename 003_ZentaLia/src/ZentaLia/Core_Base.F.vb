@@ -339,8 +339,8 @@ Partial Module Core
         Try
             Dim TarifGUID As Long = USR.Billing.Tarif.GUID
             Dim Linked As Boolean = MyParams.ConnectParams.Exists(Function(C) C.LinkedTarifs.IndexOf(TarifGUID) > -1)
-            For Each MT As Settings.Connection In MyParams.ConnectParams
-                If Not Linked OrElse MT.LinkedTarifs.IndexOf(TarifGUID) > -1 Then MT.NeedToSync = NeedToSync
+            For Each Obj As MikroTikObjects In MyParams.MTikObjects
+                If Not Linked OrElse Obj.MyConnection.LinkedTarifs.IndexOf(TarifGUID) > -1 Then Obj.NeedToSync = NeedToSync
             Next
         Catch ex As Exception
             ErrorToLog(ex)

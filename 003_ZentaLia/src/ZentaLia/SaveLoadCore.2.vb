@@ -1,4 +1,4 @@
-Imports System.Management
+﻿Imports System.Management
 Imports System.Net.Mail
 Imports System.Text.RegularExpressions
 Imports Microsoft.Win32
@@ -1899,7 +1899,8 @@ OnlyConfCheckLine:
                     ErrorToLog(ex, "", False, False, False)
                 End Try
 
-                ' The first router object is always tied to the first connection.
+                ' The first router object is always tied to the first connection. The background
+                ' loop's next pass hands the routers to their threads (ReFillMikroTiks).
                 Try
                     If MyParams.MTikObjects.Count > 0 Then
                         MyParams.MTikObjects(0).MTik.IamaFirstTik = True
@@ -1907,6 +1908,7 @@ OnlyConfCheckLine:
                             MyParams.MTikObjects(0).MyConnection = MyParams.ConnectParams(0)
                         End If
                     End If
+                    NextReinitTiksTime = Now
                 Catch ex As Exception
                     ErrorToLog(ex, "", False, False, False)
                 End Try

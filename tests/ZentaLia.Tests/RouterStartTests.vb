@@ -1,0 +1,228 @@
+Imports System.Reflection
+Imports System.Windows.Forms
+Imports Xunit
+Imports ZentaLia
+Imports ZentaLia.Tests.ConsoleWindows24
+
+''' <summary>
+''' A new install's routers from the program's own start: the core's first start on an empty
+''' database (App.exe /svc, the wizard's answers given as a silent install), the console's start
+''' form Init opening the main window, the tariff "home" made in its lists window, and the
+''' routers of the settings window's router list against the RouterOS API stand-in (stubs/RouterOS,
+''' user billing, password tik-secret).
+''' </summary>
+<Collection("Core state")>
+Public Class RouterStartTests
+
+    Private Shared ReadOnly Started As FieldInfo = GetType(Core).GetField("CoreStarted", BindingFlags.NonPublic Or BindingFlags.Static)
+
+    ''' <summary>
+    ''' The core's first start, the console's start form and the tariff "home" made in the lists
+    ''' window of its main window; then Body on that window thread with the main window, the
+    ''' stand-in and its port.
+    ''' </summary>
+    Private Shared Sub FromTheStart(Body As Action(Of MainForm, RouterOSApi, Integer))
+        Dim Api As New RouterOSApi("billing", "tik-secret")
+        Dim Port As Integer = Api.Start()
+        Dim Saved As String = StartSTests.PutConfigAside()
+        RestartTests.EmptyDatabase()
+        Started.SetValue(Nothing, False)
+        GetType(Core).GetField("UsersDB", BindingFlags.NonPublic Or BindingFlags.Static).SetValue(Nothing, Nothing)
+        Core.SILENT_INSTALL_DICT = New Dictionary(Of Object, Object) From {
+            {"db_ip", "127.0.0.1"}, {"db_port", "3306"}, {"db_name", "billing"}, {"db_login", "billing"},
+            {"db_pass", "billing"}, {"admin_login", "Admin"}, {"admin_pass", "secret1"}}
+        Core.NO_START_BG = True
+        Try
+            Core.StartCore(True)
+            OnWindowThread(Sub()
+                               Call New Init().Show()
+                               Assert.True(PumpUntil(Function() Not IsNothing(Core.MainFRM) AndAlso Core.MainFRM.Visible), "the start opened no main window")
+                               Core.MainFRM.ГруппыToolStripMenuItem.PerformClick()
+                               Dim Lists = Opened(Of GRPForm)()
+                               Dialog(Of ADD_Tarif)(Sub() Lists.ToolStripButton1.PerformClick(),
+                                                    Sub(T)
+                                                        T.NameText.Text = "home"
+                                                        T.OKButton.PerformClick()
+                                                        T.CButton.PerformClick()
+                                                    End Sub)
+                               Lists.Close()
+                               Body(Core.MainFRM, Api, Port)
+                           End Sub, 150)
+        Finally
+            For Each C In Core.MyParams.ConnectParams.ToList
+                C.Enabled = False
+                Core.MyParams.ConnectParams.Remove(C)
+            Next
+            Core.ReFillMikroTiks(0, Core.TikActionInfo.Remove)
+            Api.Stop()
+            RestartTests.StopServer()
+            Started.SetValue(Nothing, False)
+            Core.NO_START_BG = False
+            Core.SILENT_INSTALL_DICT = Nothing
+            StartSTests.RestoreConfig(Saved)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' The router window of the settings window's router list, worked by Work (a new router
+    ''' when Existing is Nothing).
+    ''' </summary>
+    Private Shared Sub RouterWindow(M As MainForm, Work As Action(Of AddTik), Optional Existing As Settings.Connection = Nothing)
+        Dim F = SettingsWindow(M)
+        If IsNothing(Existing) Then
+            Assert.True(Dialog(Of AddTik)(Sub() F.ToolStripButton4.PerformClick(), Work))
+        Else
+            F.TiksList.Items.Cast(Of ListViewItem).Single(Function(I) CLng(I.Tag) = Existing.GUID).Selected = True
+            Assert.True(Dialog(Of AddTik)(Sub() F.ToolStripButton5.PerformClick(), Work))
+        End If
+        F.Close()
+    End Sub
+
+    Private Shared Sub Fill(W As AddTik, Port As Integer, Pass As String)
+        W.MTSrvText.Text = "127.0.0.1"
+        W.MTSrvPort.Text = CStr(Port)
+        W.MTSrvLogin.Text = "billing"
+        W.MTSrvPass.Text = Pass
+    End Sub
+
+    ''' <summary>
+    ''' A client of the tariff "home" made in the card of the main window's add item.
+    ''' </summary>
+    Private Shared Sub NewClient(M As MainForm, Name As String, IP As String)
+        M.AddClientMenu.PerformClick()
+        Dim Card = Opened(Of AddUsr)()
+        Card.NameText.Text = Name
+        Card.LoginText.Text = Name
+        Card.PassText.Text = "pass-" & Name
+        Card.TarifsBOX.Text = "home"
+        Card.IpText.Text = IP
+        Card.Button1.PerformClick()
+        Card.Close()
+    End Sub
+
+    ''' <summary>
+    ''' A router on the stand-in with "home" ticked, added in the settings window and set up.
+    ''' </summary>
+    Private Shared Sub AddRouter(M As MainForm, Api As RouterOSApi, Port As Integer)
+        RouterWindow(M, Sub(W)
+                            Fill(W, Port, "tik-secret")
+                            W.TarifsList.Items.Cast(Of ListViewItem).Single(Function(I) I.Text = "home").Checked = True
+                            W.OKButton.PerformClick()
+                        End Sub)
+        Assert.True(PumpUntil(Function() Api.Items("/ip/firewall/nat").Count >= 4, 40), "the router was not set up")
+    End Sub
+
+    Private Shared Function InAddressList(Api As RouterOSApi, IP As String) As Boolean
+        SyncLock Api.Menus
+            Return Api.Items("/ip/firewall/address-list").Exists(Function(I) I.ContainsKey("address") AndAlso I("address") = IP)
+        End SyncLock
+    End Function
+
+    ''' <summary>
+    ''' The router's test in its window: a wrong password is answered with the wrong-login message
+    ''' within seconds, the right one with the success message.
+    ''' </summary>
+    <Fact>
+    Public Sub WrongRouterPasswordIsAnswered()
+        Dim Wrong As String = Nothing, Right As String = Nothing
+        FromTheStart(Sub(M, Api, Port)
+                         RouterWindow(M, Sub(W)
+                                             Fill(W, Port, "bad")
+                                             Dim T0 As Date = Now
+                                             Wrong = MessageShown(Sub() W.Button2.PerformClick())
+                                             Assert.True((Now - T0).TotalSeconds < 10, "the wrong password was answered late")
+                                             W.MTSrvPass.Text = "tik-secret"
+                                             Right = MessageShown(Sub() W.Button2.PerformClick())
+                                             W.CButton.PerformClick()
+                                         End Sub)
+                     End Sub)
+        Assert.StartsWith("Strings(611)" & vbNewLine & "Strings(917)", Wrong)
+        Assert.Equal("Strings(286)", Right)
+    End Sub
+
+    ''' <summary>
+    ''' A router added with "home" ticked is set up, and two clients of "home" made afterwards in
+    ''' the card reach it: their addresses in its address lists.
+    ''' </summary>
+    <Fact>
+    Public Sub ClientsMadeInTheCardReachTheRouter()
+        FromTheStart(Sub(M, Api, Port)
+                         AddRouter(M, Api, Port)
+                         NewClient(M, "client7", "10.24.0.7")
+                         NewClient(M, "client8", "10.24.0.8")
+                         Assert.True(PumpUntil(Function() InAddressList(Api, "10.24.0.7") And InAddressList(Api, "10.24.0.8"), 40), "the clients did not reach the router")
+                     End Sub)
+    End Sub
+
+    ''' <summary>
+    ''' After a restart (App.exe /svc on the configuration the console saved) the router is
+    ''' logged in to and read again.
+    ''' </summary>
+    <Fact>
+    Public Sub RouterIsAskedAgainAfterARestart()
+        Dim P As Process = Nothing
+        Try
+            FromTheStart(Sub(M, Api, Port)
+                             AddRouter(M, Api, Port)
+                             ' The restarted server's internet check asks this machine.
+                             Core.MyParams.PingCheckURL = "http://127.0.0.1/generate_204"
+                             Core.MyParams.PingCheckHost = "127.0.0.1"
+                             Core.MyParams.PingCheckIP = "127.0.0.1"
+                             Core.SLC.SaveCFG(True)
+                             Dim C = Core.MyParams.ConnectParams.Single
+                             C.Enabled = False
+                             Core.ReFillMikroTiks(C.GUID, Core.TikActionInfo.Edit)
+                             RestartTests.StopServer()
+                             SyncLock Api.Sentences
+                                 Api.Sentences.Clear()
+                             End SyncLock
+                             P = StartSTests.StartCoreProcess()
+                             P.StandardInput.Close()
+                             Assert.True(PumpUntil(Function()
+                                                       SyncLock Api.Sentences
+                                                           Return Api.Sentences.Contains("/ip/firewall/nat/print")
+                                                       End SyncLock
+                                                   End Function, 90), "the restarted server did not ask the router")
+                         End Sub)
+        Finally
+            StartSTests.StopCoreProcess(P)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' The router's tariff, kept in the configuration, is ticked in the router's edit window
+    ''' after the configuration is read again.
+    ''' </summary>
+    <Fact>
+    Public Sub RouterTariffStaysTickedInItsEditWindow()
+        Dim Ticked As Boolean = False
+        FromTheStart(Sub(M, Api, Port)
+                         AddRouter(M, Api, Port)
+                         Core.SLC.SaveCFG(True)
+                         RestartTests.StopServer()
+                         Core.SLC.ReadCFG()
+                         RouterWindow(M, Sub(W)
+                                             Ticked = W.TarifsList.Items.Cast(Of ListViewItem).Single(Function(I) I.Text = "home").Checked
+                                             W.CButton.PerformClick()
+                                         End Sub, Core.MyParams.ConnectParams.Single)
+                     End Sub)
+        Assert.True(Ticked, "home is not ticked")
+    End Sub
+
+    ''' <summary>
+    ''' A new install starts with the router commands a pass and the database sync interval the
+    ''' settings window accepts.
+    ''' </summary>
+    <Fact>
+    Public Sub NewInstallStartsWithIntervalsTheSettingsWindowAccepts()
+        FromTheStart(Sub(M, Api, Port)
+                         Dim F = SettingsWindow(M)
+                         Assert.Equal("10", F.CMDsPerTick.Text)
+                         Assert.NotEqual(Core.Bad_Data_Color, F.CMDsPerTick.ForeColor)
+                         Assert.Equal("10", F.DSNt.Text)
+                         Assert.NotEqual(Core.Bad_Data_Color, F.DSNt.ForeColor)
+                         F.Close()
+                     End Sub)
+    End Sub
+
+End Class
