@@ -1,4 +1,4 @@
-Imports System.Management
+﻿Imports System.Management
 Imports System.Net.Mail
 Imports System.Text.RegularExpressions
 Imports Microsoft.Win32
@@ -1509,10 +1509,10 @@ NextShortcut:
                 Try
                     If IsNothing(SQLD) Then SQLD = New SQL("", False, False, False, True, False, False, False, True, False, 15) With {.Timeout = 15}
                     If SQLD.isConnected Then
-                        ' One traffic table per day, named "trafflow_" followed by yyyy-MM-dd. It
+                        ' One traffic table per day, named "trafflow2_" followed by yyyy-MM-dd. It
                         ' is created here if missing, on the separate NetFlow database when
                         ' UseOhterMySQL_NetFlow is set.
-                        Core_Base.MyParams.CurTable = "trafflow_" & Today.ToString("yyyy-MM-dd")
+                        Core_Base.MyParams.CurTable = "trafflow2_" & Today.ToString("yyyy-MM-dd")
                         Try
                             If Core_Base.MyParams.UseOhterMySQL_NetFlow Then
                                 Dim SQ As New SQL("", False, False, False, True, False, True, False, True, False, 15) With {.Timeout = 15}
@@ -1899,7 +1899,8 @@ OnlyConfCheckLine:
                     ErrorToLog(ex, "", False, False, False)
                 End Try
 
-                ' The first router object is always tied to the first connection.
+                ' The first router object is always tied to the first connection. The background
+                ' loop's next pass hands the routers to their threads (ReFillMikroTiks).
                 Try
                     If MyParams.MTikObjects.Count > 0 Then
                         MyParams.MTikObjects(0).MTik.IamaFirstTik = True
@@ -1907,6 +1908,7 @@ OnlyConfCheckLine:
                             MyParams.MTikObjects(0).MyConnection = MyParams.ConnectParams(0)
                         End If
                     End If
+                    NextReinitTiksTime = Now
                 Catch ex As Exception
                     ErrorToLog(ex, "", False, False, False)
                 End Try
