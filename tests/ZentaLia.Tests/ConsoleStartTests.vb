@@ -118,6 +118,18 @@ Public Class ConsoleStartTests
             End Sub)
     End Sub
 
+    ''' <summary>
+    ''' The console's own menu hangs on its tray icon, which shows.
+    ''' </summary>
+    <Fact>
+    Public Sub TrayIconShowsWithTheConsolesMenu()
+        WithStartedConsole(
+            Sub(F)
+                Assert.True(F.NotifyIcon1.Visible)
+                Assert.NotNull(F.NotifyIcon1.Icon)
+            End Sub)
+    End Sub
+
     <Fact>
     Public Sub TextTypedInTheSearchBoxNarrowsTheList()
         WithStartedConsole(
