@@ -22,6 +22,7 @@ Partial Class GRPForm
         NowCheckedServices = New List(Of Long)
         If UsrsList.Count = 1 Then NowCheckedServices.AddRange(UsrsList(0).Billing.CurServices.ConvertAll(Function(C) C.DstGUID))
         For Each Box As ToolStripTextBox In {SearchBOX1, SearchBOX2, SearchBOX3}
+            KeepResourceWidth(Box, GetType(GRPForm))
             Box.Text = Strings(127)
             Box.ForeColor = Color.FromKnownColor(KnownColor.ControlDarkDark)
         Next

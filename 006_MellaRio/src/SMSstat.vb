@@ -24,6 +24,7 @@ Partial Class SMSstat
 
 #Region "Reading"
     Private Sub SMSstat_Shown(sender As Object, e As EventArgs) Handles Me.Shown
+        KeepResourceWidth(SearchText, GetType(SMSstat))
         SearchText_LostFocus(SearchText, Nothing)
         ToolStripButton3_Click(Me, Nothing)
     End Sub

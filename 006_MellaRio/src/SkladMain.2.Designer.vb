@@ -111,6 +111,7 @@ Partial Class SkladMain
         Me.SearchBOX2.ForeColor = System.Drawing.SystemColors.ControlDarkDark
         Me.SearchBOX2.Name = "SearchBOX2"
         Me.SearchBOX2.Size = New System.Drawing.Size(200, 25)
+        Me.SearchBOX2.TextBox.MinimumSize = New System.Drawing.Size(200, 0)
         Me.ToolStripSeparator2.Name = "ToolStripSeparator2"
         Me.ToolStripDropDownButton1.Image = Global.MellaRio.My.Resources.Resources.tag_red_2596
         Me.ToolStripDropDownButton1.Name = "ToolStripDropDownButton1"

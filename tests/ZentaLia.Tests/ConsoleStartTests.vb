@@ -144,6 +144,22 @@ Public Class ConsoleStartTests
     End Sub
 
     ''' <summary>
+    ''' The search boxes of the stock window and the message log keep their width (under Mono a
+    ''' tool strip's text box was 1 pixel wide and could not be typed into).
+    ''' </summary>
+    <Fact>
+    Public Sub StockAndMessageLogSearchBoxesCanBeTypedInto()
+        WithStartedConsole(
+            Sub(F)
+                F.StockMenu.PerformClick()
+                F.SendedMesagesMenu.PerformClick()
+                Application.DoEvents()
+                Assert.Equal(200, Application.OpenForms.OfType(Of SkladMain).Single.SearchBOX2.TextBox.Width)
+                Assert.Equal(150, Application.OpenForms.OfType(Of SMSstat).Single.SearchText.TextBox.Width)
+            End Sub)
+    End Sub
+
+    ''' <summary>
     ''' The filter panel's list (OR mode) offers the console's tariff; with nothing ticked it hides
     ''' no one.
     ''' </summary>
