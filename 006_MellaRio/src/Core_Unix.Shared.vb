@@ -8,9 +8,16 @@ Partial Module Core_Unix
     ''' <summary>
     ''' The foreground window: the handle of the program's active form, the one that holds the
     ''' keyboard focus (Mono's Form.ActiveForm waits for the window manager, which leaves a borderless
-    ''' menu window just shown out); zero when none of its forms has it.
+    ''' menu window just shown out); while a mouse button is held, the form under the pointer (a
+    ''' click elsewhere takes no focus from a menu window); zero when none of its forms has it.
     ''' </summary>
     Friend Function ActiveFormHandle() As IntPtr
+        If Control.MouseButtons <> MouseButtons.None Then
+            For Each F As Form In Application.OpenForms.Cast(Of Form).Reverse
+                If F.Visible AndAlso F.Bounds.Contains(Control.MousePosition) Then Return F.Handle
+            Next
+            Return IntPtr.Zero
+        End If
         For Each F As Form In Application.OpenForms
             If F.ContainsFocus Then Return F.Handle
         Next

@@ -199,6 +199,43 @@ Public Class ConsoleStartTests
             End Sub)
     End Sub
 
+    ''' <summary>
+    ''' The filter panel opened by its tool button, a tariff ticked, then a mouse press outside it:
+    ''' the panel hides and its tariff narrows the list (under Mono a click outside took no focus
+    ''' from the panel, which stayed open behind the window, and the next opening laid a second
+    ''' panel over it).
+    ''' </summary>
+    <Fact>
+    Public Sub FilterPanelHidesOnAPressOutsideAndItsTariffNarrowsTheList()
+        WithStartedConsole(
+            Sub(F)
+                ClientsOn("Tarif100", "Ivanov")
+                ClientsOn("Tarif200", "Sidorov")
+                Dim State As Reflection.FieldInfo = GetType(Form).Assembly.GetType("System.Windows.Forms.XplatUIX11").GetField("MouseState", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static)
+                Dim Started As Date = Now, HidByItself As Boolean = True
+                Dim Tm As New Timer With {.Interval = 50}
+                AddHandler Tm.Tick, Sub()
+                                        Dim Panel As MenuForm = Application.OpenForms.OfType(Of MenuForm).FirstOrDefault(Function(M) M.Visible)
+                                        If IsNothing(Panel) Then Exit Sub
+                                        Panel.Items.Single(Function(I) I.Text = "Tarif200").Checked = True
+                                        Panel.MenuList.Focus()
+                                        Panel.Location = New Drawing.Point(Cursor.Position.X + 10, Cursor.Position.Y + 10)
+                                        State.SetValue(Nothing, MouseButtons.Left)
+                                        If (Now - Started).TotalSeconds > 3 Then HidByItself = False : Panel.Visible = False
+                                    End Sub
+                Tm.Start()
+                Try
+                    F.ToolStripDropDownButton2_777.PerformClick()
+                Finally
+                    Tm.Dispose()
+                    State.SetValue(Nothing, MouseButtons.None)
+                End Try
+                Assert.True(HidByItself)
+                Assert.True(Rows(F, 1))
+                Assert.Equal("Sidorov", F.UsersList.Items(0).Text)
+            End Sub)
+    End Sub
+
     <Fact>
     Public Sub PaymentMadeThroughTheClientMenuIsInThePaymentsReport()
         WithStartedConsole(
