@@ -83,7 +83,13 @@ Public Class ConsoleWebNewsUpdatesTests
                                                Sub(A)
                                                    Page = CStr(A.NewsBrowser.Tag)
                                                    Made = NewsRow(Page.Substring(Page.LastIndexOf("=") + 1))
+                                                   ' The OK first shows the link menu with its title and waits until it
+                                                   ' is left: a press outside it hides it.
+                                                   Dim Outside As New Timer With {.Interval = 200}
+                                                   AddHandler Outside.Tick, Sub() Application.OpenForms.OfType(Of MenuForm).Where(Function(W) W.Visible).ToList.ForEach(Sub(W) W.Visible = False)
+                                                   Outside.Start()
                                                    Said = MessageShown(Sub() A.OKButton.PerformClick())
+                                                   Outside.Stop()
                                                End Sub)
                        End Sub)
         Assert.Matches("^/kassa/newseditor/index\.php\?isnew=1&secret=s24&id=\d+$", Page)

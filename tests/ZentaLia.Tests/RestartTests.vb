@@ -60,6 +60,8 @@ Public Class RestartTests
     ''' </summary>
     Friend Shared Sub NewInstall()
         EmptyDatabase()
+        ' A start run by an earlier test leaves the core marked started.
+        GetType(Core).GetField("CoreStarted", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).SetValue(Nothing, False)
         Core.SILENT_INSTALL_DICT = New Dictionary(Of Object, Object) From {
             {"db_ip", "127.0.0.1"}, {"db_port", "3306"}, {"db_name", "billing"}, {"db_login", "billing"},
             {"db_pass", "billing"}, {"admin_login", "Admin"}, {"admin_pass", "secret1"}}
