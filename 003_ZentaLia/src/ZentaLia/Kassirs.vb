@@ -26,15 +26,6 @@ Friend Class Kassirs
         CashiersList.EndUpdate()
     End Sub
 
-#If Mikrotik Then
-    Private Function CashierRow(C As CashierInfo) As ListViewItem
-        Dim Item As New ListViewItem(C.CashierLogin)
-        Item.SubItems.Add(C.CashierFIO)
-        Item.Tag = C
-        Return Item
-    End Function
-#End If
-
     ''' <summary>
     ''' A new cashier has the class's defaults and the permissions the server's add path gives a
     ''' cashier it makes without a console's list (every one False): AddKassir's permission rows
@@ -45,6 +36,13 @@ Friend Class Kassirs
     End Sub
 
 #If Mikrotik Then
+    Private Function CashierRow(C As CashierInfo) As ListViewItem
+        Dim Item As New ListViewItem(C.CashierLogin)
+        Item.SubItems.Add(C.CashierFIO)
+        Item.Tag = C
+        Return Item
+    End Function
+
     Private Sub CashiersList_DoubleClick(sender As Object, e As EventArgs) Handles CashiersList.DoubleClick
         If CashiersList.SelectedItems.Count = 0 Then Exit Sub
         EditCashier(CType(CashiersList.SelectedItems(0).Tag, CashierInfo), "EDIT_CASHIER")
