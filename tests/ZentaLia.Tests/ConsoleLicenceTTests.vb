@@ -74,16 +74,25 @@ Public Class ConsoleLicenceTTests
                                ' The report window runs on a thread of its own.
                                Dim W = Opened(Of AddBug)()
                                Assert.NotNull(W)
-                               W.Invoke(Sub()
-                                            W.FIO.Text = "Иван Петров"
-                                            W.BugText.Text = "the list does not refresh"
-                                            W.Email.Text = "x"
-                                        End Sub)
-                               Refused = CloseMessageBox(Sub() W.BeginInvoke(Sub() W.OKButton.PerformClick()))
-                               Assert.True(W.Visible)
-                               W.Invoke(Sub() W.Email.Text = "ivan@example.org")
-                               Answered = CloseMessageBox(Sub() W.BeginInvoke(Sub() W.OKButton.PerformClick()))
-                               Assert.True(PumpUntil(Function() W.IsDisposed OrElse Not W.Visible))
+                               ' The window's layout puts the saved name and mail back into the boxes, so each
+                               ' is typed just before the press, as a user's typing is.
+                               Try
+                                   Refused = CloseMessageBox(Sub() W.BeginInvoke(Sub()
+                                                                                     W.FIO.Text = "Иван Петров"
+                                                                                     W.BugText.Text = "the list does not refresh"
+                                                                                     W.Email.Text = "x"
+                                                                                     W.OKButton.PerformClick()
+                                                                                 End Sub))
+                                   Assert.True(W.Visible)
+                                   Answered = CloseMessageBox(Sub() W.BeginInvoke(Sub()
+                                                                                      W.Email.Text = "ivan@example.org"
+                                                                                      W.OKButton.PerformClick()
+                                                                                  End Sub))
+                                   Assert.True(PumpUntil(Function() W.IsDisposed OrElse Not W.Visible))
+                               Finally
+                                   ' The window runs on a thread of its own that would keep the run alive.
+                                   If Not W.IsDisposed Then W.Invoke(Sub() W.Close())
+                               End Try
                            End Sub)
         Finally
             Page.Close()
