@@ -153,6 +153,22 @@ Friend Class ConsoleWindows24
     End Function
 
     ''' <summary>
+    ''' Closes W, a window shown on a thread of its own, through that thread, again while it stays
+    ''' on the screen (under a window manager a close may be lost, as a box's may): one left open
+    ''' keeps its thread's messages running against the next tests' windows, which then lock.
+    ''' </summary>
+    Friend Shared Sub CloseOnItsThread(W As Form)
+        Dim Till As Date = Now.AddSeconds(20)
+        Do While W.Visible And Not W.IsDisposed And Now < Till
+            Try
+                W.Invoke(Sub() W.Close())
+            Catch ex As InvalidOperationException
+            End Try
+            Threading.Thread.Sleep(200)
+        Loop
+    End Sub
+
+    ''' <summary>
     ''' A TCP port free on 127.0.0.1 now.
     ''' </summary>
     Friend Shared Function FreePort() As Integer

@@ -1,0 +1,274 @@
+Imports System.Reflection
+Imports System.Windows.Forms
+Imports Xunit
+Imports ZentaLia
+
+''' <summary>
+''' The local console as the program starts it: the start form Init starts the core on the
+''' configuration of a first start (the local database "billing", emptied) and opens the main
+''' window; each job is then done in the main window and the windows it opens.
+''' </summary>
+<Collection("Core state")>
+Public Class ConsoleStartTests
+
+    ''' <summary>
+    ''' Body runs on the window thread with the main window Init opened.
+    ''' </summary>
+    Private Shared Sub WithStartedConsole(Body As Action(Of MainForm))
+        Dim Saved As String = StartSTests.PutConfigAside()
+        Dim Started As FieldInfo = GetType(Core).GetField("CoreStarted", BindingFlags.NonPublic Or BindingFlags.Static)
+        Try
+            RestartTests.EmptyDatabase()
+            Core.SILENT_INSTALL_DICT = New Dictionary(Of Object, Object) From {
+                {"db_ip", "127.0.0.1"}, {"db_port", "3306"}, {"db_name", "billing"}, {"db_login", "billing"},
+                {"db_pass", "billing"}, {"admin_login", "Admin"}, {"admin_pass", "secret1"}}
+            Core.NO_START_BG = True
+            Started.SetValue(Nothing, False)
+            Core.StartCore(True)
+            RestartTests.StopServer()
+            Started.SetValue(Nothing, False)
+            Core.SILENT_INSTALL_DICT = Nothing
+            FormEventsTests.OnWindowThread(
+                Sub()
+                    Try
+                        Call New Init().Show()
+                        Body(Core.MainFRM)
+                    Finally
+                        StopAnswers()
+                        For Each W As Form In Application.OpenForms.Cast(Of Form).ToList
+                            W.Dispose()
+                        Next
+                        Core.MainFRM = Nothing
+                    End Try
+                End Sub)
+        Finally
+            RestartTests.StopServer()
+            Started.SetValue(Nothing, False)
+            Core.NO_START_BG = False
+            StartSTests.RestoreConfig(Saved)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' A tariff linked to the console's cashier (as the lists window makes one) and clients on it.
+    ''' </summary>
+    Private Shared Function ClientsOn(TarifName As String, ParamArray Names As String()) As Settings.TarifInfo
+        Dim T As New Settings.TarifInfo(TarifName, 0, "10", Settings.TarifInfo.TariffPaymentType.Everyday, False, 0, False, 0)
+        Core.MyParams.Tarifs.Insert(0, T)
+        Core.MyCashier.CashierGroups.Add(CStr(T.GUID))
+        Core.MyCashier.ProcessCashierGroups()
+        For Each Name In Names
+            Dim U As New User(False)
+            U.Autorize.Client = Name
+            U.Autorize.Login = Name
+            U.Billing.SetTarif(T.Name)
+            Core.UsersArray.Add(U)
+        Next
+        Return T
+    End Function
+
+    ''' <summary>
+    ''' The list once the window's timer has filled it again.
+    ''' </summary>
+    Private Shared Function Rows(F As MainForm, Count As Integer) As Boolean
+        Return MyConfigTests.PumpUntil(Function() F.UsersList.VirtualListSize = Count, 5)
+    End Function
+
+    <Fact>
+    Public Sub TariffAndGroupMadeInTheListsWindowShowTheirClients()
+        WithStartedConsole(
+            Sub(F)
+                F.ГруппыToolStripMenuItem1.PerformClick()
+                Dim Lists As GRPForm = Application.OpenForms.OfType(Of GRPForm).Single
+                Answer(Of AddUserGroup)(Sub(G)
+                                            G.NameText.Text = "Group2"
+                                            G.OKButton.PerformClick()
+                                        End Sub)
+                Lists.ToolStripButton15.PerformClick()
+                Answer(Of ADD_Tarif)(Sub(T)
+                                         T.NameText.Text = "Tarif100"
+                                         T.OKButton.PerformClick()
+                                         T.CButton.PerformClick()
+                                     End Sub)
+                Lists.ДобавитьКарточкуToolStripMenuItem.PerformClick()
+                Dim Ivanov As New User(False), Sidorov As New User(False)
+                Ivanov.Autorize.Client = "Ivanov"
+                Ivanov.Billing.SetTarif("Tarif100")
+                Sidorov.Autorize.Client = "Sidorov"
+                Sidorov.Billing.Group = Core.MyParams.Groups.Single(Function(G) G.Name = "Group2")
+                Core.UsersArray.AddRange({Ivanov, Sidorov})
+                F.FillUsersList()
+                Assert.Equal(2, F.UsersList.VirtualListSize)
+            End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub ClientMadeInTheCardShowsInTheListAtOnce()
+        WithStartedConsole(
+            Sub(F)
+                ClientsOn("Tarif100")
+                Assert.True(Rows(F, 0))
+                F.AddClientMenu.PerformClick()
+                Dim Card As AddUsr = Application.OpenForms.OfType(Of AddUsr).Single
+                Card.NameText.Text = "Kuznetsov"
+                Card.LoginText.Text = "kuznetsov"
+                Card.TarifsBOX.Text = "Tarif100"
+                Card.Button1.PerformClick()
+                Assert.True(Rows(F, 1))
+            End Sub)
+    End Sub
+
+    ''' <summary>
+    ''' The console's own menu hangs on its tray icon, which shows.
+    ''' </summary>
+    <Fact>
+    Public Sub TrayIconShowsWithTheConsolesMenu()
+        WithStartedConsole(
+            Sub(F)
+                Assert.True(F.NotifyIcon1.Visible)
+                Assert.NotNull(F.NotifyIcon1.Icon)
+            End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub TextTypedInTheSearchBoxNarrowsTheList()
+        WithStartedConsole(
+            Sub(F)
+                ClientsOn("Tarif100", "Ivanov", "Sidorov", "Kuznetsov")
+                Assert.True(F.Filter_777.Width >= 100)
+                Assert.True(Rows(F, 3))
+                F.Filter_777.Text = "Sid"
+                Assert.True(Rows(F, 1))
+                Assert.Equal("Sidorov", F.UsersList.Items(0).Text)
+            End Sub)
+    End Sub
+
+    ''' <summary>
+    ''' The search boxes of the stock window and the message log keep their width (under Mono a
+    ''' tool strip's text box was 1 pixel wide and could not be typed into).
+    ''' </summary>
+    <Fact>
+    Public Sub StockAndMessageLogSearchBoxesCanBeTypedInto()
+        WithStartedConsole(
+            Sub(F)
+                F.StockMenu.PerformClick()
+                F.SendedMesagesMenu.PerformClick()
+                Application.DoEvents()
+                Assert.Equal(200, Application.OpenForms.OfType(Of SkladMain).Single.SearchBOX2.TextBox.Width)
+                Assert.Equal(150, Application.OpenForms.OfType(Of SMSstat).Single.SearchText.TextBox.Width)
+            End Sub)
+    End Sub
+
+    ''' <summary>
+    ''' The filter panel's list (OR mode) offers the console's tariff; with nothing ticked it hides
+    ''' no one.
+    ''' </summary>
+    <Fact>
+    Public Sub FilterPanelOffersItsConditionsAndEmptyHidesNoOne()
+        WithStartedConsole(
+            Sub(F)
+                ClientsOn("Tarif100", "Ivanov", "Sidorov")
+                F.CondOr.PerformClick()
+                Dim Items As List(Of ListViewItem) = F.GetFilterElements(False, New MenuForm)
+                Assert.Contains("Tarif100", Items.Select(Function(I) I.Text))
+                F.SetFilterData(Items)
+                Assert.True(Rows(F, 2))
+            End Sub)
+    End Sub
+
+    ''' <summary>
+    ''' The window in front is the one that holds the focus (the filter panel's timer asks for it and
+    ''' hides the panel otherwise: under Mono the user32 call failed and the panel hid itself at once);
+    ''' a tariff ticked in the panel narrows the list.
+    ''' </summary>
+    <Fact>
+    Public Sub FilterPanelStaysInFrontAndItsConditionNarrowsTheList()
+        WithStartedConsole(
+            Sub(F)
+                ClientsOn("Tarif100", "Ivanov")
+                ClientsOn("Tarif200", "Sidorov")
+                Dim Panel As New MenuForm
+                Panel.Items.AddRange(F.GetFilterElements(False, Panel))
+                Panel.Show()
+                Panel.MenuList.Focus()
+                Assert.Equal(Panel.Handle, Core.GetForegroundWindow())
+                Panel.Items.Single(Function(I) I.Text = "Tarif200").Checked = True
+                F.SetFilterData(Panel.Items)
+                Assert.True(Rows(F, 1))
+                Assert.Equal("Sidorov", F.UsersList.Items(0).Text)
+            End Sub)
+    End Sub
+
+    ''' <summary>
+    ''' The filter panel opened by its tool button, a tariff ticked, then a mouse press outside it:
+    ''' the panel hides and its tariff narrows the list (under Mono a click outside took no focus
+    ''' from the panel, which stayed open behind the window, and the next opening laid a second
+    ''' panel over it).
+    ''' </summary>
+    <Fact>
+    Public Sub FilterPanelHidesOnAPressOutsideAndItsTariffNarrowsTheList()
+        WithStartedConsole(
+            Sub(F)
+                ClientsOn("Tarif100", "Ivanov")
+                ClientsOn("Tarif200", "Sidorov")
+                Dim State As Reflection.FieldInfo = GetType(Form).Assembly.GetType("System.Windows.Forms.XplatUIX11").GetField("MouseState", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static)
+                Dim Started As Date, HidByItself As Boolean = True
+                Dim Tm As New Timer With {.Interval = 50}
+                AddHandler Tm.Tick, Sub()
+                                        Dim Panel As MenuForm = Application.OpenForms.OfType(Of MenuForm).FirstOrDefault(Function(M) M.Visible)
+                                        If IsNothing(Panel) Then Exit Sub
+                                        If Started = Nothing Then Started = Now
+                                        Panel.Items.Single(Function(I) I.Text = "Tarif200").Checked = True
+                                        Panel.MenuList.Focus()
+                                        Panel.Location = New Drawing.Point(Cursor.Position.X + 10, Cursor.Position.Y + 10)
+                                        State.SetValue(Nothing, MouseButtons.Left)
+                                        If (Now - Started).TotalSeconds > 3 Then HidByItself = False : Panel.Visible = False
+                                    End Sub
+                Tm.Start()
+                Try
+                    F.ToolStripDropDownButton2_777.PerformClick()
+                Finally
+                    Tm.Dispose()
+                    State.SetValue(Nothing, MouseButtons.None)
+                End Try
+                Assert.True(HidByItself)
+                Assert.True(Rows(F, 1))
+                Assert.Equal("Sidorov", F.UsersList.Items(0).Text)
+            End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub PaymentMadeThroughTheClientMenuIsInThePaymentsReport()
+        WithStartedConsole(
+            Sub(F)
+                ClientsOn("Tarif100", "Ivanov")
+                Assert.True(Rows(F, 1))
+                F.UsersList.SelectedIndices.Add(0)
+                Answer(Of MoneyOrDays)(Sub(M)
+                                           M.MoneyBox.Checked = True
+                                           M.AddBall.Text = "100"
+                                           M.Button1.PerformClick()
+                                       End Sub)
+                F.AddCashMenu.PerformClick()
+                ' The server's SQL worker writes the payment's moneys row.
+                Dim Db As New SQL("", , , , True, , , , True, , 0)
+                Core.BG_SQL_Worker.Action2(Db)
+                Db.ConnectionClose()
+                F.ПомесячныйОтчётОФинансовыхПоступленияхToolStripMenuItem.PerformClick()
+                ' The report builds on a thread of its own as it opens: waited for without pumping this
+                ' thread's messages (under Mono that can lock against the other thread's windows) until
+                ' built whole (its charts last, then its chart button), and only then read and closed
+                ' (read and closed midway, its build threw and left an error box open on its thread).
+                Dim Report As MoneyReport = Nothing, Till As Date = Now.AddSeconds(20)
+                Do Until (Report IsNot Nothing AndAlso Report.ResultList.VirtualListSize = 2 AndAlso Report.ToolStripButton2.Enabled) Or Now > Till
+                    Threading.Thread.Sleep(10)
+                    Report = Application.OpenForms.OfType(Of MoneyReport).FirstOrDefault
+                Loop
+                ' The client's row and the total's, this month's column first.
+                Dim Row As ListViewItem = Report.ResultList.Items(0)
+                ConsoleWindows24.CloseOnItsThread(Report)
+                Assert.Equal({"Ivanov", "100"}, {Row.Text, Row.SubItems(1).Text})
+            End Sub)
+    End Sub
+
+End Class
