@@ -189,9 +189,10 @@ Partial Friend Class MainForm
 
     ''' <summary>
     ''' Client data from a text file: the import columns chosen in the text import window
-    ''' (ColumnsToImport) in each line, split by the export separator; the client is found by its
-    ''' login (column 7) or contract (21), its balance (4) is set to the value or, with the second
-    ''' balance option, the value is paid in. Payments import (AsPayments) always pays it in.
+    ''' (ColumnsToImport) in each line, split by the window's separator (a tab when it is empty);
+    ''' the client is found by its login (column 7) or contract (21), its balance (4) is set to the
+    ''' value or, with the second balance option, the value is paid in. Payments import (AsPayments)
+    ''' always pays it in.
     ''' </summary>
     Private Sub ImportFromTXT(AsPayments As Boolean)
         Try
@@ -201,7 +202,7 @@ Partial Friend Class MainForm
             Using OFD As New OpenFileDialog
                 If OFD.ShowDialog <> DialogResult.OK Then Exit Sub
                 Dim Columns As String() = MyParams.ColumnsToImport.Split("*"c)
-                Dim Sep As String = If(MyParams.ExportDataSerarationChar.Length > 0, MyParams.ExportDataSerarationChar, vbTab)
+                Dim Sep As String = If(MyParams.ImportDataSerarationChar.Length > 0, MyParams.ImportDataSerarationChar, vbTab)
                 For Each Line As String In File.ReadAllLines(OFD.FileName)
                     Dim Fields As String() = Split(Line, Sep)
                     Dim Key As String = "", Balance As String = ""

@@ -106,8 +106,10 @@ Public Class ConsoleImportNTests
     End Sub
 
     ''' <summary>
-    ''' The text import with the login and balance columns (as saved before): each line's client
-    ''' found by the login gets the balance of the line; a line of an unknown login is passed over.
+    ''' The text import with the login column (as saved before) and the balance column ticked by a
+    ''' click on its box, in a window away from the screen's corner, the lines split by the
+    ''' separator typed in the window: each line's client found by the login gets the balance of
+    ''' the line; a line of an unknown login is passed over.
     ''' </summary>
     <Fact>
     Public Sub BalancesFromATextFileThroughTheImportColumns()
@@ -116,13 +118,19 @@ Public Class ConsoleImportNTests
         U.Billing.Tarif = Core.NullTarif
         U.Billing.Group = Core.NullGroup
         Core.UsersArray.Add(U)
-        Core.MyParams.ColumnsToImport = "7*4"
-        File.WriteAllLines(FileName, {"txt24" & vbTab & "150", "nobody24" & vbTab & "70"})
+        Core.MyParams.ColumnsToImport = "7"
+        File.WriteAllLines(FileName, {"txt24;150", "nobody24;70"})
         Dim Columns As String() = Nothing
         OnWindowThread(Sub()
                            Dim M = MainWindow()
                            Answer(Of TXTDataExportParams)(Sub(W)
+                                                              W.Location = New Drawing.Point(200, 150)
+                                                              Application.DoEvents()
+                                                              Dim Box As Drawing.Rectangle = W.ColumnsList.Items(W.ColumnsData.FindIndex(Function(C) C.ColumnID = 4)).Bounds
+                                                              Cursor.Position = W.ColumnsList.PointToScreen(New Drawing.Point(8, Box.Top + Box.Height \ 2))
+                                                              W.GetType.GetMethod("ColumnsList_MouseDown", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(W, {W.ColumnsList, New MouseEventArgs(MouseButtons.Left, 1, 8, Box.Top, 0)})
                                                               Columns = W.ColumnsData.Where(Function(C) C.Checked).Select(Function(C) CStr(C.ColumnID)).ToArray
+                                                              W.TabChar.Text = ";"
                                                               W.BallanceOption1.Checked = True
                                                               AnswerOpenDialog()
                                                               W.OKButton.PerformClick()

@@ -16,11 +16,13 @@ Class TXTDataExportParams
             End If
         Next
         ' NoDisableClient False means export mode and True means import mode; each mode keeps its
-        ' own column string.
+        ' own column string and separator.
         If NoDisableClient = False Then
             MyParams.ColumnsToExport = CPStr.ToString.Trim("*")
+            MyParams.ExportDataSerarationChar = TabChar.Text
         Else
             MyParams.ColumnsToImport = CPStr.ToString.Trim("*")
+            MyParams.ImportDataSerarationChar = TabChar.Text
             ' BallanceImportType True means the second balance option; Shown maps it back the same
             ' way.
             If BallanceOption2.Checked = True Then
@@ -52,6 +54,7 @@ Class TXTDataExportParams
             BallanceBox.Visible = False
             NewClientsOnTXTImport.Visible = False
         End If
+        TabChar.Text = If(NoDisableClient, MyParams.ImportDataSerarationChar, MyParams.ExportDataSerarationChar)
         If MyParams.BallanceImportType = True Then
             BallanceOption2.Checked = True
         Else
