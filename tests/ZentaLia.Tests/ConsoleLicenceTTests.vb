@@ -91,7 +91,7 @@ Public Class ConsoleLicenceTTests
                                    Assert.True(PumpUntil(Function() W.IsDisposed OrElse Not W.Visible))
                                Finally
                                    ' The window runs on a thread of its own that would keep the run alive.
-                                   If Not W.IsDisposed Then W.Invoke(Sub() W.Close())
+                                   If Not W.IsDisposed AndAlso W.IsHandleCreated Then W.Invoke(Sub() W.Close())
                                End Try
                            End Sub)
         Finally
@@ -117,7 +117,12 @@ Public Class ConsoleLicenceTTests
                                   Return Not IsNothing(Box)
                               End Function), "no message came")
         Dim Text As String = CStr(Box.GetType.GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(Box))
-        Box.Invoke(Sub() Box.Close())
+        ' Under a window manager a box may need a second close.
+        Assert.True(PumpUntil(Function()
+                                  If Box.IsDisposed OrElse Not Box.Visible Then Return True
+                                  Box.Invoke(Sub() Box.Close())
+                                  Return False
+                              End Function), "the message stayed")
         Return Text
     End Function
 
