@@ -211,6 +211,9 @@ Public Class ConsoleStartTests
             Sub(F)
                 ClientsOn("Tarif100", "Ivanov")
                 ClientsOn("Tarif200", "Sidorov")
+                ' Both shown first: the window manager has then settled the new window's focus, which
+                ' it gave back to the main window after the panel opened when pressed at once.
+                Assert.True(Rows(F, 2))
                 Dim State As Reflection.FieldInfo = GetType(Form).Assembly.GetType("System.Windows.Forms.XplatUIX11").GetField("MouseState", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static)
                 Dim Started As Date, HidByItself As Boolean = True
                 Dim Tm As New Timer With {.Interval = 50}
