@@ -433,9 +433,11 @@ Partial Public Class API
         Try
             If Not IsNothing(Me.SVC_Connector_Thread) Then
                 ' Abort raises ThreadAbortException in the connector thread. Interrupt also
-                ' wakes it if it is blocked in a wait or sleep.
+                ' wakes it if it is blocked in a wait or sleep; under Mono an interrupt that comes
+                ' while the abort's exception is being made ends the process, and the abort wakes
+                ' the thread there.
                 Me.SVC_Connector_Thread.Abort()
-                Me.SVC_Connector_Thread.Interrupt()
+                If Environment.OSVersion.Platform = PlatformID.Win32NT Then Me.SVC_Connector_Thread.Interrupt()
                 Me.SVC_Connector_Thread = Nothing
             End If
         Catch ex As Exception
