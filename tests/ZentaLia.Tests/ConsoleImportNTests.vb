@@ -125,8 +125,9 @@ Public Class ConsoleImportNTests
                            Dim M = MainWindow()
                            Answer(Of TXTDataExportParams)(Sub(W)
                                                               W.Location = New Drawing.Point(200, 150)
-                                                              ' The window manager moves the window a moment later.
-                                                              PumpUntil(Function() W.PointToScreen(Drawing.Point.Empty).X >= 200, 5)
+                                                              ' The window manager moves the window a moment later (from where it placed it
+                                                              ' first, right of 200 too when other windows are on the screen).
+                                                              PumpUntil(Function() W.PointToScreen(Drawing.Point.Empty).X >= 200 And W.PointToScreen(Drawing.Point.Empty).X < 230, 5)
                                                               Dim Box As Drawing.Rectangle = W.ColumnsList.Items(W.ColumnsData.FindIndex(Function(C) C.ColumnID = 4)).Bounds
                                                               Cursor.Position = W.ColumnsList.PointToScreen(New Drawing.Point(8, Box.Top + Box.Height \ 2))
                                                               W.GetType.GetMethod("ColumnsList_MouseDown", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(W, {W.ColumnsList, New MouseEventArgs(MouseButtons.Left, 1, 8, Box.Top, 0)})
