@@ -554,10 +554,15 @@ Partial Public Class LocalConsoleJobsTests
                 Loop
                 Dim Report As MoneyReport = Application.OpenForms.OfType(Of MoneyReport).Single
                 Assert.True(Report.AllClients)
-                ' It builds at once: waited for, so that it is done before the next test resets the core.
-                Do Until Report.ResultList.VirtualListSize > 0 Or Now > Till
+                ' It builds at once: waited for whole (its chart button last), so that it is done before
+                ' it is closed and the next test resets the core.
+                Do Until (Report.ResultList.VirtualListSize > 0 AndAlso Report.ToolStripButton2.Enabled) Or Now > Till
                     Threading.Thread.Sleep(10)
                 Loop
+                ' Its thread runs the window until it is closed.
+                Assert.True(Report.Visible)
+                ConsoleWindows24.CloseOnItsThread(Report)
+                Assert.False(Report.Visible)
             End Sub)
     End Sub
 

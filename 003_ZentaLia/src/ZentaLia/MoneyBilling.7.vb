@@ -103,7 +103,7 @@ Partial Public Class MoneyBilling
         G.Usr.AddRange(ClientsList)
         ' MoneyReport runs on its own STA thread because Windows Forms requires STA for a thread
         ' that shows UI.
-        Dim T_ As New Threading.Thread(AddressOf G.Show)
+        Dim T_ As New Threading.Thread(AddressOf G.ShowDialog)
         T_.SetApartmentState(Threading.ApartmentState.STA)
         T_.Start()
 
