@@ -11,7 +11,8 @@ Public Class CashierAddedInTheServersConsoleTests
     ''' <summary>
     ''' The server of MainLoginTests (group North: Ivanov, Petrov) with a second group, South, and
     ''' its client Sidorov; the administrator is logged on from the remote console. In the cashier
-    ''' window that InKassirs opens an OK with no login is refused (Strings(248)) and adds no one;
+    ''' window that InKassirs opens an OK with no login is refused (Strings(248)), keeps the cashier
+    ''' window open and adds no one;
     ''' "kassa2" with group South then sees only Sidorov from the remote console, logged in after
     ''' the administrator's logout there. Switched off in the same window (his group kept), his
     ''' logon is refused as switched off.
@@ -28,10 +29,8 @@ Public Class CashierAddedInTheServersConsoleTests
         Global.Core.InitStrings()
 
         Dim F = AdminLogIn(Port)
-        Dim Refused As String = Nothing, AfterRefusal As Integer
+        Dim Refused As String = Nothing, AfterRefusal As Integer, StayedOpen As Boolean
         InKassirs(Sub(K)
-                      ' (Under Mono the refused window closes as cancelled: its DialogResult
-                      ' setter runs the closing check before Close runs it again.)
                       WindowAnswers.Answer(Of Form)(
                           Sub(A)
                               WindowAnswers.Answer(Of Form)(Sub(M)
@@ -39,6 +38,7 @@ Public Class CashierAddedInTheServersConsoleTests
                                                                 M.Close()
                                                             End Sub, "MessageBoxForm")
                               Find(Of Button)(A, "Button1").PerformClick()
+                              StayedOpen = A.Visible
                               Find(Of Button)(A, "Button2").PerformClick()
                           End Sub, "AddKassir")
                       Find(Of Button)(K, "AddButton").PerformClick()
@@ -54,6 +54,7 @@ Public Class CashierAddedInTheServersConsoleTests
                       Find(Of Button)(K, "AddButton").PerformClick()
                   End Sub)
         Assert.Equal(Global.Core.Strings(248), Refused)
+        Assert.True(StayedOpen, "the refused cashier window closed")
         Assert.Equal(1, AfterRefusal)
         Assert.True(MainLoginTests.WaitFor(Function() Global.Core.MyParams.CashiersList.Exists(Function(C) C.CashierLogin = "kassa2"), 10), "no kassa2 on the server")
         Dim Kassa2 = Global.Core.MyParams.CashiersList.Single(Function(C) C.CashierLogin = "kassa2")

@@ -14,7 +14,9 @@ Friend Class AddKassir
 
     Private Sub Button1_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles Button1.Click
         Me.DialogResult = System.Windows.Forms.DialogResult.OK
-        Me.Close()
+        ' Under Mono the setter runs the closing check itself and, refused, puts None back: a Close
+        ' then would close the window as cancelled.
+        If Me.DialogResult = System.Windows.Forms.DialogResult.OK Then Me.Close()
     End Sub
 
     Private Sub Button2_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles Button2.Click
