@@ -239,6 +239,31 @@ Public Class ClientCardTests
     End Sub
 
     ''' <summary>
+    ''' A new client of the card has the group chosen in it in the server's row of `users_list`
+    ''' at once, before any edit or save (a start of the server reads its clients from there).
+    ''' </summary>
+    <Fact>
+    Public Sub NewClientsGroupIsInTheServersRowAtOnce()
+        EnsureTables("users_list")
+        Logon()
+        Try
+            Dim U = AddedClient("Test Five", "client5")
+            Dim Row = Function()
+                          Using Con As New MySqlConnection(DB)
+                              Con.Open()
+                              Using Cmd As New MySqlCommand("SELECT `billing` FROM `users_list` WHERE `shortguid` = @g", Con)
+                                  Cmd.Parameters.AddWithValue("@g", U.Autorize.ShortGUID)
+                                  Return CStr(If(Cmd.ExecuteScalar(), ""))
+                              End Using
+                          End Using
+                      End Function
+            Assert.True(WaitFor(Function() Row().Contains("||" & U.Billing.Group.GUID & "||"), 10))
+        Finally
+            Logoff()
+        End Try
+    End Sub
+
+    ''' <summary>
     ''' Cancel closes a card with changes and sends nothing: the server's client is as it was.
     ''' </summary>
     <Fact>
