@@ -127,8 +127,9 @@ Public Class RestartTests
             Dim Conf As New Xml.XmlDocument
             Conf.Load(Path.Combine(StartSTests.ConfDir, "MikroBILL.xml"))
             Assert.Equal(0, Conf.SelectNodes("/MikroBill_config/Users/UserItem").Count)
-            ' A tariff added after that save, just before the stop.
+            ' A tariff and a group added after that save, just before the stop.
             SBG.ProcessCommand2({"ADD_TARIFF", "8", "Late", "0", "0", "10240", "10240", "0", "0", "1", "10", "0", "0", "1"}, T)
+            SBG.ProcessCommand2({"ADD_GROUP", "9", "South"}, T)
 
             ' The key of the database's encrypted objects, made at the first start.
             Dim ObjectsKey As String = Core.MyParams.DB_Key
@@ -140,7 +141,7 @@ Public Class RestartTests
             Assert.Equal(ObjectsKey, Core.MyParams.DB_Key)
             Assert.Equal({"Home", "Office", "Late"}, Core.MyParams.Tarifs.Select(Function(X) X.Name).Where(Function(N) N = "Home" Or N = "Office" Or N = "Late").ToArray)
             Assert.Equal({"Core router 127.0.0.1:8728"}, Core.MyParams.ConnectParams.Select(Function(C) C.Comment & " " & C.IP & ":" & C.Port).ToArray)
-            Assert.Equal({"North"}, Core.MyParams.Groups.Select(Function(X) X.Name).ToArray)
+            Assert.Equal({"North", "South"}, Core.MyParams.Groups.Select(Function(X) X.Name).ToArray)
             Dim Clients = Core.UsersArray.OrderBy(Function(U) U.Autorize.Client).ToList
             Assert.Equal({"client1", "client2", "client3"}, Clients.Select(Function(U) U.Autorize.Client).ToArray)
             Assert.Equal({"Home", "Home", "Office"}, Clients.Select(Function(U) U.Billing.Tarif.Name).ToArray)
@@ -192,6 +193,31 @@ Public Class RestartTests
                 Sent = Console.CMD_Stack.Select(Function(C) Split(C.CMD, ChrW(1))(0)).ToList
             End SyncLock
             Assert.All({"SET_PARAMS", "GOOD_LOGIN", "PLUGINS_LIST", "SMS_PARAMS", "SET_TEMP_USERS"}, Sub(Verb) Assert.Contains(Verb, Sent))
+        Finally
+            EndNewInstall(Saved)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' A client added through the API after a save that kept the clients in the file too (the
+    ''' three-hourly copy, the first save of a start) is there after a restart made before the next
+    ''' save: the start reads the clients from the database, where the add was written at once.
+    ''' </summary>
+    <Fact>
+    Public Sub ClientAddedAfterASaveOfTheClientsInTheFileIsThereAfterARestart()
+        Dim Saved As String = StartSTests.PutConfigAside()
+        Try
+            NewInstall()
+            Dim SBG As New ServiceBG
+            Dim T = ApiTerminal(Core.MyParams.CashiersList.Single(Function(C) C.CashierLogin = "Admin"))
+            SBG.ProcessCommand2({"ADD_USER", "1", "client1", "login1", "pass1", "10.0.0.1", "", CStr(Core.MyParams.Tarifs(0).GUID), "0"}, T)
+            Core.MyParams.LastUsersBackup = Date.MinValue
+            Core.SLC.SaveCFG(True)
+            SBG.ProcessCommand2({"ADD_USER", "2", "client2", "login2", "pass2", "10.0.0.2", "", CStr(Core.MyParams.Tarifs(0).GUID), "0"}, T)
+            StopServer()
+            Core.CreateParams(True)
+            Core.SLC.ReadCFG()
+            Assert.Equal({"client1", "client2"}, Core.UsersArray.Select(Function(U) U.Autorize.Client).OrderBy(Function(N) N).ToArray)
         Finally
             EndNewInstall(Saved)
         End Try

@@ -1570,14 +1570,14 @@ NextShortcut:
                     Dim EmptyUsersConfig As Boolean = False
                     If XML_TO_DB Then MyParams.PrevXMLtext = ConfTxt
                     Dim UserOptNode As XmlNodeList = ConfFile1.SelectNodes("/MikroBill_config/Users/UserItem")
-                    ' Users are taken from the database instead of the XML only when all of these
-                    ' hold: the file has no UserItem nodes, XML_TO_DB is on, NO_XML_TO_DB is off,
-                    ' this is not an import or a FullRead, no ConfName is set, and Ver is at least
-                    ' 142. Any one of them failing keeps the XML path, even if the file has no
-                    ' users.
-                    If UserOptNode.Count = 0 AndAlso Not (Not XML_TO_DB Or IsImport Or FullRead Or ConfName.Length > 0 Or Ver < 142 Or NO_XML_TO_DB) Then GoTo ReadUsersFromDB
-
                     If IsNothing(SQLD) Then SQLD = New SQL("", False, False, False, True, False, False, False, True, False, 15) With {.Timeout = 15}
+                    ' Users are taken from the database instead of the XML only when all of these
+                    ' hold: the file has no UserItem nodes or the database holds clients (a client's
+                    ' add, edit or removal is written there at once, the file's copy only at a save),
+                    ' XML_TO_DB is on, NO_XML_TO_DB is off, this is not an import or a FullRead, no
+                    ' ConfName is set, and Ver is at least 142.
+                    Dim DBUsers = If(UserOptNode.Count > 0 AndAlso SQLD.isConnected, SQLD.ReadSQLQuery("SELECT count(*) FROM `users_list`", False), Nothing)
+                    If (UserOptNode.Count = 0 OrElse Not IsNothing(DBUsers) AndAlso DBUsers.Count > 0 AndAlso Val(DBUsers(0)(0)) > 0) AndAlso Not (Not XML_TO_DB Or IsImport Or FullRead Or ConfName.Length > 0 Or Ver < 142 Or NO_XML_TO_DB) Then GoTo ReadUsersFromDB
                     If Not IsNothing(SQLD) Then
                         If SQLD.isConnected = False Then
                             ConnectDBerrorOnReadUsers = SQLD.SQL_Status

@@ -288,6 +288,8 @@ Partial Module ServiceBG_Core
                             End If
                         End If
                         NeedToResend_Groups = True
+                        ' Groups are kept in the configuration only, as tariffs are: it is saved at once.
+                        SLC.SaveCFG(True)
                     Else
                         If ConnectedTerminal.ConnectionType = ConnectedTerminalInfo.ConnectionTypeInfo.API_Engine Then SBG.Send(ConnectedTerminal, "WAITER_BAD", New String() {MyCommand(1), String.Format(Strings(1125), CIND.CashierLogin)})
                     End If
