@@ -223,4 +223,22 @@ Public Class RestartTests
         End Try
     End Sub
 
+    ''' <summary>
+    ''' A new install's export of the web's work parameters (the database sync's pass) ends: its
+    ''' list of proposed free logins is made of logins of the install's length.
+    ''' </summary>
+    <Fact>
+    Public Sub NewInstallsWorkparamsExportEnds()
+        Dim Saved As String = StartSTests.PutConfigAside()
+        Try
+            NewInstall()
+            Dim DB As New SQL("", , , , True, , , , True, , 0)
+            Dim Export = Threading.Tasks.Task.Run(Sub() Core.NW.ExportWorkparams2(DB))
+            Assert.True(Export.Wait(30000), "the export did not end")
+            DB.ConnectionClose()
+        Finally
+            EndNewInstall(Saved)
+        End Try
+    End Sub
+
 End Class

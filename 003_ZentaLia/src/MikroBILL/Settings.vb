@@ -347,7 +347,9 @@ Partial Class Settings
     ''' </summary>
     Friend NumbersA() As Byte
     Friend NumbersB() As Char
-    Friend LoginLenght As Integer
+    ' A new install proposes logins of 8 characters, as its cards do (at 0 every proposal was "" and
+    ' the web export's list of free logins looked for a second one for ever, a core busy while idle).
+    Friend LoginLenght As Integer = 8
     Friend PassLenght As Integer
     Friend NoSendSMS As Boolean
     Friend UseNewWEB As Boolean
