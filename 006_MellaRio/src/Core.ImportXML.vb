@@ -8,6 +8,8 @@ Partial Module Core
                 XMLImp = New XMLImport
                 If XMLImp.ShowDialog = DialogResult.OK Then
                     SLC.ReadCFG(OFD.FileName, True, XMLImp.RestoreOptions)
+                    ' Kept at once: the imported clients go to the database, the rest to the configuration.
+                    SLC.SaveCFG(True)
                     GetYesOrNo(Strings(46), "", vbInformation, 3, False, DialogResult.OK)
                 End If
             End If

@@ -106,7 +106,7 @@ Public Class ConsoleBackupsNTests
 
     ''' <summary>
     ''' A client restored with the clients, the database and the configuration (all three parts)
-    ''' is written into the new `users_list` by the next save, and the saves go on in the
+    ''' is written into the new `users_list` at once, and the saves go on in the
     ''' configuration file, not in the backup's file the restore read.
     ''' </summary>
     <Fact>
@@ -123,6 +123,8 @@ Public Class ConsoleBackupsNTests
         Try
             Restore(True, True, True)
             Assert.True(PumpUntil(Function() Core.UsersArray.Exists(Function(X) X.Autorize.Login = "restore24"), 20), "the client was not restored")
+            ' In the new users_list at once, before the saver's next pass.
+            Assert.True(PumpUntil(Function() LocalConsoleJobsTests.Column("SELECT `shortguid` FROM `users_list`").Contains(CStr(U.Autorize.ShortGUID)), 20), "the restored client is not in users_list")
             ' The saver's next two passes: the day's backup again (the restored configuration has
             ' none made), then the clients to the database.
             Core.SaveCFGcore.GO()

@@ -55,6 +55,8 @@ Public Class ConsoleImportNTests
         Dim Back = Assert.Single(Core.UsersArray)
         Assert.Equal("xml24", Back.Autorize.Login)
         Assert.Equal("2403", Back.PersonalInfo.Contract)
+        ' Kept at once in the configuration file (this server has no database).
+        Assert.Contains("xml24", File.ReadAllText(Core.GetConfigName()))
     End Sub
 
     ''' <summary>

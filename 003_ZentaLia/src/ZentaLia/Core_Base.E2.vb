@@ -490,6 +490,8 @@ Partial Module Core
             Else
                 SLC.ReadCFG(ClientsXML, False, New List(Of ImportOptions) From {ImportOptions.Clients}, True, False, False, False, CIND)
             End If
+            ' Kept at once: the restored clients go to the new users_list, the rest to the configuration.
+            SLC.SaveCFG(True)
         Catch ex As Exception
             ErrorToLog(ex, "", False, False, False)
         End Try

@@ -41,6 +41,8 @@ Friend Class RestoreForm
             Else
                 SLC.ReadCFG(ClientsXML, False, New List(Of ImportOptions) From {ImportOptions.Clients}, True)
             End If
+            ' Kept at once: the restored clients go to the new users_list, the rest to the configuration.
+            SLC.SaveCFG(True)
         Catch ex As Exception
             ErrorToLog(ex, "", False, True)
         End Try
