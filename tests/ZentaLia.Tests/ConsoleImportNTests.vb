@@ -99,10 +99,15 @@ Public Class ConsoleImportNTests
         Core.MyParams.UseAgent = True
         Core.Agent = New AgentBG
         Core.Agent_Connector = Running
+        Core.SLC.InitServicePort(False)
         Try
             ExportedAndImported()
             Assert.Same(Running, Core.Agent_Connector)
+            ' The console/API server is restarted: the running one ended, a new one listens.
+            Threading.Thread.Sleep(500)
+            Assert.True(Core.SVC_Connector_Thread.IsAlive, "no console/API server after the import")
         Finally
+            RestartTests.StopServer()
             Core.Agent_Connector = Nothing
         End Try
     End Sub
