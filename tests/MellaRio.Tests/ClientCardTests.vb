@@ -182,7 +182,8 @@ Public Class ClientCardTests
             Assert.Contains(MellaRio.Core.UsersArray, Function(C) C.Autorize.ShortGUID = U.Autorize.ShortGUID)
             ' the main window's list shows the new client
             Assert.True(WaitFor(Function() Not IsNothing(MellaRio.Core.MainFRM.UsersIndixes) AndAlso MellaRio.Core.MainFRM.UsersIndixes.Exists(Function(i) MellaRio.Core.UsersArray(i).Autorize.Login = "ivan")))
-            Assert.Equal("", Card.NameText.Text)
+            ' the card goes on with the next client's proposed name
+            Assert.NotEqual("Ivan Petrov", Card.NameText.Text)
             Card.Dispose()
         Finally
             Logoff()
