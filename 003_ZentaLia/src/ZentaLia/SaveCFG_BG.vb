@@ -987,13 +987,15 @@ write_users_to_xml:
                 End Try
                 ' The database gets them too: a start reads the clients from there, where an add, edit
                 ' or removal after this save is written at once.
-                Dim DBusers = New SQL()
-                If XML_TO_DB AndAlso DBusers.isConnected Then
-                    For Each U In RemovedUsers.Concat(UsersArray).ToList
-                        UpdateUserInDB(U, FullWriteDBusers, Nothing, False, True)
-                    Next
+                If XML_TO_DB Then
+                    Dim DBusers = New SQL()
+                    If DBusers.isConnected Then
+                        For Each U In RemovedUsers.Concat(UsersArray).ToList
+                            UpdateUserInDB(U, FullWriteDBusers, Nothing, False, True)
+                        Next
+                    End If
+                    DBusers.ConnectionClose()
                 End If
-                DBusers.ConnectionClose()
             Else 'write users to database
                 '---------------------------------------------------------
                 Dim sSQL = New SQL()
