@@ -105,8 +105,8 @@ Public Class ConsoleAgentsRTests
             Using P As Process = Process.Start(Start)
                 Dim Output = P.StandardOutput.ReadToEndAsync()
                 ' The server hands the waiting messages to the agents once a minute: the next pass comes once the
-                ' agent is in.
-                If PumpUntil(Function() Core.Agent.ConnectedClients.Any(Function(C) C.Usr Is U), 60) Then Core.Agent.LastCheckAgentMessages = Now.AddMinutes(-2)
+                ' agent is in. The listener adds to the list on its own thread: a copy is looked through.
+                If PumpUntil(Function() Core.Agent.ConnectedClients.ToArray().Any(Function(C) C IsNot Nothing AndAlso C.Usr Is U), 60) Then Core.Agent.LastCheckAgentMessages = Now.AddMinutes(-2)
                 If Not P.WaitForExit(120000) Then P.Kill()
                 Assert.Equal({"login True", "message Works from 2:00"}, Output.Result.Split({vbLf}, StringSplitOptions.RemoveEmptyEntries))
             End Using
