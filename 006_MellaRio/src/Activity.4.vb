@@ -296,9 +296,10 @@ Partial Class Activity
                 Next
             End If
 
-            Dim WhileDate As Date = startDate
+            Dim WhileDate As Date = startDate.Date
             ' The loop body runs at least once, so a range inside one day still checks that day's
-            ' table. It steps in whole days from the start time.
+            ' table. It steps in whole days from the start's day, so a range past midnight reads
+            ' the end day's table too.
             Do
                 Dim TBLName As String = "`trafflow2_" & WhileDate.ToString("yyyy-MM-dd") & "`"
                 If MyParams.FlowTables.IndexOf(TBLName) > -1 Then

@@ -59,6 +59,8 @@ Public Class NetFlowActivityTests
             ConsoleWindows24.OnWindowThread(
                 Sub()
                     Dim F As New Activity With {.AllClients = True}
+                    ' From yesterday's last hour: a range past midnight reads both days' tables.
+                    F.DataText1.Text = CStr(Today.AddHours(-1))
                     F.Show()
                     F.TabControl1.SelectedIndex = 1
                     Assert.True(ConsoleWindows24.PumpUntil(Function() F.FlowList.VirtualListSize = 2), "the flows page shows " & F.FlowList.VirtualListSize & " flows")
