@@ -224,6 +224,42 @@ Public Class RestartTests
     End Sub
 
     ''' <summary>
+    ''' A read of the configuration while the console/API server runs (a restore's) leaves one
+    ''' server: the running one ends and a new one serves the port; a later restart (an import's)
+    ''' reaches that one and moves it to the port set since.
+    ''' </summary>
+    <Fact>
+    Public Sub AReadWithTheServerRunningLeavesOneServerThatARestartMoves()
+        Dim Saved As String = StartSTests.PutConfigAside()
+        Try
+            NewInstall()
+            Dim Port As Integer = StartSTests.FreePort()
+            Core.MyParams.MikroREMOTE_Port = Port
+            Core.SLC.SaveCFG(True)
+            Dim First As Threading.Thread = Core.SVC_Connector_Thread
+            Core.SLC.ReadCFG()
+            Assert.True(First.Join(5000), "the running server did not end")
+            Assert.True(MyConfigTests.PumpUntil(Function() Listens(Port)), "the port is not served")
+            Core.MyParams.MikroREMOTE_Port = StartSTests.FreePort()
+            Core.RestartMikroREMOTEserver()
+            Assert.True(MyConfigTests.PumpUntil(Function() Listens(Core.MyParams.MikroREMOTE_Port)), "the new port is not served")
+            Assert.False(Listens(Port), "the old port is still served")
+        Finally
+            EndNewInstall(Saved)
+        End Try
+    End Sub
+
+    Private Shared Function Listens(Port As Integer) As Boolean
+        Try
+            Using C As New Net.Sockets.TcpClient("127.0.0.1", Port)
+                Return True
+            End Using
+        Catch
+            Return False
+        End Try
+    End Function
+
+    ''' <summary>
     ''' A new install's export of the web's work parameters (the database sync's pass) ends: its
     ''' list of proposed free logins is made of logins of the install's length.
     ''' </summary>

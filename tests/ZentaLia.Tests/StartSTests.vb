@@ -110,7 +110,7 @@ Public Class StartSTests
         Return Split(Doc.SelectSingleNode("/MikroBill_config/Program").Attributes("MainSettings").Value, "||")
     End Function
 
-    Private Shared Function FreePort() As Integer
+    Friend Shared Function FreePort() As Integer
         Dim L As New TcpListener(IPAddress.Loopback, 0)
         L.Start()
         Dim Port As Integer = CType(L.LocalEndpoint, IPEndPoint).Port

@@ -214,7 +214,7 @@ Partial Module Core
 
     ''' <summary>Has the server's listeners for consoles and the API started again.</summary>
     Friend Sub RestartMikroREMOTEserver()
-        If Not IsNothing(SVCc) Then SVCc.NeedToRestart = True
+        If Not IsNothing(SVCc) Then SLC.InitServicePort(False)
     End Sub
 #End Region
 

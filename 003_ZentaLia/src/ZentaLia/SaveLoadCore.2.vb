@@ -406,15 +406,14 @@ Creating_default_tariffs:
                     Exit Sub
                 End If
                 Try
-                    ' A normal load starts the service port, while an import restarts the remote
-                    ' server: the running one ends and a new one starts. OnlyConfLoad does neither.
+                    ' A normal load starts the service port (a server running ends first), while an
+                    ' import restarts the remote server: the running one ends and a new one starts.
+                    ' OnlyConfLoad does neither.
                     If Not OnlyConfLoad Then
                         If Not IsImport Then
                             InitServicePort(IsImport)
                         Else
                             RestartMikroREMOTEserver()
-                            If Not IsNothing(SVC_Connector_Thread) Then SVC_Connector_Thread.Join(2000)
-                            InitServicePort(False)
                         End If
                     End If
                 Catch ex As Exception

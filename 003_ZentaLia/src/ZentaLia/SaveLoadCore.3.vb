@@ -57,11 +57,17 @@ Partial Class SaveLoadCore
         End Try
     End Sub
     ''' <summary>
-    ''' Threads start only when not importing. Both run on the same ServiceBG instance.
+    ''' Threads start only when not importing. Both run on the same ServiceBG instance. A server
+    ''' already running ends first, so one server serves the ports.
     ''' </summary>
     Public Sub InitServicePort(IsImport As Boolean)
         Try
             If IsImport = False Then
+                If Not IsNothing(SVCc) Then
+                    SVCc.NeedToRestart = True
+                    SVCc.NeedToRestart2 = True
+                    If Not IsNothing(SVC_Connector_Thread) Then SVC_Connector_Thread.Join(2000)
+                End If
                 SVCc = New ServiceBG
                 SVC_Connector_Thread = New Threading.Thread(AddressOf SVCc.GoConector)
                 ' A failure to set the name is ignored so the thread still starts.
