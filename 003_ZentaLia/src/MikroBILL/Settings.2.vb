@@ -160,7 +160,7 @@ Partial Class Settings
             End If
         End Set
     End Property
-    Friend Property MySLQ_Update_Errors As System.Text.StringBuilder
+    Friend Property MySLQ_Update_Errors As New System.Text.StringBuilder
 
 
     Friend Property AutoResolveHostsInFlow As Boolean

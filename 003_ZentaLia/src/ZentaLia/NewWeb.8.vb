@@ -286,6 +286,7 @@ Namespace ZentaLia
                 Dim total_e As Single = CSng((Now - st_sel).TotalSeconds)
 
                 If SQL_A.Count > 0 Then
+                    ReDim Preserve MyParams.SQL_workparams_Data(SQL_O.Count - 1)
                     Dim SQL_Q As New System.Text.StringBuilder
                     Dim U As Integer = 0
                     Dim K As Integer = MyParams.MAX_QUERY_SIZE \ 3

@@ -499,7 +499,7 @@ Namespace ZentaLia
 
             Friend TrinitY_UserID As Integer
             Friend Sweet_UserID As Integer
-            Friend _Wink_UserName As String
+            Friend _Wink_UserName As String = ""
 
             Friend Wink_OTTcode As String
 
