@@ -438,8 +438,10 @@ Partial Class Activity
         Me.ToolStrip3.AllowDrop = True
         Me.DataText1.AutoSize = False
         Me.DataText1.Size = New System.Drawing.Size(100, 25)
+        Me.DataText1.TextBox.MinimumSize = New System.Drawing.Size(100, 0)
         Me.DataText2.AutoSize = False
         Me.DataText2.Size = New System.Drawing.Size(100, 25)
+        Me.DataText2.TextBox.MinimumSize = New System.Drawing.Size(100, 0)
         Me.IPText.AutoSize = False
         Me.IPText.Size = New System.Drawing.Size(100, 25)
         Me.IPText.TextBox.MinimumSize = New System.Drawing.Size(100, 0)
@@ -454,8 +456,10 @@ Partial Class Activity
         Me.HostText.TextBox.MinimumSize = New System.Drawing.Size(100, 0)
         Me.MyDate1.AutoSize = False
         Me.MyDate1.Size = New System.Drawing.Size(100, 25)
+        Me.MyDate1.TextBox.MinimumSize = New System.Drawing.Size(100, 0)
         Me.MyDate2.AutoSize = False
         Me.MyDate2.Size = New System.Drawing.Size(100, 25)
+        Me.MyDate2.TextBox.MinimumSize = New System.Drawing.Size(100, 0)
         Me.ProtocolText.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
         Me.ProtocolText.Items.AddRange(New Object() {"-", "ICMP", "IGMP", "GGP", "IP-ENCAP", "ST", "TCP", "EGP", "PUP", "UDP", "HMP", "XNS-IDP", "RDP", "ISO-TP4", "XTP", "DDP", "IDPR-CMTP", "GRE", "IPSEC-ESP", "IPSEC-AH", "RSPF", "VMTP", "OSPF", "IPIP", "ENCAP", "IPX-IN-IP", "VRRP", "SM"})
         Me.ToolStripButton6.AllowDrop = True

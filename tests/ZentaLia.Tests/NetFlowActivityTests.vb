@@ -14,7 +14,7 @@ Public Class NetFlowActivityTests
     ''' them), a router sending NetFlow and its client Flowov 10.0.0.21; a v5 packet of two flows
     ''' (1.5 MB to 8.8.8.8, 0.7 MB from 1.1.1.1) sent to the router's flow port is written by the
     ''' flow writer into today's table; the activity window lists both with their addresses and
-    ''' sizes, and the IP filter's box (100 wide) with 8.8.8.8 typed, then Enter, keeps that flow alone.
+    ''' sizes (the empty end box 100 wide), and the IP filter's box (100 wide) with 8.8.8.8 typed, then Enter, keeps that flow alone.
     ''' </summary>
     <Fact>
     Public Sub NewInstallWritesTheFlowsTheActivityWindowShowsAndFilters()
@@ -63,6 +63,7 @@ Public Class NetFlowActivityTests
                     F.DataText1.Text = CStr(Today.AddHours(-1))
                     F.Show()
                     F.TabControl1.SelectedIndex = 1
+                    Assert.Equal(100, F.DataText2.Bounds.Width)
                     Assert.True(ConsoleWindows24.PumpUntil(Function() F.FlowList.VirtualListSize = 2), "the flows page shows " & F.FlowList.VirtualListSize & " flows")
                     Dim Shown = Enumerable.Range(0, 2).Select(Function(i) String.Join(" ", F.FlowList.Items(i).SubItems.Cast(Of ListViewItem.ListViewSubItem).Select(Function(S) S.Text))).ToList
                     Assert.True(Shown.Exists(Function(S) S.Contains("8.8.8.8:443") And S.Contains("1 500 000")) And Shown.Exists(Function(S) S.Contains("1.1.1.1:443") And S.Contains("700 000")), String.Join(" | ", Shown))
