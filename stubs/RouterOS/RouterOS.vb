@@ -6,7 +6,9 @@
 ' then "/login =name= =response=00<md5 of 0, password, challenge>". Menus are kept in memory:
 ' "<menu>/add" makes an item (=.id=*N, answered with =ret=*N), "set", "enable", "disable" and
 ' "remove" change items by =.id= or =numbers= (several separated by commas), "print"/"getall"
-' list them (?name=value queries must all match; =count-only= answers =ret=count). Other commands
+' list them (the query words ?name=value, ?=name=value, ?<name=value, ?>name=value, ?#& and ?#|;
+' =.proplist= gives the properties and their order; =count-only= answers =ret=count). An added
+' item is static and enabled (dynamic=false, disabled=false); yes and no are kept as true and false. Other commands
 ' are answered with !done; a refused one (a wrong login too) with !trap and then !done, as a router
 ' ends every reply. Seeded: the user and its group (full rights), the system resource (version),
 ' the clock and connection tracking.
@@ -95,9 +97,12 @@ Public Class RouterOSApi
                         ElseIf W.StartsWith("=") Then
                             Dim Eq As Integer = W.IndexOf("="c, 1)
                             If Eq > 0 Then Attr(W.Substring(1, Eq - 1)) = W.Substring(Eq + 1) Else Attr(W.Substring(1)) = ""
-                        ElseIf W.StartsWith("?") AndAlso Not W.StartsWith("?#") Then
-                            Dim Eq As Integer = W.IndexOf("="c)
-                            If Eq > 0 Then Query.Add(New KeyValuePair(Of String, String)(W.Substring(1, Eq - 1), W.Substring(Eq + 1)))
+                        ElseIf W.StartsWith("?#") Then
+                            Query.Add(New KeyValuePair(Of String, String)("#", W.Substring(2)))
+                        ElseIf W.StartsWith("?") Then
+                            Dim Q As String = W.Substring(If(W.StartsWith("?="), 2, 1))
+                            Dim Eq As Integer = Q.IndexOf("="c, 1)
+                            If Eq > 0 Then Query.Add(New KeyValuePair(Of String, String)(Q.Substring(0, Eq), Q.Substring(Eq + 1)))
                         End If
                     Next
                     Dim Reply As New List(Of List(Of String))
@@ -146,9 +151,9 @@ Public Class RouterOSApi
             Select Case Verb
                 Case "add"
                     Attr.Remove(".id")
-                    Dim Id As String = Item(Menu)
+                    Dim Id As String = Item(Menu, "dynamic", "false", "disabled", "false")
                     For Each A In Attr
-                        List.Last()(A.Key) = A.Value
+                        List.Last()(A.Key) = Stored(A.Value)
                     Next
                     Reply.Add(New List(Of String) From {"!done", "=ret=" & Id})
                     Return
@@ -171,26 +176,56 @@ Public Class RouterOSApi
                                 Case "unset" : I.Remove(Val(Attr, "value-name", ""))
                                 Case Else
                                     For Each A In Attr
-                                        If A.Key <> ".id" And A.Key <> "numbers" Then I(A.Key) = A.Value
+                                        If A.Key <> ".id" And A.Key <> "numbers" Then I(A.Key) = Stored(A.Value)
                                     Next
                             End Select
                         Next
                     End If
                 Case "print", "getall"
-                    Dim Hits = List.Where(Function(I) Query.All(Function(Q) Val(I, Q.Key, "") = Q.Value)).ToList
+                    Dim Hits = List.Where(Function(I) Matches(I, Query)).ToList
                     If Attr.ContainsKey("count-only") Then
                         Reply.Add(New List(Of String) From {"!done", "=ret=" & Hits.Count})
                         Return
                     End If
                     For Each I In Hits
                         Dim Re As New List(Of String) From {"!re"}
-                        Re.AddRange(I.Select(Function(P) "=" & P.Key & "=" & P.Value))
+                        Dim Keys As IEnumerable(Of String) = If(Attr.ContainsKey(".proplist"), Attr(".proplist").Split(","c).Where(Function(P) I.ContainsKey(P)), I.Keys)
+                        Re.AddRange(Keys.Select(Function(P) "=" & P & "=" & I(P)))
                         Reply.Add(Re)
                     Next
             End Select
         End SyncLock
         Reply.Add(New List(Of String) From {"!done"})
     End Sub
+
+    ''' <summary>
+    ''' A print's query as a router takes it: each ?name=value (?=name=value the same), ?<name=value
+    ''' and ?>name=value (ordinal string order) pushes its result, ?#& and ?#| join the top two;
+    ''' the item matches when every result left is true.
+    ''' </summary>
+    Private Shared Function Matches(I As Dictionary(Of String, String), Query As List(Of KeyValuePair(Of String, String))) As Boolean
+        Dim Stack As New List(Of Boolean)
+        For Each Q In Query
+            If Q.Key = "#" Then
+                For Each Op In Q.Value
+                    Dim A As Boolean = Stack(Stack.Count - 2), B As Boolean = Stack(Stack.Count - 1)
+                    Stack.RemoveRange(Stack.Count - 2, 2)
+                    Stack.Add(If(Op = "|"c, A Or B, A And B))
+                Next
+            Else
+                Dim C As Integer = String.CompareOrdinal(Val(I, Q.Key.TrimStart("<"c, ">"c), ""), Q.Value)
+                Stack.Add(If(Q.Key.StartsWith("<"), C < 0, If(Q.Key.StartsWith(">"), C > 0, C = 0)))
+            End If
+        Next
+        Return Stack.All(Function(B) B)
+    End Function
+
+    ''' <summary>
+    ''' A value as a router keeps and prints it: yes and no are the booleans true and false.
+    ''' </summary>
+    Private Shared Function Stored(V As String) As String
+        Return If(V = "yes", "true", If(V = "no", "false", V))
+    End Function
 
     Private Shared Function Val(D As Dictionary(Of String, String), Key As String, Optional Def As String = Nothing) As String
         Dim V As String = Nothing
