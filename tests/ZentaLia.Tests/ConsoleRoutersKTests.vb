@@ -67,7 +67,7 @@ Public Class ConsoleRoutersKTests
             Assert.Contains(Api.Items("/ip/firewall/nat"), Function(I) I("comment") = "MikroBILL Users NAT" And I("action") = "masquerade")
             ' The client of the router's tariff: his address in the router's lists (the server's own lists
             ' beside them), his PPP account.
-            Assert.All(Api.Items("/ip/firewall/address-list").Where(Function(I) I("list").StartsWith("EldaTor_")), Sub(I) Assert.Equal("10.24.0.7", I("address")))
+            Assert.All(Api.Items("/ip/firewall/address-list").Where(Function(I) I("list").StartsWith("MikroBILL_")), Sub(I) Assert.Equal("10.24.0.7", I("address")))
             Dim Secret = Assert.Single(Api.Items("/ppp/secret"))
             Assert.Equal("tik24", Secret("name"))
             Assert.Equal("10.24.0.7", Secret("remote-address"))

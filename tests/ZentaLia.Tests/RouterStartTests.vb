@@ -21,7 +21,7 @@ Public Class RouterStartTests
     ''' window of its main window; then Body on that window thread with the main window, the
     ''' stand-in and its port.
     ''' </summary>
-    Private Shared Sub FromTheStart(Body As Action(Of MainForm, RouterOSApi, Integer))
+    Private Shared Sub FromTheStart(Body As Action(Of MainForm, RouterOSApi, Integer), Optional Limit As Integer = 150)
         Dim Api As New RouterOSApi("billing", "tik-secret")
         Dim Port As Integer = Api.Start()
         Dim Saved As String = StartSTests.PutConfigAside()
@@ -47,7 +47,7 @@ Public Class RouterStartTests
                                                     End Sub)
                                Lists.Close()
                                Body(Core.MainFRM, Api, Port)
-                           End Sub, 150)
+                           End Sub, Limit)
         Finally
             For Each C In Core.MyParams.ConnectParams.ToList
                 C.Enabled = False
@@ -142,7 +142,8 @@ Public Class RouterStartTests
 
     ''' <summary>
     ''' A router added with "home" ticked is set up, and two clients of "home" made afterwards in
-    ''' the card reach it: their addresses in its address lists.
+    ''' the card reach it: their addresses in its address lists. Further full passes add nothing
+    ''' to the router: they read back what the earlier passes made.
     ''' </summary>
     <Fact>
     Public Sub ClientsMadeInTheCardReachTheRouter()
@@ -151,8 +152,42 @@ Public Class RouterStartTests
                          NewClient(M, "client7", "10.24.0.7")
                          NewClient(M, "client8", "10.24.0.8")
                          Assert.True(PumpUntil(Function() InAddressList(Api, "10.24.0.7") And InAddressList(Api, "10.24.0.8"), 40), "the clients did not reach the router")
-                     End Sub)
+                         FullPass(Api)
+                         FullPass(Api)
+                         Dim Before As String = Counts(Api)
+                         FullPass(Api)
+                         FullPass(Api)
+                         Assert.Equal(Before, Counts(Api))
+                     End Sub, 300)
     End Sub
+
+    ''' <summary>
+    ''' A full pass of the router sync, asked for as a change of the router asks for it, waited for
+    ''' until it has read the router's billing address lists and sent what it found missing.
+    ''' </summary>
+    Private Shared Sub FullPass(Api As RouterOSApi)
+        Dim Reads As Func(Of Integer) = Function()
+                                            SyncLock Api.Sentences
+                                                Return Api.Sentences.Where(Function(S) S.Contains("?>list=MikroBILL ")).Count
+                                            End SyncLock
+                                        End Function
+        Dim Before As Integer = Reads()
+        Dim Tik = Core.MyParams.MTikObjects.Single
+        Assert.True(PumpUntil(Function()
+                                  If Not Tik.MT_Sync.SyncStarted Then Tik.NeedToSync = True
+                                  Return Reads() > Before
+                              End Function, 60), "no full pass")
+        PumpUntil(Function() False, 10)
+    End Sub
+
+    ''' <summary>
+    ''' The counts of the router's address-list items, filter and NAT rules and simple queues.
+    ''' </summary>
+    Private Shared Function Counts(Api As RouterOSApi) As String
+        SyncLock Api.Menus
+            Return String.Join(" ", {"/ip/firewall/address-list", "/ip/firewall/filter", "/ip/firewall/nat", "/queue/simple"}.Select(Function(L) Api.Items(L).Count))
+        End SyncLock
+    End Function
 
     ''' <summary>
     ''' After a restart (App.exe /svc on the configuration the console saved) the router is

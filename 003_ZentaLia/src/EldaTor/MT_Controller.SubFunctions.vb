@@ -881,7 +881,7 @@ Partial Class MT_Controller
                                             ' Below 700 the ping goes through the link's own
                                             ' routing table. From 700 up no routing-table is sent.
                                             If MyTik.Ver.Ver_INT < 700 Then
-                                                CurrentSendParams.Add("=routing-table=" & "EldaTor_LanBallance_MARK_" & _interface.InterfaceName)
+                                                CurrentSendParams.Add("=routing-table=" & "MikroBILL_LanBallance_MARK_" & _interface.InterfaceName)
                                             End If
                                         End If
                                         CurrentSendParams.Add("=count=" & _count)

@@ -318,13 +318,13 @@ FromSchedule:
                 _Name = value
                 ' The property sets all four derived values, so they change together on every
                 ' rename. For example, "Home 10/5,5" gives NameToMangle "Home 10_5,5", CleanName
-                ' "Home 10/5.5" and LinkedAdrList "EldaTor_Tarif_Home 10/5.5".
+                ' "Home 10/5.5" and LinkedAdrList "MikroBILL_Tarif_Home 10/5.5".
                 _NameToMangle = value.Replace("/", "_").Replace("\", "_")
                 NameUP = _Name.ToUpper
                 _CleanName = _Name.Replace(",", ".")
                 ' The address-list name follows the tariff name. Renaming a tariff therefore
                 ' changes the list name it points to.
-                LinkedAdrList = "EldaTor_Tarif_" & _CleanName
+                LinkedAdrList = "MikroBILL_Tarif_" & _CleanName
 
             End Set
         End Property

@@ -642,7 +642,7 @@ CaseADD:
                         If AdrListID.Length = 0 Then
 
                             DelayedCMD_arr.Add("/ip/firewall/address-list/add")
-                            DelayedCMD_arr.Add("=list=" & "EldaTor_Tarif_Turbo_" & Usr.Billing.Tarif.NameToMangle)
+                            DelayedCMD_arr.Add("=list=" & "MikroBILL_Tarif_Turbo_" & Usr.Billing.Tarif.NameToMangle)
                             ' The entry is disabled while the user's status is off.
                             DelayedCMD_arr.Add("=disabled=" & IIf(Usr.Billing.StatusON, "no", "yes"))
                             DelayedCMD_arr.Add("=comment=" & GetComment(Usr, False))
@@ -746,7 +746,7 @@ CaseADD:
                             Dim __GroupName As String = If(Usr.Billing.Group.Name.Length = 0, "NullGroup", Usr.Billing.Group.Name)
 
                             DelayedCMD_arr.Add("/ip/firewall/address-list/add")
-                            DelayedCMD_arr.Add("=list=" & "EldaTor_Group_" & __GroupName)
+                            DelayedCMD_arr.Add("=list=" & "MikroBILL_Group_" & __GroupName)
                             DelayedCMD_arr.Add("=disabled=" & "no")
                             DelayedCMD_arr.Add("=comment=" & GetComment(Usr, False))
                             DelayedCMD_arr.Add("=address=" & IP_Obj.IP)
@@ -764,7 +764,7 @@ CaseChange:
                             Dim __GroupName As String = If(Usr.Billing.Group.Name.Length = 0, "NullGroup", Usr.Billing.Group.Name)
                             ' Change rewrites the list name too, so a group change moves the
                             ' existing entry to the new group's list.
-                            DelayedCMD_arr.Add("=list=" & "EldaTor_Group_" & __GroupName)
+                            DelayedCMD_arr.Add("=list=" & "MikroBILL_Group_" & __GroupName)
                             DelayedCMD_arr.Add("=disabled=" & "no")
                         Else
                             GoTo RemoveELM
@@ -897,7 +897,7 @@ CaseADD:
                     If IP_Obj.IsCorrectIP Then
                         If AdrListID.Length = 0 Then
                             DelayedCMD_arr.Add("/ip/firewall/address-list/add")
-                            DelayedCMD_arr.Add("=list=" & "EldaTor_LinkedServices_" & SVC.Name)
+                            DelayedCMD_arr.Add("=list=" & "MikroBill_LinkedServices_" & SVC.Name)
                             DelayedCMD_arr.Add("=comment=" & GetComment(Usr, False))
                             If IsNothing(curSVC) = False Then
                                 Dim __ServiceBloked As Boolean
@@ -1070,7 +1070,7 @@ CaseADD:
                     If IP_Obj.IsCorrectIP Then
                         If AdrListID.Length = 0 Then
                             DelayedCMD_arr.Add("/ip/firewall/address-list/add")
-                            DelayedCMD_arr.Add("=list=" & "EldaTor_Users")
+                            DelayedCMD_arr.Add("=list=" & "MikroBill_Users")
 
                             DelayedCMD_arr.Add("=disabled=" & __Enable)
                             DelayedCMD_arr.Add("=comment=" & GetComment(Usr, False))
@@ -1136,7 +1136,7 @@ CaseADD:
                         If AdrListID.Length = 0 Then
 
                             DelayedCMD_arr.Add("/ip/firewall/address-list/add")
-                            DelayedCMD_arr.Add("=list=" & "EldaTor_WhiteIP_Users")
+                            DelayedCMD_arr.Add("=list=" & "MikroBILL_WhiteIP_Users")
                             DelayedCMD_arr.Add("=comment=" & GetComment(Usr, False))
                             DelayedCMD_arr.Add("=address=" & IP_Obj.IP)
                         Else
@@ -1229,7 +1229,7 @@ CaseADD:
                     If IP_Obj.IsCorrectIP Then
                         If AdrListID.Length = 0 Then
                             DelayedCMD_arr.Add("/ip/firewall/address-list/add")
-                            DelayedCMD_arr.Add("=list=" & "EldaTor_All_Users")
+                            DelayedCMD_arr.Add("=list=" & "MikroBill_All_Users")
 
                             DelayedCMD_arr.Add("=comment=" & GetComment(Usr, False))
                             DelayedCMD_arr.Add("=address=" & IP_Obj.IP)
@@ -1343,7 +1343,7 @@ CaseADD:
                     If IP_Obj.IsCorrectIP Then
                         If AdrListID.Length = 0 Then
                             DelayedCMD_arr.Add("/ip/firewall/address-list/add")
-                            DelayedCMD_arr.Add("=list=EldaTor_OFF_Users")
+                            DelayedCMD_arr.Add("=list=MikroBill_OFF_Users")
 
                             DelayedCMD_arr.Add("=disabled=" & __Enable)
                             DelayedCMD_arr.Add("=comment=" & GetComment(Usr, False))
@@ -1424,7 +1424,7 @@ RemoveELM:
         Try
             Dim Usr As User = DelayedAction_Obj.IP.Parent
             Dim IP_Obj As Settings.IP_MAC_Info = DelayedAction_Obj.IP
-            Dim __AdrListName As String = If(Usr.Billing.Tarif.Name.Length > 0, "EldaTor_Tarif_" & Usr.Billing.Tarif.NameToMangle, "")
+            Dim __AdrListName As String = If(Usr.Billing.Tarif.Name.Length > 0, "MikroBILL_Tarif_" & Usr.Billing.Tarif.NameToMangle, "")
             ' __Enable True is written as disabled=yes, so the tariff entry is disabled while the
             ' status is off or turbo is active. When not activating on all routers, activity last
             ' seen on another router clears the flag and the entry is written as enabled.
@@ -1458,7 +1458,7 @@ CaseADD:
                     If Usr.Billing.Tarif.Name.Length > 0 And IP_Obj.IsCorrectIP Then
                         If AdrListID.Length = 0 Then
                             DelayedCMD_arr.Add("/ip/firewall/address-list/add")
-                            DelayedCMD_arr.Add("=list=" & "EldaTor_Tarif_" & Usr.Billing.Tarif.NameToMangle)
+                            DelayedCMD_arr.Add("=list=" & "MikroBILL_Tarif_" & Usr.Billing.Tarif.NameToMangle)
                             DelayedCMD_arr.Add("=comment=" & GetComment(Usr, False))
                             DelayedCMD_arr.Add("=disabled=" & IIf(__Enable, "yes", "no"))
                             DelayedCMD_arr.Add("=address=" & IP_Obj.IP)
@@ -1476,7 +1476,7 @@ CaseChange:
                             SetAdrlist(DelayedCMD_arr, AdrListID, IP_Obj, False)
                             ' Change rewrites the list name, so a tariff change moves the existing
                             ' entry.
-                            DelayedCMD_arr.Add("=list=" & "EldaTor_Tarif_" & Usr.Billing.Tarif.NameToMangle)
+                            DelayedCMD_arr.Add("=list=" & "MikroBILL_Tarif_" & Usr.Billing.Tarif.NameToMangle)
                             DelayedCMD_arr.Add("=disabled=" & IIf(__Enable, "yes", "no"))
                         Else
                             GoTo RemoveELM
@@ -1536,7 +1536,7 @@ RemoveELM:
         Try
             Dim Usr As User = DelayedAction_Obj.IP.Parent
             Dim IP_Obj As Settings.IP_MAC_Info = DelayedAction_Obj.IP
-            Dim __AdrListName As String = If(Usr.Billing.Tarif.Name.Length > 0, "EldaTor_Tarif_OFF_" & Usr.Billing.Tarif.NameToMangle, "")
+            Dim __AdrListName As String = If(Usr.Billing.Tarif.Name.Length > 0, "MikroBILL_Tarif_OFF_" & Usr.Billing.Tarif.NameToMangle, "")
             ' __Enable True is written as disabled=yes, so this entry is disabled while the status
             ' is on, with AccessWhenBlocked, or when activity was last seen on another router and
             ' users are not activated on all routers.
@@ -1570,7 +1570,7 @@ CaseADD:
                     If IP_Obj.IsCorrectIP And Usr.Billing.Tarif.Name.Length > 0 Then
                         If AdrListID.Length = 0 Then
                             DelayedCMD_arr.Add("/ip/firewall/address-list/add")
-                            DelayedCMD_arr.Add("=list=" & "EldaTor_Tarif_OFF_" & Usr.Billing.Tarif.NameToMangle)
+                            DelayedCMD_arr.Add("=list=" & "MikroBILL_Tarif_OFF_" & Usr.Billing.Tarif.NameToMangle)
                             DelayedCMD_arr.Add("=comment=" & GetComment(Usr, False))
                             DelayedCMD_arr.Add("=disabled=" & IIf(__Enable, "yes", "no"))
                             DelayedCMD_arr.Add("=address=" & IP_Obj.IP)
@@ -1585,7 +1585,7 @@ CaseChange:
                     If AdrListID.Length > 0 Then
                         If IP_Obj.IsCorrectIP And Usr.Billing.Tarif.Name.Length > 0 Then
                             SetAdrlist(DelayedCMD_arr, AdrListID, IP_Obj, False)
-                            DelayedCMD_arr.Add("=list=" & "EldaTor_Tarif_OFF_" & Usr.Billing.Tarif.NameToMangle)
+                            DelayedCMD_arr.Add("=list=" & "MikroBILL_Tarif_OFF_" & Usr.Billing.Tarif.NameToMangle)
                             DelayedCMD_arr.Add("=disabled=" & IIf(__Enable, "yes", "no"))
                         Else
                             GoTo RemoveELM
@@ -1653,7 +1653,7 @@ RemoveELM:
         Try
             Dim Usr As User = DelayedAction_Obj.IP.Parent
             Dim IP_Obj As Settings.IP_MAC_Info = DelayedAction_Obj.IP
-            Dim __AdrListName As String = If(Usr.Billing.Tarif.Name.Length > 0, "EldaTor_Tarif_Credit_" & Usr.Billing.Tarif.NameToMangle, "")
+            Dim __AdrListName As String = If(Usr.Billing.Tarif.Name.Length > 0, "MikroBILL_Tarif_Credit_" & Usr.Billing.Tarif.NameToMangle, "")
 
             Dim AdrListID As String = IP_Obj.GetCreditUsersTariffAdrListID(MyConnection.GUID)
 
@@ -1677,7 +1677,7 @@ CaseADD:
                     If IP_Obj.IsCorrectIP And Usr.Billing.Tarif.Name.Length > 0 And Usr.Billing.IsCredit Then
                         If AdrListID.Length = 0 Then
                             DelayedCMD_arr.Add("/ip/firewall/address-list/add")
-                            DelayedCMD_arr.Add("=list=" & "EldaTor_Tarif_Credit_" & Usr.Billing.Tarif.NameToMangle)
+                            DelayedCMD_arr.Add("=list=" & "MikroBILL_Tarif_Credit_" & Usr.Billing.Tarif.NameToMangle)
                             DelayedCMD_arr.Add("=comment=" & GetComment(Usr, False))
                             DelayedCMD_arr.Add("=address=" & IP_Obj.IP)
 
@@ -1779,7 +1779,7 @@ CaseADD:
                             DelayedCMD_arr.Add("/ip/firewall/address-list/add")
                             ' The list name comes from the tariff's DelayedFee name, and a Change
                             ' does not rewrite it.
-                            DelayedCMD_arr.Add("=list=" & "EldaTor_PromisedPay_" & Usr.Billing.Tarif.DelayedFee.Name)
+                            DelayedCMD_arr.Add("=list=" & "MikroBILL_PromisedPay_" & Usr.Billing.Tarif.DelayedFee.Name)
                             DelayedCMD_arr.Add("=comment=" & GetComment(Usr, False))
                             DelayedCMD_arr.Add("=address=" & IP_Obj.IP)
 
@@ -1901,7 +1901,7 @@ CaseADD:
                             If AdrListID.Length = 0 Then
                                 'Добавляем запись
                                 DelayedCMD_arr.Add("/ip/firewall/address-list/add")
-                                DelayedCMD_arr.Add("=list=" & "EldaTor_LanBallance_" & Usr.Billing.LanFromBallance)
+                                DelayedCMD_arr.Add("=list=" & "MikroBILL_LanBallance_" & Usr.Billing.LanFromBallance)
                                 DelayedCMD_arr.Add("=comment=" & GetComment(Usr, False))
                                 DelayedCMD_arr.Add("=address=" & IP_Obj.IP)
 
@@ -1918,7 +1918,7 @@ CaseChange:
                         If IP_Obj.IsCorrectIP And Usr.Billing.LanFromBallance.Length > 0 Then
                             SetAdrlist(DelayedCMD_arr, AdrListID, IP_Obj, False)
 
-                            DelayedCMD_arr.Add("=list=" & "EldaTor_LanBallance_" & Usr.Billing.LanFromBallance)
+                            DelayedCMD_arr.Add("=list=" & "MikroBILL_LanBallance_" & Usr.Billing.LanFromBallance)
 
                         Else
                             GoTo RemoveELM
@@ -2853,14 +2853,14 @@ CaseADD:
                         If Usr.Billing.Tarif.Credit > 0 Then
                             ' Queue names hold the tariff's NameToMangle and GUID joined by '|',
                             ' written as "up/down".
-                            Queue = "EldaTor_Tarif_CREDIT_UP_" & Usr.Billing.Tarif.NameToMangle & "|" & Usr.Billing.Tarif.GUID & "/EldaTor_Tarif_CREDIT_DOWN_" & Usr.Billing.Tarif.NameToMangle & "|" & Usr.Billing.Tarif.GUID
+                            Queue = "MikroBILL_Tarif_CREDIT_UP_" & Usr.Billing.Tarif.NameToMangle & "|" & Usr.Billing.Tarif.GUID & "/MikroBILL_Tarif_CREDIT_DOWN_" & Usr.Billing.Tarif.NameToMangle & "|" & Usr.Billing.Tarif.GUID
                         Else
                             TarOfOn = True
                         End If
                     End If
-                    If Usr.Billing.StatusON = False Then Queue = "EldaTor_Tarif_BLOCKED_UP_" & Usr.Billing.Tarif.NameToMangle & "|" & Usr.Billing.Tarif.GUID & "/EldaTor_Tarif_BLOCKED_DOWN_" & Usr.Billing.Tarif.NameToMangle & "|" & Usr.Billing.Tarif.GUID
-                    If (Usr.Billing.UsePersonalSpeed = False And Usr.Billing.IsCredit = False And Usr.Billing.StatusON) Or (Usr.Billing.StatusON And TarOfOn) Then Queue = "EldaTor_Tarif_UP_" & Usr.Billing.Tarif.NameToMangle & "|" & Usr.Billing.Tarif.GUID & "/EldaTor_Tarif_DOWN_" & Usr.Billing.Tarif.NameToMangle & "|" & Usr.Billing.Tarif.GUID
-                    If IsTurbo(Usr, 0) Then Queue = "EldaTor_Tarif_TURBO_UP_" & Usr.Billing.Tarif.NameToMangle & "|" & Usr.Billing.Tarif.GUID & "/EldaTor_Tarif_TURBO_DOWN_" & Usr.Billing.Tarif.NameToMangle & "|" & Usr.Billing.Tarif.GUID
+                    If Usr.Billing.StatusON = False Then Queue = "MikroBILL_Tarif_BLOCKED_UP_" & Usr.Billing.Tarif.NameToMangle & "|" & Usr.Billing.Tarif.GUID & "/MikroBILL_Tarif_BLOCKED_DOWN_" & Usr.Billing.Tarif.NameToMangle & "|" & Usr.Billing.Tarif.GUID
+                    If (Usr.Billing.UsePersonalSpeed = False And Usr.Billing.IsCredit = False And Usr.Billing.StatusON) Or (Usr.Billing.StatusON And TarOfOn) Then Queue = "MikroBILL_Tarif_UP_" & Usr.Billing.Tarif.NameToMangle & "|" & Usr.Billing.Tarif.GUID & "/MikroBILL_Tarif_DOWN_" & Usr.Billing.Tarif.NameToMangle & "|" & Usr.Billing.Tarif.GUID
+                    If IsTurbo(Usr, 0) Then Queue = "MikroBILL_Tarif_TURBO_UP_" & Usr.Billing.Tarif.NameToMangle & "|" & Usr.Billing.Tarif.GUID & "/MikroBILL_Tarif_TURBO_DOWN_" & Usr.Billing.Tarif.NameToMangle & "|" & Usr.Billing.Tarif.GUID
                     If Queue.Length = 0 Then
                         GoTo UseNotPCQ
                     Else
@@ -2884,15 +2884,15 @@ UseNotPCQ:
             ' used.
             If Usr.Billing.Group.Name.Length > 0 Then
                 If Usr.Billing.Group.SQkind_UP = "PCQ" Then
-                    Queue = "EldaTor_" & Usr.Billing.Group.SQkind_UP & "_UP" & "/EldaTor_" & Usr.Billing.Group.SQkind_UP & "_DOWN"
+                    Queue = "MikroBILL_" & Usr.Billing.Group.SQkind_UP & "_UP" & "/MikroBILL_" & Usr.Billing.Group.SQkind_UP & "_DOWN"
                 Else
-                    Queue = "EldaTor_" & Usr.Billing.Group.SQkind_UP & "/EldaTor_" & Usr.Billing.Group.SQkind_UP
+                    Queue = "MikroBILL_" & Usr.Billing.Group.SQkind_UP & "/MikroBILL_" & Usr.Billing.Group.SQkind_UP
                 End If
             Else
                 If Usr.Billing.Group.SQkind_UP = "PCQ" Then
-                    Queue = "EldaTor_" & Usr.Billing.Tarif.SQkind_UP & "_UP" & "/EldaTor_" & Usr.Billing.Tarif.SQkind_UP & "_DOWN"
+                    Queue = "MikroBILL_" & Usr.Billing.Tarif.SQkind_UP & "_UP" & "/MikroBILL_" & Usr.Billing.Tarif.SQkind_UP & "_DOWN"
                 Else
-                    Queue = "EldaTor_" & Usr.Billing.Tarif.SQkind_UP & "/EldaTor_" & Usr.Billing.Tarif.SQkind_UP
+                    Queue = "MikroBILL_" & Usr.Billing.Tarif.SQkind_UP & "/MikroBILL_" & Usr.Billing.Tarif.SQkind_UP
                 End If
             End If
 UseTariff:
@@ -2910,8 +2910,8 @@ UseTariff:
             ' For Ver_INT under 700, CAKE kind names are mapped to their PCQ counterparts and
             ' CODEL to SFQ.
             If MT_Obj.MTik.Ver.Ver_INT < 700 Then
-                Queue = Queue.Replace("EldaTor_CAKE_UP", "EldaTor_PCQ_UP").Replace("EldaTor_CAKE_DOWN", "EldaTor_PCQ_DOWN").Replace("EldaTor_CAKE", "EldaTor_PCQ").Replace("EldaTor_CODEL", "EldaTor_SFQ")
-                TotalQueue = TotalQueue.Replace("EldaTor_CAKE_UP", "EldaTor_PCQ_UP").Replace("EldaTor_CAKE_DOWN", "EldaTor_PCQ_DOWN").Replace("EldaTor_CAKE", "EldaTor_PCQ").Replace("EldaTor_CODEL", "EldaTor_SFQ")
+                Queue = Queue.Replace("MikroBILL_CAKE_UP", "MikroBILL_PCQ_UP").Replace("MikroBILL_CAKE_DOWN", "MikroBILL_PCQ_DOWN").Replace("MikroBILL_CAKE", "MikroBILL_PCQ").Replace("MikroBILL_CODEL", "MikroBILL_SFQ")
+                TotalQueue = TotalQueue.Replace("MikroBILL_CAKE_UP", "MikroBILL_PCQ_UP").Replace("MikroBILL_CAKE_DOWN", "MikroBILL_PCQ_DOWN").Replace("MikroBILL_CAKE", "MikroBILL_PCQ").Replace("MikroBILL_CODEL", "MikroBILL_SFQ")
 
             End If
             If TotalQueue.Length > 0 Then

@@ -63,22 +63,22 @@ Namespace ZentaLia
                     For i As Integer = 0 To MyConnection.InterfaceBallance.Count - 1
                         Try
                             If MyConnection.InterfaceBallance(i).IsWAN And MyConnection.InterfaceBallance(i).IsVisible Then
-                                Dim LanBallanceSearch_Mark As String = "EldaTor_LanBallance_" & MyConnection.InterfaceBallance(i).InterfaceName
-                                Dim LanBallanceSearch_Con As String = "EldaTor_LanBallanceConnection_" & MyConnection.InterfaceBallance(i).InterfaceName
-                                Dim LanBallanceSearch_Mark_NEW As String = "EldaTor_LanBallance_MARK_" & MyConnection.InterfaceBallance(i).InterfaceName
+                                Dim LanBallanceSearch_Mark As String = "MikroBILL_LanBallance_" & MyConnection.InterfaceBallance(i).InterfaceName
+                                Dim LanBallanceSearch_Con As String = "MikroBILL_LanBallanceConnection_" & MyConnection.InterfaceBallance(i).InterfaceName
+                                Dim LanBallanceSearch_Mark_NEW As String = "MikroBILL_LanBallance_MARK_" & MyConnection.InterfaceBallance(i).InterfaceName
 
                                 CheckMark.Add(LanBallanceSearch_Mark_NEW)
                                 Dim HaveUnTouch As Boolean = False
                                 Dim ConnectionUnTouch As Boolean = False
 
                                 For Each lb As MTRI In MangleM
-                                    If lb.Comment.StartsWith("EldaTor_LanBallance_") Then
+                                    If lb.Comment.StartsWith("MikroBILL_LanBallance_") Then
                                         'Wykasowanie marek dla interface'ow ktore zostaly usuniete
                                         If lb.Comment = LanBallanceSearch_Mark Or lb.Comment = LanBallanceSearch_Con Then
                                             HaveUnTouch = True
                                         Else
                                             Dim InterfaceName As String = ""
-                                            InterfaceName = lb.Comment.Replace("EldaTor_LanBallance_", "")
+                                            InterfaceName = lb.Comment.Replace("MikroBILL_LanBallance_", "")
 
                                             ' The rule is kept while its interface is still
                                             ' configured as WAN. Visibility is not checked here.
@@ -117,13 +117,13 @@ outlbn11:
                                                 mangleDL.Add(mangleConnsb)
                                             End If
                                         End If
-                                    ElseIf lb.Comment.StartsWith("EldaTor_LanBallanceConnection_") Then
+                                    ElseIf lb.Comment.StartsWith("MikroBILL_LanBallanceConnection_") Then
                                         'Wykasowanie marek dla interface'ow ktore zostaly usuniete
                                         If lb.Comment = LanBallanceSearch_Con Then
                                             ConnectionUnTouch = True
                                         Else
                                             Dim InterfaceName As String = ""
-                                            InterfaceName = lb.Comment.Replace("EldaTor_LanBallanceConnection_", "")
+                                            InterfaceName = lb.Comment.Replace("MikroBILL_LanBallanceConnection_", "")
 
                                             For i2 As Integer = 0 To MyConnection.InterfaceBallance.Count - 1
                                                 If MyConnection.InterfaceBallance(i2).InterfaceName = InterfaceName And MyConnection.InterfaceBallance(i2).IsWAN Then
@@ -159,7 +159,7 @@ outlbn1:
                             'route update-----------------------------------------
 
                             For Each rb As MTRI In RouteM
-                                If rb.Comment.StartsWith("EldaTor_LanBallance_") Then
+                                If rb.Comment.StartsWith("MikroBILL_LanBallance_") Then
                                     If CheckMark(i) = rb.Comment Then
                                         'edytuj with out add'
                                         rb.Gateway = Split(rb.Gateway, " reachable")(0)
@@ -237,13 +237,13 @@ nextmark:
                     Next
 lbn1:
                     ' Final pass: a balance mangle rule whose MARK_ name is not in CheckMark is
-                    ' removed. For example, "EldaTor_LanBallance_ether2" looks up
-                    ' "EldaTor_LanBallance_MARK_ether2".
+                    ' removed. For example, "MikroBILL_LanBallance_ether2" looks up
+                    ' "MikroBILL_LanBallance_MARK_ether2".
                     For Each lb As MTRI In MangleM
-                        If lb.Comment.StartsWith("EldaTor_LanBallance_") Then
+                        If lb.Comment.StartsWith("MikroBILL_LanBallance_") Then
 
                             Dim LanBallanceSearch_Mark_NEW As String = ""
-                            LanBallanceSearch_Mark_NEW = lb.Comment.Replace("EldaTor_LanBallance_", "EldaTor_LanBallance_MARK_")
+                            LanBallanceSearch_Mark_NEW = lb.Comment.Replace("MikroBILL_LanBallance_", "MikroBILL_LanBallance_MARK_")
 
                             If CheckMark.IndexOf(LanBallanceSearch_Mark_NEW) = -1 Then
                                 Dim mangleConnsb As New System.Text.StringBuilder
@@ -280,7 +280,7 @@ lbn1:
             Dim GW As String = ""
             Try
                 Dim InterfaceName As String = ""
-                InterfaceName = CheckMark(i).Replace("EldaTor_LanBallance_MARK_", "")
+                InterfaceName = CheckMark(i).Replace("MikroBILL_LanBallance_MARK_", "")
 
                 ' Scanning backwards means the last configuration entry for this interface
                 ' decides. Option 1 routes via the interface name, and option 2 uses GatewayIP

@@ -33,23 +33,23 @@ Partial Class SyncStates
                 Case Settings.DenyListInfo.TargetType.Group
                     Dim GI As Settings.GroupInfo = FindGroupIndexFromGUID(CLng(MyDeny.AtAddr))
                     If IsNothing(GI) Then Exit Select
-                    Required = (M.src_address_list <> "EldaTor_Group_" & GI.Name Or M.src_address.Length > 0)
+                    Required = (M.src_address_list <> "MikroBILL_Group_" & GI.Name Or M.src_address.Length > 0)
                 Case Settings.DenyListInfo.TargetType.Service
                     Dim SI As Settings.CustomServiceInfo = FindServiceIndexFromGUID(CLng(MyDeny.AtAddr))
                     If IsNothing(SI) Then Exit Select
-                    Required = (M.src_address_list <> "EldaTor_LinkedServices_" & SI.Name Or M.src_address.Length > 0)
+                    Required = (M.src_address_list <> "MikroBill_LinkedServices_" & SI.Name Or M.src_address.Length > 0)
                 Case Settings.DenyListInfo.TargetType.IPaddr
                     Required = (M.src_address <> MyDeny.AtAddr Or M.src_address_list.Length > 0)
                 Case Settings.DenyListInfo.TargetType.System
-                    ' For system targets only the list name is compared, against the fixed EldaTor
+                    ' For system targets only the list name is compared, against the fixed MikroBill
                     ' user list that matches the target.
                     Select Case CLng(MyDeny.AtAddr)
                         Case Settings.DenyListInfo.SystemTarget.System_Acive_Users
-                            Required = (M.src_address_list <> "EldaTor_Users")
+                            Required = (M.src_address_list <> "MikroBill_Users")
                         Case Settings.DenyListInfo.SystemTarget.System_Inacive_Users
-                            Required = (M.src_address_list <> "EldaTor_OFF_Users")
+                            Required = (M.src_address_list <> "MikroBill_OFF_Users")
                         Case Settings.DenyListInfo.SystemTarget.System_All_Users
-                            Required = (M.src_address_list <> "EldaTor_All_Users")
+                            Required = (M.src_address_list <> "MikroBill_All_Users")
                     End Select
             End Select
             ' The first difference found is enough. GoTo skips the remaining comparisons and goes
@@ -73,21 +73,21 @@ Partial Class SyncStates
                 Case Settings.DenyListInfo.TargetType.Group
                     Dim GI As Settings.GroupInfo = FindGroupIndexFromGUID(CLng(MyDeny.ToAddr))
                     If IsNothing(GI) Then Exit Select
-                    Required = (M.dst_address_list <> "EldaTor_Group_" & GI.Name Or M.dst_address.Length > 0)
+                    Required = (M.dst_address_list <> "MikroBILL_Group_" & GI.Name Or M.dst_address.Length > 0)
                 Case Settings.DenyListInfo.TargetType.Service
                     Dim SI As Settings.CustomServiceInfo = FindServiceIndexFromGUID(CLng(MyDeny.ToAddr))
                     If IsNothing(SI) Then Exit Select
-                    Required = (M.dst_address_list <> "EldaTor_LinkedServices_" & SI.Name Or M.dst_address.Length > 0)
+                    Required = (M.dst_address_list <> "MikroBill_LinkedServices_" & SI.Name Or M.dst_address.Length > 0)
                 Case Settings.DenyListInfo.TargetType.IPaddr
                     Required = (M.dst_address <> MyDeny.ToAddr Or M.dst_address_list.Length > 0)
                 Case Settings.DenyListInfo.TargetType.System
                     Select Case CLng(MyDeny.ToAddr)
                         Case Settings.DenyListInfo.SystemTarget.System_Acive_Users
-                            Required = (M.dst_address_list <> "EldaTor_Users")
+                            Required = (M.dst_address_list <> "MikroBill_Users")
                         Case Settings.DenyListInfo.SystemTarget.System_Inacive_Users
-                            Required = (M.dst_address_list <> "EldaTor_OFF_Users")
+                            Required = (M.dst_address_list <> "MikroBill_OFF_Users")
                         Case Settings.DenyListInfo.SystemTarget.System_All_Users
-                            Required = (M.dst_address_list <> "EldaTor_All_Users")
+                            Required = (M.dst_address_list <> "MikroBill_All_Users")
                     End Select
             End Select
             If Required Then GoTo DoSet
@@ -123,8 +123,8 @@ DoSet:
                 SC.Add("/ip/firewall/filter/add")
                 SC.Add("=action=add-src-to-address-list")
                 SC.Add("=chain=forward")
-                SC.Add("=src-address-list=EldaTor_OFF_Users")
-                SC.Add("=address-list=EldaTor_BLOCKED_FLOOD")
+                SC.Add("=src-address-list=MikroBill_OFF_Users")
+                SC.Add("=address-list=MikroBILL_BLOCKED_FLOOD")
                 If POS.Length > 0 Then SC.Add("=place-before=" & POS)
                 SC.Add("=address-list-timeout=3m")
                 ' Under RouterOS connection-limit syntax, a value of 35,32 matches a single source
@@ -134,8 +134,8 @@ DoSet:
                 SC.Add("=dst-port=80")
                 SC.Add("=protocol=tcp")
                 ' This comment always puts "_" after a non-empty Name. Name "Web" with GUID2 "abc"
-                ' gives "EldaTor_Web_abc". An empty Name gives "EldaTor_abc".
-                SC.Add("=comment=EldaTor_" & If(String.IsNullOrEmpty(DenyRule.Name), "", DenyRule.Name & "_") & DenyRule.GUID2)
+                ' gives "MikroBILL_Web_abc". An empty Name gives "MikroBILL_abc".
+                SC.Add("=comment=MikroBILL_" & If(String.IsNullOrEmpty(DenyRule.Name), "", DenyRule.Name & "_") & DenyRule.GUID2)
                 Dim RetVal As String = ""
                 If IsNothing(MyTik) Then
                     Back_MT_Controller.Parent.MTik.Send3(SC)
@@ -270,7 +270,7 @@ DoSet:
                 Case Settings.DenyListInfo.TargetType.Tarif
                     Dim TI As Settings.TarifInfo = FindTarifIndexFromGUID(CLng(DenyRule.AtAddr))
                     If Not IsNothing(TI) Then
-                        SC.Add("=src-address-list=EldaTor_Tarif_" & TI.NameToMangle)
+                        SC.Add("=src-address-list=MikroBILL_Tarif_" & TI.NameToMangle)
                     End If
                     If Not IsNothing(M) Then
                         If Not String.IsNullOrEmpty(M.src_address) Then
@@ -284,7 +284,7 @@ DoSet:
                 Case Settings.DenyListInfo.TargetType.Group
                     Dim GI As Settings.GroupInfo = FindGroupIndexFromGUID(CLng(DenyRule.AtAddr))
                     If Not IsNothing(GI) Then
-                        SC.Add("=src-address-list=EldaTor_Group_" & GI.Name)
+                        SC.Add("=src-address-list=MikroBILL_Group_" & GI.Name)
                     End If
                     If Not IsNothing(M) Then
                         If Not String.IsNullOrEmpty(M.src_address) Then
@@ -298,7 +298,7 @@ DoSet:
                 Case Settings.DenyListInfo.TargetType.Service
                     Dim SI As Settings.CustomServiceInfo = FindServiceIndexFromGUID(CLng(DenyRule.AtAddr))
                     If Not IsNothing(SI) Then
-                        SC.Add("=src-address-list=EldaTor_LinkedServices_" & SI.Name)
+                        SC.Add("=src-address-list=MikroBill_LinkedServices_" & SI.Name)
                     End If
                     If Not IsNothing(M) Then
                         If Not String.IsNullOrEmpty(M.src_address) Then
@@ -326,11 +326,11 @@ DoSet:
                     ' Unknown system target values leave AT empty, and then no list is sent.
                     Select Case CLng(DenyRule.AtAddr)
                         Case Settings.DenyListInfo.SystemTarget.System_Acive_Users
-                            AT = "EldaTor_Users"
+                            AT = "MikroBill_Users"
                         Case Settings.DenyListInfo.SystemTarget.System_Inacive_Users
-                            AT = "EldaTor_OFF_Users"
+                            AT = "MikroBill_OFF_Users"
                         Case Settings.DenyListInfo.SystemTarget.System_All_Users
-                            AT = "EldaTor_All_Users"
+                            AT = "MikroBill_All_Users"
                     End Select
                     If AT.Length > 0 Then
                         SC.Add("=src-address-list=" & AT)
@@ -375,7 +375,7 @@ DoSet:
                 Case Settings.DenyListInfo.TargetType.Tarif
                     Dim TI As Settings.TarifInfo = FindTarifIndexFromGUID(CLng(DenyRule.ToAddr))
                     If Not IsNothing(TI) Then
-                        SC.Add("=dst-address-list=EldaTor_Tarif_" & TI.NameToMangle)
+                        SC.Add("=dst-address-list=MikroBILL_Tarif_" & TI.NameToMangle)
                     End If
                     If Not IsNothing(M) Then
                         If Not String.IsNullOrEmpty(M.dst_address) Then
@@ -389,7 +389,7 @@ DoSet:
                 Case Settings.DenyListInfo.TargetType.Group
                     Dim GI As Settings.GroupInfo = FindGroupIndexFromGUID(CLng(DenyRule.ToAddr))
                     If Not IsNothing(GI) Then
-                        SC.Add("=dst-address-list=EldaTor_Group_" & GI.Name)
+                        SC.Add("=dst-address-list=MikroBILL_Group_" & GI.Name)
                     End If
                     If Not IsNothing(M) Then
                         If Not String.IsNullOrEmpty(M.dst_address) Then
@@ -403,7 +403,7 @@ DoSet:
                 Case Settings.DenyListInfo.TargetType.Service
                     Dim SI As Settings.CustomServiceInfo = FindServiceIndexFromGUID(CLng(DenyRule.ToAddr))
                     If Not IsNothing(SI) Then
-                        SC.Add("=dst-address-list=EldaTor_LinkedServices_" & SI.Name)
+                        SC.Add("=dst-address-list=MikroBill_LinkedServices_" & SI.Name)
                     End If
                     If Not IsNothing(M) Then
                         If Not String.IsNullOrEmpty(M.dst_address) Then
@@ -429,11 +429,11 @@ DoSet:
                     Dim AT As String = ""
                     Select Case CLng(DenyRule.ToAddr)
                         Case Settings.DenyListInfo.SystemTarget.System_Acive_Users
-                            AT = "EldaTor_Users"
+                            AT = "MikroBill_Users"
                         Case Settings.DenyListInfo.SystemTarget.System_Inacive_Users
-                            AT = "EldaTor_OFF_Users"
+                            AT = "MikroBill_OFF_Users"
                         Case Settings.DenyListInfo.SystemTarget.System_All_Users
-                            AT = "EldaTor_All_Users"
+                            AT = "MikroBill_All_Users"
                     End Select
                     If AT.Length > 0 Then
                         SC.Add("=dst-address-list=" & AT)
@@ -461,9 +461,9 @@ DoSet:
             End If
             If POS.Length > 0 Then SC.Add("=place-before=" & POS)
             ' The "_" separator is added only when both Name and GUID2 are non-empty. Name "Web"
-            ' with an empty GUID2 gives "EldaTor_Web". An empty Name with GUID2 "abc" gives
-            ' "EldaTor_abc".
-            SC.Add("=comment=EldaTor_" & If(String.IsNullOrEmpty(DenyRule.Name), "", DenyRule.Name & If(DenyRule.GUID2.Length > 0, "_", "")) & DenyRule.GUID2)
+            ' with an empty GUID2 gives "MikroBILL_Web". An empty Name with GUID2 "abc" gives
+            ' "MikroBILL_abc".
+            SC.Add("=comment=MikroBILL_" & If(String.IsNullOrEmpty(DenyRule.Name), "", DenyRule.Name & If(DenyRule.GUID2.Length > 0, "_", "")) & DenyRule.GUID2)
             Dim NewId As String = ""
             If IsNothing(MyTik) Then
                 Back_MT_Controller.Parent.MTik.Send3(SC)

@@ -34,7 +34,7 @@ Partial Class SyncStates
                                 Tar.SetPCQ_UP_ID(Q.ID, MyConnection.GUID)
                                 ' Q.Name is compared with this name below, so a changed list name,
                                 ' plan name or GUID renames the router type through set.
-                                Dim TName = "EldaTor_" & ListName & "_UP_" & Tar.NameToMangle & "|" & Tar.GUID.ToString()
+                                Dim TName = "MikroBILL_" & ListName & "_UP_" & Tar.NameToMangle & "|" & Tar.GUID.ToString()
                                 If Not Finded(Ti, 0) Then
                                     Dim TopTx As Long = 0
                                     Dim Pr As Integer = 8
@@ -156,7 +156,7 @@ Partial Class SyncStates
                         For Each Tar In Tarifs
                             If Tar.GUID = tarifGUID Then
                                 Tar.SetPCQ_DOWN_ID(Q.ID, MyConnection.GUID)
-                                Dim TName = "EldaTor_" & ListName & "_DOWN_" & Tar.NameToMangle & "|" & Tar.GUID.ToString()
+                                Dim TName = "MikroBILL_" & ListName & "_DOWN_" & Tar.NameToMangle & "|" & Tar.GUID.ToString()
                                 If Not Finded(Ti, 1) Then
                                     Dim TopRx As Long = 0
                                     Dim Pr As Integer = 8
@@ -231,7 +231,7 @@ Partial Class SyncStates
                     If Not Finded(Ti, 0) Then
                         ' Tarifs(Ti) throws if Finded has more rows than Tarifs. The Try logs it.
                         Dim TarifInfo = Tarifs(Ti)
-                        Dim TName = "EldaTor_" & ListName & "_UP_" & TarifInfo.NameToMangle & "|" & TarifInfo.GUID.ToString()
+                        Dim TName = "MikroBILL_" & ListName & "_UP_" & TarifInfo.NameToMangle & "|" & TarifInfo.GUID.ToString()
                         Dim TopTx As Long = 0
                         Dim Pr As Integer = 8
                         If TarifInfo.LimitsOnOFF Then
@@ -290,7 +290,7 @@ Partial Class SyncStates
                     ' still missing.
                     If Not Finded(Ti, 1) Then
                         Dim TarifInfo = Tarifs(Ti)
-                        Dim TName = "EldaTor_" & ListName & "_DOWN_" & TarifInfo.NameToMangle & "|" & TarifInfo.GUID.ToString()
+                        Dim TName = "MikroBILL_" & ListName & "_DOWN_" & TarifInfo.NameToMangle & "|" & TarifInfo.GUID.ToString()
                         Dim TopRx As Long = 0
                         Dim Pr As Integer = 8
                         If TarifInfo.LimitsOnOFF Then
@@ -354,7 +354,7 @@ Partial Class SyncStates
                                 ' The router id is stored before the Finded check, as in the UP
                                 ' pass.
                                 Tar.SetPCQ_Blocled_UP_ID(Q.ID, MyConnection.GUID)
-                                Dim TName = "EldaTor_" & ListName & "_BLOCKED_UP_" & Tar.NameToMangle & "|" & Tar.GUID.ToString()
+                                Dim TName = "MikroBILL_" & ListName & "_BLOCKED_UP_" & Tar.NameToMangle & "|" & Tar.GUID.ToString()
                                 If Not Finded(Ti, 2) Then
                                     Dim Proz As Single = 1
                                     Dim TopTx As Long = 0
@@ -448,7 +448,7 @@ Partial Class SyncStates
                         For Each Tar In Tarifs
                             If Tar.GUID = tarifGUID Then
                                 Tar.SetPCQ_Blocled_DOWN_ID(Q.ID, MyConnection.GUID)
-                                Dim TName = "EldaTor_" & ListName & "_BLOCKED_DOWN_" & Tar.NameToMangle & "|" & Tar.GUID.ToString()
+                                Dim TName = "MikroBILL_" & ListName & "_BLOCKED_DOWN_" & Tar.NameToMangle & "|" & Tar.GUID.ToString()
                                 If Not Finded(Ti, 3) Then
                                     Dim Proz As Single = 1
                                     Dim TopRx As Long = 0
@@ -532,7 +532,7 @@ Partial Class SyncStates
                     ' already True.
                     If Not Finded(Ti, 2) And (Tarifs(Ti).QueueTree_BLOCKED Or MyConnection.UsePCQforSimpleQueues) Then
                         Dim TarifInfo = Tarifs(Ti)
-                        Dim TName = "EldaTor_" & ListName & "_BLOCKED_UP_" & TarifInfo.NameToMangle & "|" & TarifInfo.GUID.ToString()
+                        Dim TName = "MikroBILL_" & ListName & "_BLOCKED_UP_" & TarifInfo.NameToMangle & "|" & TarifInfo.GUID.ToString()
                         Dim TopTx As Long = 0
                         Dim Pr As Integer = 8
                         Dim Proz As Single = 0
@@ -595,7 +595,7 @@ Partial Class SyncStates
                     ' upload.
                     If Not Finded(Ti, 3) And (Tarifs(Ti).QueueTree_BLOCKED Or MyConnection.UsePCQforSimpleQueues) Then
                         Dim TarifInfo = Tarifs(Ti)
-                        Dim TName = "EldaTor_" & ListName & "_BLOCKED_DOWN_" & TarifInfo.NameToMangle & "|" & TarifInfo.GUID.ToString()
+                        Dim TName = "MikroBILL_" & ListName & "_BLOCKED_DOWN_" & TarifInfo.NameToMangle & "|" & TarifInfo.GUID.ToString()
                         Dim TopRx As Long = 0
                         Dim Proz As Single = 0
                         Dim Pr As Integer = 8
@@ -670,7 +670,7 @@ Partial Class SyncStates
                             For Each Tar In Tarifs
                                 If Tar.GUID = tarifGUID Then
                                     Tar.SetPCQ_Credit_UP_ID(Q.ID, MyConnection.GUID)
-                                    Dim TName = "EldaTor_" & ListName & "_CREDIT_UP_" & Tar.NameToMangle & "|" & Tar.GUID.ToString()
+                                    Dim TName = "MikroBILL_" & ListName & "_CREDIT_UP_" & Tar.NameToMangle & "|" & Tar.GUID.ToString()
                                     If Not Finded(Ti, 4) Then
                                         Dim TopTx As Long = 0
                                         Dim Creditsproz As Single = 1
@@ -757,7 +757,7 @@ Partial Class SyncStates
                             For Each Tar In Tarifs
                                 If Tar.GUID = tarifGUID Then
                                     Tar.SetPCQ_Credit_DOWN_ID(Q.ID, MyConnection.GUID)
-                                    Dim TName = "EldaTor_" & ListName & "_CREDIT_DOWN_" & Tar.NameToMangle & "|" & Tar.GUID.ToString()
+                                    Dim TName = "MikroBILL_" & ListName & "_CREDIT_DOWN_" & Tar.NameToMangle & "|" & Tar.GUID.ToString()
                                     If Not Finded(Ti, 5) Then
                                         Dim Creditsproz As Single = 1
                                         Dim TopRx As Long = 0
@@ -836,7 +836,7 @@ Partial Class SyncStates
                         If Not Finded(Ti, 4) And (Tarifs(Ti).QueueTree_CREDIT Or MyConnection.UsePCQforSimpleQueues) Then
                             Dim TarifInfo = Tarifs(Ti)
                             Dim Creditsproz As Single = 0
-                            Dim TName = "EldaTor_" & ListName & "_CREDIT_UP_" & TarifInfo.NameToMangle & "|" & TarifInfo.GUID.ToString()
+                            Dim TName = "MikroBILL_" & ListName & "_CREDIT_UP_" & TarifInfo.NameToMangle & "|" & TarifInfo.GUID.ToString()
                             Dim TopTx As Long = 0
                             Dim Pr As Integer = 8
                             If TarifInfo.LimitsOnOFF Then
@@ -896,7 +896,7 @@ Partial Class SyncStates
                         If Not Finded(Ti, 5) And (Tarifs(Ti).QueueTree_CREDIT Or MyConnection.UsePCQforSimpleQueues) Then
                             Dim TarifInfo = Tarifs(Ti)
                             Dim Creditsproz As Single = 0
-                            Dim TName = "EldaTor_" & ListName & "_CREDIT_DOWN_" & TarifInfo.NameToMangle & "|" & TarifInfo.GUID.ToString()
+                            Dim TName = "MikroBILL_" & ListName & "_CREDIT_DOWN_" & TarifInfo.NameToMangle & "|" & TarifInfo.GUID.ToString()
                             Dim TopRx As Long = 0
                             Dim Pr As Integer = 8
                             If TarifInfo.LimitsOnOFF Then
@@ -971,7 +971,7 @@ Partial Class SyncStates
                             For Each Tar In Tarifs
                                 If Tar.GUID = tarifGUID Then
                                     Tar.SetPCQ_Turbo_UP_ID(Q.ID, MyConnection.GUID)
-                                    Dim TName = "EldaTor_" & ListName & "_TURBO_UP_" & Tar.NameToMangle & "|" & Tar.GUID.ToString()
+                                    Dim TName = "MikroBILL_" & ListName & "_TURBO_UP_" & Tar.NameToMangle & "|" & Tar.GUID.ToString()
                                     If Not Finded(Ti, 6) Then
                                         ' TurboProzTx raises upload and TurboProzRx raises
                                         ' download.
@@ -1055,7 +1055,7 @@ Partial Class SyncStates
                             For Each Tar In Tarifs
                                 If Tar.GUID = tarifGUID Then
                                     Tar.SetPCQ_PCQ_Turbo_DOWN_ID(Q.ID, MyConnection.GUID)
-                                    Dim TName = "EldaTor_" & ListName & "_TURBO_DOWN_" & Tar.NameToMangle & "|" & Tar.GUID.ToString()
+                                    Dim TName = "MikroBILL_" & ListName & "_TURBO_DOWN_" & Tar.NameToMangle & "|" & Tar.GUID.ToString()
                                     If Not Finded(Ti, 7) Then
                                         Dim Pr As Integer = 8
                                         Dim TopRx As Long = 0
@@ -1128,7 +1128,7 @@ Partial Class SyncStates
                     Try
                         If Not Finded(Ti, 6) And (Tarifs(Ti).QueueTree_TURBO Or MyConnection.UsePCQforSimpleQueues) Then
                             Dim TarifInfo = Tarifs(Ti)
-                            Dim TName = "EldaTor_" & ListName & "_TURBO_UP_" & TarifInfo.NameToMangle & "|" & TarifInfo.GUID.ToString()
+                            Dim TName = "MikroBILL_" & ListName & "_TURBO_UP_" & TarifInfo.NameToMangle & "|" & TarifInfo.GUID.ToString()
                             Dim TopTx As Long = 0
                             Dim Pr As Integer = 8
                             If TarifInfo.LimitsOnOFF Then
@@ -1186,7 +1186,7 @@ Partial Class SyncStates
                         ' Turbo download is gated by the same plan and connection flags.
                         If Not Finded(Ti, 7) And (Tarifs(Ti).QueueTree_TURBO Or MyConnection.UsePCQforSimpleQueues) Then
                             Dim TarifInfo = Tarifs(Ti)
-                            Dim TName = "EldaTor_" & ListName & "_TURBO_DOWN_" & TarifInfo.NameToMangle & "|" & TarifInfo.GUID.ToString()
+                            Dim TName = "MikroBILL_" & ListName & "_TURBO_DOWN_" & TarifInfo.NameToMangle & "|" & TarifInfo.GUID.ToString()
                             Dim TopRX As Long = 0
                             Dim Pr As Integer = 8
                             If TarifInfo.LimitsOnOFF Then
