@@ -1577,8 +1577,10 @@ NextShortcut:
                     ' add, edit or removal is written there at once, the file's copy only at a save),
                     ' XML_TO_DB is on, NO_XML_TO_DB is off, this is not an import or a FullRead, no
                     ' ConfName is set, and Ver is at least 142.
-                    Dim DBUsers = If(UserOptNode.Count > 0 AndAlso SQLD.isConnected, SQLD.ReadSQLQuery("SELECT count(*) FROM `users_list`", False), Nothing)
-                    If (UserOptNode.Count = 0 OrElse Not IsNothing(DBUsers) AndAlso DBUsers.Count > 0 AndAlso Val(DBUsers(0)(0)) > 0) AndAlso Not (Not XML_TO_DB Or IsImport Or FullRead Or ConfName.Length > 0 Or Ver < 142 Or NO_XML_TO_DB) Then GoTo ReadUsersFromDB
+                    ' The database is asked for its clients only where the flags let it be read.
+                    Dim UsersFromDB As Boolean = Not (Not XML_TO_DB Or IsImport Or FullRead Or ConfName.Length > 0 Or Ver < 142 Or NO_XML_TO_DB)
+                    Dim DBUsers = If(UsersFromDB AndAlso UserOptNode.Count > 0 AndAlso SQLD.isConnected, SQLD.ReadSQLQuery("SELECT count(*) FROM `users_list`", False), Nothing)
+                    If UsersFromDB AndAlso (UserOptNode.Count = 0 OrElse Not IsNothing(DBUsers) AndAlso DBUsers.Count > 0 AndAlso Val(DBUsers(0)(0)) > 0) Then GoTo ReadUsersFromDB
                     If Not IsNothing(SQLD) Then
                         If SQLD.isConnected = False Then
                             ConnectDBerrorOnReadUsers = SQLD.SQL_Status
