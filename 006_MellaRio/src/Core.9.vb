@@ -1,5 +1,13 @@
 Partial Module Core
 
+    ''' <summary>
+    ''' The unidentified payments (UnknownPaymentsSQL) over the console's own database connection,
+    ''' read in the background while Form (its NowClosing) waits; Nothing when there are none.
+    ''' </summary>
+    Friend Function ReadUnknownPayments(Form As Object) As List(Of Settings.UnknownMoney_DB)
+        Return WaitBGsql_UnknownMoney(New SQL_BG(New List(Of String) From {UnknownPaymentsSQL}), True, Form, Nothing)
+    End Function
+
     Friend Function WaitBGsql_UnknownMoney(ByVal SQL_BGwrk As SQL_BG, ByVal Yell As Boolean, ByVal BackLink As Object, ByVal StatOut As Object) As List(Of Settings.UnknownMoney_DB)
         WaitBGsql_UnknownMoney = Nothing
         Try
@@ -23,7 +31,7 @@ Partial Module Core
                 If BackLink.NowClosing Then Return Nothing
                 System.Windows.Forms.Application.DoEvents()
             Loop Until SQL_BGwrk.ReadDone
-            If Not IsNothing(SQL_BGwrk.ReadedData_Money) Then
+            If Not IsNothing(SQL_BGwrk.ReadedData_UnknownMoney) Then
                 If SQL_BGwrk.ReadedData_UnknownMoney.Count > 0 Then
                     WaitBGsql_UnknownMoney = SQL_BGwrk.ReadedData_UnknownMoney
                 End If

@@ -5,6 +5,11 @@ Imports ZedGraph
 ' The console's Core functions that the server program (003_ZentaLia) links too.
 Partial Module Core
     ''' <summary>
+    ''' The unidentified payments, newest first, in the columns ReadUnknownMoneyQuery reads.
+    ''' </summary>
+    Friend Const UnknownPaymentsSQL As String = "SELECT `id`, `moneytime`, `cash`, `pay_type`, `comment` FROM `unknown_payments` ORDER BY `id` DESC;"
+
+    ''' <summary>
     ''' Gives a file dialog's form to the message-table entries the programs give a dialog as
     ''' its Filter: the table's texts are placeholders, and a dialog takes a filter only as
     ''' "description|pattern", so each of these entries gets "|" and its dialog's file pattern.

@@ -154,7 +154,8 @@ Partial Friend Class MainForm
 
     ''' <summary>
     ''' The column picker of the client list: the columns of MyParams.Columns with their check
-    ''' state; when the picker hides, each column shows as it was left checked.
+    ''' state; when the picker hides, each column shows as it was left checked, and the layout is
+    ''' kept as the cashier's (COLUMNS_LIST to the server).
     ''' </summary>
     Friend Sub ShowColumnSelector()
         Try
@@ -184,16 +185,24 @@ Partial Friend Class MainForm
             MenuCol.MenuList.EndUpdate()
             MenuCol.ProcessSize(False)
             MenuCol.Show()
+            MenuCol.Activate()
+            ' A click on the list closes the picker as Enter does: the window manager leaves the
+            ' main window active under a borderless menu, so the picker keeps the focus it checks.
+            Dim HideOnClick As MouseEventHandler = Sub() MenuCol.Visible = False
+            AddHandler UsersList.MouseDown, HideOnClick
             Do While MenuCol.Visible
                 Thread.Sleep(1)
                 Application.DoEvents()
             Loop
+            RemoveHandler UsersList.MouseDown, HideOnClick
             For Each mitem As ListViewItem In list
                 For Each item As ColumnInfo In MyParams.Columns
                     If item.ColumnID = mitem.Tag Then item.ShowColumn = mitem.Checked
                 Next
             Next
             MenuCol.Dispose()
+            InitializeColumns()
+            SVC_Connector.CMD_Stack.Add("COLUMNS_LIST" & ChrW(1) & ColumnsLayout())
             UsersList.Refresh()
         Catch ex As Exception
             ErrorToLog(ex, , True)

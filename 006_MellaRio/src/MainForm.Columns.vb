@@ -46,6 +46,42 @@ Partial Class MainForm
     End Sub
 
     ''' <summary>
+    ''' The list's shown columns as the cashier's layout keeps them (CashierInfo.InitialColumnsParams,
+    ''' sent to the console as COLUMNS_LIST): "ColumnID||width||position||…".
+    ''' </summary>
+    Friend Function ColumnsLayout() As String
+        Dim Parts As New List(Of String)
+        For Each C As ColumnInfo In MyParams.Columns
+            If Not C.ShowColumn Then Continue For
+            Dim i As Integer = FindColIndex2(UsersList, C.ColumnID)
+            Parts.Add(C.ColumnID & "||" & If(i > -1, UsersList.Columns(i).Width, C.Width) & "||" & If(i > -1, UsersList.Columns(i).DisplayIndex, C.DisplayIndex))
+        Next
+        Return String.Join("||", Parts)
+    End Function
+
+    ''' <summary>
+    ''' Takes a cashier's layout ("ColumnID||width||position||…"): the listed columns are shown with
+    ''' their width and position, the others hidden; False for an empty layout, which keeps the
+    ''' columns as they are.
+    ''' </summary>
+    Friend Shared Function ReadColumnsLayout(Layout As String) As Boolean
+        Dim Params() As String = Split(Layout, "||")
+        If Params.Length < 3 Then Return False
+        For Each C In MyParams.Columns
+            C.ShowColumn = False
+        Next
+        For ci = 0 To Params.Length - 3 Step 3
+            Dim I As Integer = FindColIndex(MyParams.Columns, CLng(Params(ci)))
+            If I > -1 Then
+                MyParams.Columns(I).ShowColumn = True
+                MyParams.Columns(I).Width = CInt(Params(ci + 1))
+                MyParams.Columns(I).DisplayIndex = CInt(Params(ci + 2))
+            End If
+        Next
+        Return True
+    End Function
+
+    ''' <summary>
     ''' Puts this text into the client list's filter box.
     ''' </summary>
     Friend WriteOnly Property SetFilter As String

@@ -70,10 +70,11 @@ Partial Friend Class MainForm
     End Sub
 
     ''' <summary>
-    ''' Payments no client was found for, and the payments that went astray: the payments window.
+    ''' The payments no client was found for (`unknown_payments`): their window.
     ''' </summary>
     Private Sub НеопознанныеПлатежиToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles НеопознанныеПлатежиToolStripMenuItem.Click, LostPayments_777.Click
-        ShowPayments(New List(Of User))
+        Dim F As New UnknownPayments
+        F.Show()
     End Sub
 
     ''' <summary>
@@ -145,17 +146,25 @@ Partial Friend Class MainForm
     End Sub
 
     ''' <summary>
-    ''' The client list (its rows, selected or all) to a text file, one row a line, the columns
-    ''' separated by tabs.
+    ''' The clients of the list (its rows, selected or all) to a text file, one a line: the columns
+    ''' and separator chosen in the text export window (ColumnsToExport, ExportDataSerarationChar),
+    ''' which "copy client info" copies too.
     ''' </summary>
     Private Sub ВыгрузкаВТекстовыйФайлToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles ВыгрузкаВТекстовыйФайлToolStripMenuItem.Click
         Try
+            Using P As New TXTDataExportParams
+                If P.ShowDialog <> DialogResult.OK Then Exit Sub
+            End Using
             If UsersList.SelectedIndices.Count = 0 Then
                 For i As Integer = 0 To UsersList.VirtualListSize - 1
                     UsersList.SelectedIndices.Add(i)
                 Next
             End If
-            ExportToTXT(Me, UsersList)
+            Using SFD As New SaveFileDialog With {.Filter = Strings(185)}
+                If SFD.ShowDialog <> DialogResult.OK Then Exit Sub
+                File.WriteAllText(SFD.FileName, ExportUsrData(GetSelectedUsers().ToArray), Encoding.UTF8)
+            End Using
+            MsgBox(Strings(187), MsgBoxStyle.Information)
         Catch ex As Exception
             ErrorToLog(ex, "", False, True)
         End Try

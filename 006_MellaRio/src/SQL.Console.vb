@@ -2,7 +2,7 @@ Imports MySqlConnector
 
 Namespace ZentaLia
 ' The console's part of the database class (SQL, 003_ZentaLia/src/ZentaLia/SQL.A.vb): the stock
-' and unknown payments readers and the background reader (SQL_BG) that uses the connection.
+' reader and the background reader (SQL_BG) that uses the connection.
 Partial Class SQL
 
     ''' <summary>
@@ -18,18 +18,6 @@ Partial Class SQL
         Dim Rows As New List(Of Settings.Stock_DB)
         Dim Ok As Boolean = ReadRows(SQLtext, NoWriteErrors, Sub(Rd As MySqlDataReader)
                                                                  Rows.Add(New Settings.Stock_DB(CLng(DBValue(Rd(0), 0L)), CLng(DBValue(Rd(1), 0L)), CLng(DBValue(Rd(2), 0L)), CStr(DBValue(Rd(3), "")), CLng(DBValue(Rd(4), 0L)), CStr(DBValue(Rd(5), "")), CDec(DBValue(Rd(6), 0D)), CDec(DBValue(Rd(7), 0D)), CDec(DBValue(Rd(8), 0D))))
-                                                             End Sub)
-        Return If(Ok, Rows, Nothing)
-    End Function
-
-    ''' <summary>
-    ''' Reads rows of `unknown_payments` in the column order id, moneytime (UNIX time), cash,
-    ''' pay_type, comment. A failure gives Nothing.
-    ''' </summary>
-    Friend Function ReadUnknownMoneyQuery(SQLtext As String, Optional NoWriteErrors As Boolean = False) As List(Of Settings.UnknownMoney_DB)
-        Dim Rows As New List(Of Settings.UnknownMoney_DB)
-        Dim Ok As Boolean = ReadRows(SQLtext, NoWriteErrors, Sub(Rd As MySqlDataReader)
-                                                                 Rows.Add(New Settings.UnknownMoney_DB(CLng(DBValue(Rd(0), 0L)), DateFromUNIXtime2(CLng(DBValue(Rd(1), 0L))), CDec(DBValue(Rd(2), 0D)), CInt(DBValue(Rd(3), 0)), CStr(DBValue(Rd(4), ""))))
                                                              End Sub)
         Return If(Ok, Rows, Nothing)
     End Function

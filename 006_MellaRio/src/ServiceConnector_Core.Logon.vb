@@ -58,19 +58,7 @@ Partial Module ServiceConnector_Core
     ''' with their width and position, the others hidden; an empty layout keeps the defaults.
     ''' </summary>
     Friend Sub Service_COLUMNS_LIST(SBG As ServiceConnector, MyCommand() As String)
-        Dim Params() As String = Split(MyCommand(1), "||")
-        If Params.Length < 3 Then Exit Sub
-        For Each C In MyParams.Columns
-            C.ShowColumn = False
-        Next
-        For ci = 0 To Params.Length - 3 Step 3
-            Dim I As Integer = FindColIndex(MyParams.Columns, CLng(Params(ci)))
-            If I > -1 Then
-                MyParams.Columns(I).ShowColumn = True
-                MyParams.Columns(I).Width = CInt(Params(ci + 1))
-                MyParams.Columns(I).DisplayIndex = CInt(Params(ci + 2))
-            End If
-        Next
+        If Not MainForm.ReadColumnsLayout(MyCommand(1)) Then Exit Sub
         If Not IsNothing(MainFRM) Then MainFRM.BeginInvoke(Sub() MainFRM.ProcessColumns())
     End Sub
 

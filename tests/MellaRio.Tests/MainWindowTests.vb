@@ -168,14 +168,68 @@ Public Class MainWindowTests
 
     <Fact>
     Public Sub ListIsExportedToATextFile()
-        ' No row selected: the handler exports them all.
+        ' No row selected: the handler exports them all, in the columns of the text export window.
         Dim Text As String = ExportedText(Sub(FileName) WithWindow(Sub(F)
                                                                        F.UsersList.SelectedIndices.Clear()
+                                                                       Answer(Of MellaRio.ZentaLia.TXTDataExportParams)(Sub(P) P.OKButton.PerformClick())
                                                                        AnswerSaveDialog(FileName)
                                                                        F.ВыгрузкаВТекстовыйФайлToolStripMenuItem.PerformClick()
                                                                    End Sub))
         Assert.Contains("Ivanov", Text)
         Assert.Contains("Petrov", Text)
+    End Sub
+
+    ''' <summary>
+    ''' The column picker of the list's header: the status column ticked, then a click on the list
+    ''' closes the picker; the column shows and the server keeps it as the cashier's layout, which
+    ''' it sends the console at the next logon.
+    ''' </summary>
+    <Fact>
+    Public Sub TickedColumnShowsAndTheServerKeepsIt()
+        WithWindow(Sub(F)
+                       Answer(Of MellaRio.ZentaLia.MenuForm)(Sub(M)
+                                                                M.Items.Single(Function(I) CLng(I.Tag) = 54).Checked = True
+                                                                GetType(Control).GetMethod("OnMouseDown", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(F.UsersList, {New MouseEventArgs(MouseButtons.Left, 1, 20, 60, 0)})
+                                                            End Sub)
+                       F.ShowColumnSelector()
+                       Assert.Contains(F.UsersList.Columns.Cast(Of ColumnHeader), Function(C) CLng(C.Tag) = 54)
+                       Dim Admin = Global.Core.MyParams.CashiersList.Single(Function(C) C.CashierLogin = "Admin")
+                       Assert.True(MainLoginTests.WaitFor(Function() Admin.InitialColumnsParams.StartsWith("54||") Or Admin.InitialColumnsParams.Contains("||54||"), 20), Admin.InitialColumnsParams)
+                   End Sub)
+    End Sub
+
+    ''' <summary>
+    ''' The top strip's lost payments button lists the rows of `unknown_payments` (read from the
+    ''' database the server names), newest first.
+    ''' </summary>
+    <Fact>
+    Public Sub LostPaymentsButtonListsTheUnidentifiedPayments()
+        Using C As New MySqlConnector.MySqlConnection("Server=127.0.0.1;Port=3306;Database=billing;User ID=billing;Password=billing")
+            C.Open()
+            Call New MySqlConnector.MySqlCommand("DELETE FROM `unknown_payments`; INSERT INTO `unknown_payments` (`moneytime`, `cash`, `pay_type`, `comment`) VALUES (1797330000, 150, 3, 'acc 100500'), (1797411900, 275.5, 3, 'acc 777');", C).ExecuteNonQuery()
+        End Using
+        WithWindow(Sub(F)
+                       With MellaRio.Core.MyParams
+                           .MySQLSrv = "127.0.0.1" : .MySQL_Port = 3306 : .MySQL_DB_Name = "billing" : .MySQL_Login = "billing" : .MySQL_Pass = "billing"
+                       End With
+                       F.LostPayments_777.PerformClick()
+                       Assert.True(MainLoginTests.WaitFor(Function() Application.OpenForms.OfType(Of MellaRio.UnknownPayments).Any(Function(W) W.PaymentsList.Items.Count = 2), 20))
+                       Dim Row As ListViewItem = Application.OpenForms.OfType(Of MellaRio.UnknownPayments).First.PaymentsList.Items(0)
+                       Assert.Equal({CStr(#12/16/2026 09:05:00#), "acc 777"}, {Row.Text, Row.SubItems(3).Text})
+                   End Sub)
+    End Sub
+
+    ''' <summary>
+    ''' "Copy client info" on the server's new install settings copies the client's name, login
+    ''' and address.
+    ''' </summary>
+    <Fact>
+    Public Sub CopyClientInfoCopiesNameLoginAndAddress()
+        WithWindow(Sub(F)
+                       InConsole("Ivanov").PersonalInfo.Address = "Lenina 1"
+                       F.CopyClinetInfo.PerformClick()
+                       Assert.True(MainLoginTests.WaitFor(Function() Clipboard.GetText.Trim = "Ivanov;ivanov;Lenina 1", 20), Clipboard.GetText)
+                   End Sub)
     End Sub
 
     ''' <summary>

@@ -169,14 +169,65 @@ Public Class MainWindowTests
                         End Sub)
     End Sub
 
+    ''' <summary>
+    ''' The export to a text file asks its columns first (the text export window, OK on a new
+    ''' install's: name, login, address).
+    ''' </summary>
     <Fact>
     Public Sub ListIsExportedToATextFile()
         Dim Text As String = ExportedText(Sub(FileName) WithWindow({}, Sub(F)
+                                                                           Answer(Of TXTDataExportParams)(Sub(P) P.OKButton.PerformClick())
                                                                            AnswerSaveDialog(FileName)
                                                                            F.ВыгрузкаВТекстовыйФайлToolStripMenuItem.PerformClick()
                                                                        End Sub))
         Assert.Contains("client1", Text)
         Assert.Contains("client3", Text)
+    End Sub
+
+    ''' <summary>
+    ''' The column picker of the list's header: the status column ticked, then a click on the list
+    ''' closes the picker; the column shows, and the next main window (a restart) shows it from the
+    ''' cashier's layout.
+    ''' </summary>
+    <Fact>
+    Public Sub TickedColumnShowsAndStaysForTheNextWindow()
+        Dim HasStatus As Func(Of MainForm, Boolean) = Function(F) F.UsersList.Columns.Cast(Of ColumnHeader).Any(Function(C) CLng(C.Tag) = 54)
+        WithWindow({}, Sub(F)
+                           Answer(Of MenuForm)(Sub(M)
+                                                   M.Items.Single(Function(I) CLng(I.Tag) = 54).Checked = True
+                                                   GetType(Control).GetMethod("OnMouseDown", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(F.UsersList, {New MouseEventArgs(MouseButtons.Left, 1, 20, 60, 0)})
+                                               End Sub)
+                           F.ShowColumnSelector()
+                           Assert.True(HasStatus(F))
+                       End Sub)
+        Core.MyParams.Columns.Single(Function(C) C.ColumnID = 54).ShowColumn = False
+        WithWindow({}, Sub(F) Assert.True(HasStatus(F)))
+    End Sub
+
+    ''' <summary>
+    ''' The top strip's lost payments button lists the rows of `unknown_payments`, newest first.
+    ''' </summary>
+    <Fact>
+    Public Sub LostPaymentsButtonListsTheUnidentifiedPayments()
+        Core.GetNewSQLConnection().ExecuteSQL("DELETE FROM `unknown_payments`; INSERT INTO `unknown_payments` (`moneytime`, `cash`, `pay_type`, `comment`) VALUES (1797330000, 150, 3, 'acc 100500'), (1797411900, 275.5, 3, 'acc 777');")
+        WithWindow({}, Sub(F)
+                           F.LostPayments_777.PerformClick()
+                           Assert.True(MyConfigTests.PumpUntil(Function() Application.OpenForms.OfType(Of UnknownPayments).Any(Function(W) W.PaymentsList.Items.Count = 2)))
+                           Dim Row As ListViewItem = Application.OpenForms.OfType(Of UnknownPayments).First.PaymentsList.Items(0)
+                           Assert.Equal({CStr(#12/16/2026 09:05:00#), "acc 777"}, {Row.Text, Row.SubItems(3).Text})
+                       End Sub)
+    End Sub
+
+    ''' <summary>
+    ''' "Copy client info" on a new install's settings copies the client's name, login and address.
+    ''' </summary>
+    <Fact>
+    Public Sub CopyClientInfoCopiesNameLoginAndAddress()
+        Clients(0).PersonalInfo.Address = "Lenina 1"
+        WithWindow({0}, Sub(F)
+                            F.CopyClinetInfo.PerformClick()
+                            Assert.True(MyConfigTests.PumpUntil(Function() Clipboard.GetText.Trim = "client1;client1;Lenina 1"), Clipboard.GetText)
+                        End Sub)
     End Sub
 
     ''' <summary>

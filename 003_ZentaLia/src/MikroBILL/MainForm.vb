@@ -16,6 +16,8 @@ Partial Class MainForm
     Friend TimesToExit As Integer = 0
     Friend Sub New()
         InitializeComponent()
+        ' The client list's columns as the console's cashier left them.
+        If Not IsNothing(MyCashier) Then ReadColumnsLayout(MyCashier.InitialColumnsParams)
         ' The lists of open windows that the other windows add themselves to and remove on closing.
         MoneysWindows = New List(Of MoneyBilling)
         SpeedsWindows = New List(Of Speed)

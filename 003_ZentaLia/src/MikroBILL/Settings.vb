@@ -695,7 +695,11 @@ Partial Class Settings
     Friend ReadedDBUsersError As Boolean
     Friend SMS_Send_Interval As Integer
     Friend ImportDataSerarationChar As String
-    Friend ExportDataSerarationChar As String
+    ''' <summary>
+    ''' The client data export's separator (a new install: ";"; an empty one cannot be replaced in
+    ''' the fields).
+    ''' </summary>
+    Friend ExportDataSerarationChar As String = ";"
     Friend FilterConfigArr As List(Of FilterConfInfo)
     Friend FlowCollectorTime As Integer = 1
     Friend BadMikroREMOTE As Boolean
@@ -958,7 +962,11 @@ Partial Class Settings
     ''' Integer array, Nothing until allocated, the same as the other array fields.
     ''' </summary>
     Friend CustomColors As Integer()
-    Friend ColumnsToExport As String
+    ''' <summary>
+    ''' The client data export's columns, their IDs joined by "*" (a new install: the client's
+    ''' name, login and address).
+    ''' </summary>
+    Friend ColumnsToExport As String = "0*7*22"
     Friend ColumnsToImport As String
     Friend BallanceImportType As Boolean
     Friend EasyPayServiceID As String

@@ -57,6 +57,17 @@ Partial Module Core
     End Function
 
     ''' <summary>
+    ''' The unidentified payments (UnknownPaymentsSQL), read in this process; Nothing when the
+    ''' database cannot be read.
+    ''' </summary>
+    Friend Function ReadUnknownPayments(Form As Object) As List(Of Settings.UnknownMoney_DB)
+        Dim SQLobj As SQL = GetNewSQLConnection(False)
+        If IsNothing(SQLobj) OrElse Not SQLobj.isConnected Then Return Nothing
+        ReadUnknownPayments = SQLobj.ReadUnknownMoneyQuery(UnknownPaymentsSQL)
+        SQLobj.ConnectionClose()
+    End Function
+
+    ''' <summary>
     ''' The service of this GUID enabled for the client, as the administrator's.
     ''' </summary>
     Friend Sub ProcessServiceEnable(SVC_GUID As Long, Usr As User, Quantity As Decimal)

@@ -182,6 +182,18 @@ Partial Class SQL
     End Function
 
     ''' <summary>
+    ''' Reads rows of `unknown_payments` in the column order id, moneytime (UNIX seconds, as its
+    ''' writers put it), cash, pay_type, comment. A failure gives Nothing.
+    ''' </summary>
+    Friend Function ReadUnknownMoneyQuery(SQLtext As String, Optional NoWriteErrors As Boolean = False) As List(Of Settings.UnknownMoney_DB)
+        Dim Rows As New List(Of Settings.UnknownMoney_DB)
+        Dim Ok As Boolean = ReadRows(SQLtext, NoWriteErrors, Sub(Rd As MySqlDataReader)
+                                                                 Rows.Add(New Settings.UnknownMoney_DB(CLng(DBValue(Rd(0), 0L)), DateFromUNIXtime(CLng(DBValue(Rd(1), 0L))), CDec(DBValue(Rd(2), 0D)), CInt(DBValue(Rd(3), 0)), CStr(DBValue(Rd(4), ""))))
+                                                             End Sub)
+        Return If(Ok, Rows, Nothing)
+    End Function
+
+    ''' <summary>
     ''' Reads flow rows (the columns of a trafflow2_ table in their order). A failure gives
     ''' Nothing.
     ''' </summary>

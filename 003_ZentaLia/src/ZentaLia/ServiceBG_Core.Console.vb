@@ -15,6 +15,14 @@ Partial Module ServiceBG_Core
         Service_ADD_CASHIER(ConnectedTerminal, SBG, MyCommand, CIND)
     End Sub
 
+    ''' <summary>
+    ''' COLUMNS_LIST from a console: the client list's layout its column picker left
+    ''' ("ColumnID||width||position||…"), kept as the cashier's and sent back at the next logon.
+    ''' </summary>
+    Friend Sub Service_COLUMNS_LIST(ConnectedTerminal As Settings.ConnectedTerminalInfo, MyCommand() As String, CIND As Settings.CashierInfo)
+        If Not IsNothing(CIND) And MyCommand.Length > 1 Then CIND.InitialColumnsParams = MyCommand(1)
+    End Sub
+
     Friend Sub Service_EDIT_GROUP(ConnectedTerminal As Settings.ConnectedTerminalInfo, SBG As ServiceBG, MyCommand() As String, CIND As Settings.CashierInfo)
         Service_ADD_GROUP(ConnectedTerminal, SBG, MyCommand, CIND)
     End Sub
