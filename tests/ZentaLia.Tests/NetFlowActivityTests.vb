@@ -21,31 +21,11 @@ Public Class NetFlowActivityTests
         Dim Saved As String = StartSTests.PutConfigAside()
         Dim Writer As Threading.Thread = Nothing
         Try
-            RestartTests.NewInstall()
-            Dim SBG As New ServiceBG
-            Dim T = RestartTests.ApiTerminal(Core.MyParams.CashiersList.Single(Function(C) C.CashierLogin = "Admin"))
-            SBG.ProcessCommand2({"ADD_TARIFF", "1", "Flows", "0", "0", "10240", "10240", "0", "0", "1", "10", "0", "0", "1"}, T)
-            Dim Home = Core.MyParams.Tarifs.Single(Function(X) X.Name = "Flows")
-            SBG.ProcessCommand2({"ADD_USER", "2", "Flowov", "flowov", "pass1", "10.0.0.21", "00:11:22:33:44:21", CStr(Home.GUID), "0"}, T)
-            SBG.ProcessCommand2({"ADD_MIKROTIK", "<MikroTikItem GUID=""353535"" IP=""127.0.0.1"" Port=""8728"" Login=""admin"" Enabled=""False"" UseNetFlow=""True"" GetTrafficAndSpeedFrom=""2"" LinkedTarifs=""" & Home.GUID & """ />"}, T)
-            Dim Router = Core.MyParams.ConnectParams.Single(Function(C) C.GUID = 353535)
-            Core.CheckFlowThreads()
+            Dim Port = NewInstallWithFlowClient("Flows", "Flowov", "10.0.0.21")
             Writer = New Threading.Thread(AddressOf Core.BG_Worker.FlowWriterObj.Go) With {.IsBackground = True}
             Writer.Start()
 
-            Dim Packet(24 + 2 * 48 - 1) As Byte
-            Packet(1) = 5
-            Packet(3) = 2
-            For Each Flow In {(24, "10.0.0.21", "8.8.8.8", 1500000, 50000, 443), (72, "1.1.1.1", "10.0.0.21", 700000, 443, 50001)}
-                Array.Copy(Net.IPAddress.Parse(Flow.Item2).GetAddressBytes, 0, Packet, Flow.Item1, 4)
-                Array.Copy(Net.IPAddress.Parse(Flow.Item3).GetAddressBytes, 0, Packet, Flow.Item1 + 4, 4)
-                Array.Copy(BitConverter.GetBytes(Net.IPAddress.HostToNetworkOrder(Flow.Item4)), 0, Packet, Flow.Item1 + 20, 4)
-                Array.Copy({CByte(Flow.Item5 \ 256), CByte(Flow.Item5 Mod 256), CByte(Flow.Item6 \ 256), CByte(Flow.Item6 Mod 256)}, 0, Packet, Flow.Item1 + 32, 4)
-                Packet(Flow.Item1 + 38) = 6
-            Next
-            Using Sender As New Net.Sockets.UdpClient
-                Sender.Send(Packet, Packet.Length, "127.0.0.1", Router.FlowPort)
-            End Using
+            SendFlows("10.0.0.21", Port)
             ' Both flows wait for the writer's minute (FlowCollectorTime minutes); the minute is
             ' taken as passed.
             Dim Flowov = Core.UsersArray.Single(Function(U) U.Autorize.Client = "Flowov")
@@ -77,10 +57,91 @@ Public Class NetFlowActivityTests
                 End Sub)
         Finally
             If Not IsNothing(Writer) Then Writer.Abort()
+            EndFlowClient(Saved)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' A new install (RestartTests.NewInstall) with a tariff, its client at IP and a router
+    ''' (switched off: no connection is tried) sending NetFlow for the tariff, listened to; returns
+    ''' the router's flow port.
+    ''' </summary>
+    Private Shared Function NewInstallWithFlowClient(Tariff As String, Client As String, IP As String) As Integer
+        RestartTests.NewInstall()
+        Dim SBG As New ServiceBG
+        Dim T = RestartTests.ApiTerminal(Core.MyParams.CashiersList.Single(Function(C) C.CashierLogin = "Admin"))
+        SBG.ProcessCommand2({"ADD_TARIFF", "1", Tariff, "0", "0", "10240", "10240", "0", "0", "1", "10", "0", "0", "1"}, T)
+        Dim Home = Core.MyParams.Tarifs.Single(Function(X) X.Name = Tariff)
+        SBG.ProcessCommand2({"ADD_USER", "2", Client, Client.ToLower, "pass1", IP, "00:11:22:33:44:" & IP.Substring(IP.LastIndexOf(".") + 1), CStr(Home.GUID), "0"}, T)
+        SBG.ProcessCommand2({"ADD_MIKROTIK", "<MikroTikItem GUID=""353535"" IP=""127.0.0.1"" Port=""8728"" Login=""admin"" Enabled=""False"" UseNetFlow=""True"" GetTrafficAndSpeedFrom=""2"" LinkedTarifs=""" & Home.GUID & """ />"}, T)
+        Core.CheckFlowThreads()
+        Return Core.MyParams.ConnectParams.Single(Function(C) C.GUID = 353535).FlowPort
+    End Function
+
+    ''' <summary>
+    ''' The end of NewInstallWithFlowClient's core: its flow listeners closed, its router gone.
+    ''' </summary>
+    Private Shared Sub EndFlowClient(Saved As String)
+        Core.FlowListeners.States.ForEach(Sub(S) S.UDP.Close())
+        Core.FlowListeners.States.Clear()
+        Core.MyParams.ConnectParams.RemoveAll(Function(C) C.GUID = 353535)
+        RestartTests.EndNewInstall(Saved)
+    End Sub
+
+    ''' <summary>
+    ''' A NetFlow v5 packet of two flows of the client at ClientIP (1.5 MB to 8.8.8.8, 0.7 MB from
+    ''' 1.1.1.1) sent to a router's flow port.
+    ''' </summary>
+    Private Shared Sub SendFlows(ClientIP As String, Port As Integer)
+        Dim Packet(24 + 2 * 48 - 1) As Byte
+        Packet(1) = 5
+        Packet(3) = 2
+        For Each Flow In {(24, ClientIP, "8.8.8.8", 1500000, 50000, 443), (72, "1.1.1.1", ClientIP, 700000, 443, 50001)}
+            Array.Copy(Net.IPAddress.Parse(Flow.Item2).GetAddressBytes, 0, Packet, Flow.Item1, 4)
+            Array.Copy(Net.IPAddress.Parse(Flow.Item3).GetAddressBytes, 0, Packet, Flow.Item1 + 4, 4)
+            Array.Copy(BitConverter.GetBytes(Net.IPAddress.HostToNetworkOrder(Flow.Item4)), 0, Packet, Flow.Item1 + 20, 4)
+            Array.Copy({CByte(Flow.Item5 \ 256), CByte(Flow.Item5 Mod 256), CByte(Flow.Item6 \ 256), CByte(Flow.Item6 Mod 256)}, 0, Packet, Flow.Item1 + 32, 4)
+            Packet(Flow.Item1 + 38) = 6
+        Next
+        Using Sender As New Net.Sockets.UdpClient
+            Sender.Send(Packet, Packet.Length, "127.0.0.1", Port)
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' Needs the local MariaDB (README). A new install's client Trafov 10.0.0.22 on a tariff
+    ''' with traffic prices (2 in, 3 out a MB), charged for a NetFlow packet of his router: after
+    ''' the save and a restart (a fresh read and the SQL worker's first balance read) his balance
+    ''' is the one before, and the same packet sent again adds its charge to it.
+    ''' </summary>
+    <Fact>
+    Public Sub TrafficChargeIsKeptOverARestart()
+        Dim Saved As String = StartSTests.PutConfigAside()
+        Try
+            Dim Port = NewInstallWithFlowClient("TrafT", "Trafov", "10.0.0.22")
+            Dim TrafT = Core.MyParams.Tarifs.Single(Function(X) X.Name = "TrafT")
+            TrafT.TrafficCost = 2 : TrafT.TrafficCostOut = 3
+            ' Both flows charged: the balance at Expected (to the cent).
+            Dim Charge = Sub(Expected As Double)
+                             Core.CheckFlowThreads()
+                             Dim Trafov = Core.UsersArray.Single(Function(U) U.Autorize.Client = "Trafov")
+                             SendFlows("10.0.0.22", Port)
+                             Assert.True(ConsoleWindows24.PumpUntil(Function() Math.Round(Trafov.Billing.Money, 2) = Expected, 10), "the balance is " & Trafov.Billing.Money)
+                         End Sub
+            Charge(-5.63)
+            Dim First = Core.UsersArray.Single(Function(U) U.Autorize.Client = "Trafov").Billing.Money
+            Core.SLC.SaveCFG(True)
+
             Core.FlowListeners.States.ForEach(Sub(S) S.UDP.Close())
             Core.FlowListeners.States.Clear()
-            Core.MyParams.ConnectParams.RemoveAll(Function(C) C.GUID = 353535)
-            RestartTests.EndNewInstall(Saved)
+            RestartTests.StopServer()
+            Core.CreateParams(True)
+            Core.SLC.ReadCFG()
+            RestartTests.FirstBalanceRead()
+            Assert.Equal(First, Core.UsersArray.Single(Function(U) U.Autorize.Client = "Trafov").Billing.Money)
+            Charge(-11.25)
+        Finally
+            EndFlowClient(Saved)
         End Try
     End Sub
 

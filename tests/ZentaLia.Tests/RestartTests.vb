@@ -80,6 +80,17 @@ Public Class RestartTests
     End Sub
 
     ''' <summary>
+    ''' The core's first balance read: a pass of its SQL worker (the queue, then the balances).
+    ''' </summary>
+    Friend Shared Sub FirstBalanceRead()
+        Dim Worker As New SQL_BG2
+        Dim DB As New SQL("", , , , True, , , , True, , 0)
+        Worker.Action2(DB)
+        GetType(SQL_BG2).GetMethod("Action", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(Worker, {DB})
+        DB.ConnectionClose()
+    End Sub
+
+    ''' <summary>
     ''' Needs the local MariaDB (README). A first start of the core on an empty database (the
     ''' wizard's answers given as a silent install; its background workers left off), then two
     ''' tariffs, a group and three clients added by an API terminal of the wizard's administrator,
@@ -153,11 +164,7 @@ Public Class RestartTests
             Assert.All(Queued, Sub(R) Assert.Equal(CObj(Today), R.Values(1)))
             ' The core's first balance read (a pass of its SQL worker: the queue, then the balances) takes each
             ' client's balance from his latest moneys row.
-            Dim Worker As New SQL_BG2
-            Dim DB As New SQL("", , , , True, , , , True, , 0)
-            Worker.Action2(DB)
-            GetType(SQL_BG2).GetMethod("Action", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(Worker, {DB})
-            DB.ConnectionClose()
+            FirstBalanceRead()
             Assert.Equal({150.5F, 0F, 0F}, Clients.Select(Function(U) U.Billing.Money).ToArray)
             With Core.MyParams.SMSInformer
                 Assert.Equal("Pay soon" & vbCrLf & "%SUMM%", .SMSInformerTextCash(0))

@@ -129,6 +129,8 @@ Partial Module Core
             Dim Summ As Decimal = BytesIn / MB * CostIn + BytesOut / MB * CostOut
             If Summ <= 0 Then Exit Sub
             Usr.Billing.Money = CSng(CDec(Usr.Billing.Money) - Summ)
+            ' No moneys row holds the charge: the next start keeps the saved balance.
+            Usr.Billing.NoReadDBmoneyOnStartup = True
             Usr.DayTrafLimits.CurDayFeeMoney += Summ
             WaitNewCash(Usr)
         Catch ex As Exception
