@@ -389,9 +389,11 @@ Partial Friend Class MainForm
 
     ''' <summary>
     ''' Shows a menu window and waits until it hides (it hides itself on a click outside, as a menu
-    ''' does), then disposes of it.
+    ''' does), then disposes of it. The tool strip lets the mouse go first: under Mono it holds it
+    ''' while its button's click runs, and the menu's first click went to the tool strip.
     ''' </summary>
     Friend Sub RunMenu(Menu As MenuForm)
+        TopInformer.Capture = False
         Menu.Show()
         Do While Menu.Visible
             Threading.Thread.Sleep(1)

@@ -240,6 +240,67 @@ Public Class ConsoleStartTests
             End Sub)
     End Sub
 
+    ''' <summary>
+    ''' The pointer moved to P (C's client coordinates), the left button pressed and released there,
+    ''' as the display hands them to the control (its window messages).
+    ''' </summary>
+    Private Shared Sub Click(C As Control, P As Drawing.Point)
+        Dim WndProc As MethodInfo = GetType(Control).GetMethod("WndProc", BindingFlags.NonPublic Or BindingFlags.Instance)
+        For Each Msg In {&H200, &H201, &H202}
+            WndProc.Invoke(C, {Message.Create(C.Handle, Msg, New IntPtr(If(Msg = &H201, 1, 0)), New IntPtr(P.Y << 16 Or P.X))})
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' The filter panel opened by a click on its tool button: a click on Tarif200's box ticks it, a
+    ''' click on its text unticks it, one more on the box ticks it again, and the closed panel
+    ''' narrows the list to its client (under Mono the tool strip held the mouse while the panel
+    ''' was open, so the panel's first click went to the tool strip; a click on a box raised no
+    ''' MouseClick; a click on a text toggled the row selected before it).
+    ''' </summary>
+    <Fact>
+    Public Sub FilterPanelsClickOnARowsBoxOrTextTicksThatRow()
+        WithStartedConsole(
+            Sub(F)
+                ClientsOn("Tarif100", "Ivanov")
+                ClientsOn("Tarif200", "Sidorov")
+                Assert.True(Rows(F, 2))
+                Dim Held As Boolean, Ticks As New List(Of Boolean)
+                Dim Tm As New Timer With {.Interval = 50}
+                AddHandler Tm.Tick, Sub()
+                                        Dim Panel As MenuForm = Application.OpenForms.OfType(Of MenuForm).FirstOrDefault(Function(M) M.Visible)
+                                        If IsNothing(Panel) Then Exit Sub
+                                        Tm.Stop()
+                                        Try
+                                            Held = F.TopInformer.Capture
+                                            ' The list's rows are drawn by its inner control, which takes the clicks.
+                                            Dim Inner As Control = CType(GetType(ListView).GetField("item_control", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(Panel.MenuList), Control)
+                                            Dim Row As ListViewItem = Panel.MenuList.Items(Panel.Items.FindIndex(Function(I) I.Text = "Tarif200"))
+                                            Dim Box As Drawing.Rectangle = CType(GetType(ListViewItem).GetProperty("CheckRectReal", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(Row), Drawing.Rectangle)
+                                            Dim Text As Drawing.Rectangle = Row.GetBounds(ItemBoundsPortion.Label)
+                                            For Each At In {Box, Text, Box}
+                                                Cursor.Position = Panel.MenuList.PointToScreen(New Drawing.Point(At.X + At.Width \ 2, At.Y + At.Height \ 2))
+                                                Click(Inner, Inner.PointToClient(Cursor.Position))
+                                                Ticks.Add(Panel.Items.Single(Function(I) I.Text = "Tarif200").Checked)
+                                            Next
+                                        Finally
+                                            Panel.Visible = False
+                                        End Try
+                                    End Sub
+                Tm.Start()
+                Try
+                    Dim Button As Drawing.Rectangle = F.ToolStripDropDownButton2_777.Bounds
+                    Click(F.TopInformer, New Drawing.Point(Button.X + Button.Width \ 2, Button.Y + Button.Height \ 2))
+                Finally
+                    Tm.Dispose()
+                End Try
+                Assert.False(Held)
+                Assert.Equal({True, False, True}, Ticks)
+                Assert.True(Rows(F, 1))
+                Assert.Equal("Sidorov", F.UsersList.Items(0).Text)
+            End Sub)
+    End Sub
+
     <Fact>
     Public Sub PaymentMadeThroughTheClientMenuIsInThePaymentsReport()
         WithStartedConsole(

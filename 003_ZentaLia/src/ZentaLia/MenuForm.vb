@@ -158,30 +158,20 @@ Friend Class MenuForm
 
     End Sub
     Friend OnlyRead As Boolean = False
-    Private Sub MenuList_MouseClick(sender As Object, e As System.Windows.Forms.MouseEventArgs) Handles MenuList.MouseClick
+    Private Sub MenuList_MouseClick(sender As Object, e As System.Windows.Forms.MouseEventArgs) Handles MenuList.MouseDown
         On Error Resume Next
         If OnlyRead Then Exit Sub
         Dim handled As Boolean = False
-        Dim CliKPos As Point = MenuList.PointToClient(MousePosition)
         Dim MyItems As List(Of ListViewItem)
         If Items.Count > 30 And SearchText.Text.Length > 0 Then MyItems = Items2 Else MyItems = Items
-        ' Clicks past the first 16 pixels toggle the selected row; clicks inside them toggle the
-        ' row under the pointer.
-        If CliKPos.X > 16 Then
-            Dim IT As ListViewItem = MenuList.GetItemAt(CliKPos.X, CliKPos.Y)
-            If MenuList.SelectedIndices.Count = 1 Then
-                MyItems(MenuList.SelectedIndices(0)).Checked = Not MyItems(MenuList.SelectedIndices(0)).Checked
-
-                MenuList.Refresh()
+        ' A press on a row's box or text toggles the row under the pointer (under Mono a click on
+        ' the box raises no MouseClick, and the selection may not have moved yet).
+        If e.Button = MouseButtons.Left Then
+            Dim index As ListViewItem = MenuList.GetItemAt(e.X, e.Y)
+            If Not IsNothing(index) Then
+                MyItems(index.Index).Checked = Not MyItems(index.Index).Checked
             End If
-        Else
-            If e.Button = MouseButtons.Left Then
-                Dim index As ListViewItem = MenuList.GetItemAt(e.X, e.Y)
-                If Not IsNothing(index) Then
-                    MyItems(index.Index).Checked = Not MyItems(index.Index).Checked
-                End If
-                MenuList.Refresh()
-            End If
+            MenuList.Refresh()
         End If
 
         ' A right click closes the form.
