@@ -278,6 +278,7 @@ Public Class ConsoleStartTests
                                             Dim Row As ListViewItem = Panel.MenuList.Items(Panel.Items.FindIndex(Function(I) I.Text = "Tarif200"))
                                             Dim Box As Drawing.Rectangle = CType(GetType(ListViewItem).GetProperty("CheckRectReal", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(Row), Drawing.Rectangle)
                                             Dim Text As Drawing.Rectangle = Row.GetBounds(ItemBoundsPortion.Label)
+                                            ' Mono's list takes the point of its events from the pointer.
                                             For Each At In {Box, Text, Box}
                                                 Cursor.Position = Panel.MenuList.PointToScreen(New Drawing.Point(At.X + At.Width \ 2, At.Y + At.Height \ 2))
                                                 Click(Inner, Inner.PointToClient(Cursor.Position))
