@@ -342,7 +342,9 @@ Partial Module Core
             Loop Until thx.ThreadState = Threading.ThreadState.Stopped
             If Not IsNothing(BackLabel) Then BackLabel.text = ""
             Try
-                If ShowGetingData Then NewWait.Close()
+                ' Disposed: Close left the box of the monthly report (shown on the report's own
+                ' thread as its dialog opens) on screen, and neither its Cancel nor Alt+F4 closed it.
+                If ShowGetingData Then NewWait.Dispose()
             Catch ex As Exception
                 ErrorToLog(ex, "", False, False)
             End Try

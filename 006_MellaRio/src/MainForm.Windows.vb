@@ -43,13 +43,16 @@ Partial Friend Class MainForm
     End Sub
 
     ''' <summary>
-    ''' The windows the server's own console has for these jobs (the news, the clients' statuses,
-    ''' the database's upgrade) edit the settings the server sends: here the settings window.
+    ''' The news the server's clients see (the database's news), in the server's console's window.
     ''' </summary>
     Friend Sub ShowNews()
-        ShowSettings()
+        Call New News().Show()
     End Sub
 
+    ''' <summary>
+    ''' The windows the server's own console has for these jobs (the clients' statuses, the
+    ''' database's upgrade) edit the settings the server sends: here the settings window.
+    ''' </summary>
     Friend Sub ShowStatuses()
         ShowSettings()
     End Sub

@@ -7,7 +7,7 @@ Imports MessagingToolkit
 Partial Public Class MoneyBilling
     Inherits Form
 
-    Private Sub HideTimer_Tick(sender As Object, e As EventArgs)
+    Private Sub HideTimer_Tick(sender As Object, e As EventArgs) Handles HideTimer.Tick
         Try
             HideTimer.Enabled = False
             MyProgress.Visible = False
@@ -29,11 +29,11 @@ Partial Public Class MoneyBilling
         End Try
     End Sub
 
-    Private Sub ContextMenuStrip1_Opening(sender As Object, e As CancelEventArgs)
+    Private Sub ContextMenuStrip1_Opening(sender As Object, e As CancelEventArgs) Handles ContextMenuStrip1.Opening
 
     End Sub
 
-    Private Sub ПополнитьБалансToolStripMenuItem_Click(sender As Object, e As EventArgs)
+    Private Sub ПополнитьБалансToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles ПополнитьБалансToolStripMenuItem.Click
         Try
             Dim MyMoneyOrDays As New MoneyOrDays
             MyMoneyOrDays.MoneyAccountMode = True
@@ -85,7 +85,7 @@ Partial Public Class MoneyBilling
         End Try
     End Sub
 
-    Private Sub UsrList2_SelectedIndexChanged(sender As Object, e As EventArgs)
+    Private Sub UsrList2_SelectedIndexChanged(sender As Object, e As EventArgs) Handles UsrList2.SelectedIndexChanged
         Try
             Dim isSelected As Boolean = UsrList2.SelectedIndices.Count > 0
             УдалитьИзОтчётаToolStripMenuItem.Enabled = isSelected
@@ -111,7 +111,7 @@ Partial Public Class MoneyBilling
         End Try
     End Sub
 
-    Private Sub РедактироватьToolStripMenuItem_Click(sender As Object, e As EventArgs)
+    Private Sub РедактироватьToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles РедактироватьToolStripMenuItem.Click
         Try
             ' For a money account, only the first selected row is edited.
             If TypeOf UsrList2.Items(UsrList2.SelectedIndices(0)).Tag Is MoneyAccountInfo Then
@@ -138,7 +138,7 @@ Partial Public Class MoneyBilling
         End Try
     End Sub
 
-    Private Sub ПополнитьБалансToolStripMenuItem1_Click(sender As Object, e As EventArgs)
+    Private Sub ПополнитьБалансToolStripMenuItem1_Click(sender As Object, e As EventArgs) Handles ПополнитьБалансToolStripMenuItem1.Click
         Try
             Dim SelectedItems As Integer() = New Integer(BillingList.SelectedIndices.Count - 1) {}
             BillingList.SelectedIndices.CopyTo(SelectedItems, 0)
@@ -168,7 +168,7 @@ Partial Public Class MoneyBilling
     End Sub
 
 
-    Private Sub РедактироватьКлиентаToolStripMenuItem_Click(sender As Object, e As EventArgs)
+    Private Sub РедактироватьКлиентаToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles РедактироватьКлиентаToolStripMenuItem.Click
         Try
             Dim SelectedItems As Integer() = New Integer(BillingList.SelectedIndices.Count - 1) {}
             BillingList.SelectedIndices.CopyTo(SelectedItems, 0)
@@ -191,11 +191,11 @@ Partial Public Class MoneyBilling
 
     End Sub
 
-    Private Sub Button1_MouseDown(sender As Object, e As MouseEventArgs)
+    Private Sub Button1_MouseDown(sender As Object, e As MouseEventArgs) Handles Button1.MouseDown
 
     End Sub
 
-    Private Sub ДобавитьПлатёжToolStripMenuItem_Click(sender As Object, e As EventArgs)
+    Private Sub ДобавитьПлатёжToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles ДобавитьПлатёжToolStripMenuItem.Click
         Try
             If Not CheckPermission(CashierPermission.ChangeBallance) Then Exit Sub
             ' A missing or dropped second connection is reopened once. If that fails, the action
@@ -333,7 +333,7 @@ Step1:
         End Try
     End Sub
 
-    Private Sub ContextMenuStrip2_Opening(sender As Object, e As CancelEventArgs)
+    Private Sub ContextMenuStrip2_Opening(sender As Object, e As CancelEventArgs) Handles ContextMenuStrip2.Opening
         Try
             ' The click point is stored relative to the form, minus 3 pixels, for
             ' GetColomnIndexFromCord.
@@ -437,7 +437,7 @@ Step1:
         End Try
     End Function
 
-    Private Sub Button1_Click_1(sender As Object, e As EventArgs)
+    Private Sub Button1_Click_1(sender As Object, e As EventArgs) Handles Button1.Click
         Try
             DisableALL(1)
             Dim MenuMF As MenuForm = Nothing
@@ -546,7 +546,7 @@ Step1:
         End Try
     End Sub
 
-    Private Sub Button2_Click(sender As Object, e As EventArgs)
+    Private Sub Button2_Click(sender As Object, e As EventArgs) Handles Button2.Click
         ' This resets every type, plugin and service filter. The cashier list is kept.
         ShowTurbo = False
         ShowPromisedPay = False
@@ -564,18 +564,19 @@ Step1:
     End Sub
 
     ''' <summary>
-    ''' Checking a cashier also clears the turbo, promised-pay and subscription/port filters.
+    ''' Checking a cashier (the item's Tag is his GUID) also clears the turbo, promised-pay and
+    ''' subscription/port filters.
     ''' </summary>
     Private Sub Kassir_Click(sender As Object, e As EventArgs)
         sender.checked = Not sender.checked
         If sender.checked Then
-            KassirsList.Add(sender.text)
+            KassirsList.Add(sender.Tag)
             ShowTurbo = False
             ShowPromisedPay = False
             HideAbonPlat = False
             HidePortPlat = False
         Else
-            KassirsList.Remove(sender.text)
+            KassirsList.Remove(sender.Tag)
         End If
         ' Button4 narrows to 144 scaled pixels while Button3 is shown, and widens to 178 when no
         ' cashier is selected.

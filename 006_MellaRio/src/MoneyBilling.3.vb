@@ -117,8 +117,9 @@
                 Next
             End If
 
-            ' The fifth column lands in the record's actball field: here it carries the payment sum.
-            Ret = WaitBGsql_Money(New SQL_BG(SQLobj, "SELECT `user_name`, `moneytime`, `actionid`, `actionsubid`, `cash`, `uid`, `actionsubsubid` FROM `moneys` ORDER BY `moneytime`;", Me), True, Me, MyProgress)
+            ' The fifth column lands in the record's actball field: here it carries the payment sum;
+            ' the seventh (the comment) its actionsubsubid.
+            Ret = WaitBGsql_Money(New SQL_BG(SQLobj, "SELECT `user_name`, `moneytime`, `actionid`, `actionsubid`, `cash`, `uid`, `value1` FROM `moneys` ORDER BY `moneytime`;", Me), True, Me, MyProgress)
 
             MoneyBillingItems = New List(Of ListViewItem)
             If Not IsNothing(Ret) Then
@@ -141,8 +142,12 @@
             For i As Integer = 0 To MoneyBillingItems.Count - 1
                 MoneyBillingIndixies(i) = i
             Next
-            BillingList.VirtualListSize = MoneyBillingItems.Count
+            MoneyBillingItems2 = Totals()
+            BillingList.VirtualListSize = MoneyBillingItems.Count + MoneyBillingItems2.Count
             BillingList.Refresh()
+            ' The count of payments, hidden by HideTimer.
+            MyProgress.Text = String.Format(Strings(421), MoneyBillingItems.Count)
+            HideTimer.Enabled = True
         Catch ex As Exception
             ErrorToLog(ex)
         End Try
@@ -151,8 +156,115 @@
         SearchBOX.Visible = True
     End Sub
 
+    ''' <summary>
+    ''' The rows under the payments (as the server's console lists them): the period's total and
+    ''' each cashier's cash payments (actionid 1, the cashier's GUID in actionsubid).
+    ''' </summary>
+    Private Function Totals() As List(Of ListViewItem)
+        Dim Recs = MoneyBillingItems.ConvertAll(Function(I) DirectCast(I.Tag, Settings.Money_DB))
+        Dim L As New List(Of ListViewItem) From {New ListViewItem(Strings(424)) With {.Font = New Font(BillingList.Font, FontStyle.Bold)}}
+        L.Add(New ListViewItem({Strings(425), "", CStr(Math.Round(Recs.Sum(Function(R) CDec(R.actball)), 2, MidpointRounding.AwayFromZero))}))
+        For Each C In MyParams.CashiersList.ToArray
+            Dim Own = Recs.FindAll(Function(R) R.actionid = 1 And R.actionsubid = CStr(C.GUID))
+            If Own.Count > 0 Then L.Add(New ListViewItem({"   " & C.CashierLogin & ":", "", CStr(Math.Round(Own.Sum(Function(R) CDec(R.actball)), 2, MidpointRounding.AwayFromZero))}))
+        Next
+        Return L
+    End Function
+
     Private Sub BillingList_RetrieveVirtualItem(sender As Object, e As RetrieveVirtualItemEventArgs) Handles BillingList.RetrieveVirtualItem
-        e.Item = MoneyBillingItems(MoneyBillingIndixies(e.ItemIndex))
+        If e.ItemIndex < MoneyBillingItems.Count Then
+            e.Item = MoneyBillingItems(MoneyBillingIndixies(e.ItemIndex))
+        Else
+            e.Item = MoneyBillingItems2(e.ItemIndex - MoneyBillingItems.Count)
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' The filters' lists, empty, the text boxes at a date's width; the period at the window's start (the server's default ranges: the second for several or
+    ''' all clients, the first for one; else from the first day of last month) up to tomorrow, then
+    ''' its payments.
+    ''' </summary>
+    Private Sub MoneyBilling_Shown(sender As Object, e As EventArgs) Handles Me.Shown
+        KassirsList = New List(Of Long) : TarifsList = New List(Of Long) : GroupsList = New List(Of Long) : ServicesList = New List(Of Long)
+        OnlyServices = New List(Of Long) : PluginsInFilter = New List(Of Byte)
+        ' Mono lays a tool strip's text box out at its text box's least size (1 point here): the
+        ' boxes are given the width of a date.
+        For Each Box As ToolStripTextBox In {DataText1, DataText2, SearchBOX}
+            Box.TextBox.MinimumSize = New Size(110, 0)
+        Next
+        Dim Start As Date = If(AllClients.Checked OrElse IsNothing(ClientsList) OrElse ClientsList.Count > 1, MyParams.MoneyStatDefDataRange2_1, MyParams.MoneyStatDefDataRange1_1)
+        DataText1.Text = If(Start.Year > 1970, Start, Today.AddDays(0 - Today.Day + 1).AddMonths(-1))
+        DataText2.Text = Today.AddDays(1)
+        ToolStripButton3_Click(Me, Nothing)
+    End Sub
+
+    ''' <summary>
+    ''' The period menu: this hour, day, month, year, last year or all the time, then its payments.
+    ''' </summary>
+    Private Sub Period_Click(sender As Object, e As EventArgs) Handles ЗаЧасToolStripMenuItem.Click, ЗаСуткиToolStripMenuItem.Click, ЗаМесяцToolStripMenuItem.Click, ЗаГодToolStripMenuItem.Click, ЗаПрошлыйГодToolStripMenuItem.Click, ЗаВсёВремяToolStripMenuItem.Click
+        Dim Year As Date = New Date(Today.Year, 1, 1), Month As Date = Today.AddDays(1 - Today.Day)
+        Dim Range As Date() = If(sender Is ЗаЧасToolStripMenuItem, {Today.AddHours(Now.Hour), Today.AddHours(Now.Hour + 1)},
+            If(sender Is ЗаСуткиToolStripMenuItem, {Today, Today.AddDays(1)}, If(sender Is ЗаМесяцToolStripMenuItem, {Month, Month.AddMonths(1)},
+            If(sender Is ЗаГодToolStripMenuItem, {Year, Year.AddYears(1)}, If(sender Is ЗаПрошлыйГодToolStripMenuItem, {Year.AddYears(-1), Year}, {New Date(2010, 1, 1), Year.AddYears(2)})))))
+        DataText1.Text = Range(0).ToString("dd.MM.yyyy HH:mm")
+        DataText2.Text = Range(1).ToString("dd.MM.yyyy HH:mm")
+        ToolStripButton3_Click(Me, Nothing)
+    End Sub
+
+    Private Sub SelectTimeInterval_ButtonClick(sender As Object, e As EventArgs) Handles SelectTimeInterval.ButtonClick
+        SelectTimeInterval.ShowDropDown()
+    End Sub
+
+    ''' <summary>
+    ''' Corrects the selected payment (its date, sum and comment in EditMoneyStat) on the server
+    ''' (CORRECT_PAYMENT, which writes it to moneys and, with the recalculation checked, the
+    ''' client's balance), then reads the period again.
+    ''' </summary>
+    Private Sub ToolStripMenuItem1_Click(sender As Object, e As EventArgs) Handles ToolStripMenuItem1.Click, BillingList.DoubleClick
+        Try
+            If BillingList.SelectedIndices.Count <> 1 OrElse BillingList.SelectedIndices(0) >= MoneyBillingItems.Count Then Exit Sub
+            Dim Row As ListViewItem = MoneyBillingItems(MoneyBillingIndixies(BillingList.SelectedIndices(0)))
+            Dim Rec As Settings.Money_DB = Row.Tag
+            Dim Usr As User = FindIndexCore.FindUSRindexFromShortGUID(Rec.user_name, -1, False, False)
+            If IsNothing(Usr) Then Exit Sub
+            Using F As New EditMoneyStat
+                F.Label3.Text = Strings(448) & ", " & MyParams.CurrencyName & ":"
+                F.Data1.Text = Row.Text : F.Data1.Tag = Row.Text
+                F.Summ.Text = Row.SubItems(2).Text : F.Summ.Tag = Row.SubItems(2).Text
+                F.Comment.Text = Rec.actionsubsubid
+                Do
+                    If F.ShowDialog <> DialogResult.OK Then Exit Sub
+                    If IsNumeric(F.Summ.Text) AndAlso IsDate(F.Data1.Text) Then Exit Do
+                    MsgBox(Strings(453), MsgBoxStyle.Exclamation)
+                Loop
+                CorrectPayment(CStr(Rec.uid), Usr, {F.Summ.Text, F.Summ.Tag, Nothing, Nothing, Nothing, CDate(F.Data1.Text), CDate(F.Data1.Tag), Rec.actionsubsubid, F.Comment.Text}, F.ReCalcBallance.Checked)
+            End Using
+            ToolStripButton3_Click(Me, Nothing)
+        Catch ex As Exception
+            ErrorToLog(ex, "", False, True)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' The cashiers' button lists the cashiers (KassirContext); the reset button beside it drops the
+    ''' cashiers chosen there.
+    ''' </summary>
+    Private Sub Button4_Click(sender As Object, e As EventArgs) Handles Button4.Click
+        KassirContext.Show(Button4, 0, Button4.Height)
+    End Sub
+
+    Private Sub KassirContext_Opening(sender As Object, e As System.ComponentModel.CancelEventArgs) Handles KassirContext.Opening
+        KassirContext.Items.Clear()
+        For Each C In MyParams.CashiersList.ToArray
+            Dim Item = CType(KassirContext.Items.Add(C.CashierLogin, Nothing, AddressOf Kassir_Click), ToolStripMenuItem)
+            Item.Tag = C.GUID
+            Item.Checked = KassirsList.Contains(C.GUID)
+        Next
+    End Sub
+
+    Private Sub Button3_Click(sender As Object, e As EventArgs) Handles Button3.Click
+        KassirsList.Clear()
+        ToolStripButton3_Click(Me, Nothing)
     End Sub
 
 End Class

@@ -49,7 +49,8 @@ Friend Class AddSMS
     End Sub
 
     ''' <summary>
-    ''' Puts the message on MyParams.SMS_Stack, as the SMS scheduler does: for each client of
+    ''' Puts the message in the SMS queue (QueueSMS: this process's, the server's for the remote
+    ''' console), as the SMS scheduler does: for each client of
     ''' UsersGuids, else for the client named in ClientsBOX, else for the phone number typed there
     ''' (stored against its client when one has that number). A time outside the sending hours is
     ''' sent there only when confirmed (forced). Returns False when there is no valid recipient.
@@ -87,10 +88,10 @@ Friend Class AddSMS
             Return False
         End If
         For Each U In Recipients
-            MyParams.SMS_Stack.Add(New Settings.SMS_SEND_INFO(0, MessageTextBox.Text, U, 0, "0", True, Time, Forced, SendWithCard, MyParams.SMSOnlyToMessangers))
+            Core.QueueSMS(New Settings.SMS_SEND_INFO(0, MessageTextBox.Text, U, 0, "0", True, Time, Forced, SendWithCard, MyParams.SMSOnlyToMessangers))
         Next
         If Tel.Length > 0 Then
-            MyParams.SMS_Stack.Add(New Settings.SMS_SEND_INFO(0, MessageTextBox.Text, Nothing, 0, Tel, True, Time, Forced, SendWithCard, MyParams.SMSOnlyToMessangers))
+            Core.QueueSMS(New Settings.SMS_SEND_INFO(0, MessageTextBox.Text, Nothing, 0, Tel, True, Time, Forced, SendWithCard, MyParams.SMSOnlyToMessangers))
         End If
         Return True
     End Function

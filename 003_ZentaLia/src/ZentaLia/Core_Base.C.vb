@@ -278,15 +278,6 @@ Partial Module Core
 
 #Region "Windows, routers, address lists, services"
     ''' <summary>
-    ''' Indexes for GetSystemMetrics (Win32): heights of the caption and of the window frame.
-    ''' </summary>
-    Friend Enum SystemMetric
-        SM_CYCAPTION = 4
-        SM_CYFRAME = 33
-        SM_CYSIZEFRAME = 33
-    End Enum
-
-    ''' <summary>
     ''' How many router threads (MT_ThreadController) the routers are spread over: one a processor.
     ''' </summary>
     Friend THREADS_CPU_COUNT As Integer = Environment.ProcessorCount

@@ -967,4 +967,12 @@ Partial Module Core
         Return If(IsWin(), GetWindowRectWin(hWnd, lpRect), Core_Unix.WindowRect(hWnd, lpRect))
     End Function
 
+    ''' <summary>
+    ''' Indexes for GetSystemMetrics (Win32): heights of the caption and of the window frame.
+    ''' </summary>
+    Friend Enum SystemMetric
+        SM_CYCAPTION = 4
+        SM_CYFRAME = 33
+        SM_CYSIZEFRAME = 33
+    End Enum
 End Module

@@ -199,6 +199,10 @@ Friend Class RemovedClients
                     usersDeleted.Add(nLVI.Tag)
                 End If
             Next
+#If Not Mikrotik Then
+            ' The remote console restores them on the server too (RESTORE_REMOVED_USER).
+            If usersDeleted.Count > 0 Then SVC_Connector.CMD_Stack.Add(String.Join(ChrW(1), {"RESTORE_REMOVED_USER"}.Concat(usersDeleted.Select(Function(i) CStr(MyParams.RemovedUsers(i).Autorize.ShortGUID)))))
+#End If
             ' Indices are removed from the highest down, so each RemoveAt leaves the positions
             ' still waiting to be removed unshifted.
             usersDeleted.Sort()
@@ -209,6 +213,8 @@ Friend Class RemovedClients
             ' items again, or rows would map past the end.
             FillList()
             UsersList.EndUpdate()
+            ' The main window lists them again.
+            If Not IsNothing(MainFRM) Then MainFRM.RefreshList()
             If incLimit Then
                 MsgBox(Strings(1088), MsgBoxStyle.Exclamation)
             End If
