@@ -13,7 +13,7 @@ Public Class ActivitySmsTests
 
     Private Const DB As String = "Server=127.0.0.1;Port=3306;Database=billing;User ID=billing;Password=billing;CharSet=utf8"
 
-    Private Shared Sub Exec(Query As String, ParamArray Values() As Object)
+    Friend Shared Sub Exec(Query As String, ParamArray Values() As Object)
         Using C As New MySqlConnection(DB)
             C.Open()
             Using Cmd As New MySqlCommand(Query, C)
@@ -25,7 +25,7 @@ Public Class ActivitySmsTests
         End Using
     End Sub
 
-    Private Shared Function Count(Query As String) As Long
+    Friend Shared Function Count(Query As String) As Long
         Using C As New MySqlConnection(DB)
             C.Open()
             Using Cmd As New MySqlCommand(Query, C)
@@ -37,7 +37,7 @@ Public Class ActivitySmsTests
     ''' <summary>
     ''' Both consoles' settings pointed at the local database.
     ''' </summary>
-    Private Shared Sub Databases()
+    Friend Shared Sub Databases()
         With MellaRio.Core.MyParams
             .MySQLSrv = "127.0.0.1" : .MySQL_Port = 3306 : .MySQL_DB_Name = "billing" : .MySQL_Login = "billing" : .MySQL_Pass = "billing"
         End With
