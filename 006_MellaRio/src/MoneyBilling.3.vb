@@ -180,9 +180,9 @@
     End Sub
 
     ''' <summary>
-    ''' The filters' lists, empty, the text boxes at a date's width; the period at the window's start (the server's default ranges: the second for several or
-    ''' all clients, the first for one; else from the first day of last month) up to tomorrow, then
-    ''' its payments.
+    ''' The filters' lists, empty, the text boxes at a date's width; the period at the window's
+    ''' start (the server's default ranges: the second for several or all clients, the first for
+    ''' one; else from the first day of last month) up to tomorrow, then its payments.
     ''' </summary>
     Private Sub MoneyBilling_Shown(sender As Object, e As EventArgs) Handles Me.Shown
         KassirsList = New List(Of Long) : TarifsList = New List(Of Long) : GroupsList = New List(Of Long) : ServicesList = New List(Of Long)
