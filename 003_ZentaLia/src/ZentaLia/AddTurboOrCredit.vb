@@ -46,10 +46,10 @@ Partial Friend Class AddTurboOrCredit
     ''' </summary>
     Friend WithEvents Timer1 As System.Windows.Forms.Timer
     ''' <summary>
-    ''' MyRootService2 likewise starts as Nothing and raises no events. It must be assigned before
-    ''' use, and it can hold duplicate values.
+    ''' The root services chosen for a service (its link's menu; the lists window fills it for an
+    ''' edit and reads it on OK). It can hold duplicate values.
     ''' </summary>
-    Friend MyRootService2 As List(Of Long)
+    Friend MyRootService2 As New List(Of Long)
 
 End Class
 End Namespace
