@@ -284,7 +284,13 @@ Partial Friend Class MainForm
             Next
             Menu.Items.AddRange(Items)
             Menu.ProcessSize(False)
-            Menu.ShowDialog()
+            ' The list hides itself when chosen (Enter, a click outside): a hidden modal window
+            ' never returned from ShowDialog under Mono, which left the main window disabled.
+            Menu.Show()
+            Do While Menu.Visible
+                Threading.Thread.Sleep(1)
+                Application.DoEvents()
+            Loop
             For Each Item As ListViewItem In Items
                 Dim SVC As Settings.CustomServiceInfo = Item.Tag
                 For Each Usr As User In GetSelectedUsers()

@@ -387,6 +387,8 @@ Partial Module Core
                     PaySize += CDec(If(StartCost > 0, StartCost, SVC.StartCost))
                     If PaySize <> 0 Then AddCash(Usr, -PaySize, False, False, SVC.Name, False, Nothing, True)
                 End If
+                ' Its next fee is planned, as the configuration read plans it for a client's services.
+                BG_Fee.CheckServiceFeeExist(Usr, SVC, New List(Of Date)(Usr.Billing.DaysInLastMonthWithNegativeBallance2), New List(Of Date)(Usr.Billing.DaysInLastMonthWithPositiveBallance2))
                 WriteActionLog(InitiatorAction.ClientServiceEnableOrDisable, Initiator, InitiatorGUID, Usr.Autorize.ShortGUID, SVC.GUID, Usr.Autorize.Client, "1", SVC.Name)
             End If
             Handler.BlockedWithNoMoney = False
