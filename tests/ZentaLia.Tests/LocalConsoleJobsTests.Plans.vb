@@ -49,4 +49,20 @@ Partial Public Class LocalConsoleJobsTests
         Assert.False(S.PayAfterDay)
     End Sub
 
+    ''' <summary>
+    ''' A periodic service enabled for client1 as the client menu's services list enables it: its
+    ''' fee is planned a month on.
+    ''' </summary>
+    <Fact>
+    Public Sub APeriodicServiceEnabledForAClientHasItsFeePlanned()
+        AddClients()
+        Dim U As User = Core.UsersArray(0)
+        Dim S As New Settings.CustomServiceInfo("Antenna", 30, False, 0, 0, True, 50, False, 0, "", "", False, False, 0, 0, New List(Of Long), False)
+        Core.MyParams.ClientServices.Add(S)
+        Core.ProcessServiceEnable(S.GUID, U, 1)
+        Dim Fee = U.Billing.ScheduledPaying.Single(Function(P) P.DstGUID = S.GUID)
+        Assert.Equal(-30.0F, Fee.PaySize)
+        Assert.Equal(Today.AddMonths(1), Fee.PayDate.Date)
+    End Sub
+
 End Class
