@@ -270,7 +270,7 @@ Partial Friend Class MainForm
     ''' has it; each service ticked or unticked then is enabled or disabled for every selected
     ''' client.
     ''' </summary>
-    Private Sub SelectServices_Click(sender As Object, e As EventArgs) Handles SelectServices.Click, EckeubToolStripMenuItem.Click
+    Private Sub SelectServices_Click(sender As Object, e As EventArgs) Handles SelectServices.Click
         Try
             Dim U As User = FirstSelected()
             If IsNothing(U) Then Exit Sub
