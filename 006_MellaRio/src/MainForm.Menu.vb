@@ -270,7 +270,7 @@ Partial Friend Class MainForm
     ''' has it; each service ticked or unticked then is enabled or disabled for every selected
     ''' client.
     ''' </summary>
-    Private Sub SelectServices_Click(sender As Object, e As EventArgs) Handles SelectServices.Click, EckeubToolStripMenuItem.Click
+    Private Sub SelectServices_Click(sender As Object, e As EventArgs) Handles SelectServices.Click
         Try
             Dim U As User = FirstSelected()
             If IsNothing(U) Then Exit Sub
@@ -284,7 +284,13 @@ Partial Friend Class MainForm
             Next
             Menu.Items.AddRange(Items)
             Menu.ProcessSize(False)
-            Menu.ShowDialog()
+            ' The list hides itself when chosen (Enter, a click outside): a hidden modal window
+            ' never returned from ShowDialog under Mono, which left the main window disabled.
+            Menu.Show()
+            Do While Menu.Visible
+                Threading.Thread.Sleep(1)
+                Application.DoEvents()
+            Loop
             For Each Item As ListViewItem In Items
                 Dim SVC As Settings.CustomServiceInfo = Item.Tag
                 For Each Usr As User In GetSelectedUsers()
