@@ -21,7 +21,7 @@ Public Class RouterStartTests
     ''' window of its main window; then Body on that window thread with the main window, the
     ''' stand-in and its port.
     ''' </summary>
-    Private Shared Sub FromTheStart(Body As Action(Of MainForm, RouterOSApi, Integer), Optional Limit As Integer = 150)
+    Private Shared Sub FromTheStart(Body As Action(Of MainForm, RouterOSApi, Integer), Optional Limit As Integer = 150, Optional PaidAfterUse As Boolean = False)
         Dim Api As New RouterOSApi("billing", "tik-secret")
         Dim Port As Integer = Api.Start()
         Dim Saved As String = StartSTests.PutConfigAside()
@@ -42,6 +42,7 @@ Public Class RouterStartTests
                                Dialog(Of ADD_Tarif)(Sub() Lists.ToolStripButton1.PerformClick(),
                                                     Sub(T)
                                                         T.NameText.Text = "home"
+                                                        If PaidAfterUse Then T.PayTime.SelectedIndex = 0
                                                         T.OKButton.PerformClick()
                                                         T.CButton.PerformClick()
                                                     End Sub)
@@ -88,9 +89,10 @@ Public Class RouterStartTests
     ''' <summary>
     ''' A client of the tariff "home" made in the card of the main window's add item.
     ''' </summary>
-    Private Shared Sub NewClient(M As MainForm, Name As String, IP As String)
+    Private Shared Sub NewClient(M As MainForm, Name As String, IP As String, Optional StopDate As Date = Nothing)
         M.AddClientMenu.PerformClick()
         Dim Card = Opened(Of AddUsr)()
+        If StopDate <> Nothing Then Card.DataText2.Text = CStr(StopDate)
         Card.NameText.Text = Name
         Card.LoginText.Text = Name
         Card.PassText.Text = "pass-" & Name
@@ -160,6 +162,92 @@ Public Class RouterStartTests
                          Assert.Equal(Before, Counts(Api))
                      End Sub, 300)
     End Sub
+
+    ''' <summary>
+    ''' A client of "home" (paid after use) made in the card is switched on: the state pass keeps
+    ''' him on at the router.
+    ''' </summary>
+    <Fact>
+    Public Sub NewClientMadeInTheCardIsOn()
+        Dim U As User = Nothing
+        FromTheStart(Sub(M, Api, Port)
+                         AddRouter(M, Api, Port)
+                         NewClient(M, "client9", "10.24.0.9")
+                         U = Core.UsersArray.Single(Function(X) X.Autorize.Client = "client9")
+                         WithStatePass(Sub()
+                                           Assert.True(PumpUntil(Function() IsOn(Api, "10.24.0.9"), 40), "the new client is not on at the router")
+                                           Assert.False(PumpUntil(Function() Not IsOn(Api, "10.24.0.9"), 15), "the new client went off")
+                                       End Sub)
+                     End Sub, 300, True)
+        Assert.True(U.Autorize.Enabled And U.Billing.StatusON)
+    End Sub
+
+    ''' <summary>
+    ''' A client stopped from the client menu (the top strip's stop) goes off at the router within
+    ''' a pass; started again he is on at once.
+    ''' </summary>
+    <Fact>
+    Public Sub ClientStoppedFromTheMenuGoesOffAndStartedIsOnAtOnce()
+        FromTheStart(Sub(M, Api, Port)
+                         AddRouter(M, Api, Port)
+                         NewClient(M, "client9", "10.24.0.9")
+                         Dim U = Core.UsersArray.Single(Function(X) X.Autorize.Client = "client9")
+                         M.FillUsersList()
+                         M.UsersList.SelectedIndices.Add(0)
+                         WithStatePass(Sub()
+                                           M.StopBTN.PerformClick()
+                                           Assert.True(PumpUntil(Function() Not IsOn(Api, "10.24.0.9"), 30), "the stopped client is on at the router")
+                                           M.StartBTN.PerformClick()
+                                           Assert.True(U.Billing.StatusON, "the started client is not on")
+                                           Assert.True(PumpUntil(Function() IsOn(Api, "10.24.0.9"), 15), "the started client is off at the router")
+                                       End Sub)
+                     End Sub, 300, True)
+    End Sub
+
+    ''' <summary>
+    ''' A client whose stop date (the card's second date) passes goes off at the router, with
+    ''' nobody touching him.
+    ''' </summary>
+    <Fact>
+    Public Sub ClientPastHisStopDateGoesOff()
+        FromTheStart(Sub(M, Api, Port)
+                         AddRouter(M, Api, Port)
+                         NewClient(M, "client9", "10.24.0.9", Now.AddSeconds(20))
+                         WithStatePass(Sub()
+                                           Assert.True(PumpUntil(Function() IsOn(Api, "10.24.0.9"), 15), "the client is off before his stop date")
+                                           Assert.True(PumpUntil(Function() Not IsOn(Api, "10.24.0.9"), 45), "the client is on past his stop date")
+                                       End Sub)
+                     End Sub, 300, True)
+    End Sub
+
+    ''' <summary>
+    ''' Body with the core's state loop running (States_BG.GO, as the background start runs it:
+    ''' its pass works out each client's state from his on/off flag, dates and balance).
+    ''' </summary>
+    Private Shared Sub WithStatePass(Body As Action)
+        Dim Loop1 As New Threading.Thread(AddressOf Core.BG_Worker.CheckUserStates_BG.GO) With {.IsBackground = True}
+        ' The pass waits for the database worker's first round (not started here).
+        Core.MyParams.DB_To_Money_initialized2 = True
+        Loop1.Start()
+        Try
+            Body()
+        Finally
+            Loop1.Abort()
+            Loop1.Join()
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' The client's address is on at the router: enabled in the on clients' list, disabled in
+    ''' the off clients' list.
+    ''' </summary>
+    Private Shared Function IsOn(Api As RouterOSApi, IP As String) As Boolean
+        SyncLock Api.Menus
+            Dim Items = Api.Items("/ip/firewall/address-list").Where(Function(I) I.ContainsKey("address") AndAlso I("address") = IP).ToList
+            Return Items.Exists(Function(I) I("list") = "MikroBill_Users" And I("disabled") = "false") And
+                Items.Exists(Function(I) I("list") = "MikroBill_OFF_Users" And I("disabled") = "true")
+        End SyncLock
+    End Function
 
     ''' <summary>
     ''' A full pass of the router sync, asked for as a change of the router asks for it, waited for

@@ -45,12 +45,13 @@ Class States_BG
                 If (Now - LastMyTickTime).TotalSeconds >= newSpeed And MyParams.Initialized Then
                     LastMyTickTime = Now
                     Dim time As Date = Now
-                    ' The user list is copied so the groups pass works on a fixed set even if
-                    ' UsersArray changes meanwhile.
+                    ' The user list is copied so the status and groups passes work on a fixed set
+                    ' even if UsersArray changes meanwhile.
                     Dim tmp_UsersArray As New List(Of User)
                     tmp_UsersArray.AddRange(UsersArray)
                     Dim tmp_speed As Single = CSng((Now - time).TotalSeconds)
                     time = Now
+                    CheckONStatuses(tmp_UsersArray)
                     SyncActionStack()
                     tmp_speed = CSng((Now - time).TotalSeconds)
                     time = Now
@@ -408,8 +409,8 @@ CheckOnUnblock:     usr.Ind = i11
                         Dim l_StateOn() As Boolean = GetUserStatusON_NEW(usr, Now, True)
                         ' True only during the first pass after start.
                         usr.Billing.ChangeStateNoCreateAction = FirstRun
-                        usr.Billing.StatusON = l_StateOn(0)
-                        usr.Billing.StatusON2 = l_StateOn(1)
+                        usr.Billing.StatusON2 = l_StateOn(0)
+                        usr.Billing.StatusON = l_StateOn(1)
                         If MyParams.NeedToProcessUserDates Then ProcessCurDate(usr)
                         ' Stopped when now is before StartDate or after StopDate.
                         usr.Billing.StopedByDates = (Now - usr.Autorize.StartDate).TotalSeconds < 0 Or (Now - usr.Autorize.StopDate).TotalSeconds > 0

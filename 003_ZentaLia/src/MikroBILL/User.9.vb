@@ -316,7 +316,8 @@ Partial Class User
                                 Dim sql = "INSERT INTO `moneys` (`user_name`,`moneytime`,`cash`,`cash_name`,`value1`,`actball`,`client_login`,`actionid`,`actionsubid`,`corrected`,`basevalue`,`actionsubsubid`,`moneytype`) VALUES ('" & MoneyAccountOrShortGUID & "','" & DateToUNIXtime2(Now) & "', '0','" & EscapeString(MyParams.CurrencyName) & "','" & EscapeString(Comment) & "','" & Math.Round(CDec(Parent.Billing.Money), 2, MidpointRounding.AwayFromZero).ToString.Replace(",", ".") & "','" & EscapeString(If(Parent.Billing.MoneyAccount = 0, Login, ShortGUID)) & "',24, '" & actionsubid & "', 0, '0', '', 0);"
                                 AddToSQLStack(sql, True, "-1", Settings.PaymentTypeID.BusinessRU, Nothing, False)
                             End If
-                            If value = True Then AddCheckUnblock(Parent)
+                            ' The field first: the check works out his state from it.
+                            If value = True Then _Enabled = value : AddCheckUnblock(Parent)
                         End If
                         ' EnabledComment is consumed by any real change after initialization. Set
                         ' it just before setting Enabled.

@@ -92,13 +92,14 @@ Partial Module Core
     End Sub
 
     ''' <summary>
-    ''' Checks at once whether a stopped client can be started; the state monitor skips the
-    ''' client meanwhile.
+    ''' Checks at once whether a stopped client can be started, and starts him when he can; the
+    ''' state monitor skips the client meanwhile.
     ''' </summary>
     Friend Sub AddCheckUnblock(Usr As User)
         Try
             Usr.Billing.WaitingCheckUnblock = True
             CheckUnblock(Usr, New List(Of Date)(Usr.Billing.DaysInLastMonthWithNegativeBallance2), New List(Of Date)(Usr.Billing.DaysInLastMonthWithPositiveBallance2))
+            ProcessUserState(Usr)
         Catch ex As Exception
             ErrorToLog(ex)
         Finally

@@ -188,6 +188,8 @@ Partial Module ServiceBG_Core
                             NewUSR.Autorize.Client = MyCommand(2)
                             NewUSR.Autorize.Login = MyCommand(3)
                             NewUSR.Autorize.Pass = MyCommand(4)
+                            ' A client the API adds is switched on.
+                            NewUSR.Autorize._Enabled = True
                             NewUSR.Autorize.IP_MAC(0).IP = MyCommand(5)
                             NewUSR.Autorize.IP_MAC(0).MAC = MyCommand(6)
                             NewUSR.Billing.LastProcessSubscriptionFee = Now
