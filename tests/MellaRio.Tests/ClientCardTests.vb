@@ -178,7 +178,10 @@ Public Class ClientCardTests
             Assert.Equal("Home", U.Billing.Tarif.Name)
             Assert.Equal("Flat", U.Billing.Group.Name)
             Assert.Equal("10.1.1.5", U.Autorize.IP_MAC(0).IP)
-            Assert.Equal("+79001234567", U.PersonalInfo.MobileTel)
+            ' the new client is on: his state's change writes him to the web cabinet, whose
+            ' export keeps the number's digits alone
+            Assert.Equal("79001234567", U.PersonalInfo.MobileTel)
+            Assert.True(U.Autorize.Enabled, "the new client is switched off")
             Assert.Contains(MellaRio.Core.UsersArray, Function(C) C.Autorize.ShortGUID = U.Autorize.ShortGUID)
             ' the main window's list shows the new client
             Assert.True(WaitFor(Function() Not IsNothing(MellaRio.Core.MainFRM.UsersIndixes) AndAlso MellaRio.Core.MainFRM.UsersIndixes.Exists(Function(i) MellaRio.Core.UsersArray(i).Autorize.Login = "ivan")))

@@ -76,6 +76,7 @@ Public Class ApiLibraryTests
             ' Blocked switches the client off and on (SET_USERS_STATE), journalled as on a
             ' running server.
             Dim U = Global.Core.UsersArray.First(Function(X) X.Autorize.ShortGUID = C.GUID)
+            Assert.True(U.Autorize.Enabled, "the client the API added is switched off")
             Global.Core.MyParams.Initialized = True
             For Each Blocked In {False, True}
                 C.Status.Blocked = Blocked
