@@ -172,8 +172,13 @@ Partial Class FeeMonitor
         Dim MyTariff As Settings.TarifInfo = Usr.Billing.Tarif
         If Not IsNothing(ForceOtherTarifff) Then MyTariff = ForceOtherTarifff
         ' Free-length, every-month tariffs with PeriodLen below 1 keep the exact FeeTime; all
-        ' others use its date plus the FeeDivSecs offset.
-        If PersonalFeeDate = Nothing Then If MyTariff.DayOrMonth2 <> Settings.TarifInfo.TariffPaymentPerion.FreeLen Or MyTariff.PeriodLen >= 1 Or MyTariff.DayOrMonthCost <> Settings.TarifInfo.TariffPaymentType.Everymonth Then PersonalFeeDate = Usr.Billing.FeeTime.Date.AddSeconds(Usr.Billing.FeeDivSecs(Nothing)) Else PersonalFeeDate = Usr.Billing.FeeTime
+        ' others use its date plus the FeeDivSecs offset. A fee taken before that day's fee time
+        ' (on entering a tariff at 02:10 with a fee time of 02:20) belongs to the period that began
+        ' at the day before's fee time: the next fee is due at 02:20 that day.
+        If PersonalFeeDate = Nothing Then
+            If MyTariff.DayOrMonth2 <> Settings.TarifInfo.TariffPaymentPerion.FreeLen Or MyTariff.PeriodLen >= 1 Or MyTariff.DayOrMonthCost <> Settings.TarifInfo.TariffPaymentType.Everymonth Then PersonalFeeDate = Usr.Billing.FeeTime.Date.AddSeconds(Usr.Billing.FeeDivSecs(Nothing)) Else PersonalFeeDate = Usr.Billing.FeeTime
+            If PersonalFeeDate > Usr.Billing.FeeTime And Usr.Billing.FeeTime.Year > 1 And MyTariff.DayOrMonthCost <> Settings.TarifInfo.TariffPaymentType.Everymonth Then PersonalFeeDate = PersonalFeeDate.AddDays(-1)
+        End If
         If IsNothing(AddOptions) Then AddOptions = New AddSubscrFeeOptionsInfo() {AddSubscrFeeOptionsInfo.StandartFee, AddSubscrFeeOptionsInfo.PortFee}
         If ReturnRealPaySize Then
             ' Ignores AddOptions, always computes both entries, and leaves the schedule untouched.
