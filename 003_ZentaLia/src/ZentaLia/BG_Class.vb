@@ -212,6 +212,8 @@ Partial Class BG_Class
                 CheckDecimalSeparator()
                 CheckDirectMessages()
                 ChangeSecret()
+                ' A client who is off and paid a minute or two ago is checked for a start.
+                ProcessUnblcok()
                 Try
                     If FirstSQLConnect Then
 

@@ -76,7 +76,8 @@ Partial Module Core
     ''' <summary>
     ''' The client's state at CurDate: (0) on by balance, dates and the enabled flag alone;
     ''' (1) the working state, which a running promised payment or friendly access keeps on and
-    ''' a reservation turns off.
+    ''' a reservation turns off. Refresh keeps them as the client's state (StatusON2, StatusON) with
+    ''' the reason he is off (BlockReason, NoBlock while on), which the unblock checks read.
     ''' </summary>
     Friend Function GetUserStatusON_NEW(Usr As User, CurDate As Date, Optional Refresh As Boolean = False, Optional NoLoop As Boolean = False, Optional Quiet As Boolean = False) As Boolean()
         Dim Res() As Boolean = {False, False}
@@ -89,6 +90,13 @@ Partial Module Core
                 If IsPromisedPay(Usr) Or IsFriendlyAccess(Usr) Then Res(1) = True
             End If
             If IsReserving(Usr) Then Res(1) = False
+            If Refresh Then
+                Dim NoMoney As Boolean = CDec(Usr.Billing.Money) + CDec(Usr.Billing.MyCredit) < 0
+                Usr.Billing.StatusON2 = Res(0)
+                Usr.Billing.StatusON = Res(1)
+                Usr.Billing.BlockReason = If(Res(1), BlockReasonInfo.NoBlock, If(Not Usr.Autorize.Enabled, BlockReasonInfo.Disabled, If(Not ByDates, BlockReasonInfo.Dates,
+                    If(Usr.Billing.BlockedWithNoMoney, If(NoMoney, BlockReasonInfo.NoMoneyToFeeAndBalance, BlockReasonInfo.NoMoneyToFee), If(NoMoney, BlockReasonInfo.Balance, If(IsReserving(Usr), BlockReasonInfo.Reserved, BlockReasonInfo.NoBlock))))))
+            End If
         Catch ex As Exception
             ErrorToLog(ex)
         End Try
@@ -100,9 +108,7 @@ Partial Module Core
     ''' </summary>
     Friend Sub ProcessUserState(Usr As User)
         Try
-            Dim St = GetUserStatusON_NEW(Usr, Now)
-            Usr.Billing.StatusON2 = St(0)
-            Usr.Billing.StatusON = St(1)
+            GetUserStatusON_NEW(Usr, Now, True)
         Catch ex As Exception
             ErrorToLog(ex, "", False, False)
         End Try

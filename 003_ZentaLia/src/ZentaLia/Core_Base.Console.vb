@@ -606,6 +606,8 @@ Partial Module Core
     ''' Works out when the client's money runs out at its day cost, from FromDate: sets
     ''' ActiveState.DaysToStop3 (days) and DaysToStop2 (the date) and returns the days as text.
     ''' A client with no day cost gets 9999 days.
+    ''' The turbo and promised-payment flags of the client's state record stay due for their
+    ''' rebuild (NeedToUpdateRecomendations): the state pass rebuilds them and clears the flag.
     ''' </summary>
     Friend Function ProcessStopDate(Usr As User, Optional FromDate As Date = Nothing) As String
         Dim Days As Integer = 9999
@@ -619,7 +621,6 @@ Partial Module Core
             Usr.ActiveState.DaysToStop3 = Days
             Usr.ActiveState.DaysToStop2 = If(Days >= 9999, Date.MaxValue, FromDate.Date.AddDays(Days))
             Usr.ActiveState.CurPaySize = Cost
-            Usr.Billing.NeedToUpdateRecomendations = False
             Usr.Billing.LastUpdateRecomendation = Now
         Catch ex As Exception
             ErrorToLog(ex)
