@@ -750,7 +750,7 @@ ext_file_save:
 
                 Try
                     For i = MyParams.SMS_Stack.Count - 1 To 0 Step -1
-                        If i < MyParams.SMS_Stack.Count - 1 Then
+                        If i < MyParams.SMS_Stack.Count Then
                             Dim c = MyParams.SMS_Stack(i)
                             xml.WriteRaw(SLC3.Get_SMS_STACK_XMLstring(c) & NewLineConst)
                         End If
