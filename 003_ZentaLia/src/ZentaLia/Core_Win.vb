@@ -549,24 +549,6 @@ Module Core_Win
         End Try
     End Sub
 
-    ''' <summary>
-    ''' LogPixels 96 is 100 %; 144 gives DPI_Scale 1.5 and DPI_Scale_R 0.667. Above 288 DPI (scale
-    ''' over 3) both reset to 1.
-    ''' </summary>
-    Friend Sub GetDPIscale()
-        Try
-            Dim DPI As Integer = CInt(My.Computer.Registry.GetValue("HKEY_CURRENT_USER\Control Panel\Desktop", "LogPixels", 96))
-            DPI_Scale = CSng((DPI / 96))
-            DPI_Scale_R = CSng(96 / DPI)
-            If DPI_Scale > 3 Then
-                DPI_Scale = 1
-                DPI_Scale_R = 1
-            End If
-        Catch ex As Exception
-            ErrorToLog(ex)
-        End Try
-    End Sub
-
     Friend Function GetUnixFreeMem() As Single
         Return -1
     End Function

@@ -11,11 +11,13 @@ Namespace My
         Private WithEvents Domain As AppDomain = AppDomain.CurrentDomain
 
         ''' <summary>
-        ''' Fills the message table and creates the settings before the first window is created.
+        ''' Fills the message table, creates the settings and takes the screen's scale (DPI_Scale, by
+        ''' which the payments window sizes its filter buttons) before the first window is created.
         ''' </summary>
         Private Sub MyApplication_Startup(sender As Object, e As ApplicationServices.StartupEventArgs) Handles Me.Startup
             InitStrings()
             CreateParams()
+            GetDPIscale()
         End Sub
         ''' <summary>
         ''' Runs only after normal probing fails. e.Name is the full display name, so each test is a
