@@ -108,6 +108,28 @@ Partial Public Class MainWindowTests
     End Sub
 
     ''' <summary>
+    ''' A news item made in the news window (its new-item button, the editor's headline, OK, the list of
+    ''' the tariffs and groups it is for closed) is in the server's news, shown, with that headline.
+    ''' </summary>
+    <Fact>
+    Public Sub NewsItemMadeInTheEditorIsInTheServersNews()
+        ClientCardTests.EnsureTables("news")
+        ActivitySmsTests.Exec("DELETE FROM `news`")
+        WithWindow(Sub(F)
+                       ActivitySmsTests.Databases()
+                       F.NewsMenu.PerformClick()
+                       Dim N = Application.OpenForms.OfType(Of News).Last
+                       Answer(Of Add_News)(Sub(A)
+                                               A.NewsHeader.Text = "Праздничный график"
+                                               Answer(Of MenuForm)(Sub(M) M.Hide())
+                                               A.OKButton.PerformClick()
+                                           End Sub)
+                       N.ToolStripButton5.PerformClick()
+                       Assert.Equal(1L, ActivitySmsTests.Count("SELECT COUNT(*) FROM `news` WHERE `isvisible` = 1 AND `newsheader` = 'Праздничный график'"))
+                   End Sub)
+    End Sub
+
+    ''' <summary>
     ''' A service made in the lists window (its new-service button, the extra-service window's OK)
     ''' is listed on the services tab once the server has it, without a new logon.
     ''' </summary>

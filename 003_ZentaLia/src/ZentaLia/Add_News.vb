@@ -70,8 +70,11 @@ Public Class Add_News
 
 
     Private Sub Add_News_Resize(sender As Object, e As EventArgs) Handles Me.Resize
-        ' 370 px is left for the other toolstrip items.
+        ' 370 px is left for the other toolstrip items. Mono lays a tool strip's text box out at its
+        ' text box's least size: that is given the headline's width (and the date box a date's).
         NewsHeader.Width = Width - 370
+        NewsHeader.TextBox.MinimumSize = New Size(NewsHeader.Width, 0)
+        DataText1.TextBox.MinimumSize = New Size(110, 0)
     End Sub
 
     Private Sub Add_News_Shown(sender As Object, e As EventArgs) Handles Me.Shown
@@ -283,6 +286,15 @@ Public Class Add_News
             End If
         End If
     End Sub
+
+    ''' <summary>
+    ''' The text of the editor's page; empty where no browser engine shows the page (Mono has
+    ''' none), so that the headline is saved without it.
+    ''' </summary>
+    Friend Function BodyText() As String
+        If IsNothing(NewsBrowser.Document) Then Return ""
+        Return NewsBrowser.Document.Body.InnerText
+    End Function
 
     Private Sub NewsBrowser_DocumentCompleted(sender As Object, e As WebBrowserDocumentCompletedEventArgs) Handles NewsBrowser.DocumentCompleted
         ' Reaching save.php means the editor has saved the item, so the dialog closes as OK.

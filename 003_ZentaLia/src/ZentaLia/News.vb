@@ -325,8 +325,8 @@ Partial Public Class News
                 If IsDate(AddForm.DataText1.Text) Then
                     NewID = CDate(AddForm.DataText1.Text)
                 End If
-                If Not IsNothing(AddForm.NewsBrowser.Document.Body.InnerText) Then
-                    SQLobj2.ExecuteSQL("UPDATE `news` SET `isvisible` = 1, `actiondate` = '" & NewID.ToString("yyyy-MM-dd HH:mm:ss") & "', `newsheader` = '" & AddForm.NewsHeader.Text.Replace("\", "\\").Replace("'", "\'") & "', `planetext` = '" & Mid(AddForm.NewsBrowser.Document.Body.InnerText.Trim.Replace("\", "\\").Replace("'", "\'"), 1, 254) & "' , `filename` = '" & FileName.Replace("\", "\\").Replace("'", "\'") & "', `linkedobjects` = '" & CStr(AddForm.LinkedObjects).Replace("\", "\\").Replace("'", "\'") & "' WHERE `id` = '" & SQLobj2.LastInsertID & "';", False)
+                If Not IsNothing(AddForm.BodyText) Then
+                    SQLobj2.ExecuteSQL("UPDATE `news` SET `isvisible` = 1, `actiondate` = '" & NewID.ToString("yyyy-MM-dd HH:mm:ss") & "', `newsheader` = '" & AddForm.NewsHeader.Text.Replace("\", "\\").Replace("'", "\'") & "', `planetext` = '" & Mid(AddForm.BodyText.Trim.Replace("\", "\\").Replace("'", "\'"), 1, 254) & "' , `filename` = '" & FileName.Replace("\", "\\").Replace("'", "\'") & "', `linkedobjects` = '" & CStr(AddForm.LinkedObjects).Replace("\", "\\").Replace("'", "\'") & "' WHERE `id` = '" & SQLobj2.LastInsertID & "';", False)
                 End If
                 Application.DoEvents()
                 ToolStripButton1_Click(Me, Nothing)
@@ -373,8 +373,8 @@ Partial Public Class News
                     newid = CDate(AddForm.DataText1.Text)
                 End If
                 Try
-                    If Not IsNothing(AddForm.NewsBrowser.Document.Body.InnerText) Then
-                        SQLobj2.ExecuteSQL("UPDATE `news` SET `actiondate` = '" & newid.ToString("yyyy-MM-dd HH:mm:ss") & "', `newsheader` = '" & AddForm.NewsHeader.Text.Replace("\", "\\").Replace("'", "\'") & "', `planetext` = '" & Mid(AddForm.NewsBrowser.Document.Body.InnerText.Trim.Replace("\", "\\").Replace("'", "\'"), 1, 254) & "' , `filename` = '" & CStr(FileName).Replace("\", "\\").Replace("'", "\'") & "', `linkedobjects` = '" & CStr(AddForm.LinkedObjects).Replace("\", "\\").Replace("'", "\'") & "' WHERE `id` = '" & CStr(CFG.Tag).Replace("\", "\\").Replace("'", "\'") & "';", False)
+                    If Not IsNothing(AddForm.BodyText) Then
+                        SQLobj2.ExecuteSQL("UPDATE `news` SET `actiondate` = '" & newid.ToString("yyyy-MM-dd HH:mm:ss") & "', `newsheader` = '" & AddForm.NewsHeader.Text.Replace("\", "\\").Replace("'", "\'") & "', `planetext` = '" & Mid(AddForm.BodyText.Trim.Replace("\", "\\").Replace("'", "\'"), 1, 254) & "' , `filename` = '" & CStr(FileName).Replace("\", "\\").Replace("'", "\'") & "', `linkedobjects` = '" & CStr(AddForm.LinkedObjects).Replace("\", "\\").Replace("'", "\'") & "' WHERE `id` = '" & CStr(CFG.Tag).Replace("\", "\\").Replace("'", "\'") & "';", False)
                     End If
                 Catch ex As Exception
                     ErrorToLog(ex, "", False, False)
