@@ -180,6 +180,19 @@
     End Sub
 
     ''' <summary>
+    ''' The clients list: the window's clients by name, each row's Tag the User or MoneyAccountInfo
+    ''' that the add-payment and top-up items take.
+    ''' </summary>
+    Private Sub UsrList2_RetrieveVirtualItem(sender As Object, e As RetrieveVirtualItemEventArgs) Handles UsrList2.RetrieveVirtualItem
+        Dim Row As Object = ClientsList(e.ItemIndex)
+        If TypeOf Row Is User Then
+            e.Item = New ListViewItem(DirectCast(Row, User).Autorize.Client, 0) With {.Tag = Row}
+        Else
+            e.Item = New ListViewItem(DirectCast(Row, MoneyAccountInfo).Name, 2) With {.Tag = Row}
+        End If
+    End Sub
+
+    ''' <summary>
     ''' The filters' lists, empty, the text boxes at a date's width; the period at the window's
     ''' start (the server's default ranges: the second for several or all clients, the first for
     ''' one; else from the first day of last month) up to tomorrow, then its payments.
@@ -195,6 +208,7 @@
         Dim Start As Date = If(AllClients.Checked OrElse IsNothing(ClientsList) OrElse ClientsList.Count > 1, MyParams.MoneyStatDefDataRange2_1, MyParams.MoneyStatDefDataRange1_1)
         DataText1.Text = If(Start.Year > 1970, Start, Today.AddDays(0 - Today.Day + 1).AddMonths(-1))
         DataText2.Text = Today.AddDays(1)
+        UsrList2.VirtualListSize = If(IsNothing(ClientsList), 0, ClientsList.Count)
         ToolStripButton3_Click(Me, Nothing)
     End Sub
 

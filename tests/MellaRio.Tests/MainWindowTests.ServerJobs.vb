@@ -44,6 +44,29 @@ Partial Public Class MainWindowTests
     End Sub
 
     ''' <summary>
+    ''' A payment of 250 added from Ivanov's payments window (the payments list's add-payment item,
+    ''' confirmed for the window's one client) is Ivanov's in moneys.
+    ''' </summary>
+    <Fact>
+    Public Sub PaymentAddedInThePaymentsWindowIsTheClients()
+        ClientCardTests.EnsureTables("moneys")
+        ActivitySmsTests.Exec("DELETE FROM `moneys`")
+        WithWindow(Sub(F)
+                       ActivitySmsTests.Databases()
+                       F.UsersList.SelectedIndices.Add(Row(F, "Ivanov"))
+                       F.PaymentsMenu.PerformClick()
+                       Dim M = Application.OpenForms.OfType(Of MellaRio.MoneyBilling).Last
+                       Answer(Of EditMoneyStat)(Sub(D)
+                                                    D.Summ.Text = "250"
+                                                    Answer(Of Form)(Sub(B) B.DialogResult = DialogResult.OK, "Form")
+                                                    D.OKButton.PerformClick()
+                                                End Sub)
+                       M.ДобавитьПлатёжToolStripMenuItem.PerformClick()
+                       Assert.Equal(1L, ActivitySmsTests.Count("SELECT COUNT(*) FROM `moneys` WHERE `cash` = 250 AND `user_name` = '" & OnServer("Ivanov").Autorize.ShortGUID & "'"))
+                   End Sub)
+    End Sub
+
+    ''' <summary>
     ''' Ivanov removed from the list and restored in the removed clients window is the server's
     ''' client again and in the list.
     ''' </summary>
