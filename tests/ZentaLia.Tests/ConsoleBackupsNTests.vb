@@ -47,6 +47,22 @@ Public Class ConsoleBackupsNTests
     End Sub
 
     ''' <summary>
+    ''' The configuration saver's pass writes the whole SMS queue: both of two queued SMS are in the
+    ''' saved configuration.
+    ''' </summary>
+    <Fact>
+    Public Sub BothQueuedSmsAreInTheSavedConfiguration()
+        For Each Msg In {"Pay 1", "Pay 2"}
+            Core.MyParams.SMS_Stack.Add(New Settings.SMS_SEND_INFO(0, Msg, Nothing, 0, "+79990000001", True, Now.AddHours(1), False, -1, False))
+        Next
+        Dim Saver As New SaveCFG_BG With {.ExtFile = Path.Combine(Dir, "saved.xml")}
+        Saver.GO()
+        Dim Saved As String = File.ReadAllText(Path.Combine(Dir, "saved.xml"))
+        Assert.Contains("Text=""Pay 1""", Saved)
+        Assert.Contains("Text=""Pay 2""", Saved)
+    End Sub
+
+    ''' <summary>
     ''' The automatic backup set to the folder "copies" in the settings window (other options),
     ''' then made by the configuration saver's next pass (of the started server).
     ''' </summary>
