@@ -92,6 +92,26 @@ Public Class FeeCycleTests
     End Sub
 
     ''' <summary>
+    ''' A client who paid the day's fee of a daily tariff after its fee time has his next fee at
+    ''' tomorrow's fee time after a start too, which reads him without the tariff's fee schedule
+    ''' (a save keeps no unchanged system payment) and makes it anew (InitFee with the file's
+    ''' version, as CreateUserFromString does): the start takes nothing more. The schedule was
+    ''' made from the last fee's date alone, so the day's fee time came again.
+    ''' </summary>
+    <Fact>
+    Public Sub AStartAfterTheDaysFeeTakesNothingMore()
+        Dim At As Date = Now.AddMinutes(-2)
+        At = At.Date.AddHours(At.Hour).AddMinutes(At.Minute)
+        Dim U As User = ClientOn(New Settings.TarifInfo("Day10", 0, "10", Settings.TarifInfo.TariffPaymentType.Everyday, False, 0, False, 0) With {.GUID = 0, .PayTime = Settings.PayTimeInfo.PreFee, .UseTarifFeeTime = True, .FeeTime = At.ToString("HH:mm")})
+        U.Billing.ScheduledPaying.Clear()
+        Core.InitFee(U, 98)
+
+        Core.BG_Fee.ProcessFee()
+        Assert.Equal(90.0F, U.Billing.Money)
+        Assert.Equal({At.AddDays(1)}, U.Billing.ScheduledPaying.Where(Function(S) S.SystemPayAction = User.BillingInfo.ScheduledPayingServiceAction.ProcessFee).Select(Function(S) S.PayDate).ToArray)
+    End Sub
+
+    ''' <summary>
     ''' A client blocked on entering a prepaid tariff he cannot pay is blocked for the fee, and a
     ''' payment that covers it starts him at the monitor's unblock check (which reads that reason).
     ''' </summary>

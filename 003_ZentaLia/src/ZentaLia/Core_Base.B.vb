@@ -303,7 +303,8 @@ Partial Module Core
     End Sub
 
     ''' <summary>
-    ''' Schedules the client's next tariff fees. A loaded or restored client (Reason: the config
+    ''' Schedules the client's next tariff fees from his last fee (its time, FeeTime, when it fell
+    ''' on his last fee date). A loaded or restored client (Reason: the config
     ''' version it was read with) gets them only when it has none; a manual change
     ''' (AddedManualy) rebuilds them; a client deleted for good keeps none.
     ''' </summary>
@@ -320,7 +321,7 @@ Partial Module Core
             End SyncLock
             If Reason = FeesType.PermanentlyDeleted Then Exit Sub
             If IsNothing(BG_Fee) Then Exit Sub
-            BG_Fee.AddNextTariffSubscrFee(Usr, Usr.Billing.Tarif, Usr.Billing.FeeDate, {FeeMonitor.AddSubscrFeeOptionsInfo.StandartFee, FeeMonitor.AddSubscrFeeOptionsInfo.PortFee}, True, Usr.Billing.DaysInLastMonthWithNegativeBallance2, Usr.Billing.DaysInLastMonthWithPositiveBallance2)
+            BG_Fee.AddNextTariffSubscrFee(Usr, Usr.Billing.Tarif, If(Usr.Billing.FeeTime.Date = Usr.Billing.FeeDate, Usr.Billing.FeeTime, Usr.Billing.FeeDate), {FeeMonitor.AddSubscrFeeOptionsInfo.StandartFee, FeeMonitor.AddSubscrFeeOptionsInfo.PortFee}, True, Usr.Billing.DaysInLastMonthWithNegativeBallance2, Usr.Billing.DaysInLastMonthWithPositiveBallance2)
         Catch ex As Exception
             ErrorToLog(ex)
         End Try

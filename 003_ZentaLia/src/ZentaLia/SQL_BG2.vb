@@ -539,16 +539,17 @@ Class SQL_BG2
                                     If Not User.Billing.NoReadDBmoneyOnStartup Then SetBal(User, User.Billing.PlannedMoney2, If(User.Billing.FindedPlannedPrevMoney2, User.Billing.PlannedPrevMoney2, User.Billing.PrevMoney))
                                 End If
 
-                                ' The stored fee date is applied only for the user's current
-                                ' tariff and only if it is later than the date in memory. An
-                                ' earlier date is ignored.
+                                ' The stored fee time is applied only for the user's current
+                                ' tariff and only if it is later than the fee time in memory (a
+                                ' fee taken after the last save of the client), and the fee
+                                ' schedule is made anew from it. An earlier one is ignored.
                                 If User.Billing.FindedPlannedSetFeeDate = True And User.Billing.PlannedSetFeeDateTariff = User.Billing.Tarif.GUID Then
-                                    If User.Billing.FeeDate.Date <> User.Billing.PlannedSetFeeDate.Date Then
-                                        If (User.Billing.FeeDate.Date - User.Billing.PlannedSetFeeDate.Date).TotalDays < 0 Then
+                                    If User.Billing.FeeTime < User.Billing.PlannedSetFeeDate Then
+                                        If (User.Billing.FeeDate.Date - User.Billing.PlannedSetFeeDate.Date).TotalDays <= 0 Then
                                             User.Billing.FeeDate = User.Billing.PlannedSetFeeDate.Date
                                             User.Billing.FeeTime = User.Billing.PlannedSetFeeDate
                                             User.Billing.FindedPlannedSetFeeDate = False
-                                            InitFee(User, 98)
+                                            InitFee(User, 1000) ' FeesType.AddedManualy: made anew
                                         End If
                                     End If
                                 End If
