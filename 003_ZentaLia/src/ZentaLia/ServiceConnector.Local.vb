@@ -32,16 +32,24 @@ Partial Friend Class ServiceConnector
     ''' The terminal the commands come from: no socket, past the handshake and the logon, as the
     ''' administrator cashier.
     ''' </summary>
-    Friend ReadOnly Terminal As New Settings.ConnectedTerminalInfo(Nothing, 0) With {.HandShake = True, .GoodLogin = True, .ConnectTime = Now,
-        .ConnectionType = Settings.ConnectedTerminalInfo.ConnectionTypeInfo.MikroREMOTE}
+    Friend Terminal As Settings.ConnectedTerminalInfo = NewTerminal()
+
+    Private Shared Function NewTerminal() As Settings.ConnectedTerminalInfo
+        Return New Settings.ConnectedTerminalInfo(Nothing, 0) With {.HandShake = True, .GoodLogin = True, .ConnectTime = Now,
+            .ConnectionType = Settings.ConnectedTerminalInfo.ConnectionTypeInfo.MikroREMOTE}
+    End Function
 
     ''' <summary>
     ''' Runs one command (verb and fields joined by Chr(1)) through the server's dispatcher.
     ''' </summary>
     Friend Sub Run(Command As String)
         Try
-            If IsNothing(MyCashier) Then Exit Sub
-            Terminal.ParentCashierGUID = MyCashier.GUID
+            Dim Cashier As Settings.CashierInfo = MyCashier
+            If IsNothing(Cashier) Then Exit Sub
+            ' The terminal keeps the cashier it first found; a configuration read (a restore, an
+            ' import) makes the cashiers anew, and the terminal is made anew for the current one.
+            If Terminal.ParentCashier IsNot Cashier Then Terminal = NewTerminal()
+            Terminal.ParentCashierGUID = Cashier.GUID
             Dim SBG As New ServiceBG With {.DSTterminal = Terminal}
             SBG.ProcessCommand2(Command.Split(ChrW(1)), Terminal)
             SyncLock Terminal.CMD_Stack
