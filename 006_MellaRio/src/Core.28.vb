@@ -1431,6 +1431,9 @@ servStartPlanner2(3).Replace(BadDecimalSeparator, GoodDecimalSeparator), servSta
 
                                 End SyncLock
                             End If
+                            ' A client new to the console after the load (made in the other console or through
+                            ' the API) shows in the list at once.
+                            If Add And Not FirstUserState And Not IsNothing(MainFRM) Then MainFRM.ForceRefillList = True
                         End If
                     Catch ex As Exception
                         ' One bad record is logged and the loop continues with the next.

@@ -51,7 +51,9 @@ Partial Module Core
 
     ''' <summary>
     ''' Makes a newly added (or restored) client work: it joins the quick search, its state,
-    ''' stop date and speed are worked out, and with SyncNow its services are set up at once.
+    ''' stop date and speed are worked out, and with SyncNow its services are set up at once; the
+    ''' console's main list is filled again and the consoles' state pass goes at once, so he shows
+    ''' in their lists at once.
     ''' </summary>
     Friend Sub InitUser(Usr As User, Optional SyncNow As Boolean = False, Optional NoServices As Boolean = False, Optional Terminal As Object = Nothing)
         Try
@@ -61,6 +63,8 @@ Partial Module Core
             Usr.Billing.NeedToUpdateSpeedLimits = True
             ProcessUserState(Usr)
             ProcessStopDate(Usr, Now)
+            If Not IsNothing(MainFRM) Then MainFRM.ForceRefillList = True
+            If Not IsNothing(SVC_States_Thread_Obj) Then SVC_States_Thread_Obj.LastSendUsersStates = Date.MinValue
             If SyncNow And Not NoServices Then
                 For Each CS As CurServiceInfo In Usr.Billing.CurServices.ToArray
                     CS.Parent = Usr

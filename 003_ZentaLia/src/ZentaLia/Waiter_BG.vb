@@ -293,9 +293,11 @@ Friend Class Waiter_BG
 
     ''' <summary>
     ''' Sends the console the state records of its clients that changed since the last call: the
-    ''' full record when it changed, else the short one when that changed (NEW_USERS_LIST, a zipped
-    ''' UserStateItems XML as base64). The hashes of what was sent are kept per client number in
-    ''' the terminal's UsrStr (full) and UsrStr3 (short). Returns the number of records sent.
+    ''' full record when it changed and the short one when that changed, the full one first
+    ''' (NEW_USERS_LIST, a zipped UserStateItems XML as base64; a new client's full record leaves
+    ''' his connections, login and IP to the short one). The hashes of what was sent are kept per
+    ''' client number in the terminal's UsrStr (full) and UsrStr3 (short). Returns the number of
+    ''' records sent.
     ''' </summary>
     Friend Function SendUsersStates(Terminal As ConnectedTerminalInfo) As Integer
         Dim CIND = Terminal.ParentCashier
@@ -317,19 +319,17 @@ Friend Class Waiter_BG
                 If Not IsVisible(U, CIND) Then Continue For
                 Dim Full = StateOf(U, i, 1)
                 Dim ShortState = StateOf(U, i, 3)
-                Dim State As String = Nothing
-                If Full.Length > 0 AndAlso Full.GetHashCode <> Terminal.UsrStr(i) Then
-                    State = Full
-                ElseIf ShortState.Length > 0 AndAlso ShortState.GetHashCode <> Terminal.UsrStr3(i) Then
-                    State = ShortState
-                End If
+                Dim States As New List(Of String)
+                If Full.Length > 0 AndAlso Full.GetHashCode <> Terminal.UsrStr(i) Then States.Add(Full)
+                If ShortState.Length > 0 AndAlso ShortState.GetHashCode <> Terminal.UsrStr3(i) Then States.Add(ShortState)
                 If Full.Length > 0 Then Terminal.UsrStr(i) = Full.GetHashCode
                 If ShortState.Length > 0 Then Terminal.UsrStr3(i) = ShortState.GetHashCode
-                If IsNothing(State) Then Continue For
-                XW.WriteStartElement("UserStateItem")
-                XW.WriteAttributeString("UserStateItem", State)
-                XW.WriteEndElement()
-                Count += 1
+                For Each State In States
+                    XW.WriteStartElement("UserStateItem")
+                    XW.WriteAttributeString("UserStateItem", State)
+                    XW.WriteEndElement()
+                    Count += 1
+                Next
             Next
             XW.WriteEndElement()
             XW.WriteEndDocument()
