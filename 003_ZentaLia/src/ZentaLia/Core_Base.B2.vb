@@ -389,6 +389,8 @@ Partial Module Core
                 End If
                 ' Its next fee is planned, as the configuration read plans it for a client's services.
                 BG_Fee.CheckServiceFeeExist(Usr, SVC, New List(Of Date)(Usr.Billing.DaysInLastMonthWithNegativeBallance2), New List(Of Date)(Usr.Billing.DaysInLastMonthWithPositiveBallance2))
+                ' Kept at once, as a new client is: the start fee's row is already written.
+                UpdateUserInDB(Usr, False, Nothing, False, True)
                 WriteActionLog(InitiatorAction.ClientServiceEnableOrDisable, Initiator, InitiatorGUID, Usr.Autorize.ShortGUID, SVC.GUID, Usr.Autorize.Client, "1", SVC.Name)
             End If
             Handler.BlockedWithNoMoney = False

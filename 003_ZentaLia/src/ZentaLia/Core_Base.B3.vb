@@ -239,6 +239,8 @@ Partial Module Core
             If ReCalcBallance And NewSumm <> OldSumm Then
                 WaitNewCash(USR)
                 USR.Billing.Money = CSng(Math.Round(CDec(USR.Billing.Money) + NewSumm - OldSumm, 2, MidpointRounding.AwayFromZero))
+                ' No moneys row holds the new balance: the next start keeps the saved balance.
+                USR.Billing.NoReadDBmoneyOnStartup = True
                 ProcessUserState(USR)
             End If
         Catch ex As Exception
