@@ -194,26 +194,26 @@ Partial Module Core
 
 #Region "Billing states"
     ''' <summary>
-    ''' Why a client is blocked. The value goes to the console in the user state, so the order is
-    ''' the console's (006 BillingCore.BlockReasonInfo).
+    ''' Why a client is blocked. The value goes to the consoles and the API in the user state, so
+    ''' the numbers are the protocol's (004 BlockReasonType): NoBlock is -1.
     ''' </summary>
     Friend Enum BlockReasonInfo
-        NoBlock
-        Archived
-        Balance
-        BlockTariff
-        Dates
-        Disabled
-        NoMoneyToFee
-        Reserved
-        NoMoneyToFeeAndBalance
-        Agent
-        NoOferta
-        AfterBlockMonthPaymentNeeded
-        DayTraffic
-        MonthTraffic
-        NoTariff
-        PassportExpired
+        NoBlock = -1
+        Balance = 0
+        NoMoneyToFee = 1
+        Dates = 2
+        Disabled = 3
+        BlockTariff = 4
+        Reserved = 5
+        Archived = 6
+        NoMoneyToFeeAndBalance = 7
+        Agent = 8
+        NoOferta = 9
+        AfterBlockMonthPaymentNeeded = 10
+        DayTraffic = 11
+        MonthTraffic = 12
+        NoTariff = 13
+        PassportExpired = 14
     End Enum
 
     ''' <summary>

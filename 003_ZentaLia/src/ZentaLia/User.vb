@@ -555,7 +555,7 @@ Namespace ZentaLia
             Friend FindedChangeCerdit As Boolean
             Friend FindedPlannedBlockedWithNoMoney As Boolean
             Friend PlannedBlockedWithNoMoney As Boolean
-            Friend BlockReason As BlockReasonInfo
+            Friend BlockReason As BlockReasonInfo = BlockReasonInfo.NoBlock
             Friend NoUpdateInRemote As Boolean
             Friend LastBallanceChanged As DateTime
             Friend LastMoneyAccountChanger As Int64
