@@ -199,9 +199,10 @@ Partial Module Core
     End Function
 
     ''' <summary>
-    ''' Reads the number a router object's comment or name carries after its last "|" (the
-    ''' client's index in UsersArray, or a tariff's GUID): {number, 0}, or {-1, -1} when there is
-    ''' none. "Ivanov|12 (EldaTor)" gives {12, 0}.
+    ''' Reads the numbers a router object's comment or name carries after its bars: a client's
+    ''' index in UsersArray and his short GUID (GetComment) as {index, short GUID}, a single number
+    ''' (a tariff's GUID) as {number, 0}, or {-1, -1} when there is none.
+    ''' "Ivanov|12|4839201 (EldaTor)" gives {12, 4839201}, "home|7" gives {7, 0}.
     ''' </summary>
     Friend Function GetStartIndex(Comment As String) As Long()
         Try
@@ -217,7 +218,9 @@ Partial Module Core
                         L += 1
                     End While
                     Dim N As Long
-                    If Long.TryParse(S.Substring(0, L), N) Then Return New Long() {N, 0}
+                    Dim Ind As Long
+                    Dim j As Integer = If(i > 1, InStrRev(Comment, "|", i - 1), 0)
+                    If Long.TryParse(S.Substring(0, L), N) Then Return If(j > 0 AndAlso Long.TryParse(Mid(Comment, j + 1, i - j - 1), Ind), New Long() {Ind, N}, New Long() {N, 0})
                 End If
             End If
         Catch ex As Exception
@@ -228,14 +231,14 @@ Partial Module Core
 
     ''' <summary>
     ''' The comment a client's objects get on the routers: the client's name, with FullName also
-    ''' the full name, and after "|" the client's index in UsersArray, which GetStartIndex reads
-    ''' back to find the client quickly.
+    ''' the full name, and after "|" the client's index in UsersArray and after a second "|" his
+    ''' short GUID, which GetStartIndex reads back to find the client.
     ''' </summary>
     Friend Function GetComment(Usr As User, Optional FullName As Boolean = False) As String
         Try
             Dim Name As String = Usr.Autorize.Client
             If FullName Then Name = (Name & " " & Usr.PersonalInfo.SecondName & " " & Usr.PersonalInfo.Name & " " & Usr.PersonalInfo.ThirdName).Trim
-            Return Name.Replace("|", " ") & "|" & UsersArray.IndexOf(Usr)
+            Return Name.Replace("|", " ") & "|" & UsersArray.IndexOf(Usr) & "|" & Usr.Autorize.ShortGUID
         Catch ex As Exception
             ErrorToLog(ex, "", False, False, False)
         End Try
