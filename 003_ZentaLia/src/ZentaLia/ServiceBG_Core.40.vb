@@ -192,6 +192,7 @@ Partial Module ServiceBG_Core
                             NewUSR.Autorize._Enabled = True
                             NewUSR.Autorize.IP_MAC(0).IP = MyCommand(5)
                             NewUSR.Autorize.IP_MAC(0).MAC = MyCommand(6)
+                            NewUSR.Autorize.InterfaseName = ""
                             NewUSR.Billing.LastProcessSubscriptionFee = Now
                             NewUSR.Billing.RemovedDate = Date.MaxValue
 
