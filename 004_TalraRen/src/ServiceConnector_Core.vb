@@ -71,15 +71,32 @@ Friend Module ServiceConnector_Core
     End Sub
 
     ''' <summary>
-    ''' The client services (ServiceItem) of the service lists.
+    ''' The services of the service lists: the client services (ServiceItem), the turbos, the
+    ''' reservations and the promised payments, each a service of its type.
     ''' </summary>
     Friend Sub Service_SERVICES_LIST(SBG As ServiceConnector, MyCommand As String())
         ReadServices(SBG.API_Parent, Load(MyCommand(1)))
     End Sub
 
     Private Sub ReadServices(API As API, Services As XmlNode)
-        Replace(API.ServicesObj, ReadItems(Services.SelectSingleNode("CustomServices"), AddressOf API.GetServiceFromXML))
+        Dim Items = ReadItems(Services.SelectSingleNode("CustomServices"), AddressOf API.GetServiceFromXML)
+        Items.AddRange(ReadItems(Services.SelectSingleNode("TurbosItems"), Function(N) ReadTurbo(API, N)))
+        Items.AddRange(ReadItems(Services.SelectSingleNode("ReservingItems"), Function(N) New API.Service(CLng(N.Attributes("GUID").Value), N.Attributes("Name").Value, API.ServiceTypeInfo.Reserving, API) With {._ServiceObject = New API.Service.ReservingInfo}))
+        Items.AddRange(ReadItems(Services.SelectSingleNode("DelayedPaysItems"), Function(N) New API.Service(CLng(N.Attributes("GUID").Value), N.Attributes("DelayedFeeName").Value, API.ServiceTypeInfo.PromisedPayment, API) With {._ServiceObject = New API.Service.PromisedPaymentInfo}))
+        Replace(API.ServicesObj, Items)
     End Sub
+
+    ''' <summary>
+    ''' A turbo (TurboItem) as a service of the type Turbo, with its settings.
+    ''' </summary>
+    Private Function ReadTurbo(API As API, N As XmlNode) As API.Service
+        Dim S As New API.Service(CLng(N.Attributes("GUID").Value), N.Attributes("TurboName").Value, API.ServiceTypeInfo.Turbo, API)
+        Dim V = Function(Name As String) N.Attributes(Name).Value.Replace(BadDecimalSeparator, GoodDecimalSeparator)
+        S._ServiceObject = New API.Service.TurboInfo(API, S) With {._Enabled = CInt(V("Enabled")) <> 0, ._TurboCost = CSng(V("TurboCost")),
+            ._TurboLen = CInt(V("TurboLen")), ._TurboPause = CInt(V("TurboPause")), ._PaymentType = CInt(V("PayTime")),
+            ._BurstType = CInt(V("TurboType")), ._BurstInput = CSng(V("TurboProzRx")), ._BurstOutput = CSng(V("TurboProzTx"))}
+        Return S
+    End Function
 
     ''' <summary>
     ''' What a tariff and a group refer to, in one document: routers (read first, as the
