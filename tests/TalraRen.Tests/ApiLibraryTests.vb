@@ -141,4 +141,56 @@ Public Class ApiLibraryTests
         End Try
     End Sub
 
+    ''' <summary>
+    ''' A client's block reason reads as the library numbers it: on, NoBlock; switched off (and
+    ''' his state worked out again), Disabled.
+    ''' </summary>
+    <Fact>
+    Public Sub BlockReasonIsReadAsTheServerGivesIt()
+        Dim Api As New API("127.0.0.1", StartServer(), "api", "pass1")
+        ' As on a running server: a change of the balance or the state works the state out.
+        Global.Core.MyParams.Initialized = True
+        Try
+            Dim C = Api.AddClient("Kuznetsov", "kuzm04", "pw4", "10.0.0.14", "", Api.AddTariff("home"))
+            Assert.Equal(API.BlockReasonType.NoBlock, Api.GetClients(C.GUID).Status.BlockReason)
+            C.Status.Blocked = True
+            ' A payment works his state out anew.
+            Assert.True(C.Billing.AddCash(10, "payment"))
+            Assert.Equal(API.BlockReasonType.Disabled, Api.GetClients(C.GUID).Status.BlockReason)
+        Finally
+            Global.Core.MyParams.Initialized = False
+            Api.Close()
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' A turbo made through the API is listed by GetServices as a turbo, takes its cost and a
+    ''' tariff through the library, and a paid client on that tariff takes it.
+    ''' </summary>
+    <Fact>
+    Public Sub TurboMadeThroughTheApiIsListedPricedAndTaken()
+        Dim Api As New API("127.0.0.1", StartServer(), "api", "pass1")
+        ' As on a running server: a change of the balance or the state works the state out.
+        Global.Core.MyParams.Initialized = True
+        Try
+            Dim S = Api.AddService("Turbo50", API.ServiceTypeInfo.Turbo)
+            Assert.Contains(Api.GetServices(), Function(X) X.Name = "Turbo50" And X.ServiceType = API.ServiceTypeInfo.Turbo)
+            CType(S.ServiceObject, API.Service.TurboInfo).TurboCost = 50
+            Dim T = Api.AddTariff("home")
+            T.LinkedServices.TurboEnabled = True
+            T.LinkedServices.Turbo = S
+            Assert.Equal(50.0F, CType(Api.GetServices("Turbo50").ServiceObject, API.Service.TurboInfo).TurboCost)
+            Assert.Equal("Turbo50", Api.GetTariffs("home").LinkedServices.Turbo.Name)
+            Dim C = Api.AddClient("Turbin", "turbin", "pw5", "10.0.0.15", "", Api.GetTariffs("home"))
+            Assert.True(C.Billing.AddCash(100, "payment"))
+            Dim Started As Boolean
+            Dim Errors = LoggedErrors(Sub() Started = C.Billing.StartTurbo(Api.GetServices("Turbo50")))
+            Assert.True(Started, "the turbo was not started: " & Errors)
+            Assert.Equal(50.0F, Api.GetClients(C.GUID).Billing.Money)
+        Finally
+            Global.Core.MyParams.Initialized = False
+            Api.Close()
+        End Try
+    End Sub
+
 End Class

@@ -348,4 +348,57 @@ Public Class RouterStartTests
                      End Sub)
     End Sub
 
+    ''' <summary>
+    ''' A client of "home" added through the API (ADD_USER of an API terminal, as the library
+    ''' sends it), who gets a PPP secret at the router.
+    ''' </summary>
+    Private Shared Sub ApiClient()
+        Dim T = RestartTests.ApiTerminal(Core.MyParams.CashiersList.Single(Function(C) C.CashierLogin = "Admin"))
+        Dim Home = Core.MyParams.Tarifs.Single(Function(X) X.Name = "home")
+        Call New ServiceBG().ProcessCommand2({"ADD_USER", "1", "Kuznetsov Kuzma", "kuzm04", "pass04", "10.24.0.14", "", CStr(Home.GUID), "0"}, T)
+    End Sub
+
+    Private Shared Function Secrets(Api As RouterOSApi) As Integer
+        SyncLock Api.Menus
+            Return Api.Items("/ppp/secret").Count
+        End SyncLock
+    End Function
+
+    ''' <summary>
+    ''' The API's client keeps one PPP secret at the router: full passes read it back as his and
+    ''' add it no more.
+    ''' </summary>
+    <Fact>
+    Public Sub ApiClientKeepsOneSecretOverFullPasses()
+        FromTheStart(Sub(M, Api, Port)
+                         AddRouter(M, Api, Port)
+                         ApiClient()
+                         Assert.True(PumpUntil(Function() Secrets(Api) = 1, 40), "the client got no secret")
+                         FullPass(Api)
+                         FullPass(Api)
+                         Assert.Equal(1, Secrets(Api))
+                     End Sub, 300)
+    End Sub
+
+    ''' <summary>
+    ''' The router work of the API's add (his ARP entry among it) logs no error.
+    ''' </summary>
+    <Fact>
+    Public Sub ApiClientsRouterWorkLogsNoError()
+        Dim Errors As String() = Nothing
+        FromTheStart(Sub(M, Api, Port)
+                         AddRouter(M, Api, Port)
+                         SyncLock Core.MyParams.ErrorsStack
+                             Core.MyParams.ErrorsStack.Clear()
+                         End SyncLock
+                         ApiClient()
+                         Assert.True(PumpUntil(Function() Secrets(Api) = 1, 40), "the client got no secret")
+                         PumpUntil(Function() False, 5)
+                         SyncLock Core.MyParams.ErrorsStack
+                             Errors = Core.MyParams.ErrorsStack.ToArray
+                         End SyncLock
+                     End Sub, 300)
+        Assert.Empty(Errors)
+    End Sub
+
 End Class
