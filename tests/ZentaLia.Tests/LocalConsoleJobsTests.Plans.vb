@@ -65,4 +65,29 @@ Partial Public Class LocalConsoleJobsTests
         Assert.Equal(Today.AddMonths(1), Fee.PayDate.Date)
     End Sub
 
+    ''' <summary>
+    ''' A periodic service made with the window's defaults (its name, start fee and fee typed, the
+    ''' rest as the window gives it) is made.
+    ''' </summary>
+    <Fact>
+    Public Sub PeriodicServiceIsMadeWithTheWindowsDefaults()
+        WithMainWindow(
+            Sub(F)
+                F.EckeubToolStripMenuItem.PerformClick()
+                Dim Lists = Opened(Of GRPForm)()
+                Answer(Of Form)(Sub(M) M.Close(), "MessageBoxForm")
+                Answer(Of AddTurboOrCredit)(
+                    Sub(A)
+                        A.TypeText.SelectedIndex = 3
+                        A.NameText.Text = "ServiceIP"
+                        A.StartCost.Text = "50"
+                        A.PaySize.Text = "30"
+                        A.OKButton.PerformClick()
+                    End Sub)
+                Lists.ToolStripButton20.PerformClick()
+            End Sub)
+        Dim S = Core.MyParams.ClientServices.Single(Function(X) X.Name = "ServiceIP")
+        Assert.Equal({50.0F, 30.0F, 0.0F}, {CSng(S.StartCost), CSng(S.PaySize), CSng(S.FeeAfterNpays)})
+    End Sub
+
 End Class
