@@ -164,4 +164,20 @@ Public Class FeeCycleTests
         Assert.Equal("True", Offered())
     End Sub
 
+    ''' <summary>
+    ''' The state pass works out again what a client on a tariff with a turbo may start: past the
+    ''' turbo's pause it marks him for the recheck and rebuilds his offers.
+    ''' </summary>
+    <Fact>
+    Public Sub StatePassRebuildsTheOffersOfAClientOnATurboTariff()
+        Core.MyParams.Turbos.Add(New Settings.TurboInfo(434343434343, "Fast", 60, 200, 5, 0, 0, True, Settings.PayTimeInfo.PreFee, 200))
+        Dim U As User = ClientOn(New Settings.TarifInfo("Day10", 0, "10", Settings.TarifInfo.TariffPaymentType.Everyday, False, 0, False, 0) With {.GUID = 0, .LinkedTurbo = 434343434343, .TurboEnabled = True})
+        Core.MyParams.DB_To_Money_initialized2 = True
+        U.Billing.LastUpdateRecomendation = Date.MinValue
+
+        Call New States_BG().CheckONStatuses(New List(Of User) From {U})
+        Assert.True(U.Billing.RecheckAfterTurbo)
+        Assert.True(U.Billing.LastUpdateRecomendation > Now.AddMinutes(-1))
+    End Sub
+
 End Class

@@ -75,6 +75,7 @@ Partial Module Core
         MyParams.SMSInformer = New Settings.SMSInformerInfo
         MyParams.MailInfo = New Settings.MailAcc
         MyParams.TIConnectionInfo = New Settings.TIConnect
+        MyParams.NullTurbo = New Settings.TurboInfo
         MyParams.NullReservation = New Settings.ReservingInfo
         MyParams.SMSInformer = New Settings.SMSInformerInfo
         MyParams.MailInfo = New Settings.MailAcc
