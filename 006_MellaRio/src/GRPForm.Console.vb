@@ -340,6 +340,13 @@ Partial Friend Class GRPForm
             FRM.LoginText.Text = C.ID
             FRM.PassText.Text = C.Password
             FRM.PinCode.Text = C.PinCode
+            FRM.CardType.SelectedIndex = Array.IndexOf({SMScard.smspilot_ru, SMScard.smsclub_mobi, SMScard.bulksms_md, SMScard.sms_mir_ru, SMScard.usbmodem, SMScard.usbmodem2, SMScard.customapi}, C.CardType)
+            FRM.PassText2.Text = C.Password2
+            FRM.PORT.Text = C.USB_PORT
+            FRM.ModemChannel.Text = C.Channel
+            FRM.POST_Query.Text = C.POST_Query
+            Dim HID As Integer = FindTikIndexFromGUID(C.TikID)
+            If HID > -1 Then FRM.Tiks.Text = MyParams.ConnectParams(HID).IP & ":" & MyParams.ConnectParams(HID).Port
         End If
         FRM.ShowDialog()
         FRM.Dispose()
