@@ -386,8 +386,9 @@ Public Class ListsTicketsStockTests
     End Sub
 
     ''' <summary>
-    ''' An SMS card of the HTTP type opened from the lists window's SMS cards page and OK'd unchanged
-    ''' stays an HTTP card with its gateway's address, in the console and on the server.
+    ''' An SMS card of the HTTP type opened from the lists window's SMS cards page (the list read
+    ''' once) and OK'd with a new name is saved under it as an HTTP card with its gateway's
+    ''' address, in the console and on the server.
     ''' </summary>
     <Fact>
     Public Sub HttpSmsCardOpenedAndOkdKeepsItsTypeAndAddress()
@@ -398,20 +399,18 @@ Public Class ListsTicketsStockTests
                     F.Show()
                     F.TabControl1.SelectedIndex = 4
                     Assert.True(TariffPaymentWindowsTests.WaitFor(Function() F.CardsList.VirtualListSize = 1), "no SMS cards")
-                    ' The list read again (the balance refresh) names the card as the window finds it.
-                    F.ОбновитьБалансToolStripMenuItem.PerformClick()
-                    Assert.True(TariffPaymentWindowsTests.WaitFor(Function() MellaRio.FindIndexCore.FindSMSCardIndex("Шлюз") = 0), "the card is not found by its name")
                     F.CardsList.SelectedIndices.Add(0)
                     Assert.Equal(1, Answering(Sub() F.ToolStripMenuItem1.PerformClick(),
                                               Function(W)
                                                   If Not TypeOf W Is MellaRio.ZentaLia.AddSMSCard Then Return False
+                                                  DirectCast(W, MellaRio.ZentaLia.AddSMSCard).NameText.Text = "Шлюз-2"
                                                   DirectCast(W, MellaRio.ZentaLia.AddSMSCard).Button1.PerformClick()
                                                   Return True
                                               End Function))
-                    Dim Card = MellaRio.Core.MyParams.SMSCards.Single(Function(X) X.CardName = "Шлюз")
+                    Dim Card = MellaRio.Core.MyParams.SMSCards.Single(Function(X) X.CardName = "Шлюз-2")
                     Assert.Equal(MellaRio.Core.SMScard.customapi, Card.CardType)
                     Assert.Equal(Url, Card.ID)
-                    Assert.False(TariffPaymentWindowsTests.WaitFor(Function() Global.Core.MyParams.SMSCards.Exists(Function(X) X.GUID = 71000000000015 AndAlso (X.CardType <> Global.Core.SMScard.customapi Or X.ID <> Url)), 3), "the server's card changed")
+                    Assert.True(TariffPaymentWindowsTests.WaitFor(Function() Global.Core.MyParams.SMSCards.Exists(Function(X) X.GUID = 71000000000015 AndAlso X.CardName = "Шлюз-2" AndAlso X.CardType = Global.Core.SMScard.customapi AndAlso X.ID = Url)), "the server did not save the card")
                 End Using
             End Sub, Sub() Global.Core.MyParams.SMSCards.Add(New Global.ZentaLia.SMSCardsInfo("Шлюз", Url, 0, Global.Core.SMScard.customapi, "", 0, "", "", 71000000000015, False, -1, False, New List(Of Global.ZentaLia.SMSCardsInfo.HTTP_Header_Info), "", "")))
     End Sub

@@ -91,7 +91,7 @@ Friend Class SMSCardsInfo
         End Set
     End Property
     Public Sub New(CardName_ As String, ID_ As String, Ballance_ As Int64, CardType_ As SMScard, Password_ As String, TikID_ As Int64, USB_PORT_ As String, Password2_ As String, GUID_ As Int64, IsDefault_ As Boolean, _Channel As Integer, UseBasicAuth_ As Boolean, HTTP_Headers_ As List(Of HTTP_Header_Info), HTTP_Basic_Login_ As String, HTTP_Basic_Password_ As String)
-        _Name = CardName_
+        Name = CardName_
         ID = ID_
         Ballance = Ballance_
         CardType = CardType_
