@@ -193,4 +193,24 @@ Public Class ApiLibraryTests
         End Try
     End Sub
 
+    ''' <summary>
+    ''' A tariff added through the API goes before the archive tariff, which stays last, as the
+    ''' router window takes it (it lists every tariff but the last).
+    ''' </summary>
+    <Fact>
+    Public Sub TariffAddedThroughTheApiLeavesTheArchiveLast()
+        Dim Api As New API("127.0.0.1", StartServer(), "api", "pass1")
+        ' As on a running server: the archive tariff and the web writer are made at the start.
+        Global.Core.AddArchive()
+        Global.Core.NW = New NewWeb
+        Try
+            Assert.NotNull(Api.AddTariff("home"))
+            Dim Tarifs = Global.Core.MyParams.Tarifs
+            Assert.True(Tarifs.Last.Archive, "the archive tariff is not last")
+            Assert.Equal("home", Tarifs(Tarifs.Count - 2).Name)
+        Finally
+            Api.Close()
+        End Try
+    End Sub
+
 End Class

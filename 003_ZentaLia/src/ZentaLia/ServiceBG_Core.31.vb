@@ -353,6 +353,8 @@ Partial Module ServiceBG_Core
                                     CIND.ProcessCashierGroups()
                                     WriteActionLog(InitiatorAction.TariffAdd, InitiatorType.CashierAPI, CIND.GUID, TarifIndex.GUID, 0, TarifIndex.Name)
                                     MyParams.Tarifs.Add(TarifIndex)
+                                    ' The archive stays last, as after the tariff window's add.
+                                    CheckArchivePos()
 
                                     Dim SQLCommand As New List(Of String)
                                     NW.MakeTarifString2(TarifIndex, SQLCommand)
