@@ -14,7 +14,7 @@ Public Class ConsoleStartTests
     ''' <summary>
     ''' Body runs on the window thread with the main window Init opened.
     ''' </summary>
-    Private Shared Sub WithStartedConsole(Body As Action(Of MainForm))
+    Private Shared Sub WithStartedConsole(Body As Action(Of MainForm), Optional BeforeInit As Action = Nothing)
         Dim Saved As String = StartSTests.PutConfigAside()
         Dim Started As FieldInfo = GetType(Core).GetField("CoreStarted", BindingFlags.NonPublic Or BindingFlags.Static)
         Try
@@ -31,6 +31,7 @@ Public Class ConsoleStartTests
             FormEventsTests.OnWindowThread(
                 Sub()
                     Try
+                        If Not IsNothing(BeforeInit) Then BeforeInit()
                         Call New Init().Show()
                         Body(Core.MainFRM)
                     Finally
@@ -334,6 +335,20 @@ Public Class ConsoleStartTests
                 ConsoleWindows24.CloseOnItsThread(Report)
                 Assert.Equal({"Ivanov", "100"}, {Row.Text, Row.SubItems(1).Text})
             End Sub)
+    End Sub
+
+    ''' <summary>
+    ''' The console started as a new process starts it (no configuration saved in it yet): its
+    ''' timer's checks every 31st tick (about 34 s) run to the end, the memory use taken (the
+    ''' unsaved configuration's path was Nothing and stopped them with a NullReference).
+    ''' </summary>
+    <Fact>
+    Public Sub TimersChecksRunBeforeTheConfigurationIsSaved()
+        WithStartedConsole(Sub(F) Assert.True(MyConfigTests.PumpUntil(Function() F.PrevMemUsage <> 0, 45)),
+                           Sub()
+                               Core.ActualConfigPath = Nothing
+                               Core.LastSaveConfig = Nothing
+                           End Sub)
     End Sub
 
 End Class

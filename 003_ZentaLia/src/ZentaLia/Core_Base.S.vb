@@ -86,6 +86,8 @@ Partial Module Core
         UsersArray = New List(Of User)
         RecentlyEditedUsers = New List(Of RecentlyUsers)
         ConfName = ""
+        ' The saved configuration's path, empty until a save (the console's timer copies it then).
+        ActualConfigPath = ""
         ' The PPP services a client's PPP secret may name, in the order of the API's
         ' authorization types from PPP_Any on.
         PPP_Auth = New List(Of String) From {"any", "async", "l2tp", "ovpn", "pppoe", "pptp", "sstp"}
