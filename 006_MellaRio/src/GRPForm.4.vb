@@ -41,6 +41,8 @@ Partial Class GRPForm
                                     End If
                                 End Sub
         FillLists()
+        ' The page the window opens on does its work as a change to it does (the SMS cards are asked for).
+        TabControl1_SelectedIndexChanged(Me, Nothing)
     End Sub
 
     Private Sub GRPForm_Activated(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Activated

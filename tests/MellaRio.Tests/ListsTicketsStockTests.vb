@@ -415,4 +415,20 @@ Public Class ListsTicketsStockTests
             End Sub, Sub() Global.Core.MyParams.SMSCards.Add(New Global.ZentaLia.SMSCardsInfo("Шлюз", Url, 0, Global.Core.SMScard.customapi, "", 0, "", "", 71000000000015, False, -1, False, New List(Of Global.ZentaLia.SMSCardsInfo.HTTP_Header_Info), "", "")))
     End Sub
 
+    ''' <summary>
+    ''' The lists window opened straight onto its SMS page, as the main window's SMS cards item
+    ''' opens it (ShowLists(4)), lists the server's card with no change of tab.
+    ''' </summary>
+    <Fact>
+    Public Sub ListsWindowOpenedOnItsSmsPageListsTheCards()
+        TariffPaymentWindowsTests.LoggedOn(
+            Sub(C)
+                Using F As New MellaRio.GRPForm
+                    F.TabControl1.SelectedIndex = 4
+                    F.Show()
+                    Assert.True(TariffPaymentWindowsTests.WaitFor(Function() F.CardsList.VirtualListSize = 1), "no SMS cards")
+                End Using
+            End Sub, AddressOf ServerLists)
+    End Sub
+
 End Class
