@@ -493,12 +493,11 @@ Partial Friend Class MainForm
             For Each S In MyParams.ScriptsList
                 Items.Add(New ListViewItem(S.Name) With {.Tag = S.GUID})
             Next
-            Using Menu As New MenuForm
-                Menu.BackLink = Me
-                Menu.Items.AddRange(Items)
-                Menu.ProcessSize(False)
-                Menu.ShowDialog()
-            End Using
+            Dim Menu As New MenuForm
+            Menu.BackLink = Me
+            Menu.Items.AddRange(Items)
+            Menu.ProcessSize(False)
+            RunMenu(Menu)
             For Each Item As ListViewItem In Items.Where(Function(I) I.Checked)
                 For Each U As User In GetSelectedUsers()
                     SVC_Connector.CMD_Stack.Add("RUN_SCRIPT_FOR_CLIENT" & ChrW(1) & Item.Tag & ChrW(1) & U.Autorize.ShortGUID)
