@@ -252,7 +252,6 @@ Partial Class MenuForm
         Me.MaximizeBox = False
         Me.MinimizeBox = False
         Me.Name = "MenuForm"
-        Me.ShowIcon = False
         Me.ShowInTaskbar = False
         Me.SizeGripStyle = System.Windows.Forms.SizeGripStyle.Hide
         Me.Tag = " "

@@ -56,8 +56,9 @@ Friend Class MenuForm
                 If m > mz Then mz = m
             Next
             ' Width is the widest item text plus 65 pixels of room for the check box, icon and
-            ' margins.
-            Me.Width = mz + 65
+            ' margins, at least the system's smallest window: a window made narrower is widened
+            ' back (Mono), which lays the form out again, without end, each time at the pointer.
+            Me.Width = Math.Max(mz + 65, SystemInformation.MinimumWindowSize.Width)
 
             If Me.Top + Me.Height > Screen.PrimaryScreen.WorkingArea.Height Then Me.Top = Screen.PrimaryScreen.WorkingArea.Height - Me.Height
             Try
