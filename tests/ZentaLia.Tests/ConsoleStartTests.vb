@@ -336,4 +336,62 @@ Public Class ConsoleStartTests
             End Sub)
     End Sub
 
+    ''' <summary>
+    ''' Two scripts, the client menu's run-scripts item on a client: the list shows both rows whole
+    ''' (no scroll bar) and stays where it opened, a click on the second row's box ticks it, and with
+    ''' the list closed that script has run for the client and no modal window is left to hold the
+    ''' main window (under Mono the list shown with ShowDialog hid itself and left the main window
+    ''' taking no input; a window frame and the list's grid took the room of a short list's rows; a
+    ''' list narrower than the smallest window laid itself out at the pointer without end).
+    ''' </summary>
+    <Fact>
+    Public Sub RunScriptsItemShowsBothScriptsRunsTheTickedOneAndLeavesTheWindowUsable()
+        Dim Out As String = IO.Path.Combine(IO.Path.GetTempPath(), "client-" & Guid.NewGuid.ToString("N") & ".txt")
+        WithStartedConsole(
+            Sub(F)
+                ClientsOn("Tarif100", "Bov")
+                Assert.True(Rows(F, 1))
+                Core.MyParams.ScriptsList.Add(New ScriptInfo("files", "VAR n = 1", 1, Date.MinValue, 0, False, 7524000011, New Boolean(30) {}, New Boolean(23) {}))
+                Core.MyParams.ScriptsList.Add(New ScriptInfo("login", "WriteToFile(""" & Out & """, CLIENTEXT)", 1, Date.MinValue, 0, False, 7524000012, New Boolean(30) {}, New Boolean(23) {}))
+                F.UsersList.SelectedIndices.Add(0)
+                Dim Scrolls As New List(Of Boolean), Ticked As Boolean, Moved As Boolean = True
+                Dim Tm As New Timer With {.Interval = 50}
+                AddHandler Tm.Tick, Sub()
+                                        Dim Panel As MenuForm = Application.OpenForms.OfType(Of MenuForm).FirstOrDefault(Function(M) M.Visible)
+                                        If IsNothing(Panel) Then Exit Sub
+                                        Tm.Stop()
+                                        Try
+                                            MyConfigTests.PumpUntil(Function() False, 1)
+                                            For Each Bar In {"h_scroll", "v_scroll"}
+                                                Scrolls.Add(CType(GetType(ListView).GetField(Bar, BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(Panel.MenuList), Control).Visible)
+                                            Next
+                                            Dim Opened As Drawing.Point = Panel.Location
+                                            Dim Inner As Control = CType(GetType(ListView).GetField("item_control", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(Panel.MenuList), Control)
+                                            Dim Box As Drawing.Rectangle = CType(GetType(ListViewItem).GetProperty("CheckRectReal", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(Panel.MenuList.Items(1)), Drawing.Rectangle)
+                                            Cursor.Position = Panel.MenuList.PointToScreen(New Drawing.Point(Box.X + Box.Width \ 2, Box.Y + Box.Height \ 2))
+                                            Click(Inner, Inner.PointToClient(Cursor.Position))
+                                            MyConfigTests.PumpUntil(Function() False, 1)
+                                            Ticked = Panel.Items(1).Checked
+                                            Moved = Panel.Location <> Opened
+                                        Finally
+                                            Panel.Visible = False
+                                        End Try
+                                    End Sub
+                Tm.Start()
+                Try
+                    F.ВыполнитьСкриптДляАбонентовToolStripMenuItem.PerformClick()
+                Finally
+                    Tm.Dispose()
+                End Try
+                Assert.Equal({False, False}, Scrolls)
+                Assert.False(Moved)
+                Assert.True(Ticked)
+                Assert.True(MyConfigTests.PumpUntil(Function() IO.File.Exists(Out), 10))
+                Assert.Equal("Bov", IO.File.ReadAllText(Out))
+                Dim Modal As Collections.Stack = GetType(Form).Assembly.GetType("System.Windows.Forms.XplatUIX11").GetField("ModalWindows", BindingFlags.NonPublic Or BindingFlags.Static).GetValue(Nothing)
+                Assert.Equal(0, Modal.Count)
+            End Sub)
+        IO.File.Delete(Out)
+    End Sub
+
 End Class
