@@ -264,4 +264,22 @@ Public Class TariffPaymentWindowsTests
                      Assert.Equal("True", Params(Array.IndexOf(Params, "PSB_isTest") + 1))
                  End Sub)
     End Sub
+
+    ''' <summary>
+    ''' A new tariff sent by the window goes before the server's archive tariff, which stays last:
+    ''' the router window lists every tariff but the last, so the new one can be ticked there.
+    ''' </summary>
+    <Fact>
+    Public Sub NewTariffLeavesTheArchiveLast()
+        LoggedOn(Sub(C)
+                     Using F As New MellaRio.ADD_Tarif
+                         F.PrepareNew()
+                         F.Show()
+                         F.NameText.Text = "Дачный"
+                         F.DayCost.Text = "100"
+                         F.OkButtonMain.PerformClick()
+                         Assert.True(WaitFor(Function() Not IsNothing(ServerTariff("Дачный")) AndAlso Global.Core.MyParams.Tarifs.Last.Archive), "the archive tariff is not last")
+                     End Using
+                 End Sub, Sub() Global.Core.AddArchive())
+    End Sub
 End Class

@@ -153,6 +153,8 @@ Partial Module ServiceBG_Core
                                     Catch ass As Exception
                                         ErrorToLog(ass)
                                     End Try
+                                    ' The archive stays last, as after the tariff window's add.
+                                    CheckArchivePos()
                                 Else 'возможно изменен профиль скорости на клиентских правилах, и надо подстроить всех клиентов, кто использует этот тариф
                                     WriteActionLog(InitiatorAction.TariffEdit, InitiatorType.Cashier, CIND.GUID, CT.GUID, 0, CT.Name)
                                     ' If the GUID is not found in the list, the replacement block
