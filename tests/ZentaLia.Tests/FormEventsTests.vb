@@ -37,7 +37,7 @@ Public Class FormEventsTests
         T.SetApartmentState(ApartmentState.STA)
         T.IsBackground = True
         T.Start()
-        Assert.True(T.Join(60000), "the window did not finish within a minute (a message box waiting?)")
+        If Not T.Join(60000) Then Assert.True(False, "the window did not finish within a minute; open: " & String.Join("; ", Application.OpenForms.Cast(Of Form).Select(Function(F) F.GetType.Name & " """ & F.Text & """")))
         If Not IsNothing(Failure) Then Throw New Exception(Failure.Message, Failure)
     End Sub
 
