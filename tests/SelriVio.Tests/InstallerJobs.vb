@@ -15,6 +15,9 @@ Public Class InstallerJobs
             File.Copy(Recorder, Path.Combine(R.Inst, "windowsdesktop-runtime-6.0.36-win-x64.exe"))
             File.Copy(Recorder, Path.Combine(R.Root, "Run64.exe"))
             Assert.Equal(0, R.Run("/NET_INSTALL", 60))
+            ' Run64.exe is started and not waited for: its line comes once it has run.
+            Dim Deadline As Date = Now.AddSeconds(30)
+            Do While R.ServiceCommands().Length < 2 AndAlso Now < Deadline : Threading.Thread.Sleep(100) : Loop
             Assert.Equal({"windowsdesktop-runtime-6.0.36-win-x64.exe /install /quiet /norestart", "inst\..\Run64.exe"}, R.ServiceCommands())
         End Using
     End Sub
