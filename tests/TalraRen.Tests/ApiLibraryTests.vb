@@ -213,4 +213,27 @@ Public Class ApiLibraryTests
         End Try
     End Sub
 
+    ''' <summary>
+    ''' A payment is read back at once by a new read of the client and of all clients, though the
+    ''' state pass kept his records before it (a server with no remote console).
+    ''' </summary>
+    <Fact>
+    Public Sub PaymentIsReadBackAtOnceAfterAStatePass()
+        Dim Api As New API("127.0.0.1", StartServer(), "api", "pass1")
+        ' As on a running server whose balances are read.
+        Global.Core.MyParams.Initialized = True
+        Global.Core.MyParams.DB_To_Money_initialized2 = True
+        Try
+            Dim C = Api.AddClient("Richov", "richov", "pw6", "10.0.0.16", "", Api.GetTariffs("Basic"))
+            Assert.True(C.Billing.AddCash(165, "payment"))
+            Call New States_BG().CheckONStatuses(Global.Core.UsersArray.ToList)
+            Assert.True(C.Billing.AddCash(10, "payment"))
+            Assert.Equal(175.0F, Api.GetClients(C.GUID).Billing.Money)
+            Assert.Equal(175.0F, Api.GetClients().Single(Function(X) X.GUID = C.GUID).Billing.Money)
+        Finally
+            Global.Core.MyParams.Initialized = False
+            Api.Close()
+        End Try
+    End Sub
+
 End Class

@@ -43,10 +43,11 @@ Public Class KeptOverARestartTests
 
     ''' <summary>
     ''' Sidorov's payment of 50 corrected to 55 from 006's payments window (CORRECT_PAYMENT with
-    ''' the recalculation): his balance 50 → 55 is 55 after the timed save and a restart.
+    ''' the recalculation), and the server ended (killed) before its next save: his balance 50 → 55
+    ''' is 55 after the start.
     ''' </summary>
     <Fact>
-    Public Sub CorrectedPaymentsBalanceIsKeptOverARestart()
+    Public Sub CorrectedPaymentsBalanceIsKeptOverARestartBeforeASave()
         Dim Saved As String = StartSTests.PutConfigAside()
         Try
             Dim Sidorov = NewInstallWithClient("Sidorov")
@@ -55,7 +56,6 @@ Public Class KeptOverARestartTests
             Dim Row As String = LocalConsoleJobsTests.Column("SELECT `uid` FROM `moneys` WHERE `cash` = 50").Single
             Call New ServiceBG().ProcessCommand2({"CORRECT_PAYMENT", "3", Row, CStr(Sidorov.Autorize.ShortGUID), "55", "1", "", CStr(Core.DateToBinary(Now)), "0"}, ConsoleTerminal())
             Assert.Equal(55.0F, Sidorov.Billing.Money)
-            Core.SLC.SaveCFG(True)
             Assert.Equal(55.0F, Restarted("Sidorov").Billing.Money)
         Finally
             RestartTests.EndNewInstall(Saved)

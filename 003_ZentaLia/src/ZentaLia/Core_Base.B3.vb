@@ -243,9 +243,11 @@ Partial Module Core
             If ReCalcBallance And NewSumm <> OldSumm Then
                 WaitNewCash(USR)
                 USR.Billing.Money = CSng(Math.Round(CDec(USR.Billing.Money) + NewSumm - OldSumm, 2, MidpointRounding.AwayFromZero))
-                ' No moneys row holds the new balance: the next start keeps the saved balance.
+                ' No moneys row holds the new balance: the next start keeps the balance saved
+                ' with the client, who is written at once.
                 USR.Billing.NoReadDBmoneyOnStartup = True
                 ProcessUserState(USR)
+                UpdateUserInDB(USR, False, Nothing, False, True)
             End If
         Catch ex As Exception
             ErrorToLog(ex)

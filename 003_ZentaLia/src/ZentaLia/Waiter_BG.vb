@@ -276,7 +276,8 @@ Friend Class Waiter_BG
     ''' <summary>
     ''' The state record of client U (number Index in UsersArray): Kind 1 the console's full
     ''' record, 2 the API's record, 3 the console's short record (connections and traffic). The
-    ''' records States_BG keeps (ActiveState.MikroExport...) are taken when it has made them.
+    ''' consoles' records States_BG keeps (ActiveState.MikroExport...) are taken when it has made
+    ''' them; the API's record is made as the client is now (the kept one waits for a console).
     ''' </summary>
     Friend Shared Function StateOf(U As User, Index As Integer, Kind As Integer) As String
         With U.ActiveState
@@ -284,7 +285,7 @@ Friend Class Waiter_BG
                 Case 1
                     Return If(.MikroExportHash <> -1, .MikroExport, SLC2.GetUsersStates(U, Index, True, False))
                 Case 2
-                    Return If(.MikroExportHash2 <> -1, .MikroExport2, SLC2.GetUsersStates(U, Index))
+                    Return SLC2.GetUsersStates(U, Index)
                 Case Else
                     Return If(.MikroExportHash3 <> -1, .MikroExport3, SLC2.GetUsersStates3(U, Index))
             End Select
