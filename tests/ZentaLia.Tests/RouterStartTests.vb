@@ -352,10 +352,10 @@ Public Class RouterStartTests
     ''' A client of "home" added through the API (ADD_USER of an API terminal, as the library
     ''' sends it), who gets a PPP secret at the router.
     ''' </summary>
-    Private Shared Sub ApiClient()
+    Private Shared Sub ApiClient(Optional Name As String = "Kuznetsov Kuzma", Optional Login As String = "kuzm04", Optional IP As String = "10.24.0.14")
         Dim T = RestartTests.ApiTerminal(Core.MyParams.CashiersList.Single(Function(C) C.CashierLogin = "Admin"))
         Dim Home = Core.MyParams.Tarifs.Single(Function(X) X.Name = "home")
-        Call New ServiceBG().ProcessCommand2({"ADD_USER", "1", "Kuznetsov Kuzma", "kuzm04", "pass04", "10.24.0.14", "", CStr(Home.GUID), "0"}, T)
+        Call New ServiceBG().ProcessCommand2({"ADD_USER", "1", Name, Login, "pass04", IP, "", CStr(Home.GUID), "0"}, T)
     End Sub
 
     Private Shared Function Secrets(Api As RouterOSApi) As Integer
@@ -365,18 +365,36 @@ Public Class RouterStartTests
     End Function
 
     ''' <summary>
-    ''' The API's client keeps one PPP secret at the router: full passes read it back as his and
-    ''' add it no more.
+    ''' PPP secrets over two full passes: of two clients added through the API, one removed (the
+    ''' server's REMOVE_USER, which the client menu and the API send) loses his; the other keeps his
+    ''' one, set no more; a secret made by hand at the router, without the program's marker, stays.
     ''' </summary>
     <Fact>
-    Public Sub ApiClientKeepsOneSecretOverFullPasses()
+    Public Sub RemovedClientsSecretGoesAndTheOthersStayOverFullPasses()
         FromTheStart(Sub(M, Api, Port)
                          AddRouter(M, Api, Port)
                          ApiClient()
-                         Assert.True(PumpUntil(Function() Secrets(Api) = 1, 40), "the client got no secret")
+                         ApiClient("Smirnov Semen", "smir06", "10.24.0.16")
+                         Assert.True(PumpUntil(Function() Secrets(Api) = 2, 40), "the clients got no secrets")
+                         Api.Item("/ppp/secret", "name", "office", "password", "office1", "comment", "office router", "dynamic", "false", "disabled", "false")
+                         Dim Smirnov = Core.UsersArray.Single(Function(U) U.Autorize.Login = "smir06")
+                         Call New ServiceBG().ProcessCommand2({"REMOVE_USER", "2", CStr(Smirnov.Autorize.ShortGUID), ""}, RestartTests.ApiTerminal(Core.MyParams.CashiersList.Single(Function(C) C.CashierLogin = "Admin")))
+                         ' A pass for the work the adds and the removal queued, then two more.
+                         FullPass(Api)
+                         SyncLock Api.Sentences
+                             Api.Sentences.Clear()
+                         End SyncLock
                          FullPass(Api)
                          FullPass(Api)
-                         Assert.Equal(1, Secrets(Api))
+                         Dim Kept As String
+                         SyncLock Api.Menus
+                             Assert.Equal({"kuzm04", "office"}, Api.Items("/ppp/secret").Select(Function(I) I("name")).OrderBy(Function(N) N).ToArray)
+                             Kept = Api.Items("/ppp/secret").Single(Function(I) I("name") = "kuzm04")(".id")
+                         End SyncLock
+                         SyncLock Api.Sentences
+                             Assert.Contains("/ppp/secret/print", Api.Sentences)
+                             Assert.DoesNotContain(Api.Sentences, Function(S) S.StartsWith("/ppp/secret/set =.id=" & Kept & " "))
+                         End SyncLock
                      End Sub, 300)
     End Sub
 

@@ -2490,7 +2490,7 @@ CaseADD:
                         DelayedCMD_arr.Add("=name=" & __Login)
                         DelayedCMD_arr.Add("=password=" & __Pass)
                         DelayedCMD_arr.Add("=profile=" & Usr.Billing.PPPprofile)
-                        Dim __Comment As String = GetComment(Usr, True)
+                        Dim __Comment As String = GetComment(Usr, True) & " (EldaTor)"
                         ' local-address is the gateway IP, written only when NoWriteGetway is
                         ' false and the value is longer than 6 characters.
                         If Not Usr.Billing.NoWriteGetway(Parent) Then
@@ -2534,7 +2534,7 @@ CaseChange:
                         If IP_Obj.RealIP.Length > 6 Then __gateway2 = GetGatewayIP(IP_Obj)
                         If __PPPUserID.Length > 0 Then
                             Dim MyString As New StringBuilder
-                            Dim __Comment As String = GetComment(Usr, True)
+                            Dim __Comment As String = GetComment(Usr, True) & " (EldaTor)"
                             Dim IP_Idx As Integer = FindIPindexFromGUIDi(Usr, IP_Obj.GUID)
 
                             Dim idx As Int32 = Usr.Autorize.IP_MAC.IndexOf(IP_Obj)
