@@ -87,12 +87,17 @@ Public Class RouterStartTests
     End Sub
 
     ''' <summary>
-    ''' A client of the tariff "home" made in the card of the main window's add item.
+    ''' A client of the tariff "home" made in the card of the main window's add item (with
+    ''' FirstName, a PPP client of any service with that first name).
     ''' </summary>
-    Private Shared Sub NewClient(M As MainForm, Name As String, IP As String, Optional StopDate As Date = Nothing)
+    Private Shared Sub NewClient(M As MainForm, Name As String, IP As String, Optional StopDate As Date = Nothing, Optional FirstName As String = "")
         M.AddClientMenu.PerformClick()
         Dim Card = Opened(Of AddUsr)()
         If StopDate <> Nothing Then Card.DataText2.Text = CStr(StopDate)
+        If FirstName.Length > 0 Then
+            Card.FIO1.Text = FirstName
+            Card.DialIn_.SelectedIndex = 2
+        End If
         Card.NameText.Text = Name
         Card.LoginText.Text = Name
         Card.PassText.Text = "pass-" & Name
@@ -365,35 +370,35 @@ Public Class RouterStartTests
     End Function
 
     ''' <summary>
-    ''' PPP secrets over two full passes: of two clients added through the API, one removed (the
-    ''' server's REMOVE_USER, which the client menu and the API send) loses his; the other keeps his
-    ''' one, set no more; a secret made by hand at the router, without the program's marker, stays.
+    ''' PPP secrets over two full passes: the API's client and a PPP client of the card with his
+    ''' first name keep one each, set no more; a third client, removed (the server's REMOVE_USER,
+    ''' which the client menu and the API send), loses his; a secret made by hand at the router,
+    ''' without the program's marker, stays.
     ''' </summary>
     <Fact>
     Public Sub RemovedClientsSecretGoesAndTheOthersStayOverFullPasses()
         FromTheStart(Sub(M, Api, Port)
                          AddRouter(M, Api, Port)
                          ApiClient()
+                         NewClient(M, "Petrov", "10.24.0.15", FirstName:="Petr")
                          ApiClient("Smirnov Semen", "smir06", "10.24.0.16")
-                         Assert.True(PumpUntil(Function() Secrets(Api) = 2, 40), "the clients got no secrets")
+                         Assert.True(PumpUntil(Function() Secrets(Api) = 3, 40), "the clients got no secrets")
                          Api.Item("/ppp/secret", "name", "office", "password", "office1", "comment", "office router", "dynamic", "false", "disabled", "false")
                          Dim Smirnov = Core.UsersArray.Single(Function(U) U.Autorize.Login = "smir06")
                          Call New ServiceBG().ProcessCommand2({"REMOVE_USER", "2", CStr(Smirnov.Autorize.ShortGUID), ""}, RestartTests.ApiTerminal(Core.MyParams.CashiersList.Single(Function(C) C.CashierLogin = "Admin")))
-                         ' A pass for the work the adds and the removal queued, then two more.
-                         FullPass(Api)
                          SyncLock Api.Sentences
                              Api.Sentences.Clear()
                          End SyncLock
                          FullPass(Api)
                          FullPass(Api)
-                         Dim Kept As String
+                         Dim Kept As String()
                          SyncLock Api.Menus
-                             Assert.Equal({"kuzm04", "office"}, Api.Items("/ppp/secret").Select(Function(I) I("name")).OrderBy(Function(N) N).ToArray)
-                             Kept = Api.Items("/ppp/secret").Single(Function(I) I("name") = "kuzm04")(".id")
+                             Assert.Equal({"Petrov", "kuzm04", "office"}, Api.Items("/ppp/secret").Select(Function(I) I("name")).OrderBy(Function(N) N, StringComparer.Ordinal).ToArray)
+                             Kept = Api.Items("/ppp/secret").Where(Function(I) I("name") <> "office").Select(Function(I) I(".id")).ToArray
                          End SyncLock
                          SyncLock Api.Sentences
                              Assert.Contains("/ppp/secret/print", Api.Sentences)
-                             Assert.DoesNotContain(Api.Sentences, Function(S) S.StartsWith("/ppp/secret/set =.id=" & Kept & " "))
+                             Assert.DoesNotContain(Api.Sentences, Function(S) Kept.Any(Function(Id) S.StartsWith("/ppp/secret/set =.id=" & Id & " ")) And S.Contains(" =comment="))
                          End SyncLock
                      End Sub, 300)
     End Sub

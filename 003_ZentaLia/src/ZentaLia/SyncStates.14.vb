@@ -468,7 +468,7 @@ nextroutes:
                     If activepeer3.RealIP.Length > 6 Then
                         LocalGW2 = GetGatewayIP(activepeer3)
                     End If
-                    Dim RealFM_Comment2 As String = GetComment(Finded) & " (EldaTor)"
+                    Dim RealFM_Comment2 As String = GetComment(Finded, True) & " (EldaTor)"
 
                     Dim PPPzmiana2 As Boolean = False
 
