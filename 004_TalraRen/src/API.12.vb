@@ -22,16 +22,17 @@ Partial Public Class API
     ''' Builds a Client from one record split on DVD, using fixed field positions. A failure
     ''' outside the per-item Try blocks is logged and returns Nothing, so callers must handle a
     ''' missing client. A bad connected service, scheduled payment or custom field is only
-    ''' logged and skipped.
+    ''' logged and skipped. With Parent, the record is read into that client (its parts made anew
+    ''' with it as their parent), as a refresh of an object the caller holds.
     ''' </summary>
-    Friend Function CreateUserFromString2(ByVal Usr As String) As Client
+    Friend Function CreateUserFromString2(ByVal Usr As String, Optional Parent As Client = Nothing) As Client
         Try
             Dim VIA_Parse_Delimetr_Expand As Boolean = False
             Dim ttTEMP = Usr.Split(DVD)
             Dim ClientID = CLng(ttTEMP(0))
             Dim GUID = CLng(ttTEMP(127))
             Dim AccountsCount As Integer = CInt(ttTEMP(123))
-            Dim NewUser As New Client(ClientID, API_BG)
+            Dim NewUser As Client = If(Parent, New Client(ClientID, API_BG))
             NewUser._GUID2 = GUID
             Dim NewA As New List(Of Client.AutorizeInfo.AccountsInfo)
             Dim Accounts As String() = Split(ttTEMP(1), "/|\")

@@ -406,7 +406,7 @@ Partial Public Class API
 					Dim UsersStates = RES.SelectNodes("/UsersStates/UserState")
 					Dim UserItem As Client
 					If UsersStates.Count > 0 Then
-						UserItem = CreateUserFromString2(UsersStates(0).Attributes("UserStateItem").Value)
+						UserItem = CreateUserFromString2(UsersStates(0).Attributes("UserStateItem").Value, Parent)
 						If Not IsNothing(UserItem) Then Return UserItem
 					End If
 				End If

@@ -215,7 +215,8 @@ Public Class ApiLibraryTests
 
     ''' <summary>
     ''' A payment is read back at once by a new read of the client and of all clients, though the
-    ''' state pass kept his records before it (a server with no remote console).
+    ''' state pass kept his records before it (a server with no remote console), and by the client
+    ''' object it was made through, which loads itself again after each change.
     ''' </summary>
     <Fact>
     Public Sub PaymentIsReadBackAtOnceAfterAStatePass()
@@ -230,6 +231,7 @@ Public Class ApiLibraryTests
             Assert.True(C.Billing.AddCash(10, "payment"))
             Assert.Equal(175.0F, Api.GetClients(C.GUID).Billing.Money)
             Assert.Equal(175.0F, Api.GetClients().Single(Function(X) X.GUID = C.GUID).Billing.Money)
+            Assert.Equal(175.0F, C.Billing.Money)
         Finally
             Global.Core.MyParams.Initialized = False
             Api.Close()
