@@ -44,8 +44,8 @@ Partial Class User
                             ' resets the second-stop tracking on every real state change.
                             SecondStopAction = Not True
                             _StatusON = value
-                            ' The state records kept for the consoles and the API are made anew.
-                            Parent.ActiveState.MikroExportHash = -1 : Parent.ActiveState.MikroExportHash2 = -1 : Parent.ActiveState.MikroExportHash3 = -1
+                            ' The state records kept for the consoles are made anew.
+                            Parent.ActiveState.MikroExportHash = -1 : Parent.ActiveState.MikroExportHash3 = -1
                             ' Runs after _StatusON is set, so anything that reads StatusON through
                             ' Parent sees the new state.
                             UpdateUserStateInRADIUS(Parent)
