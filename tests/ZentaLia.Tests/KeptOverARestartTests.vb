@@ -42,6 +42,19 @@ Public Class KeptOverARestartTests
     End Function
 
     ''' <summary>
+    ''' A new install whose client Name paid 50, corrected to 55 from 006's payments window
+    ''' (CORRECT_PAYMENT with the recalculation), the row dated When.
+    ''' </summary>
+    Private Shared Function WithCorrectedPayment(Name As String, [When] As Date) As User
+        Dim U = NewInstallWithClient(Name)
+        Core.AddCash(U, 50D, False, False, "")
+        RestartTests.FirstBalanceRead()
+        Dim Row As String = LocalConsoleJobsTests.Column("SELECT `uid` FROM `moneys` WHERE `cash` = 50").Single
+        Call New ServiceBG().ProcessCommand2({"CORRECT_PAYMENT", "3", Row, CStr(U.Autorize.ShortGUID), "55", "1", "", CStr(Core.DateToBinary([When])), "0"}, ConsoleTerminal())
+        Return U
+    End Function
+
+    ''' <summary>
     ''' Sidorov's payment of 50 corrected to 55 from 006's payments window (CORRECT_PAYMENT with
     ''' the recalculation), and the server ended (killed) before its next save: his balance 50 → 55
     ''' is 55 after the start.
@@ -50,13 +63,29 @@ Public Class KeptOverARestartTests
     Public Sub CorrectedPaymentsBalanceIsKeptOverARestartBeforeASave()
         Dim Saved As String = StartSTests.PutConfigAside()
         Try
-            Dim Sidorov = NewInstallWithClient("Sidorov")
-            Core.AddCash(Sidorov, 50D, False, False, "")
-            RestartTests.FirstBalanceRead()
-            Dim Row As String = LocalConsoleJobsTests.Column("SELECT `uid` FROM `moneys` WHERE `cash` = 50").Single
-            Call New ServiceBG().ProcessCommand2({"CORRECT_PAYMENT", "3", Row, CStr(Sidorov.Autorize.ShortGUID), "55", "1", "", CStr(Core.DateToBinary(Now)), "0"}, ConsoleTerminal())
+            Dim Sidorov = WithCorrectedPayment("Sidorov", Now)
             Assert.Equal(55.0F, Sidorov.Billing.Money)
             Assert.Equal(55.0F, Restarted("Sidorov").Billing.Money)
+        Finally
+            RestartTests.EndNewInstall(Saved)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' Kozlov's payment of 50 corrected to 55 from 006's payments window (dated a minute before),
+    ''' then a payment of 5, and the server ended (killed) before its next save: 60 after the start
+    ''' and after a second one.
+    ''' </summary>
+    <Fact>
+    Public Sub PaymentAfterACorrectionIsKeptOverRestartsBeforeASave()
+        Dim Saved As String = StartSTests.PutConfigAside()
+        Try
+            Dim Kozlov = WithCorrectedPayment("Kozlov", Now.AddMinutes(-1))
+            Core.AddCash(Kozlov, 5D, False, False, "")
+            ' The SQL worker's passes in the seconds before the end write its moneys row.
+            RestartTests.FirstBalanceRead()
+            Assert.Equal(60.0F, Restarted("Kozlov").Billing.Money)
+            Assert.Equal(60.0F, Restarted("Kozlov").Billing.Money)
         Finally
             RestartTests.EndNewInstall(Saved)
         End Try

@@ -133,8 +133,11 @@ Partial Module Core
             Dim MB As Decimal = 1048576D
             Dim Summ As Decimal = BytesIn / MB * CostIn + BytesOut / MB * CostOut
             If Summ <= 0 Then Exit Sub
+            ' No moneys row holds the charge: the next start keeps the saved balance. The flag is down
+            ' through the change, which writes the client where it clears the flag, so a charge at
+            ' each flow writes nothing and the timed save keeps the flag.
+            Usr.Billing.NoReadDBmoneyOnStartup = False
             Usr.Billing.Money = CSng(CDec(Usr.Billing.Money) - Summ)
-            ' No moneys row holds the charge: the next start keeps the saved balance.
             Usr.Billing.NoReadDBmoneyOnStartup = True
             Usr.DayTrafLimits.CurDayFeeMoney += Summ
             WaitNewCash(Usr)

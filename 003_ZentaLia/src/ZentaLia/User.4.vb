@@ -411,7 +411,12 @@ Partial Class User
                     ' SMS are queued only after status has been recalculated. An exception earlier
                     ' in the setter drops the whole list.
                     Core_Base.MyParams.SMS_Stack.AddRange(smsList)
-                    If Core_Base.MyParams.Initialized And Core_Base.MyParams.DB_To_Money_initialized2 Then NoReadDBmoneyOnStartup = False
+                    ' The flag is saved with the client: written at once where it is cleared, so the next
+                    ' start takes the balance from the moneys rows again.
+                    If Core_Base.MyParams.Initialized And Core_Base.MyParams.DB_To_Money_initialized2 And NoReadDBmoneyOnStartup Then
+                        NoReadDBmoneyOnStartup = False
+                        Core_Base.UpdateUserInDB(usr, False, Nothing, False, True)
+                    End If
                     NeedToUpdateRecomendations = True
                     NeedToUpdateSpeedLimits = True
                     ' A zero-cash moneys row with actionid 10 is written once per downward
