@@ -37,7 +37,7 @@ Public Class MikroMainForm
             Dim FileTXT As String
             Dim FileCR As Long
             Dim Bt As Byte
-            ReDim FileData(0 To CInt(flStream.Length))
+            ReDim FileData(0 To CInt(flStream.Length) - 1)
             flStream.Read(FileData, 0, FileData.Length)
             flStream.Close()
             stBytesContents = New System.Text.StringBuilder(FileData.Length)
