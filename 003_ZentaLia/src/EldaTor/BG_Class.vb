@@ -34,8 +34,14 @@ Partial Class BG_Class
             Try
                 Dim wc As New MyWebClient
                 Dim URL As String = "https://" & MyHost & "/api.php?action=GET_PUNYCODE&value=" & Uri.EscapeDataString(MyHost) & "&secret=" & MyParams.EldaTor_Secret
+                Dim PrevCallback As System.Net.Security.RemoteCertificateValidationCallback = ServicePointManager.ServerCertificateValidationCallback
                 ServicePointManager.ServerCertificateValidationCallback = AddressOf AcceptAllCertifications
-                Dim Ret As String = wc.DownloadMyString(URL, 10000)
+                Dim Ret As String
+                Try
+                    Ret = wc.DownloadMyString(URL, 10000)
+                Finally
+                    ServicePointManager.ServerCertificateValidationCallback = PrevCallback
+                End Try
                 wc.Dispose()
                 wc = Nothing
                 If Ret.Length > 0 And Ret.Length < 75 And Uri.CheckHostName(Ret) <> UriHostNameType.Unknown Then
@@ -105,6 +111,7 @@ Partial Class BG_Class
                                     xdx.ReadToEnd(False, 0L, False, False)
                                 End If
                             End If
+                            If Not DisabledMT.Contains(xdx) Then xdx.Close()
                         End If
                     Next
                 End If
@@ -157,7 +164,7 @@ Partial Class BG_Class
 
                 Try
                     Dim T1 As Date = Now
-                    Do Until InvokeCmd._process.Threads(0).ThreadState = 16
+                    Do Until InvokeCmd._process.HasExited
                         If Not Key1Entered Then
                             If InvokeCmd._output.ToString.ToLower.Contains("open in default application?") Then
                                 InvokeCmd._process.StandardInput.WriteLine("y")
@@ -226,12 +233,12 @@ Partial Class BG_Class
 
                     Cmd = "/root/.acme.sh/acme.sh --upgrade"
                     WriteToLog("[dbg] ACME cmd: " & Cmd, False)
-                    UnixShell(Cmd, True, False)
+                    UnixRet = UnixShell(Cmd, True, False)
                     WriteToLog("[dbg] ACME Ret: " & UnixRet, False)
 
                     Cmd = "/root/.acme.sh/acme.sh --register-account -m " & MyParams.EmailsForACME
                     WriteToLog("[dbg] ACME cmd: " & Cmd, False)
-                    UnixShell(Cmd, True, False)
+                    UnixRet = UnixShell(Cmd, True, False)
                     WriteToLog("[dbg] ACME Ret: " & UnixRet, False)
 
                     Cmd = "/root/.acme.sh/acme.sh --force --issue -d " & MyHost & " --webroot " & PreparePath(MyParams.WEBFolder.TrimEnd(PathDelemiter) & " --log")
@@ -377,6 +384,7 @@ Partial Class BG_Class
                     If MyParams.HTTPS_CertType >= 0 And MyParams.HTTPS_CertType < 3 And MyParams.HTTP_Back.ToLower.StartsWith("https://") Then
                         CheckedHTTPS = True
                         Dim wc As New MyWebClient
+                        Dim PrevCallback As System.Net.Security.RemoteCertificateValidationCallback = ServicePointManager.ServerCertificateValidationCallback
                         Try
                             ServicePointManager.ServerCertificateValidationCallback = AddressOf AcceptAllCertifications
                             wc.DownloadMyString(MyParams.HTTP_Back, 10000)
@@ -391,8 +399,10 @@ Partial Class BG_Class
                                     InitHTTPS(True)
                                 End If
                             Catch ex2 As Exception
-                                ErrorToLog(ex, "", False, False, False)
+                                ErrorToLog(ex2, "", False, False, False)
                             End Try
+                        Finally
+                            ServicePointManager.ServerCertificateValidationCallback = PrevCallback
                         End Try
                         wc.Dispose()
                         wc = Nothing
