@@ -67,6 +67,16 @@ Module Core_Unix
                 WriteBaseParam("CFG", MyParams.FTPSRV & "||" & MyParams.FTPLogin & "||" & MyParams.FTPPass & "||||" &
                            MyParams.UseFTPconfig & "||" & MyParams.LooserCode)
                 WriteBaseParam("WEB_Path", MyParams.WEBFolder)
+                Try
+                    For Each p As Process In Process.GetProcessesByName("Update")
+                        Try
+                            p.Kill()
+                            p.WaitForExit()
+                        Catch ex As Exception
+                        End Try
+                    Next
+                Catch ex As Exception
+                End Try
                 Dim TEMP_UpdatePath As String = (ConfPath & "\UpdateFiles\Update\Update.exe").Replace("\\", "\")
                 Try
                     Try
@@ -80,20 +90,14 @@ Module Core_Unix
                         End Try
                     End If
                     FileOpen(7, TEMP_UpdatePath, OpenMode.Binary)
-                    FilePut(7, My.Resources.Update)
-                    FileClose(7)
+                    Try
+                        FilePut(7, My.Resources.Update)
+                    Finally
+                        FileClose(7)
+                    End Try
                 Catch ex As Exception
                 End Try
                 Dim UpPath As String = (ConfPath & "\UpdateFiles\Update\").Replace("\\", "\")
-                Try
-                    For Each p As Process In Process.GetProcessesByName("Update")
-                        Try
-                            p.Kill()
-                        Catch ex As Exception
-                        End Try
-                    Next
-                Catch ex As Exception
-                End Try
                 Select Case Act
                     Case 0
                         If IO.File.Exists(TEMP_UpdatePath) Then
@@ -273,7 +277,7 @@ ShortDotnetInit & " /tmp/EldaTor/EldaTor.dll").Replace(vbCrLf, vbLf), New UTF8En
     Friend Function TIGetGroupsCount() As Long
         Select Case MyParams.TIver
             Case 1
-                If Not IsNothing(BG_TI.TI1GrpList) Then Return UBound(BG_TI.TI1GrpList)
+                If Not IsNothing(BG_TI.TI1GrpList) Then Return UBound(BG_TI.TI1GrpList) + 1
             Case 2
                 If Not IsNothing(BG_TI.TI2GroupsX) Then Return BG_TI.TI2GroupsX.Count()
         End Select
@@ -838,8 +842,8 @@ vbCrLf &
                                         writer.WriteStartElement("UserList")
                                         writer.WriteStartElement("UserItem")
                                         writer.WriteStartAttribute("GUID")
-                                        writer.WriteValue(SRV.ItemGUIDByName(3,
-                                                                      Item.Attributes.GetNamedItem("GUID").Value))
+                                        writer.WriteValue(
+                                                                      Item.Attributes.GetNamedItem("GUID").Value)
                                         writer.WriteEndAttribute()
                                         writer.WriteEndElement()
                                         writer.WriteEndElement()
@@ -1123,7 +1127,7 @@ vbCrLf &
             End Using
             Dim Str1() As String = LSize.Split(vbLf)
             Dim Str2 As String() = Str1(1).Split({" "}, StringSplitOptions.RemoveEmptyEntries)
-            Return CSng(Double.Parse(Str2(1).Replace(BadDecimalSeparator, GoodDecimalSeparator)))
+            Return CSng(Double.Parse(Str2(If(Str2.Length > 6, 6, 3)).Replace(BadDecimalSeparator, GoodDecimalSeparator)))
         Catch ex As Exception
         End Try
         Return -1
