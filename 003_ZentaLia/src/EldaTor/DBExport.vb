@@ -12,7 +12,7 @@ Partial Class DBExport
     ''' next run retries it. Versions below 146 or above 221 change nothing.
     ''' </summary>
     Public Sub OldUpd(ByVal SqlObj As SQL, ByVal DB_VER As Int32)
-        ' The Catch below is empty. Any exception from any step ends the run without an entry in
+        ' Any exception from any step ends the run with its message appended to
         ' MySLQ_Update_Errors, and the stored version stays at the last step recorded before it.
         Try
 ' Every GoTo Upd jumps back here with the raised DB_VER. Steps 146 to 174 are separate Ifs, so one
@@ -885,6 +885,7 @@ Upd:        If DB_VER = 146 Then
             ' Loops back so that the next version's step is applied on the following pass.
             GoTo Upd
         Catch ex As Exception
+            MyParams.MySLQ_Update_Errors.AppendLine(NewLineConst & ex.Message)
         End Try
     End Sub
 
