@@ -207,7 +207,7 @@ SleepConnect:
                         Next
                         If Not CurTableFound Then
                             ' Only queued here; it is sent by the next Send.
-                            Flow_Stack.Add("CREATE TABLE IF NOT EXISTS`" & MyParams.CurTable & "` (`usr` MEDIUMINT UNSIGNED not null, `timeval` INT not null, `ip` INT not null, `port` smallint not null, `protocolanddirection` tinyint UNSIGNED not null, `trafsize` INT UNSIGNED not null, `acc_index` tinyint UNSIGNED not null, `host` tinytext CHARACTER SET utf8 COLLATE utf8_general_ci NULL) ENGINE = MyISAM DEFAULT CHARACTER SET=" & DBCharset & " COLLATE=" & DBCharset & "_general_ci CHECKSUM = 0 ROW_FORMAT = FIXED DELAY_KEY_WRITE = 0;")
+                            Flow_Stack.Add("CREATE TABLE IF NOT EXISTS`" & MyParams.CurTable & "` (`usr` MEDIUMINT UNSIGNED not null, `timeval` INT not null, `ip` INT not null, `port` smallint not null, `protocolanddirection` tinyint UNSIGNED not null, `trafsize` BIGINT UNSIGNED not null, `acc_index` tinyint UNSIGNED not null, `host` tinytext CHARACTER SET utf8 COLLATE utf8_general_ci NULL) ENGINE = MyISAM DEFAULT CHARACTER SET=" & DBCharset & " COLLATE=" & DBCharset & "_general_ci CHECKSUM = 0 ROW_FORMAT = FIXED DELAY_KEY_WRITE = 0;")
                         End If
                         ' Reverse order because entries are removed at i.
                         For i As Integer = MyParams.FlowTables.Count - 1 To 0 Step -1
