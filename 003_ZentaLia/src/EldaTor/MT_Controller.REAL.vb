@@ -136,7 +136,7 @@ Partial Class MT_Controller
             Parent.MT_Sync.Quick = Parent.QuickSync
             Parent.QuickSync = False
             Parent.NeedToSync = False
-            If Parent.QuickSync Then
+            If Parent.MT_Sync.Quick Then
                 LastSyncStatesTimeQuick = Now
             Else
                 LastSyncStatesTime = Now
@@ -213,6 +213,7 @@ Partial Class MT_Controller
                                             If DestUsr.Autorize.IP_MAC.Count = 0 Then
                                                 DestUsr.Autorize.IP_MAC.Add(New Settings.IP_MAC_Info("", "", 0, "", 0, DestUsr))
                                             End If
+                                            Continue For
                                         Else
                                             If IPMAC1.IP = DestUsr.Autorize.IP_MAC(I4).IP Then
                                                 If FULL_LOG Then FullLog("[Dbg] Remove IP from:" & GetStackTrace())
@@ -221,12 +222,13 @@ Partial Class MT_Controller
                                                 If DestUsr.Autorize.IP_MAC.Count = 0 Then
                                                     DestUsr.Autorize.IP_MAC.Add(New Settings.IP_MAC_Info("", "", 0, "", 0, DestUsr))
                                                 End If
+                                                Continue For
                                             End If
                                         End If
                                     End If
                                 End If
                                 If IPMAC1.MAC_INT = IPMAC2.MAC_INT Then
-                                    If IPMAC2.MAC.Length > 0 And IPMAC2.MAC.Length > 0 Then
+                                    If IPMAC1.MAC.Length > 0 And IPMAC2.MAC.Length > 0 Then
                                         IPMAC2.Dispose(0, False, False, True)
                                         DestUsr.Autorize.IP_MAC.RemoveAt(I4)
                                         If DestUsr.Autorize.IP_MAC.Count = 0 Then
@@ -925,7 +927,7 @@ Start_NewCheck:
                         Case "CLOSE_CONNECTION"
                             SyncLock Parent.MTik.NetworkLock
                                 Parent.MTik.Send("/ip/firewall/connection/remove", False)
-                                Parent.MTik.Send(TmpParams(1), True)
+                                Parent.MTik.Send("=numbers=" & Parent.ActionStack.Item(0).Substring(LastCheck.Length + 1), True)
                             End SyncLock
                             Parent.MTik.ReadToEnd()
                             ' When the connection is lost, the command stays at the head of the
