@@ -34,7 +34,7 @@ Partial Class MT_Controller
                             For Each ConL As String In connections
 
                                 Dim ActC As MTRI = MTstackF.FindParams(ConL, Parent)
-                                If ActC.src_address.Contains(UsersArray(MuKa).Autorize.IP_MAC(I).IP & ":") Then
+                                If ActC.src_address.StartsWith(UsersArray(MuKa).Autorize.IP_MAC(I).IP & ":") Then
                                     Dim sb As New Text.StringBuilder
                                     sb.Append(ReturnWithLen("/ip/firewall/connection/remove"))
                                     sb.Append(ReturnWithLen("=numbers=" & ActC.ID) & vbNullChar)
@@ -281,11 +281,8 @@ Partial Class MT_Controller
                     sb.Append(ReturnWithLen("=active-flow-timeout=00:02:00"))
                     sb.Append(ReturnWithLen("=inactive-flow-timeout=00:00:30"))
                     sb.Append(ReturnWithLen("=interfaces=" & sParams.TrimEnd(CChar(","))) & vbNullChar)
-                    ' The same sentence is queued on every router listed in ConnectParams, matched
-                    ' by index, and all of them share one StringBuilder.
-                    For I As Integer = 0 To MyParams.ConnectParams.Count - 1
-                        MyParams.MTikObjects(I).DelayedActions.Add(sb)
-                    Next
+                    ' The sentence is queued on this router only.
+                    Parent.DelayedActions.Add(sb)
                 End If
 
 
@@ -303,13 +300,17 @@ Partial Class MT_Controller
                 Dim ip As System.Drawing.Color = CheckIP(MyConnection.IP, True, -1, -1, False, -1, True)
                 Dim CorrectedIP As New List(Of String)
                 CorrectedIP.Add(MyConnection.IP)
-                ' When the router IP fails CheckIP, the addresses resolved for the server address
+                ' When the router IP fails CheckIP, the addresses resolved for the router address
                 ' are added. The last CorrectedIP entry becomes src-address on RouterOS 7.
                 If ip = Bad_Data_Color Then
-                    Dim IPList As String() = System.Net.Dns.GetHostEntry(address).AddressList.Select(Function(x) x.ToString()).ToArray()
-                    For Each IP2 As String In IPList
-                        CorrectedIP.Add(IP2)
-                    Next
+                    Try
+                        Dim IPList As String() = System.Net.Dns.GetHostEntry(MyConnection.ConnectionArray(MyConnection.PrevGoodIPind).Trim()).AddressList.Select(Function(x) x.ToString()).ToArray()
+                        For Each IP2 As String In IPList
+                            CorrectedIP.Add(IP2)
+                        Next
+                    Catch ex As Exception
+                        ErrorToLog(ex)
+                    End Try
                 End If
                 For Each line As String In received2
                     Dim MT3 As MTRI = MTstackF.FindParams(line, Parent)
@@ -337,8 +338,8 @@ Partial Class MT_Controller
                             ' not in CorrectedIP (7 and up).
                             If Not _version = 5 Or
                                     Not CInt(params2(1)) = port Or
-                                    Not MT3.dst_address = address And Parent.MTik.Ver.MajorVer < 6 Or
-                                    Not CorrectedIP.IndexOf(MT3.src_address) > -1 And Parent.MTik.Ver.MajorVer >= 7 Then
+                                    Not MT3.dst_address = address And (Not IsNothing(Parent.MTik.Ver) AndAlso Parent.MTik.Ver.MajorVer < 6) Or
+                                    Not CorrectedIP.IndexOf(MT3.src_address) > -1 And (Not IsNothing(Parent.MTik.Ver) AndAlso Parent.MTik.Ver.MajorVer >= 7) Then
                                 SyncLock Parent.MTik.NetworkLock
                                     Parent.MTik.Send("/ip/traffic-flow/target/set", False)
                                     Parent.MTik.Send("=numbers=" & MT3.ID, False)
@@ -354,7 +355,7 @@ Partial Class MT_Controller
 GetOurIp:                               'new Ver 6
                                         Parent.MTik.Send("=dst-address=" & address, False)
                                         Parent.MTik.Send("=port=" & port, False)
-                                        If Parent.MTik.Ver.MajorVer >= 7 Then
+                                        If Not IsNothing(Parent.MTik.Ver) AndAlso Parent.MTik.Ver.MajorVer >= 7 Then
                                             Try
                                                 Parent.MTik.Send("=src-address=" & CorrectedIP(CorrectedIP.Count - 1), False)
                                             Catch ex As Exception
@@ -398,7 +399,7 @@ GetOurIp:                               'new Ver 6
 GetOurIpAdd:
                             Parent.MTik.Send("=dst-address=" & address, False)
                             Parent.MTik.Send("=port=" & port, False)
-                            If Parent.MTik.Ver.MajorVer >= 7 Then
+                            If Not IsNothing(Parent.MTik.Ver) AndAlso Parent.MTik.Ver.MajorVer >= 7 Then
                                 Try
                                     Parent.MTik.Send("=src-address=" & CorrectedIP(CorrectedIP.Count - 1), False)
                                 Catch ex As Exception
