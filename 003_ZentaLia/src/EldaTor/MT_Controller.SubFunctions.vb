@@ -260,7 +260,8 @@ Partial Class MT_Controller
                                         Dim TIndex As Settings.TarifInfo = FindTarifIndex(TName)
                                         Dim TiNew As New Settings.TarifInfo(TName, "0", "0", Settings.TarifInfo.TariffPaymentType.Everyday, False, 0, False, 0.0) ' Connect is not disable!
 
-                                        MyConnection.LinkedTarifs.Add(TiNew.GUID)
+                                        Dim LinkTar As Settings.TarifInfo = If(IsNothing(TIndex), TiNew, TIndex)
+                                        If Not MyConnection.LinkedTarifs.Contains(LinkTar.GUID) Then MyConnection.LinkedTarifs.Add(LinkTar.GUID)
                                         If IsNothing(TIndex) Then
                                             WriteActionLog(InitiatorAction.TariffAdd, InitiatorType.Auto, 0, TiNew.GUID, 0, TiNew.Name)
                                             ' A tariff is created only when none has this name.
@@ -775,8 +776,8 @@ Partial Class MT_Controller
                             Dim newUser As New User(False)
                             Dim DefAcc As New List(Of Settings.IP_MAC_Info)
                             DefAcc.Add(New Settings.IP_MAC_Info(MTR.address, MTR.MAC, MTR.address2, "", 0, newUser))
-                            newUser.Autorize.HotSpot = True
                             newUser.Autorize = New User.AutorizeSettings(_name, _name, "", DefAcc, "", "", "", Not MTR.Disabled, "", -1, newUser)
+                            newUser.Autorize.HotSpot = True
                             newUser.PersonalInfo.Contract = GetFirstFreeContract(True)
                             newUser.Billing = New User.BillingInfo(Date.MinValue, Date.MinValue, Date.MinValue, 0D, 0.01F, True, MTR.MaxLimits.MaxRx, MTR.MaxLimits.MaxTx, 8, False, 0, 0, Date.MinValue, Now, newUser)
                             newUser.Autorize.IP_MAC(0).LastActiveTime = Date.MinValue
