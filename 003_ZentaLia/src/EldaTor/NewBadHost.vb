@@ -49,9 +49,10 @@ Class NewBadHost
                 ' applies to a static signature below.
                 If Not IO.File.Exists(PreparePath(BH_Path & "Static\request.xml")) Then 'Проверяем наличие статического файла
                     Dim XMLText As String = GeneratingRequest() 'Формируем XML Запрос
-                    Dim sw As New IO.StreamWriter(NewXMLFile, False, Text.Encoding.GetEncoding("Windows-1251"))
-                    sw.Write(XMLText)
-                    sw.Close()
+                    Using sw As New IO.StreamWriter(NewXMLFile, False, Text.Encoding.GetEncoding("Windows-1251"))
+                        sw.Write(XMLText)
+                        sw.Close()
+                    End Using
                 Else
                     FileCopy(PreparePath(BH_Path & "Static\request.xml"), NewXMLFile)
                     WriteToLog(Strings(961), False)
@@ -166,6 +167,7 @@ Class NewBadHost
             End Try
 
             Dim BHZ As Ionic.Zip.ZipFile = New Ionic.Zip.ZipFile(BadHostsZipFile)
+            Try
             Dim ExtractPath As String = PreparePath(ConfPath & "\BadHosts\")
             Dim ExtractFullPath As String = IO.Path.GetFullPath(ExtractPath)
             If Not ExtractFullPath.EndsWith(IO.Path.DirectorySeparatorChar) Then ExtractFullPath &= IO.Path.DirectorySeparatorChar
@@ -180,8 +182,10 @@ Class NewBadHost
                     WriteToLog("BadHosts: Skipped archive entry " & Entry.FileName, False)
                 End If
             Next
+            Finally
             BHZ.Dispose()
             BHZ = Nothing
+            End Try
 
             IO.File.Delete(BadHostsZipFile)
             BG_Worker.IgnoreBadHostsTime = True
@@ -261,6 +265,7 @@ Class NewBadHost
                 Dim StartDate = Now
                 Try
                     Dim reader As XmlReader = XmlReader.Create(BadHostFile)
+                    Try
 
                     While (reader.Read())
                         If reader.NodeType = XmlNodeType.Element Then
@@ -301,15 +306,18 @@ Class NewBadHost
                             End If
                         End If
                     End While
+                    Finally
                     reader.Close()
                     reader = Nothing
+                    End Try
                 Catch ex As Exception
+                    Throw
                 End Try
                 ' Sorting puts duplicate entries next to each other, so one backward pass can
                 ' remove them.
                 NewBadHosts.Sort()
                 Try
-                    For i As Integer = NewBadHosts.Count - 1 To 0 Step -1
+                    For i As Integer = NewBadHosts.Count - 1 To 1 Step -1
                         If NewBadHosts(i) = NewBadHosts(i - 1) Then NewBadHosts.RemoveAt(i)
                     Next
                 Catch ex As Exception
