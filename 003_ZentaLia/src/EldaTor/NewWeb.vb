@@ -509,7 +509,7 @@ Partial Class NewWeb
                 JsonService.writer.WriteValue(OnPaykeeplink.ToString)
             Next
             JsonService.EndArray()
-            JsonService.AddParam("UseOnpayIPFilter", CurrCfg.UseTinkoffIPFilter)
+            JsonService.AddParam("UseOnpayIPFilter", CurrCfg.UseOnpayIPFilter)
             JsonService.StartArray("OnpayAllowedIP")
             For Each xSTR As String In CurrCfg.OnpayAllowedIP
                 If xSTR.Length > 0 Then
@@ -803,7 +803,7 @@ Partial Class NewWeb
             JsonService.StartArray("PayHUBItems") 'должен быть пустым - для совместимости
             JsonService.EndArray()
             JsonService.AddParam("UsePayHUBStdTitle", CurrCfg.UsePayHUBStdTitle)
-            JsonService.AddParam("PayHUBTitle", CurrCfg.PayMeTitle, True)
+            JsonService.AddParam("PayHUBTitle", CurrCfg.PayHUBTitle, True)
             JsonService.AddParam("UsePayHUBIPFilter", CurrCfg.UsePayHUBIPFilter)
             JsonService.StartArray("PayHUBAllowedIP")
             For Each xSTR As String In CurrCfg.PayHUBAllowedIP
