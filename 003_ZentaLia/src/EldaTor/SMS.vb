@@ -42,6 +42,7 @@ Partial Class SMS
             If Not IsNothing(APIKey) Then
                 If MyParams.SMSCards.IndexOf(APIKey) < 0 Then APIKey = Nothing
             End If
+            If Not IsNothing(APIKey) AndAlso IsNothing(Usr) Then Return
             If Not IsNothing(Usr) Then
                 If Usr.Billing.Group.ParentSMSCard <> 0 Then
                     Dim Stat = FindIndexCore.FindSMSCardIndex2(Usr.Billing.Group.ParentSMSCard)
@@ -194,7 +195,7 @@ Partial Class SMS
 
                             If ex.Message.Contains(" SSL ") Then
                                 TelegramHTTPSerror = True
-                                AlternateSendToTelegram(New MyWebClient, URL)
+                                result = AlternateSendToTelegram(New MyWebClient, URL)
                             End If
                         End Try
                         SUCCESS = result.Contains("""ok"":true")
@@ -375,6 +376,7 @@ SkipError:
 
         Usr = Nothing
         TestCard = Nothing
+        APIKey = Nothing
     End Sub
 
     Friend Function PrepareTags(Text As String) As String
@@ -450,7 +452,7 @@ SkipError:
             Dim Hdr As New List(Of String)
             For Each itm In TestCard.HTTP_Headers
                 Dim val = itm.Value
-                val = val.Replace("#MSG#", If(MyParams.AllSMSTranslit, Translit(MySMStext), MySMStext)).Replace("#TEL#", ToAbonent.Replace("+", "%2B")).Replace("#SENDER#", SenderName).Replace("+", "%2B").Replace("#RND#", Rnd).Replace("#MSG_UTF8#", Cp1251ToUTF8(If(MyParams.AllSMSTranslit, Translit(MySMStext), MySMStext))).Replace("#DAY#", Now.Day).Replace("#MONTH#", Now.Month).Replace("#YEAR#", Now.Year).Replace("#HOUR#", Now.Hour).Replace("#MINUTE#", Now.Minute).Replace("#SECOND#", Now.Second)
+                val = val.Replace("#MSG#", If(MyParams.AllSMSTranslit, Translit(MySMStext), MySMStext)).Replace("#TEL#", ToAbonent.Replace("+", "%2B")).Replace("#SENDER#", SenderName).Replace("#RND#", Rnd).Replace("#MSG_UTF8#", Cp1251ToUTF8(If(MyParams.AllSMSTranslit, Translit(MySMStext), MySMStext))).Replace("#DAY#", Now.Day).Replace("#MONTH#", Now.Month).Replace("#YEAR#", Now.Year).Replace("#HOUR#", Now.Hour).Replace("#MINUTE#", Now.Minute).Replace("#SECOND#", Now.Second)
                 If Not IsNothing(Usr) Then val = ProcessTelnetTags(Usr, val)
                 Hdr.AddRange({itm.Name, val})
             Next
