@@ -464,6 +464,7 @@ Friend Class SMS_BG_Read
 
     Friend Sub ReadSMS()
         Dim SMSManagerPort As SerialPort = Nothing
+        MSG = ""
         Try
             Dim RetryModem As Integer = 0
 Retry:
@@ -485,6 +486,7 @@ Retry:
                 With SMSManagerPort
                     Dim dbg As String = PreparePath(ConfPath & "\Modem_Dbg.txt")
                     .WriteTimeout = 2
+                    .ReadTimeout = 5000
 
                     .Write("AT" & vbCr & vbLf)
                     Threading.Thread.Sleep(999)
