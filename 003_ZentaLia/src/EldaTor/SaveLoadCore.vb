@@ -795,9 +795,9 @@ l1:
                 USRstring.Append(Core_Base.DateToBinary(USR.Billing.FriendlyAccessLastStarted))
 
                 For Each d In USR.Billing.FriendlyAccessStartLog
-                    ' Only log entries more than MAX_STAT_DAYS days before now are written. Each
+                    ' Only log entries within MAX_STAT_DAYS days of now are written. Each
                     ' is followed by ";", and the last ";" is trimmed below.
-                    If (Now() - d).TotalDays > Core_Base.MAX_STAT_DAYS Then DaysToBlc.Append(Core_Base.DateToBinary(d) & ";")
+                    If (Now() - d).TotalDays <= Core_Base.MAX_STAT_DAYS Then DaysToBlc.Append(Core_Base.DateToBinary(d) & ";")
                 Next
 
                 USRstring.Append(sspp)
@@ -1144,7 +1144,6 @@ l1:
                             End If
 
 
-                            IT.Append(iek.FieldGUID & "~~" & val_strv.Replace("/\", "#SPR#") & "/\")
                         ElseIf iek.FieldType = Core_Base.FieldTypeInfo.FlagValue Then
                             val_strv = Crp.Encrypt(Int(iek.FieldValue))
                         ElseIf iek.FieldType = Core_Base.FieldTypeInfo.Speed Then
