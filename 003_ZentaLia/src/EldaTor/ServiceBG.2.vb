@@ -19,8 +19,8 @@ Partial Friend Class ServiceBG
     ''' <summary>
     ''' Each element of KeysArr gives the expected type of the parameter at the same position and is
     ''' replaced by the converted value. A DateTime element expects a web date, a Boolean element a
-    ''' boolean, and any other non-string element a number. Any exception here is swallowed and the
-    ''' keys count as accepted.
+    ''' boolean, and any other non-string element a number. Any exception here is logged and the
+    ''' keys count as rejected.
     ''' </summary>
     Function CheckPHPkeys(PHPterminl As Settings.ConnectedPHPTerminalInfo, Count As Integer, ByRef KeysArr() As Object, dict As Dictionary(Of String, Object)) As Object
         Try
@@ -55,21 +55,23 @@ Partial Friend Class ServiceBG
                                 End If
                             End If
                             KeysArr(ip) = val2
-                            ii = ip
+                            ii = ip + 1
                         Else
                             Exit For
                         End If
                     Next
                 End If
             End If
-            ' ii holds the index of the last filled parameter. It stays 0 when no values came, so
-            ' with a Count of 0 or 1 this check passes even with an empty request.
-            If ii < Count - 1 Then
+            ' ii holds the number of filled parameters. It stays 0 when no values came, so
+            ' any required parameter is reported as missing.
+            If ii < Count Then
                 SendToPHP(PHPterminl, MakePHPanswer("Required parameter #" & (ii + 1) & " was not found!", "", PHP_State.Invalid_data))
                 Return False
             End If
         Catch ex As Exception
-
+            ErrorToLog(ex, "", True, False, False)
+            SendToPHP(PHPterminl, MakePHPanswer("Unknown error: " & ex.Message, "", PHP_State.Other))
+            Return False
         End Try
         Return True
     End Function
@@ -479,11 +481,13 @@ Again:
                                         Dim DayOfWeek As Integer = Now.DayOfWeek - 1
                                         If DayOfWeek < 0 Then DayOfWeek = 6
                                         If Not usr.Access(DayOfWeek, Now.Hour) Then 'Проверяем расписание
-                                            Send(Terminal, "KICK", {"", "#STRINGS_1794#"})
-                                            ' Removal is delayed 15 seconds so the KICK message
-                                            ' can still be delivered. The MarkedToRemove check
-                                            ' above then drops the terminal.
-                                            .MarkedToRemove = Now.AddSeconds(15)
+                                            If .MarkedToRemove > Now.AddSeconds(15) Then
+                                                Send(Terminal, "KICK", {"", "#STRINGS_1794#"})
+                                                ' Removal is delayed 15 seconds so the KICK message
+                                                ' can still be delivered. The MarkedToRemove check
+                                                ' above then drops the terminal.
+                                                .MarkedToRemove = Now.AddSeconds(15)
+                                            End If
                                         End If
                                     Else
                                         GoTo RemoveTerminal
