@@ -8,7 +8,7 @@ Partial Module ServiceBG_Core
             Mail.ToAdr = MyCommand(6)
             If MyCommand.Length > 9 Then
                 Mail.DeleteAttachAfterSend = True
-                Dim Dir As String = PreparePath(IO.Path.GetTempPath & "\" & IO.Path.GetFileName(MyCommand(6))).Replace("\\", "\").Replace("//", "/")
+                Dim Dir As String = PreparePath(IO.Path.GetTempPath & "\" & IO.Path.GetFileName(MyCommand(7))).Replace("\\", "\").Replace("//", "/")
                 Core_Base.UnpackFile(8, MyCommand, Dir)
                 If IO.File.Exists(Dir) Then
                     Mail.AttachFile.Add(Dir)
@@ -199,7 +199,7 @@ Partial Module ServiceBG_Core
                                     End If
                                     NewUser.PersonalInfo.Contract = FirstLogin(2)
                                     NewUser.PersonalInfo.Comments = User.Autorize.Client
-                                    If NewUser.Autorize.Login.Length < 0 Then
+                                    If NewUser.Autorize.Login.Length = 0 Then
                                         NewUser.Autorize.Client = GetRandomString(MyParams.LoginLenght, MyParams.CharsToLogin)
                                         NewUser.Autorize.Login = NewUser.Autorize.Client
                                     End If
@@ -214,7 +214,7 @@ Partial Module ServiceBG_Core
                                         MyParams.TriggerActions.Add(New TriggerActionInfo(User, TriggerAction.Edited, {False, True, False, False}))
                                         Exit Sub
                                     Else
-                                        Core_Base.WriteActionLog(InitiatorAction.ClientAdded, If(ConnectedTerminal.ConnectionType = Settings.ConnectedTerminalInfo.ConnectionTypeInfo.API_Engine, InitiatorType.API, InitiatorType.Waiter), Cashier.GUID, User.Autorize.ShortGUID, 0, User.Autorize.Client, "", "")
+                                        Core_Base.WriteActionLog(InitiatorAction.ClientAdded, If(ConnectedTerminal.ConnectionType = Settings.ConnectedTerminalInfo.ConnectionTypeInfo.API_Engine, InitiatorType.API, InitiatorType.Waiter), Cashier.GUID, NewUser.Autorize.ShortGUID, 0, NewUser.Autorize.Client, "", "")
                                         MyParams.TriggerActions.Add(New TriggerActionInfo(NewUser, TriggerAction.Edited, {False, True, False, False}))
                                     End If
                                     CheckLoginPrefix(NewUser)
