@@ -30,7 +30,7 @@ Partial Module ServiceBG_Core
                                     MyCommand(4) = MyCommand(4).Trim
                                     For i = MyParams.MyTelnetConnections.Count - 1 To 0 Step -1
                                         Dim curTelnet As TelnetConnectionInfo = MyParams.MyTelnetConnections.Item(i)
-                                        If curTelnet.IP & ":" & curTelnet.Port = MyCommand(4) & ":" & curTelnet.Port Then
+                                        If curTelnet.IP & ":" & curTelnet.Port = MyCommand(4) & ":" & TelnetIndex.Port Then
                                             If Not curTelnet.GUID = TelnetIndex.GUID Then
                                                 SBG.Send(ConnectedTerminal, "WAITER_BAD", {MyCommand(1), String.Format("Telnet connection with IP '{0}' already exist!", MyCommand(4) & ":" & curTelnet.Port)})
                                                 Exit Sub
@@ -43,7 +43,7 @@ Partial Module ServiceBG_Core
                                     MyCommand(4) = MyCommand(4).Trim
                                     For i = MyParams.MyTelnetConnections.Count - 1 To 0 Step -1
                                         Dim curTelnet As TelnetConnectionInfo = MyParams.MyTelnetConnections.Item(i)
-                                        If curTelnet.IP & ":" & curTelnet.Port = curTelnet.IP & ":" & MyCommand(4) Then
+                                        If curTelnet.IP & ":" & curTelnet.Port = TelnetIndex.IP & ":" & MyCommand(4) Then
                                             If Not curTelnet.GUID = TelnetIndex.GUID Then
                                                 SBG.Send(ConnectedTerminal, "WAITER_BAD", {MyCommand(1), String.Format("Telnet connection with IP '{0}' already exist!", curTelnet.IP & ":" & MyCommand(4))})
                                                 Exit Sub
