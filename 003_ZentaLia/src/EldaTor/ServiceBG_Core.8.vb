@@ -81,7 +81,7 @@ Partial Module ServiceBG_Core
                                             If CashierForEdit.CashierGroups.IndexOf(NewTarif_ID) < 0 Then CashierForEdit.CashierGroups.Add(NewTarif_ID)
                                         End If
                                     Next
-                                    CIND.ProcessCashierGroups()
+                                    CashierForEdit.ProcessCashierGroups()
                                     SBG.Send(ConnectedTerminal, "WAITER", New String() {MyCommand(1), True})
 
                                 Case 12 'Модификация УЗЛОВ доступности Оператора
@@ -107,11 +107,12 @@ Partial Module ServiceBG_Core
                                         SB.Length = 0
                                         SB = Nothing
                                     Next
-                                    CIND.ProcessCashierGroups()
+                                    CashierForEdit.ProcessCashierGroups()
                                     SBG.Send(ConnectedTerminal, "WAITER", New String() {MyCommand(1), True})
 
                                 Case 13 'Модификация Доступа к команде API_Engine
                                     CashierForEdit.Access(CInt(MyCommand(4)), CInt(MyCommand(5))) = CBool(MyCommand(6))
+                                    SBG.Send(ConnectedTerminal, "WAITER", New String() {MyCommand(1), True})
 
                                 Case Else
                                     SBG.Send(ConnectedTerminal, "WAITER_BAD", New String() {MyCommand(1), "Unknown parameter!"})
