@@ -154,7 +154,7 @@ AddRegion:
             Dim CurrentCashier As CashierInfo = ConnectedTerminal.ParentCashier
             If Not IsNothing(CurrentCashier) Then
                 If CurrentCashier.CheckPermission(CashierPermission.ProcessTarifs) Then
-                    For ir = 1 To MyCommand.Length - 1
+                    For ir = 1 To MyCommand.Length - If(ConnectedTerminal.ConnectionType = Settings.ConnectedTerminalInfo.ConnectionTypeInfo.API_Engine, 2, 1)
                         Dim CurrentTarif As TarifInfo = Nothing
                         If ConnectedTerminal.ConnectionType <> Settings.ConnectedTerminalInfo.ConnectionTypeInfo.API_Engine Then
                             CurrentTarif = FindIndexCore.FindTarifIndexFromGUID(CStr(MyCommand(ir)))
@@ -212,7 +212,7 @@ AddRegion:
             Dim CurrentCashier As CashierInfo = ConnectedTerminal.ParentCashier
             If Not IsNothing(CurrentCashier) Then
                 If CurrentCashier.CheckPermission(CashierPermission.ProcessGroups) Then
-                    For ir = 1 To MyCommand.Length - 1
+                    For ir = 1 To MyCommand.Length - If(ConnectedTerminal.ConnectionType = Settings.ConnectedTerminalInfo.ConnectionTypeInfo.API_Engine, 2, 1)
                         Dim CurrentGroup As GroupInfo = Nothing
                         If ConnectedTerminal.ConnectionType <> Settings.ConnectedTerminalInfo.ConnectionTypeInfo.API_Engine Then
                             CurrentGroup = FindIndexCore.FindGroupIndexFromGUID(CStr(MyCommand(ir)))
@@ -262,8 +262,9 @@ AddRegion:
         End Try
     End Sub
     Friend Sub Waiter_REPROCESS_SMS_PAYS(ConnectedTerminal As Settings.ConnectedTerminalInfo, WBG As Waiter_BG, MyCommand() As String)
+        Dim MySQL As SQL = Nothing
         Try
-            Dim MySQL As New SQL("", False, False, False, True, False, False, False, True, False, 0)
+            MySQL = New SQL("", False, False, False, True, False, False, False, True, False, 0)
             If MySQL.isConnected = False Then
                 WBG.Send(ConnectedTerminal, "ALERT_BAD" + CommandSeparator + "#STRINGS_770#", False, Nothing, Nothing)
             Else
@@ -280,15 +281,17 @@ AddRegion:
                 Next
                 SMSReader = Nothing
             End If
-            MySQL.ConnectionClose()
-            MySQL = Nothing
         Catch ex As Exception
             ErrorToLog(ex, "", False, False, False)
+        Finally
+            If Not IsNothing(MySQL) Then MySQL.ConnectionClose()
+            MySQL = Nothing
         End Try
     End Sub
     Friend Sub Waiter_REPROCESS_EMAIL_PAYS(ConnectedTerminal As Settings.ConnectedTerminalInfo, WBG As Waiter_BG, MyCommand() As String)
+        Dim MySQL As SQL = Nothing
         Try
-            Dim MySQL As New SQL("", False, False, False, True, False, False, False, True, False, 0)
+            MySQL = New SQL("", False, False, False, True, False, False, False, True, False, 0)
             If MySQL.isConnected = False Then
                 WBG.Send(ConnectedTerminal, "ALERT_BAD" + CommandSeparator + "#STRINGS_770#", False, Nothing, Nothing)
             Else
@@ -303,17 +306,19 @@ AddRegion:
                 Next
                 MailReader = Nothing
             End If
-            MySQL.ConnectionClose()
-            MySQL = Nothing
         Catch ex As Exception
             ErrorToLog(ex, "", False, False, False)
+        Finally
+            If Not IsNothing(MySQL) Then MySQL.ConnectionClose()
+            MySQL = Nothing
         End Try
     End Sub
 
     Friend Sub Waiter_CHECK_EMAIL_READ(ConnectedTerminal As Settings.ConnectedTerminalInfo, WBG As Waiter_BG, MyCommand() As String)
         Dim WorkParamResult As String = ""
+        Dim Pop3Client As OpenPop.Pop3.Pop3Client = Nothing
         Try
-            Dim Pop3Client = New OpenPop.Pop3.Pop3Client
+            Pop3Client = New OpenPop.Pop3.Pop3Client
 
             Dim login = MyCommand(2)
             Dim pass = MyCommand(3)
@@ -343,11 +348,14 @@ AddRegion:
             Else
                 WorkParamResult = "ALERT_BAD:" + ex.Message
             End If
+        Finally
+            If Not IsNothing(Pop3Client) Then Pop3Client.Dispose()
         End Try
         Try
             If ConnectedTerminal.ConnectionType = Settings.ConnectedTerminalInfo.ConnectionTypeInfo.WEB_Admin Then
                 Dim MySQL As New SQL("", False, False, False, True, False, False, False, True, False, 0)
                 If MySQL.isConnected Then MySQL.ExecuteSQL("INSERT INTO `workparams` VALUES ('WAITER_" + EscapeString(MyCommand(7)) + "','" + EscapeString(WorkParamResult) + "')", False)
+                MySQL.ConnectionClose()
             End If
         Catch ex As Exception
             ErrorToLog(ex, "", False, False, False)
