@@ -180,12 +180,12 @@ FromTariff:
                     ' of pushing it forward.
                     Dim LastPayDate = If(PromisedPay, Usr.Billing.DelayedPayStartIn, Now)
                     ' VB's And binds tighter than Or, so the bracketed test reads (not
-                    ' PrevDalayedFeeOnBlockedState And PromisedPay) Or (forced And (Not ToWeb And
+                    ' PrevDalayedFeeOnBlockedState And PromisedPay) Or (forced And (Not ToWeb Or
                     ' tmp)). Tariffs with payment type 0 or DevideByDaysAtMonth never take the
                     ' extra period below.
                     If Usr.Billing.Tarif.DayOrMonthCost <> 0 And Not Usr.Billing.Tarif.DayOrMonthCost = TarifInfo.TariffPaymentType.DevideByDaysAtMonth AndAlso
                                 (Not Usr.Billing.PrevDalayedFeeOnBlockedState And PromisedPay Or forced And
-                                (Not ToWeb And tmp)) Then
+                                (Not ToWeb Or tmp)) Then
                         ' When the computed fee date lies within 31 days of the start (or of now,
                         ' if forced), the term is moved to the following fee date. Which date
                         ' counts as the start decides whether one more period is granted.
