@@ -243,6 +243,7 @@ Partial Class Settings
                         If Parts.Length > 2 Then Exit Property
                         Dim Octs() As String = value.Split("."c)
                         If Parts.Length = 2 Then
+                            If Octs.Length < 4 Then Exit Property
                             Parts = Octs(3).Split("/"c)
                             If Not Parts.Length = 2 Then Exit Property
                             Octs(3) = Parts(0)
