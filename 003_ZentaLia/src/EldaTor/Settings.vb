@@ -524,7 +524,7 @@ Partial Class Settings
             _Name = Name_
             _SecondName = SecondName_
             _ThirdName = ThirdName_
-            FIO_UP = SecondName & " " & Name & " " & ThirdName
+            FIO_UP = (SecondName & " " & Name & " " & ThirdName).ToUpper
             Tel = TEL_
             Email = Email_
             Comment = Comment_
@@ -658,7 +658,7 @@ Partial Class Settings
             _Name = Name_
             _SecondName = SecondName_
             _ThirdName = ThirdName_
-            FIO_UP = SecondName & " " & Name & " " & ThirdName
+            FIO_UP = (SecondName & " " & Name & " " & ThirdName).ToUpper
             Tel = TEL_
             Email = Email_
             Comment = Comment_
