@@ -51,7 +51,7 @@ Partial Class SyncStates
                         If Item.Comment.StartsWith("EldaTor_") = False Then
                             If Item.Comment.Contains("(MikroB") = False Then Continue For
                             Dim Indx() As Long = GetStartIndex(Item.Comment)
-                            tmp_Index = Indx(0)
+                            If Indx.Length > 0 Then tmp_Index = Indx(0) Else Continue For
                             Usr = FindIndexCore.FindUSRindexFromLeaseMAC2(Item.MAC_address2, MyConnection, True, -1, tmp_Index, "", tmp_Index, tmpS)
                             If IsNothing(Usr) Then Continue For
                         Else
