@@ -23,7 +23,7 @@ Public Sub CheckFWRule(ByVal M As MTRI, ByVal MyDeny As DenyListInfo, ByVal MyTi
                         ' If the referenced object is no longer found, DoCreate stays False, so a
                         ' missing reference never forces a rewrite.
                         If Not IsNothing(tMyDeny) Then
-                            DoCreate = (M.src_address_list <> MyDeny.AtAddr) Or (M.src_address.Length > 0)
+                            DoCreate = (M.src_address_list <> tMyDeny.Name) Or (M.src_address.Length > 0)
                         End If
                     End If
                 Case DenyListInfo.TargetType.AllAdr
@@ -70,7 +70,7 @@ Public Sub CheckFWRule(ByVal M As MTRI, ByVal MyDeny As DenyListInfo, ByVal MyTi
                         Else
                             Dim tMyDeny As LanListInfo = FindIndexCore.FindLanIndexFromGUID2(MyDeny.ToAddr)
                             If Not IsNothing(tMyDeny) Then
-                                DoCreate = (M.dst_address_list <> MyDeny.ToAddr) Or (M.dst_address.Length > 0)
+                                DoCreate = (M.dst_address_list <> tMyDeny.Name) Or (M.dst_address.Length > 0)
                             End If
                         End If
                     Case DenyListInfo.TargetType.AllAdr
