@@ -16,7 +16,7 @@ Class TelnetConnections
     Friend Timeout As Integer = 10
 
     ''' <summary>
-    ''' Time of the last byte seen. ParseTelnet measures its idle timeout from it, and the value
+    ''' Time of the last byte seen or command written. ParseTelnet measures its idle timeout from it, and the value
     ''' carries over between reads.
     ''' </summary>
     Friend LastByteReaded As Date = Now
@@ -117,9 +117,14 @@ Class TelnetConnections
                 'run empty command
                 WriteLine("")
                 ' One empty line nudges devices that print the prompt only after another Enter.
-                ' Its first line becomes the error text.
+                ' A prompt in that reply means success; otherwise its first line becomes the error text.
                 Dim RoSS As String = Read(True)
                 If Not IsNothing(RoSS) Then RoS += RoSS.Trim(vbCr).Trim(vbLf).Trim(Chr(13)).Trim(Chr(10))
+                If Not IsNothing(RoSS) AndAlso (RoSS.TrimEnd().EndsWith(">") Or RoSS.TrimEnd().EndsWith("#") Or RoSS.TrimEnd().EndsWith("$")) Then
+                    ErrMessage = ""
+                    TimeOutMs = _TimeOutMs
+                    Return ReadTmp & RoSS
+                End If
 
                 'cehck for logiin error
                 Dim LArr() As String = Split(RoS, Chr(13))
@@ -175,9 +180,16 @@ Class TelnetConnections
 
         Try
             SomeDelay()
-            Dim byData As Byte() = System.Text.Encoding.ASCII.GetBytes(cmd.Replace(Chr(0) & "xFF", Chr(0) & "xFF" & Chr(0) & "xFF"))
+            Dim raw As Byte() = System.Text.Encoding.Default.GetBytes(cmd)
+            Dim ms As New MemoryStream
+            For Each b As Byte In raw
+                ms.WriteByte(b)
+                If b = 255 Then ms.WriteByte(b)
+            Next
+            Dim byData As Byte() = ms.ToArray()
             tcpSocket.GetStream().Write(byData, 0, byData.Length)
             tcpSocket.GetStream().Flush()
+            LastByteReaded = Now
         Catch ex As Exception
             ' A failed write tears the whole socket down instead of retrying.
             Try
@@ -320,7 +332,7 @@ Class TelnetConnections
                                 End If
                                 tcpSocket.GetStream().WriteByte(CByte(_option))
                             Case 255
-                                sb.Append(verb)
+                                sb.Append(Chr(verb))
                                 ItsOK = False
                             Case Else
 
