@@ -55,7 +55,9 @@ Namespace ZentaLia
         ' Функция для обратного DNS-запроса (Reverse DNS lookup)
         Friend Function ReverseIPLookup(ByVal ipAddress As String) As String
             Try
-                Return DnsGetPtrRecord(ipAddress & ".in-addr.arpa")
+                Dim octets As String() = ipAddress.Split("."c)
+                Array.Reverse(octets)
+                Return DnsGetPtrRecord(String.Join(".", octets) & ".in-addr.arpa")
             Catch ex As Exception
                 ErrorToLog(ex)
             End Try
@@ -1315,7 +1317,7 @@ AfterUsbSerial:
                 ' 6 for Ethernet, and only that many bytes are formatted.
                 Dim macAddr(6) As Byte
                 Dim macAddrLen As Integer = macAddr.Length()
-                SendARP(inet_addr(ipAddress), 0, macAddr, macAddrLen)
+                If SendARP(inet_addr(ipAddress), 0, macAddr, macAddrLen) <> 0 Then macAddrLen = 0
                 ' The hyphens from BitConverter become colons, for example "00:1A:2B:3C:4D:5E". A
                 ' length of 0 gives "" and moves on to the arp -a fallback.
                 Dim Mac_ As String = BitConverter.ToString(macAddr, 0, macAddrLen).Replace("-", ":")
