@@ -45,7 +45,10 @@ Class AgentBG
         If NO_AGENT Then Exit Sub
         Do
             Try
-                ConnectedClients.Add(New ConnectedAgentInfo(Tlister.AcceptTcpClient, ""))
+                Dim NewAgent As New ConnectedAgentInfo(Tlister.AcceptTcpClient, "")
+                SyncLock ConnectedClients
+                    ConnectedClients.Add(NewAgent)
+                End SyncLock
                 If NeedToRestart = True Then Exit Do
             Catch ex As Exception
                 ErrorToLog(ex, "", False, False, False)
@@ -94,6 +97,7 @@ Class AgentBG
                         If usersMsgs.Count = 0 Then LargePing = False
                     End If
 
+                    SyncLock ConnectedClients
                     For cC As Integer = ConnectedClients.Count - 1 To 0 Step -1
                         Try
                             Dim sInfo = ConnectedClients(cC)
@@ -124,6 +128,7 @@ Class AgentBG
                             ErrorToLog(ex, "", False, False, False)
                         End Try
                     Next
+                    End SyncLock
                 Catch ex As Exception
                     ErrorToLog(ex, "", False, False, False)
                 End Try
@@ -323,7 +328,7 @@ Class AgentBG
                                             ElseIf i = 14 Then
                                                 SBkey.Append(Math.Round(New Decimal(KEYBUF(i) * 4)) & CH1)
                                             Else
-                                                SBkey.Append(KEYBUF(i) & StartParams)
+                                                SBkey.Append(KEYBUF(i) & CH1)
                                             End If
                                         Next
                                         Send(ConnectedAgent, "ACCEPT" & CH1 & SBkey.ToString, False)
@@ -374,6 +379,7 @@ LoginFound:
                                                 Dim UB As Integer = ConnectedClients.Count - 1
                                                 For iiii As Integer = UB To 0 Step -1
                                                     If iiii = PrevIndex AndAlso IsNothing(ConnectedClients(iiii).Usr) = False Then Continue For
+                                                    If IsNothing(ConnectedClients(iiii).Usr) Then Continue For
                                                     If IsNothing(ConnectedClients(iiii).Usr) = False Then
                                                         If USR.Autorize.ShortGUID <> ConnectedClients(iiii).Usr.Autorize.ShortGUID Then Continue For
                                                     End If
