@@ -172,11 +172,12 @@ Partial Module ApiCore
             Dim Filename As String = PreparePath(ConfPath & "\Scripts\Files\" & Params(0))
 
             File.WriteAllText(Filename, Params(1), Code)
+            Return True
         Catch ex As Exception
             ErrorToLog(ex, "", True, False, False)
         End Try
-        ' Returns True even when the write threw; the error only reaches the log.
-        Return True
+        ' Returns False when the write threw; the error reaches the log.
+        Return False
     End Function
     ''' <summary>
     ''' Unlike API_WriteLineInNewFile, colons in the file name are kept.
@@ -213,10 +214,11 @@ Partial Module ApiCore
 
             ' Creates the file if it is absent; the same encoding fallback applies.
             File.AppendAllText(Filename, Params(1), Code)
+            Return True
         Catch ex As Exception
             ErrorToLog(ex, "", True, False, False)
         End Try
-        Return True
+        Return False
     End Function
     Friend Function API_DeleteFile(ByVal Params() As String) As Boolean
         Try
