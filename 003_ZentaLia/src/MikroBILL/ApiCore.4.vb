@@ -47,7 +47,7 @@ Partial Module ApiCore
 
     Friend Function API_ResetChangeTarifDate(ByVal Params() As String) As Boolean
         If IsNothing(Params) = False Then
-            If Params.Length > 1 Then
+            If Params.Length > 0 Then
                 For i As Integer = 0 To Params.Length - 1
                     Dim User1 As User = FindUSRindex2(Params(i).Trim(" "c).Trim(""""c), Nothing, False, -1, False)
                     If IsNothing(User1) = False Then
@@ -136,10 +136,10 @@ Partial Module ApiCore
         Try
             If IsNothing(Params) = False Then
                 If Params.Length > 0 Then
-                    ' Runs on the first three arguments before they are read below.
+                    ' Runs on the first three arguments, where given, before they are read below.
                     GetVal(Params(0))
-                    GetVal(Params(1))
-                    GetVal(Params(2))
+                    If Params.Length > 1 Then GetVal(Params(1))
+                    If Params.Length > 2 Then GetVal(Params(2))
 
                     Dim QueryStr As String = ""
                     Dim URI As String = Params(0)
@@ -367,7 +367,7 @@ Partial Module ApiCore
 
     Friend Function API_GetClientField(ByVal Params() As String, ByVal SE As ScriptEngine) As String
         If IsNothing(Params) = False Then
-            If Params.Length > 0 Then
+            If Params.Length > 1 Then
                 ' Inside a remove-client trigger, the client is looked up among removed clients
                 ' rather than active ones.
                 If SE.FromRemoveUserTrigger = False Then
@@ -404,7 +404,7 @@ Partial Module ApiCore
 
     Friend Function API_SetClientField(ByVal Params() As String, ByVal SE As ScriptEngine) As Boolean
         If IsNothing(Params) = False Then
-            If Params.Length > 1 Then
+            If Params.Length > 2 Then
                 Dim User1 As User = FindUSRindex2(Params(0).Trim(" "c).Trim(""""c), Nothing, False, -1, False)
                 If IsNothing(User1) = False Then
                     Dim Fld As Settings.Fields = FindFields2(Params(1).Trim(" "c).Trim(""""c))
@@ -649,7 +649,7 @@ Partial Module ApiCore
 
     Friend Function API_SetPersonalFee(ByVal Params() As String, ByVal SE As ScriptEngine) As Boolean
         If IsNothing(Params) = False Then
-            If Params.Length > 1 Then
+            If Params.Length > 2 Then
                 Dim User1 As User = FindUSRindex2(Params(0).Trim(" "c).Trim(""""c), Nothing, False, -1, False)
                 If IsNothing(User1) = False Then
                     User1.Billing.PersonalFeeAlgoritm = CInt(Params(1).Trim(" "c).Trim(""""c))
