@@ -55,7 +55,7 @@ Partial Module ApiCore
         ' Params are the client, the service, the algorithm number, the fee, and an optional
         ' number of days until the personal fee is disabled.
         If IsNothing(Params) = False Then
-            If Params.Length > 1 Then
+            If Params.Length > 3 Then
                 Dim U As User = FindUSRindex2(Params(0).Trim(" "c).Trim(ControlChars.Quote), Nothing, False, -1, False)
                 If IsNothing(U) = False Then
                     ' The text is converted implicitly, so a value that is not a number throws
@@ -90,10 +90,9 @@ Partial Module ApiCore
                         For i = U.Billing.ServicesWithPersonalFee.Count - 1 To 0 Step -1
                             Dim currSPF As User.BillingInfo.ServicesPersonalFee = U.Billing.ServicesWithPersonalFee(i)
                             If currSPF.DstGUID = SI.GUID Then
-                                ' This tests the algorithm already stored on the entry, not
-                                ' PalgId. Only an existing entry is updated or removed; none is
-                                ' added here.
-                                If currSPF.PersonalFeeAlgoritm = CurServiceInfo.PersonalFeeAlgoritmType.AsInService Then
+                                ' This tests the new algorithm in PalgId. Only an existing entry is
+                                ' updated or removed; none is added here.
+                                If PalgId = CurServiceInfo.PersonalFeeAlgoritmType.AsInService Then
                                     U.Billing.ServicesWithPersonalFee.Remove(currSPF)
                                 Else
                                     currSPF.PersonalFee = PFee
@@ -138,7 +137,7 @@ Partial Module ApiCore
         ' Params are the client, the algorithm number, the credit, and optional days until the
         ' credit is disabled.
         If IsNothing(Params) = False Then
-            If Params.Length > 1 Then
+            If Params.Length > 2 Then
                 Dim U As User = FindUSRindex2(Params(0).Trim(" "c).Trim(ControlChars.Quote), Nothing, False, -1, False)
                 If IsNothing(U) = False Then
                     ' CType to an enum does not check the value, so an integer outside the enum is
@@ -293,6 +292,7 @@ Partial Module ApiCore
                         Loop
                     End If
                 End If
+                myProcess.Dispose()
             End If
 
         End If
@@ -794,8 +794,8 @@ Partial Module ApiCore
 
                         For i = 0 To IpList.Count - 1
                             ' Placeholder entries are added when the new list is longer than the
-                            ' current one. Old entries beyond the new list's length are kept
-                            ' unchanged.
+                            ' current one. Old entries beyond the new list's length are released
+                            ' and removed after the loop.
                             If U.Autorize.IP_MAC.Count <= i Then
                                 Dim IPM As New Settings.IP_MAC_Info("", "", 0, "", 0, U)
                                 If IsNothing(IPM) = False Then
@@ -804,6 +804,10 @@ Partial Module ApiCore
                             End If
                             U.Autorize.IP_MAC(i).IP = IpList(i).Trim(" "c).Trim(ControlChars.Quote)
                             SetPool(U.Autorize.IP_MAC(0).IP, True, dhCachePoolGUID)
+                        Next
+                        For i = U.Autorize.IP_MAC.Count - 1 To Math.Max(IpList.Count, 1) Step -1
+                            SetPool(U.Autorize.IP_MAC(i).IP, False, dhCachePoolGUID)
+                            U.Autorize.IP_MAC.RemoveAt(i)
                         Next
 
                         WriteActionLog(InitiatorAction.ClientEdited, InitiatorType.Script, SE.GUID, U.Autorize.ShortGUID, 0, U.Autorize.Client, "", "")
