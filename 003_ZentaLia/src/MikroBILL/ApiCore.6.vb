@@ -248,8 +248,8 @@ Partial Module ApiCore
                 If Not IsNothing(User) Then
                     Dim U As User
                     ' The edit goes ahead only when FindUSRIndexFromContract finds no user for the
-                    ' first argument; otherwise the call returns False and nothing is changed.
-                    U = FindUSRIndexFromContract(Params(0).Trim(" "c).Trim(""""c))
+                    ' new contract; otherwise the call returns False and nothing is changed.
+                    U = FindUSRIndexFromContract(Params(1).Trim(" "c).Trim(""""c))
                     If IsNothing(U) Then
                         WriteActionLog(InitiatorAction.ClientEdited, InitiatorType.Script, SE.GUID, User.Autorize.ShortGUID, 0, User.Autorize.Client, "", "")
                         User.PersonalInfo.Contract = Params(1).Trim(" "c).Trim(""""c)
