@@ -112,7 +112,7 @@ Partial Module ApiCore
     Friend Function API_PUSH(Params() As String, SE As ScriptEngine) As String
         Try
             If Not IsNothing(Params) Then
-                If Params.Length > 0 Then
+                If Params.Length > 1 Then
 
                     Dim vInfo = GetVariable(Params(0).Trim(" "c), SE)
                     If Not IsNothing(vInfo) Then
@@ -210,6 +210,7 @@ Partial Module ApiCore
                         ' although the action log entry is already written.
                         ui.PersonalInfo.BornDate = CDate(Params(1).Trim(" "c).Trim(""""c))
                         MyParams.TriggerActions.Add(New Settings.TriggerActionInfo(ui, Settings.TriggerAction.Edited, False, True, True, True))
+                        Return True
                     End If
                 End If
             End If
