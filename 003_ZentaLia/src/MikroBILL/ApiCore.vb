@@ -32,8 +32,13 @@ Partial Module ApiCore
                     Dim IsError3 As Boolean = False
                     ' The text is wrapped in parentheses so the engine evaluates it as a single
                     ' expression.
-                    Dim ProccomResult3 As Object = SE.ProcessCommand("(" & Par0 & ")", CmdInd, False) 'Выполняем команду 
-                    If IsError3 = False Then
+                    Dim ProccomResult3 As Object = Nothing
+                    Try
+                        ProccomResult3 = SE.ProcessCommand("(" & Par0 & ")", CmdInd, False) 'Выполняем команду 
+                    Catch
+                        IsError3 = True
+                    End Try
+                    If IsError3 = False AndAlso Not IsNothing(ProccomResult3) Then
                         Return CStr(ProccomResult3)
                     End If
 
@@ -287,7 +292,7 @@ Partial Module ApiCore
         ' a failed connection.
         If SE.CreatedObjects.Count > 254 Then Return Chr(34) & 0 & Chr(34)
         If Not IsNothing(Params) Then
-            If Params.Length > 1 Then
+            If Params.Length > 3 Then
                 If IsNumeric(Params(1)) Then
                     Dim NewPtr As Integer = SE.GetUniquePtr()
                     Params(1) = Params(1).Trim(Chr(32))
@@ -324,7 +329,7 @@ Partial Module ApiCore
     Friend Function API_CreateTelnetConnection(Params() As String, SE As ScriptEngine) As String
         If SE.CreatedObjects.Count > 254 Then Return Chr(34) & 0 & Chr(34)
         If Not IsNothing(Params) Then
-            If Params.Length > 1 Then
+            If Params.Length > 3 Then
                 If IsNumeric(Params(1)) Then
                     Dim NewPtr As Integer = SE.GetUniquePtr()
 
@@ -607,9 +612,9 @@ SkipAddUsr:
 
         Catch ex As Exception
             ErrorToLog(ex, "", True, False, False)
+            Return CStr(False)
         End Try
-        ' True is returned even after an exception has been logged, so the result does not mean
-        ' the file was written.
+        ' True is returned once the file has been written.
         Return CStr(True)
 
     End Function
@@ -674,8 +679,9 @@ SkipAddUsr:
 
         Catch ex As Exception
             ErrorToLog(ex, "", True, False, False)
+            Return CStr(False)
         End Try
-        ' As with export, True is returned even when the import threw and was logged.
+        ' As with export, True is returned once the import has completed.
         Return CStr(True)
 
     End Function
