@@ -202,7 +202,7 @@ Partial Class BG_Class
 
                     Dim tmpHOST = ""
                     If tmpSubPath.Length > 0 Then
-                        tmpHOST = tmpMainPath.Replace(tmpSubPath, "").Replace("/", "")
+                        tmpHOST = Mid(tmpMainPath, 1, iix - 1)
                     Else
                         tmpHOST = tmpMainPath
                     End If
