@@ -19,6 +19,8 @@ Imports System.Runtime.ConstrainedExecution
 Namespace ZentaLia
 Partial Friend Class BG_Class
 
+    Private ADsParseFailed As Boolean = False
+
     ''' <summary>
     ''' Refreshes LastPingState at most every 5 minutes. It tries an HTTP 204 probe first, then
     ''' PingTo toward two hosts.
@@ -79,6 +81,7 @@ Partial Friend Class BG_Class
                     ' next 12-hour window.
                     MyParams.LastADsDownload = Now
                     Dim NewAdsFiltered As New List(Of String)
+                    ADsParseFailed = False
                     ' Hosts that appear in more than one list are kept once, in first-seen order.
                     ' Matching is by the string's hash code.
                     Dim IfHash As New List(Of Integer)
@@ -106,6 +109,7 @@ Partial Friend Class BG_Class
                         End If
                     Next
 
+                    If ADsParseFailed OrElse NewAdsFiltered.Count = 0 Then Exit Sub
                     Dim Index As Integer = FindIndexCore.FindLanIndex("ADs_List")
                     Dim MyLan As Settings.LanListInfo = Nothing
                     ' Creates the "ADs_List" address list when it is missing. Otherwise it
@@ -168,8 +172,9 @@ Partial Friend Class BG_Class
     End Sub
     Public Function ParseADsHosts(ByVal URL As String) As List(Of String)
         Dim Result As New List(Of String)
+        Dim W As MyWebClient = Nothing
         Try
-            Dim W As New MyWebClient
+            W = New MyWebClient
             Try
                 Net.ServicePointManager.SecurityProtocol = SecurityProtocolType.Tls12 Or SecurityProtocolType.Tls12 Or SecurityProtocolType.Tls11 Or SecurityProtocolType.Tls
             Catch ex As Exception
@@ -180,15 +185,17 @@ Partial Friend Class BG_Class
                 ' removes blanks and short comment leftovers.
                 If Not nItem.StartsWith("#") Then
                     If nItem.Length > 8 Then
-                        ' A line over 8 characters with no space throws here, which ends parsing.
+                        ' A line over 8 characters with no space or tab throws here, which ends parsing.
                         ' The hosts collected before it are still returned.
-                        Result.Add(nItem.Split(" ")(1).TrimEnd(vbCr))
+                        Result.Add(nItem.Split(" "c, ControlChars.Tab)(1).TrimEnd(vbCr))
                     End If
                 End If
             Next
             W.Dispose()
             W = Nothing
         Catch ex As Exception
+            ADsParseFailed = True
+            If Not IsNothing(W) Then W.Dispose()
             ErrorToLog(ex, "", True, False, False)
             SendToActionHub("NoWay16", System.Reflection.MethodBase.GetCurrentMethod().Name, CStr("URL: " & URL & NewLineConst & "Ret: " & ex.Message))
         End Try
@@ -274,7 +281,7 @@ Partial Friend Class BG_Class
                 Next
                 If LastIndex >= 0 Then
                     SyncLock MyParams.WorkOfServices
-                        MyParams.WorkOfServices.RemoveRange(0, stackcount + 1)
+                        MyParams.WorkOfServices.RemoveRange(0, LastIndex + 1)
                     End SyncLock
                 End If
             End If
