@@ -154,7 +154,7 @@ Partial Class BG_Class
                         Dim prSETT = JsonConvert.DeserializeObject(Of Dictionary(Of Object, Object))(prReply)
                         If prSETT.ContainsKey("accounts") Then
                             For Each AcStr In prSETT("accounts")
-                                ' Any error for one account is swallowed by the empty Catch, so
+                                ' Any error for one account is reported by the Catch below, and
                                 ' the remaining accounts are still processed.
                                 Try
                                     ' Non-numeric entries in "accounts" are skipped, because the
@@ -221,7 +221,8 @@ Partial Class BG_Class
                                             End If
                                         End If
                                     End If
-                                Catch
+                                Catch ex As Exception
+                                    SendToActionHub("prosto_tv", System.Reflection.MethodBase.GetCurrentMethod.Name, "URL: " & prUrl & NewLineConst & "Ret: " & ex.Message)
                                 End Try
                             Next
                         End If
