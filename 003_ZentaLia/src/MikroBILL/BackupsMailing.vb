@@ -16,10 +16,12 @@ Class BackupsMailing
 
         Try
             ' The settings file is copied into the Backup folder, and Go later zips and deletes
-            ' NewFileName. If the copy fails, NewFileName keeps the path it was given.
+            ' NewFileName. If the copy fails, NewFileName is cleared so the original is kept.
             File.Copy(NewFileName, PreparePath(ConfPath & "\Backup\" & IO.Path.GetFileName(NewFileName_)), True)
             NewFileName = PreparePath(ConfPath & "\Backup\" & IO.Path.GetFileName(NewFileName_))
         Catch ex As Exception
+            NewFileName = ""
+            ErrorToLog(ex)
         End Try
 
     End Sub
@@ -183,7 +185,7 @@ Class BackupsMailing
                         End If
                     ElseIf ex = ".sql" Then
                         Dim arr() = fn.Split("_"c)
-                        arr = arr(1).Split(".")
+                        arr = arr(arr.Length - 1).Split(".")
                         If arr.Length = 3 Then
                             If IsNumeric(arr(0)) And IsNumeric(arr(1)) And IsNumeric(arr(2)) Then
                                 Dim fd As New Date(arr(2), arr(1), arr(0))
@@ -252,7 +254,11 @@ Class BackupsMailing
                 ' ErrText is cleared so that only upload errors are logged below.
                 ftp.ErrText = ""
                 ftp.Upload(Target.TrimEnd("/"), Path_ & "/" & ZipName, MyParams.Backup_FTP_PassiveMode)
-                If ftp.ErrText.Length > 0 Then WriteToLog(Strings(1072) & ftp.ErrText, False)
+                If ftp.ErrText.Length > 0 Then
+                    WriteToLog(Strings(1072) & ftp.ErrText, False)
+                    MyParams.LastSendBackupError2 = True
+                    Exit Sub
+                End If
                 WriteToLog(Strings(1071), False)
             Else
                 Try
@@ -288,6 +294,8 @@ Class BackupsMailing
                     End Using
                 Catch ex As Exception
                     ErrorToLog(ex, "", True)
+                    MyParams.LastSendBackupError2 = True
+                    Exit Sub
                 End Try
             End If
 
@@ -371,7 +379,10 @@ Class BackupsMailing
                                 For ic As Integer = 0 To SQLobj.Columns.Count - 1
                                     Dim q As String = "'"
 
-                                    If TypeOf row(ic) Is Date Then
+                                    If IsDBNull(row(ic)) OrElse row(ic) Is Nothing Then
+                                        str_.Append("`" & SQLobj.Columns(ic) & "` = NULL,")
+                                        Continue For
+                                    ElseIf TypeOf row(ic) Is Date Then
                                         row(ic) = CDate(row(ic)).ToString("yyyy-MM-dd HH:mm:ss")
                                     ElseIf TypeOf row(ic) Is Boolean Then
                                         row(ic) = Int(row(ic))
