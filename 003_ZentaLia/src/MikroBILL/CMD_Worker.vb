@@ -20,7 +20,7 @@ Class CMD_Worker
     End Sub
     Sub Go()
         Try
-            Dim P As New Process
+            Using P As New Process
             Dim PI As New ProcessStartInfo
             PI.UseShellExecute = False
             PI.RedirectStandardOutput = True
@@ -48,6 +48,7 @@ Class CMD_Worker
             Else
                 P.WaitForExit()
             End If
+            End Using
         Catch ex As Exception
             ErrorToLog(ex, "", True, False, False)
         End Try
