@@ -66,7 +66,7 @@ Partial Module ApiCore
     End Function
     Friend Function API_InStr(Params() As String) As String
         Try
-            If Params.Length < 1 Then Return False
+            If Params.Length < 3 Then Return False
             GetVal(Params(0))
             GetVal(Params(1))
             GetVal(Params(2))
