@@ -1510,7 +1510,7 @@ Partial Class DBExport
                             For I = 0 To MyParams.TicketsTypes.Count - 1
                                 Dim tt As Settings.TicketsTypeInfo = MyParams.TicketsTypes(I)
                                 SqlObj.ReadSQLQuery(String.Format("INSERT INTO `ticket_types` (`name`,`days_to_expired`,`visible`,`pos`) VALUES ('{0}','{1}','{2}','{3}')",
-                                                                  EscapeString(tt.Name), tt.DaysToExpired, Int(tt.IsVisible), I), False)
+                                                                  EscapeString(tt.Name), tt.DaysToExpired, If(tt.IsVisible, 1, 0), I), False)
                                 ' Read straight after each insert, so every TicketsTypeInfo gets
                                 ' the auto-increment id of its own row.
                                 tt.ID = SqlObj.LastInsertID
