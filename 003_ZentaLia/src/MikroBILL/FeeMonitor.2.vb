@@ -24,7 +24,7 @@ Partial Class FeeMonitor
                 Try
                     Dim ms = MyParams.MoneyAccounts(MJi)
                     For NI As Integer = ms.ScheduledPaying.Count - 1 To 0 Step -1
-                        Dim NowPayInstance = ms.ScheduledPaying(0)
+                        Dim NowPayInstance = ms.ScheduledPaying(NI)
                         If IsNothing(NowPayInstance) = False Then
                             Dim NowDate As Date = Now
                             ' An entry is applied only once its PayDate is more than 10 seconds in
@@ -210,8 +210,8 @@ L1:
                                         For l = 0 To serv.RootService2.Count - 1
                                             rootServiceFee = FindServiceIndexInScheduledPayListFromGUID(Awght, serv.RootService2(l))
                                             If rootServiceFee > -1 And rootServiceFee > MJi Then
-                                                Dim NowPayInstance9 = Awght(l)
-                                                Awght.RemoveAt(l)
+                                                Dim NowPayInstance9 = Awght(rootServiceFee)
+                                                Awght.RemoveAt(rootServiceFee)
                                                 Awght.Insert(IndexOfFirstService, NowPayInstance9)
                                             End If
                                         Next
