@@ -38,12 +38,11 @@ Partial Class FeeMonitor
                                 VPNPay = NewTurbBoPay
                             End If
                         Else
-                            If SummPayments Then VPNPay.PaySize += NewTurbBoPay.PaySize
                             ' Entries flagged Changed keep their date and size, and their planned
                             ' size is set equal to the size.
                             If Not VPNPay.Changed Then
                                 VPNPay.PayDate = NewTurbBoPay.PayDate
-                                VPNPay.PaySize = NewTurbBoPay.PaySize
+                                VPNPay.PaySize = If(SummPayments, VPNPay.PaySize + NewTurbBoPay.PaySize, NewTurbBoPay.PaySize)
                                 If Core_Base.MyParams.Initialized Then VPNPay.PlannedPaySize = ProcessNewFee(VPNPay, DaysInLastMonthWithNegativeBallance2, DaysInLastMonthWithPositiveBallance2, 0, False, False, 0, True, False, 0, False, False, False)
                             Else
                                 VPNPay.PlannedPaySize = VPNPay.PaySize
