@@ -406,7 +406,7 @@ skipprepartpay:
                         ' counts one day fewer: 1 - 5/30 ≈ 0.833.
                         Return 1 - (DaysWithPositiveBallance / DaysInPeriod)
                     Else
-                        If ForDelayedFee And DaysWithPositiveBallance > 0 Then DaysWithPositiveBallance += 1
+                        If ForDelayedFee And DaysWithPositiveBallance > 0 And DaysWithPositiveBallance < DaysInPeriod Then DaysWithPositiveBallance += 1
                         ' Reversed logic charges for the counted days themselves. 6 of 30 gives
                         ' 0.2; a delayed fee gives 7/30 ≈ 0.233.
                         Return DaysWithPositiveBallance / DaysInPeriod
