@@ -661,7 +661,7 @@ Partial Module FindIndexCore
     Public Function FindBlockTarif(ByVal TikInd As Integer) As Settings.TarifInfo
         Try
             ' A BlockTarifGUID below 9999 gives Nothing without any tariff lookup.
-            If MyParams.ConnectParams(TikInd).BlockTarifGUID < 9999 Then Return Nothing
+            If TikInd < 0 OrElse TikInd >= MyParams.ConnectParams.Count OrElse MyParams.ConnectParams(TikInd).BlockTarifGUID < 9999 Then Return Nothing
             If TikInd > -1 And TikInd < MyParams.ConnectParams.Count Then
                 Return FindTarifIndexFromGUID(MyParams.ConnectParams(TikInd).BlockTarifGUID)
             End If
