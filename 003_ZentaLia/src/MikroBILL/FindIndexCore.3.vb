@@ -105,6 +105,7 @@ Partial Module FindIndexCore
                 Dim TmpEx = SrvIp.Split(":"c)
                 If TmpEx.Length > 1 Then
                     If IsNumeric(TmpEx(1)) Then
+                        SrvIp = TmpEx(0)
                         SrvPort = CInt(TmpEx(1))
                     Else
                         SrvPort = 8728
@@ -408,7 +409,6 @@ Partial Module FindIndexCore
                             If Obj.Billing.LinkedToTik3(MyConnection) = True Then
                                 UserIndex = I
                                 Return Obj
-                            Else : Return Nothing
                             End If
                         Else
                             UserIndex = I
