@@ -96,8 +96,8 @@ Partial Friend Module FindIndexCore
         Try
             For I As Integer = MyParams.ClientServices.Count - 1 To 0 Step -1
                 Dim Object1 As Settings.CustomServiceInfo = MyParams.ClientServices.Item(I)
-                If Object1.ServiceType <> ServiceType Then Continue For
                 If IsNothing(Object1) Then Continue For
+                If Object1.ServiceType <> ServiceType Then Continue For
                 ' Same matching rule as the handler lookup: the packet GUID must equal the service
                 ' GUID with its first six digits removed, so 987654321 matches 321.
                 If Object1.GUID.ToString.Substring(6) = GUID.ToString Then
