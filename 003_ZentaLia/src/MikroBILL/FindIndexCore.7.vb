@@ -434,7 +434,7 @@ Partial Module FindIndexCore
             ' Once the last step covered fewer than 6 positions, a linear scan from StartPos to
             ' EndRangePos finishes the search.
             If SearchRange < 6 Then
-                For i = StartPos To EndRangePos
+                For i = If(SearchRange < 0, 0, StartPos) To EndRangePos
                     If IsNothing(MyParams.Toponyms(i)) Then Continue For
                     If MyParams.Toponyms(i).id = SearchVal Then Return i
                 Next
