@@ -138,11 +138,11 @@ Namespace ZentaLia
                         Return FastFindUSRindexFromIP(IP_INT, StartPos, LastCenter)
                     End If
                 Else
-                    If UsersIPs.Count > LastCenter + 1 Then
-                        If UsersIPs(LastCenter + 1).IP_INT = IP_INT Then
-                            Return UsersIPs(LastCenter + 1).IPobj
+                    For i As Integer = StartPos To EndPos
+                        If i >= 0 AndAlso i < UsersIPs.Count AndAlso UsersIPs(i).IP_INT = IP_INT Then
+                            Return UsersIPs(i).IPobj
                         End If
-                    End If
+                    Next
                 End If
             Catch ex As Exception
                 ErrorToLog(ex, "", False, False, False)
@@ -219,14 +219,16 @@ Namespace ZentaLia
                             DestIPng = Nothing
                             SourceIPRes = Nothing
                             DestIPRes = Nothing
-                            SourceIPRes = FastFindUSRindexFromIP(SourceIP, 0, UsersIPs.Count - 1)
-                            If Not IsNothing(SourceIPRes) Then
-                                SourceIPng = SourceIPRes.Parent
-                            End If
-                            DestIPRes = FastFindUSRindexFromIP(DestinationIP, 0, UsersIPs.Count - 1)
-                            If Not IsNothing(DestIPRes) Then
-                                DestIPng = DestIPRes.Parent
-                            End If
+                            SyncLock UsersIPs
+                                SourceIPRes = FastFindUSRindexFromIP(SourceIP, 0, UsersIPs.Count - 1)
+                                If Not IsNothing(SourceIPRes) Then
+                                    SourceIPng = SourceIPRes.Parent
+                                End If
+                                DestIPRes = FastFindUSRindexFromIP(DestinationIP, 0, UsersIPs.Count - 1)
+                                If Not IsNothing(DestIPRes) Then
+                                    DestIPng = DestIPRes.Parent
+                                End If
+                            End SyncLock
 
                             ' The slower FindUserFromIP2 lookup runs only when neither address is
                             ' in UsersIPs. The destination is tried only if the source is still
