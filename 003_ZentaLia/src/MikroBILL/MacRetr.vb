@@ -111,12 +111,12 @@ Class MacRetr
 
                                 Thread.Sleep(3333)
                                 Dim SizePing As Integer
-                                Dim infoPingOK As Boolean
+                                Dim infoPingOK As Boolean = False
                                 Dim lstPing As Generic.List(Of String)
 
-                                ' One 1024-byte ping, then a fresh ARP read. This repeats about
-                                ' every 3.3 s until a row for IP, or the old address, carries a
-                                ' MAC. There is no attempt limit.
+                                ' One 1024-byte ping, then a fresh ARP read for IP, or the old
+                                ' address. If no row carries a MAC, one more attempt follows
+                                ' after a 3.3 s pause, then the loop ends.
                                 While True
                                     SizePing = 1024
                                     SyncLock MyMikroTik.NetworkLock
@@ -127,7 +127,6 @@ Class MacRetr
                                         MyMikroTik.Send("=count=1", True)
                                     End SyncLock
                                     lstPing = MyMikroTik.ReadToEnd(False, 0, False, False)
-                                    infoPingOK = False
                                     SyncLock MyMikroTik.NetworkLock
                                         MyMikroTik.Send("/ip/arp/print", False)
                                         MyMikroTik.Send("=.proplist=mac-address,.id", False)
@@ -180,7 +179,7 @@ Class MacRetr
                             Dim lstPPP As Generic.List(Of String)
                             SyncLock MyMikroTik.NetworkLock
                                 MyMikroTik.Send("/ppp/active/print", False)
-                                MyMikroTik.Send("=caller-id", False)
+                                MyMikroTik.Send("=.proplist=caller-id", False)
                                 MyMikroTik.Send("?=address=" & IP, True)
                             End SyncLock
                             lstPPP = MyMikroTik.ReadToEnd(False, 0, False, False)
