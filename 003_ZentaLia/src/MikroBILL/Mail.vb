@@ -84,7 +84,7 @@ Class Mail
             End If
             SmtpServer.UseDefaultCredentials = MailInfo.MailUseNTLM
             SmtpServer.DeliveryMethod = SmtpDeliveryMethod.Network
-            SmtpServer.Credentials = New System.Net.NetworkCredential(Mail_, MailInfo.SrvPass)
+            If Not MailInfo.MailUseNTLM Then SmtpServer.Credentials = New System.Net.NetworkCredential(Mail_, MailInfo.SrvPass)
             SmtpServer.EnableSsl = MailInfo.UseSSL
             ' 300000 ms gives each send up to five minutes.
             SmtpServer.Timeout = 300000
@@ -182,6 +182,10 @@ Class Mail
                 End With
             End If
 
+            ' The signature is added to Text before Body is set. It reaches the body, the logged
+            ' text and, for IsHTML without a template file, the HTML view built in SendMail2.
+            If MyParams.SMSInformer.Signature(cLang).Length > 0 And HTML_File.Length = 0 Then Text &= NewLineConst & MyParams.SMSInformer.Signature(cLang)
+
             eMail.Body = Cp1251ToUTF8(Text)
 
             If AttachFile.Count > 0 Then
@@ -192,11 +196,6 @@ Class Mail
                     End If
                 Next
             End If
-
-            ' Body was already set from Text above. The signature therefore reaches only the
-            ' logged text and, for IsHTML without a template file, the HTML view built in
-            ' SendMail2.
-            If MyParams.SMSInformer.Signature(cLang).Length > 0 And HTML_File.Length = 0 Then Text &= NewLineConst & MyParams.SMSInformer.Signature(cLang)
 
             eMail.DeliveryNotificationOptions = Net.Mail.DeliveryNotificationOptions.OnFailure
 
@@ -253,6 +252,7 @@ Class Mail
 
                 ' NeedLog is already set, so an error while deleting attachments still lets the
                 ' message be logged.
+                eMail.Dispose()
                 If DeleteAttachAfterSend Then
                     For Each oFile As String In AttachFile
                         File.Delete(oFile)
@@ -320,6 +320,8 @@ Class Mail
                     ' The link is joined to the template's folder, and doubled separators from the
                     ' join are collapsed.
                     Dim ComPa As String = PreparePath((HTMLFilePathOnly & "\" & iLink).Replace("\\", "\").Replace("//", "/"))
+                    ' A remote or missing file stays a plain link in the HTML view.
+                    If Not File.Exists(ComPa) Then Continue For
                     Dim Res As New LinkedResource(ComPa, Attach_Type)
                     ' Content ids run EmbeddedContent_1, _2, … in the order images, then styles,
                     ' then scripts.
@@ -375,10 +377,11 @@ Class Mail
             While C > 0
                 ' Steps back from the "text/css" marker to the start of its tag, so that the href
                 ' is looked for from the tag start onward.
+                Dim CM As Integer = C
                 C = InStrRev(lText, "<", C) 'Начало тела тэга
                 If C > 0 Then
                     Dim C2 As Integer = InStr(C, lText, "href") 'Ищем признак источника
-                    If C2 > 0 Then
+                    If C2 > 0 And C2 < InStr(C, lText, ">") Then
                         Dim IsNextSimv As Boolean = False
                         Dim Pos As Integer = 0
                         For n As Integer = C2 To C2 + 255
@@ -417,9 +420,9 @@ Class Mail
                         End If
                     End If
                 End If
-                ' Searching again from 100 chars past the tag start skips the marker that was just
+                ' Searching again from just past the marker skips the marker that was just
                 ' handled.
-                C = InStr(C + 100, lText, "text/css") 'Ищем маркер для стилей
+                C = InStr(CM + 1, lText, "text/css") 'Ищем маркер для стилей
             End While
         Catch ex As Exception
             ErrorToLog(ex, "", False, False, False)
