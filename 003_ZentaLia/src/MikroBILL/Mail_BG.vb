@@ -45,9 +45,9 @@ Class Mail_BG
             If MyParams.EmailPaymentPOP3_Srv.Length < 3 Then
                 Exit Sub
             End If
+            Dim MyMail As New Pop3Client
             Try
 
-                Dim MyMail As New Pop3Client
                 MyMail.Connect(MyParams.EmailPaymentPOP3_Srv, MyParams.EmailPaymentPOP3_Port, MyParams.EmailPaymentPOP3_SSL)
                 MyMail.Authenticate(MyParams.EmailPaymentPOP3_Login, MyParams.EmailPaymentPOP3_Pass)
 
@@ -87,10 +87,11 @@ Class Mail_BG
                     WriteToLog("Can`t connect to mail server: " & MyParams.EmailPaymentPOP3_Srv)
                 End If
 
-                MyMail.Disconnect() 'Close
-                MyMail.Dispose()
             Catch ex As Exception
                 ErrorToLog(ex, "Connect to mail server:")
+            Finally
+                If MyMail.Connected Then MyMail.Disconnect() 'Close
+                MyMail.Dispose()
             End Try
         Catch ex As Exception
             ErrorToLog(ex, , True)
@@ -119,8 +120,6 @@ Class Mail_BG
                     Dim Msg = MaD(I).Headers
                     If MyParams.LastPaymentMailHashs.IndexOf(Msg.MessageId) >= 0 Then Continue For
                     If MyParams.EmailPaymentTrustedSenders.IndexOf(Msg.From.Address) > -1 Or MyParams.EmailPaymentTrustedSenders.Count = 0 Then 'Verification sender
-
-                        MyParams.LastPaymentMailHashs.Add(Msg.MessageId)
 
                         Dim OutMsg As String = ""
                         Dim TheMail As OpenPop.Mime.Message = MyMail.GetMessage(MaD(I).MailNumber)
@@ -169,6 +168,7 @@ Class Mail_BG
                                 End If
                             End If
                         End If
+                        MyParams.LastPaymentMailHashs.Add(Msg.MessageId)
                         If OutMsg.Length > 2 And OutMsg.Contains(MyParams.EmailPaymentKeyWord) Then
                             If ProcessMail(OutMsg) Then
                                 If MyParams.EmailPaymentDeleteMailAfterRead Then MyMail.DeleteMessage(MaD(I).MailNumber)
@@ -523,7 +523,7 @@ Passed:
 
 No:
             Dim Data As String = ""
-            If Log_MailTAGS.Count > 0 Then Data = EscapeString(Join(Log_MailTAGS.ToArray, "; "))
+            If Log_MailTAGS.Count > 0 Then Data = Join(Log_MailTAGS.ToArray, "; ")
             Try
                 If ID = -1 Then
                     If AnyPaymentProcessedFromEmail Or TryCount > 0 Then 'Are new instanse
