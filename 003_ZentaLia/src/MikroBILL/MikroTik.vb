@@ -243,6 +243,7 @@ TcpConnected:
                 Else
                     HostsToConnect2.Add(IP)
                 End If
+                If Not IsNothing(tcpCon) Then tcpCon.Close()
                 tcpCon = New Net.Sockets.TcpClient
                 MY_IP = IP
                 MY_PORT = Port
@@ -329,7 +330,7 @@ TcpConnected:
                     End If
                 Else
                     Try
-                        If state.LastAsyncIPindex >= state.HostsToConnect.Count Then
+                        If state.LastAsyncIPindex >= state.HostsToConnect.Count - 1 Then
                             Dim exResult As Exception = Nothing
                             Dim exType As Type = ar.GetType
                             ' The failure is read from the non-public "Result" property by name.
@@ -346,6 +347,7 @@ TcpConnected:
                                 WriteToLog("[" & ConnectID & "] " & exResult.Message, False)
                             End If
                             Try
+                                If Not IsNothing(curCon) Then curCon.Inited = True
                                 If IamaFirstTik Then ParentConnection.PrevGoodIPind += 1
                             Catch exx As Exception
                             End Try
@@ -438,8 +440,9 @@ TcpConnected:
                             For x = MyParams.ConnectParams.Count - 1 To 0 Step -1
                                 Dim tmpCon As Settings.Connection = MyParams.ConnectParams(x)
                                 If tmpCon.GUID <> ParentConnection.GUID And tmpCon.Enabled Then
-                                    Dim format2 As Drawing.Color = CheckIP(tmpCon.ConnectionArray(_current_tik_ind), True, -1, -1, False, -1, True)
-                                    Dim test_ipx As String = tmpCon.ConnectionArray(_current_tik_ind)
+                                    Dim tmpInd As Integer = If(_current_tik_ind < tmpCon.ConnectionArray.Count, _current_tik_ind, 0)
+                                    Dim format2 As Drawing.Color = CheckIP(tmpCon.ConnectionArray(tmpInd), True, -1, -1, False, -1, True)
+                                    Dim test_ipx As String = tmpCon.ConnectionArray(tmpInd)
                                     If format2 = Bad_Data_Color Then  'Это не IP адрес, а URL
                                         Dim host As IPHostEntry = Dns.GetHostEntry(test_ipx)
                                         If host.AddressList.Length > 0 Then test_ipx = host.AddressList(0).ToString
@@ -474,8 +477,10 @@ TcpConnected:
                             Next
                         End If
                         Dim TestErrorMSG As String = ""
+                        Dim LastTcpEx As Exception = Nothing
+                        Dim KnownHosts As New List(Of String)(ParentMTikObject.StateObj.HostsToConnect)
                         HostsToConnect2.Clear()
-                        HostsToConnect2.AddRange(ParentMTikObject.StateObj.HostsToConnect)
+                        HostsToConnect2.AddRange(KnownHosts)
                         Dim listOfIps As New List(Of String)
                         For i = 0 To HostsToConnect2.Count - 1
                             If ParentMTikObject.StateObj.LastGoodIP = HostsToConnect2(i) Then
@@ -489,6 +494,7 @@ TcpConnected:
                         If listOfIps.Count = 0 Then listOfIps.Add(MY_IP.Split(";"c)(0))
                         For i = 0 To listOfIps.Count - 1
                             Try
+                                If Not IsNothing(tcpCon) Then tcpCon.Close()
                                 tcpCon = New Net.Sockets.TcpClient
                                 tcpCon.ReceiveTimeout = 5555 'Read data time-out
                                 tcpCon.SendTimeout = 7777 'Sending a time-out
@@ -500,11 +506,13 @@ TcpConnected:
                             Catch exTCP As Exception
                                 ErrorToLog(exTCP, "[" & ConnectID & "] ", True, False, False)
                                 TestErrorMSG = exTCP.Message
+                                LastTcpEx = exTCP
                             End Try
                         Next
-                        ' Reached when every address failed. The returned client is then not
-                        ' connected.
+                        ' Reached when every address failed. A socket error from the last address
+                        ' goes to the handler below; otherwise the returned client is not connected.
                         WriteToLog("[" & ConnectID & "] " & TestErrorMSG, True)
+                        If TypeOf LastTcpEx Is Win32Exception Then Throw LastTcpEx
 HostConnected:
                         ConnectID = (MY_IP & ":" & MY_PORT).ToLower
                         Return tcpCon
@@ -532,7 +540,7 @@ HostConnected:
                         End Try
                     End If
                     Me.Close()
-                    If IamaFirstTik Then _current_tik_ind += 1
+                    If IamaFirstTik Then ParentConnection.PrevGoodIPind += 1
                     SetLogedIN(False)
                     ErrText = exTCPSock.Message
                     ' Error code 10060 is not logged as an error, but ErrText is still set.
@@ -711,8 +719,8 @@ Lbl_CheckResult:
                     TickAfterConnection = 0
                     ErrText = ""
                     ' The rights check runs only for the first connection. The account's group
-                    ' policy must contain local, telnet, reboot, read, write and test, matched as
-                    ' substrings. Otherwise the connection is closed and BadPriv and RedAlert are
+                    ' policy must contain local, telnet, reboot, read, write and test, each as a
+                    ' whole comma-separated entry. Otherwise the connection is closed and BadPriv and RedAlert are
                     ' set.
                     If IamaFirstTik Then
                         TemporaryNoWriteAPIlogs = True
@@ -916,30 +924,30 @@ Lbl_CheckResult:
                                 If Not IsNothing(res) Then
                                     For Each JobRes In res
                                         ' Script jobs whose line contains "api-login" are removed
-                                        ' when their start day differs from the router clock's day
-                                        ' by 2 or more. Example: a job from day 5 with the clock
-                                        ' on day 8 gives 3 and is removed.
+                                        ' when their start date differs from the router clock's date
+                                        ' by 2 or more days. Example: a job from day 5 with the clock
+                                        ' on day 8 of the same month gives 3 and is removed.
                                         If JobRes.Contains("api-login") Then
                                             Dim ThJob = MTstackF.FindParams(JobRes, Nothing)
                                             Dim TodayDay As Integer = Today.Day
                                             Dim ServerDay As Integer = TodayDay
-                                            ' Two date layouts are handled. With "/" the day is
-                                            ' the second field. Otherwise the "-" form is used and
-                                            ' the day is the third field, cut at the first space.
-                                            ' TodayDay holds the job's day here, not the local
-                                            ' date.
+                                            ' Two date layouts are handled. With "/" the fields
+                                            ' are month, day and year. Otherwise the "-" form is
+                                            ' year, month and day, with the day cut at the first
+                                            ' space. TodayDay and ServerDay hold day counts; TodayDay
+                                            ' holds the job's date here, not the local date.
                                             If ThJob.started.Contains("/") Then
                                                 ThJob.started = ThJob.started.Split(" "c)(0)
                                                 Dim jobArr = ThJob.started.Split("/"c)
-                                                TodayDay = jobArr(1)
+                                                TodayDay = DayNumber(jobArr(2), jobArr(0), jobArr(1))
                                                 Dim serArr = ServerTime.date.Split("/"c)
-                                                ServerDay = serArr(1)
+                                                ServerDay = DayNumber(serArr(2), serArr(0), serArr(1))
                                             Else
                                                 Dim jobArr = ThJob.started.Split("-"c)
-                                                TodayDay = jobArr(2).Split(" "c)(0)
+                                                TodayDay = DayNumber(jobArr(0), jobArr(1), jobArr(2).Split(" "c)(0))
                                                 Dim serArr = ServerTime.date.Split("-"c)
                                                 Dim dateSer As String = serArr(2).Split(" "c)(0)
-                                                ServerDay = dateSer
+                                                ServerDay = DayNumber(serArr(0), serArr(1), dateSer)
                                             End If
                                             ' A clock date of 5 characters or fewer is taken as
                                             ' unusable, and nothing is removed.
@@ -1008,6 +1016,11 @@ Lbl_LoginFailed:
                 Close()
                 Return False
             End Try
+        End Function
+        Private Function DayNumber(y As String, m As String, d As String) As Integer
+            Dim mon As Integer
+            If Not Integer.TryParse(m, mon) Then mon = Array.IndexOf(New String() {"jan", "feb", "mar", "apr", "may", "jun", "jul", "aug", "sep", "oct", "nov", "dec"}, m.Trim.ToLower) + 1
+            Return (New Date(CInt(y), mon, CInt(d)) - Date.MinValue).Days
         End Function
         Friend TemporaryNoWriteAPIlogs As Boolean = False
         ''' <summary>
