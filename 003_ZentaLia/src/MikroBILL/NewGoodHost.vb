@@ -4,6 +4,7 @@ Namespace ZentaLia
 Class NewGoodHost
     Dim VigruzkaURL As String = "http://vigruzki2.rkn.gov.ru/services/OperatorRequest/"
     Friend GoodHostFile As String = "" 'файл с хостами
+    Private GoodHostsExtractFailed As Boolean = False
 
 
     Friend Function GeneratingRequest() As String
@@ -101,9 +102,15 @@ Class NewGoodHost
                                 BG_Worker.IgnoreGoodHostsTime = True
                                 If Not IsNothing(byteArrayZIP) Then
                                     ExtractGoodHosts(byteArrayZIP)
-                                    System.IO.File.Delete(FullXMLFlePath)
-                                    System.IO.File.Delete(FullXMLFlePath & ".sign")
-                                    BG_Worker.ReadOnlyGoodhostDump = True
+                                    If GoodHostsExtractFailed Then
+                                        BG_Worker.IgnoreGoodHostsTime = False
+                                        MyParams.GoodHostError = True
+                                        MyParams.GoodHost_LastDumpDate = Now.AddHours((-MyParams.GOOD_HOST_REFRESH_TIME) * 0.75)
+                                    Else
+                                        System.IO.File.Delete(FullXMLFlePath)
+                                        System.IO.File.Delete(FullXMLFlePath & ".sign")
+                                        BG_Worker.ReadOnlyGoodhostDump = True
+                                    End If
                                 End If
                                 Exit For
                             Else
@@ -137,6 +144,7 @@ Class NewGoodHost
     End Sub
 
     Friend Sub ExtractGoodHosts(BFH() As Byte)
+        GoodHostsExtractFailed = False
         Try
             Try
                 If Not System.IO.Directory.Exists(PreparePath(ConfPath + "\GoodHosts\")) Then MkDir(PreparePath(ConfPath + "\GoodHosts\"))
@@ -151,6 +159,7 @@ Class NewGoodHost
             Catch ex As Exception
             End Try
             Dim _ExtractZipMod As New Ionic.Zip.ZipFile(zipFileName)
+            Try
 
             Dim ExtractFolder As String = PreparePath(ConfPath + "\GoodHosts\")
             Dim ExtractFolderFull As String = System.IO.Path.GetFullPath(ExtractFolder)
@@ -160,14 +169,16 @@ Class NewGoodHost
                 If Not EntryTarget.StartsWith(ExtractFolderFull, StringComparison.OrdinalIgnoreCase) Then Continue For
                 _Entry.Extract(ExtractFolder, Ionic.Zip.ExtractExistingFileAction.OverwriteSilently)
             Next
-            _ExtractZipMod.Dispose()
+            Finally
+                _ExtractZipMod.Dispose()
+            End Try
             _ExtractZipMod = Nothing
 
             System.IO.File.Delete(zipFileName)
             BG_Worker.IgnoreGoodHostsTime = True
         Catch ex As Exception
             ErrorToLog(ex)
-
+            GoodHostsExtractFailed = True
         End Try
         NowReadNewGoodHosts = False
     End Sub
@@ -241,8 +252,9 @@ Class NewGoodHost
                 NowGoodHostReading = True
                 FullLog("BG_C - ReadGoodHosts Load")
                 Dim DTstart As DateTime = Now
+                Dim reader As System.Xml.XmlReader = Nothing
                 Try
-                    Dim reader As System.Xml.XmlReader = System.Xml.XmlReader.Create(GoodHostFile)
+                    reader = System.Xml.XmlReader.Create(GoodHostFile)
                     Do While reader.Read()
                         If reader.NodeType = Xml.XmlNodeType.Element Then
                             If Not MyParams.NewGoodHostsWithoutDomains Then
@@ -268,7 +280,9 @@ Class NewGoodHost
                     reader.Close()
                     reader = Nothing
                 Catch ex As Exception
-
+                    Throw
+                Finally
+                    If Not IsNothing(reader) Then reader.Close()
                 End Try
                 'Now we check for Dublicates
                 GoodList.Sort()
