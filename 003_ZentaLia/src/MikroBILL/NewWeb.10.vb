@@ -101,7 +101,7 @@ Partial Class NewWeb
             JSON.EndObject(1)
             Dim JS As String = JSON.RedadToEnd
 
-            SQL_A.Add("INSERT INTO `system_objects` (`id`, `object_name`, `object_type`, `object_data`, `quick_info`) VALUES (" & SVC.GUID & ", '" & SVC.Name.Replace("\", "\\").Replace(ControlChars.Quote, "\" & ControlChars.Quote).Replace("'", "\'") & "',3,'" & JS.Replace("'", "\'") & "', '')" & " ON DUPLICATE KEY UPDATE `object_name` = VALUES(`object_name`), `object_data` = VALUES(`object_data`), `quick_info` = '';")
+            SQL_A.Add("INSERT INTO `system_objects` (`id`, `object_name`, `object_type`, `object_data`, `quick_info`) VALUES (" & SVC.GUID & ", '" & SVC.Name.Replace("\", "\\").Replace(ControlChars.Quote, "\" & ControlChars.Quote).Replace("'", "\'") & "',3,'" & JS.Replace("\", "\\").Replace("'", "\'") & "', '')" & " ON DUPLICATE KEY UPDATE `object_name` = VALUES(`object_name`), `object_data` = VALUES(`object_data`), `quick_info` = '';")
         Catch ex As Exception
             ErrorToLog(ex, "", False, False, False)
         End Try
@@ -127,7 +127,7 @@ Partial Class NewWeb
             End With
             JSON.EndObject(1)
             Dim JS As String = JSON.RedadToEnd
-            SQL_A.Add("INSERT INTO `system_objects` (`id`, `object_name`, `object_type`, `object_data`, `quick_info`) VALUES (" & IPpool.GUID & ", '" & IPpool.Name.Replace("\", "\\").Replace(ControlChars.Quote, "\" & ControlChars.Quote).Replace("'", "\'") & "',4,'" & JS.Replace("'", "\'") & "', '') ON DUPLICATE KEY UPDATE `object_name` = VALUES(`object_name`), `object_data` = VALUES(`object_data`), `quick_info` = '';")
+            SQL_A.Add("INSERT INTO `system_objects` (`id`, `object_name`, `object_type`, `object_data`, `quick_info`) VALUES (" & IPpool.GUID & ", '" & IPpool.Name.Replace("\", "\\").Replace(ControlChars.Quote, "\" & ControlChars.Quote).Replace("'", "\'") & "',4,'" & JS.Replace("\", "\\").Replace("'", "\'") & "', '') ON DUPLICATE KEY UPDATE `object_name` = VALUES(`object_name`), `object_data` = VALUES(`object_data`), `quick_info` = '';")
         Catch ex As Exception
             ErrorToLog(ex, "", False, False, False)
         End Try
