@@ -781,6 +781,7 @@ NextClientService:
             PinfoStr.Append("||")
             Dim DaysAndMoneySpended As New StringBuilder
             For i = 0 To Usr.Autorize.IP_MAC.Count - 1
+                If i > 0 Then DaysAndMoneySpended.Append(";")
                 DaysAndMoneySpended.Append(Math.Round(Usr.Autorize.IP_MAC(i).CurDayTraffic / (MyParams.Kbit_Size * MyParams.Kbit_Size), 2, MidpointRounding.AwayFromZero) & ";" & Math.Round(Usr.Autorize.IP_MAC(i).CurDayTrafficOut / (MyParams.Kbit_Size * MyParams.Kbit_Size), 2, MidpointRounding.AwayFromZero) & ";" & Math.Round(Usr.Autorize.IP_MAC(i).CurMonthTraffic / (MyParams.Kbit_Size * MyParams.Kbit_Size), 2, MidpointRounding.AwayFromZero) & ";" & Math.Round(Usr.Autorize.IP_MAC(i).CurMonthTrafficOut / (MyParams.Kbit_Size * MyParams.Kbit_Size), 2, MidpointRounding.AwayFromZero) & ";" & Math.Round(Usr.Autorize.IP_MAC(i).Traffic / (MyParams.Kbit_Size * MyParams.Kbit_Size), 2, MidpointRounding.AwayFromZero) & ";" & Math.Round(Usr.Autorize.IP_MAC(i).TrafficOut / (MyParams.Kbit_Size * MyParams.Kbit_Size), 2, MidpointRounding.AwayFromZero))
             Next
             ' StringBuilder.Replace turns decimal commas into dots in every value at once.
@@ -1327,7 +1328,7 @@ NextClientService:
                         Dim ByScheduledPay As Single = 0
                         Select Case ScheduledPayInfo.PeriodType
                             Case User.BillingInfo.ScheduledPayingPeriod.Dayly
-                                ByScheduledPay = Int((NextTarifDate - ScheduledPayInfo.PayDate).TotalDays)
+                                ByScheduledPay = ScheduledPayInfo.PaySize * Int((NextTarifDate - ScheduledPayInfo.PayDate).TotalDays)
                             ' Monthly payments count only when due by the next tariff fee date,
                             ' and one-time payments always count. Positive amounts are shown with
                             ' a leading "+".
