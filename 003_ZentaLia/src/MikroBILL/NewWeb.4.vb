@@ -56,11 +56,11 @@ Partial Friend Class NewWeb
                     ' text. After a failed batch those groups differ from the cache and are sent
                     ' again next time.
                     If SQLobj.SQL_Status = "ОК" Then
-                        For I = prevX To X - 1
+                        For I = prevX To Math.Min(X, SQLarr.Count - 1)
                             MyParams.Groups(UI_arr(I)).SQL_groups_list_Data = SQL_Obj_arr(I)
                         Next
                     End If
-                    prevX = X
+                    prevX = X + 1
                 Next
             End If
 
