@@ -325,8 +325,8 @@ Partial Friend Class NewWeb
                 jsonWriter.EndObject(1)
                 jsonWriter.AddParam("UseExtermalSpeedTest", .UseExtermalSpeedTest)
                 jsonWriter.AddParam("WEB_Pass_Restore", .WEB_Pass_Restore)
-                For i As Integer = 0 To .SMSInformer.CreateClientEmailText3.Length - 1
-                    jsonWriter.AddParam("RestorePassSMSText_" & i, .SMSInformer.CreateClientSMSText(i), True)
+                For i As Integer = 0 To .SMSInformer.RestorePassSMSText.Length - 1
+                    jsonWriter.AddParam("RestorePassSMSText_" & i, .SMSInformer.RestorePassSMSText(i), True)
                 Next
                 jsonWriter.AddParam("WEB_Pass_Restore_Email", .WEB_Pass_Restore_Email)
                 For i As Integer = 0 To .SMSInformer.RestorePassEmailText3.Length - 1
