@@ -554,6 +554,7 @@ Partial Class NewWeb
 
                     ' Every client service is offered by GUID and name.
                     For ser As Integer = 0 To MyParams.ClientServices.Count - 1
+                        If MyParams.ClientServices(ser).ServiceType = Settings.CustomServiceInfo.ServiceTypeInfo.FriendlyAccess Then MyServiceList.Add(MyParams.ClientServices(ser))
                         With MyParams.ClientServices(ser)
                             ww.WriteShortObject(.GUID.ToString, "name", .Name)
                         End With
@@ -572,7 +573,7 @@ Partial Class NewWeb
                 ww.AddParam("UseFriendlyAccess", .UseFriendlyAccess)
 
                 If isTemplate Then
-                    ww.WriteDropdownObject("LinkedFriendlyAccess", .SimpleQueueParent, MyServiceList)
+                    ww.WriteDropdownObject("LinkedFriendlyAccess", .LinkedFriendlyAccess, MyServiceList)
                 Else
                     ww.AddParam("LinkedFriendlyAccess", .LinkedFriendlyAccess)
                 End If
