@@ -93,7 +93,7 @@ Partial Class NewWeb
                 ' become dots so SQL always receives numbers in one form, whatever the system
                 ' locale.
                 Dim TCurTarif() As Object = {EscapeString(.Name), TvalueX.Replace(",", "."),
-                                             CTurbo.TurboType, TLen.Replace(",", "."), TPause, TCost, .TurboEnabled,
+                                             CTurbo.TurboType, TLen.Replace(",", "."), TPause, TCost.Replace(",", "."), .TurboEnabled,
                                              .DelayedFee.DelayedFeeAddMoney.ToString.Replace(",", "."),
                                              .DelayedFee.DelayedFeeAddDays, .DelayedFeeEnabled,
                                              .DelayedFee.DelayedFeeLen.ToString.Replace(",", "."), EscapeString(TarifsToChange.ToString).Replace(NewLineConst, ""),
@@ -249,13 +249,13 @@ Partial Class NewWeb
                     If SQLobj.SQL_Status = "ОК" Then
                         ' The snapshot is stored only after ExecuteSQL reports success, so rows
                         ' from a failed batch still differ from their snapshot and are rebuilt on
-                        ' the next run. The range stops at I-1, so the last statement of a batch
-                        ' is marked when the following batch succeeds.
-                        For F_L = StartI To I - 1
+                        ' the next run. The range covers every statement of this batch, up to
+                        ' and including the last one sent.
+                        For F_L = StartI To Math.Min(I, SQL_A.Count - 1)
                             MyParams.CashiersList(UI(F_L)).SQL_cashiers_list_Data = SQL_O(F_L)
                         Next
                     End If
-                    StartI = I
+                    StartI = I + 1
                 Next
 
                 SQL_A.Clear() : SQL_A = Nothing
