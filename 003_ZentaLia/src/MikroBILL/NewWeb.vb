@@ -42,9 +42,9 @@ Partial Friend Class NewWeb
             ' A timestamp in the future (for example after the clock moved back) is reset so the
             ' diagnosis runs now instead of waiting.
             If (MyParams.LastDiagnoseDB - Date.Now).TotalSeconds > 0 Then MyParams.LastDiagnoseDB = Date.MinValue
-            ' Runs at most once per 12 hours. LastDiagnoseDB is set only after the commands are
+            ' Runs at most once per the interval in hours chosen above. LastDiagnoseDB is set only after the commands are
             ' queued, so an early return repeats the whole pass on the next call.
-            If (Date.Now - MyParams.LastDiagnoseDB).TotalHours > 12 Or (Date.Now - MyParams.LastDiagnoseDB).TotalSeconds < 0 Then
+            If (Date.Now - MyParams.LastDiagnoseDB).TotalHours > hour Or (Date.Now - MyParams.LastDiagnoseDB).TotalSeconds < 0 Then
                 Dim lookuptable As List(Of Object())
                 Dim commands As New List(Of String)
                 Dim StartTime As Date
@@ -278,6 +278,7 @@ Partial Friend Class NewWeb
 
                     Dim c As Integer = 0
                     Dim b As Integer = M
+                    Dim s As Integer = i
                     ' A batch holds up to M + 1 statements (at runs 0 to M) and closes early once
                     ' the text reaches MAX_QUERY_LEN. The statement that crosses the limit stays
                     ' in the batch. For example, with M = 50 and 120 statements, the batches are
@@ -304,7 +305,7 @@ Partial Friend Class NewWeb
                         ' On failure, statements are resent one at a time, so a single bad
                         ' statement does not stop the others in its batch from being written.
                         For at As Integer = 0 To M
-                            c = i + at
+                            c = s + at
                             If c >= commands.Count Then
                                 i = c
                                 Exit For
@@ -360,6 +361,7 @@ Partial Friend Class NewWeb
 
                     Dim c As Integer = 0
                     Dim b As Integer = M
+                    Dim s As Integer = i
                     For at As Integer = 0 To b
                         c = i + at
                         If c >= commands.Count Then
@@ -374,12 +376,12 @@ Partial Friend Class NewWeb
                     bstr.Length = 0
 
                     ' Here i moves to the batch end before the retry loop, so any retry counts
-                    ' from that position.
+                    ' from the saved batch start s up to that position.
                     i = c
                     If SQLobj.SQL_Status = "ОК" Then
                     Else
-                        For at As Integer = 0 To M
-                            c = i + at
+                        For at As Integer = 0 To i - s
+                            c = s + at
                             If c >= commands.Count Then
                                 i = c
                                 Exit For
