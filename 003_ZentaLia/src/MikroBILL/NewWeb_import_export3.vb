@@ -567,11 +567,11 @@ Partial Class NewWeb
                     ' Cached SQL_tarifs_list_Data is written back only when SQL_Status is "ОК"
                     ' after the batch; otherwise the cached values stay as they were.
                     If SQLobj.SQL_Status = "ОК" Then
-                        For a = IndexStart To i - 1
+                        For a = IndexStart To Math.Min(i, ListOfTariffs.Count - 1)
                             MyParams.Tarifs.Item(ListOfIndex(a)).SQL_tarifs_list_Data = ListOfUpdatedTariffs(a)
                         Next
                     End If
-                    IndexStart = i
+                    IndexStart = i + 1
                 Next
             End If
             ListOfTariffs.Clear()
