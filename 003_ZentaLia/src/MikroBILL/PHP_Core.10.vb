@@ -114,9 +114,8 @@ Partial Module PHP_Core
                         If CIND.CheckPermission(Core_Base.CashierPermission.ProcessTarifs) Then
                             ' IsNumeric accepts fractions, which CInt then rounds to even, e.g.
                             ' "2.5" gives 2 and "3.5" gives 4. A number beyond Integer range
-                            ' passes this test but throws in CInt after "OK" and the log entry
-                            ' have already gone out.
-                            If IsNumeric(Value("value")) Then
+                            ' is refused before "OK" and the log entry go out.
+                            If IsNumeric(Value("value")) AndAlso Math.Round(CDbl(Value("value"))) >= Integer.MinValue AndAlso Math.Round(CDbl(Value("value"))) <= Integer.MaxValue Then
                                 SBG.SendToPHP(PHPterminl, SBG.MakePHPanswer("OK", Path.ToArray.MyJoin(".").TrimEnd("."c), ServiceBG.PHP_State.GoodAction))
                                 Core_Base.WriteActionLog(Core_Base.InitiatorAction.TariffEdit, Core_Base.InitiatorType.CashierAPI, CIND.GUID, Tariff.GUID, 0, CStr(Value("value")))
                                 Tariff.ChangeTarifTerms2 = CInt(Value("value"))
