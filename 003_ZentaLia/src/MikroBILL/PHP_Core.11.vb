@@ -53,7 +53,7 @@ Partial Module PHP_Core
             ' range GUID comes from the request body rather than from the path.
             Case "REMOVEAUTOADDCLIENTSRANGE"
                 If CIND.CheckPermission(Core_Base.CashierPermission.ProcessGroups) Then
-                    If IsNumeric(Value("value")) Then
+                    If Not IsNothing(Value) AndAlso IsNumeric(Value("value")) Then
                         If CIND.CheckPermission(Core_Base.CashierPermission.ProcessGroups) Then
                             ' Only ranges in this group's AutoAddRanges can be found, so a GUID
                             ' from another group gives Not_found.
