@@ -290,8 +290,8 @@ Partial Module PHP_Core
                             ' that test is assigned below.
                             If CStr(Value("value")).IsBoolean Then
                                 SBG.SendToPHP(PHPterminl, SBG.MakePHPanswer("OK", Path.ToArray.MyJoin(".").TrimEnd("."), ServiceBG.PHP_State.GoodAction), False)
-                                WriteActionLog(InitiatorAction.GroupEdit, InitiatorType.CashierAPI, CIND.GUID, Group.GUID, 0, Value("value"), Group.NoWriteGetway, "")
-                                Group.InfineteAdrList = Not (Value("value"))
+                                Group.InfineteAdrList = Not CBool(Value("value"))
+                                WriteActionLog(InitiatorAction.GroupEdit, InitiatorType.CashierAPI, CIND.GUID, Group.GUID, 0, Value("value"), Group.InfineteAdrList, "")
                             Else
                                 SBG.SendPHPerror(PHPterminl, ServiceBG.PHP_State.Bad_Number, Path.ToArray.MyJoin(".").TrimEnd("."), "")
                             End If
