@@ -101,6 +101,8 @@ Partial Module PHP_Core
                                                         If GetDateFromWEBformat(Value.Item("value"), TempDateTime) Then
                                                             fv.FieldValue = TempDateTime
                                                             SBG.SendToPHP(PHPterminl, SBG.MakePHPanswer("OK", Path.ToArray.MyJoin(".").TrimEnd("."c), ServiceBG.PHP_State.GoodAction), False)
+                                                        Else
+                                                            SBG.SendPHPerror(PHPterminl, ServiceBG.PHP_State.Bad_Date, Path.ToArray.MyJoin(".").TrimEnd("."c), "")
                                                         End If
                                                     Else
                                                         ' An array-valued entry keeps its layout and only
@@ -272,7 +274,7 @@ Partial Module PHP_Core
                             ' commas. Components {"a","b"} give ["a","b"], and an empty array
                             ' gives [].
                             For i As Integer = 0 To Usr.PersonalInfo.AddressComponentsStr.Length - 1
-                                SB.Append("""" & Usr.PersonalInfo.AddressComponentsStr(i) & """" & If(i < Usr.PersonalInfo.AddressComponentsStr.Length - 1, ",", ""))
+                                SB.Append(Newtonsoft.Json.JsonConvert.ToString(If(Usr.PersonalInfo.AddressComponentsStr(i), "")) & If(i < Usr.PersonalInfo.AddressComponentsStr.Length - 1, ",", ""))
                             Next
                             SB.Append("]")
                             SBG.SendToPHP(PHPterminl, SBG.MakePHPanswer(SB.ToString, Path.ToArray.MyJoin(".").TrimEnd("."c), ServiceBG.PHP_State.GoodAction), False)
@@ -539,7 +541,6 @@ Partial Module PHP_Core
                                 Else
                                     SBG.SendPHPerror(PHPterminl, ServiceBG.PHP_State.Bad_Number, Path.ToArray.MyJoin(".").TrimEnd("."c), "")
                                 End If
-                                WriteActionLog(InitiatorAction.ClientEdited, InitiatorType.CashierAPI, CIND.GUID, Usr.Autorize.ShortGUID, 0, Usr.Autorize.Client, "", "")
                             Else
                                 SBG.SendPHPerror(PHPterminl, ServiceBG.PHP_State.Permissoins, Path.ToArray.MyJoin(".").TrimEnd("."c), CIND.CashierLogin)
                             End If
@@ -868,10 +869,10 @@ Partial Module PHP_Core
                                 ' the time part is not cut off afterwards.
                                 If GetDateFromWEBformat(Value.Item("value"), Usr.PersonalInfo.PassportDate) Then
                                     SBG.SendToPHP(PHPterminl, SBG.MakePHPanswer("OK", Path.ToArray.MyJoin(".").TrimEnd("."c), ServiceBG.PHP_State.GoodAction), False)
+                                    WriteActionLog(InitiatorAction.ClientEdited, InitiatorType.CashierAPI, CIND.GUID, Usr.Autorize.ShortGUID, 0, Usr.Autorize.Client, "", "")
                                 Else
                                     SBG.SendPHPerror(PHPterminl, ServiceBG.PHP_State.Bad_Date, Path.ToArray.MyJoin(".").TrimEnd("."c), "")
                                 End If
-                                WriteActionLog(InitiatorAction.ClientEdited, InitiatorType.CashierAPI, CIND.GUID, Usr.Autorize.ShortGUID, 0, Usr.Autorize.Client, "", "")
                             Else
                                 SBG.SendPHPerror(PHPterminl, ServiceBG.PHP_State.Permissoins, Path.ToArray.MyJoin(".").TrimEnd("."c), CIND.CashierLogin)
                             End If
@@ -999,12 +1000,15 @@ Partial Module PHP_Core
                         GoTo Bad_Path
                     End If
 
+                Case Else
+                    GoTo Bad_Path
+
             End Select
             ' Every handled branch ends here, so control never falls into Bad_Path below.
             Exit Sub
 
-' Bad_Path is reached only by GoTo, when a path is deeper than allowed or a FIELD sub-item is
-' unknown. It sits inside the ShowPersonalInfo branch, so it is never reached without that
+' Bad_Path is reached only by GoTo, when a path is deeper than allowed or an item or FIELD
+' sub-item is unknown. It sits inside the ShowPersonalInfo branch, so it is never reached without that
 ' permission.
 Bad_Path:
             ' The text "Unknown path!" is sent with the Bad_Path code.
