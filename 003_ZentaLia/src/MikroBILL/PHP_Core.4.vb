@@ -53,6 +53,8 @@ Partial Module PHP_Core
                             End If
                             tmpusr.Clear()
                             tmpusr = Nothing
+                        Else
+                            SBG.SendPHPerror(PHPterminl, ServiceBG.PHP_State.Permissoins, JsonConversionExtensions.MyJoin(Path.ToArray, ".").TrimEnd("."c), CIND.CashierLogin)
                         End If
                     End If
                     Exit Sub
@@ -84,6 +86,7 @@ Partial Module PHP_Core
                                     Case 0
                                         Usr.Autorize.DialInName = ""
                                         Usr.Autorize.DialIn = False
+                                        Usr.Autorize.HotSpot = False
                                         SBG.SendToPHP(PHPterminl, SBG.MakePHPanswer("OK", JsonConversionExtensions.MyJoin(Path.ToArray, ".").TrimEnd("."c), ServiceBG.PHP_State.GoodAction), False)
                                     Case 1
                                         Usr.Autorize.DialInName = ""
@@ -178,10 +181,12 @@ Partial Module PHP_Core
                                     Usr.Autorize.IP_MAC.Add(netident)
                                     MyParams.TriggerActions.Add(New TriggerActionInfo(Usr, TriggerAction.NetIdent))
                                     MyParams.TriggerActions.Add(New TriggerActionInfo(Usr, TriggerAction.Edited, False, True, False, False))
+                                    SBG.SendToPHP(PHPterminl, SBG.MakePHPanswer(netident.GUID, JsonConversionExtensions.MyJoin(Path.ToArray, ".").TrimEnd("."c), ServiceBG.PHP_State.GoodAction), False)
+                                    WriteActionLog(InitiatorAction.ClientEdited, InitiatorType.CashierAPI, CIND.GUID, Usr.Autorize.ShortGUID, 0, Usr.Autorize.Client, "", "")
+                                Else
+                                    SBG.SendPHPerror(PHPterminl, ServiceBG.PHP_State.Bad_Credentials, JsonConversionExtensions.MyJoin(Path.ToArray, ".").TrimEnd("."c), "")
                                 End If
                             End If
-                            SBG.SendToPHP(PHPterminl, SBG.MakePHPanswer(netident.GUID, JsonConversionExtensions.MyJoin(Path.ToArray, ".").TrimEnd("."c), ServiceBG.PHP_State.GoodAction), False)
-                            WriteActionLog(InitiatorAction.ClientEdited, InitiatorType.CashierAPI, CIND.GUID, Usr.Autorize.ShortGUID, 0, Usr.Autorize.Client, "", "")
                         Else
                             SBG.SendPHPerror(PHPterminl, ServiceBG.PHP_State.Invalid_data, JsonConversionExtensions.MyJoin(Path.ToArray, ".").TrimEnd("."c), "")
                         End If
