@@ -260,7 +260,7 @@ Partial Module PHP_Core
             Case "REMOVEAUTOADDCLIENTSRANGE"
                 'Remove range(FirstIP, LastIP) with GUID
                 If CIND.CheckPermission(Core_Base.CashierPermission.ProcessTarifs) Then
-                    If IsNumeric(Value("value")) Then
+                    If Not IsNothing(Value) AndAlso IsNumeric(Value("value")) Then
                         If CIND.CheckPermission(Core_Base.CashierPermission.ProcessTarifs) Then
                             Dim IPRA = FindIPRangeFromGUID(CLng(Value("value")), Tariff)
                             If Not IsNothing(IPRA) Then
