@@ -64,7 +64,7 @@ Partial Module PHP_Core
                     SBG.SendToPHP(PHPterminl, SBG.MakePHPanswer(Tariff.TarifDescr, MyJoin(Path.ToArray, ".").TrimEnd("."), ServiceBG.PHP_State.GoodAction))
                 Else
                     If CIND.CheckPermission(CashierPermission.ProcessTarifs) Then
-                        If IsNumeric(Value("value")) Then
+                        If Not IsNothing(Value("value")) Then
                             ' The OK reply goes out before the assignment below.
                             SBG.SendToPHP(PHPterminl, SBG.MakePHPanswer("OK", MyJoin(Path.ToArray, ".").TrimEnd("."), ServiceBG.PHP_State.GoodAction))
                             WriteActionLog(InitiatorAction.TariffEdit, InitiatorType.CashierAPI, CIND.GUID, Tariff.GUID)
@@ -124,7 +124,7 @@ Partial Module PHP_Core
                             ' NoWriteGetway, not the new one.
                             WriteActionLog(InitiatorAction.TariffEdit, InitiatorType.CashierAPI, CIND.GUID, Tariff.GUID, , Value("value"), Tariff.NoWriteGetway)
                             ' Negated before storing, mirroring the negated read above.
-                            Tariff.NoWriteGetway = CBool(Not Value("value"))
+                            Tariff.NoWriteGetway = Not CBool(Value("value"))
                         Else
                             SBG.SendPHPerror(PHPterminl, ServiceBG.PHP_State.Bad_Number, MyJoin(Path.ToArray, ".").TrimEnd("."))
                         End If
