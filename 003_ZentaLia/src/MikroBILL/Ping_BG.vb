@@ -72,6 +72,7 @@ Class Ping_BG
                     Dim Conp = CP(i)
 
                     Dim Tik = New MikroTik(Conp.GUID) With {.ParentGUID = Conp.GUID}
+                    Try
                     Dim Client = Tik.ConnectToMikroTik(False)
                     If Not IsNothing(Client) Then
                         Dim LogResult = Tik.Login(Conp.Login, Conp.Pass, False, False)
@@ -107,7 +108,7 @@ Class Ping_BG
                             ' shows a running total.
                             If IsNumeric(RI.received) Then SucesfullPinged += RI.received
 
-                            Dim PL = RI.packet_loss.Trim("0")
+                            Dim PL = RI.packet_loss.TrimStart("0")
                             ' A non-numeric loss value counts as 0.
                             If Not IsNumeric(PL) Then PL = 0
 
@@ -135,6 +136,9 @@ Class Ping_BG
                             SB.AppendLine(String.Format(Strings(1039).Replace("<b>", "#b#").Replace("</b>", "#/b#"), ResTime, RI.size, Str(i2 + 1), SucesfullPinged, PacketLoss))
                         Next
                     Next
+                    Finally
+                        If Tik.Connected Then Tik.Close()
+                    End Try
                 Next
 
             End If
