@@ -666,7 +666,7 @@ Class SaveCFG_BG
                     ' Walks the stack from the highest index down, so the file lists it in reverse
                     ' index order.
                     For j = MyParams.SMS_Stack.Count - 1 To 0 Step -1
-                        If j < MyParams.SMS_Stack.Count - 1 Then
+                        If j < MyParams.SMS_Stack.Count Then
                             Dim SMSitem As Settings.SMS_SEND_INFO = MyParams.SMS_Stack(j)
                             Writer.WriteRaw(SLC3.Get_SMS_STACK_XMLstring(SMSitem) & NewLineConst)
                         End If
@@ -1027,10 +1027,11 @@ SaveToDB:
                     ' write leaves the previous file intact, and there is never more than one
                     ' "_old" generation. Between the two moves the target name briefly does not
                     ' exist.
-                    Dim fstr As FileStream = New FileStream(FileNameToSave & "_tmp", System.IO.FileMode.Create)
-                    stream.WriteTo(fstr)
-                    fstr.Flush()
-                    fstr.Close()
+                    Using fstr As FileStream = New FileStream(FileNameToSave & "_tmp", System.IO.FileMode.Create)
+                        stream.WriteTo(fstr)
+                        fstr.Flush()
+                        fstr.Close()
+                    End Using
                     Try
                         If File.Exists(FileNameToSave) Then
                             If File.Exists(FileNameToSave & "_old") Then File.Delete(FileNameToSave & "_old")
