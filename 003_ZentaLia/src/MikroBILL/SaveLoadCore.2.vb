@@ -372,7 +372,7 @@ adminFound:
                                     If Not IsNothing(xmlDoc.SelectNodes("/MikroBill_config/Config")(0).Attributes.Item("FileVersion")) Then
                                         Dim fileVer As String = xmlDoc.SelectNodes("/MikroBill_config/Config")(0).Attributes.Item("FileVersion").Value
                                         Dim configTmpVer As String = fileVer.Split(" ")(0).Replace(".", "")
-                                        Dim CurVer As String = System.Reflection.Assembly.GetEntryAssembly.GetName.Version.ToString
+                                        Dim CurVer As String = System.Reflection.Assembly.GetEntryAssembly.GetName.Version.ToString.Replace(".", "")
                                         If configTmpVer <> CurVer Then
                                             Dim pp() As String = Split(tmpCB.PersonalParams, "||")
                                             If pp.Length > 133 Then pp(133) = "0"
@@ -743,7 +743,7 @@ eee3:
                             SeriesComment = ""
                             Dim LansNodes As XmlNodeList = xmlDoc.SelectNodes("/MikroBill_config/Lans/LanItem")
                             If Not IsImport Then
-                                If Opt.IndexOf(ImportOptions.LansAndFirewall) = -1 Then .LansList.Clear()
+                                If Opt.IndexOf(ImportOptions.LansAndFirewall) > -1 Then .LansList.Clear()
                             End If
 
                             ' whl first acts as a limit. A file with 1024 or more LanItem nodes
@@ -1717,7 +1717,7 @@ eee5:
 
 
                             ' Payment and gateway settings come from the database. Stock is read
-                            ' only from config version 60 on. Any error in this block is ignored.
+                            ' only from config version 60 on. Any error in this block is logged.
                             ReadYandexes(mn)
                             ReadLiqpays(mn)
                             ReadPaymentParams(mn, False)
@@ -1726,7 +1726,7 @@ eee5:
                             End If
                         End If
                     Catch ex As Exception
-
+                        ErrorToLog(ex)
                     End Try
 
                     Try
