@@ -1521,8 +1521,6 @@ Partial Class SaveLoadCore
 
                                 End If
 
-                                SumlFields.Append(FL.FieldGUID & "~~" & FieldValue.Replace("/\", "#SPR#") & "/\")
-
                             ElseIf FL.FieldType = FieldTypeInfo.FlagValue Then
 
                                 FieldValue = Crp.Encrypt(Int(FL.FieldValue))
