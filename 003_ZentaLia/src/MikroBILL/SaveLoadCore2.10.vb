@@ -177,8 +177,8 @@ Partial Class SaveLoadCore2
                     End If
                     ' Trimming has to come after the type checks, because they depend on the
                     ' markers still being present.
-                    AT_Adr = AT_Adr.Trim("["c).Trim("{"c).Trim("]"c)
-                    TO_Adr = TO_Adr.Trim("["c).Trim("{"c).Trim("]"c)
+                    AT_Adr = AT_Adr.Trim("["c).Trim("{"c).Trim("]"c).Trim("}"c)
+                    TO_Adr = TO_Adr.Trim("["c).Trim("{"c).Trim("]"c).Trim("}"c)
                 End If
             Catch ex As Exception
             End Try
