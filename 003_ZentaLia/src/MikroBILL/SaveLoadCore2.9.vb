@@ -280,10 +280,10 @@ Partial Class SaveLoadCore2
             If Not IsNothing(Groups_Node.Attributes("MonthTrafLimits")) Then
                 Dim ArrStr() As String = Split(Groups_Node.Attributes("MonthTrafLimits").Value, "||")
                 If Not IsNothing(ArrStr) Then
-                    If ArrStr.Length > 9 Then
+                    If ArrStr.Length > 10 Then
                         ' Fields are positional and passed in a different order from how they are
                         ' stored: field 0, then 5, 6, 4, 2, 3, 1 and 10. Fields 8 and 9 are set
-                        ' afterwards, and field 7 is not read. A record with 9 or fewer fields
+                        ' afterwards, and field 7 is not read. A record with 10 or fewer fields
                         ' leaves the previous limits untouched.
                         CurGroupInfo.MonthTrafLimits = New User.MonthLimits(CDec(ArrStr(0).Replace(BadDecimalSeparator, GoodDecimalSeparator)), Nothing, CLng(ArrStr(5)), CLng(ArrStr(6)), CSng(ArrStr(4).Replace(BadDecimalSeparator, GoodDecimalSeparator)), CLng(ArrStr(2)), CLng(ArrStr(3)), CSng(ArrStr(1).Replace(BadDecimalSeparator, GoodDecimalSeparator)), CBool(ArrStr(10)), 0, 0)
                         CurGroupInfo.MonthTrafLimits.CurMonthStart = ArrStr(8)
@@ -295,7 +295,7 @@ Partial Class SaveLoadCore2
             If Not IsNothing(Groups_Node.Attributes("DayTrafLimits")) Then
                 Dim ArrStr() As String = Split(Groups_Node.Attributes("DayTrafLimits").Value, "||")
                 If Not IsNothing(ArrStr) Then
-                    If ArrStr.Length > 5 Then
+                    If ArrStr.Length > 9 Then
                         ' Same positional mapping as the monthly limits, except the flag comes
                         ' from field 9. Fields 7 and 8 are not read.
                         CurGroupInfo.DayTrafLimits = New User.DayLimits(CDec(ArrStr(0).Replace(BadDecimalSeparator, GoodDecimalSeparator)), Nothing, CLng(ArrStr(5)), CLng(ArrStr(6)), CSng(ArrStr(4).Replace(BadDecimalSeparator, GoodDecimalSeparator)), CLng(ArrStr(2)), CLng(ArrStr(3)), CSng(ArrStr(1).Replace(BadDecimalSeparator, GoodDecimalSeparator)), CBool(ArrStr(9)), 0, 0)
