@@ -349,7 +349,6 @@ Partial Class ServiceBG
                 For i = ConnectedTerminals.Count - 1 To 0 Step -1
                     Send(ConnectedTerminals(i), "REMOVE_USERS_LIST" & ChrW(1) & str.ToString, Nothing)
                 Next
-                NeedToResend_Cashiers = False
             End If
 
 
@@ -512,7 +511,7 @@ Partial Class ServiceBG
                     If (Now - RemoteTerminal.ManyWaiters).TotalSeconds < 5 And (Now - RemoteTerminal.NoWaiters).TotalSeconds < 25 Then
                         Return
                     End If
-                    SyncLock RemoteTerminal.CMD_Stack(0)
+                    SyncLock If(CObj(RemoteTerminal.CMD_Stack(0)), RemoteTerminal.CMD_Stack)
                         If Not IsNothing(RemoteTerminal.CMD_Stack(0)) Then
                             With RemoteTerminal.CMD_Stack(0)
                                 Dim OK As Boolean = False
