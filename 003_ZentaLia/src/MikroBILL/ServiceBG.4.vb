@@ -147,7 +147,7 @@ Partial Class ServiceBG
                 If Not IsNothing(MyCommand) Then
                     If ConnectedTerminal.ConnectionType = Settings.ConnectedTerminalInfo.ConnectionTypeInfo.API_Engine Then
                         If ConnectedTerminal.ConnectionType = Settings.ConnectedTerminalInfo.ConnectionTypeInfo.API_Engine Then
-                            If IsNumeric(MyCommand(1)) Then
+                            If MyCommand.Length > 1 AndAlso IsNumeric(MyCommand(1)) Then
                                 Send(ConnectedTerminal, "WAITER", MyCommand(1), True)
                             End If
                         End If
@@ -176,9 +176,9 @@ Partial Class ServiceBG
                 Send(ConnectedTerminal, "TRIGGERS_LIST", PCommand.ToString)
                 If ConnectedTerminal.ConnectionType = Settings.ConnectedTerminalInfo.ConnectionTypeInfo.API_Engine Then
                     If ConnectedTerminal.ConnectionType = Settings.ConnectedTerminalInfo.ConnectionTypeInfo.API_Engine Then
-                        ' MyCommand is indexed here without the Nothing or length checks used in
+                        ' MyCommand is checked for Nothing and length before indexing, as in
                         ' SendTelnet and SendPools.
-                        If IsNumeric(MyCommand(1)) Then
+                        If Not IsNothing(MyCommand) AndAlso MyCommand.Length > 1 AndAlso IsNumeric(MyCommand(1)) Then
                             Send(ConnectedTerminal, "WAITER", MyCommand(1), True)
                         End If
                     End If
