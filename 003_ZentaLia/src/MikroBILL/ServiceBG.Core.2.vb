@@ -166,7 +166,7 @@ Partial Module ServiceBG_Core
                     Dim Snd As New Text.StringBuilder
                     With MyParams
                         .UseProstoTV = CBool(MyCommand(1)) : .ProstoTV_Login = CStr(MyCommand(2)) : .ProstoTV_Password = CStr(MyCommand(3))
-                        .ProstoTV_By_Client = CBool(MyCommand(4)) : .ProstoTVNeedFIO = CBool(MyCommand(5)) : .Prosto_Logs = CBool(MyCommand(6))
+                        .ProstoTV_By_Client = CBool(MyCommand(4)) : .ProstoTVNeedFIO = CBool(MyCommand(5)) : .Prosto_Logs = CBool(MyCommand(8))
                         MyParams.ProstoBase.Clear()
                         Dim Arr() As String = CStr(MyCommand(6)).Split("^"c)
                         For Each Line In Arr
