@@ -25,10 +25,8 @@ Partial Module ServiceBG_Core
                 ' The client is looked up by the numeric short GUID in element 3.
                 Dim xUser As User = FindIndexCore.FindUSRindexFromShortGUID(CLng(MyCommand(3)), 0, Nothing, FND_User)
                 If IsNothing(xUser) Then SBG.Send(ConnectedTerminal, "WAITER_BAD", {MyCommand(1), "Client not found!"}) : Exit Sub
-                ' The edit is logged before the limit type and parameter are checked. A request
-                ' later rejected as a bad type or parameter still leaves a ClientEdited entry. The
-                ' tariff branch writes no such entry.
-                Core_Base.WriteActionLog(Core_Base.InitiatorAction.ClientEdited, Core_Base.InitiatorType.CashierAPI, CIND.GUID, xUser.Autorize.ShortGUID, 0, xUser.Autorize.Client)
+                ' The edit is logged after the value is applied, and only for a known limit type
+                ' and parameter. The tariff branch writes no such entry.
 
                 ' Element 4 selects day (0) or month (1). Element 5 selects the field. Every
                 ' accepted field sends WAITER with True, and every unknown code sends WAITER_BAD.
@@ -38,10 +36,9 @@ Partial Module ServiceBG_Core
                             ' Amounts and thresholds have their decimal separator swapped before
                             ' parsing.
                             Case 0 'Day traffic
-                                ' The value is parsed as Single before becoming Decimal, so only
-                                ' about seven significant digits survive. For example, 123456789
-                                ' is stored as 123456792.
-                                xUser.DayTrafLimits.MaxDayTraffic = CDec(CSng(MyCommand(6).Replace(Core_Base.BadDecimalSeparator, Core_Base.GoodDecimalSeparator)))
+                                ' The value is parsed directly as Decimal, so all significant
+                                ' digits are kept.
+                                xUser.DayTrafLimits.MaxDayTraffic = CDec(MyCommand(6).Replace(Core_Base.BadDecimalSeparator, Core_Base.GoodDecimalSeparator))
                                 SBG.Send(ConnectedTerminal, "WAITER", {MyCommand(1), CBool(True)})
                             Case 1 'Day Limit: Rx 
                                 ' Rx, Tx and the stepped minimums get no separator swap. A
@@ -84,7 +81,7 @@ Partial Module ServiceBG_Core
                     Case 1 'Month Limit
                         Select Case CInt(MyCommand(5))
                             Case 0 'Month traffic
-                                xUser.MonthTrafLimits.MaxMonthTraffic = CDec(CSng(MyCommand(6).Replace(Core_Base.BadDecimalSeparator, Core_Base.GoodDecimalSeparator)))
+                                xUser.MonthTrafLimits.MaxMonthTraffic = CDec(MyCommand(6).Replace(Core_Base.BadDecimalSeparator, Core_Base.GoodDecimalSeparator))
                                 SBG.Send(ConnectedTerminal, "WAITER", {MyCommand(1), CBool(True)})
                             Case 1 'Month Limit: Rx 
                                 xUser.MonthTrafLimits.StepRx = CSng(MyCommand(6))
@@ -120,6 +117,7 @@ Partial Module ServiceBG_Core
                     Case Else
                         SBG.Send(ConnectedTerminal, "WAITER_BAD", {MyCommand(1), "Bad traffic limit type!"})
                 End Select
+                If (CInt(MyCommand(4)) = 0 AndAlso CInt(MyCommand(5)) >= 0 AndAlso CInt(MyCommand(5)) <= 9 AndAlso CInt(MyCommand(5)) <> 7) OrElse (CInt(MyCommand(4)) = 1 AndAlso CInt(MyCommand(5)) >= 0 AndAlso CInt(MyCommand(5)) <= 9) Then Core_Base.WriteActionLog(Core_Base.InitiatorAction.ClientEdited, Core_Base.InitiatorType.CashierAPI, CIND.GUID, xUser.Autorize.ShortGUID, 0, xUser.Autorize.Client)
             ElseIf ObjType = 1 Then
                 ' A cashier who lacks ProcessTarifs is refused before the tariff lookup, so a
                 ' missing tariff is never reported to them.
@@ -135,7 +133,7 @@ Partial Module ServiceBG_Core
                     Case 0 'Day Limit
                         Select Case CInt(MyCommand(5))
                             Case 0 'Day traffic
-                                xTarif.DayTrafLimits.MaxDayTraffic = CDec(CSng(MyCommand(6).Replace(Core_Base.BadDecimalSeparator, Core_Base.GoodDecimalSeparator)))
+                                xTarif.DayTrafLimits.MaxDayTraffic = CDec(MyCommand(6).Replace(Core_Base.BadDecimalSeparator, Core_Base.GoodDecimalSeparator))
                                 SBG.Send(ConnectedTerminal, "WAITER", {MyCommand(1), CBool(True)})
                             Case 1 'Day Limit: Rx 
                                 xTarif.DayTrafLimits.StepRx = CSng(MyCommand(6))
@@ -167,7 +165,7 @@ Partial Module ServiceBG_Core
                     Case 1 'Month Limit
                         Select Case CInt(MyCommand(5))
                             Case 0 'Month traffic
-                                xTarif.MonthTrafLimits.MaxMonthTraffic = CDec(CSng(MyCommand(6).Replace(Core_Base.BadDecimalSeparator, Core_Base.GoodDecimalSeparator)))
+                                xTarif.MonthTrafLimits.MaxMonthTraffic = CDec(MyCommand(6).Replace(Core_Base.BadDecimalSeparator, Core_Base.GoodDecimalSeparator))
                                 SBG.Send(ConnectedTerminal, "WAITER", {MyCommand(1), CBool(True)})
                             Case 1 'Month Limit: Rx 
                                 xTarif.MonthTrafLimits.StepRx = CSng(MyCommand(6))
@@ -205,8 +203,14 @@ Partial Module ServiceBG_Core
             End If
         Catch ex As Exception
             ' Any conversion or lookup exception ends here. It is logged, and the terminal gets
-            ' neither WAITER nor WAITER_BAD for that command id.
+            ' WAITER_BAD for that command id when the id is present.
             Core_Base.ErrorToLog(ex, "", False, False, False)
+            If MyCommand IsNot Nothing AndAlso MyCommand.Length > 1 Then
+                Try
+                    SBG.Send(ConnectedTerminal, "WAITER_BAD", {MyCommand(1), "Bad command parameters!"})
+                Catch
+                End Try
+            End If
         End Try
     End Sub
 
