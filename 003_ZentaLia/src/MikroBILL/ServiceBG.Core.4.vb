@@ -418,6 +418,19 @@ Namespace ZentaLia
                                 ' Raised for every found service whatever the code, including one
                                 ' answered with "Unknown parameter!".
                                 NeedToResend_Cashiers = True
+                                NeedToResend_Services = True
+                                ServiceObject.NeedToSync = True
+
+                                Dim ResultList = New List(Of String)
+                                Dim ExecParams = New List(Of Object)
+                                Dim ExecCmds = New List(Of Integer)
+
+                                Dim ind As Integer = MyParams.ClientServices.IndexOf(ServiceObject)
+                                If ind > -1 Then
+                                    NW.MakeServiceString(ind, ExecParams, ExecCmds, ResultList, True)
+                                    NW.MakeServiceString2(ServiceObject, ResultList, False)
+                                    If ResultList.Count > 0 Then AddToSQLStack(Join(ResultList.ToArray, " "), False, "-1", Settings.PaymentTypeID.BusinessRU, Nothing, False)
+                                End If
                             Else
                                 SBG.Send(ConnectedTerminal, "WAITER_BAD", New String() {MyCommand(1), "Service not found!"})
                             End If
