@@ -130,7 +130,7 @@ Partial Module ServiceBG_Core
                             End If
                             ' This reads the entry through MasterIndex, so it has to stay before
                             ' RemoveAt on the next line.
-                            MyParams.DeletedMasters.Add(New Settings.DeletedMasterInfo(MyParams.TicketsMasters(MasterIndex).GUID, MyParams.TicketsMasters(MasterIndex).PublicName))
+                            If tMaster.CreateLinkedUser = False Then MyParams.DeletedMasters.Add(New Settings.DeletedMasterInfo(MyParams.TicketsMasters(MasterIndex).GUID, MyParams.TicketsMasters(MasterIndex).PublicName))
                             MyParams.TicketsMasters.RemoveAt(MasterIndex)
                             NeedToUpdate_Params = True
                         End If
@@ -249,7 +249,7 @@ Partial Module ServiceBG_Core
                     Case Else
                         FieldVAL = FV.FieldValue
                 End Select
-                sbResult.Append("""" & FV.FieldGUID & """" & ":" & """" & FieldVAL.Replace("""", "\""") & """" & ",")
+                sbResult.Append("""" & FV.FieldGUID & """" & ":" & """" & FieldVAL.Replace("\", "\\").Replace("""", "\""").Replace(vbCr, "\r").Replace(vbLf, "\n").Replace(vbTab, "\t") & """" & ",")
             Next
         Catch ex As Exception
             ErrorToLog(ex, , True)
