@@ -182,6 +182,7 @@ Partial Module ServiceBG_Core
                                 MyParams.TimelyPaymentDiscounts.Add(Discount)
                             Else
                                 WriteActionLog(InitiatorAction.DiscountEdit, InitiatorType.Cashier, CIND.GUID, Discount.GUID, 0, CStr(Math.Round(Discount.DiscountStepSize, 2, MidpointRounding.AwayFromZero)))
+                                MyParams.TimelyPaymentDiscounts(MyParams.TimelyPaymentDiscounts.IndexOf(CurrentDiscount)) = Discount
                             End If
                             NeedToResend_Discounts = True
                             MyParams.NeedToSync_Config_Finance = True
