@@ -196,9 +196,9 @@ Partial Module ServiceBG_Core
 
 												MyParams.DHCPPools.Add(poolx)
 											End If
+											SBG.Send(ConnectedTerminal, "WAITER", New String() {MyCommand(1), True})
 										End If
 
-										SBG.Send(ConnectedTerminal, "WAITER", New String() {MyCommand(1), True})
 									Else
 										SBG.Send(ConnectedTerminal, "WAITER_BAD", New String() {MyCommand(1), "Bad pool name!"})
 									End If
