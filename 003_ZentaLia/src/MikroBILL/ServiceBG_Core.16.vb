@@ -49,6 +49,7 @@ Partial Module ServiceBG_Core
                         Dim TINF As New TelnetConnectionInfo(MyCommand(3), CInt(MyCommand(4)), MyCommand(5), MyCommand(6), 0, MyCommand(7), CType(MyCommand(8), Boolean), MyCommand(2), True, False, CInt(MyCommand(9)))
                         WriteActionLog(InitiatorAction.TelnetAdd, InitiatorType.CashierAPI, CIND.GUID, TINF.GUID, 0, TINF.Name, TINF.IP & ":" & TINF.Port, "")
                         MyParams.MyTelnetConnections.Add(TINF)
+                        NeedToResend_Telnets = True
                         SBG.Send(ConnectedTerminal, "WAITER", New String() {MyCommand(1), CStr(True)})
                     Else
                         SBG.Send(ConnectedTerminal, "WAITER_BAD", New String() {MyCommand(1), String.Format(Strings(1125), CIND.CashierLogin)})
@@ -125,7 +126,7 @@ Partial Module ServiceBG_Core
                     SB.Append("<SMS_STACK_Items>")
                     Dim ID As Long = MyCommand(2)
                     For Each SM As SMS_SEND_INFO In MyParams.SMS_Stack
-                        If SM.GUID = SM.Usr.Autorize.ShortGUID Then SB.Append(SLC3.Get_SMS_STACK_XMLstring(SM))
+                        If Not IsNothing(SM.Usr) AndAlso SM.Usr.Autorize.ShortGUID = ID Then SB.Append(SLC3.Get_SMS_STACK_XMLstring(SM))
                     Next
                     SB.Append("</SMS_STACK_Items>")
                     If Not (ConnectedTerminal.ConnectionType = ConnectedTerminalInfo.ConnectionTypeInfo.API_Engine) Then
@@ -267,6 +268,7 @@ Partial Module ServiceBG_Core
             End If
         Catch ex As Exception
             ErrorToLog(ex, "", False, False, False)
+            If ConnectedTerminal.ConnectionType = ConnectedTerminalInfo.ConnectionTypeInfo.API_Engine Then SBG.Send(ConnectedTerminal, "WAITER_BAD", New String() {MyCommand(1), ex.Message & NewLineConst & ex.StackTrace})
         End Try
     End Sub
     Friend Sub Service_ADD_SMS(ByVal ConnectedTerminal As ConnectedTerminalInfo, ByVal SBG As ServiceBG, ByVal MyCommand() As String, ByVal CIND As CashierInfo)
