@@ -55,8 +55,8 @@ Partial Module ServiceBG_Core
                             AddToSQLStack("INSERT INTO `moneys` (`user_name`,`moneytime`,`cash`,`cash_name`,`value1`,`actball`,`client_login`," & _
                                           "`actionid`,`actionsubid`,`corrected`,`basevalue`,`actionsubsubid`,`moneytype`) VALUES ('" &
                                           UnKnownUser.Autorize.MoneyAccountOrShortGUID & "','" & DateToUNIXtime2(EvDate) &
-                                          "', '" & UserCash & "','" & EscapeString(MyParams.CurrencyName) & "','" & EscapeString(PayComment) & "','" & Math.Round(CDec(pblnc), 2, MidpointRounding.AwayFromZero).ToString.Replace(",", ".") &
-                                          "','" & EscapeString(UnKnownUser.Autorize.ShortGUID) & "'," & PaymentType & ", '" & PID & "', " & 0 & ", '" & UserCash & "', '', 0);", True, "-1", Settings.PaymentTypeID.BusinessRU, _
+                                          "', '" & UserCash.ToString.Replace(",", ".") & "','" & EscapeString(MyParams.CurrencyName) & "','" & EscapeString(PayComment) & "','" & Math.Round(CDec(pblnc), 2, MidpointRounding.AwayFromZero).ToString.Replace(",", ".") &
+                                          "','" & EscapeString(UnKnownUser.Autorize.ShortGUID) & "'," & PaymentType & ", '" & PID & "', " & 0 & ", '" & UserCash.ToString.Replace(",", ".") & "', '', 0);", True, "-1", Settings.PaymentTypeID.BusinessRU, _
                                           New ReceiptObjectInfo(UnKnownUser, EvDate, UserCash, PayComment, UnKnownUser.PersonalInfo.MyVAT))
                             UnKnownUser.Billing.Money = pblnc
                             MyParams.LostPayments.Remove(LPay)
