@@ -275,6 +275,7 @@ Partial Module [ServiceBG_Core]
                                 MyParams.ScriptsList.Add(NewScript)
 
                                 WriteActionLog(InitiatorAction.ScriptAdd, InitiatorType.CashierAPI, CIND.GUID, NewScript.GUID, 0, NewScript.Name)
+                                NeedToResend_Scripts = True
 
                                 UpdTarifsInDB2()
                                 UpdGroupsInDB2()
@@ -341,7 +342,7 @@ Partial Module [ServiceBG_Core]
                                     SBG.Send(ConnectedTerminal, "WAITER_BAD", {MyCommand(1), "Unknown parameter!"})
                             End Select
                             ' This runs after every selector, including an unknown one.
-                            NeedToResend_Cashiers = True
+                            NeedToResend_Scripts = True
                         Else
                             SBG.Send(ConnectedTerminal, "WAITER_BAD", {MyCommand(1), "Cashier not found!"})
                         End If
