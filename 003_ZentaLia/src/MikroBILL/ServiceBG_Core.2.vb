@@ -118,9 +118,9 @@ Partial Module ServiceBG_Core
                         SBG.Send(ConnectedTerminal, "WAITER", {MyCommand(1), Int(IO.File.Exists(ConfPath & "\WinACME\wacs.exe")), MyParams.EmailsForACME})
                     Else
                         Dim ACMEState As String = UnixShell("/root/.acme.sh/acme.sh --version", True, False)
-                        ' On Unix the flag is -1 when the version output does not contain
-                        ' "acme.sh", and 0 when it does.
-                        SBG.Send(ConnectedTerminal, "WAITER", {MyCommand(1), Int(ACMEState.Contains("acme.sh") = False), MyParams.EmailsForACME})
+                        ' On Unix the flag is -1 when the version output contains
+                        ' "acme.sh", and 0 when it does not.
+                        SBG.Send(ConnectedTerminal, "WAITER", {MyCommand(1), Int(ACMEState.Contains("acme.sh")), MyParams.EmailsForACME})
                     End If
                 End If
             End If
