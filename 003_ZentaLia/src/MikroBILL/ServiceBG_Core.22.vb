@@ -58,8 +58,8 @@ Partial Module ServiceBG_Core
                             If CashierChecked Then
                                 ' Records are 7 fields wide and start at index 2. For example,
                                 ' with Length 16, records start at i = 2 and i = 9. A trailing
-                                ' partial record still runs if it starts at or before Length - 2.
-                                For i As Integer = 2 To MyCommand.Length - 2 Step 7
+                                ' record runs only when it holds at least its first six fields.
+                                For i As Integer = 2 To MyCommand.Length - 6 Step 7
                                     ' The amount's decimal separator is normalised before AddCash
                                     ' converts the string.
                                     MyCommand(i + 1) = MyCommand(i + 1).Replace(BadDecimalSeparator, GoodDecimalSeparator)
@@ -132,8 +132,8 @@ Partial Module ServiceBG_Core
             If Not IsNothing(CIND) Then
                 If CIND.CheckPermission(CashierPermission.ProcessLanLists) Then
                     'net+add+lan+list+<xml>
-                    Dim MyCommandStr As String = MyCommand(1)
                     If MyCommand.Length > 1 Then
+                        Dim MyCommandStr As String = MyCommand(1)
                         Dim xDoc As New Xml.XmlDocument
                         xDoc.LoadXml(MyCommandStr)
                         Dim tlist As New List(Of Int64)
@@ -188,9 +188,12 @@ Partial Module ServiceBG_Core
                                             If STIfromXML.LinkedToTik.IndexOf(elem.GUID) > -1 Or STIfromXML.LinkedToTik.IndexOf(12211221122112) > -1 Then
                                                 For ilst = ConnectedMikroTik.Mikro.LansListToEdit.Count - 1 To 0 Step -1
                                                     ' A queued edit for this list name already exists on
-                                                    ' this router, so the first queued entry is kept and
-                                                    ' the jump moves on to the next router.
-                                                    If ConnectedMikroTik.Mikro.LansListToEdit(ilst)(0) = Command(0) Then GoTo NextConnectedLAn
+                                                    ' this router, so that entry keeps its old name, takes
+                                                    ' the newer text, and the jump moves on to the next router.
+                                                    If ConnectedMikroTik.Mikro.LansListToEdit(ilst)(0) = Command(0) Then
+                                                        ConnectedMikroTik.Mikro.LansListToEdit(ilst) = {Command(0), ConnectedMikroTik.Mikro.LansListToEdit(ilst)(1), If(STIfromXML.IsBadHosts, STIfromXML.LanText, Command(2)), Command(3)}
+                                                        GoTo NextConnectedLAn
+                                                    End If
                                                 Next
                                                 ' Entry layout is {new name, old name, text, GUID}.
                                                 ' Bad-hosts lists send their own LanText, which for
@@ -226,7 +229,10 @@ NextConnectedLAn:
                                             Dim ConnectedMikroTik As MikroTikObjects = FindTikIndexFromGUID3(tlist(itik))
                                             If Not IsNothing(ConnectedMikroTik) Then
                                                 For ilst = ConnectedMikroTik.Mikro.LansListToEdit.Count - 1 To 0 Step -1
-                                                    If ConnectedMikroTik.Mikro.LansListToEdit(ilst)(0) = Command(0) Then GoTo NextConnectedLAn_xtix
+                                                    If ConnectedMikroTik.Mikro.LansListToEdit(ilst)(0) = Command(0) Then
+                                                        ConnectedMikroTik.Mikro.LansListToEdit(ilst) = {Command(0), ConnectedMikroTik.Mikro.LansListToEdit(ilst)(1), If(STIfromXML.IsBadHosts, STIfromXML.LanText, Command(2)), Command(3)}
+                                                        GoTo NextConnectedLAn_xtix
+                                                    End If
                                                 Next
                                                 ConnectedMikroTik.Mikro.LansListToEdit.Add({Command(0), Command(1), If(STIfromXML.IsBadHosts, STIfromXML.LanText, Command(2)), Command(3)})
                                                 If Not IsNothing(ConnectedMikroTik.MT_Sync) Then
