@@ -56,10 +56,9 @@ Partial Module ServiceBG_Core
                                     MyCommand(4) = MyCommand(4).Trim
                                     For i = MyParams.ConnectParams.Count - 1 To 0 Step -1
                                         Dim item = MyParams.ConnectParams(i)
-                                        ' The existing IP is prepended on both sides, so only the
-                                        ' port decides the match: another connection using this
-                                        ' port on any IP rejects the change.
-                                        If item.IP & ":" & item.Port = item.Port & ":" & MyCommand(4) Then
+                                        ' A clash is another connection with this connection's IP
+                                        ' together with the new port.
+                                        If item.IP & ":" & item.Port = CurTelnetTMP.IP & ":" & MyCommand(4) Then
                                             If item.GUID <> CurTelnetTMP.GUID Then
                                                 SBG.Send(ConnectedTerminal, "WAITER_BAD", {MyCommand(1), $"MikroTik connection with IP '{item.IP & ":" & MyCommand(4)}' already exist!"})
                                                 Exit Sub
@@ -207,6 +206,43 @@ Partial Module ServiceBG_Core
                                         CurUserTmp.Billing.CurServices.Remove(CurService2)
                                     End If
                                 Next
+
+                                If CurService.ServiceType = CustomServiceInfo.ServiceTypeInfo.ProstoTV Then
+                                    For i = MyParams.ProstoBase.Count - 1 To 0 Step -1
+                                        Dim CurProsto = MyParams.ProstoBase(i)
+                                        If CurProsto.ID.ToString = CurService.GUID.ToString.Substring(6) Then
+                                            MyParams.ProstoBase.Remove(CurProsto)
+                                        End If
+                                    Next
+                                ElseIf CurService.ServiceType = CustomServiceInfo.ServiceTypeInfo.TrinitY Then
+                                    For i = MyParams.TrinitYBase.Count - 1 To 0 Step -1
+                                        Dim CurTrinitYtmp = MyParams.TrinitYBase(i)
+                                        If CurTrinitYtmp.ID.ToString = CurService.GUID.ToString.Substring(6) Then
+                                            MyParams.TrinitYBase.Remove(CurTrinitYtmp)
+                                        End If
+                                    Next
+                                ElseIf CurService.ServiceType = CustomServiceInfo.ServiceTypeInfo.SweetTV Then
+                                    For i = MyParams.SweetYBase.Count - 1 To 0 Step -1
+                                        Dim CurSweetYTmp = MyParams.SweetYBase(i)
+                                        If CurSweetYTmp.ID.ToString = CurService.GUID.ToString.Substring(6) Then
+                                            MyParams.SweetYBase.Remove(CurSweetYTmp)
+                                        End If
+                                    Next
+                                ElseIf CurService.ServiceType = CustomServiceInfo.ServiceTypeInfo.IPTVPORTAL Then
+                                    For i = MyParams.IPTVPORTAL_Base.Count - 1 To 0 Step -1
+                                        Dim CurIPTVPORTAL_Tmp = MyParams.IPTVPORTAL_Base(i)
+                                        If CurIPTVPORTAL_Tmp.ID.ToString = CurService.GUID.ToString.Substring(6) Then
+                                            MyParams.IPTVPORTAL_Base.Remove(CurIPTVPORTAL_Tmp)
+                                        End If
+                                    Next
+                                ElseIf CurService.ServiceType = CustomServiceInfo.ServiceTypeInfo.Wink Then
+                                    For i = MyParams.Wink_Base.Count - 1 To 0 Step -1
+                                        Dim CurWink_Tmp = MyParams.Wink_Base(i)
+                                        If CurWink_Tmp.ID.ToString = CurService.GUID.ToString.Substring(6) Then
+                                            MyParams.Wink_Base.Remove(CurWink_Tmp)
+                                        End If
+                                    Next
+                                End If
 
                                 SBG.Send(ConnectedTerminal, "WAITER", {MyCommand(1), True})
                             Else
