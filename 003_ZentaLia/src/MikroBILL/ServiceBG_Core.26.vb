@@ -101,7 +101,7 @@ Partial Module ServiceBG_Core
                                         Temp_TarifInfo.PCQ_Turbo_UP_ID = MyParams.Tarifs(CurTarifIndex).PCQ_Turbo_UP_ID
                                         Temp_TarifInfo.PCQ_UP_ID = MyParams.Tarifs(CurTarifIndex).PCQ_UP_ID
 
-                                        Dim NeedToRecreateSKATprofile As Boolean = MyParams.Tarifs(CurTarifIndex).SKAT_DPI_Name = Temp_TarifInfo.SKAT_DPI_Name
+                                        Dim NeedToRecreateSKATprofile As Boolean = Not MyParams.Tarifs(CurTarifIndex).SKAT_DPI_Name = Temp_TarifInfo.SKAT_DPI_Name
 
                                         Dim OLD_SKAT_DPI_Name As String = MyParams.Tarifs(CurTarifIndex).SKAT_DPI_Name
 
@@ -490,6 +490,7 @@ Partial Module ServiceBG_Core
                                 End If
                             Case Else
                                 SBG.Send(ConnectedTerminal, "WAITER_BAD", {MyCommand(1), "Unknown property!"})
+                                Exit Sub
                         End Select
 
                     Else
