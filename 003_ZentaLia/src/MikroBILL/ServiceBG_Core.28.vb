@@ -220,6 +220,8 @@ Partial Module ServiceBG_Core
                                                     If IsNothing(pool) = False Then
                                                         mItem.LinkedPoolGUID = pool.GUID
                                                         SBG.Send(ConnectedTerminal, "WAITER", {MyCommand(1), True})
+                                                    Else
+                                                        SBG.Send(ConnectedTerminal, "WAITER_BAD", {MyCommand(1), "Pool not found!"})
                                                     End If
 
                                             End Select
@@ -238,6 +240,8 @@ Partial Module ServiceBG_Core
                                                     If IsNothing(pool) = False Then
                                                         mItem.LinkedPoolGUID2 = pool.GUID
                                                         SBG.Send(ConnectedTerminal, "WAITER", {MyCommand(1), True})
+                                                    Else
+                                                        SBG.Send(ConnectedTerminal, "WAITER_BAD", {MyCommand(1), "Pool not found!"})
                                                     End If
 
                                             End Select
