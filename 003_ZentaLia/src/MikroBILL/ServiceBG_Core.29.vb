@@ -327,7 +327,7 @@ Partial Module ServiceBG_Core
                                 End If
 
                                 ' stock
-                                If _sf.ToLower.Contains("stock") Then
+                                If _sf.ToLower.Contains("stock") AndAlso _sf.ToLower.Contains("stock_types") = False Then
                                     Try
                                         FileCopy(_sf, PreparePath(ConfPath & "\Backup\" & Today.Day & "." & Today.Month & "." & Today.Year & "_stock_before_restore__" & Now.Hour & "-" & Now.Minute & ".sql"))
                                     Catch ex As Exception
