@@ -156,9 +156,9 @@ Partial Module ServiceBG_Core
 
                             .UserSide_AllowedIP.Clear()
                             .UserSide_AllowedIP.AddRange(Split(MyCommand(9).Trim(";"c), ";"))
-                            ' List.Remove drops only the first empty entry, so "a;;;b" still
-                            ' leaves one empty string in the list.
-                            .UserSide_AllowedIP.Remove("")
+                            ' Every empty entry is dropped, so "a;;;b" leaves only "a" and "b"
+                            ' in the list.
+                            .UserSide_AllowedIP.RemoveAll(Function(ip) ip = "")
                             .UserSideCashier = MyCommand(10)
                             .TalraRen_IP = MyCommand(11)
                             If Not .UseUserSide = MyCommand(1) And MyCommand(1) = True Then
