@@ -142,7 +142,7 @@ GoOut:
                 PreparedLogon = True
                 SBG.Send(ConnectedTerminal, "BAD_LOGIN" & ChrW(1) & Result, Nothing)
 6:
-                If MyParams.CashiersPreemptiveAuthorization Then
+                If MyParams.CashiersPreemptiveAuthorization AndAlso Not PreparedLogon Then
                     SyncLock ConnectedTerminals
                         'Раздаем команду на отключение
                         For i = ConnectedTerminals.Count - 1 To 0 Step -1
@@ -204,7 +204,7 @@ GoOut:
                                     If Not IsNothing(FM) Then FM.CreateLinkedUser = False
                                 End If
                             Else
-                                If ConnectedTerminal.ConnectionType = Settings.ConnectedTerminalInfo.ConnectionTypeInfo.API_Engine Then SBG.Send(ConnectedTerminal, "WAITER_BAD", MyCommand(1), "Client not found!")
+                                If ConnectedTerminal.ConnectionType = Settings.ConnectedTerminalInfo.ConnectionTypeInfo.API_Engine Then SBG.Send(ConnectedTerminal, "WAITER_BAD", MyCommand(1), "Client not found!") : Continue For
                             End If
 
                             SBG.Send(ConnectedTerminal, "WAITER", MyCommand(1), True)
