@@ -35,9 +35,9 @@ Partial Module ServiceBG_Core
 
                                         Dim FromInt As Integer = CInt(MyCommand(5))
                                         Dim ToInt As Integer = CInt(MyCommand(6))
-                                        ' Both hours must lie in 0..23. Their order is not checked
-                                        ' here.
-                                        If FromInt < 0 Or FromInt > 23 Or ToInt < 0 Or ToInt > 23 Then
+                                        ' Both hours must lie in 0..23 and the start may not come
+                                        ' after the end.
+                                        If FromInt < 0 Or FromInt > 23 Or ToInt < 0 Or ToInt > 23 Or FromInt > ToInt Or MyCommand.Length < 13 Then
                                             SBG.Send(ConnectedTerminal, "WAITER_BAD", {MyCommand(1), "Invalid time interval!"})
                                             Exit Sub
                                         End If
@@ -83,8 +83,8 @@ Partial Module ServiceBG_Core
                                                     ' reads (FromInt < NewTimeStart And ToInt >
                                                     ' NewTimeEnd) and drops an entry lying strictly
                                                     ' inside the new range. The other tests drop entries
-                                                    ' trimmed past hour 0 or 23, entries left with start
-                                                    ' after end, and every entry when FromInt > ToInt.
+                                                    ' trimmed past hour 0 or 23 and entries left with start
+                                                    ' after end (FromInt > ToInt is refused above).
                                                     If NewTimeEnd < 0 Or NewTimeEnd > 23 Or NewTimeStart > 23 Or NewTimeStart < 0 Or FromInt > ToInt Or FromInt < NewTimeStart And ToInt > NewTimeEnd Or NewTimeStart > NewTimeEnd Then
 
                                                         ' ReDim Preserve gives a new array one slot shorter,
@@ -189,8 +189,8 @@ NextStep:
                                             Dim VPX2 As Long = CLng(ALX(2))
                                             Dim VPX3 As Integer = CInt(ALX(3))
                                             Dim VPX4 As String = CStr(ALX(4))
-                                            Dim VPX5 As Boolean = CBool(ALX(5))
-                                            Dim VPX6 As Integer = 0
+                                            Dim VPX5 As Boolean = ALX.Length < 7 OrElse ALX(6).Length = 0 OrElse CBool(ALX(6))
+                                            Dim VPX6 As String = If(ALX.Length > 7, ALX(7), "")
 
                                             Select Case Int(MyCommand(4))
 
@@ -204,7 +204,7 @@ NextStep:
 
                                                 Case 2
 
-                                                    VPX1 = CLng(MyCommand(5))
+                                                    VPX3 = CInt(MyCommand(5))
 
                                                 Case 3
 
@@ -341,7 +341,7 @@ SendResult:
 
                                         Dim FromInt As Integer = CInt(MyCommand(5))
                                         Dim ToInt As Integer = CInt(MyCommand(6))
-                                        If FromInt < 0 Or FromInt > 23 Or ToInt < 0 Or ToInt > 23 Then
+                                        If FromInt < 0 Or FromInt > 23 Or ToInt < 0 Or ToInt > 23 Or FromInt > ToInt Or MyCommand.Length < 13 Then
                                             SBG.Send(ConnectedTerminal, "WAITER_BAD", {MyCommand(1), "Invalid time interval!"})
                                             Exit Sub
                                         End If
@@ -463,8 +463,8 @@ NextStep:
                                         Dim VPX2 As Long = CLng(ALX(2))
                                         Dim VPX3 As Integer = CInt(ALX(3))
                                         Dim VPX4 As String = CStr(ALX(4))
-                                        Dim VPX5 As Boolean = CBool(ALX(5))
-                                        Dim VPX6 As Integer = 0
+                                        Dim VPX5 As Boolean = ALX.Length < 7 OrElse ALX(6).Length = 0 OrElse CBool(ALX(6))
+                                        Dim VPX6 As String = If(ALX.Length > 7, ALX(7), "")
 
                                         Select Case Int(MyCommand(4))
 
@@ -478,7 +478,7 @@ NextStep:
 
                                             Case 2
 
-                                                VPX1 = CLng(MyCommand(5))
+                                                VPX3 = CInt(MyCommand(5))
 
                                             Case 3
 
