@@ -58,13 +58,17 @@ Partial Module ServiceBG_Core
                             Res = "http://partners.trinity-tv.net/partners/user/deletedevice?requestid=" & RequestID & "&partnerid=" & MyParams.Sweet_PartnerID & "&localid=" & UID & "&mac=" & Uri.EscapeDataString(MyCommand(4)) & "&uuid=" & Uri.EscapeDataString(MyCommand(3)) & "&hash=" & Hash
                         End If
 
-                        Res2 = WC.DownloadMyString(Res, 10000)
-                        ' A reply wrapped in a one-element array has its outer brackets stripped
-                        ' so it parses as a single object. An empty reply deserializes to Nothing,
-                        ' so ContainsKey throws and the catch block answers WAITER_BAD.
-                        Dim JSR = JsonConvert.DeserializeObject(Of Dictionary(Of Object, Object))(Res2.Trim().TrimStart("["c).TrimEnd("]"c))
-                        WC.Dispose()
-                        WC = Nothing
+                        Dim JSR As Dictionary(Of Object, Object)
+                        Try
+                            Res2 = WC.DownloadMyString(Res, 10000)
+                            ' A reply wrapped in a one-element array has its outer brackets stripped
+                            ' so it parses as a single object. An empty reply deserializes to Nothing,
+                            ' so ContainsKey throws and the catch block answers WAITER_BAD.
+                            JSR = JsonConvert.DeserializeObject(Of Dictionary(Of Object, Object))(Res2.Trim().TrimStart("["c).TrimEnd("]"c))
+                        Finally
+                            WC.Dispose()
+                            WC = Nothing
+                        End Try
 
                         If JSR.ContainsKey("result") Then
                             If JSR("result") = "success" Then
@@ -143,10 +147,14 @@ Partial Module ServiceBG_Core
                             Res = "http://partners.trinity-tv.net/partners/user/autorizedevice?requestid=" & RequestID & "&partnerid=" & MyParams.Sweet_PartnerID & "&localid=" & UID & "&mac=" & Uri.EscapeDataString(MyCommand(4)) & "&uuid=" & Uri.EscapeDataString(MyCommand(3)) & "&hash=" & Hash
                         End If
 
-                        Res2 = WC.DownloadMyString(Res, 10000)
-                        Dim JSR = JsonConvert.DeserializeObject(Of Dictionary(Of Object, Object))(Res2.Trim().TrimStart("["c).TrimEnd("]"c))
-                        WC.Dispose()
-                        WC = Nothing
+                        Dim JSR As Dictionary(Of Object, Object)
+                        Try
+                            Res2 = WC.DownloadMyString(Res, 10000)
+                            JSR = JsonConvert.DeserializeObject(Of Dictionary(Of Object, Object))(Res2.Trim().TrimStart("["c).TrimEnd("]"c))
+                        Finally
+                            WC.Dispose()
+                            WC = Nothing
+                        End Try
 
                         If JSR.ContainsKey("result") Then
                             If JSR("result") = "success" Then
@@ -215,6 +223,7 @@ Partial Module ServiceBG_Core
                         Answer = "http://partners.trinity-tv.net/partners/user/subscriberlist?requestid=" & RequestID & "&partnerid=" & MyParams.Sweet_PartnerID & "&hash=" & Hash
                     End If
 
+                    Try
                     Dim Ret As String = WC.DownloadMyString(Answer, 10000)
                     Dim JSR = JsonConvert.DeserializeObject(Of Dictionary(Of Object, Object))(Ret.Trim().TrimStart("["c).TrimEnd("]"c))
                     If JSR.ContainsKey("result") Then
@@ -238,8 +247,10 @@ Partial Module ServiceBG_Core
                         WBG.Send(ConnectedTerminal, "WAITER_BAD" & Chr(1) & MyCommand(1) & Chr(1) & "Unknown error!", True, Nothing, Nothing)
                     End If
 
+                    Finally
                     WC.Dispose()
                     WC = Nothing
+                    End Try
                 End If
             End If
         Catch ex As Exception
@@ -320,7 +331,7 @@ Partial Module ServiceBG_Core
                             Else
                                 WBG.Send(ConnectedTerminal, "WAITER_BAD" & Chr(1) & MyCommand(1) & Chr(1) & CStr(False), True, Nothing, Nothing)
                                 SendToActionHub("IPTVPORTAL3",
-                                        "REMOVE_IPTVPORTAL_DEVICES",
+                                        MyCommand(0),
                                         Token & NewLineConst &
                                         "Usr: " & Usr)
                             End If
@@ -394,7 +405,7 @@ Partial Module ServiceBG_Core
                             Else
                                 WBG.Send(ConnectedTerminal, "WAITER_BAD" & Chr(1) & MyCommand(1) & Chr(1) & CStr(False), True, Nothing, Nothing)
                                 SendToActionHub("IPTVPORTAL3",
-                                        "REMOVE_IPTVPORTAL_DEVICES",
+                                        MyCommand(0),
                                         Token & NewLineConst &
                                         "Usr: " & Usr)
                             End If
