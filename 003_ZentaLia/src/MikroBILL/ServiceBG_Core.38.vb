@@ -67,9 +67,12 @@ Partial Module ServiceBG_Core
                                 Net.ServicePointManager.SecurityProtocol = Net.SecurityProtocolType.Tls12 Or Net.SecurityProtocolType.Tls11 Or Net.SecurityProtocolType.Tls
                             Catch ex As Exception
                             End Try
-                            resp = MyWebClient.DownloadMyString(URL, 10000)
-                            MyWebClient.Dispose()
-                            MyWebClient = Nothing
+                            Try
+                                resp = MyWebClient.DownloadMyString(URL, 10000)
+                            Finally
+                                MyWebClient.Dispose()
+                                MyWebClient = Nothing
+                            End Try
 
                             ' An empty or malformed reply throws here or at ContainsKey, which
                             ' ends in the outer Catch.
@@ -192,6 +195,8 @@ Partial Module ServiceBG_Core
                     Dim MyUserIndex As Integer = -1
                     Dim MyUser As User = FindUSRindexFromShortGUID(CLng(MyCommand(2)), 0, Nothing, MyUserIndex)
                     If Not IsNothing(MyUser) Then
+                        MyCashierLogin = MyUser.Autorize.Login
+
                         If IsNumeric(MyCommand(3)) Then
                             Dim loginpass() As String = {MyParams.ProstoTV_Login, MyParams.ProstoTV_Password}
                             Dim restkn As String = ""
