@@ -47,7 +47,7 @@ Partial Module ServiceBG_Core
                         Else '                                                                                 //v.1.0.7 
                             Dim usr As User = FindIndexCore.FindUSRindexFromShortGUID(CLng(MyCommand(4)), 0)
                             If Not IsNothing(usr) Then
-                                SetCash(usr, CSng(MyCommand(2)), True, ChCashier, MyCommand(3))
+                                SetCash(usr, CSng(MyCommand(2).Replace(BadDecimalSeparator, GoodDecimalSeparator)), True, ChCashier, MyCommand(3))
                                 ' The success reply is always True and does not depend on what
                                 ' SetCash did.
                                 WBG.Send(ConnectedTerminal, "WAITER" + ChrW(1) + MyCommand(1) + ChrW(1) + CStr(True))          '//v.1.0.7 
@@ -116,7 +116,7 @@ Partial Module ServiceBG_Core
                                     ' both are already in place when the state flips.
                                     usr.Autorize.ChangeEnabledParentGUID = ChCashier.GUID
 
-                                    usr.Autorize.EnabledComment = MyCommand(2)
+                                    usr.Autorize.EnabledComment = If(ConnectedTerminal.ConnectionType <> Settings.ConnectedTerminalInfo.ConnectionTypeInfo.API_Engine, MyCommand(2), MyCommand(3))
                                     usr.Autorize.Enabled = newstate
 
                                     ' This is computed after Enabled is assigned, so the flags
@@ -172,7 +172,7 @@ Partial Module ServiceBG_Core
                         If ConnectedTerminal.ConnectionType <> Settings.ConnectedTerminalInfo.ConnectionTypeInfo.API_Engine Then         '//v.2.0.3 Начало
                             Dim usr As User = FindIndexCore.FindUSRindexFromShortGUID(CLng(MyCommand(1)), 0)
                             If Not IsNothing(usr) Then
-                                StartFriendlyAccess(usr, True, ChCashier.GUID, InitiatorType.CashierAPI)
+                                StartFriendlyAccess(usr, True, ChCashier.GUID, InitiatorType.Cashier)
                             End If
                         Else
                             Dim usr As User = FindIndexCore.FindUSRindexFromShortGUID(CLng(MyCommand(2)), 0)
