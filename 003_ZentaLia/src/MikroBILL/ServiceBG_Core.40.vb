@@ -92,6 +92,7 @@ Partial Module ServiceBG_Core
                                             MyUSR.Autorize.IP_MAC(Index).TrafficOut = CDbl(MyCommand(5))
                                         Case Else
                                             WBG.Send(ConnectedTerminal, "WAITER_BAD" & Chr(1) & MyCommand(1) & Chr(1) & "Unknown parameter!", False, Nothing, Nothing)
+                                            Exit Sub
                                     End Select
                                     WBG.Send(ConnectedTerminal, "WAITER" & Chr(1) & MyCommand(1) & Chr(1) & CStr(True), False, Nothing, Nothing)
                                 Else
