@@ -234,7 +234,7 @@ Partial Module ServiceBG_Core
                 End If
             Next
 
-            Dim VR As List(Of Object()) = SQL.ReadSQLQuery("SELECT `id`, `name`,`days_to_expired`,`visible`,`pos` FROM `ticket_types` GROUP BY `pos` ASC;", False)
+            Dim VR As List(Of Object()) = SQL.ReadSQLQuery("SELECT `id`, `name`,`days_to_expired`,`visible`,`pos` FROM `ticket_types` ORDER BY `pos` ASC;", False)
             If Not IsNothing(VR) Then
                 MyParams.TicketsTypes.Clear()
                 For i As Integer = 0 To VR.Count - 1
