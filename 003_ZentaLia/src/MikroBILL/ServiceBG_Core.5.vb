@@ -192,11 +192,13 @@ Partial Module ServiceBG_Core
         Dim SLB As New Text.StringBuilder
         Try
             If Not IsNothing(CIND) Then
-                ' Names are collected from every entry, with no filter on the cashier. They run
+                ' Names are collected from this cashier's own entries only. They run
                 ' newest first, because SET_BINARY_DATA appends new entries. A missing cashier
                 ' still gets an empty reply.
                 For i As Integer = MyParams.BinaryData.Count - 1 To 0 Step -1
-                    AddArgsToString(SLB, MyParams.BinaryData(i).Name)
+                    If MyParams.BinaryData.Item(i).CashierGUID = CIND.GUID Then
+                        AddArgsToString(SLB, MyParams.BinaryData(i).Name)
+                    End If
                 Next
             End If
             SBG.Send(ConnectedTerminal, "WAITER", MyCommand(1), SLB.ToString)
@@ -429,7 +431,7 @@ Partial Module ServiceBG_Core
                                     If SPs.GUID = SPGUID Then
                                         ' The log is written before the change, so it records the
                                         ' comment as it was.
-                                        WriteActionLog(InitiatorAction.ClientScheduledPaymentEdit, InitiatorType.Cashier, CIND.GUID, ClientIDX.Autorize.ShortGUID, SPs.GUID, SPs.Comment, "", "")
+                                        WriteActionLog(InitiatorAction.ClientScheduledPaymentEdit, InitiatorType.CashierAPI, CIND.GUID, ClientIDX.Autorize.ShortGUID, SPs.GUID, SPs.Comment, "", "")
                                         If PropNum = 0 Then
                                             SPs.PayDate = DateFromBinary(CLng(MyCommand(5)))
                                         ElseIf PropNum = 1 Then
