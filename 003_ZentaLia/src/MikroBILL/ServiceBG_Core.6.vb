@@ -79,7 +79,7 @@ Partial Friend Module ServiceBG_Core
                             .DropSaveSpeedsInterval = Now
                             ' The cutoff is the same months-back date, formatted as text because
                             ' this table stores a date string rather than UNIX time.
-                            AddToSQLStack("DELETE FROM `trafstat` WHERE `traftime` BETWEEN '" & Today.AddMonths(CInt(-CDbl(MyCommand(8)))).ToString("yyyy-MM-dd HH:mm:ss") & "' and '2099-1-1';", False, "-1", Settings.PaymentTypeID.BusinessRU, Nothing, False)
+                            AddToSQLStack("DELETE FROM `trafstat` WHERE `traftime` < '" & Today.AddMonths(CInt(-CDbl(MyCommand(8)))).ToString("yyyy-MM-dd HH:mm:ss") & "';", False, "-1", Settings.PaymentTypeID.BusinessRU, Nothing, False)
                         End If
                         If .SaveChangeOnOfflineStatusInterval <> CDbl(MyCommand(9)) Then
                             .DropSaveChangeOnOfflineStatusInterval = Now
