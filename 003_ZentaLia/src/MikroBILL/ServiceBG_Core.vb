@@ -126,7 +126,7 @@ Partial Module ServiceBG_Core
             If MyCommand.Length > 1 Then
                 If Not IsNothing(CIND) Then
                     If CIND.CheckPermission(CashierPermission.EnableDisableClient) Then
-                        Dim Block = CBool(MyCommand(1))
+                        Dim Block = CBool(If(ConnectedTerminal.ConnectionType = ConnectedTerminalInfo.ConnectionTypeInfo.API_Engine, MyCommand(3), MyCommand(1)))
                         Dim BLN = CInt(Int(Block))
                         If Not ConnectedTerminal.ConnectionType = ConnectedTerminalInfo.ConnectionTypeInfo.API_Engine Then 'Свой бинарный
                             For s = 2 To MyCommand.Length - 1 Step 1
@@ -161,7 +161,7 @@ Partial Module ServiceBG_Core
             If MyCommand.Length > 1 Then
                 If Not IsNothing(CIND) Then
                     If CIND.CheckPermission(CashierPermission.ProcessServices) Then
-                        Dim Block = CBool(MyCommand(1))
+                        Dim Block = CBool(If(ConnectedTerminal.ConnectionType = ConnectedTerminalInfo.ConnectionTypeInfo.API_Engine, MyCommand(3), MyCommand(1)))
                         Dim BLN = CInt(Int(Block))
                         If Not ConnectedTerminal.ConnectionType = ConnectedTerminalInfo.ConnectionTypeInfo.API_Engine Then 'Свой бинарный
                             For s = 2 To MyCommand.Length - 1 Step 1
