@@ -172,12 +172,14 @@ Partial Class Settings
                     If _AutoResolveHostsInFlow = True Then
                         CheckedDNS = True
                         Try
-                            With New MyWebClient
-                                ' A DNS-over-HTTPS request checks whether the HTTPS resolver can
-                                ' be reached from this host.
-                                .DownloadMyString("https://dns.google/resolve?name=8.8.8.8.in-addr.arpa", 10000)
-                                .Dispose()
-                            End With
+                            Using ProbeClient As New MyWebClient
+                                With ProbeClient
+                                    ' A DNS-over-HTTPS request checks whether the HTTPS resolver can
+                                    ' be reached from this host.
+                                    .DownloadMyString("https://dns.google/resolve?name=8.8.8.8.in-addr.arpa", 10000)
+                                    .Dispose()
+                                End With
+                            End Using
                         Catch ex As Exception
                             ' Only a TLS failure switches to legacy resolving, and the message is
                             ' logged only on the first switch. Any other error is just logged.
