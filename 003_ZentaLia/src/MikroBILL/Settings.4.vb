@@ -691,7 +691,7 @@ Partial Class Settings
                                 ' 100.00 to 100.004 rounds to 0.00, so there is no unblock scan.
                                 ' 100.00 to 99.50 gives -0.50, which fires the notifications but
                                 ' also skips the scan.
-                                Dim AddMoney As Single = Math.Round(value - _Money, 2)
+                                Dim AddMoney As Decimal = Math.Round(value - _Money, 2)
                                 Try
                                     ' The balance is stored before the trigger and the send, so
                                     ' both see the new amount through Me. A failure in either is
