@@ -29,6 +29,7 @@ Partial Class Settings
             Me.Comment = Comment_
             _Money = Money_
             Me.ScheduledPaying = ScheduledPaying_
+            _RecomendedPay = RecomendedPay
         End Sub
         Friend Property RecomendedPay As Single
             Get
