@@ -179,6 +179,7 @@ Partial Friend Class Settings
                         End If
                         'find this class
                         Dim Found As Boolean = False
+                        Dim Alone As Boolean = False
                         For i = MT_ThreadController.Count - 1 To 0 Step -1
                             With MT_ThreadController(i)
                                 For II = .MT_Base_Obj.MT_Objs.Count - 1 To 0 Step -1
@@ -192,6 +193,8 @@ Partial Friend Class Settings
                                                     MT_ThreadController(i).MT_Base_Obj.MT_Objs.Remove(MT_ThreadController(i).MT_Base_Obj.MT_Objs(II))
                                                     Found = True
                                                     Exit For
+                                                Else
+                                                    Alone = True
                                                 End If
                                             End If
                                         End If
@@ -202,6 +205,12 @@ Partial Friend Class Settings
                             ' same GUID would lose its entry too.
                             If Found Then Exit For
                         Next
+                        ' Turning slow mode off for a connection that already runs alone on its
+                        ' own thread keeps it there rather than adding it to a second one.
+                        If value = False AndAlso Alone AndAlso Not Found Then
+                            _SlowMode = value
+                            Exit Property
+                        End If
                         ' The object handed to a worker is what FindTikIndexFromGUID3 returns for
                         ' this GUID, looked up after the old entry was removed.
                         Dim ttt = FindIndexCore.FindTikIndexFromGUID3(Me.GUID)
