@@ -75,7 +75,7 @@ Partial Class BG_Class
                         If model.ContainsKey("accounts") Then
 
                             For Each AcID In model("accounts")
-                                ' Errors for a single account are swallowed, so one bad object or
+                                ' Errors for a single account are reported, and one bad object or
                                 ' response does not stop the rest of the list.
                                 Try
                                     ' Non-numeric entries in the accounts list are skipped.
@@ -152,7 +152,9 @@ Partial Class BG_Class
                                     End If
 
                                 Catch ex As Exception
-
+                                    SendToActionHub("prosto_tv", System.Reflection.MethodBase.GetCurrentMethod.Name,
+                                                                                "URL: " & RequestURL & NewLineConst &
+                                                                                "Ret: " & ex.Message)
                                 End Try
                             Next
 
