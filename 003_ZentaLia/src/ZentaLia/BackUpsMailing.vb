@@ -12,7 +12,8 @@ Class BackupsMailing
     Friend Tables As String() = {"moneys", "cards", "tickets", "sms_templates", "liqpay_params", "yandex_params", "toponyms", "fields", "stock_types", "payment_params", "operations_businessru", "stock"}
     ''' <summary>
     ''' Copies the given file into the Backup folder and switches NewFileName to the copy, so the
-    ''' copy is what gets zipped and deleted afterwards. If the copy fails, the path stays as given.
+    ''' copy is what gets zipped and deleted afterwards. If the copy fails, NewFileName is cleared so
+    ''' the original is kept.
     ''' </summary>
     Public Sub New(NewFileName_ As String)
         NewFileName = NewFileName_
@@ -20,7 +21,8 @@ Class BackupsMailing
             File.Copy(NewFileName, PreparePath(ConfPath & "\Backup\" & System.IO.Path.GetFileName(NewFileName_)), True)
             NewFileName = PreparePath(ConfPath & "\Backup\" & System.IO.Path.GetFileName(NewFileName_))
         Catch ex As Exception
-
+            NewFileName = ""
+            ErrorToLog(ex)
         End Try
     End Sub
     ''' <summary>
@@ -191,6 +193,8 @@ Class BackupsMailing
                 ftp.Upload(Target.TrimEnd("/"c), DIR & "/" & ZipName, MyParams.Backup_FTP_PassiveMode)
                 If ftp.ErrText.Length > 0 Then
                     WriteToLog(Strings(1072) & ftp.ErrText, False)
+                    MyParams.LastSendBackupError2 = True
+                    Exit Sub
                 End If
                 WriteToLog(Strings(1071), False)
             Else
@@ -226,9 +230,9 @@ Class BackupsMailing
                         End If
                     End Using
                 Catch ex As Exception
-                    ' SFTP errors stop here, so the outer handler and LastSendBackupError2 = True
-                    ' are not reached for them.
                     ErrorToLog(ex, "", True, False, False)
+                    MyParams.LastSendBackupError2 = True
+                    Exit Sub
                 End Try
             End If
             MyParams.LastSendBackupError2 = False
@@ -308,6 +312,7 @@ Class BackupsMailing
                                 For column As Integer = 0 To SQLobj.Columns.Count - 1
                                     'escape the columns and values
                                     Dim Q As String = "'"
+                                    If IsDBNull(srow(column)) Then scurrow.Append("`" & SQLobj.Columns(column) & "` = NULL,") : Continue For
                                     If TypeOf srow(column) Is DateTime Then
                                         srow(column) = CDate(srow(column)).ToString("yyyy-MM-dd HH:mm:ss")
                                     ElseIf TypeOf srow(column) Is Boolean Then
@@ -322,7 +327,7 @@ Class BackupsMailing
                                         Continue For
                                     End If
                                     ' Line breaks become the \n escape so each INSERT stays on one
-                                    ' line. A DBNull value is written as ''.
+                                    ' line. A DBNull value is written as NULL above.
                                     scurrow.Append("`" & SQLobj.Columns(column) & "` = " & Q & EscapeString(srow(column).ToString).Replace(NewLineConst, "\n").Replace(vbLf, "\n").Replace(vbCr, "\n").Replace(vbNullChar, "") & Q & ",")
                                 Next
                                 res2.Append(scurrow.ToString.TrimEnd(","c) & ";" & NewLineConst)
