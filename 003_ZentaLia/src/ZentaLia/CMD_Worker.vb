@@ -14,7 +14,7 @@ Class CMD_Worker
     End Sub
     Sub Go()
         Try
-            Dim p = New Process
+            Using p As New Process
             Dim startInfo As ProcessStartInfo = New ProcessStartInfo()
             startInfo.UseShellExecute = False
             startInfo.RedirectStandardOutput = True
@@ -48,6 +48,7 @@ Class CMD_Worker
             End If
 
             p.WaitForExit()
+            End Using
         Catch ex As Exception
             Core_Base.ErrorToLog(ex, "", True, False, False)
         End Try
