@@ -80,7 +80,7 @@ Partial Module ApiCore
 
     Friend Function API_Mid(Params() As String) As String
         Try
-            If Params.Length < 1 Then Return False
+            If Params.Length < 2 Then Return False
             GetVal(Params(0))
             GetVal(Params(1))
             If Params.Length > 2 Then
