@@ -49,7 +49,7 @@ Partial Class UpdateDBWorker
                 SQLobj.ReadSQLQuery("DELETE FROM `ticket_types`")
                 For T = 0 To MyParams.TicketsTypes.Count - 1
                     Dim TT = MyParams.TicketsTypes(T)
-                    SQLobj.ReadSQLQuery(String.Format("INSERT INTO `ticket_types` (`name`,`days_to_expired`,`visible`,`pos`) VALUES ('{0}','{1}','{2}','{3}')", EscapeString(TT.Name), TT.DaysToExpired, Int(TT.IsVisible), T))
+                    SQLobj.ReadSQLQuery(String.Format("INSERT INTO `ticket_types` (`name`,`days_to_expired`,`visible`,`pos`) VALUES ('{0}','{1}','{2}','{3}')", EscapeString(TT.Name), TT.DaysToExpired, If(TT.IsVisible, 1, 0), T))
                     TT.ID = SQLobj.LastInsertID
                 Next
 
