@@ -216,8 +216,8 @@ skipCreditCheck:
                                             For c2 = 0 To srvdst.RootService2.Count - 1
                                                 targetidx = FindIndexCore.FindServiceIndexInScheduledPayListFromGUID(sps, srvdst.RootService2(c2))
                                                 If targetidx > -1 And targetidx > i11 Then
-                                                    Dim itm = sps(c2)
-                                                    sps.RemoveAt(c2)
+                                                    Dim itm = sps(targetidx)
+                                                    sps.RemoveAt(targetidx)
                                                     sps.Insert(count, itm)
                                                 End If
                                             Next
