@@ -137,7 +137,9 @@ Class FlowMonitor
                     Return FastFindUSRindexFromIP(IP_INT, StartPos, E)
                 End If
             Else
-                If UsersIPs.Count > E + 1 AndAlso UsersIPs(E + 1).IP_INT = IP_INT Then Return UsersIPs(E + 1).IPobj
+                For K As Integer = StartPos To EndPos
+                    If K >= 0 AndAlso K < UsersIPs.Count AndAlso UsersIPs(K).IP_INT = IP_INT Then Return UsersIPs(K).IPobj
+                Next
             End If
         Catch ex As Exception
             ErrorToLog(ex, "", False, False, False)
@@ -200,10 +202,12 @@ Class FlowMonitor
                         ' Both ends of the flow are looked up. Each end that belongs to a
                         ' subscriber is processed, so a flow between two subscribers counts for
                         ' both.
-                        SubIndex = FastFindUSRindexFromIP(DstIP, 0, UsersIPs.Count - 1)
-                        If Not IsNothing(SubIndex) Then USR = SubIndex.Parent
-                        SubIndex2 = FastFindUSRindexFromIP(NextHop, 0, UsersIPs.Count - 1)
-                        If Not IsNothing(SubIndex2) Then USR2 = SubIndex2.Parent
+                        SyncLock UsersIPs
+                            SubIndex = FastFindUSRindexFromIP(DstIP, 0, UsersIPs.Count - 1)
+                            If Not IsNothing(SubIndex) Then USR = SubIndex.Parent
+                            SubIndex2 = FastFindUSRindexFromIP(NextHop, 0, UsersIPs.Count - 1)
+                            If Not IsNothing(SubIndex2) Then USR2 = SubIndex2.Parent
+                        End SyncLock
                         ' FindUserFromIP2 is tried only when the sorted list matched neither end.
                         ' It tries the second end only when the first also fails, so at most one
                         ' user comes from it.
