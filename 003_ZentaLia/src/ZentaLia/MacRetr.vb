@@ -209,7 +209,7 @@ Class MacRetr
 
                             'В MicroTik/Ppp/active
                             MK.Send("/ppp/active/print", False)
-                            MK.Send("=caller-id", False)
+                            MK.Send("=.proplist=caller-id", False)
                             MK.Send("?=address=" & IP, True)
 
                             Dim LStr = MK.ReadToEnd(False, 0, False, False)
