@@ -51,7 +51,7 @@ Friend Class Mail
                 Using SmtpServer As New SmtpClient(MailInfo.SrvAdr.Trim, If(Port > 0, Port, 25))
                     SmtpServer.UseDefaultCredentials = MailInfo.MailUseNTLM
                     SmtpServer.DeliveryMethod = SmtpDeliveryMethod.Network
-                    SmtpServer.Credentials = New Net.NetworkCredential(MailInfo.SrvAcc, MailInfo.SrvPass)
+                    If Not MailInfo.MailUseNTLM Then SmtpServer.Credentials = New Net.NetworkCredential(MailInfo.SrvAcc, MailInfo.SrvPass)
                     SmtpServer.EnableSsl = MailInfo.UseSSL
                     SmtpServer.Timeout = 300000
                     SmtpServer.Send(eMail)
