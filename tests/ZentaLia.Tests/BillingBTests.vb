@@ -110,4 +110,41 @@ Public Class BillingBTests
         End Try
     End Sub
 
+    ''' <summary>
+    ''' A flow of 1.5 MB between two clients of the same router, on 2 per MB in and 1 out, costs
+    ''' each of them his end: 1.5 for the sender, 3 for the receiver.
+    ''' </summary>
+    <Fact>
+    Public Sub NetFlowBetweenTwoClientsOfARouterChargesBoth()
+        Dim T As New Settings.TarifInfo With {.Name = "home", .GUID = 7524100012, .TrafficCost = 2, .TrafficCostOut = 1}
+        Core.MyParams.Tarifs.Add(T)
+        Dim Client = Function(IP As String) As User
+                         Dim U As New User
+                         U.Billing.Tarif = T
+                         U.Billing.Money = 100
+                         U.Autorize.IP_MAC.Clear()
+                         U.Autorize.IP_MAC.Add(New Settings.IP_MAC_Info(IP, "", Core.ConvertIPtoINT(IP), "", 0, U))
+                         Core.UsersArray.Add(U)
+                         Return U
+                     End Function
+        Dim A As User = Client("10.24.0.5"), B As User = Client("10.24.0.6")
+        Dim C As New Settings.Connection(0) With {.GetTrafficAndSpeedFrom = 2}
+        C.LinkedTarifs.Add(T.GUID)
+        Dim M As New FlowMonitor With {.Parent = New MikroTikObjects(C)}
+        M.FillIPRange()
+        Dim Packet(24 + 48 - 1) As Byte
+        Packet(1) = 5
+        Array.Copy(New Byte() {10, 24, 0, 5, 10, 24, 0, 6}, 0, Packet, 24, 8)
+        Array.Copy(BitConverter.GetBytes(CUInt(1572864)).Reverse.ToArray, 0, Packet, 24 + 20, 4)
+        Packet(24 + 38) = 6
+        Try
+            M.ProcessPacket(Packet)
+            Assert.Equal(100 - 1.5, A.Billing.Money, 3)
+            Assert.Equal(100 - 3.0, B.Billing.Money, 3)
+        Finally
+            Core.UsersArray.Remove(A)
+            Core.UsersArray.Remove(B)
+        End Try
+    End Sub
+
 End Class
