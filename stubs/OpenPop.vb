@@ -52,6 +52,17 @@ Namespace OpenPop.Pop3
             Client.DeleteMessage(ToIndex(messageNumber))
         End Sub
 
+        ''' <summary>
+        ''' Ends the session with QUIT; messages marked deleted are removed then.
+        ''' </summary>
+        Public Sub Disconnect()
+            Client.Disconnect(True)
+        End Sub
+
+        Public Sub Dispose()
+            Client.Dispose()
+        End Sub
+
         Private Function ToIndex(messageNumber As Integer) As Integer
             If messageNumber < 1 OrElse messageNumber > Client.Count Then Throw New ArgumentOutOfRangeException("messageNumber", messageNumber, "No message with this number in the mailbox")
             Return messageNumber - 1

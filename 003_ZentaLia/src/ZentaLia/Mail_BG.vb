@@ -43,9 +43,9 @@ Class Mail_BG
             If MyParams.EmailPaymentTrustedSenders.Count = 1 Then If MyParams.EmailPaymentTrustedSenders.Item(0).Trim.Length = 0 Then MyParams.EmailPaymentTrustedSenders.Clear()
             If MyParams.EmailPaymentLimit > 100 Then MyParams.EmailPaymentLimit = 100
             If MyParams.EmailPaymentPOP3_Srv.Length < 3 Then Exit Sub
+            Dim MyMail As New Pop3Client
             Try
 
-                Dim MyMail As New Pop3Client
                 MyMail.Connect(MyParams.EmailPaymentPOP3_Srv, MyParams.EmailPaymentPOP3_Port, MyParams.EmailPaymentPOP3_SSL)
                 MyMail.Authenticate(MyParams.EmailPaymentPOP3_Login, MyParams.EmailPaymentPOP3_Pass)
                 If MyMail.Connected Then
@@ -89,6 +89,9 @@ Class Mail_BG
                 End If
             Catch ex As Exception
                 ErrorToLog(ex, "Connect to mail server:", False, False, False)
+            Finally
+                If MyMail.Connected Then MyMail.Disconnect()
+                MyMail.Dispose()
             End Try
         Catch ex As Exception
             ErrorToLog(ex, "", True, False, False)
@@ -122,8 +125,6 @@ Class Mail_BG
 
 
                     If MyParams.EmailPaymentTrustedSenders.IndexOf(H.From.Address) <= -1 And MyParams.EmailPaymentTrustedSenders.Count > 0 Then Continue For
-
-                    MyParams.LastPaymentMailHashs.Add(H.MessageId)
 
                     Dim M_ = ""
 
@@ -173,6 +174,7 @@ Class Mail_BG
                         End If
                     End If
 
+                    MyParams.LastPaymentMailHashs.Add(H.MessageId)
                     If M_.Length > 2 And M_.Contains(MyParams.EmailPaymentKeyWord) Then
 
                         If ProcessMail(M_) Then
@@ -550,7 +552,7 @@ Exit_payment:
             Dim EmailTagThis$ = ""
 
             If AddTagToLog.Count > 0 Then
-                EmailTagThis = EscapeString(Join(AddTagToLog.ToArray, "; "))
+                EmailTagThis = Join(AddTagToLog.ToArray, "; ")
             End If
 
             Try
