@@ -637,7 +637,7 @@ NextP:
 
                 End If
                 Dim ParamsList As String = ""
-                If ParamsListValue.Count > 0 Then ParamsList = EscapeString(Join(ParamsListValue.ToArray, "; "))
+                If ParamsListValue.Count > 0 Then ParamsList = Join(ParamsListValue.ToArray, "; ")
                 If ID = -1 Then
                     If Add_sms_errou Or String_replace_count = 1 Then
                         AddToSQLStack(String.Format("INSERT INTO `smspay_log` (`actiondate`, `sms_text`, `finded_tags`, `result`, `sender`) VALUES ({0}, '{1}', '{2}', {3}, '{4}')", DateToUNIXtime(SMS_Obj.SmsTime), EscapeString(FullSMS), ParamsList, Int(Not IsNothing(Finded_User) And PAYSIZEFinded), EscapeString(SMS_Obj.Sender)), False, "-1", Settings.PaymentTypeID.BusinessRU, Nothing, False)
