@@ -333,7 +333,7 @@ Friend Class SMS_BG_Read
             End If
 
             Dim FindedDataTagsStr As String = ""
-            If FindedDataTags.Count > 0 Then FindedDataTagsStr = EscapeString(Join(FindedDataTags.ToArray, "; "))
+            If FindedDataTags.Count > 0 Then FindedDataTagsStr = Join(FindedDataTags.ToArray, "; ")
             If ID = -1 Then
                 If IsPaymentDone Or PaymentCommentStep = 1 Then
                     AddToSQLStack("INSERT INTO `smspay_log` (`actiondate`, `sms_text`, `finded_tags`, `result`, `sender`) VALUES (" & DateToUNIXtime(SMS_Obj.SmsTime) & ", '" & EscapeString(TextSMS) & "', '" & FindedDataTagsStr & "', " & Int(Not IsNothing(myUser) And HaveAmount) & ", '" & EscapeString(SMS_Obj.Sender) & "')", False, "-1", Settings.PaymentTypeID.BusinessRU, Nothing, False)
