@@ -176,6 +176,7 @@ Namespace ZentaLia
                 For i = 0 To List_ips.Count - 1
                     Try
                         If List_ips(i).Length > 0 Then
+                            If Not IsNothing(tcpCon) Then tcpCon.Close()
                             tcpCon = New Net.Sockets.TcpClient
                             ' These client time-outs cover connecting. Read later sets its own
                             ' 30-second stream time-out, and Send sets a 30-second write time-out.
