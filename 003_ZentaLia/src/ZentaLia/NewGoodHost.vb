@@ -5,6 +5,7 @@ Namespace ZentaLia
 Friend Class NewGoodHost
     Private VigruzkaURL As String = "http://vigruzki2.rkn.gov.ru/services/OperatorRequest/"
     Friend GoodHostFile As String = ""
+    Private GoodHostsExtractFailed As Boolean = False
 
 #Region "Load dump"
 
@@ -114,15 +115,21 @@ Friend Class NewGoodHost
                             Dim Л_Результат_zip_архива(0) As Byte
                             If GetResult(ResultComment, Л_Результат_zip_архива, RequestCode) Then
                                 ' The dump date is updated whenever the service reports success,
-                                ' even if no archive came back.
+                                ' even if no archive came back. A failed extract sets it back so
+                                ' the request is retried after a quarter of the refresh period.
                                 MyParams.GoodHost_LastDumpDate = Now
                                 MyParams.GoodHostError = False
                                 If Not IsNothing(Л_Результат_zip_архива) Then
                                     ExtractGoodHosts(Л_Результат_zip_архива)
-                                    IO.File.Delete(RequestXMLFile)
-                                    IO.File.Delete(RequestXMLFile & ".sign")
-                                    BG_Worker.ReadOnlyGoodhostDump = True
-                                    BG_Worker.IgnoreGoodHostsTime = True
+                                    If GoodHostsExtractFailed Then
+                                        MyParams.GoodHostError = True
+                                        MyParams.GoodHost_LastDumpDate = Now.AddHours((-MyParams.GOOD_HOST_REFRESH_TIME) * 0.75)
+                                    Else
+                                        IO.File.Delete(RequestXMLFile)
+                                        IO.File.Delete(RequestXMLFile & ".sign")
+                                        BG_Worker.ReadOnlyGoodhostDump = True
+                                        BG_Worker.IgnoreGoodHostsTime = True
+                                    End If
 
                                 End If
                                 Exit For
@@ -153,6 +160,7 @@ Friend Class NewGoodHost
     Friend Sub ExtractGoodHosts(ByVal BFH() As Byte)
         Dim DumpFile As String
         Dim DumpFileZip As String
+        GoodHostsExtractFailed = False
         Try
             Try
                 If Not IO.Directory.Exists(PreparePath(ConfPath + "\GoodHosts\")) Then MkDir(PreparePath(ConfPath + "\GoodHosts\"))
@@ -173,18 +181,22 @@ Friend Class NewGoodHost
             End Try
             Dim ExtractDirectory As String = PreparePath(ConfPath + "\GoodHosts\")
             Dim zip As Ionic.Zip.ZipFile = New Ionic.Zip.ZipFile(DumpFileZip)
-            For Each entry As Ionic.Zip.ZipEntry In zip
-                If IsInsideFolder(ExtractDirectory, entry.FileName) Then
-                    entry.Extract(ExtractDirectory, Ionic.Zip.ExtractExistingFileAction.OverwriteSilently)
-                End If
-            Next
-            ' Disposed before the delete below so the archive file is released.
-            zip.Dispose()
+            Try
+                For Each entry As Ionic.Zip.ZipEntry In zip
+                    If IsInsideFolder(ExtractDirectory, entry.FileName) Then
+                        entry.Extract(ExtractDirectory, Ionic.Zip.ExtractExistingFileAction.OverwriteSilently)
+                    End If
+                Next
+            Finally
+                ' Disposed before the delete below, and on an extract error, so the archive file is released.
+                zip.Dispose()
+            End Try
             zip = Nothing
             IO.File.Delete(DumpFileZip)
             BG_Worker.IgnoreGoodHostsTime = True
         Catch ex As Exception
             ErrorToLog(ex)
+            GoodHostsExtractFailed = True
         End Try
         NowReadNewGoodHosts = False
     End Sub
@@ -287,7 +299,7 @@ Friend Class NewGoodHost
                 FullLog("BG_C - ReadGoodHosts Load")
                 Dim ReaderTime As Date = Now
 #Region "NewMethod"
-                Dim reader As XmlReader
+                Dim reader As XmlReader = Nothing
                 Try
 
                     reader = XmlReader.Create(GoodHostFile)
@@ -320,6 +332,9 @@ Friend Class NewGoodHost
                     reader.Close()
                     reader = Nothing
                 Catch ex As Exception
+                    Throw
+                Finally
+                    If Not IsNothing(reader) Then reader.Close()
                 End Try
 
                 ' Sorting puts equal addresses next to each other. The loop runs backwards so
