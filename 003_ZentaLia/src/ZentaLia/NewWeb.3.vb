@@ -798,6 +798,7 @@ CONTINUE_FOR3:
             'PPP Traffic traffIN, traffOut; month traffIN, traffOut; summ traffIn, traffOut
             Dim strTrafficSizesStr = New Text.StringBuilder
             For i As Integer = 0 To Usr.Autorize.IP_MAC.Count - 1
+                If i > 0 Then strTrafficSizesStr.Append(";")
                 strTrafficSizesStr.Append(Math.Round(Usr.Autorize.IP_MAC.Item(i).CurDayTraffic / (MyParams.Kbit_Size * MyParams.Kbit_Size), 2, MidpointRounding.AwayFromZero) & ";" & Math.Round(Usr.Autorize.IP_MAC.Item(i).CurDayTrafficOut / (MyParams.Kbit_Size * MyParams.Kbit_Size), 2, MidpointRounding.AwayFromZero) & ";" & Math.Round(Usr.Autorize.IP_MAC.Item(i).CurMonthTraffic / (MyParams.Kbit_Size * MyParams.Kbit_Size), 2, MidpointRounding.AwayFromZero) & ";" & Math.Round(Usr.Autorize.IP_MAC.Item(i).CurMonthTrafficOut / (MyParams.Kbit_Size * MyParams.Kbit_Size), 2, MidpointRounding.AwayFromZero) & ";" & Math.Round(Usr.Autorize.IP_MAC.Item(i).Traffic / (MyParams.Kbit_Size * MyParams.Kbit_Size), 2, MidpointRounding.AwayFromZero) & ";" & Math.Round(Usr.Autorize.IP_MAC.Item(i).TrafficOut / (MyParams.Kbit_Size * MyParams.Kbit_Size), 2, MidpointRounding.AwayFromZero))
             Next
             ' Decimal commas in all traffic values are turned into dots at once.
@@ -1328,7 +1329,7 @@ CONTINUE_FOR3:
                         Dim c2 As Single = 0
                         Select Case sch.PeriodType
                             Case User.BillingInfo.ScheduledPayingPeriod.Dayly
-                                c2 = CSng(Int((tariffEndDate - sch.PayDate).TotalDays))
+                                c2 = sch.PaySize * CSng(Int((tariffEndDate - sch.PayDate).TotalDays))
                             Case User.BillingInfo.ScheduledPayingPeriod.Monthly
                                 ' Monthly payments count only if they are due on or before the
                                 ' tariff end date. Once payments always count. Positive amounts
