@@ -321,11 +321,11 @@ EXPORT:
                     ' literal, so groups from a failed batch still differ from their snapshot and
                     ' are rebuilt on the next run.
                     If SQLobj.SQL_Status = "ОК" Then
-                        For j = prevJ To i - 1
+                        For j = prevJ To Math.Min(i, SQL_A.Count - 1)
                             MyParams.Groups(SQL_UI(j)).SQL_groups_list_Data = SQL_O(j)
                         Next
                     End If
-                    prevJ = i
+                    prevJ = i + 1
                 Next
             End If
             SQL_A.Clear() : SQL_O.Clear() : SQL_UI.Clear()
