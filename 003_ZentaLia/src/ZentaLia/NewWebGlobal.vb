@@ -121,12 +121,12 @@ Partial Friend Class NewWeb
                     ' batch leaves it unchanged. Queries, SQLdata and TarifIDs must stay
                     ' index-aligned for this lookup.
                     If SQLobj.SQL_Status = "ОК" Then
-                        For q = fromidx To i - 1
+                        For q = fromidx To Math.Min(i, Queries.Count - 1)
                             MyParams.Tarifs(TarifIDs(q)).SQL_tarifs_list_Data = SQLdata(q)
                         Next
                     End If
 
-                    fromidx = i
+                    fromidx = i + 1
 
                 Next
 
