@@ -119,11 +119,11 @@ Namespace ZentaLia
                         SQL_Q.Length = 0 : i = last_added
 
                         If SQLobj.SQL_Status = "ОК" Then
-                            For j As Integer = U To i - 1
+                            For j As Integer = U To Math.Min(i, SQL_A.Count - 1)
                                 MyParams.ClientServices(UI(j)).SQL_services_list_Data = SQL_O(j)
                             Next
                         End If
-                        U = i
+                        U = i + 1
                     Next
 
                     SQL_A.Clear() : SQL_A = Nothing
@@ -307,11 +307,11 @@ Namespace ZentaLia
                         SQL_Q.Length = 0 : i = last_added
 
                         If SQLobj.SQL_Status = "ОК" Then
-                            For j As Integer = U To i - 1
+                            For j As Integer = U To Math.Min(i, SQL_A.Count - 1)
                                 MyParams.SQL_workparams_Data(j) = SQL_O(j)
                             Next
                         End If
-                        U = i
+                        U = i + 1
                     Next
                     SQL_A.Clear() : SQL_A = Nothing : SQL_O.Clear() : SQL_O = Nothing
                 End If
