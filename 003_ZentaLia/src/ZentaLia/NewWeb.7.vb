@@ -150,7 +150,7 @@ Namespace ZentaLia
 
                 ' The order of V is the column order of the INSERT below and of the stored
                 ' snapshot. Adding or moving a value means changing all three together.
-                Dim V() As Object = {EscapeString(T.Name), ts.Replace(",", "."), T_.TurboType, tlen.Replace(",", "."), tpause, tcost, T.TurboEnabled, T.DelayedFee.DelayedFeeAddMoney.ToString.Replace(",", "."),
+                Dim V() As Object = {EscapeString(T.Name), ts.Replace(",", "."), T_.TurboType, tlen.Replace(",", "."), tpause, tcost.Replace(",", "."), T.TurboEnabled, T.DelayedFee.DelayedFeeAddMoney.ToString.Replace(",", "."),
                     T.DelayedFee.DelayedFeeAddDays, T.DelayedFeeEnabled, T.DelayedFee.DelayedFeeLen.ToString.Replace(",", "."), EscapeString(ChangeTo.ToString).Replace(NewLineConst, ""),
                     T.ChangeTarifCost.ToString.Replace(",", "."), tdescr, T.GUID, dcost.Replace(",", "."), pport.Replace(",", "."), ff1, ff2,
                     T.Reserving.ReservingCost.ToString.Replace(BadDecimalSeparator, GoodDecimalSeparator), T.Reserving.MaxReservingDays, T.Reserving.MinReservingDays, T.DefInterface, Int(T.Reserving.StartAtFeeDate),
@@ -269,13 +269,13 @@ cc1:
                         ' failed batch therefore differ from their snapshot and are regenerated on
                         ' the next export.
                         If SQLobj.SQL_Status = "ОК" Then
-                            For iInsert As Integer = iStart To iBigLoop - 1
+                            For iInsert As Integer = iStart To Math.Min(iBigLoop, SQL_A.Count - 1)
                                 MyParams.CashiersList(UI(iInsert)).SQL_cashiers_list_Data = SQL_O(iInsert)
                             Next
                         End If
 
 
-                        iStart = iBigLoop
+                        iStart = iBigLoop + 1
                     Next
 
 
