@@ -51,13 +51,13 @@ Partial Class NewWeb
             If (MyParams.LastDiagnoseDB - Now).TotalSeconds > 0 Then
                 MyParams.LastDiagnoseDB = DateTime.MinValue
             End If
-            ' The pass runs when more than 12 hours have passed since the last one, or when the
+            ' The pass runs when more than RepeatHours have passed since the last one, or when the
             ' stored time is ahead of the clock.
-            If (Now - MyParams.LastDiagnoseDB).TotalHours > 12 Or (Now - MyParams.LastDiagnoseDB).TotalSeconds < 0 Then
+            If (Now - MyParams.LastDiagnoseDB).TotalHours > RepeatHours Or (Now - MyParams.LastDiagnoseDB).TotalSeconds < 0 Then
                 Dim QueryDeleteMissedTarifsGroupsConnections As New List(Of String)
                 If Not SQLobj.isConnected Then Exit Sub
                 ' When MULTI_BILL_DB is set, no table is checked. The timestamp is still updated,
-                ' so the next attempt is again 12 hours away.
+                ' so the next attempt is again RepeatHours away.
                 If Not MULTI_BILL_DB Then
                     Dim SystemObjects = SQLobj.ReadSQLQuery("SELECT `id`, `object_type` FROM `system_objects`;", False)
                     If Not SQLobj.isConnected Then Exit Sub
@@ -263,6 +263,7 @@ Partial Class NewWeb
                 Dim BatchCount As Integer = MyParams.MAX_QUERY_SIZE
                 For I As Integer = 0 To SQLquery.Count - 1
                     Dim REAL_I As Integer = 0
+                    Dim S As Integer = I
                     For J As Integer = 0 To BatchCount
                         REAL_I = I + J
                         If REAL_I >= SQLquery.Count Then
@@ -285,7 +286,7 @@ Partial Class NewWeb
                         Next
                     Else  '# Error read SQL by one!
                         For J As Integer = 0 To BatchCount
-                            REAL_I = I + J
+                            REAL_I = S + J
                             If REAL_I >= SQLquery.Count Then
                                 I = REAL_I
                                 Exit For
@@ -321,6 +322,7 @@ Partial Class NewWeb
                 Dim BatchCount As Integer = MyParams.MAX_QUERY_SIZE
                 For I As Integer = 0 To SQLquery.Count - 1
                     Dim REAL_I As Integer = 0
+                    Dim S As Integer = I
                     For J As Integer = 0 To BatchCount
                         REAL_I = I + J
                         If REAL_I >= SQLquery.Count Then
@@ -336,8 +338,8 @@ Partial Class NewWeb
                     I = REAL_I
                     If SQLobj.SQL_Status = "ОК" Then
                     Else  '# Error read SQL by one!
-                        For J As Integer = 0 To BatchCount
-                            REAL_I = I + J
+                        For J As Integer = 0 To I - S
+                            REAL_I = S + J
                             If REAL_I >= SQLquery.Count Then
                                 I = REAL_I
                                 Exit For
