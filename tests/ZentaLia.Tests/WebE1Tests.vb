@@ -59,4 +59,30 @@ Public Class WebE1Tests
         Assert.Empty(BG.ProcessJSON("not json"))
     End Sub
 
+    ''' <summary>
+    ''' A daily planned payment of 10 with five days left to the next tariff fee counts 50 in the
+    ''' planned sum of the client's web record.
+    ''' </summary>
+    <Fact>
+    Public Sub DailyPlannedPayIsCountedForEachDayLeft()
+        Dim T As New Settings.TarifInfo("Daily 1", 0, "1", Settings.TarifInfo.TariffPaymentType.Everyday, False, 0, False, 0)
+        Core.MyParams.Tarifs.Add(T)
+        Dim U As New User(False)
+        U.Autorize.Client = "daily1"
+        U.Autorize.Login = "daily1"
+        U.Billing.SetTarif(T.Name)
+        U.PersonalInfo.PassportVidan = "issuer"
+        Dim PrevFee As FeeMonitor = Core.BG_Fee
+        Core.BG_Fee = New FeeMonitor
+        Dim SQL_A As New List(Of String)
+        Try
+            Dim FeeDate As Date = Core.BG_Fee.GetNextTariffFeeDateFromDate(U, U.Billing.Tarif, Now)
+            U.Billing.ScheduledPaying.Add(New User.BillingInfo.ScheduledPayingInfo(FeeDate.AddDays(-5), 10, "", U, 0, User.BillingInfo.ScheduledPayingPeriod.Dayly))
+            Call New NewWeb().MakeUserString(U, New List(Of Object), New List(Of User), SQL_A, New List(Of Integer), True)
+        Finally
+            Core.BG_Fee = PrevFee
+        End Try
+        Assert.Contains("issuer||50||", String.Join(vbLf, SQL_A))
+    End Sub
+
 End Class
