@@ -28,6 +28,7 @@ Partial Module ServiceBG_Core
                                     'new parameter
                                     Dim SrartHour As Integer = ParseIntervalHour(MyCommand(5))
                                     Dim EndHour As Integer = ParseIntervalHour(MyCommand(6))
+                                    If SrartHour > EndHour Then SBG.Send(ConnectedTerminal, "WAITER_BAD", {MyCommand(1), "Invalid time interval!"}) : Exit Sub
                                     Dim NewDownload As Long = MyCommand(7)
                                     Dim NewUpload As Long = MyCommand(8)
                                     Dim NewPriority As Integer = MyCommand(9)
@@ -68,11 +69,10 @@ Partial Module ServiceBG_Core
                                                 End If
                                                 ' The entry is dropped when trimming pushed an hour
                                                 ' outside 0..23, when it now ends before it starts,
-                                                ' or when it lies wholly inside the new interval. A
-                                                ' new range whose start is after its end drops every
-                                                ' entry. Example: existing 12:00 -- 14:00 with new
+                                                ' or when it lies wholly inside the new interval.
+                                                ' Example: existing 12:00 -- 14:00 with new
                                                 ' 10..20 gives start 21 and end 9, so it is removed.
-                                                If NewEndHour < 0 Or NewEndHour > 23 Or NewStartHour > 23 Or NewStartHour < 0 Or SrartHour > EndHour Or (SrartHour < NewStartHour And EndHour > NewEndHour) Or NewStartHour > NewEndHour Then
+                                                If NewEndHour < 0 Or NewEndHour > 23 Or NewStartHour > 23 Or NewStartHour < 0 Or (SrartHour < NewStartHour And EndHour > NewEndHour) Or NewStartHour > NewEndHour Then
                                                     Dim ar() As String = TrfInfo.TimeBilling2.TimeBillingData
                                                     ' ar keeps the old array. ReDim Preserve gives a new
                                                     ' array one shorter, and the loop copies every entry
@@ -240,6 +240,7 @@ CanselEdit:
                                     'new parameter
                                     Dim SrartHour As Integer = ParseIntervalHour(MyCommand(5))
                                     Dim EndHour As Integer = ParseIntervalHour(MyCommand(6))
+                                    If SrartHour > EndHour Then SBG.Send(ConnectedTerminal, "WAITER_BAD", {MyCommand(1), "Invalid time interval!"}) : Exit Sub
                                     Dim NewDownload As Long = MyCommand(7)
                                     Dim NewUpload As Long = MyCommand(8)
                                     Dim NewPriority As Integer = MyCommand(9)
@@ -269,7 +270,7 @@ CanselEdit:
                                             End If
                                             ' Same removal rules as for TimeBilling2; see the
                                             ' example there.
-                                            If NewEndHour < 0 Or NewEndHour > 23 Or NewStartHour > 23 Or NewStartHour < 0 Or SrartHour > EndHour Or (SrartHour < NewStartHour And EndHour > NewEndHour) Or NewStartHour > NewEndHour Then
+                                            If NewEndHour < 0 Or NewEndHour > 23 Or NewStartHour > 23 Or NewStartHour < 0 Or (SrartHour < NewStartHour And EndHour > NewEndHour) Or NewStartHour > NewEndHour Then
                                                 Dim ar() As String = TrfInfo.TimeBilling.TimeBillingData
                                                 ReDim Preserve TrfInfo.TimeBilling.TimeBillingData(TrfInfo.TimeBilling.TimeBillingData.Length - 2)
                                                 Dim j As Integer = 0
