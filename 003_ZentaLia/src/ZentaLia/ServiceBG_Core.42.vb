@@ -68,16 +68,19 @@ Partial Module ServiceBG_Core
                 MyURL = "http://partners.trinity-tv.net/partners/user/deletedevice?requestid=" & RandomRequestID.ToString() & "&partnerid=" & MyParams.Sweet_PartnerID & "&localid=" & PartnerID & "&mac=" & Uri.EscapeDataString(If(MyCommand(4), "")) & "&uuid=" & Uri.EscapeDataString(If(MyCommand(3), "")) & "&hash=" & MyHash
             End If
 
-            MyRET = WC.DownloadMyString(MyURL, 10000)
+            Dim myJson As Dictionary(Of Object, Object)
+            Try
+                MyRET = WC.DownloadMyString(MyURL, 10000)
 
-            ' Whitespace and every leading "[" and trailing "]" are stripped so that a one-element
-            ' JSON array parses as a single object. A reply with two or more objects is still not
-            ' a single object after trimming, so deserializing throws and the Catch below answers
-            ' the terminal.
-            Dim myJson As Dictionary(Of Object, Object) = JsonConvert.DeserializeObject(Of Dictionary(Of Object, Object))(MyRET.Trim().TrimStart("[").TrimEnd("]"))
-
-            WC.Dispose()
-            WC = Nothing
+                ' Whitespace and every leading "[" and trailing "]" are stripped so that a one-element
+                ' JSON array parses as a single object. A reply with two or more objects is still not
+                ' a single object after trimming, so deserializing throws and the Catch below answers
+                ' the terminal.
+                myJson = JsonConvert.DeserializeObject(Of Dictionary(Of Object, Object))(MyRET.Trim().TrimStart("[").TrimEnd("]"))
+            Finally
+                WC.Dispose()
+                WC = Nothing
+            End Try
 
             If myJson.ContainsKey("result") = True Then
                 ' The non-success result text goes back to the terminal. The full URL, the raw
@@ -146,12 +149,15 @@ Partial Module ServiceBG_Core
                 MyURL = "http://partners.trinity-tv.net/partners/user/autorizedevice?requestid=" & RandomRequestID.ToString() & "&partnerid=" & MyParams.Sweet_PartnerID & "&localid=" & PartnerID & "&mac=" & Uri.EscapeDataString(If(MyCommand(4), "")) & "&uuid=" & Uri.EscapeDataString(If(MyCommand(3), "")) & "&hash=" & MyHash
             End If
 
-            MyRET = WC.DownloadMyString(MyURL, 10000)
+            Dim myJson As Dictionary(Of Object, Object)
+            Try
+                MyRET = WC.DownloadMyString(MyURL, 10000)
 
-            Dim myJson As Dictionary(Of Object, Object) = JsonConvert.DeserializeObject(Of Dictionary(Of Object, Object))(MyRET.Trim().TrimStart("[").TrimEnd("]"))
-
-            WC.Dispose()
-            WC = Nothing
+                myJson = JsonConvert.DeserializeObject(Of Dictionary(Of Object, Object))(MyRET.Trim().TrimStart("[").TrimEnd("]"))
+            Finally
+                WC.Dispose()
+                WC = Nothing
+            End Try
 
             If myJson.ContainsKey("result") = True Then
                 If myJson("result") = "success" Then
@@ -207,8 +213,15 @@ Partial Module ServiceBG_Core
                 MyURL = "http://partners.trinity-tv.net/partners/user/subscriberlist?requestid=" & RandomRequestID.ToString() & "&partnerid=" & MyParams.Sweet_PartnerID & "&hash=" & MyHash
             End If
 
-            Dim MyRET As String = WC.DownloadMyString(MyURL, 10000)
-            Dim myJson As Dictionary(Of Object, Object) = JsonConvert.DeserializeObject(Of Dictionary(Of Object, Object))(MyRET.Trim().TrimStart("[").TrimEnd("]"))
+            Dim MyRET As String
+            Dim myJson As Dictionary(Of Object, Object)
+            Try
+                MyRET = WC.DownloadMyString(MyURL, 10000)
+                myJson = JsonConvert.DeserializeObject(Of Dictionary(Of Object, Object))(MyRET.Trim().TrimStart("[").TrimEnd("]"))
+            Finally
+                WC.Dispose()
+                WC = Nothing
+            End Try
 
             If myJson.ContainsKey("result") = True Then
                 If myJson("result") = "success" Then
@@ -225,9 +238,6 @@ Partial Module ServiceBG_Core
             Else
                 WBG.Send(ConnectedTerminal, "WAITER_BAD" & Chr(1) & MyCommand(1) & Chr(1) & "Unknown error!", True)
             End If
-
-            WC.Dispose()
-            WC = Nothing
 
         Catch ex As Exception
             ' Unlike the add and remove handlers, this one sends the exception message to the
@@ -307,9 +317,8 @@ Partial Module ServiceBG_Core
                     WBG.Send(ConnectedTerminal, "WAITER" & Chr(1) & MyCommand(1), True)
                 Else
                     WBG.Send(ConnectedTerminal, "WAITER_BAD" & Chr(1) & MyCommand(1) & Chr(1) & False, True)
-                    ' A token failure is reported under the fixed name shown, together with the
-                    ' token error text left in MyRES.
-                    SendToActionHub("IPTVPORTAL3", "REMOVE_IPTVPORTAL_DEVICES", MyRES & NewLineConst & "Usr: " & MyUSR)
+                    ' A token failure is reported with the token error text left in MyRES.
+                    SendToActionHub("IPTVPORTAL3", MyCommand(0), MyRES & NewLineConst & "Usr: " & MyUSR)
                 End If
             End If
 
@@ -372,7 +381,7 @@ Partial Module ServiceBG_Core
                     WBG.Send(ConnectedTerminal, "WAITER" & Chr(1) & MyCommand(1), True)
                 Else
                     WBG.Send(ConnectedTerminal, "WAITER_BAD" & Chr(1) & MyCommand(1) & Chr(1) & False, True)
-                    SendToActionHub("IPTVPORTAL3", "REMOVE_IPTVPORTAL_DEVICES", MyRES & NewLineConst & "Usr: " & MyUSR)
+                    SendToActionHub("IPTVPORTAL3", MyCommand(0), MyRES & NewLineConst & "Usr: " & MyUSR)
                 End If
             End If
 
