@@ -85,9 +85,12 @@ Partial Module ServiceBG_Core
                                 System.Net.ServicePointManager.SecurityProtocol = System.Net.SecurityProtocolType.Tls12 Or System.Net.SecurityProtocolType.Tls11 Or System.Net.SecurityProtocolType.Tls
                             Catch ex As Exception
                             End Try
-                            json = Request.DownloadMyString(URL, 10000)
-                            Request.Dispose()
-                            Request = Nothing
+                            Try
+                                json = Request.DownloadMyString(URL, 10000)
+                            Finally
+                                Request.Dispose()
+                                Request = Nothing
+                            End Try
 
                             '{
                             'devices =
@@ -228,6 +231,9 @@ Partial Module ServiceBG_Core
                     Dim User As User = FindIndexCore.FindUSRindexFromShortGUID(CLng(MyCommand(2)), 0, Nothing, -1)
 
                     If Not IsNothing(User) Then
+
+                        ParentCashierLogin = User.Autorize.Login
+
                         If IsNumeric(MyCommand(3)) Then
                             If GetProstoTVtoken({MyParams.ProstoTV_Login, MyParams.ProstoTV_Password}, True, "") = True Then
                                 ' The header reads MyParams.ProstoTV_Token right after
