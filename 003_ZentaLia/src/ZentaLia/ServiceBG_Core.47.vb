@@ -251,7 +251,7 @@ Finish:
                         Else
                             Dim tmpUsr As User = FindIndexCore.FindUSRindexFromShortGUID(MyCommand(4))
                             If IsNothing(tmpUsr) = False Then
-                                SetCash(tmpUsr, CSng(MyCommand(2)), True, MC, MyCommand(3))
+                                SetCash(tmpUsr, CSng(MyCommand(2).Replace(BadDecimalSeparator, GoodDecimalSeparator)), True, MC, MyCommand(3))
                                 WBG.Send(ConnectedTerminal, "WAITER" & ChrW(1) & MyCommand(1) & ChrW(1) & True)
                             Else
                                 WBG.Send(ConnectedTerminal, "WAITER_BAD" & ChrW(1) & MyCommand(1) & ChrW(1) & "Client not found!")
@@ -296,7 +296,7 @@ Finish:
                                 If MC.CheckPermission(CashierPermission.EnableDisableClient) Then
                                     WriteActionLog(InitiatorAction.ClientEnableOrDisable, InitiatorType.Cashier, MC.GUID, tmpUsr.Autorize.ShortGUID, STS, tmpUsr.Autorize.Client)
                                     tmpUsr.Autorize.ChangeEnabledParentGUID = MC.GUID
-                                    tmpUsr.Autorize.EnabledComment = MyCommand(2)
+                                    tmpUsr.Autorize.EnabledComment = If(ConnectedTerminal.ConnectionType <> ConnectedTerminalInfo.ConnectionTypeInfo.API_Engine, MyCommand(2), MyCommand(3))
                                     ' Enabled must be set before GetUserStatusON_NEW, which
                                     ' derives both status values from the current state.
                                     tmpUsr.Autorize.Enabled = newStateON
