@@ -109,7 +109,7 @@ Partial Module ServiceBG_Core
                             Dim CurUser As User = FindIndexCore.FindUSRindexFromShortGUID(CLng(MyCommand(1)))
 
                             If IsNothing(CurUser) = False Then
-                                StartFriendlyAccess(CurUser, True, PrevCashier.GUID, InitiatorType.CashierAPI)
+                                StartFriendlyAccess(CurUser, True, PrevCashier.GUID, InitiatorType.Cashier)
                             End If
                         Else
                             Dim CurUser As User = FindIndexCore.FindUSRindexFromShortGUID(CLng(MyCommand(2)))
