@@ -65,6 +65,7 @@ Partial Module ServiceBG_Core
                                         Case Else
                                             'WaiterREQUESTAccepted/Res
                                             WBG.Send(ConnectedTerminal, "WAITER_BAD" & ChrW(1) & MyCommand(1) & ChrW(1) & "Unknown parameter!", False)
+                                            Exit Sub
                                     End Select
 
                                     'WaiterREQUESTAccepted/Res
