@@ -149,7 +149,9 @@ Partial Module ServiceBG_Core
             Dim MyAnswer As New StringBuilder
             If IsNothing(CIND) = False Then
                 For i As Integer = MyParams.BinaryData.Count - 1 To 0 Step -1
-                    AddArgsToString(MyAnswer, {MyParams.BinaryData(i).Name})
+                    If MyParams.BinaryData(i).CashierGUID = CIND.GUID Then
+                        AddArgsToString(MyAnswer, {MyParams.BinaryData(i).Name})
+                    End If
                 Next
             End If
             SBG.Send(ConnectedTerminal, "WAITER", {MyCommand(1), MyAnswer.ToString}, False)
