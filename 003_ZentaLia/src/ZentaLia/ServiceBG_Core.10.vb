@@ -325,7 +325,7 @@ Partial Module ServiceBG_Core
                         .CallerIDlogFrom = NEW_I
                         If .SaveSpeedsInterval <> CDbl(MyCommand(8)) Then
                             .DropSaveSpeedsInterval = Now
-                            AddToSQLStack("DELETE FROM `trafstat` WHERE `traftime` BETWEEN '" & Today.AddMonths(CInt(-CDbl(MyCommand(8)))).ToString("yyyy-MM-dd HH:mm:ss") & "' and '2099-1-1';" & NewLineConst)
+                            AddToSQLStack("DELETE FROM `trafstat` WHERE `traftime` < '" & Today.AddMonths(CInt(-CDbl(MyCommand(8)))).ToString("yyyy-MM-dd HH:mm:ss") & "';" & NewLineConst)
                         End If
                         ' Cleanup is queued only when the interval differs from the stored one.
                         ' Resending the same value deletes nothing.
