@@ -57,9 +57,9 @@ Partial Class BG_Class
                             .DropSaveSpeedsInterval = Now
                             Dim DropFrom = Today
                             DropFrom = DropFrom.AddMonths(-.SaveSpeedsInterval)
-                            AddToSQLStack("DELETE FROM `trafstat` WHERE `traftime` BETWEEN '" _
+                            AddToSQLStack("DELETE FROM `trafstat` WHERE `traftime` < '" _
                                           & DropFrom.ToString("yyyy-MM-dd HH:mm:ss") _
-                                          & "' and '2099-1-1';" & NewLineConst, False, "-1", Settings.PaymentTypeID.BusinessRU, Nothing, False)
+                                          & "';" & NewLineConst, False, "-1", Settings.PaymentTypeID.BusinessRU, Nothing, False)
                         End If
                     End If
                     If .SaveChangeOnOfflineStatus Then
