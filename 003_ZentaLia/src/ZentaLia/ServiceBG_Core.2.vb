@@ -160,7 +160,7 @@ Partial Module ServiceBG_Core
             If MyCommand.Length > 1 Then
                 If Not IsNothing(CIND) Then
                     If CIND.CheckPermission(CashierPermission.EnableDisableClient) Then
-                        Dim OfertaState As Boolean = MyCommand(1)
+                        Dim OfertaState As Boolean = CBool(If(ConnectedTerminal.ConnectionType = Settings.ConnectedTerminalInfo.ConnectionTypeInfo.API_Engine, MyCommand(3), MyCommand(1)))
                         Dim OfertaStateInt As Integer = [Int](OfertaState)
                         If Not ConnectedTerminal.ConnectionType = Settings.ConnectedTerminalInfo.ConnectionTypeInfo.API_Engine _
                             Then
@@ -207,7 +207,7 @@ Partial Module ServiceBG_Core
             If MyCommand.Length > 1 Then
                 If Not IsNothing(CIND) Then
                     If CIND.CheckPermission(CashierPermission.ProcessServices) Then
-                        Dim PromisePayNew As Boolean = MyCommand(1)
+                        Dim PromisePayNew As Boolean = CBool(If(ConnectedTerminal.ConnectionType = Settings.ConnectedTerminalInfo.ConnectionTypeInfo.API_Engine, MyCommand(3), MyCommand(1)))
                         Dim PromisePayNewInt As Integer = [Int](PromisePayNew)
                         If Not ConnectedTerminal.ConnectionType = Settings.ConnectedTerminalInfo.ConnectionTypeInfo.API_Engine _
                             Then
