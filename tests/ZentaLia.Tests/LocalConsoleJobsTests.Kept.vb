@@ -97,4 +97,25 @@ Partial Public Class LocalConsoleJobsTests
         Assert.Equal({31001L, Home.GUID}, {Queued.TriggerGUID, Queued.ObjGUID})
     End Sub
 
+    ''' <summary>
+    ''' Server's USERS_SET_CASH from the API with the sum written with the decimal separator this
+    ''' culture does not use: the client's balance is set to that sum.
+    ''' </summary>
+    <Fact>
+    Public Sub ApiBalanceWithTheOtherDecimalSeparatorIsSetToTheSum()
+        Sql("DELETE FROM `users_list`")
+        Dim T = RestartTests.ApiTerminal(Core.MyParams.CashiersList.First)
+        Dim SBG As New ServiceBG
+        SBG.ProcessCommand2({"ADD_USER", "1", "client1", "login1", "pass1", "10.0.0.1", "", CStr(Core.MyParams.Tarifs(0).GUID), "0"}, T)
+        Dim U = Core.UsersArray.Single(Function(X) X.Autorize.Client = "client1")
+        Dim Sum As String = If(Globalization.CultureInfo.CurrentCulture.NumberFormat.NumberDecimalSeparator = ".", "12,50", "12.50")
+        SBG.ProcessCommand2({"USERS_SET_CASH", "2", Sum, "api", CStr(U.Autorize.ShortGUID)}, T)
+        Assert.True(MyConfigTests.PumpUntil(Function()
+                                                SyncLock T.CMD_Stack
+                                                    Return T.CMD_Stack.Exists(Function(C) Not IsNothing(C.CMD) AndAlso C.CMD.StartsWith("WAITER" & ChrW(1) & "2" & ChrW(1)))
+                                                End SyncLock
+                                            End Function), "the sum was not accepted")
+        Assert.Equal(12.5F, U.Billing.Money)
+    End Sub
+
 End Class
