@@ -118,4 +118,26 @@ Partial Public Class LocalConsoleJobsTests
         Assert.Equal(12.5F, U.Billing.Money)
     End Sub
 
+    ''' <summary>
+    ''' Server's SET_CLIENTS_LOGS_PARAMS with the speeds kept 12 months instead of 1 (the SQL
+    ''' worker's pass): the speeds older than that leave `trafstat`, yesterday's stay.
+    ''' </summary>
+    <Fact>
+    Public Sub NewSpeedLogIntervalDeletesOnlyTheOlderSpeeds()
+        Sql("DELETE FROM `trafstat`")
+        Sql("INSERT INTO `trafstat` (`user_name`, `in_traf`, `out_traf`, `traftime`) VALUES (1, 10, 20, '" & Today.AddDays(-1).ToString("yyyy-MM-dd HH:mm:ss") & "'), (2, 10, 20, '" & Today.AddMonths(-13).ToString("yyyy-MM-dd HH:mm:ss") & "')")
+        Dim Admin = Core.MyParams.CashiersList.First
+        Dim T As New Settings.ConnectedTerminalInfo(Nothing, Admin.GUID) With {.HandShake = True, .GoodLogin = True, .ParentCashierGUID = Admin.GUID, .ConnectionType = Settings.ConnectedTerminalInfo.ConnectionTypeInfo.MikroREMOTE}
+        With Core.MyParams
+            .SaveSpeedsInterval = 1
+            Call New ServiceBG().ProcessCommand2({"SET_CLIENTS_LOGS_PARAMS", "True", "False", "False", "False", "False", "False", "0", "12",
+                                                  CStr(.SaveChangeOnOfflineStatusInterval), CStr(.SavePPP_IPsInterval), CStr(.SaveTrafOfDayInterval), CStr(.ActionsLogInterval), CStr(.UseCallerIDloginInterval)}, T)
+            Assert.Equal(12, .SaveSpeedsInterval)
+        End With
+        Dim DB As New SQL("", , , , True, , , , True, , 0)
+        Call New SQL_BG2().Action2(DB)
+        DB.ConnectionClose()
+        Assert.Equal({"1"}, Column("SELECT `user_name` FROM `trafstat`"))
+    End Sub
+
 End Class
