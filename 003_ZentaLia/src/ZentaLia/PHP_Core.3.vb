@@ -30,6 +30,8 @@ Partial Module PHP_Core
 Pass_I:
                         UsersList.Clear()
                         UsersList = Nothing
+                    Else
+                        SBG.SendPHPerror(PHPterminl, ServiceBG.PHP_State.Permissoins, String.Join(".", Path.ToArray()).TrimEnd("."), CIND.CashierLogin)
                     End If
                 End If
             Case "AUTHORIZATION"
@@ -54,6 +56,7 @@ Pass_I:
                                 Case 0
                                     Usr.Autorize.DialInName = ""
                                     Usr.Autorize.DialIn = False
+                                    Usr.Autorize.HotSpot = False
                                     SBG.SendToPHP(PHPterminl, SBG.MakePHPanswer("OK", String.Join(".", Path.ToArray()).TrimEnd("."), ServiceBG.PHP_State.GoodAction))
                                 Case 1
                                     Usr.Autorize.DialInName = ""
