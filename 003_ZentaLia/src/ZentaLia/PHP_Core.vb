@@ -64,7 +64,7 @@ Partial Module PHP_Core
                             ' The OK reply goes out before the flag is changed and the action is
                             ' logged.
                             SBG.SendToPHP(PHPterminl, SBG.MakePHPanswer("OK", Join(Path.ToArray, ".").TrimEnd("."), ServiceBG.PHP_State.GoodAction), False)
-                            Usr.Autorize.Enabled = Not Value("value")
+                            Usr.Autorize.Enabled = Not CBool(Value("value"))
                             ' Logged with the CashierAPI initiator, tied to this cashier and this
                             ' subscriber.
                             Core_Base.WriteActionLog(Core_Base.InitiatorAction.ClientEdited, Core_Base.InitiatorType.CashierAPI, CIND.GUID, Usr.Autorize.ShortGUID, 0, Usr.Autorize.Client, "", "")
