@@ -397,7 +397,7 @@ Partial Module PHP_Core
                 Else
                     If CStr(Value("value")).IsBoolean Then
                         If CIND.CheckPermission(CashierPermission.ProcessGroups) Then
-                            Group.NoWriteGetway = Not (Value("value"))
+                            Group.NoWriteGetway = Not CBool(Value("value"))
                             SBG.SendToPHP(PHPterminl, SBG.MakePHPanswer("OK", Path.ToArray.MyJoin(".").TrimEnd("."), ServiceBG.PHP_State.GoodAction), False)
                         Else
                             SBG.SendPHPerror(PHPterminl, ServiceBG.PHP_State.Permissoins, Path.ToArray.MyJoin(".").TrimEnd("."), CIND.CashierLogin)
