@@ -62,9 +62,9 @@ Friend Class Ping_BG
                             ' so each line shows running totals and a second Go call continues
                             ' from them.
                             If IsNumeric(MTR.received) Then Received += MTR.received
-                            ' Zeros are trimmed from both ends. A loss made only of zeros becomes
-                            ' empty and counts as 0.
-                            Dim LossT As String = MTR.packet_loss.trim("0")
+                            ' Leading zeros are trimmed. A loss made only of zeros becomes empty
+                            ' and counts as 0.
+                            Dim LossT As String = MTR.packet_loss.TrimStart("0")
                             If IsNumeric(LossT) = False Then LossT = 0
                             Loss += LossT
 
@@ -74,6 +74,7 @@ Friend Class Ping_BG
                         Next
                     Next
                     Result = Content.ToString
+                    If MM.Connected Then MM.Close()
                 End If
             Else
                 ' Result gets the no-router text, but the stored row still falls back to the
