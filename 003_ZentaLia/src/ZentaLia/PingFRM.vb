@@ -78,7 +78,7 @@ Friend Class PingFRM
                             ' runs.
                             Received += T.received
                         End If
-                        Dim MBS As String = T.packet_loss.trim("0")
+                        Dim MBS As String = T.packet_loss.TrimStart("0")
                         ' Empty or non-numeric loss text counts as 0.
                         If Not IsNumeric(MBS) Then MBS = "0"
                         Loss += MBS
