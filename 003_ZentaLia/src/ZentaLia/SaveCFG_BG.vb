@@ -1151,10 +1151,11 @@ write_users_to_xml:
                     ' The new document goes to a _tmp file first, then the current file becomes
                     ' _old and _tmp takes its name. If the process stops between steps, the
                     ' previous content still exists as the file itself or as _old.
-                    Dim fn = New IO.FileStream(fName & "_tmp", IO.FileMode.Create) 'create new config.xml_tmp file
-                    ms.WriteTo(fn) 'dump memory stream to file
-                    fn.Flush()
-                    fn.Close() 'close file
+                    Using fn = New IO.FileStream(fName & "_tmp", IO.FileMode.Create) 'create new config.xml_tmp file
+                        ms.WriteTo(fn) 'dump memory stream to file
+                        fn.Flush()
+                        fn.Close() 'close file
+                    End Using
 
                     Try
                         If IO.File.Exists(fName) Then
@@ -1233,10 +1234,11 @@ write_users_to_xml:
                     ms.Flush() 'write xml to memory stream
                     ms.Position = 0
 
-                    Dim fn = New IO.FileStream(fName & "_tmp", IO.FileMode.Create) 'create new config.xml_tmp file
-                    ms.WriteTo(fn) 'dump memory stream to file
-                    fn.Flush()
-                    fn.Close() 'close file
+                    Using fn = New IO.FileStream(fName & "_tmp", IO.FileMode.Create) 'create new config.xml_tmp file
+                        ms.WriteTo(fn) 'dump memory stream to file
+                        fn.Flush()
+                        fn.Close() 'close file
+                    End Using
 
                     Try
                         If IO.File.Exists(fName) Then
