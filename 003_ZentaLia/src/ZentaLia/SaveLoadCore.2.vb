@@ -364,7 +364,7 @@ Creating_default_tariffs:
                                     If Not IsNothing(ConfFile1.SelectNodes("/MikroBill_config/Config")(0).Attributes("FileVersion")) Then
                                         Dim PrvVers As String = ConfFile1.SelectNodes("/MikroBill_config/Config")(0).Attributes("FileVersion").Value
                                         Dim PrevMBVerStr As String = PrvVers.Split(" "c)(0).Replace(".", "")
-                                        Dim CurMBVerStr As String = System.Reflection.Assembly.GetExecutingAssembly.GetName().Version.ToString
+                                        Dim CurMBVerStr As String = System.Reflection.Assembly.GetExecutingAssembly.GetName().Version.ToString.Replace(".", "")
                                         If PrevMBVerStr <> CurMBVerStr Then
                                             Dim PrevP As String() = Split(CINF.PersonalParams, "||")
                                             ' Only lists with at least 134 entries are changed.
@@ -692,7 +692,7 @@ NextDeny:
                             AttrValue = ""
                             Dim LanNodes As XmlNodeList = ConfFile1.SelectNodes("/MikroBill_config/Lans/LanItem")
                             If Not IsImport Then
-                                If Opt.IndexOf(ImportOptions.LansAndFirewall) = -1 Then MyParams.LansList.Clear()
+                                If Opt.IndexOf(ImportOptions.LansAndFirewall) > -1 Then MyParams.LansList.Clear()
                             End If
                             ' The LAN list is loaded only when it has fewer than 1024 items. A
                             ' file with 1024 or more LanItem nodes adds none of them.
@@ -1533,7 +1533,7 @@ NextShortcut:
                         If Not Prg_ver < 60 Then ReadStock(SQLD, True)
                     End If
                 Catch ex As Exception
-
+                    ErrorToLog(ex, "", False, False, False)
                 End Try
 
                 Try
