@@ -1148,9 +1148,6 @@ Partial Class SaveLoadCore
                                 tmp2.Clear()
                                 tmp2 = Nothing
                             End If
-                            ' "/\" ends each field entry, so any "/\" inside the encrypted value
-                            ' is replaced with "#SPR#".
-                            AddDataStr.Append(cur.FieldGUID & "~~" & curVal.Replace("/\", "#SPR#") & "/\")
                         ElseIf cur.FieldType = FieldTypeInfo.FlagValue Then
                             ' The flag is turned into a number with Int before encryption, so True
                             ' is stored as the encryption of -1.
