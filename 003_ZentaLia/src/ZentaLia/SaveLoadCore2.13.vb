@@ -1113,7 +1113,6 @@ Partial Class SaveLoadCore
                                     rez = Crp.Encrypt(a1.ToString(), False)
                                     a1.Clear() : a1 = Nothing
                                 End If
-                                uk.Append(CStr(cr.FieldGUID) & "~~" & rez.Replace("/\", "#SPR#") & "/\")
                             ElseIf cr.FieldType = Core_Base.FieldTypeInfo.FlagValue Then
                                 rez = Crp.Encrypt(CStr(Int(cr.FieldValue)), False)
                             ElseIf cr.FieldType = Core_Base.FieldTypeInfo.Speed Then
