@@ -150,8 +150,8 @@ Partial Friend Class SaveLoadCore2
 
                     ' The markers are stripped only after the type checks above, which need them
                     ' still present.
-                    D_AtAddr = D_AtAddr.Trim("["c).Trim("{"c).Trim("]"c)
-                    D_ToAddr = D_ToAddr.Trim("["c).Trim("{"c).Trim("]"c)
+                    D_AtAddr = D_AtAddr.Trim("["c).Trim("{"c).Trim("]"c).Trim("}"c)
+                    D_ToAddr = D_ToAddr.Trim("["c).Trim("{"c).Trim("]"c).Trim("}"c)
 
                 End If
             Catch ex As Exception
