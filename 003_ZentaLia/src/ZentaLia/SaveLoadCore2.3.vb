@@ -356,7 +356,6 @@ Partial Class SaveLoadCore2
                 ToolPanel.Add(GetInt64HashCode("SendMailMenu"))
                 ToolPanel.Add(GetInt64HashCode("SendSMSmenu"))
                 ToolPanel.Add(GetInt64HashCode("NewsMenu"))
-                ToolPanel.Add(GetInt64HashCode("SpeedGraph"))
                 ToolPanel.Add(GetInt64HashCode("CopyClinetInfo"))
                 ToolPanel.Add(GetInt64HashCode("ClientsOnMap"))
             End If
