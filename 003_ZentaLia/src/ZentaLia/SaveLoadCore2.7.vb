@@ -196,6 +196,7 @@ Partial Class SaveLoadCore2
             End If
 
             If Not IsNothing(MikroTik_Node.Attributes("CheckAliveOnBallance")) Then CheckAliveOnBallance = MikroTik_Node.Attributes("CheckAliveOnBallance").Value
+            If Not IsNothing(MikroTik_Node.Attributes("AlwaysDynamicAdrLists")) Then AlwaysDynamicAdrLists = MikroTik_Node.Attributes("AlwaysDynamicAdrLists").Value
             If Not IsNothing(MikroTik_Node.Attributes("Address_Lists_CreateFor_Tarifs")) Then Address_Lists_CreateFor_Tarifs = MikroTik_Node.Attributes("Address_Lists_CreateFor_Tarifs").Value
             If Not IsNothing(MikroTik_Node.Attributes("Address_Lists_CreateFor_Tarifs_OFF")) Then Address_Lists_CreateFor_Tarifs_OFF = MikroTik_Node.Attributes("Address_Lists_CreateFor_Tarifs_OFF").Value
             If Not IsNothing(MikroTik_Node.Attributes("Address_Lists_CreateFor_Tarifs_Credit")) Then Address_Lists_CreateFor_Tarifs_Credit = MikroTik_Node.Attributes("Address_Lists_CreateFor_Tarifs_Credit").Value
