@@ -279,10 +279,10 @@ Partial Class SaveLoadCore2
             If Not IsNothing(Groups_Node.Attributes("MonthTrafLimits")) Then
                 Dim MonthLimitsParams() As String = Split(Groups_Node.Attributes("MonthTrafLimits").Value, "||")
                 If Not IsNothing(MonthLimitsParams) Then
-                    ' Month limits are replaced only when the attribute has more than nine
+                    ' Month limits are replaced only when the attribute has more than ten
                     ' "||"-separated fields; otherwise the group keeps its existing limits. The
                     ' fields are positional and are not in constructor order.
-                    If MonthLimitsParams.Length > 9 Then
+                    If MonthLimitsParams.Length > 10 Then
                         CurGroup.MonthTrafLimits = New User.MonthLimits(MonthLimitsParams(0).Replace(BadDecimalSeparator, GoodDecimalSeparator), Nothing, MonthLimitsParams(5), MonthLimitsParams(6), MonthLimitsParams(4).Replace(BadDecimalSeparator, GoodDecimalSeparator), MonthLimitsParams(2), MonthLimitsParams(3), MonthLimitsParams(1).Replace(BadDecimalSeparator, GoodDecimalSeparator), MonthLimitsParams(10), 0, 0)
                         CurGroup.MonthTrafLimits.CurMonthStart = MonthLimitsParams(8)
                         CurGroup.MonthTrafLimits.ResetTrafficOn1stDayInMonth = MonthLimitsParams(9)
@@ -293,8 +293,8 @@ Partial Class SaveLoadCore2
             If Not IsNothing(Groups_Node.Attributes("DayTrafLimits")) Then
                 Dim DayLimitsParams() As String = Split(Groups_Node.Attributes("DayTrafLimits").Value, "||")
                 If Not IsNothing(DayLimitsParams) Then
-                    ' Day limits are replaced only when there are more than five fields.
-                    If DayLimitsParams.Length > 5 Then CurGroup.DayTrafLimits = New User.DayLimits(DayLimitsParams(0).Replace(BadDecimalSeparator, GoodDecimalSeparator), Nothing, DayLimitsParams(5), DayLimitsParams(6), DayLimitsParams(4).Replace(BadDecimalSeparator, GoodDecimalSeparator), DayLimitsParams(2), DayLimitsParams(3), DayLimitsParams(1).Replace(BadDecimalSeparator, GoodDecimalSeparator), DayLimitsParams(9), 0, 0)
+                    ' Day limits are replaced only when there are more than nine fields.
+                    If DayLimitsParams.Length > 9 Then CurGroup.DayTrafLimits = New User.DayLimits(DayLimitsParams(0).Replace(BadDecimalSeparator, GoodDecimalSeparator), Nothing, DayLimitsParams(5), DayLimitsParams(6), DayLimitsParams(4).Replace(BadDecimalSeparator, GoodDecimalSeparator), DayLimitsParams(2), DayLimitsParams(3), DayLimitsParams(1).Replace(BadDecimalSeparator, GoodDecimalSeparator), DayLimitsParams(9), 0, 0)
                 End If
                 DayLimitsParams = Nothing
             End If
