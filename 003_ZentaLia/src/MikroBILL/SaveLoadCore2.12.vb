@@ -713,7 +713,7 @@ Namespace ZentaLia
                     ' Fields 0, 1 and 4 are decimal and have their separator normalized. Field 8
                     ' is parsed by CDate using the current culture.
                     Templist = Split(Tarifs_Node.Attributes("MonthTrafLimits").Value, "||")
-                    If Not IsNothing(Templist) AndAlso Templist.Length > 9 Then
+                    If Not IsNothing(Templist) AndAlso Templist.Length > 10 Then
                         TempTarif.MonthTrafLimits = New User.MonthLimits(CDec(Templist(0).Replace(Core_Base.BadDecimalSeparator, Core_Base.GoodDecimalSeparator)), Nothing, CLng(Templist(5)), CLng(Templist(6)), CSng(Templist(4).Replace(Core_Base.BadDecimalSeparator, Core_Base.GoodDecimalSeparator)), CLng(Templist(2)), CLng(Templist(3)), CSng(Templist(1).Replace(Core_Base.BadDecimalSeparator, Core_Base.GoodDecimalSeparator)), CBool(Templist(10)), 0, 0)
                         TempTarif.MonthTrafLimits.CurMonthStart = CDate(Templist(8))
                         TempTarif.MonthTrafLimits.ResetTrafficOn1stDayInMonth = CBool(Templist(9))
