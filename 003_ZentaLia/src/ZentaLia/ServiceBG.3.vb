@@ -445,8 +445,6 @@ Partial Friend Class ServiceBG
                 For i1 As Integer = SVCc.ConnectedTerminals.Count - 1 To 0 Step -1
                     Send(SVCc.ConnectedTerminals(i1), "REMOVE_USERS_LIST" & Chr(1) & tmpSend.ToString)
                 Next
-
-                NeedToResend_Cashiers = False
             End If
 
         Catch ex As Exception
