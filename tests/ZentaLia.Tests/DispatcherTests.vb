@@ -140,6 +140,38 @@ Public Class DispatcherTests
         Assert.False(WaitQueued(N, "", 1))
     End Sub
 
+    ''' <summary>
+    ''' A PHP API terminal of a cashier with every right sends BLOCKED with the number 1 for a
+    ''' client of his tariff (CLIENT.id.STATUSINFO.BLOCKED): the client is no longer enabled. The
+    ''' number 0 enables him again.
+    ''' </summary>
+    <Fact>
+    Public Sub PhpBlockedWithANumberSetsTheClientsEnabledFlag()
+        Dim Perms As String = String.Join("||", Enumerable.Repeat("True", 120))
+        SyncLock Core.MyParams.CashiersList
+            Core.MyParams.CashiersList.RemoveAll(Function(C) C.GUID = 74904)
+            Core.MyParams.CashiersList.Add(New Settings.CashierInfo("cashier74904", "pass", Perms, New List(Of String) From {CStr(Core.NullTarif.GUID)}, "", 74904, "", "", New List(Of ULong), New List(Of ULong), 0, 0, Nothing))
+        End SyncLock
+        Dim U As New User
+        U.Autorize.ShortGUID = 749040000000001
+        U.Autorize.Enabled = True
+        U.Billing.Tarif = Core.NullTarif
+        U.Billing.Group = Core.NullGroup
+        Core.UsersArray.Add(U)
+        Dim SBG As New ServiceBG
+        Dim Prev = ServiceBG_Core.SVCc
+        ServiceBG_Core.SVCc = SBG
+        Try
+            Dim T As New Settings.ConnectedPHPTerminalInfo(Nothing, 74904) With {.ParentCashierGUID = 74904}
+            SBG.ProcessPHPcommand(T, New List(Of String) From {"CLIENT", "749040000000001", "STATUSINFO", "BLOCKED"}, New Dictionary(Of String, Object) From {{"value", 1L}})
+            Assert.False(U.Autorize.Enabled)
+            SBG.ProcessPHPcommand(T, New List(Of String) From {"CLIENT", "749040000000001", "STATUSINFO", "BLOCKED"}, New Dictionary(Of String, Object) From {{"value", 0L}})
+            Assert.True(U.Autorize.Enabled)
+        Finally
+            ServiceBG_Core.SVCc = Prev
+        End Try
+    End Sub
+
     <Fact>
     Public Sub DeviceCheckWithoutLicenceLeavesTheInstallUnlicensed()
         Dim P As New Settings With {.Activation = New Activation}
