@@ -60,6 +60,25 @@ Public Class ConsoleImportNTests
     End Sub
 
     ''' <summary>
+    ''' A client with a value of a custom field of Master type (his master's GUID and name),
+    ''' exported to XML and imported back: the client has the field once.
+    ''' </summary>
+    <Fact>
+    Public Sub MasterFieldComesBackOnceThroughTheImport()
+        Dim F As New Settings.Fields(7490000000000011, "Master", Core.FieldTypeInfo.Master, {})
+        Core.MyParams.FieldsList.Add(F)
+        Dim U As New User
+        U.Autorize.Login = "master24"
+        U.Billing.Tarif = Core.NullTarif
+        U.Billing.Group = Core.NullGroup
+        U.PersonalInfo.Fields.Add(New User.PersonalInfo2.FieldsAndValues(F.GUID, New Object() {5L, "Ivanov"}, Core.FieldTypeInfo.Master))
+        Core.UsersArray.Add(U)
+        ExportedAndImported()
+        Dim Back = Assert.Single(Core.UsersArray)
+        Assert.Single(Back.PersonalInfo.Fields, Function(X) X.FieldGUID = F.GUID)
+    End Sub
+
+    ''' <summary>
     ''' The clients exported from the main window's menu to FileName, the list emptied, and the
     ''' file's clients imported through the same menu; returns the message the import showed.
     ''' </summary>
