@@ -195,6 +195,7 @@ Partial Class BG_Class
                                         tmt.ReadToEnd(False, 0, False, False)
                                     End If
                                 End If
+                                If Not SuspendedWEB_CAPconns.Contains(tmt) Then tmt.Close()
                             End If
                         End With
                     Next
@@ -245,7 +246,7 @@ Partial Class BG_Class
                 Dim __prevoutput As Integer = 0
                 Dim __prevoutputstring As String = ""
                 Try
-                    Do Until Processor._process.Threads(0).ThreadState = 16
+                    Do Until Processor._process.HasExited
                         If Not isPageOpen Then
                             If Processor._output.ToString.ToLower.Contains("open in default application?") Then
                                 Processor._process.StandardInput.WriteLine("y")
@@ -392,7 +393,7 @@ Partial Class BG_Class
                                     InitHTTPS(True)
                                 End If
                             Catch ex2 As Exception
-                                ErrorToLog(ex, "", False, False, False)
+                                ErrorToLog(ex2, "", False, False, False)
                             End Try
                         Finally
                             ServicePointManager.ServerCertificateValidationCallback = prevCallback
