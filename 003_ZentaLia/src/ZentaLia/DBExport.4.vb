@@ -9,8 +9,8 @@ Partial Class DBExport
     ''' value and the new version lives only in the database.
     ''' </summary>
     Public Sub OldUpd(SqlObj As SQL, DB_VER As Integer)
-        ' Any exception ends the method here without an entry in MySLQ_Update_Errors. Versions
-        ' stored before the exception stay stored.
+        ' Any exception ends the method here with its message appended to MySLQ_Update_Errors.
+        ' Versions stored before the exception stay stored.
         Try
 ' Each jump restarts the chain of If blocks from the top. A block must always raise DB_VER before
 ' jumping here, or the same block would match again and the loop would never end.
@@ -962,7 +962,7 @@ lblUpd:
                 GoTo lblUpd
             End If
         Catch ex As Exception
-
+            MyParams.MySLQ_Update_Errors.AppendLine(NewLineConst + ex.Message)
         End Try
     End Sub
 End Class
