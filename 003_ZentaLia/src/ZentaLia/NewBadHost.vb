@@ -63,9 +63,9 @@ Class NewBadHost
         ' static signature, since a generated request carries a new timestamp each time.
         If Not System.IO.File.Exists(PreparePath(BadHostPath & "Static\request.xml")) Then
           Dim XML_SOURCE_1 As String = GeneratingRequest()
-          Dim SR As New IO.StreamWriter(BadEventFilePath, False, System.Text.Encoding.GetEncoding("Windows-1251"))
-          SR.Write(XML_SOURCE_1)
-          SR.Close()
+          Using SR As New IO.StreamWriter(BadEventFilePath, False, System.Text.Encoding.GetEncoding("Windows-1251"))
+            SR.Write(XML_SOURCE_1)
+          End Using
         Else
           FileCopy(PreparePath(BadHostPath & "Static\request.xml"), BadEventFilePath)
           WriteToLog(Strings(961))
@@ -179,10 +179,9 @@ Class NewBadHost
           System.IO.File.Delete(PreparePath(ConfPath & "\BadHosts\dump.xml.tmp"))
       Catch ex As Exception
       End Try
-      Dim zip As New Ionic.Zip.ZipFile(BadEventZip)
-      zip.ExtractAll(PreparePath(ConfPath & "\BadHosts\"), Ionic.Zip.ExtractExistingFileAction.OverwriteSilently)
-      zip.Dispose()
-      zip = Nothing
+      Using zip As New Ionic.Zip.ZipFile(BadEventZip)
+        zip.ExtractAll(PreparePath(ConfPath & "\BadHosts\"), Ionic.Zip.ExtractExistingFileAction.OverwriteSilently)
+      End Using
       System.IO.File.Delete(BadEventZip)
       BG_Worker.IgnoreBadHostsTime = True
     Catch ex As Exception
@@ -272,6 +271,7 @@ Class NewBadHost
         Dim FieldValue As String
         Try
           xmlReader = Xml.XmlReader.Create(BadHostFile)
+          Try
           While (xmlReader.Read())
             If xmlReader.NodeType = Xml.XmlNodeType.Element Then
               If Not MyParams.NewBadHostsWithoutDomains AndAlso xmlReader.Name = "domain" Then
@@ -308,14 +308,17 @@ Class NewBadHost
               End If
             End If
           End While
-          xmlReader.Close()
+          Finally
+            xmlReader.Close()
+          End Try
           xmlReader = Nothing
         Catch ex As Exception
+          Throw
         End Try
         ' Sorting puts duplicates next to each other so that one backward pass removes them.
         IP_List.Sort()
         Try
-          For i = IP_List.Count - 1 To 0 Step -1
+          For i = IP_List.Count - 1 To 1 Step -1
             If IP_List(i) = IP_List(i - 1) Then
               IP_List.RemoveAt(i)
             End If
