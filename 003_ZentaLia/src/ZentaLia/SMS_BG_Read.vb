@@ -58,6 +58,7 @@ Namespace ZentaLia
 
         Friend Sub ReadSMS()
             Dim ComPort As SerialPort = Nothing
+            MSG = ""
             Try
                 Dim TryCount As Integer = 0
                 While True
@@ -78,6 +79,7 @@ Namespace ZentaLia
                         With ComPort
                             Dim dbgFile As String = PreparePath(ConfPath & "\Modem_Dbg.txt")
                             .WriteTimeout = 2
+                            .ReadTimeout = 5000
                             .Write("AT" & vbCrLf)
                             Thread.Sleep(999)
                             If MyParams.SMSPaymentPIN.Length = 4 Then .Write("AT+CPIN=""" & MyParams.SMSPaymentPIN & """" & Environment.NewLine) : Thread.Sleep(999)
