@@ -796,7 +796,7 @@ Partial Class SaveLoadCore
                 StrToWr.Append(DateToBinary(USR.Billing.FriendlyAccessLastStarted))
                 StrToWr.Append(delim)
                 For Each CurDate As Date In USR.Billing.FriendlyAccessStartLog
-                    If (Now - CurDate).TotalDays > Core_Base.MAX_STAT_DAYS Then
+                    If (Now - CurDate).TotalDays <= Core_Base.MAX_STAT_DAYS Then
                         tmpDaysInLastMonthWithNegativeBallance.Append(DateToBinary(CurDate) & ";")
                     End If
                 Next
