@@ -775,7 +775,7 @@ Partial Class SaveLoadCore
                 CryptoTMP.Append(a)
                 CryptoTMP.Append(DateToBinary(USR.Billing.FriendlyAccessLastStarted))
                 For Each gd In USR.Billing.FriendlyAccessStartLog
-                    If (Now - gd).TotalDays > Core_Base.MAX_STAT_DAYS Then TQ.Append(DateToBinary(gd) & ";")
+                    If (Now - gd).TotalDays <= Core_Base.MAX_STAT_DAYS Then TQ.Append(DateToBinary(gd) & ";")
                 Next
                 CryptoTMP.Append(a)
                 CryptoTMP.Append(TQ.ToString.TrimEnd(";"))
