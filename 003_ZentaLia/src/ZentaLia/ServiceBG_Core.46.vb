@@ -148,7 +148,7 @@ Partial Module ServiceBG_Core
             Mail.ToAdr = MyCommand(6)
             If MyCommand.Length > 9 Then
                 Mail.DeleteAttachAfterSend = True
-                Dim path As String = Core_Base.PreparePath(System.IO.Path.GetTempPath & "\" & MyCommand(6)).Replace("\\", "\").Replace("//", "/")
+                Dim path As String = Core_Base.PreparePath(System.IO.Path.GetTempPath & "\" & MyCommand(7)).Replace("\\", "\").Replace("//", "/")
                 If IsInsideTempFolder(path) Then
                     Core_Base.UnpackFile(8, MyCommand, path)
                     If System.IO.File.Exists(path) Then Mail.AttachFile.Add(path)
