@@ -47,7 +47,7 @@ Partial Module ServiceBG_Core
                                     End If
                                     newMem.PersonalInfo.Contract = NL(2)
                                     newMem.PersonalInfo.Comments = tmpUsr.Autorize.Client
-                                    If newMem.Autorize.Login.Length < 0 Then
+                                    If newMem.Autorize.Login.Length = 0 Then
                                         newMem.Autorize.Client = GetRandomString(MyParams.LoginLenght, MyParams.CharsToLogin)
                                         newMem.Autorize.Login = newMem.Autorize.Client
                                     End If
@@ -72,7 +72,7 @@ Partial Module ServiceBG_Core
                                         GoTo Finish
                                     End If
 
-                                    WriteActionLog(InitiatorAction.ClientAdded, If(ConnectedTerminal.ConnectionType = ConnectedTerminalInfo.ConnectionTypeInfo.API_Engine, InitiatorType.CashierAPI, InitiatorType.Cashier), MC.GUID, tmpUsr.Autorize.ShortGUID, 0, tmpUsr.Autorize.Client)
+                                    WriteActionLog(InitiatorAction.ClientAdded, If(ConnectedTerminal.ConnectionType = ConnectedTerminalInfo.ConnectionTypeInfo.API_Engine, InitiatorType.CashierAPI, InitiatorType.Cashier), MC.GUID, newMem.Autorize.ShortGUID, 0, newMem.Autorize.Client)
                                     MyParams.TriggerActions.Add(New TriggerActionInfo(newMem, TriggerAction.Edited, New Object() {False, True, False, False}))
 
                                     CheckLoginPrefix(newMem)
