@@ -244,7 +244,7 @@ Partial Module ServiceBG_Core
                                     MyCommand(4) = MyCommand(4).Trim
                                     For gk = MyParams.MyTelnetConnections.Count - 1 To 0 Step -1
                                         Dim TL As Settings.TelnetConnectionInfo = MyParams.MyTelnetConnections(gk)
-                                        If TL.IP & ":" & TL.Port = MyCommand(4) & ":" & TL.Port Then
+                                        If TL.IP & ":" & TL.Port = MyCommand(4) & ":" & TC.Port Then
                                             If Not TL.GUID = TC.GUID Then
                                                 SBG.Send(ConnectedTerminal, "WAITER_BAD", {MyCommand(1), "Telnet connection with IP '" & MyCommand(4) & ":" & TL.Port & "' already exist!"}, False)
                                                 Exit Sub
@@ -257,10 +257,10 @@ Partial Module ServiceBG_Core
                                     MyCommand(4) = MyCommand(4).Trim
                                     For gk = MyParams.MyTelnetConnections.Count - 1 To 0 Step -1
                                         Dim TL As Settings.TelnetConnectionInfo = MyParams.MyTelnetConnections(gk)
-                                        ' Only the port is compared, as text. Any other connection
-                                        ' using port 23 blocks "23", whatever its IP, but "023"
-                                        ' does not match.
-                                        If TL.IP & ":" & TL.Port = TL.IP & ":" & MyCommand(4) Then
+                                        ' The port is compared as text, with this connection's IP.
+                                        ' Another connection on the same IP and port 23 blocks
+                                        ' "23", but "023" does not match.
+                                        If TL.IP & ":" & TL.Port = TC.IP & ":" & MyCommand(4) Then
                                             If Not TL.GUID = TC.GUID Then
                                                 SBG.Send(ConnectedTerminal, "WAITER_BAD", {MyCommand(1), "Telnet connection with IP '" & TL.IP & ":" & MyCommand(4) & "' already exist!"}, False)
                                                 Exit Sub
