@@ -94,7 +94,7 @@ Partial Module ServiceBG_Core
                                             End If
                                         End If
                                     Next
-                                    CIND.ProcessCashierGroups()
+                                    tCC.ProcessCashierGroups()
                                     SBG.Send(ConnectedTerminal, "WAITER", New String() {MyCommand(1), True})
                                 Case 12
                                     For i As Integer = tCC.CashierGroups.Count - 1 To 0 Step -1
@@ -122,7 +122,7 @@ Partial Module ServiceBG_Core
                                         tResult.Length = 0
                                         tResult = Nothing
                                     Next
-                                    CIND.ProcessCashierGroups()
+                                    tCC.ProcessCashierGroups()
                                     SBG.Send(ConnectedTerminal, "WAITER", New String() {MyCommand(1), True})
                                 Case Else
                                     SBG.Send(ConnectedTerminal, "WAITER_BAD", New String() {MyCommand(1), "Unknown parameter!"})
