@@ -21,7 +21,7 @@ Partial Module ServiceBG_Core
             If Not CI.CheckPermission(CashierPermission.ProcessTarifs) Then
                 Exit Sub
             End If
-            For I As Integer = 1 To MyCommand.Length - 1
+            For I As Integer = 1 To MyCommand.Length - If(ConnectedTerminal.ConnectionType = ConnectedTerminalInfo.ConnectionTypeInfo.API_Engine, 2, 1)
                 Dim ND As TarifInfo
                 If ConnectedTerminal.ConnectionType <> ConnectedTerminalInfo.ConnectionTypeInfo.API_Engine Then
                     ND = FindTarifIndexFromGUID(MyCommand(I))
@@ -82,7 +82,7 @@ Partial Module ServiceBG_Core
                 If ConnectedTerminal.ConnectionType = ConnectedTerminalInfo.ConnectionTypeInfo.API_Engine Then WBG.Send(ConnectedTerminal, ZB_BAD & MyCommand(1) & ZB & String.Format(Strings(1125), CI.CashierLogin), False)
                 Exit Sub
             End If
-            For I As Integer = 1 To MyCommand.Length - 1
+            For I As Integer = 1 To MyCommand.Length - If(ConnectedTerminal.ConnectionType = ConnectedTerminalInfo.ConnectionTypeInfo.API_Engine, 2, 1)
                 Dim GI As GroupInfo
                 If ConnectedTerminal.ConnectionType <> ConnectedTerminalInfo.ConnectionTypeInfo.API_Engine Then
                     GI = FindGroupIndexFromGUID(MyCommand(I))
@@ -129,8 +129,9 @@ Partial Module ServiceBG_Core
     Friend Sub Waiter_REPROCESS_SMS_PAYS(ByVal ConnectedTerminal As ConnectedTerminalInfo,
                                    ByVal WBG As Waiter_BG,
                                    ByVal MyCommand() As String)
+        Dim MySQLClass As SQL = Nothing
         Try
-            Dim MySQLClass As SQL = New SQL
+            MySQLClass = New SQL
             If Not MySQLClass.isConnected Then
                 WBG.Send(ConnectedTerminal, ZB_ALERT_BAD & "#STRINGS_770#", False)
             Else
@@ -146,18 +147,20 @@ Partial Module ServiceBG_Core
                 Next
                 R = Nothing
             End If
-            MySQLClass.ConnectionClose()
-            MySQLClass = Nothing
         Catch EX As Exception
             ErrorToLog(EX)
+        Finally
+            If Not IsNothing(MySQLClass) Then MySQLClass.ConnectionClose()
+            MySQLClass = Nothing
         End Try
     End Sub
 
     Friend Sub Waiter_REPROCESS_EMAIL_PAYS(ByVal ConnectedTerminal As ConnectedTerminalInfo,
                                    ByVal WBG As Waiter_BG,
                                    ByVal MyCommand() As String)
+        Dim MySQLClass As SQL = Nothing
         Try
-            Dim MySQLClass As SQL = New SQL
+            MySQLClass = New SQL
             If Not MySQLClass.isConnected Then
                 WBG.Send(ConnectedTerminal, ZB_ALERT_BAD & "#STRINGS_770#", False)
             Else
@@ -176,10 +179,11 @@ Partial Module ServiceBG_Core
                 Next
                 R = Nothing
             End If
-            MySQLClass.ConnectionClose()
-            MySQLClass = Nothing
         Catch EX As Exception
             ErrorToLog(EX)
+        Finally
+            If Not IsNothing(MySQLClass) Then MySQLClass.ConnectionClose()
+            MySQLClass = Nothing
         End Try
     End Sub
 
