@@ -22,7 +22,7 @@ Partial Class SyncStates
                         ' on its own, and the check moves on to the destination side.
                         Dim LLI As Settings.LanListInfo = FindLanIndexFromGUID2(CLng(MyDeny.AtAddr))
                         If IsNothing(LLI) Then Exit Select
-                        Required = (M.src_address_list <> MyDeny.AtAddr Or M.src_address.Length > 0)
+                        Required = (M.src_address_list <> LLI.Name Or M.src_address.Length > 0)
                     End If
                 Case Settings.DenyListInfo.TargetType.AllAdr
                     Required = (M.src_address.Length > 0 Or M.src_address_list.Length > 0)
@@ -62,7 +62,7 @@ Partial Class SyncStates
                     Else
                         Dim LLI As Settings.LanListInfo = FindLanIndexFromGUID2(CLng(MyDeny.ToAddr))
                         If IsNothing(LLI) Then Exit Select
-                        Required = (M.dst_address_list <> MyDeny.ToAddr Or M.dst_address.Length > 0)
+                        Required = (M.dst_address_list <> LLI.Name Or M.dst_address.Length > 0)
                     End If
                 Case Settings.DenyListInfo.TargetType.AllAdr
                     Required = (M.dst_address.Length > 0 Or M.dst_address_list.Length > 0)
