@@ -126,4 +126,21 @@ Public Class KeptOverARestartTests
         End Try
     End Sub
 
+    ''' <summary>
+    ''' Frendov's friendly access started yesterday, and the configuration saved: after a restart
+    ''' that start is still in his log, so it counts towards the month's starts.
+    ''' </summary>
+    <Fact>
+    Public Sub FriendlyAccessStartIsKeptOverARestart()
+        Dim Saved As String = StartSTests.PutConfigAside()
+        Try
+            Dim Frendov = NewInstallWithClient("Frendov")
+            Frendov.Billing.FriendlyAccessStartLog.Add(Now.AddDays(-1))
+            Core.SLC.SaveCFG(True)
+            Assert.Equal(Today.AddDays(-1), Restarted("Frendov").Billing.FriendlyAccessStartLog.Single.Date)
+        Finally
+            RestartTests.EndNewInstall(Saved)
+        End Try
+    End Sub
+
 End Class
