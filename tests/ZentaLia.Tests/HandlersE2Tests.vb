@@ -129,4 +129,42 @@ Public Class HandlersE2Tests
         End Try
     End Sub
 
+    ''' <summary>
+    ''' A tariff removed by an API terminal: it is gone, the removal is answered, and the routers
+    ''' are set to sync their queues and address lists again.
+    ''' </summary>
+    <Fact>
+    Public Sub TariffRemovedThroughTheApiQueuesTheRoutersSync()
+        Dim PrevConn As New List(Of Settings.Connection)(Core.MyParams.ConnectParams)
+        Dim PrevObjs As New List(Of MikroTikObjects)(Core.MyParams.MTikObjects)
+        Try
+            Core.MyParams.ConnectParams.Clear()
+            Core.MyParams.MTikObjects.Clear()
+            ' Switched off, so no router thread is started for it.
+            Core.MyParams.ConnectParams.Add(RouterDTests.Router(7490600001L))
+            Core.ReFillMikroTiks(0, Core.TikActionInfo.Edit)
+            LoggedConsole(74906, True)
+            Dim T = RestartTests.ApiTerminal(Core.MyParams.CashiersList.Single(Function(X) X.GUID = 74906))
+            Dim SBG As New ServiceBG
+            Core.BG_Worker = New BG_Class
+            Dim Old As New Settings.TarifInfo("Old", 0, "10", Settings.TarifInfo.TariffPaymentType.Everyday, False, 0, False, 0)
+            Core.MyParams.Tarifs.Add(Old)
+            Dim Tik = Core.MyParams.MTikObjects(0)
+            Tik.MT_Sync = New SyncStates With {.Back_MT_Controller = New MT_Controller(Tik)}
+            Tik.NeedToSync = False
+
+            SBG.ProcessCommand2({"REMOVE_TARIF", "2", CStr(Old.GUID)}, T)
+            Assert.True(MyConfigTests.PumpUntil(Function() Tik.NeedToSync, 10), "no router sync")
+            Assert.DoesNotContain(Old, Core.MyParams.Tarifs)
+            Assert.Contains("WAITER" & CH1 & "2" & CH1 & "True", Queued(T))
+            Assert.Contains(SyncStates.SyncActions.OnlyQueueTree, Tik.MT_Sync.OnlyActionList)
+            Assert.Contains(SyncStates.SyncActions.OnlyAdrList, Tik.MT_Sync.OnlyActionList)
+        Finally
+            Core.MyParams.ConnectParams.Clear()
+            Core.MyParams.ConnectParams.AddRange(PrevConn)
+            Core.MyParams.MTikObjects.Clear()
+            Core.MyParams.MTikObjects.AddRange(PrevObjs)
+        End Try
+    End Sub
+
 End Class

@@ -24,7 +24,7 @@ Public Class RouterDTests
     ''' <summary>
     ''' A router connection that is switched off, so no router thread is started for it.
     ''' </summary>
-    Private Shared Function Router(GUID As Long) As Settings.Connection
+    Friend Shared Function Router(GUID As Long) As Settings.Connection
         Dim C As New Settings.Connection(GUID)
         C.IP = "127.0.0.1"
         C.Enabled = False
