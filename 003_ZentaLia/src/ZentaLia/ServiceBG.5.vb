@@ -31,7 +31,7 @@ Partial Class ServiceBG
                 If Not IsNothing(MyCommand) Then
                     If ConnectedTerminal.ConnectionType = ConnectedTerminalInfo.ConnectionTypeInfo.API_Engine Then
                         If ConnectedTerminal.ConnectionType = ConnectedTerminalInfo.ConnectionTypeInfo.API_Engine Then
-                            If IsNumeric(MyCommand(1)) Then
+                            If MyCommand.Length > 1 AndAlso IsNumeric(MyCommand(1)) Then
                                 ' WAITER follows the list and carries the numeric second command
                                 ' element back to the API caller.
                                 Send(ConnectedTerminal, "WAITER", {MyCommand(1), True}, False)
@@ -60,7 +60,7 @@ Partial Class ServiceBG
                 Send(ConnectedTerminal, "TRIGGERS_LIST", {ForSend.ToString}, False)
                 If ConnectedTerminal.ConnectionType = ConnectedTerminalInfo.ConnectionTypeInfo.API_Engine Then
                     If ConnectedTerminal.ConnectionType = ConnectedTerminalInfo.ConnectionTypeInfo.API_Engine Then
-                        If IsNumeric(MyCommand(1)) Then
+                        If Not IsNothing(MyCommand) AndAlso MyCommand.Length > 1 AndAlso IsNumeric(MyCommand(1)) Then
                             Send(ConnectedTerminal, "WAITER", {MyCommand(1), True}, False)
                         End If
                     End If
