@@ -387,7 +387,7 @@ Partial Module ServiceConnector_Core
                 .ProstoTV_Password = MyCommand(3)
                 .ProstoTV_By_Client = MyCommand(4)
                 .ProstoTVNeedFIO = MyCommand(5)
-                .Prosto_Logs = MyCommand(6)
+                .Prosto_Logs = MyCommand(7)
                 MyParams.ProstoBase.Clear()
                 Dim Members = MyCommand(6).Split("^")
                 For Each member In Members
