@@ -90,9 +90,10 @@ Partial Module ServiceBG_Core
                                             If DLst.LinkedToTik.IndexOf(conn.GUID) > -1 Or DLst.LinkedToTik.IndexOf(12211221122112L) > -1 Then
                                                 Dim reccount As Integer = mt_o.Mikro.LansListToEdit.Count - 1
                                                 For rc = reccount To 0 Step -1
-                                                    ' An entry already queued under the new name is left
-                                                    ' as it is, and nothing is added for this router.
+                                                    ' An entry already queued under the new name keeps its
+                                                    ' old name and takes the newer text; nothing is added.
                                                     If mt_o.Mikro.LansListToEdit(rc)(0) = add(0) Then
+                                                        mt_o.Mikro.LansListToEdit(rc) = {add(0), mt_o.Mikro.LansListToEdit(rc)(1), If(DLst.IsBadHosts = True, DLst.LanText, add(2)), add(3)}
                                                         GoTo SkipTik
                                                     End If
                                                 Next
@@ -137,6 +138,7 @@ SkipTik:
                                                 Dim reccount As Integer = mt_o.Mikro.LansListToEdit.Count - 1
                                                 For rc = reccount To 0 Step -1
                                                     If mt_o.Mikro.LansListToEdit(rc)(0) = add(0) Then
+                                                        mt_o.Mikro.LansListToEdit(rc) = {add(0), mt_o.Mikro.LansListToEdit(rc)(1), If(DLst.IsBadHosts = True, DLst.LanText, add(2)), add(3)}
                                                         GoTo SkipLinked
                                                     End If
                                                 Next
@@ -185,7 +187,7 @@ SkipLinked:
     ''' Sets one day or month traffic field on a client or a tariff for an API terminal; other
     ''' terminal types get no processing and no reply. Arguments: 1 is echoed first in every reply,
     ''' 2 is the target (0 client, 1 tariff), 3 its id, 4 the detail type, 5 the field, 6 the value.
-    ''' Parse errors in arguments 2 to 6 fall to the catch, which logs them and sends no reply.
+    ''' Parse errors in arguments 2 to 6 fall to the catch, which logs them and sends WAITER_BAD.
     ''' </summary>
     Friend Sub Service_SET_TRAFFIC_LIMIT(ConnectedTerminal As ConnectedTerminalInfo, SBG As ServiceBG, MyCommand() As String, CIND As CashierInfo)
         Try
@@ -206,18 +208,15 @@ SkipLinked:
                             Dim CIO As Long = CLng(MyCommand(3))
                             Dim USR As User = FindUSRindexFromShortGUID(CIO)
                             If Not IsNothing(USR) Then
-                                ' The edit is logged before the detail and field are parsed, so a
-                                ' rejected or failing field still leaves a log entry. The tariff
-                                ' branch writes no action log.
-                                WriteActionLog(InitiatorAction.ClientEdited, InitiatorType.CashierAPI, CIND.GUID, USR.Autorize.ShortGUID, , USR.Autorize.Client)
+                                ' The edit is logged after the value is applied, and only for a
+                                ' known detail and field. The tariff branch writes no action log.
                                 Select Case CInt(MyCommand(4)) 'DetailType 
                                     Case TypeOfDetail.Day
                                         Select Case CInt(MyCommand(5)) 'LimitType 
                                             Case DayLimitTypes.DayLimit
-                                                ' The value passes through Single before Decimal,
-                                                ' which keeps about 7 significant digits:
-                                                ' "1234567.89" is stored as 1234568.
-                                                USR.DayTrafLimits.MaxDayTraffic = CDec(CSng(MyCommand(6).Replace(BadDecimalSeparator, GoodDecimalSeparator)))
+                                                ' The value is parsed directly as Decimal, so all
+                                                ' significant digits are kept.
+                                                USR.DayTrafLimits.MaxDayTraffic = CDec(MyCommand(6).Replace(BadDecimalSeparator, GoodDecimalSeparator))
                                                 SBG.Send(ConnectedTerminal, "WAITER", New String() {MyCommand(1), CStr(True)})
                                             Case DayLimitTypes.RxLimit
                                                 ' Parsed without the separator swap, so this value
@@ -247,19 +246,17 @@ SkipLinked:
                                                 SBG.Send(ConnectedTerminal, "WAITER", New String() {MyCommand(1), CStr(True)})
                                             Case DayLimitTypes.Start_Time
                                                 ' The value must be integer text; CLng throws on
-                                                ' anything else and the catch ends the request
-                                                ' without a reply.
+                                                ' anything else and the catch replies WAITER_BAD.
                                                 USR.DayTrafLimits.CurDayStart = DateFromBinary(CLng(MyCommand(6)))
                                                 SBG.Send(ConnectedTerminal, "WAITER", New String() {MyCommand(1), CStr(True)})
-                                            ' An unknown field is reported, but the log entry
-                                            ' above has already been written.
+                                            ' An unknown field is reported and not logged.
                                             Case Else
                                                 SBG.Send(ConnectedTerminal, "WAITER_BAD", New String() {MyCommand(1), "Bad traffic limit parameter!"})
                                         End Select
                                     Case TypeOfDetail.Month
                                         Select Case CInt(MyCommand(5)) 'LimitType
                                             Case MonthLimitTypes.MonthLimit
-                                                USR.MonthTrafLimits.MaxMonthTraffic = CDec(CSng(MyCommand(6).Replace(BadDecimalSeparator, GoodDecimalSeparator)))
+                                                USR.MonthTrafLimits.MaxMonthTraffic = CDec(MyCommand(6).Replace(BadDecimalSeparator, GoodDecimalSeparator))
                                                 SBG.Send(ConnectedTerminal, "WAITER", New String() {MyCommand(1), CStr(True)})
                                             Case MonthLimitTypes.RxLimit
                                                 USR.MonthTrafLimits.StepRx = CSng(MyCommand(6))
@@ -296,6 +293,7 @@ SkipLinked:
                                     Case Else
                                         SBG.Send(ConnectedTerminal, "WAITER_BAD", New String() {MyCommand(1), "Bad traffic limit type!"})
                                 End Select
+                                If (CInt(MyCommand(4)) = TypeOfDetail.Day AndAlso CInt(MyCommand(5)) >= 0 AndAlso CInt(MyCommand(5)) <= DayLimitTypes.Start_Time) OrElse (CInt(MyCommand(4)) = TypeOfDetail.Month AndAlso CInt(MyCommand(5)) >= 0 AndAlso CInt(MyCommand(5)) <= MonthLimitTypes.Start_Time) Then WriteActionLog(InitiatorAction.ClientEdited, InitiatorType.CashierAPI, CIND.GUID, USR.Autorize.ShortGUID, , USR.Autorize.Client)
                             Else
                                 SBG.Send(ConnectedTerminal, "WAITER_BAD", New String() {MyCommand(1), "Client not found!"})
                             End If
@@ -315,9 +313,8 @@ SkipLinked:
                                     Case TypeOfDetail.Day
                                         Select Case CInt(MyCommand(5)) 'LimitType 
                                             Case DayLimitTypes.DayLimit
-                                                ' Same Single-to-Decimal path as for clients, with
-                                                ' the same loss past about 7 significant digits.
-                                                TL.DayTrafLimits.MaxDayTraffic = CDec(CSng(MyCommand(6).Replace(BadDecimalSeparator, GoodDecimalSeparator)))
+                                                ' Parsed directly as Decimal, as for clients.
+                                                TL.DayTrafLimits.MaxDayTraffic = CDec(MyCommand(6).Replace(BadDecimalSeparator, GoodDecimalSeparator))
                                                 SBG.Send(ConnectedTerminal, "WAITER", New String() {MyCommand(1), CStr(True)})
                                             Case DayLimitTypes.RxLimit
                                                 ' Same as for clients: no separator swap, so the
@@ -351,7 +348,7 @@ SkipLinked:
                                     Case TypeOfDetail.Month
                                         Select Case CInt(MyCommand(5)) 'LimitType
                                             Case MonthLimitTypes.MonthLimit
-                                                TL.MonthTrafLimits.MaxMonthTraffic = CDec(CSng(MyCommand(6).Replace(BadDecimalSeparator, GoodDecimalSeparator)))
+                                                TL.MonthTrafLimits.MaxMonthTraffic = CDec(MyCommand(6).Replace(BadDecimalSeparator, GoodDecimalSeparator))
                                                 SBG.Send(ConnectedTerminal, "WAITER", New String() {MyCommand(1), CStr(True)})
                                             Case MonthLimitTypes.RxLimit
                                                 TL.MonthTrafLimits.StepRx = CSng(MyCommand(6))
@@ -397,7 +394,10 @@ SkipLinked:
                     End If
                 End If
             End If
-        Catch ex As Exception : ErrorToLog(ex) : End Try
+        Catch ex As Exception
+            ErrorToLog(ex)
+            If ConnectedTerminal.ConnectionType = ConnectedTerminalInfo.ConnectionTypeInfo.API_Engine AndAlso MyCommand.Length > 1 Then SBG.Send(ConnectedTerminal, "WAITER_BAD", New String() {MyCommand(1), ex.Message})
+        End Try
     End Sub
 
 End Module
