@@ -84,9 +84,13 @@ Partial Module ServiceBG_Core
                                 Case Else
                                     SBG.Send(ConnectedTerminal, "WAITER_BAD", {MyCommand(1), "Unknown parameter!"})
                             End Select
-                            ' This is set after every handled code, including an unknown one, so
-                            ' cashiers get the service list resent.
+                            ' This is done after every handled code, including an unknown one, so
+                            ' cashiers get the service list resent and the service row is stored.
                             NeedToResend_Cashiers = True
+                            NeedToResend_Services = True
+                            Dim SQLFields As New List(Of String) : Dim RadIndexes As New List(Of Object) : Dim IndexTypes As New List(Of Integer)
+                            Dim InsertPos = MyParams.ClientServices.IndexOf(SI)
+                            If InsertPos > -1 Then NW.MakeServiceString(InsertPos, RadIndexes, IndexTypes, SQLFields, True) : If SQLFields.Count > 0 Then AddToSQLStack(String.Join(" ", SQLFields))
                         Else
                             SBG.Send(ConnectedTerminal, "WAITER_BAD", {MyCommand(1), "Service not found!"})
                         End If
@@ -184,7 +188,7 @@ Partial Module ServiceBG_Core
                                         CT.PCQ_Turbo_DOWN_ID = MyParams.Tarifs(TarifIndex2).PCQ_Turbo_DOWN_ID
                                         CT.PCQ_Turbo_UP_ID = MyParams.Tarifs(TarifIndex2).PCQ_Turbo_UP_ID
                                         CT.PCQ_UP_ID = MyParams.Tarifs(TarifIndex2).PCQ_UP_ID
-                                        Dim CheckSKAT_DPI As Boolean = MyParams.Tarifs(TarifIndex2).SKAT_DPI_Name = CT.SKAT_DPI_Name
+                                        Dim CheckSKAT_DPI As Boolean = MyParams.Tarifs(TarifIndex2).SKAT_DPI_Name <> CT.SKAT_DPI_Name
                                         ' The old DPI name is kept because, once the list slot
                                         ' holds CT, it can no longer be read, and users are
                                         ' removed from Skat under this name.
