@@ -387,8 +387,8 @@ Partial Module ServiceBG_Core
         End Try
     End Sub
     ''' <summary>
-    ''' A new GUID is appended. For a known GUID only an edit entry is logged, and the stored
-    ''' discount is not changed here.
+    ''' A new GUID is appended. For a known GUID an edit entry is logged and the stored discount
+    ''' is replaced.
     ''' </summary>
     Friend Sub Service_ADD_DISCOUNT(ConnectedTerminal As Settings.ConnectedTerminalInfo, SBG As ServiceBG, MyCommand() As String, CIND As Settings.CashierInfo)
         Try
@@ -405,6 +405,7 @@ Partial Module ServiceBG_Core
                                 MyParams.TimelyPaymentDiscounts.Add(DiscountInfoNow)
                             Else
                                 Core_Base.WriteActionLog(Core_Base.InitiatorAction.DiscountEdit, Core_Base.InitiatorType.Cashier, CIND.GUID, DiscountInfoNow.GUID, 0, Math.Round(CDbl(DiscountInfoNow.DiscountStepSize), 2, MidpointRounding.AwayFromZero))
+                                MyParams.TimelyPaymentDiscounts(MyParams.TimelyPaymentDiscounts.IndexOf(DiscLd)) = DiscountInfoNow
                             End If
                             Core_Base.NeedToResend_Discounts = True
 
