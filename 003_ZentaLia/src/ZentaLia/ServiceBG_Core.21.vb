@@ -62,8 +62,8 @@ Partial Module ServiceBG_Core
                                             If IsNothing(NewPool) = False Then
                                                 MyParams.DHCPPools.Add(NewPool)
                                             End If
+                                            SBG.Send(ConnectedTerminal, "WAITER", {MyCommand(1), True})
                                         End If
-                                        SBG.Send(ConnectedTerminal, "WAITER", {MyCommand(1), True})
                                     Else
                                         SBG.Send(ConnectedTerminal, "WAITER_BAD", {MyCommand(1), "Bad pool name!"})
                                     End If
@@ -341,6 +341,7 @@ Partial Module ServiceBG_Core
                         Dim new_tc As New Settings.TelnetConnectionInfo(MyCommand(3), CInt(MyCommand(4)), MyCommand(5), MyCommand(6), 0, MyCommand(7), CBool(MyCommand(8)), MyCommand(2), True, False, CInt(MyCommand(9)))
                         WriteActionLog(InitiatorAction.TelnetAdd, InitiatorType.CashierAPI, CIND.GUID, new_tc.GUID, 0, new_tc.Name, new_tc.IP & ":" & new_tc.Port)
                         MyParams.MyTelnetConnections.Add(new_tc)
+                        NeedToResend_Telnets = True
                         SBG.Send(ConnectedTerminal, "WAITER", {MyCommand(1), True})
                     Else
                         SBG.Send(ConnectedTerminal, "WAITER_BAD", {MyCommand(1), String.Format(Strings(1125), CIND.CashierLogin)})
