@@ -160,6 +160,7 @@ Partial Module ServiceBG_Core
             End If
         Catch ex As Exception
             ErrorToLog(ex)
+            If ConnectedTerminal.ConnectionType = Settings.ConnectedTerminalInfo.ConnectionTypeInfo.API_Engine Then SBG.Send(ConnectedTerminal, "WAITER_BAD", {MyCommand(1), ex.Message & NewLineConst & ex.StackTrace})
         End Try
     End Sub
 
