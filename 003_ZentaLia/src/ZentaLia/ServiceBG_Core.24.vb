@@ -290,6 +290,7 @@ Partial Module ServiceBG_Core
                                 S.Text = MyCommand(3)
                                 MyParams.ScriptsList.Add(S)
                                 WriteActionLog(InitiatorAction.ScriptAdd, InitiatorType.CashierAPI, CIND.GUID, S.GUID, 0, S.Name)
+                                NeedToResend_Scripts = True
                                 UpdTarifsInDB2()
                                 UpdGroupsInDB2()
                             End If
@@ -343,7 +344,7 @@ Partial Module ServiceBG_Core
                                 Case Else
                                     SBG.Send(ConnectedTerminal, "WAITER_BAD", {MyCommand(1), "Unknown parameter!"})
                             End Select
-                            NeedToResend_Cashiers = True
+                            NeedToResend_Scripts = True
                         Else
                             SBG.Send(ConnectedTerminal, "WAITER_BAD", {MyCommand(1), "Cashier not found!"})
                         End If
