@@ -174,9 +174,9 @@ Partial Module ServiceBG_Core
                         ' ConfPath\WinACME.
                         SBG.Send(ConnectedTerminal, "WAITER", New String() {MyCommand(1), Int(IO.File.Exists(ConfPath & "\WinACME\wacs.exe")), MyParams.EmailsForACME}, False)
                     Else
-                        ' Elsewhere the flag is the negation of whether the version output
-                        ' contains "acme.sh", so it is true when that text is absent.
-                        SBG.Send(ConnectedTerminal, "WAITER", New String() {MyCommand(1), Int(Not Core_Win.UnixShell("acme.sh --version").Contains("acme.sh")), MyParams.EmailsForACME}, False)
+                        ' Elsewhere the flag is whether the version output contains
+                        ' "acme.sh", so it is true when acme.sh is installed, as on Windows.
+                        SBG.Send(ConnectedTerminal, "WAITER", New String() {MyCommand(1), Int(Core_Win.UnixShell("acme.sh --version").Contains("acme.sh")), MyParams.EmailsForACME}, False)
                     End If
                 End If
             End If
