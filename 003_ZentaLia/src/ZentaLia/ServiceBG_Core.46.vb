@@ -84,7 +84,7 @@ Partial Module ServiceBG_Core
             Dim SendedOk = False
             If IsUnknowTemplate Then
                 Cashier.LastGuids.Add(CLng(MyCommand(1)))
-                For i As Integer = 2 To MyCommand.Length - 2 Step 6
+                For i As Integer = 2 To MyCommand.Length - 6 Step 6
                     MyCommand(i + 1) = MyCommand(i + 1).Replace(Core_Base.BadDecimalSeparator, Core_Base.GoodDecimalSeparator)
                     Dim DoThat = True
 
