@@ -36,49 +36,7 @@ Partial Module ServiceBG_Core
                                         If Not IsNothing(CS) Then curUser.Billing.CurServices.Remove(CS)
                                     Next
 
-                                    ' TV-provider base records are keyed by the service GUID
-                                    ' without its first six characters. For example, GUID
-                                    ' 123456789 matches ID "789". A GUID shorter than six
-                                    ' characters makes Substring throw, which ends the request in
-                                    ' the Catch.
-                                    If SL.ServiceType = Settings.CustomServiceInfo.ServiceTypeInfo.ProstoTV Then
-                                        ' Walking backwards keeps the remaining indexes valid
-                                        ' while items are removed.
-                                        For ii As Integer = MyParams.ProstoBase.Count - 1 To 0 Step -1
-                                            Dim item As Settings.TrinitYBaseInfo = MyParams.ProstoBase(ii)
-                                            If item.ID.ToString = SL.GUID.ToString.Substring(6) Then
-                                                MyParams.ProstoBase.Remove(item)
-                                            End If
-                                        Next
-                                    ElseIf SL.ServiceType = Settings.CustomServiceInfo.ServiceTypeInfo.TrinitY Then
-                                        For ii As Integer = MyParams.TrinitYBase.Count - 1 To 0 Step -1
-                                            Dim item As Settings.TrinitYBaseInfo = MyParams.TrinitYBase(ii)
-                                            If item.ID.ToString = SL.GUID.ToString.Substring(6) Then
-                                                MyParams.TrinitYBase.Remove(item)
-                                            End If
-                                        Next
-                                    ElseIf SL.ServiceType = Settings.CustomServiceInfo.ServiceTypeInfo.SweetTV Then
-                                        For ii As Integer = MyParams.SweetYBase.Count - 1 To 0 Step -1
-                                            Dim item As Settings.TrinitYBaseInfo = MyParams.SweetYBase(ii)
-                                            If item.ID.ToString = SL.GUID.ToString.Substring(6) Then
-                                                MyParams.SweetYBase.Remove(item)
-                                            End If
-                                        Next
-                                    ElseIf SL.ServiceType = Settings.CustomServiceInfo.ServiceTypeInfo.IPTVPORTAL Then
-                                        For ii As Integer = MyParams.IPTVPORTAL_Base.Count - 1 To 0 Step -1
-                                            Dim item As Settings.TrinitYBaseInfo = MyParams.IPTVPORTAL_Base(ii)
-                                            If item.ID.ToString = SL.GUID.ToString.Substring(6) Then
-                                                MyParams.IPTVPORTAL_Base.Remove(item)
-                                            End If
-                                        Next
-                                    ElseIf SL.ServiceType = Settings.CustomServiceInfo.ServiceTypeInfo.Wink Then
-                                        For ii As Integer = MyParams.Wink_Base.Count - 1 To 0 Step -1
-                                            Dim item As Settings.TrinitYBaseInfo = MyParams.Wink_Base(ii)
-                                            If item.ID.ToString = SL.GUID.ToString.Substring(6) Then
-                                                MyParams.Wink_Base.Remove(item)
-                                            End If
-                                        Next
-                                    End If
+                                    RemoveTVBaseItems(SL)
                                 End If
                             Next
                         Else
@@ -94,6 +52,7 @@ Partial Module ServiceBG_Core
                                     Dim CS = FindServiceHandlerFromGUID(curUser, SL.GUID)
                                     If Not IsNothing(CS) Then curUser.Billing.CurServices.Remove(CS)
                                 Next
+                                RemoveTVBaseItems(SL)
                                 SBG.Send(ConnectedTerminal, "WAITER", {MyCommand(1), True})
                             Else
                                 SBG.Send(ConnectedTerminal, "WAITER_BAD", {MyCommand(1), "Service not found!"})
@@ -136,6 +95,55 @@ Partial Module ServiceBG_Core
                 SBG.Send(ConnectedTerminal, "WAITER_BAD", {MyCommand(1), ex.Message & NewLineConst & ex.StackTrace})
             End If
         End Try
+    End Sub
+
+    ''' <summary>
+    ''' Drops the TV-provider base records of a removed service.
+    ''' </summary>
+    Private Sub RemoveTVBaseItems(SL As Settings.CustomServiceInfo)
+        ' TV-provider base records are keyed by the service GUID
+        ' without its first six characters. For example, GUID
+        ' 123456789 matches ID "789". A GUID shorter than six
+        ' characters makes Substring throw, which ends the request in
+        ' the Catch.
+        If SL.ServiceType = Settings.CustomServiceInfo.ServiceTypeInfo.ProstoTV Then
+            ' Walking backwards keeps the remaining indexes valid
+            ' while items are removed.
+            For ii As Integer = MyParams.ProstoBase.Count - 1 To 0 Step -1
+                Dim item As Settings.TrinitYBaseInfo = MyParams.ProstoBase(ii)
+                If item.ID.ToString = SL.GUID.ToString.Substring(6) Then
+                    MyParams.ProstoBase.Remove(item)
+                End If
+            Next
+        ElseIf SL.ServiceType = Settings.CustomServiceInfo.ServiceTypeInfo.TrinitY Then
+            For ii As Integer = MyParams.TrinitYBase.Count - 1 To 0 Step -1
+                Dim item As Settings.TrinitYBaseInfo = MyParams.TrinitYBase(ii)
+                If item.ID.ToString = SL.GUID.ToString.Substring(6) Then
+                    MyParams.TrinitYBase.Remove(item)
+                End If
+            Next
+        ElseIf SL.ServiceType = Settings.CustomServiceInfo.ServiceTypeInfo.SweetTV Then
+            For ii As Integer = MyParams.SweetYBase.Count - 1 To 0 Step -1
+                Dim item As Settings.TrinitYBaseInfo = MyParams.SweetYBase(ii)
+                If item.ID.ToString = SL.GUID.ToString.Substring(6) Then
+                    MyParams.SweetYBase.Remove(item)
+                End If
+            Next
+        ElseIf SL.ServiceType = Settings.CustomServiceInfo.ServiceTypeInfo.IPTVPORTAL Then
+            For ii As Integer = MyParams.IPTVPORTAL_Base.Count - 1 To 0 Step -1
+                Dim item As Settings.TrinitYBaseInfo = MyParams.IPTVPORTAL_Base(ii)
+                If item.ID.ToString = SL.GUID.ToString.Substring(6) Then
+                    MyParams.IPTVPORTAL_Base.Remove(item)
+                End If
+            Next
+        ElseIf SL.ServiceType = Settings.CustomServiceInfo.ServiceTypeInfo.Wink Then
+            For ii As Integer = MyParams.Wink_Base.Count - 1 To 0 Step -1
+                Dim item As Settings.TrinitYBaseInfo = MyParams.Wink_Base(ii)
+                If item.ID.ToString = SL.GUID.ToString.Substring(6) Then
+                    MyParams.Wink_Base.Remove(item)
+                End If
+            Next
+        End If
     End Sub
 
     ''' <summary>
