@@ -234,6 +234,7 @@ Partial Module ServiceBG_Core
                                     cs.PersonalFeeDisableAtTariffChanged = CBool(MyCommand(4))
                                 Case Else
                                     SBG.Send(ConnectedTerminal, "WAITER_BAD", {MyCommand(1), "Unknown property!"}, False)
+                                    Exit Sub
                             End Select
                         Else
                             SBG.Send(ConnectedTerminal, "WAITER_BAD", {MyCommand(1), "Service not found!"}, False)
