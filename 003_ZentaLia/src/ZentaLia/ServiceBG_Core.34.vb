@@ -207,6 +207,8 @@ NameExistsCTRL:
                                             If Not IsNothing(Fdp) Then
                                                 FindedGroupX.LinkedPoolGUID = Fdp.GUID
                                                 SBG.Send(ConnectedTerminal, "WAITER", {MyCommand(1), True}, False)
+                                            Else
+                                                SBG.Send(ConnectedTerminal, "WAITER_BAD", {MyCommand(1), "Pool not found!"}, False)
                                             End If
                                         End If
 
@@ -219,6 +221,8 @@ NameExistsCTRL:
                                             If Not IsNothing(Fdp) Then
                                                 FindedGroupX.LinkedPoolGUID2 = Fdp.GUID
                                                 SBG.Send(ConnectedTerminal, "WAITER", {MyCommand(1), True}, False)
+                                            Else
+                                                SBG.Send(ConnectedTerminal, "WAITER_BAD", {MyCommand(1), "Pool not found!"}, False)
                                             End If
                                         End If
 
