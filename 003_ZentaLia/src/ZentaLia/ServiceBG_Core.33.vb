@@ -427,6 +427,8 @@ Partial Module ServiceBG_Core
                                                 If Not IsNothing(PoolIND) Then
                                                     CurTarif.LinkedPoolGUID = PoolIND.GUID
                                                     SBG.Send(ConnectedTerminal, "WAITER", {MyCommand(1), True}, False)
+                                                Else
+                                                    SBG.Send(ConnectedTerminal, "WAITER_BAD", {MyCommand(1), "Pool not found!"}, False)
                                                 End If
                                             End If
                                         Case 5
@@ -439,6 +441,8 @@ Partial Module ServiceBG_Core
                                                 If Not IsNothing(PoolIND) Then
                                                     CurTarif.LinkedPoolGUID2 = PoolIND.GUID
                                                     SBG.Send(ConnectedTerminal, "WAITER", {MyCommand(1), True}, False)
+                                                Else
+                                                    SBG.Send(ConnectedTerminal, "WAITER_BAD", {MyCommand(1), "Pool not found!"}, False)
                                                 End If
                                             End If
                                         Case 6
