@@ -273,7 +273,7 @@ Partial Module ServiceBG_Core
                                         End Try
                                         SQLTMP.ExecuteSQL("RENAME TABLE `operations_businessru` TO `operations_businessru_old_" & Now.ToString("dd-MM-yyyy HH-mm-ss") & "`;", False)
                                     End If
-                                    If RestoredFile.ToLower.Contains("stock") Then
+                                    If RestoredFile.ToLower.Contains("stock") AndAlso RestoredFile.ToLower.Contains("stock_types") = False Then
                                         Try
                                             FileSystem.FileCopy(RestoredFile, PreparePath(ConfPath & "\Backup\" & Today.Day & "." & Today.Month & "." & Today.Year & "_stock_before_restore__" & Now.Hour & "-" & Now.Minute & ".sql"))
                                         Catch ex As Exception
