@@ -161,9 +161,9 @@ Partial Module ServiceBG_Core
                     .UseUserSideIPFilter = MyCommand(8)
                     .UserSide_AllowedIP.Clear()
                     ' Outer ";" are trimmed first so that the ends produce no empty items.
-                    ' Remove("") then drops only the first empty item that remains.
+                    ' RemoveAll then drops every empty item that remains.
                     .UserSide_AllowedIP.AddRange(Split(MyCommand(9).Trim(";"), ";"))
-                    .UserSide_AllowedIP.Remove("")
+                    .UserSide_AllowedIP.RemoveAll(Function(ip) ip = "")
                     .UserSideCashier = MyCommand(10)
                     .TalraRen_IP = MyCommand(11)
                     ' This runs before UseUserSide is overwritten, so the balance check time
