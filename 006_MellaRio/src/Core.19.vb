@@ -372,7 +372,7 @@ SendToBILL:
                     ThisValue = MyField.FieldValue
                 End If
 
-                MyString.Append("""" & MyField.FieldGUID & """:""" & ThisValue.Replace("""", "\""") & """,")
+                MyString.Append("""" & MyField.FieldGUID & """:""" & ThisValue.Replace("\", "\\").Replace("""", "\""").Replace(vbCr, "\r").Replace(vbLf, "\n").Replace(vbTab, "\t") & """,")
 
             Next
         Catch ex As Exception
