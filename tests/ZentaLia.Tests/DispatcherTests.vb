@@ -172,6 +172,29 @@ Public Class DispatcherTests
         End Try
     End Sub
 
+    ''' <summary>
+    ''' A payment batch from an API client (six fields a payment) ending in a short record: the
+    ''' whole records are paid, the client gets WAITER and no WAITER_BAD.
+    ''' </summary>
+    <Fact>
+    Public Sub PaymentBatchWithAShortLastRecordIsAnsweredWaiter()
+        Dim SBG As New ServiceBG
+        Core.MyParams.CashiersList.Add(New Settings.CashierInfo("cashier74904", "pass", String.Join("||", Enumerable.Repeat("True", 40)), New List(Of String), "", 74904, "", "", New List(Of ULong), New List(Of ULong), 0, 0, Nothing))
+        Dim A = LoggedOnTerminal(74904, Settings.ConnectedTerminalInfo.ConnectionTypeInfo.API_Engine)
+        Dim U1 As New User(False)
+        Dim U2 As New User(False)
+        Core.UsersArray.Add(U1)
+        Core.UsersArray.Add(U2)
+        Dim G1 = CStr(U1.Autorize.ShortGUID)
+        Dim G2 = CStr(U2.Autorize.ShortGUID)
+
+        SBG.ProcessCommand2({"USERS_ADD_CASH", "43", G1, "100", "False", "False", "pay", "True", G2, "50", "False", "False", "pay", "True", G1, "10", "False"}, A)
+        Assert.True(WaitQueued(A, "WAITER" & CH1 & "43" & CH1 & "True", 10))
+        Assert.False(WaitQueued(A, "WAITER_BAD", 1))
+        Assert.Equal(100.0F, U1.Billing.Money)
+        Assert.Equal(50.0F, U2.Billing.Money)
+    End Sub
+
     <Fact>
     Public Sub DeviceCheckWithoutLicenceLeavesTheInstallUnlicensed()
         Dim P As New Settings With {.Activation = New Activation}
