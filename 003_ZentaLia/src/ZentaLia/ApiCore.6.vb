@@ -216,6 +216,7 @@ Partial Module ApiCore
                         WriteActionLog(InitiatorAction.ClientEdited, InitiatorType.Script, SE.GUID, UserInd.Autorize.ShortGUID, 0, UserInd.Autorize.Client)
                         UserInd.PersonalInfo.BornDate = Params(1).Trim(" ").Trim(""""c)
                         MyParams.TriggerActions.Add(New TriggerActionInfo(UserInd, TriggerAction.Edited, {False, True, True, True}))
+                        Return True
                     End If
                 End If
             End If
