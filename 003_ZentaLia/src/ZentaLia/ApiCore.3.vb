@@ -80,7 +80,7 @@ Partial Module ApiCore
     ''' </summary>
     Friend Function API_SetServicePersonalFee(ByVal Params() As String, ByVal SE As ScriptEngine) As Boolean
         If IsNothing(Params) = False Then
-            If Params.Length > 1 Then
+            If Params.Length > 3 Then
                 Dim tmpUSR As User = FindUSRindex2(Params(0).Trim(" ").Trim(""""), Nothing, False)
                 If IsNothing(tmpUSR) = False Then
 
@@ -286,7 +286,7 @@ Partial Module ApiCore
                         Loop
                     End If
                 End If
-
+                p.Dispose()
             End If
         End If
 
