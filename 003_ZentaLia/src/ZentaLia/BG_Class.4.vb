@@ -50,6 +50,8 @@ Partial Class BG_Class
         End Try
     End Sub
 
+    Private ADsParseFailed As Boolean = False
+
     Friend Sub ProcessADs()
         Try
             ' The ad lists are synced only when StopAds is True.
@@ -66,6 +68,7 @@ Partial Class BG_Class
 
             Dim ADsList As New List(Of String)
             Dim ADsIDList As New List(Of Integer)
+            ADsParseFailed = False
 
             ' Entries are deduplicated across the three sources by hash code. The first source
             ' that lists a host supplies its entry.
@@ -88,6 +91,7 @@ Partial Class BG_Class
                 ADsList.Add(adr)
             Next
 
+            If ADsParseFailed OrElse ADsList.Count = 0 Then Exit Sub
             Dim LIndex As Integer = FindLanIndex("ADs_List")
             Dim L As LanListInfo
             If LIndex < 0 Then
@@ -154,8 +158,9 @@ Partial Class BG_Class
     Function ParseADsHosts(URL As String) As List(Of String)
         ParseADsHosts = New List(Of String)
 
+        Dim xWebClient As MyWebClient = Nothing
         Try
-            Dim xWebClient As MyWebClient = New MyWebClient()
+            xWebClient = New MyWebClient()
             Try
                 ' SecurityProtocol is process-wide, so this setting affects every later HTTPS call
                 ' in the process, not just this download.
@@ -168,12 +173,14 @@ Partial Class BG_Class
                 ' Lines of 8 characters or fewer are skipped, which drops blank lines and trailing
                 ' fragments.
                 If line.Length > 8 Then
-                    ParseADsHosts.Add(line.Split(" ")(1).TrimEnd(vbCr))
+                    ParseADsHosts.Add(line.Split(" "c, ControlChars.Tab)(1).TrimEnd(vbCr))
                 End If
             Next
             xWebClient.Dispose()
             xWebClient = Nothing
         Catch ex As Exception
+            ADsParseFailed = True
+            If Not IsNothing(xWebClient) Then xWebClient.Dispose()
             ErrorToLog(ex, "", True, False, False)
             SendToActionHub("NoWay16", System.Reflection.MethodBase.GetCurrentMethod().Name, "URL: " & URL & NewLineConst & "Ret: " & ex.Message)
         End Try
