@@ -224,9 +224,8 @@ Partial Class BG_Class
                     End If
                     Dim FTPServer As String = ""
                     If PathAfter.Length > 0 Then
-                        ' Example: "host/www/" with "www" removed becomes "host//", and removing
-                        ' the slashes leaves "host".
-                        FTPServer = CheckSRV.Replace(PathAfter, "").Replace("/", "")
+                        ' Example: "host/www/" gives the part before the first slash, "host".
+                        FTPServer = Mid(CheckSRV, 1, WorkPath - 1)
                     Else
                         FTPServer = CheckSRV
                     End If
