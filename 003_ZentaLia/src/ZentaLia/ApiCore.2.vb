@@ -344,7 +344,7 @@ Partial Module ApiCore
 #Region "Client Field"
     Friend Function API_GetClientField(Params() As String, SE As ScriptEngine) As String
         If Not IsNothing(Params) Then
-            If Params.Length > 0 Then
+            If Params.Length > 1 Then
                 ' From the remove-user trigger the login is looked up among removed clients rather
                 ' than current ones.
                 If SE.FromRemoveUserTrigger Then
@@ -373,7 +373,7 @@ Partial Module ApiCore
     End Function
     Friend Function API_SetClientField(Params() As String, SE As ScriptEngine) As Boolean
         If Not IsNothing(Params) = True Then
-            If Params.Length > 1 Then
+            If Params.Length > 2 Then
                 Dim cUser = FindUSRindex2(Params(0).Trim(CChar(" ")).Trim(CChar("""")), Nothing, False)
                 If Not IsNothing(cUser) Then
                     Dim ff = FindFields2(Params(1).Trim(CChar(" ")).Trim(CChar("""")))
