@@ -78,7 +78,7 @@ Partial Class Settings
                                 Dim SB As New System.Text.StringBuilder
 
                                 Dim tmp As Single = 1
-                                Dim download As Long = 0
+                                Dim download As Long = _SetRx
                                 ' AccessWhenBlockedType 0 treats the setting as a percentage. Any
                                 ' other value treats it as an absolute speed scaled by Kbit_Size.
                                 If AccessWhenBlockedType = 0 Then
@@ -118,7 +118,7 @@ Partial Class Settings
                             If ID.Length > 0 Then
                                 Dim SB As New System.Text.StringBuilder
 
-                                Dim download As Long = 0
+                                Dim download As Long = _SetRx
 
                                 Dim tmp As Single = 0
                                 ' CreditSpeedType 0 treats CreditSpeedProz as a percentage, where
@@ -165,7 +165,7 @@ Partial Class Settings
                             If ID.Length > 0 Then
                                 Dim setter = Turbo
                                 Dim SB As New System.Text.StringBuilder
-                                Dim download As Long = 0
+                                Dim download As Long = _SetRx
                                 ' TurboType 0 scales by 1 + TurboProzRx/100, so 50 gives factor
                                 ' 1.5. Any other type adds TurboProzRx*Kbit_Size instead.
                                 If setter.TurboType = 0 Then
@@ -256,7 +256,7 @@ Partial Class Settings
                             If ID.Length > 0 Then
                                 Dim SB As New System.Text.StringBuilder
                                 Dim tmp As Single = 1
-                                Dim upload As Long = 0
+                                Dim upload As Long = _SetTx
                                 If AccessWhenBlockedType = 0 Then
                                     tmp = AccessWhenBlockedSpeedPercent / 100
                                     If tmp = 0 Then tmp = 1
@@ -292,7 +292,7 @@ Partial Class Settings
                             If ID.Length > 0 Then
                                 Dim SB As New System.Text.StringBuilder
 
-                                Dim Upload As Long = 0
+                                Dim Upload As Long = _SetTx
                                 Dim tmp As Single = 0
                                 If CreditSpeedType = 0 Then
                                     tmp = CreditSpeedProz / 100
@@ -332,7 +332,7 @@ Partial Class Settings
                             If ID.Length > 0 Then
                                 Dim setter = Turbo
                                 Dim SB As New System.Text.StringBuilder
-                                Dim upload As Long = 0
+                                Dim upload As Long = _SetTx
                                 If setter.TurboType = 0 Then
                                     upload *= (setter.TurboProzTx / 100 + 1)
                                 Else
