@@ -32,6 +32,7 @@ Class Skat_BG
 
 NEXT_:
 
+                    If Not IsNothing(Skat_SSH) Then Skat_SSH.Dispose()
                     Skat_SSH = New Renci.SshNet.SshClient(MyParams.SkatSSH_IP, MyParams.SkatSSH_Port, MyParams.SkatSSH_Login, MyParams.SkatSSH_Pass)
                     _PrevIP = MyParams.SkatSSH_IP
                     _PrevPort = MyParams.SkatSSH_Port
@@ -93,6 +94,7 @@ DONE_:
                             WriteToLog("[dbg] Execute SKAT command: " & MyParams.Skat_Stack_Commands(0) & " in stack " & MyParams.Skat_Stack_Commands.Count,
                                        False)
                             WriteToLog("[dbg] SKAT result: " & r.Result, False)
+                            If r.Error.Length > 0 Then WriteToLog("[dbg] SKAT error: " & r.Error, False)
                         End If
 
                         ' A command leaves the queue only after it has run, so one that throws
