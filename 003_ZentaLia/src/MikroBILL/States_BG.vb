@@ -31,15 +31,15 @@ Class States_BG
                 Select Case True
                     Case UsrCount > 99 And UsrCount < 333
                         newSpeed = 5
-                    Case UsrCount > 333 And UsrCount < 999
+                    Case UsrCount >= 333 And UsrCount < 999
                         newSpeed = 9
-                    Case UsrCount > 999 And UsrCount < 5000
+                    Case UsrCount >= 999 And UsrCount < 5000
                         newSpeed = 15
-                    Case UsrCount > 5000 And UsrCount < 25000
+                    Case UsrCount >= 5000 And UsrCount < 25000
                         newSpeed = 25
-                    Case UsrCount > 25000 And UsrCount < 45000
+                    Case UsrCount >= 25000 And UsrCount < 45000
                         newSpeed = 45
-                    Case UsrCount > 45000 And UsrCount <= 999999
+                    Case UsrCount >= 45000 And UsrCount <= 999999
                         newSpeed = 60
                 End Select
                 If (Now - LastMyTickTime).TotalSeconds >= newSpeed And MyParams.Initialized Then
@@ -188,11 +188,11 @@ DeleteLostReceipt:
                                                 ' An IP_LONG of 0 is treated as no address.
                                                 If usr.Autorize.IP_MAC.Item(i2).IP_LONG <> 0 Then
                                                     Dim ipv4 As Long = usr.Autorize.IP_MAC.Item(i2).IP_LONG
-                                                    ' Only addresses strictly between the bounds match.
+                                                    ' Addresses within the bounds, inclusive, match.
                                                     ' Because groups are scanned in order and a match
                                                     ' overwrites the group, the last matching group in
                                                     ' MyParams.Groups wins.
-                                                    If ipv4 > start1 And ipv4 < stop1 Then
+                                                    If ipv4 >= start1 And ipv4 <= stop1 Then
                                                         usr.Billing.Group = gr
                                                     End If
                                                 End If
@@ -264,7 +264,10 @@ DeleteLostReceipt:
                     If Not REMOTE_CLIENT.Inited Then
                         BadTiks.Add(CStr(REMOTE_CLIENT.GUID))
                     End If
-                Next : MyParams.BadTiks.Clear() : MyParams.BadTiks.AddRange(BadTiks)
+                Next
+                SyncLock MyParams.BadTiks
+                    MyParams.BadTiks.Clear() : MyParams.BadTiks.AddRange(BadTiks)
+                End SyncLock
                 ' Exit Try leaves only this block. The rest of the method still runs when routers
                 ' are not initialized.
                 If MyParams.BadTiks.Count > 0 Then Exit Try
@@ -500,8 +503,8 @@ CheckOnUnblock:     usr.Ind = i11
                         ' TI users are skipped here unless TISyncDirection is set.
                         If usr.Billing.TIUser And Not MyParams.BillParams.TISyncDirection Then GoTo BlockSkip
 ' Label target: after the previous tariff is restored, the scan restarts. The user is then no
-' longer on the block tariff, so the second pass stops at Exit For. Only the first connection from
-' the top that has AfterPayGetOutFromBlockTariff and a block tariff is ever examined.
+' longer on that block tariff. The scan stops at Exit For at the first connection from the top
+' with AfterPayGetOutFromBlockTariff whose block tariff the user is on.
 RestartblockTarif:      For i13 As Integer = MyParams.ConnectParams.Count - 1 To 0 Step -1
                             Dim C As Settings.Connection = MyParams.ConnectParams.Item(i13)
                             If C.AfterPayGetOutFromBlockTariff Then
@@ -546,9 +549,9 @@ RestartblockTarif:      For i13 As Integer = MyParams.ConnectParams.Count - 1 To
                                                     End If
                                                 End If
                                             End If
+                                            Exit For
                                         End If
                                     End If
-                                    Exit For
                                 End If
                             End If
                         Next
