@@ -345,13 +345,19 @@ SegmentChecked:
 
                                         Dim LST As New StringBuilder
                                         If ADL.Dynamic And ADL.ID.Length > 0 Then
-                                            ' A lease ID is queued for make-static at most once
-                                            ' per run.
+                                            ' A lease ID is made static at most once per run,
+                                            ' before the set below.
                                             If MyConnection.MakedDHCPstatic.IndexOf(ADL.ID) < 0 Then
                                                 MyConnection.MakedDHCPstatic.Add(ADL.ID)
-                                                LST.Append(ReturnWithLen("/ip/dhcp-server/lease/make-static"))
-                                                LST.Append(ReturnWithLen("=numbers=" & ADL.ID) & vbNullChar)
-                                                DelayedActions2.Add(LST)
+                                                Dim LST_ms As New List(Of String)
+                                                LST_ms.Add("/ip/dhcp-server/lease/make-static")
+                                                LST_ms.Add("=numbers=" & ADL.ID)
+                                                MyTik.Send3(LST_ms)
+                                                MyTik.ReadToEnd(False, 0, False, False)
+                                                If MyTik.Connected = False Then
+                                                    WriteToLog("[dbg] Connection lost to '" & MyTik.ConnectID & "'." & Environment.NewLine & GetStackTrace(), False)
+                                                    Exit Sub
+                                                End If
                                             End If
                                         End If
 
