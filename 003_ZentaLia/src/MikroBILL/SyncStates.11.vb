@@ -89,8 +89,9 @@ Partial Class SyncStates
                                 WriteToLog("[dbg] Connection lost to '" & MT.ConnectID & "'." & Environment.NewLine & GetStackTrace(), False)
                                 Exit Sub
                             End If
-                            ' The list is appended to here and only cleared at the end of this
-                            ' action. The full pass clears it before filling it.
+                            ' The list is cleared before filling it here and again at the end
+                            ' of this action. The full pass also clears it before filling it.
+                            QueueRAW_Global.Clear()
                             QueueRAW_Global.AddRange(str)
                             ProcessQueueTree(MT, ts, BackObj)
 
@@ -819,12 +820,12 @@ L8:
                         End If
                     Next
 
-                    ' A balance entry survives this loop only when a router interface has exactly
-                    ' its name and that interface is enabled. A disabled or missing interface
+                    ' A balance entry survives this loop only when a router interface has its name,
+                    ' ignoring letter case, and that interface is enabled. A disabled or missing interface
                     ' hides the entry and queues the deletion of its database row on every cycle.
                     For x As Integer = ts.InterfaceBallance.Count - 1 To 0 Step -1
                         For y As Integer = 0 To interfaces_templist.Count - 1
-                            If ts.InterfaceBallance(x).InterfaceName = interfaces_templist(y) Then
+                            If String.Equals(ts.InterfaceBallance(x).InterfaceName, interfaces_templist(y), StringComparison.OrdinalIgnoreCase) Then
 
                                 If ts.InterfaceBallance(x).InterfaceName <> interfaces_templist(y) Then ' сравнение должно быть обязательно с учётом регистра. RouterOS не позволяет давать интерфейсам,
                                     ' названия которые отличаются регистром букв.
