@@ -216,9 +216,9 @@ Partial Class SyncStates
                                                 WriteToLog("[dbg] Connection lost to '" & MyTik.ConnectID & "'." & vbNewLine & GetStackTrace, False)
                                                 Return Nothing
                                             End If
-                                            ' Only ResultsToWork loses the entry.
-                                            ' AddressLists_tmp, which is what gets returned, still
-                                            ' holds it.
+                                            ' The entry leaves both ResultsToWork and
+                                            ' AddressLists_tmp, which is what gets returned.
+                                            AddressLists_tmp.Remove(R_itemX)
                                             ResultsToWork.RemoveAt(XI)
                                             Continue For
                                         End If
@@ -237,6 +237,7 @@ Partial Class SyncStates
                                                 WriteToLog("[dbg] Connection lost to '" & MyTik.ConnectID & "'." & vbNewLine & GetStackTrace, False)
                                                 Return Nothing
                                             End If
+                                            AddressLists_tmp.Remove(R_itemX)
                                             ResultsToWork.RemoveAt(XI)
                                             Continue For
                                         End If
