@@ -1720,7 +1720,7 @@ gowebadr:
                         Dim mkj As Settings.IP_MAC_Info = Nothing
                         Dim mip2 As Integer = ConvertIPtoINT(list3_1.Item(gfr))
                         If mip2 <> 0 Then
-                            If list0.Count <= s Then GoTo tarcreditnwow
+                            If list3_2.Count <= s Then GoTo tarcreditnwow
                             Try
                                 If s < list3_2.Count Then
                                     Dim mmm As Integer = GetStartIndex(list3_2.Item(s))(0)
