@@ -87,10 +87,14 @@ skip1:
                                 tmpuser = FindUserFromIP3withRanger(AddressLists(y).address, GetStartIndex(AddressLists(y).Comment)(0), False, -1, tmp, UsersOnThisTik, -1)
                             End If
                             If Not IsNothing(tmpuser) Then
-                                ' The entry is for a user no longer on promised pay. Only the
-                                ' stored ID is cleared, and no router action is queued.
+                                ' The entry is for a user no longer on promised pay. The
+                                ' stored ID is cleared and the entry is removed on the router.
                                 If Not IsPromisedPay(tmpuser, 0, False, False) Then
                                     tmp.SetDelayedPayAdrListID("", MyConnection.GUID)
+                                    Dim rem1 As New StringBuilder
+                                    rem1.Append(ReturnWithLen("/ip/firewall/address-list/remove"))
+                                    rem1.Append(ReturnWithLen("=numbers=" & AddressLists(y).ID) & vbNullChar)
+                                    commands.Add(rem1)
                                     Continue For
                                 End If
                                 tmp.SetDelayedPayAdrListID(AddressLists(y).ID, MyConnection.GUID)
@@ -154,9 +158,9 @@ skip1:
                                 If c > -1 Then
                                     Dim IPinListd(element.Autorize.IP_MAC.Count - 1) As Boolean
 
-                                    ' Unlike the promised-pay pass, AdrListsHandle(c) is not
-                                    ' checked for Nothing. An unset list throws, and the catch
-                                    ' below skips this user.
+                                    ' As in the promised-pay pass, an unset AdrListsHandle(c)
+                                    ' means the user has no entries yet, so only the Add loop runs.
+                                    If Not IsNothing(AdrListsHandle(c)) Then
                                     For Each x In AdrListsHandle(c)
                                         Try
                                             If AddressLists(x).MTRI_Type = AdrListType.TurboAdrListID Then
@@ -186,6 +190,7 @@ skip1:
                                             ErrorToLog(ex, "", False, False, False)
                                         End Try
                                     Next
+                                    End If
 
                                     For y = element.Autorize.IP_MAC.Count - 1 To 0 Step -1
                                         Try
@@ -382,6 +387,7 @@ skip:
 
                 Try
                     For j = result1.Count - 1 To 0 Step -1
+                        Try
                         Dim element As MTRI = result1(j)
 
                         ' GetStartIndex returns the on-router index at position 0 and the short
@@ -454,7 +460,7 @@ skip:
                                 End If
 
                                 ' tmpuser is expected to be in onlyHotspot. An index of -1 throws,
-                                ' and the catch below then ends the whole scan of router entries.
+                                ' and the catch below then skips only this router entry.
                                 Dim tmpNE As Integer = onlyHotspot.IndexOf(tmpuser)
                                 IsolatedHotSpot(tmpNE) = True
 
@@ -474,6 +480,9 @@ skiprecreate:
 
                             commands.Add(rem1)
                         End If
+                        Catch ex As Exception
+                            ErrorToLog(ex, "", False, False, False)
+                        End Try
                     Next
                 Catch ex As Exception
                     ErrorToLog(ex, "", False, False, False)
