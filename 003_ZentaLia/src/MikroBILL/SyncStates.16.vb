@@ -129,9 +129,9 @@ Partial Friend Class SyncStates
                         If (CurrentUser.Billing.Tarif.UseCallerID) Then
                             'Привязка по порту.
                             If CurrentUser.Billing.Tarif.CallerIDMode = 0 Then
-                                ' Mode 0 checks against InfoArray.IP, but the rewrite at 223
-                                ' writes InfoArray.RealIP.
-                                If PPPlocal.CallerID = InfoArray.IP Then
+                                ' Mode 0 checks against InfoArray.RealIP, the same value the
+                                ' rewrite at 223 writes.
+                                If PPPlocal.CallerID = InfoArray.RealIP Then
                                     'Pass
                                 Else
                                     AddLimitDown = True
