@@ -285,7 +285,7 @@ DoAgain:
 
             For index = 0 To FWfinded.Length - 1
                 If FWfinded(index).Finded = False Then
-                    If FW.Count > index Then
+                    If FW.Count > index + DiffEqual Then
                         ' A new rule is placed before the rule now at its wanted position. An
                         ' empty destination lets it go at the end.
                         Dim MoveBefore As String = "*0"
@@ -296,9 +296,9 @@ DoAgain:
                         End If
                         Dim NewID As String = CreateFWRule(MyDeny(index), Nothing, MoveBefore, "", MyTik)
                         Dim newrI As New MTRI With {.ID = NewID}
-                        FW.Insert(index, newrI)
+                        FW.Insert(index + DiffEqual, newrI)
                         For index2 = 0 To FWfinded.Length - 1
-                            If FWfinded(index2).Pos >= index Then FWfinded(index2).Pos += 1
+                            If FWfinded(index2).Pos >= index + DiffEqual Then FWfinded(index2).Pos += 1
                         Next
                     Else
                         Dim NewID As String = CreateFWRule(MyDeny(index), Nothing, "", "", MyTik)
