@@ -445,11 +445,11 @@ Search:
             ' Rules are not touched at all when NO_NAT is set or creation is turned off.
             If Back_MT_Controller.Parent.MyConnection.CreateNATrules = False Then Exit Sub
 
-            If MyParams.WEB_CapIP.Length < 7 Or MyParams.WEB_CapIP.Length >= 15 Then
+            If MyParams.WEB_CapIP.Length < 7 Or MyParams.WEB_CapIP.Length > 15 Then
                 MyParams.WEB_CapIP = GetMyFirstIP()
             End If
 
-            If MyParams.WEB_CapIP2.Length < 7 Or MyParams.WEB_CapIP2.Length >= 15 Then
+            If MyParams.WEB_CapIP2.Length < 7 Or MyParams.WEB_CapIP2.Length > 15 Then
                 MyParams.WEB_CapIP2 = GetMyFirstIP()
             End If
 
