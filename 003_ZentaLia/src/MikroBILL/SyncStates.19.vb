@@ -247,6 +247,7 @@ Partial Class SyncStates
                                 ' read.
                                 Dim Tik2 As New MikroTik(MyConnection.GUID)
                                 Tik2.ParentGUID = MyConnection.GUID
+                                Try
                                 If Not IsNothing(Tik2.ConnectToMikroTik(False)) Then
                                     If Tik2.Login(MyConnection.Login, MyConnection.Pass, False, False) Then
                                         Dim T1 As Date = Now
@@ -283,9 +284,13 @@ Partial Class SyncStates
                                         Dim TS As String = ""
                                     End If
                                 End If
+                                Finally
+                                    If Tik2.Connected Then Tik2.Close()
+                                End Try
                             Else
                                 Dim Tik3 As New MikroTik(MyConnection.GUID)
                                 Tik3.ParentGUID = MyConnection.GUID
+                                Try
                                 If Not IsNothing(Tik3.ConnectToMikroTik(False)) Then
                                     If Tik3.Login(MyConnection.Login, MyConnection.Pass, False, False) Then
                                         Dim T1 As Date = Now
@@ -329,6 +334,7 @@ Partial Class SyncStates
                                                     Exit Sub
                                                 End If
                                                 Remove.Clear()
+                                                Remove.Append(ar.ID & ",")
                                             End If
                                         Next
                                         ' This sends the last partial batch. An empty reply from
@@ -358,6 +364,9 @@ Partial Class SyncStates
                                         Dim TS As String = ""
                                     End If
                                 End If
+                                Finally
+                                    If Tik3.Connected Then Tik3.Close()
+                                End Try
                             End If
                         End If
                     End If
