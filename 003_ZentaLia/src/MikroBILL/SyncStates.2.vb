@@ -16,7 +16,7 @@ Partial Class SyncStates
     ''' and Params(3) the network list GUID.
     ''' </summary>
     Friend Sub EDIT_LAN_LIST(Params() As String, ByVal AddressLists As List(Of MTRI), ByVal MyConnection As Settings.Connection, ByVal MT_Obj As MikroTikObjects)
-        Dim LanListIndex As Integer
+        Dim LanListIndex As Integer = -1
         Dim StbList As New List(Of StringBuilder)
         Try
             ' With fewer than three parameters there is no address data to sync.
@@ -40,6 +40,7 @@ Partial Class SyncStates
 
             If UseV6 = False Then
                 old_EDIT_LAN_LIST(Params, AddressLists, MyConnection)
+                If Params.Length > 3 Then LanListIndex = FindIndexCore.FindLanIndexFromGUID(CLng(Params(3)))
                 If Params(0) = "ADs_List" Then
                     ' The older path only collects names for the DNS step below. Spaces are
                     ' stripped, and the hash is taken from the lowercased name so it matches the
@@ -69,6 +70,7 @@ Partial Class SyncStates
                         ' A trailing /32 is dropped so that a single host and its plain address
                         ' hash the same.
                         If Address.EndsWith("/32") Then Address = Address.Substring(0, Address.Length - 3)
+                        If Params(0) = "ADs_List" Then Address = Address.ToLower
                         If JsonListV6.Count > 0 AndAlso JsonListV6(hl).LI = Address Then Continue For
 
                         Dim LInf As New LAN_LIST_INFO_CLASS
@@ -97,15 +99,15 @@ Partial Class SyncStates
 #If DEBUG Then
                 AnyThreadSyncClass.DebugInputSUB_A_Time = JsonListV6.Count
 #End If
-                Dim HashList_numbers As Integer = Params(1).ToUpper.GetHashCode
-                ' When the router list has another name, entries kept from it are moved to
-                ' Params(0) by a set command instead of being re-added.
-                Dim NeedToClear As Boolean = Params(0) <> Params(1)
 
                 ' additionally set to remove
                 Dim RemoveList As New List(Of MTRI)
                 If String.IsNullOrEmpty(Params(1)) And String.IsNullOrEmpty(Params(0)) = False Then Params(1) = Params(0)
                 If String.IsNullOrEmpty(Params(1)) Then Return
+                Dim HashList_numbers As Integer = Params(1).ToUpper.GetHashCode
+                ' When the router list has another name, entries kept from it are moved to
+                ' Params(0) by a set command instead of being re-added.
+                Dim NeedToClear As Boolean = Params(0) <> Params(1)
 
                 ' Collects every router entry whose list name matches Params(1) ignoring case.
                 ' These are the candidates for rename or removal.
@@ -171,7 +173,7 @@ GoOn1:
                     Back_MT_Controller.Parent.DelayedActions.AddRange(tim)
                 End SyncLock
                 tim.Clear()
-                tim = Nothing
+                tim = New List(Of StringBuilder)
 
 #If DEBUG Then
                 Dim mySw As Single = (Now - iDO).TotalSeconds
@@ -182,10 +184,11 @@ GoOn1:
 
                 ' Sorted so FindIn can search the wanted hashes. Router entries not found there
                 ' are removed later.
-                IndexArray_RAW.Sort()
+                Dim IndexArray_Sorted As New List(Of ULong)(IndexArray_RAW)
+                IndexArray_Sorted.Sort()
                 For i = RemoveList.Count - 1 To 0 Step -1
                     Try
-                        If FindIn(IndexArray_RAW, RemoveList(i).address_Hash_Int, 0, 0, IndexArray_RAW.Count - 1, 0) = False Then
+                        If FindIn(IndexArray_Sorted, RemoveList(i).address_Hash_Int, 0, 0, IndexArray_Sorted.Count - 1, 0) = False Then
                             IndID.Add(RemoveList(i).ID)
                         Else
                             If NeedToClear = True Then
@@ -204,6 +207,7 @@ GoOn1:
                 If Params(0) = "BadHosts" And Core_Base.MyParams.ImportBadHosts = False Then
                     tim.Clear()
                 End If
+                StbList.AddRange(tim)
                 Dim iSw As Single = (Now - iDOtemp).TotalSeconds
                 Dim iSwAll As Single = (Now - SW).TotalSeconds
 #If DEBUG Then
@@ -232,7 +236,7 @@ GoOn1:
             ' Z is True when this router is not listed in AdsMikroTiks2, by GUID or by
             ' 12211221122112. Its managed DNS records are then all removed.
             Dim Z As Boolean = Not (Core_Base.MyParams.AdsMikroTiks2.IndexOf(MyConnection.GUID) > -1 Or Core_Base.MyParams.AdsMikroTiks2.IndexOf(12211221122112L) > -1)
-            If Core_Base.MyParams.LansList(LanListIndex).IsADs_List = True Then
+            If LanListIndex > -1 AndAlso Core_Base.MyParams.LansList(LanListIndex).IsADs_List = True Then
                 ' API logging is turned off only while the DNS print commands are sent.
                 MT_Obj.MTik.TemporaryNoWriteAPIlogs = True
                 SyncLock MT_Obj.MTik.NetworkLock
