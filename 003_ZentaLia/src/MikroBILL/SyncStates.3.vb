@@ -336,6 +336,7 @@ Partial Class SyncStates
                                         MyTik.Send("/routing/table/remove", False)
                                         MyTik.Send("=.id=" + rt_rule.ID, True)
                                     End SyncLock
+                                    MyTik.ReadToEnd(False, 0, False, False)
                                 Else
                                     Processed(pos) = True
                                 End If
@@ -518,7 +519,7 @@ LoopNotEqual:
 
                 For FoundIndex = 0 To Finded.Length - 1
                     If Not Finded(FoundIndex).Finded Then
-                        If mangle_table.Count > FoundIndex Then
+                        If mangle_table.Count > FoundIndex + StartPos Then
                             Dim pos As String = "*0"
                             If mangle_table.Count > FoundIndex + StartPos Then
                                 pos = mangle_table(FoundIndex + StartPos).ID
@@ -535,12 +536,12 @@ LoopNotEqual:
 
                             Dim _mri As New MTRI
                             _mri.ID = newid
-                            mangle_table.Insert(FoundIndex, _mri)
+                            mangle_table.Insert(FoundIndex + StartPos, _mri)
 
                             ' Recorded positions at or after the insertion point move up by one to
                             ' follow the inserted row.
                             For i = 0 To Finded.Length - 1
-                                If Finded(i).Pos >= FoundIndex Then
+                                If Finded(i).Pos >= FoundIndex + StartPos Then
                                     Finded(i).Pos += 1
                                 End If
                             Next
