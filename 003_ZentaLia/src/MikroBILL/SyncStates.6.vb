@@ -128,7 +128,7 @@ Partial Class SyncStates
                     ' gives infinity, which forces a rewrite, or NaN when the values are equal,
                     ' which does not.
                     Dim StepLimit As Integer = queueI.PCQ_Total_Limit / 100
-                    Dim CoefLimit As Single = Math.Abs(queueI.PCQ_Total_Limit - PCQ_TotalLimit_for_ReducedDownload) / StepLimit
+                    Dim CoefLimit As Single = Math.Abs(queueI.PCQ_Total_Limit - PCQ_TotalLimit_for_ReducedUpload) / StepLimit
 
                     If queueI.Kind <> "pcq" Or queueI.PCQ_Rate <> Int(CakeRateUp * 0.0009) Or queueI.PCQ_Limit <> CalculatedCakeRateUp Or CoefLimit > 10 Then 'PCQ rate 0.9 of Cake rate
                         Dim ScriptToExecute As New List(Of String)
@@ -193,12 +193,10 @@ Partial Class SyncStates
                             Dim ScriptToExecute As New List(Of String)
                             ScriptToExecute.Add("/queue/type/set")
                             ScriptToExecute.Add("=numbers=" & queueI.ID)
-                            ScriptToExecute.Add("=pcq-limit=" & CalculatedCakeRateUp)
-                            ScriptToExecute.Add("=pcq-total-limit=" & PCQ_TotalLimit_for_ReducedUpload)
                             Dim CakeRateUp_07 As Long = CakeRateUp * 0.9
                             If CakeRateUp_07 > 4294967295 Then CakeRateUp_07 = 4294967295
-                            ScriptToExecute.Add("=pcq-rate=" & CakeRateUp_07)
-                            ScriptToExecute.Add("=kind=pcq")
+                            ScriptToExecute.Add("=cake-bandwidth=" & CakeRateUp_07)
+                            ScriptToExecute.Add("=kind=cake")
                             MyTik.Send3(ScriptToExecute)
                             Dim Rez = MyTik.ReadToEnd
                             If Not MyTik.Connected Then
@@ -210,16 +208,14 @@ Partial Class SyncStates
 
                     If queueI.Name = "MikroBILL_CAKE_DOWN" Then
                         HasCAKE_Common_Kostil = True
-                        If queueI.Kind <> "cake" Or queueI.CakeBandwidth <> Int(CakeRateUp * 0.0009) Then
+                        If queueI.Kind <> "cake" Or queueI.CakeBandwidth <> Int(CakeRateDown * 0.0009) Then
                             Dim ScriptToExecute As New List(Of String)
                             ScriptToExecute.Add("/queue/type/set")
                             ScriptToExecute.Add("=numbers=" & queueI.ID)
-                            ScriptToExecute.Add("=pcq-limit=" & CalculatedCakeRateUp)
-                            ScriptToExecute.Add("=pcq-total-limit=" & PCQ_TotalLimit_for_ReducedUpload)
-                            Dim CakeRateUp_07 As Long = CakeRateUp * 0.9
-                            If CakeRateUp_07 > 4294967295 Then CakeRateUp_07 = 4294967295
-                            ScriptToExecute.Add("=pcq-rate=" & CakeRateUp_07)
-                            ScriptToExecute.Add("=kind=pcq")
+                            Dim CakeRateDown_07 As Long = CakeRateDown * 0.9
+                            If CakeRateDown_07 > 4294967295 Then CakeRateDown_07 = 4294967295
+                            ScriptToExecute.Add("=cake-bandwidth=" & CakeRateDown_07)
+                            ScriptToExecute.Add("=kind=cake")
                             MyTik.Send3(ScriptToExecute)
                             Dim Rez = MyTik.ReadToEnd
                             If Not MyTik.Connected Then
@@ -514,6 +510,7 @@ Partial Class SyncStates
                         StringToSend.Append(ReturnWithLen("/queue/tree/remove"))
                         'Body
                         StringToSend.Append(ReturnWithLen("=numbers=" & q.ID) & Chr(0))
+                        ScriptsArray.Add(StringToSend)
                     End If
                 Next
                 '_____________________________________________________________________
