@@ -346,8 +346,8 @@ Partial Class SyncStates
                         End If
                     End If
 
-                    Dim NAME_TARIF As String = "MikroBILL_Tarif_BLOCKED_DOWN_" & GroupBase & "_" & Tarif.NameToMangle
-                    Dim QUEUE_NAME As String = "MikroBILL_Tarif_BLOCKED_DOWN_" & Tarif.NameToMangle
+                    Dim NAME_TARIF As String = "MikroBILL_Tarif_BLOCKED_DOWN_" & GroupBase & "_" & Tarif.NameToMangle & "|" & Tarif.GUID
+                    Dim QUEUE_NAME As String = "MikroBILL_Tarif_BLOCKED_DOWN_" & Tarif.NameToMangle & "|" & Tarif.GUID
                     Dim PACKET_MARK As String = "MikroBILL_Group_" & GroupName & "_Tarif_OFF_DOWN_" & Tarif.NameToMangle
 
                     ' Row 3 was matched on the "MikroBILL_Tarif_OFF_DOWN_" name.
@@ -375,8 +375,8 @@ Partial Class SyncStates
                     Else
                         If Not IsNothing(TreeInfo(3, it)) Then
 
-                            ' Unlike the other passes, QUEUE_NAME here has no "|" & GUID part, so
-                            ' it is compared and set without one.
+                            ' As in the other passes, QUEUE_NAME here has the "|" & GUID part, so
+                            ' it is compared and set with one.
                             If TreeInfo(3, it).Priority <> DownlinkSpeddLimit Or TreeInfo(3, it).Queue <> QUEUE_NAME Or TreeInfo(3, it).Parent <> ParentTree & "_Download" Or TreeInfo(3, it).PacketMark <> PACKET_MARK Then
 
                                 Dim Cmd As New List(Of String)
