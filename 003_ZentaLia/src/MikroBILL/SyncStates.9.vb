@@ -170,8 +170,10 @@ ReAddARP:
                                 For z As Integer = ARPList.Count - 1 To 0 Step -1
                                     If (ARPList(z).address2 = ipinfo.IP_INT) Or (ARPList(z).MAC2 = ipinfo.MAC_INT) Then
 
-                                        Dim ActRemoveARP = New Core_Base.DelayedAction2(Nothing, ipinfo, Core_Base.DelayedAction2.DelayedActionID.ARPrecordID, Nothing, Core_Base.DelayedAction2.ActionType.Remove, False, "")
-                                        AddToActionStack(ActRemoveARP, Back_MT_Controller.Parent)
+                                        Dim arpRemove = New StringBuilder
+                                        arpRemove.Append(ReturnWithLen("/ip/arp/remove"))
+                                        arpRemove.Append(ReturnWithLen("=numbers=" & ARPList(z).ID) & vbNullChar)
+                                        DelayedList.Add(arpRemove)
                                     End If
                                 Next
 
