@@ -82,19 +82,19 @@ Partial Friend Class SyncStates
                 If interf.Length > 2 Then
                     Dim tmpRes As New LAN_LIST_INFO_CLASS
                     tmpRes.LI = interf
-                    tmpRes.LI_Hash_Int = CULng(interf.GetHashCode)
+                    tmpRes.LI_Hash_Int = CULng(interf.GetHashCode And &HFFFFFFFFL)
                     tmpRes.IsHostA = IsHost(interf)
                     LansArr.Add(tmpRes)
                 End If
             Next
 
             dStart = Now '
+            If String.IsNullOrEmpty(Params(1)) And Not String.IsNullOrEmpty(Params(0)) Then Params(1) = Params(0)
             Dim HASHLists_INT = Params(1).ToUpper.GetHashCode() '
             Dim RenameGroup As Boolean = Params(0) <> Params(1) '
             Dim AddressLists_With_This_List_Name As New List(Of MTRI) '
             Dim AddressLists_ADDRESS_INT_HASH As New List(Of ULong) '
             Dim AddressLists_COMMENT_INT_HASH As New List(Of Integer) '
-            If String.IsNullOrEmpty(Params(1)) And Not String.IsNullOrEmpty(Params(0)) Then Params(1) = Params(0)
             ' With no list name there is nothing to match. Nothing has been queued yet, so exiting
             ' loses no commands.
             If String.IsNullOrEmpty(Params(1)) Then Exit Sub
@@ -230,7 +230,10 @@ Partial Friend Class SyncStates
                                 End If
                             End If
                         Next
-                        If Not isi Then ToRemove.Add(bxd.ID) : AddressLists_With_This_List_Name.RemoveAt(i) : Continue For
+                        If Not isi Then
+                            If Not ToRemove.Contains(bxd.ID) Then ToRemove.Add(bxd.ID)
+                            AddressLists_With_This_List_Name.RemoveAt(i) : Continue For
+                        End If
                     End If
                 Catch ex As Exception
                     ErrorToLog(ex)
