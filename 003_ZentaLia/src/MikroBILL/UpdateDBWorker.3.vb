@@ -28,14 +28,13 @@ Partial Friend Class UpdateDBWorker
                 ' UpdTickets runs before the batch, so it runs before DB_VER is written.
                 UpdTickets(SQLobj)
 
-                ' DB_VER is the first statement, so it is written before any schema change runs.
+                ' DB_VER is the last statement, so it is written after the schema changes run.
                 ' ON DUPLICATE KEY makes repeated runs overwrite the row instead of failing. Order
                 ' inside the array matters. `system_objects` must exist before `object_name` is
                 ' added to it. `do_refresh` becomes bigint before the primary key is added, and
                 ' `initiator` is placed AFTER it. `reserving_cost2` is placed AFTER
                 ' `reserving_can_set_date`, so those two must stay in sequence.
-                Dim sqlstring1 = {"INSERT INTO `workparams` (`param_name`, `param_value`) VALUES ('DB_VER', '" & 316 & "') ON DUPLICATE KEY UPDATE `param_name` = 'DB_VER', `param_value` = '" & 316 & "';",
-"CREATE TABLE IF NOT EXISTS `online_cashiers` (`cashier` bigint(18) NOT NULL , `session_id` varchar(255) CHARACTER SET utf8 COLLATE utf8_general_ci NOT NULL, `ip`  tinytext CHARACTER SET utf8 COLLATE utf8_general_ci NOT NULL, `uptime` int(11) NOT NULL, `last_activity` int(11) NOT NULL, `infinite` tinyint(1) NOT NULL, PRIMARY KEY (`cashier`, `session_id`)) ENGINE=MyISAM DEFAULT CHARACTER SET=utf8 COLLATE=utf8_general_ci CHECKSUM=0 ROW_FORMAT=DYNAMIC DELAY_KEY_WRITE=0;",
+                Dim sqlstring1 = {"CREATE TABLE IF NOT EXISTS `online_cashiers` (`cashier` bigint(18) NOT NULL , `session_id` varchar(255) CHARACTER SET utf8 COLLATE utf8_general_ci NOT NULL, `ip`  tinytext CHARACTER SET utf8 COLLATE utf8_general_ci NOT NULL, `uptime` int(11) NOT NULL, `last_activity` int(11) NOT NULL, `infinite` tinyint(1) NOT NULL, PRIMARY KEY (`cashier`, `session_id`)) ENGINE=MyISAM DEFAULT CHARACTER SET=utf8 COLLATE=utf8_general_ci CHECKSUM=0 ROW_FORMAT=DYNAMIC DELAY_KEY_WRITE=0;",
 "CREATE TABLE IF NOT EXISTS `refresh_system_db` (`do_refresh` SMALLINT(1) NOT NULL) ENGINE = MEMORY CHARACTER SET = utf8 COLLATE = utf8_general_ci ROW_FORMAT = Fixed;",
 "CREATE TABLE  IF NOT EXISTS `system_objects` (`id` bigint(18) UNSIGNED NOT NULL, `object_type` SMALLINT(1) NOT NULL, `object_data` text(65536) NOT NULL, PRIMARY KEY (`id`) USING BTREE) ENGINE = MyISAM CHARACTER SET = utf8 COLLATE = utf8_general_ci ROW_FORMAT = Dynamic;",
 "CREATE TABLE IF NOT EXISTS `custom_menu` (`menu_id` smallint(0) NOT NULL, `menu_name` tinytext CHARACTER SET utf8 COLLATE utf8_general_ci NOT NULL, `menu_value` tinytext CHARACTER SET utf8 COLLATE utf8_general_ci NOT NULL, `in_new_window` tinyint(1) NOT NULL, `in_interface` tinyint(1) NOT NULL) ENGINE = MyISAM;",
@@ -53,7 +52,8 @@ Partial Friend Class UpdateDBWorker
 "ALTER TABLE `system_objects` ADD COLUMN `object_name` tinytext NOT NULL AFTER `id`;",
 "ALTER TABLE `refresh_system_db` ADD COLUMN `initiator` bigint(18) NOT NULL AFTER `do_refresh`;",
 "CREATE TABLE IF NOT EXISTS `last_tel_check` (`shortguid` bigint(18) UNSIGNED NOT NULL, `timeval` bigint(18) UNSIGNED NOT NULL, PRIMARY KEY (`shortguid`)) ENGINE = MyISAM;",
-"ALTER TABLE `tarifs` ADD COLUMN `reserving_cost2` float(18, 2) NOT NULL AFTER `reserving_can_set_date`;"}
+"ALTER TABLE `tarifs` ADD COLUMN `reserving_cost2` float(18, 2) NOT NULL AFTER `reserving_can_set_date`;",
+"INSERT INTO `workparams` (`param_name`, `param_value`) VALUES ('DB_VER', '" & 316 & "') ON DUPLICATE KEY UPDATE `param_name` = 'DB_VER', `param_value` = '" & 316 & "';"}
 
                 Dim lists As List(Of Object())
                 ' Statements run one at a time, and no return value is checked. The ADD COLUMN
@@ -75,10 +75,9 @@ Partial Friend Class UpdateDBWorker
                                 ' tables are skipped.
                                 Dim CreateTableCmd As String = CStr(SQLobj.ReadSQLQuery("SHOW CREATE TABLE `" & lists(i)(0) & "`", False)(0)(1))
                                 If Not IsNothing(CreateTableCmd) Then
-                                    ' The test is a case-insensitive substring over the whole DDL.
-                                    ' Any "host" text, even inside another column name or a
-                                    ' comment, counts as present and skips the ALTER.
-                                    If Not CreateTableCmd.ToLower.Contains("host") Then
+                                    ' The test looks for the quoted column name `host` in the
+                                    ' DDL, case-insensitively; if present, the ALTER is skipped.
+                                    If Not CreateTableCmd.ToLower.Contains("`host`") Then
                                         Try
                                             ' AFTER `acc_index` needs that column to exist. Each
                                             ' table's failure is swallowed, so one table cannot
@@ -107,7 +106,7 @@ Partial Friend Class UpdateDBWorker
                                     If lists2(i)(0).ToString.Contains("trafflow2") Then
                                         Dim CreateTableCmd As String = CStr(BSQLobj.ReadSQLQuery("SHOW CREATE TABLE `" & lists2(i)(0) & "`", False)(0)(1))
                                         If Not IsNothing(CreateTableCmd) Then
-                                            If Not CreateTableCmd.ToLower.Contains("host") Then
+                                            If Not CreateTableCmd.ToLower.Contains("`host`") Then
                                                 Try
                                                     BSQLobj.ExecuteSQL("ALTER TABLE `" & lists2(i)(0) & "` ADD COLUMN `host` tinytext CHARACTER SET utf8 COLLATE utf8_general_ci NULL AFTER `acc_index`;", False)
                                                 Catch ex As Exception
@@ -182,7 +181,7 @@ Partial Friend Class UpdateDBWorker
                             If lists(i)(0).ToString.Contains("trafflow2") Then
                                 Dim CreateTableCmd As String = CStr(SQLobj.ReadSQLQuery("SHOW CREATE TABLE `" & lists(i)(0) & "`", False)(0)(1))
                                 If Not IsNothing(CreateTableCmd) Then
-                                    If Not CreateTableCmd.ToLower.Contains("host") Then
+                                    If Not CreateTableCmd.ToLower.Contains("`host`") Then
                                         Try
                                             SQLobj.ExecuteSQL("ALTER TABLE `" & lists(i)(0) & "` ADD COLUMN `host` tinytext CHARACTER SET utf8 COLLATE utf8_general_ci NULL AFTER `acc_index`;", False)
                                         Catch ex As Exception
