@@ -95,10 +95,9 @@ Partial Friend Class UpdateDBWorker
                     UpdateList(UpdateList.Length - 5) = "CREATE TABLE `moneys_old_" + drp + "` LIKE `moneys`;"
                     UpdateList(UpdateList.Length - 4) = Core_Base.MoneyTableCreateQuery.Replace("`moneys`", NewName)
                     ' The SELECT list is positional and must follow the column order of
-                    ' MoneyTableCreateQuery. Only whole hours of the local base offset are added,
-                    ' without daylight saving. UTC+3 adds 10800; a +05:30 zone adds 18000, not
-                    ' 19800.
-                    UpdateList(UpdateList.Length - 3) = "INSERT " + NewName + " SELECT `user_name`,  (UNIX_TIMESTAMP(`moneytime`) + " & LClientTZinfo.BaseUtcOffset.Hours * 3600 & "), `cash`, `cash_name`, `value1`, `actball`, `client_login`, `uid`, `actionid`, `actionsubid`, `corrected`, `basevalue`, `actionsubsubid`, `moneytype` FROM `moneys`;"
+                    ' MoneyTableCreateQuery. The full local base offset in seconds is added,
+                    ' without daylight saving. UTC+3 adds 10800; a +05:30 zone adds 19800.
+                    UpdateList(UpdateList.Length - 3) = "INSERT " + NewName + " SELECT `user_name`,  (UNIX_TIMESTAMP(`moneytime`) + " & CLng(LClientTZinfo.BaseUtcOffset.TotalSeconds) & "), `cash`, `cash_name`, `value1`, `actball`, `client_login`, `uid`, `actionid`, `actionsubid`, `corrected`, `basevalue`, `actionsubsubid`, `moneytype` FROM `moneys`;"
                     ' The old table is dropped only after its rows were copied into the new one.
                     ' The rename then gives the new table the original name.
                     UpdateList(UpdateList.Length - 2) = "DROP TABLE `moneys`;"
