@@ -1,4 +1,5 @@
 Imports System.Text
+Imports System.Linq
 
 Namespace ZentaLia
 Partial Class UpdateDBWorker
@@ -341,9 +342,10 @@ Partial Class UpdateDBWorker
                 SQLobj.ExecuteSQL("ALTER TABLE `stat` ADD COLUMN `can_reserving` tinyint(1) NULL DEFAULT 0 AFTER `webauth`;")
                 SQLobj.ExecuteSQL("ALTER TABLE `tickets` ADD COLUMN `working_address` text NULL AFTER `closedate`;")
                 ' LIKE matches by prefix. For logins 'ann' and 'anna', rows of 'anna' also match
-                ' 'ann%', and whichever cashier comes later in CashiersList sets the final
+                ' 'ann%', so shorter logins run first and the longer login sets the final
                 ' actionsubid.
-                For I = 0 To MyParams.CashiersList.Count - 1
+                Dim cashierOrder As Integer() = Enumerable.Range(0, MyParams.CashiersList.Count).OrderBy(Function(k) (MyParams.CashiersList(k).CashierLogin & "").Length).ToArray()
+                For Each I As Integer In cashierOrder
                     SQLobj.ExecuteSQL("UPDATE `moneys` SET `actionsubid`= '" + CStr(MyParams.CashiersList(I).GUID) + "' WHERE value1 LIKE '" + Core_Base.Strings(825) + " " + EscapeString(MyParams.CashiersList(I).CashierLogin & "") + "%';")
                 Next
             End If
@@ -392,11 +394,19 @@ Partial Class UpdateDBWorker
                 SQLobj.ExecuteSQL("CREATE TABLE `login_first`(`user_id` bigint(18) NOT NULL, PRIMARY KEY (`user_id`)) ENGINE=MyISAM;")
                 If Not IsNothing(MyParams.OldCashiers) Then
                     ' Each pair maps the old actionsubid at index 0 to the new one at index 1.
-                    ' Pairs apply in order, so if one pair's new value equals a later pair's old
-                    ' value, those rows move twice.
+                    ' All pairs apply in one statement, so each row is remapped at most once.
+                    Dim sCase As New StringBuilder
+                    Dim sIn As New StringBuilder
+                    Dim vals As New List(Of Object)
                     For Each oldnew In MyParams.OldCashiers
-                        SQLobj.ExecuteSQL("UPDATE `moneys` SET `actionsubid`='" + EscapeString(oldnew(1) & "") + "' WHERE `actionsubid`='" + EscapeString(oldnew(0) & "") + "';")
+                        sCase.Append(" WHEN @p" & vals.Count & " THEN @p" & (vals.Count + 1))
+                        If sIn.Length > 0 Then sIn.Append(",")
+                        sIn.Append("@p" & vals.Count)
+                        vals.Add(oldnew(0) & "") : vals.Add(oldnew(1) & "")
                     Next
+                    If sIn.Length > 0 Then
+                        SQLobj.ExecuteSQLparams("UPDATE `moneys` SET `actionsubid`=CASE `actionsubid`" + sCase.ToString() + " END WHERE `actionsubid` IN (" + sIn.ToString() + ");", False, vals.ToArray())
+                    End If
                 End If
             End If
         Catch ex As Exception
