@@ -199,9 +199,9 @@ applygroup:
                         If IsNothing(csh) Then
                             Dim cs = FindServiceIndexFromGUID(rr)
                             If IsNothing(cs) = False Then
-                                If cs.BlockWithClient = True And Stage = 0 Then
+                                If cs.BlockWithClient = False And Stage = 0 Then
                                     ProcessServiceEnable(cs, Parent, False, True, InitiatorType.Auto, 0, False, 0, NoWaitCash, 0, Nothing)
-                                ElseIf cs.BlockWithClient = False And Stage = 1 Then
+                                ElseIf cs.BlockWithClient = True And Stage = 1 Then
                                     ProcessServiceEnable(cs, Parent, False, True, InitiatorType.Auto, 0, True, 0, NoWaitCash, 0, Nothing)
                                 End If
                             End If
@@ -255,7 +255,7 @@ applygroup:
                         If TIND.LinkedOnScriptGUID > 999 And TIND.UseScript Then
                             Dim script As ScriptInfo = FindScriptFromGUID2(TIND.LinkedOnScriptGUID)
                             If IsNothing(script) = False Then
-                                RunScript(script, Parent, ScritStackObjectType.Tarif, Tarif.GUID, False)
+                                RunScript(script, Parent, ScritStackObjectType.Tarif, TIND.GUID, False)
                             End If
                         End If
                     End If
