@@ -233,7 +233,7 @@ Partial Class User
                 If NoPayWithSetTarif = False Then
                     LastChangeMoneyComment = Strings(952) & " '" & OldTariffName & "' --> '" & Tarif.Name & "'" & If(AdminsTarifChanged, " " & Strings(953) & " ", "") & "'"
                     Money -= Tarif.ChangeTarifCost
-                    CurrChangeTarifPayCost2 = (-CDbl(Tarif.ChangeTarifCost.ToString.Replace(",", ".")))
+                    CurrChangeTarifPayCost2 = (-Tarif.ChangeTarifCost).ToString(Global.System.Globalization.CultureInfo.InvariantCulture)
                 End If
 
                 WaitNewCash(Parent)
