@@ -1980,10 +1980,8 @@ Partial Friend Class WebConfig_Writer
                     Next
 
                     ' The addresses gathered in wl (gateway, server, portal and white-list
-                    ' addresses) are written only when there are more than three of them. With
-                    ' three or fewer, only the user-derived entries in IPFilter reach the PHP
-                    ' filter.
-                    If wl.Count > 3 Then
+                    ' addresses) are written whenever there is at least one of them.
+                    If wl.Count > 0 Then
                         IPFilter.AppendLine(Join(wl.ToArray, System.Environment.NewLine))
                     End If
 
@@ -2002,7 +2000,7 @@ Partial Friend Class WebConfig_Writer
                                        "  $WEB_IP_Filter = array();" & vbNewLine &
                                        IPFilter.ToString.TrimEnd(",") & vbNewLine & vbNewLine & "  $AccessGranted = false;" & vbNewLine & "  foreach ($WEB_IP_Filter as &$IP) {" & vbNewLine & "    $StartIP = $IP;" & vbNewLine & "    $IParr = explode('.',$IP);" & vbNewLine & "    $EndIP = $IParr[0].'.'.$IParr[1].'.'.$IParr[2].'.255';" & vbNewLine & "    $IParr=ExpandIP2($StartIP,$EndIP);" & vbNewLine & "    foreach ($IParr as &$CurIP) {" & vbNewLine & "      if (strpos($IP, '/')===false){" & vbNewLine &
                                        "		if (trim($CurIP)==$LocalIP){$AccessGranted = true; break 2;}" & vbNewLine & "	  } else {" & vbNewLine &
-                                       "        if (ipCIDRCheck2($CurIP, $LocalIP)){$AccessGranted = true; break 2;}" & vbNewLine & "      }" & vbNewLine & "    }" & vbNewLine & "  }" & vbNewLine & vbNewLine &
+                                       "        if (ipCIDRCheck2($LocalIP, $IP)){$AccessGranted = true; break 2;}" & vbNewLine & "      }" & vbNewLine & "    }" & vbNewLine & "  }" & vbNewLine & vbNewLine &
                                        "  if (!$AccessGranted){" & vbNewLine &
                                        "    // 334 - Подключение с IP: %s запрещено!" & vbNewLine &
                                        "    echo (sprintf($strings_kassa[334],$LocalIP)); exit();" & vbNewLine &
@@ -2498,7 +2496,7 @@ Partial Friend Class WebConfig_Writer
                                 ' A failing constructor or config upload falls to the Catch below.
                                 ' The later uploads in this Try are then skipped.
                                 W_FTPclient = New FTPclient(FTP_Path, FTP_Login, FTP_Password)
-                                W_FTPclient.Upload(ConfWEB_tmp.TrimEnd("/"), FTPRootDir & "/config.php", True)
+                                W_FTPclient.Upload(ConfWEB_tmp.TrimEnd("/"), FTPRootDir & "/config.php", Core_Base.MyParams.WEB_FTP_PassiveMode)
 
                                 Try
                                     ' The plugin and robots uploads each swallow their own errors,
@@ -2782,7 +2780,7 @@ Partial Friend Class WebConfig_Writer
                         ' Each failed attempt adds to WriteConfigErrorsCounter, which the check at
                         ' 2394 reads before the counter is reset at 2405.
                         Core_Base.WriteConfigErrorsCounter += 1
-                        Core_Base.MyParams.SaveWEBConfError = False
+                        Core_Base.MyParams.SaveWEBConfError = True
                         MyError = ex.Message
                         Core_Base.ErrorToLog(ex, "", True, False, False)
                         ' After the single retry has been used, a second failure leaves the loop,
@@ -2836,13 +2834,14 @@ Partial Friend Class WebConfig_Writer
                     End If
                 End If
             End If
-            ' Clearing the flag and signalling the event let the next build run.
-            Core_Base.NowWritingConfig = False
-            Core_Base.Event_WriteWEBconf.Set()
             ' The error counter is reset after every run.
             Core_Base.WriteConfigErrorsCounter = 0
         Catch ex As Exception
             Core_Base.ErrorToLog(ex, "", False, False, False)
+        Finally
+            ' Clearing the flag and signalling the event let the next build run.
+            Core_Base.NowWritingConfig = False
+            Core_Base.Event_WriteWEBconf.Set()
         End Try
 
 
