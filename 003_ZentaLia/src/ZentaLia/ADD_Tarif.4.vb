@@ -345,8 +345,8 @@ Partial Class ADD_Tarif
     End Sub
 
     ''' <summary>
-    ''' What selects the list to refill: -1 both, 0 turbos, 1 credits. ReservingBOX is appended on
-    ''' every call, whatever What is, and is not cleared first.
+    ''' What selects the list to refill: -1 both, 0 turbos, 1 credits. ReservingBOX is cleared and
+    ''' refilled on every call, whatever What is.
     ''' </summary>
     Public Sub FillTurbosAndCredit(Optional ByVal What As Integer = -1)
         On Error Resume Next
@@ -362,6 +362,7 @@ Partial Class ADD_Tarif
                 CreditsBOX.Items.Add(MyParams.DelayedPays(i).Name)
             Next
         End If
+        ReservingBOX.Items.Clear()
         For i As Integer = 0 To MyParams.Reservings.Count - 1
             ReservingBOX.Items.Add(MyParams.Reservings(i).Name)
         Next
