@@ -53,20 +53,22 @@ Public Class HTML_BG_Saver
         objWordApp.Windows(1).Selection.WholeStory()
         Dim selected As String = ""
         Dim MyList As New List(Of String)
-        selected = objwordApp.Windows(1).Selection.Text.ToString.ToLower
+        Dim original As String = objwordApp.Windows(1).Selection.Text.ToString
+        selected = original.ToLower
 
         Dim q As Integer = 1
 
         While q > 0
             q = InStr(q, selected, "http://")
             If q > 0 Then
-                Dim Q2 = InStr(q, selected, " ")
+                Dim Q2 = EndOfUrl(selected, q)
                 If Q2 < 1 Then Q2 = selected.Length - 1
 
 
-                Dim url As String = Mid(objwordApp.Windows(1).Selection.Text.ToString, q, Q2 - q)
+                Dim url As String = Mid(original, q, Q2 - q)
                 MyList.Add(url)
 
+                objWordApp.Windows(1).Selection.WholeStory()
                 objWordApp.Windows(1).Selection.Find.Text = url
                 objWordApp.Windows(1).Selection.Find.MatchCase = False
 
@@ -90,10 +92,11 @@ Public Class HTML_BG_Saver
         While q > 0
             q = InStr(q, selected, "https://")
             If q > 0 Then
-                Dim Q2 = InStr(q, selected, " ")
+                Dim Q2 = EndOfUrl(selected, q)
                 If Q2 < 1 Then Q2 = selected.Length - 1
-                Dim url As String = Mid(objwordApp.Windows(1).Selection.Text.ToString, q, Q2 - q)
+                Dim url As String = Mid(original, q, Q2 - q)
                 MyList.Add(url)
+                objWordApp.Windows(1).Selection.WholeStory()
                 objWordApp.Windows(1).Selection.Find.Text = url
                 objWordApp.Windows(1).Selection.Find.MatchCase = False
 
@@ -231,6 +234,14 @@ Public Class HTML_BG_Saver
         GC.WaitForPendingFinalizers()
         GC.Collect()
     End Sub
+
+    ' 1-based position of the first whitespace at or after start, or one past the end.
+    Private Shared Function EndOfUrl(text As String, start As Integer) As Integer
+        For i As Integer = start To text.Length
+            If Char.IsWhiteSpace(text(i - 1)) Then Return i
+        Next
+        Return text.Length + 1
+    End Function
 End Class
 
 Public Class HTML_BG_Reader
