@@ -230,7 +230,7 @@ Partial Class Activity
         lvi.SubItems.Add(New ListViewItem.ListViewSubItem(lvi, protocol.ToUpper))
 
 
-        l3 = New ListViewItem.ListViewSubItem(lvi, UsersArray(UsrIND).Autorize.Client)
+        l3 = New ListViewItem.ListViewSubItem(lvi, If(UsrIND > -1, UsersArray(UsrIND).Autorize.Client, ""))
         lvi.SubItems.Add(l3)
 
         Dim fIP As String = ""
