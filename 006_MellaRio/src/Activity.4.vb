@@ -312,7 +312,7 @@ Partial Class Activity
                     filters.Add(If(m1.Length <> 0, "(" & m1 & ") " & If(m2.Length > 0, " and ", ""), "") & m2)
                 End If
                 WhileDate = WhileDate.AddDays(1)
-            Loop While WhileDate < endDate
+            Loop While WhileDate.Date <= endDate.Date
 
             Dim StrB As New System.Text.StringBuilder
 
