@@ -137,6 +137,11 @@ Partial Friend Class Activity
             If MemAlert Then
                 MemAlert = False
                 ShowMemAlert(Nothing)
+                ToolStripButton5.Enabled = True
+                ToolStripButton4.Enabled = True
+                ToolStripButton3.Enabled = True
+                FilterButton.Enabled = True
+                FlowList.EndUpdate()
                 Exit Sub
             End If
             Application.DoEvents()
@@ -170,7 +175,7 @@ Partial Friend Class Activity
             Case 2
                 tmp_str = "INT"
             Case 3
-                tmp_str = "INT"
+                tmp_str = "STR"
             Case 4
                 tmp_str = "INT"
             Case 5
@@ -426,6 +431,7 @@ Partial Friend Class Activity
                     ThetithAR(x).Interrupt()
                 Next
                 ShowMemAlert(Nothing)
+                FlowList.EndUpdate()
                 Exit Sub
             End If
             Application.DoEvents()
@@ -531,7 +537,10 @@ Partial Friend Class Activity
         FilterButton.Image = If(FilterBar.Visible, My.Resources.filter_enabled, My.Resources.Filter_disabled)
         FilterButton.BackColor = If(FilterBar.Visible, Color.LightGray, Color.Transparent)
         ' Before the first filter run, the button only toggles the bar.
-        If FirstFilter Then Exit Sub
+        If FirstFilter Then
+            Top10.Enabled = True
+            Exit Sub
+        End If
         ' Hiding the bar re-applies the filter. SetFilter, then AcceptFilter, then FillList2 must
         ' run in this order: each step reads what the previous one built, and VirtualListSize has
         ' to match the new index array.
@@ -655,7 +664,7 @@ Partial Friend Class Activity
     End Sub
 
     Private Sub PortText_TextChanged(sender As Object, e As EventArgs) Handles PortText.TextChanged
-        CheckInt(sender, False, 65025, 1)
+        CheckInt(sender, False, 65535, 1)
     End Sub
 
     Private Sub SizeText_Click(sender As Object, e As EventArgs) Handles SizeText.Click
