@@ -155,6 +155,8 @@ Partial Class Activity
 
         WD.ItemsList = Nothing
 
+        WD.Dispose()
+
         GC.Collect(GC.MaxGeneration)
 
     End Sub
@@ -210,7 +212,7 @@ Partial Class Activity
             If Usr.IndexOf(IDX) < 0 Then
                 tmpUs = FindUSRindexFromShortGUID3(IDX, 0)
                 If Not IsNothing(tmpUs) Then
-                    IDX = tmpUs.Autorize.Client
+                    IDX = CStr(tmpUs.Autorize.ShortGUID)
                     Usr.Add(IDX)
                     k = k + 1
                     ' Usr is capped at 255 entries; the rest of the drop is ignored after the
@@ -663,7 +665,7 @@ Partial Class Activity
                     MenuButtons.ToolTip.SetToolTip(HeaderButton, Strings(363))
 
                     MenuButtons.Items.Add(HeaderButton)
-                    MenuButtons.Items.Add(HeaderButton)
+                    MenuButtons.Items.Add(HeaderButton2)
 
                     AddHandler HeaderButton.Click, AddressOf TopMostButton_Click
                     AddHandler HeaderButton.MouseDown, AddressOf TopMostButton_MouseDown
