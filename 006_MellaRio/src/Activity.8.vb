@@ -163,8 +163,8 @@ Partial Class Activity
         If Me.ДеньToolStripMenuItem.Checked Then '***ПО ДНЯМ
             Dim myT As TimeSpan = MyDate_2 - MyDate_1
             ' This is the upper array bound, not the count. A span from the 1st 00:00 to the 16th
-            ' 00:00 is 15 days, giving slots 0..14.
-            StepIndex = myT.TotalDays - 1
+            ' 00:00 is 15 days, giving slots 0..15, since the end date is inclusive.
+            StepIndex = myT.TotalDays
         Else '***ПО МЕСЯЦАМ
             ' DateDiff counts month boundaries crossed. 15 Jan to 14 Feb gives 1, so two slots.
             StepIndex = DateDiff("m", MyDate_1, MyDate_2)
@@ -250,7 +250,7 @@ Partial Class Activity
                 ' Length - 1 - x, matching value x.
                 ClientsList2(x) = MyDate_1.AddDays(br2(br2.Length - x - 1).id)
             Else ' по месяцам
-                Dim meNOW As DateTime = MyDate_1.AddMonths(x)
+                Dim meNOW As DateTime = MyDate_1.AddMonths(AmountListByStep.Length - 1 - x)
                 ClientsList2(x) = GetMonthName(meNOW.Month) & " " & meNOW.Year
             End If
         Next
