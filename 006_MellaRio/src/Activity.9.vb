@@ -20,9 +20,10 @@ Partial Class Activity
         FastList.SelectedIndices.CopyTo(indices, 0)
         Dim objCultureInfo As System.Globalization.CultureInfo = Nothing
         Dim objCultureInfoOld As System.Globalization.CultureInfo = Nothing
+        Dim frm As ProgressForm = Nothing
 
         Try
-            Dim frm As New ProgressForm
+            frm = New ProgressForm
             BreakCreation = False
             frm.ShowMe(Strings(347), Me)
             frm.ProgressBar1.Maximum = FastList.SelectedIndices.Count
@@ -114,6 +115,7 @@ Partial Class Activity
                     xlsApp.ActiveSheet.Range("A" & x - Num & ":D" & x - 1).value = arr
                     Num = 0
                 Catch ex As Exception
+                    MsgBox(Strings(355), MsgBoxStyle.Exclamation)
                 End Try
             End If
 
@@ -143,6 +145,8 @@ Partial Class Activity
             frm = Nothing
             Me.Cursor = Cursors.Default
         Catch ex As Exception
+            If frm IsNot Nothing Then frm.Close() : frm.Dispose()
+            Me.Cursor = Cursors.Default
             ErrorToLog(ex, , , True)
         End Try
 
