@@ -63,7 +63,11 @@ Friend Class AddBug
         Me.Enabled = Not Locked
     End Sub
 
+    Private StoredValuesShown As Boolean
+
     Private Sub AddBug_Layout(sender As Object, e As System.Windows.Forms.LayoutEventArgs) Handles Me.Layout
+        If StoredValuesShown Then Exit Sub
+        StoredValuesShown = Me.Visible
         Me.Email.Text = MyParams.ClientEmail
         Me.FIO.Text = MyParams.ClientName
         ' Focus jumps to the bug text only when both name and e-mail are already filled in.
@@ -106,6 +110,15 @@ Friend Class AddBug
         ' straight away.
         GlobalEnterDown = False
         Timer1.Enabled = True
+    End Sub
+
+    Private Sub AddBug_FormClosed(sender As Object, e As System.Windows.Forms.FormClosedEventArgs) Handles Me.FormClosed
+        StoredValuesShown = False
+        Timer1.Stop()
+    End Sub
+
+    Private Sub AddBug_Disposed(sender As Object, e As System.EventArgs) Handles Me.Disposed
+        Timer1.Dispose()
     End Sub
 
     Public Sub New()
