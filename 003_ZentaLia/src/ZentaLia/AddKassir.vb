@@ -28,6 +28,15 @@ Friend Class AddKassir
         ' The whole form stays disabled while Locked is set. This is re-checked only on
         ' activation.
         Me.Enabled = Not Locked
+        Timer1.Enabled = True
+    End Sub
+
+    Private Sub AddKassir_FormClosed(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosedEventArgs) Handles Me.FormClosed
+        Timer1.Enabled = False
+    End Sub
+
+    Private Sub AddKassir_Disposed(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Disposed
+        Timer1.Dispose()
     End Sub
 
     Private Sub AddKassir_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
