@@ -34,6 +34,11 @@ Friend Class AddPool
         ' activation.
         IPsList.VirtualListSize = MyIPRanges.Count
         Me.Enabled = (Not Locked)
+        Timer1.Enabled = True
+    End Sub
+
+    Private Sub AddPool_FormClosed(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosedEventArgs) Handles Me.FormClosed
+        Timer1.Stop()
     End Sub
 
     Private Sub AddPool_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
@@ -120,7 +125,7 @@ Friend Class AddPool
     End Sub
     Private Sub IPsList_KeyUp(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles IPsList.KeyUp
         If e.KeyCode = Keys.ControlKey Then
-            CtrlDown = True
+            CtrlDown = False
         End If
     End Sub
     Private Sub IPsList_RetrieveVirtualItem(ByVal sender As Object, ByVal e As System.Windows.Forms.RetrieveVirtualItemEventArgs) Handles IPsList.RetrieveVirtualItem
