@@ -40,7 +40,7 @@ Friend Class AddSMSCard
                 Dim mCard As New SMSCardsInfo(NameText.Text, LoginText.Text, 0, GetSMSCardEnumFromName(CardName), PassText.Text, TikGuId, PORT.Text, PassText2.Text, 0, False, CInt(If(ModemChannel.Text.Length > 0, ModemChannel.Text, -1)), False, New List(Of SMSCardsInfo.HTTP_Header_Info), "", "")
                 ' This is evaluated before the Add below, so the count does not include the new
                 ' card. Moving the Add above this line changes which card becomes active.
-                mCard.Active = MyParams.SMSCards.Count = 1
+                mCard.Active = MyParams.SMSCards.Count = 0
                 mCard.PinCode = PinCode.Text
                 mCard.POST_Query = POST_Query.Text
                 MyParams.SMSCards.Add(mCard)
