@@ -56,10 +56,9 @@ Public Class AddScan
                 ' when a scan is already displayed.
                 Dim IsDelete As Boolean = IsNothing(ScanPicture.Image)
                 Application.DoEvents()
-                ScanPicture.Image = Nothing
                 ' If the file is not a readable image this throws before the database is touched,
-                ' so the stored scan is kept even though the picture box is already empty.
-                ScanPicture.Image = Image.FromFile(ofd.FileName)
+                ' so the stored scan and the picture shown are kept.
+                Dim NewImage As Image = Image.FromStream(New MemoryStream(File.ReadAllBytes(ofd.FileName)))
                 Application.DoEvents()
                 If IsNothing(SQLObj) Then
                     SQLObj = GetNewSQLConnection(False, Nothing)
@@ -75,20 +74,16 @@ Public Class AddScan
                 If IsDelete = False Then
                     Dim msgError As MsgBoxResult = MsgBox(Strings(1214), vbOKCancel)
                     If Not msgError = vbOK Then
+                        NewImage.Dispose()
                         Me.Cursor = Cursors.Default
                         Exit Sub
                     End If
                 End If
 
                 Dim fstr As New FileStream(ofd.FileName, FileMode.Open, FileAccess.Read)
-                Dim FBytes(fstr.Length) As Byte
+                Dim FBytes(fstr.Length - 1) As Byte
                 fstr.Read(FBytes, 0, fstr.Length)
                 fstr.Close() 'ZAKRIVAYEM FAYL
-                'DELETE OLD OBJECT
-                If Not ObjectID < 0 Then
-                    SQLObj.ExecuteSQL("DELETE FROM `objects` WHERE `id` = " & ObjectID & ";", False)
-                End If
-                ObjectID = -1
                 'INSERTING
                 Dim cmd As New MySqlCommand
                 cmd.Connection = SQLObj.con
@@ -101,7 +96,15 @@ Public Class AddScan
                 cmd.Parameters.AddWithValue("@Size", XBytes.Length)
 
                 cmd.ExecuteNonQuery()
+                'DELETE OLD OBJECT
+                If Not ObjectID < 0 Then
+                    SQLObj.ExecuteSQL("DELETE FROM `objects` WHERE `id` = " & ObjectID & ";", False)
+                End If
+                ObjectID = -1
                 ObjectID = cmd.LastInsertedId
+                Dim OldImage As Image = ScanPicture.Image
+                ScanPicture.Image = NewImage
+                If Not IsNothing(OldImage) Then OldImage.Dispose()
                 Button2.Enabled = True
             End If
         Catch ex As Exception
