@@ -45,6 +45,8 @@ Public Class AddTelnet
     End Sub
 
     Private Sub Button3_Click(sender As Object, e As EventArgs) Handles Button3.Click
+        Dim this_form As GetingData = Nothing
+
         Try
             ' Checked first so CInt below is not reached with a port already marked bad.
             If PortText.ForeColor.ToArgb = Bad_Data_Color.ToArgb Then
@@ -56,7 +58,7 @@ Public Class AddTelnet
                 Exit Sub
             End If
 
-            Dim this_form As New GetingData
+            this_form = New GetingData
 
             ' Centres on this form, e.g. width 400 and 200 gives Left + 100.
             this_form.Location = New Point(Me.Left + (Me.Width - this_form.Width) / 2, Me.Top + (Me.Height - this_form.Height) / 2)
@@ -84,6 +86,11 @@ Public Class AddTelnet
                 MsgBox(connection.ErrMessage, MsgBoxStyle.Exclamation)
             End If
         Catch ex As Exception
+            If this_form IsNot Nothing Then
+                this_form.Close()
+                this_form.Dispose()
+            End If
+
             ErrorToLog(ex, "", False, True)
         End Try
 
