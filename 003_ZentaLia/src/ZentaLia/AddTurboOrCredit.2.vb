@@ -260,7 +260,7 @@ Partial Class AddTurboOrCredit
   End Sub
   Private Sub NameText_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles NameText.TextChanged
     ' A name equal to Tag always counts as good, so an entry keeping its own name is not flagged
-    ' as a duplicate. Types 5 and 6 have no case below and keep their previous colour.
+    ' as a duplicate. Types 5 and 6 have no duplicate check and always count as good.
     If NameText.Text = NameText.Tag Then
       NameText.ForeColor = Good_Data_Color
     Else
@@ -277,6 +277,8 @@ Partial Class AddTurboOrCredit
           NameText.ForeColor = If(IsNothing(FindServiceIndex(NameText.Text)) Or (NameText.Text = NameText.Tag), Good_Data_Color, Bad_Data_Color)
         Case 4 'Reserve
           NameText.ForeColor = If(IsNothing(FindReservationIndex(NameText.Text)) Or (NameText.Text = NameText.Tag), Good_Data_Color, Bad_Data_Color)
+        Case Else
+          NameText.ForeColor = Good_Data_Color
       End Select
     End If
   End Sub
