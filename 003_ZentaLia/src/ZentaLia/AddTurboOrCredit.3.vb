@@ -345,6 +345,8 @@ Partial Friend Class AddTurboOrCredit
                 End Select
             End If
         Next
+
+        MenuFrom2.Dispose()
     End Sub
 
     Private Sub Button3_Click_1(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles SMSTarifs2.Click
@@ -609,6 +611,8 @@ Partial Friend Class AddTurboOrCredit
                     MyRootService2.Add(MyItem.Tag)
                 End If
             Next
+
+            MenuForm2.Dispose()
 
             If MyRootService2.Count > 0 Then
                 Dim MyService As Settings.CustomServiceInfo = FindServiceIndexFromGUID(MyRootService2(0))
