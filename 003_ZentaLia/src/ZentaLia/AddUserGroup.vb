@@ -317,6 +317,16 @@ Friend Class AddUserGroup
 
     Friend WithEvents Timer1 As New System.Windows.Forms.Timer
 
+    Private Sub AddUserGroup_VisibleChanged(sender As Object, e As EventArgs) Handles Me.VisibleChanged
+        ' The timer polls only while the dialog is shown, and starts again when it is shown again.
+        Timer1.Enabled = Me.Visible
+    End Sub
+
+    Private Sub AddUserGroup_Disposed(sender As Object, e As EventArgs) Handles Me.Disposed
+        Timer1.Stop()
+        Timer1.Dispose()
+    End Sub
+
     Private Sub Timer1_Tick(sender As Object, e As EventArgs) Handles Timer1.Tick
         On Error Resume Next
         ' A tick can still arrive after the form is disposed.
