@@ -139,7 +139,7 @@ Partial Class AddUsr
                     IPIndex = 0
                     For i = 0 To SelectedUsers.Count - 1
                         T = UsersArray.IndexOf(SelectedUsers(i))
-                        If T <= UsersArray.Count - 1 Then
+                        If T >= 0 AndAlso T <= UsersArray.Count - 1 Then
                             OldTarifNAme = UsersArray(T).Billing.Tarif.Name
                             ' Snapshot the old IPs before GetUserInfo applies the edit, so changed
                             ' addresses can be found afterwards.
@@ -160,8 +160,9 @@ Partial Class AddUsr
                             ' are skipped, and so are addresses of six characters or fewer on
                             ' either side, so clearing or filling an empty field never
                             ' disconnects.
+                            Dim WasConnected As Boolean = UsersArray(T).ActiveState.Connected
                             For y = 0 To UsersArray(T).Autorize.IP_MAC.Count - 1
-                                If UsersArray(T).ActiveState.Connected And UsersArray(T).Autorize.DialIn Then
+                                If WasConnected And UsersArray(T).Autorize.DialIn Then
                                     If s.Count > y Then
                                         If Not UsersArray(T).Autorize.IP_MAC.Item(y).IP = s(y) And UsersArray(T).Autorize.IP_MAC.Item(y).IP.Length > 6 And s(y).Length > 6 Then
                                             'принудительное отключение сотрудника
