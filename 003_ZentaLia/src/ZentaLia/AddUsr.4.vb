@@ -495,14 +495,14 @@ Partial Class AddUsr
 
                     If ManyUsersLims.Tag Then
 
-                        _DayLim = UsersArray(IND).MonthTrafLimits.MaxMonthTraffic
-                        _Rx = UsersArray(IND).MonthTrafLimits.StepRx
-                        _Tx = UsersArray(IND).MonthTrafLimits.StepTx
-                        _Pr = UsersArray(IND).MonthTrafLimits.StepPriority
-                        _minRx = UsersArray(IND).MonthTrafLimits.MinStepedRx
-                        _minTx = UsersArray(IND).MonthTrafLimits.MinStepedTx
-                        _minPr = UsersArray(IND).MonthTrafLimits.MinStepedPriority
-                        _BlockOnZero = UsersArray(IND).MonthTrafLimits.BlockOnZero
+                        _DayLim = UsersArray(IND).DayTrafLimits.MaxDayTraffic
+                        _Rx = UsersArray(IND).DayTrafLimits.StepRx
+                        _Tx = UsersArray(IND).DayTrafLimits.StepTx
+                        _Pr = UsersArray(IND).DayTrafLimits.StepPriority
+                        _minRx = UsersArray(IND).DayTrafLimits.MinStepedRx
+                        _minTx = UsersArray(IND).DayTrafLimits.MinStepedTx
+                        _minPr = UsersArray(IND).DayTrafLimits.MinStepedPriority
+                        _BlockOnZero = UsersArray(IND).DayTrafLimits.BlockOnZero
 
                     End If
 
