@@ -9,9 +9,9 @@ Partial Friend Class AddUsr
 
     Private Sub СкопироватьToolStripMenuItem_Click(sender As System.Object, e As System.EventArgs) Handles СкопироватьToolStripMenuItem.Click
         On Error Resume Next
-        If IpText.Text.Length > 0 Then
-            ' SetText raises an error on an empty selection, and On Error Resume Next then leaves
-            ' the clipboard cleared.
+        If IpText.SelectionLength > 0 Then
+            ' SetText raises an error on an empty selection, so the clipboard is only touched
+            ' when text is selected.
             Clipboard.Clear()
             Clipboard.SetText(IpText.SelectedText)
         End If
@@ -67,7 +67,7 @@ Partial Friend Class AddUsr
     End Sub
 
     Private Sub ADR_KeyDown(sender As Object, e As KeyEventArgs) Handles ADR.KeyDown
-        If e.KeyCode = Keys.ControlKey Or e.KeyCode = Keys.Shift Then
+        If e.KeyCode = Keys.ControlKey Or e.KeyCode = Keys.ShiftKey Then
             CtrlDown = True
         End If
 
@@ -87,7 +87,7 @@ Partial Friend Class AddUsr
     End Sub
 
     Private Sub ADR_KeyUp(sender As Object, e As KeyEventArgs) Handles ADR.KeyUp
-        If e.KeyCode = Keys.ControlKey Or e.KeyCode = Keys.Shift Then
+        If e.KeyCode = Keys.ControlKey Or e.KeyCode = Keys.ShiftKey Then
             CtrlDown = False
             Exit Sub
         End If
@@ -265,7 +265,7 @@ Partial Friend Class AddUsr
             ' while the city is still empty.
             If I = Area.Text.Length - 1 Then
                 Dim tmpS As String = ""
-                tmpS = Mid(Area.Text, AddressPattern(0) + 1, I - AddressPattern(0)).Trim
+                tmpS = Mid(Area.Text, AddressPattern(0) + 1, I - AddressPattern(0) + 1).Trim
                 If tmpS.Length > 2 Then
                     If AddressArray(0).Length = 0 Then
                         AddressArray(0) = tmpS
