@@ -25,11 +25,11 @@ Partial Friend Class AddUsr
         If e.KeyCode = Keys.ControlKey Or e.KeyCode = Keys.Shift Then
             CtrlDown = True
         End If
-        ' Arrow keys in ADR2 move the caret of ADR, not of ADR2: Up moves it one place forward
-        ' unless it is at the start, and Down moves it one place back unless it sits at Length -
-        ' 1.
-        If e.KeyCode = Keys.Up And ADR.SelectionStart > 0 Then ADR.SelectionStart += 1
-        If e.KeyCode = Keys.Down And ADR.SelectionStart <> ADR.Text.Length - 1 Then ADR.SelectionStart -= 1
+        ' A single-line box moves the caret one step on Up and Down. As for ADR, these lines shift
+        ' the caret of ADR2 the other way so the keys only drive the list; at the start Down is
+        ' left alone, as the caret cannot go below zero.
+        If e.KeyCode = Keys.Up And ADR2.SelectionStart > 0 Then ADR2.SelectionStart += 1
+        If e.KeyCode = Keys.Down And ADR2.SelectionStart > 0 And ADR2.SelectionStart <> ADR2.Text.Length - 1 Then ADR2.SelectionStart -= 1
     End Sub
 
 
