@@ -65,6 +65,11 @@ Friend Class AddWebCap
         Timer1.Enabled = True
     End Sub
 
+    Private Sub AddWebCap_VisibleChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.VisibleChanged
+        On Error Resume Next
+        Timer1.Enabled = Visible
+    End Sub
+
     Friend WithEvents Timer1 As System.Windows.Forms.Timer
     Private Sub Timer1_Tick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Timer1.Tick
         On Error Resume Next
