@@ -10,6 +10,7 @@ Public Class Add_News
 
     Private Sub Add_News_Activated(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Activated
         Enabled = Not Locked
+        Timer1.Enabled = True
     End Sub
 
     Private Sub Add_News_FormClosing(ByVal sender As Object, ByVal e As FormClosingEventArgs) Handles Me.FormClosing
@@ -18,7 +19,7 @@ Public Class Add_News
         If NewsHeader.Text.Length < 1 And DialogResult = Windows.Forms.DialogResult.OK Then
             MsgBox(Strings(232), MsgBoxStyle.Exclamation)
             e.Cancel = True
-            NewsBrowser.GoBack()
+            If NewsBrowser.Url IsNot Nothing AndAlso NewsBrowser.Url.AbsoluteUri.ToLower.Contains("save.php") Then NewsBrowser.GoBack()
         End If
 
         ' Any close other than OK drops the row of a new item. The id is read from
@@ -32,6 +33,7 @@ Public Class Add_News
             End Try
 
         End If
+        If Not e.Cancel Then Timer1.Enabled = False
     End Sub
 
     Private Sub Add_News_Load(sender As Object, e As EventArgs) Handles MyBase.Load
@@ -254,6 +256,7 @@ Public Class Add_News
         ' A random title lets AppActivate find this window, so it is set after Show.
         SF.Text = GetRandomString(10, {"0", "1", "2", "3", "4", "5", "6", "7", "8", "9"})
         AppActivate(SF.Text)
+        If ShowHeader Then SF.Text = Strings(233)
 
         ' Pumping messages until the menu is hidden makes this call behave modally. The checks are
         ' read only after that.
