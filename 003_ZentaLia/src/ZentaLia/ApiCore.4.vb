@@ -20,8 +20,8 @@ Partial Module ApiCore
                         Core_Base.SetPool(UserIDX.Autorize.IP_MAC(0).IP, False, PoolGUID)
                         For I As Integer = 1 To Params.Length - 1
                             UserIDX.Autorize.IP_MAC(0).IP = Params(I).Trim(" ").Trim("""")
-                            Core_Base.SetPool(UserIDX.Autorize.IP_MAC(0).IP, True, PoolGUID)
                         Next
+                        Core_Base.SetPool(UserIDX.Autorize.IP_MAC(0).IP, True, PoolGUID)
                         Core_Base.WriteActionLog(InitiatorAction.ClientEdited, InitiatorType.Script, SE.GUID, UserIDX.Autorize.ShortGUID, Nothing, UserIDX.Autorize.Client, "", "")
                         ' If the list is empty here, a blank entry is added so index 0 can be read
                         ' afterwards.
