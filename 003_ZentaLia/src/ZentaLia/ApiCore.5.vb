@@ -246,7 +246,7 @@ Partial Module ApiCore
 
         Dim telnetIDX As Integer = FindIndexCore.FindTelnetIndex(Params(0).Trim(" ").Trim(Chr(34)))
         If telnetIDX > -1 Then
-            For i = 0 To Params.Length - 1
+            For i = 1 To Params.Length - 1
                 ' Items of one character or less, measured before trimming, are not queued.
                 If Params(i).Length > 1 Then
                     MyParams.MyTelnetConnections(telnetIDX).TelnetBG.ActionStack.Add(Params(i).Trim(" ").Trim(Chr(34)))
@@ -269,7 +269,7 @@ Partial Module ApiCore
 
         Dim telnetIDX As Integer = FindIndexCore.FindTelnetIndex(Params(0).Trim(" ").Trim(Chr(34)))
         If telnetIDX > -1 Then
-            For i = 0 To Params.Length - 1
+            For i = 1 To Params.Length - 1
                 If Params(i).Length > 1 Then
                     MyParams.MyTelnetConnections(telnetIDX).TelnetBG.ActionStack.Add(Params(i).Trim(" ").Trim(Chr(34)))
                 End If
@@ -395,13 +395,16 @@ Partial Module ApiCore
                         ' answer, in queue order. For example, with 4 answers and 2 queued
                         ' commands including this one, index = 4 + 2 - 1 = 5.
                         index = MyParams.MyTelnetConnections(telnetIDX).TelnetBG.TelnetAnswers.Count + MyParams.MyTelnetConnections(telnetIDX).TelnetBG.ActionStack.Count - 1
+                    Else
+                        Return False
                     End If
                     If MyParams.MyTelnetConnections(telnetIDX).TelnetBG.MyTelnet.IsConnected Then
-                        ' There is no timeout here. The loop ends only when the answer count
-                        ' passes index, and the connection state is checked once before it.
-                        Do While MyParams.MyTelnetConnections(telnetIDX).TelnetBG.TelnetAnswers.Count <= index
+                        ' There is no timeout here. The loop ends when the answer count passes
+                        ' index or the connection drops.
+                        Do While MyParams.MyTelnetConnections(telnetIDX).TelnetBG.TelnetAnswers.Count <= index AndAlso MyParams.MyTelnetConnections(telnetIDX).TelnetBG.MyTelnet.IsConnected
                             Threading.Thread.Sleep(1)
                         Loop
+                        If MyParams.MyTelnetConnections(telnetIDX).TelnetBG.TelnetAnswers.Count <= index Then Return False
                         Dim cmd As String = MyParams.MyTelnetConnections(telnetIDX).TelnetBG.TelnetAnswers(index)
                         Dim ar() As String = Split(cmd, NewLineConst)
                         ' The named-connection branch takes the last line, unlike the numeric
