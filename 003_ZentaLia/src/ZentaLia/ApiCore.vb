@@ -5,7 +5,7 @@ Namespace ZentaLia
 		Friend Function API_SetMonthTraffic(Params() As String,
 											   SE As ScriptEngine) As String
 			If Not IsNothing(Params) Then
-				If Params.Length > 0 Then
+				If Params.Length > 2 Then
 					' Logins may arrive with surrounding spaces and quotes. Numbers have their
 					' decimal separator normalised so that IsNumeric and CSng parse them.
 					Dim usr = FindIndexCore.FindUSRindex2(Params(0).Trim(" "c).Trim(""""c))
@@ -15,6 +15,7 @@ Namespace ZentaLia
 						Dim TXsize = CSng(Params(2).Trim(" "c).Trim(""""c).Replace(BadDecimalSeparator, GoodDecimalSeparator))
 
 						SetUserTraffic(usr, -1, -1, RXsize, TXsize, -1, -1, InitiatorType.Script, SE.GUID)
+						Return """True"""
 					End If
 				Else
 					Return """False"""
@@ -27,7 +28,7 @@ Namespace ZentaLia
 												 SE As ScriptEngine) As String
 
 			If Not IsNothing(Params) Then
-				If Params.Length > 0 Then
+				If Params.Length > 2 Then
 					Dim usr = FindIndexCore.FindUSRindex2(Params(0).Trim(" "c).Trim(""""c))
 					If Not IsNothing(usr) And IsNumeric(Params(1).Trim(" "c).Trim(""""c).Replace(BadDecimalSeparator, GoodDecimalSeparator)) And IsNumeric(Params(2).Trim(" "c).Trim(""""c).Replace(BadDecimalSeparator, GoodDecimalSeparator)) Then
 
@@ -45,6 +46,7 @@ Namespace ZentaLia
 						' added.
 						WriteActionLog(InitiatorAction.ClientSetBonusTraffic, InitiatorType.Script, SE.GUID, usr.Autorize.ShortGUID, 0, usr.Autorize.Client, usr.MonthTrafLimits.BonusMonthTrafRx & " / " & usr.MonthTrafLimits.BonusMonthTrafTx)
 						Call UpdateUserInREMOTE(usr)
+						Return """True"""
 					End If
 				Else
 					Return """False"""
@@ -426,9 +428,11 @@ Namespace ZentaLia
 						' all clients.
 						If TypeOf vi.Value Is Array Then
 							Dim _Users As New List(Of String)
-							For Each usr In UsersArray
-								_Users.Add(usr.Autorize.Login)
-							Next
+							SyncLock UsersArray
+								For Each usr In UsersArray
+									_Users.Add(usr.Autorize.Login)
+								Next
+							End SyncLock
 							vi.Value = _Users.ToArray
 							Return True
 						End If
@@ -443,7 +447,7 @@ Namespace ZentaLia
 		Friend Function API_GetClientIndexFromTarif(Params() As String) As String
 			If Not IsNothing(Params) Then
 				If Params.Length > 1 Then
-					If Not IsNumeric(Params(1)) Then Return """"""
+					If Not IsNumeric(Params(1).Trim(""""c)) Then Return """"""
 					Dim UserIndex = CInt(Params(1).Trim(""""c))
 					Dim i As Integer = 0
 
@@ -512,7 +516,7 @@ Namespace ZentaLia
 				If Params.Length > 1 Then
 					Dim usr = FindIndexCore.FindUSRindex2(Params(0).Trim(" "c).Trim(""""c))
 					If Not IsNothing(usr) Then
-						Dim usr2 = FindIndexCore.FindUSRindex(Params(0).Trim(" "c).Trim(""""c), False)
+						Dim usr2 = FindIndexCore.FindUSRindex(Params(1).Trim(" "c).Trim(""""c), False)
 						If IsNothing(usr2) Then
 							usr.Autorize.Client = Params(1).Trim(" "c).Trim(""""c)
 
@@ -537,7 +541,7 @@ Namespace ZentaLia
 						Dim usr2 = FindIndexCore.FindUSRindex2(Params(1).Trim(" "c).Trim(""""c))
 						' The new login is applied only when no client already uses it.
 						If IsNothing(usr2) Then
-							If Params(1).Length > 4 Then
+							If Params(1).Trim(" "c).Trim(""""c).Length > 4 Then
 								usr.Autorize.Login = Params(1).Trim(" "c).Trim(""""c)
 
 								WriteActionLog(InitiatorAction.ClientEdited, InitiatorType.Script, SE.GUID, usr.Autorize.ShortGUID, 0, usr.Autorize.Client)
