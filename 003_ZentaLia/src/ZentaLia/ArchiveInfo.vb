@@ -10,7 +10,12 @@ Friend Class ArchiveInfo
         If IsNumeric(ToArchiveAfter.Text) Then
             ' The IsNumeric check keeps CInt from failing on partial input. A period of 0 disables
             ' the negative-balance option.
-            ToArchiveIfNegativeBallance.Enabled = CInt(ToArchiveAfter.Text) <> 0
+            Try
+                ToArchiveIfNegativeBallance.Enabled = CInt(ToArchiveAfter.Text) <> 0
+            Catch ex As OverflowException
+                ' A value outside the integer range is never 0.
+                ToArchiveIfNegativeBallance.Enabled = True
+            End Try
         End If
     End Sub
 
