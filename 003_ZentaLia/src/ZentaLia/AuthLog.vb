@@ -36,8 +36,8 @@ Class AuthLog
         Dim sType As String
         ' Above 999999 entries no sort is done: rows are mapped in reverse, so row 0 shows the
         ' last record, and header clicks are turned off.
-        If IP_Indixes.Length > 999999 Then
-            ReDim IP_Indixes(IP_Indixes.Length - 1)
+        If IPList.VirtualListSize > 999999 Then
+            ReDim IP_Indixes(IPList.VirtualListSize - 1)
             For a = 0 To IP_Indixes.Length - 1
                 IP_Indixes(IP_Indixes.Length - a - 1) = a
             Next
@@ -217,7 +217,7 @@ Class AuthLog
             ' all-clients row carries Nothing.
             e.Item.Tag = If(Not AllClients.Checked, LinkedUsers(e.ItemIndex), Nothing)
         Catch ex As Exception
-            RetGoodItem(UsrList2)
+            e.Item = RetGoodItem(UsrList2)
         End Try
     End Sub
 
@@ -364,6 +364,7 @@ Class AuthLog
 
     Private Sub РедактироватьToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles РедактироватьToolStripMenuItem.Click
         Try
+            If AllClients.Checked Then Exit Sub
             Dim IND(UsrList2.SelectedIndices.Count - 1) As Integer
             UsrList2.SelectedIndices.CopyTo(IND, 0) ' Передаём список выделенных элементов
             For s = 0 To IND.Length - 1 ' Получаем реальные индексы, зная выделенные
