@@ -126,6 +126,7 @@ Partial Class BG_Class
                 If AllProcessedPackagesIDs.IndexOf(PackageID) < 0 Then
                     AllProcessedPackagesIDs.Add(PackageID)
                     ProcessTV24hChannels(R, AllProcessingServicesIDs, ServicesAdded, SB_Subscriptions, SB_Channels, -1)
+                End If
                     For Each R2 In R("available")
                         Dim ChildPackageID As Integer = R2("id")
                         If AllProcessedPackagesIDs.IndexOf(ChildPackageID) < 0 Then
@@ -147,7 +148,6 @@ Partial Class BG_Class
                             End If
                         End If
                     Next
-                End If
             Next
             Dim SB As New System.Text.StringBuilder
             For Each R In AllProcessingServicesIDs
