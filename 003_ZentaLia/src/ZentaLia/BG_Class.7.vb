@@ -391,7 +391,7 @@ Partial Class BG_Class
                                     ' Date.MaxValue means no limit. Example: starting on day 0
                                     ' with 30 days gives day 30, and a planned disable on day 35
                                     ' wins. With neither set, the service never ends here.
-                                    If (DateGetOut - DatePlanedDisable).TotalSeconds < 0 Then
+                                    If DatePlanedDisable <> Date.MaxValue AndAlso (DateGetOut - DatePlanedDisable).TotalSeconds < 0 Then
                                         DateGetOut = DatePlanedDisable
                                     End If
                                     If (Now - DateGetOut).TotalSeconds > 0 Then
@@ -549,9 +549,9 @@ DoExit:
                                 End If
                                 If r1 < mtl.MinStepedRx Then
                                     r1 = mtl.MinStepedRx
-                                    g.MonthTrafLimits.MinimumLimitTx = True
+                                    g.MonthTrafLimits.MinimumLimitRx = True
                                 Else
-                                    g.MonthTrafLimits.MinimumLimitTx = False
+                                    g.MonthTrafLimits.MinimumLimitRx = False
                                 End If
                                 If r1tx < mtl.MinStepedTx Then
                                     r1tx = mtl.MinStepedTx
