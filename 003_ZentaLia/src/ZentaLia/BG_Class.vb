@@ -178,7 +178,7 @@ Partial Class BG_Class
                         IntegrityChecks()
                     End If
                     If MyParams.BillParams.SyncToTI Then
-                        If TIProc.ThreadState <> Threading.ThreadState.Running And TIProc.ThreadState <> Threading.ThreadState.WaitSleepJoin Then
+                        If (TIProc.ThreadState And Threading.ThreadState.Unstarted) <> 0 Then
                             TIProc.Name = "Traf_Insp_Monitor"
                             TIProc.Start()
                         End If
