@@ -17,9 +17,11 @@ Class BG_DL_IMG
     ''' </summary>
     Friend Sub GO()
         Try
-            Dim srm As Stream = WebRequest.Create(URL).GetResponse.GetResponseStream
-            IMG = Image.FromStream(srm)
-            srm.Dispose()
+            Using resp As WebResponse = WebRequest.Create(URL).GetResponse
+                Using srm As Stream = resp.GetResponseStream
+                    IMG = Image.FromStream(srm)
+                End Using
+            End Using
         Catch ex As Exception
 
         End Try
