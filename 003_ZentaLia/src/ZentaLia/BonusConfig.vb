@@ -19,6 +19,18 @@ Public Class BonusConfig
     Private Sub BonusConfig_Activated(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Activated
         ' The whole window is disabled while Locked is set.
         Me.Enabled = Not Locked
+        If Not Timer1.Enabled Then
+            GlobalEnterDown = False
+            Timer1.Enabled = True
+        End If
+    End Sub
+
+    Private Sub BonusConfig_FormClosed(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosedEventArgs) Handles Me.FormClosed
+        Timer1.Stop()
+    End Sub
+
+    Private Sub BonusConfig_Disposed(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Disposed
+        Timer1.Dispose()
     End Sub
 
     Private Sub BonusConfig_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Load
@@ -140,12 +152,14 @@ Public Class BonusConfig
             abon.BonusPaySize.Text = CStr(MyParams.PayBonuses.Item(BonusList.SelectedIndices.Item(0)).PaySize)
             abon.BonusSize.Text = CStr(MyParams.PayBonuses.Item(BonusList.SelectedIndices.Item(0)).BonusSize)
             If abon.ShowDialog = Windows.Forms.DialogResult.OK Then
+                Dim NewPaySize As Single = CSng(abon.BonusPaySize.Text)
+                Dim NewBonusSize As Single = CSng(abon.BonusSize.Text)
                 BonusList.BeginUpdate()
                 ' Both fields must be written before RecalculateBonuses, because after the sort
                 ' SelectedIndices.Item(0) may point at a different entry. The count is unchanged,
                 ' so VirtualListSize is not reset here.
-                MyParams.PayBonuses.Item(BonusList.SelectedIndices.Item(0)).PaySize = CSng(abon.BonusPaySize.Text)
-                MyParams.PayBonuses.Item(BonusList.SelectedIndices.Item(0)).BonusSize = CSng(abon.BonusSize.Text)
+                MyParams.PayBonuses.Item(BonusList.SelectedIndices.Item(0)).PaySize = NewPaySize
+                MyParams.PayBonuses.Item(BonusList.SelectedIndices.Item(0)).BonusSize = NewBonusSize
                 RecalculateBonuses()
                 BonusList.EndUpdate()
                 If Not IsNothing(SVCc) Then SVCc.NeeedToResend_Bonuses = True
