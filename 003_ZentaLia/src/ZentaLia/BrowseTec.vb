@@ -59,9 +59,9 @@ Public Class BrowseTec
                     WebBrowser1.Navigate(MyParams.PaySite.TrimEnd(CChar("/")) & Usr)
                 End If
             ElseIf PrintTicket Then
-                ' In ticket mode, any loaded page without window.print() sends the browser back to
-                ' the subscriber's page.
-                If Not WebBrowser1.DocumentText.Contains("window.print();") Then
+                ' In ticket mode, any other loaded page without window.print() sends the browser
+                ' back to the subscriber's page.
+                If Not WebBrowser1.DocumentText.Contains("window.print();") AndAlso Not WebBrowser1.Url.Equals(New System.Uri(MyParams.PaySite.TrimEnd(CChar("/")) & Usr)) Then
                     WebBrowser1.Navigate(MyParams.PaySite.TrimEnd(CChar("/")) & Usr)
                 End If
             End If
