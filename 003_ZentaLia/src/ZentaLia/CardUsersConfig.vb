@@ -35,12 +35,17 @@ Public Class CardUsersConfig
         Me.Enabled = Not Locked
     End Sub
 
+    Private LayoutDone As Boolean = False
+
     ''' <summary>
-    ''' Layout can run more than once, so each pass reloads the controls from MyParams. The lists
+    ''' Layout can run more than once, so only the first pass after the form is shown reloads the
+    ''' controls from MyParams. The lists
     ''' are filled before a name is selected in them.
     ''' </summary>
     Private Sub CardUsersConfig_Layout(ByVal sender As Object, ByVal e As System.Windows.Forms.LayoutEventArgs) Handles Me.Layout
         Try
+            If LayoutDone Then Exit Sub
+            LayoutDone = True
 
             ' 0 means pool and any other value means client, matching what Button1 saves.
             If MyParams.CardClientsIP = 0 Then
@@ -67,6 +72,10 @@ Public Class CardUsersConfig
     End Sub
 
     Private Sub CardUsersConfig_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    End Sub
+
+    Private Sub CardUsersConfig_FormClosed(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosedEventArgs) Handles Me.FormClosed
+        LayoutDone = False
     End Sub
 
     Private Sub GroupsManagerStart_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles GroupsManagerStart.Click
