@@ -338,6 +338,7 @@ Friend Class CardsDesign
 
         ' The label's font changes only on OK.
         If FD.ShowDialog = System.Windows.Forms.DialogResult.OK Then CurLabel.Font = FD.Font
+        FD.Dispose()
     End Sub
 
     Private Sub CardsDesign_Paint(sender As Object, e As System.Windows.Forms.PaintEventArgs) Handles Me.Paint
@@ -350,11 +351,13 @@ Friend Class CardsDesign
 
         ' Fills everything from CardHeight down with the form colour, so any background image
         ' shows only inside the card area.
-        e.Graphics.FillRectangle(New SolidBrush(Me.BackColor), _
+        Using B As New SolidBrush(Me.BackColor)
+        e.Graphics.FillRectangle(B, _
                                  New Rectangle(New Size(0, _
                                                         MyParams.CardsConfig.CardHeight), _
                                                New Size(MyParams.CardsConfig.CardWidth, _
                                                         MyParams.CardsConfig.CardHeight * 2)))
+        End Using
 
     End Sub
 
