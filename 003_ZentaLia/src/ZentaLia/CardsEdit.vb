@@ -61,8 +61,8 @@ Friend Class CardsEdit
     Private Sub LoginText_TextChanged(sender As Object, e As System.EventArgs) Handles LoginText.TextChanged
         ' Tag is passed on as the card being edited; while it is unset, no duplicate check runs.
         If IsNothing(Me.Tag) Then Exit Sub
-        ' A result above -1 means another card already has this login and password. Only login
-        ' edits rerun this check.
+        ' A result above -1 means another card already has this login and password. Login and
+        ' password edits rerun this check.
         If ParentFRM.FindCardWithCrendential(LoginText.Text, PassText.Text, Me.Tag) > -1 Then
             LoginText.ForeColor = Bad_Data_Color
             PassText.ForeColor = Bad_Data_Color
@@ -73,6 +73,7 @@ Friend Class CardsEdit
     End Sub
 
     Private Sub PassText_TextChanged(sender As Object, e As System.EventArgs) Handles PassText.TextChanged
+        LoginText_TextChanged(sender, e)
 
     End Sub
 
@@ -94,9 +95,15 @@ Friend Class CardsEdit
     Private Sub CardsEdit_Load(sender As Object, e As System.EventArgs) Handles MyBase.Load
         On Error Resume Next
         Timer1.Interval = 10
+        Timer1.Enabled = True
         ' Cleared on load so an Enter pressed before opening cannot confirm this dialog.
         GlobalEnterDown = False
         Me.Enabled = True
+    End Sub
+
+    Private Sub CardsEdit_VisibleChanged(sender As Object, e As System.EventArgs) Handles Me.VisibleChanged
+        ' The timer polls only while the dialog is shown.
+        Timer1.Enabled = Me.Visible
     End Sub
 
     Friend WithEvents Timer1 As New Timer
