@@ -21,6 +21,9 @@ Partial Class CardsFRM
             SQLobj = Core.GetNewSQLConnection(False, ToolStripStatusLabel3)
             If SQLobj.isConnected = False Then
                 MsgBox(Core.Strings(770), MsgBoxStyle.Exclamation)
+                Cursor = Cursors.Default
+                SearchBOX.Enabled = True
+                ToolStripButton2.Enabled = True
                 Exit Sub
             End If
         Else
@@ -28,6 +31,9 @@ Partial Class CardsFRM
                 SQLobj = Core.GetNewSQLConnection(False, ToolStripStatusLabel3)
                 If SQLobj.isConnected = False Then
                     MsgBox(Core.Strings(770), MsgBoxStyle.Exclamation)
+                    Cursor = Cursors.Default
+                    SearchBOX.Enabled = True
+                    ToolStripButton2.Enabled = True
                     Exit Sub
                 End If
             End If
@@ -95,7 +101,7 @@ Partial Class CardsFRM
         CardsIndixes.Clear()
 
 
-        If IsNothing(Cards) = True Then Exit Sub
+        If IsNothing(Cards) = True Then ToolStripButton2.Enabled = True : ToolStripProgressBar1.Visible = False : CardsList.EndUpdate() : NowFiltering = False : Exit Sub
         Dim startFiltering As Date = Now
 
         Dim FieldType As String = ""
@@ -178,6 +184,11 @@ Partial Class CardsFRM
             For i = 0 To CPUcount - 1
                 CardsIndixes.AddRange(Sorters(i).CardsIndixes)
             Next
+            If SellPointsFilter.Count > 0 Then
+                For i = CardsIndixes.Count - 1 To 0 Step -1
+                    If SellPointsFilter.IndexOf(Cards(CardsIndixes(i))(11)) = -1 Then CardsIndixes.RemoveAt(i)
+                Next
+            End If
 
         Else
             For i = 0 To Cards.Count - 1
