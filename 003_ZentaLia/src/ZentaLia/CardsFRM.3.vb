@@ -159,7 +159,7 @@ Partial Class CardsFRM
 
             Dim CashIndexN As Int32 = X.CashNameCombo.SelectedIndex
 
-            If Not IsNumeric(X.Series.Text) Then NewCardFRM.Series.SelectedIndex = 0
+            If Not IsNumeric(X.Series.Text) Then X.Series.SelectedIndex = 0
 
             ' Text that is not a number fails to convert. Under On Error Resume Next, CardSeries
             ' then keeps 0.
@@ -239,7 +239,7 @@ Partial Class CardsFRM
                 ВсеКартыToolStripMenuItem.Checked = True
             End If
         End If
-        MyParams.CardsConfig.CardFltInd = 1
+        MyParams.CardsConfig.CardFltInd = If(НеиспользованныеToolStripMenuItem.Checked, 1, 0)
 
         CardsFRM_Shown(Me, Nothing)
         CardsList.Refresh()
@@ -256,7 +256,7 @@ Partial Class CardsFRM
                 ВсеКартыToolStripMenuItem.Checked = True
             End If
         End If
-        MyParams.CardsConfig.CardFltInd = 2
+        MyParams.CardsConfig.CardFltInd = If(ИспользованныеToolStripMenuItem.Checked, 2, 0)
 
         CardsFRM_Shown(Me, Nothing)
         CardsList.Refresh()
