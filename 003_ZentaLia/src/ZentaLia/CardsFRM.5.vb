@@ -28,7 +28,7 @@ Partial Friend Class CardsFRM
         CType(ToolStripSplitButton1.DropDownItems(6), ToolStripMenuItem).DropDownItems.Clear()
 
         i = (Now - t).TotalMilliseconds
-        ReDim SeriesMenuItems(CardSeriesCB.Items.Count)
+        ReDim SeriesMenuItems(CardSeriesCB.Items.Count - 1)
         For j = 0 To CardSeriesCB.Items.Count - 1
             SeriesMenuItems(j) = New ToolStripMenuItem
             SeriesMenuItems(j).Text = CardSeriesCB.Items(j)
@@ -39,7 +39,7 @@ Partial Friend Class CardsFRM
             SeriesMenuItems(j).Image = If((SeriesFilter.IndexOf(SeriesMenuItems(j).Tag) > -1), My.Resources.Series2, My.Resources.Series3)
             AddHandler SeriesMenuItems(j).Click, AddressOf menuItem3_Click
         Next
-        ReDim PointsMenuItems(MyParams.SellingPoints.Count)
+        ReDim PointsMenuItems(MyParams.SellingPoints.Count - 1)
         For j = 0 To MyParams.SellingPoints.Count - 1
             PointsMenuItems(j) = New ToolStripMenuItem
             PointsMenuItems(j).Text = MyParams.SellingPoints(j).Name
