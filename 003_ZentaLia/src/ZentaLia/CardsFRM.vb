@@ -211,10 +211,11 @@ Namespace ZentaLia
                     End If
                     MyParams.CardsConfig.LastCardNumber += 1
                     Num += 1
-                    ' Checked after each card. As with the collision limit, the inserts still
-                    ' buffered are not sent.
+                    ' Checked after each card. Unlike the collision limit, the inserts still
+                    ' buffered are sent before leaving the loop.
                     If BreakSQL Then
                         BreakSQL = False
+                        SQLobj2.ExecuteSQL(BackQuery.ToString, False)
                         GoTo ExitFor
                     End If
                     ' The progress bar and UI events are updated every 35 cards; DoEvents is the
@@ -246,6 +247,9 @@ ExitFor:
                 Me.Cursor = Cursors.Default
             Catch ex As Exception
                 ErrorToLog(ex, "", False, False)
+                ToolStripProgressBar1.Visible = False
+                ToolStripButton3.Visible = False
+                Me.Cursor = Cursors.Default
             End Try
         End Sub
 
