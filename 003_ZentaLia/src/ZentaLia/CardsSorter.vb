@@ -33,7 +33,7 @@ Namespace ZentaLia
 
                     ' When SeriesFilter has entries, column 12 must be one of them. Rejected cards
                     ' still count in Result.
-                    If SeriesFilter.Count > 0 AndAlso SeriesFilter.IndexOf(Cards(i)(12)) <= -1 Then
+                    If SeriesFilter IsNot Nothing AndAlso SeriesFilter.Count > 0 AndAlso SeriesFilter.IndexOf(Cards(i)(12)) <= -1 Then
                         Result += 1
                         Continue For
                     End If
@@ -44,7 +44,7 @@ Namespace ZentaLia
 
                         If AlternativeSearch Then
 
-                            If Cards(i)(j).ToString.Contains(Search_Str) Then
+                            If Cards(i)(j) IsNot Nothing AndAlso Not IsDBNull(Cards(i)(j)) AndAlso Cards(i)(j).ToString.Contains(Search_Str) Then
 
                                 CardsIndixes.Add(i)
                                 Exit For
@@ -52,7 +52,7 @@ Namespace ZentaLia
                             End If
 
                         Else
-                            If Cards(i)(j) Like Search_Str Then
+                            If Cards(i)(j) IsNot Nothing AndAlso Not IsDBNull(Cards(i)(j)) AndAlso Cards(i)(j) Like Search_Str Then
 
                                 CardsIndixes.Add(i)
                                 Exit For
