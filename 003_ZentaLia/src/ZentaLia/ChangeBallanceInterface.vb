@@ -23,6 +23,11 @@ Public Class ChangeBallanceInterface
     Private Sub ChangeBallanceInterface_Activated(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Activated
         ' Re-checked on every activation, so the form follows Locked each time it regains focus.
         Me.Enabled = Not Locked
+        Timer2.Enabled = True
+    End Sub
+
+    Private Sub ChangeBallanceInterface_FormClosed(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosedEventArgs) Handles Me.FormClosed
+        Timer2.Enabled = False
     End Sub
 
     Private Sub ChangeBallanceInterface_Load(sender As Object, e As System.EventArgs) Handles Me.Load
