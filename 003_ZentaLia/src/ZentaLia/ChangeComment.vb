@@ -40,5 +40,13 @@ Public Class ChangeComment
             End If
         End If
     End Sub
+
+    Private Sub ChangeComment_FormClosed(ByVal sender As System.Object, ByVal e As System.Windows.Forms.FormClosedEventArgs) Handles Me.FormClosed
+        Timer1.Stop()
+    End Sub
+
+    Private Sub ChangeComment_Disposed(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Disposed
+        Timer1.Dispose()
+    End Sub
 End Class
 End Namespace
