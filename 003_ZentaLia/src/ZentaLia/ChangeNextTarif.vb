@@ -57,6 +57,10 @@ Friend Class ChangeNextTarif
         InitializeComponent()
     End Sub
 
+    Private Sub ChangeNextTarif_FormClosed(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosedEventArgs) Handles Me.FormClosed
+        Timer1.Stop()
+    End Sub
+
     Friend WithEvents Timer1 As New Timer
     Private Sub Timer1_Tick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Timer1.Tick
         On Error Resume Next
