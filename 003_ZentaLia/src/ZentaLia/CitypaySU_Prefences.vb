@@ -62,7 +62,7 @@ Public Class CitypaySU_Prefences
             Dim On_ = IPsList.SelectedIndices.Count <> 0
             ToolStripButton8.Enabled = On_
             ToolStripButton9.Enabled = On_
-            ToolStripMenuItem6.Enabled = On_
+            ToolStripMenuItem8.Enabled = On_
             ToolStripMenuItem7.Enabled = On_
         Catch ex As Exception
         End Try
@@ -79,7 +79,7 @@ Public Class CitypaySU_Prefences
             Dim LI As New ListViewItem(MyParams.CitypaySUAllowedIP(e.ItemIndex))
             e.Item = LI
         Catch ex As Exception
-            RetGoodItem(IPsList)
+            e.Item = RetGoodItem(IPsList)
         End Try
     End Sub
 
@@ -94,15 +94,16 @@ Public Class CitypaySU_Prefences
                 If IP.Length = 4 And IP2.Length = 4 Then
                     For i As Integer = IP(0) To IP2(0)
                         Dim le1 As Integer = IP2(1)
+                        If i <> IP2(0) Then le1 = 255
                         For j As Integer = IP(1) To le1
                             Dim le2 As Integer = IP2(2)
-                            ' Every inner octet runs up to 255 except on the last value of the
-                            ' outer one, where it stops at the end address.
-                            If j <> IP2(1) Then le2 = 255
+                            ' Every inner octet runs up to 255 except when all outer octets are
+                            ' at their end values, where it stops at the end address.
+                            If i <> IP2(0) Or j <> IP2(1) Then le2 = 255
 
                             For k As Integer = IP(2) To le2
                                 Dim le3 As Integer = IP2(3)
-                                If k <> IP2(2) Then le3 = 255
+                                If i <> IP2(0) Or j <> IP2(1) Or k <> IP2(2) Then le3 = 255
 
                                 For l As Integer = IP(3) To le3
                                     Dim S As String = ""
@@ -113,16 +114,17 @@ Public Class CitypaySU_Prefences
                                         MyParams.CitypaySUAllowedIP.Add(S)
                                     End If
                                 Next
-                                IP(3) = "1"
+                                IP(3) = "0"
                             Next
-                            IP(2) = "1"
+                            IP(2) = "0"
                         Next
-                        IP(1) = "1"
+                        IP(1) = "0"
                     Next
                 End If
                 IPsList.VirtualListSize = MyParams.CitypaySUAllowedIP.Count
                 IPsList.Refresh()
             End If
+            IPList.Dispose()
         Catch ex As Exception
             ErrorToLog(ex, "", False, False)
         End Try
