@@ -41,7 +41,7 @@ Public Class CitypayUA
             Dim flg As Boolean = (IPsList.SelectedIndices.Count <> 0)
             ToolStripButton8.Enabled = flg
             ToolStripButton9.Enabled = flg
-            ToolStripMenuItem6.Enabled = flg
+            ToolStripMenuItem8.Enabled = flg
             ToolStripMenuItem7.Enabled = flg
         Catch ex As Exception
         End Try
@@ -60,7 +60,7 @@ Public Class CitypayUA
             Dim lvi As New ListViewItem(MyParams.City24AllowedIP(e.ItemIndex))
             e.Item = lvi
         Catch ex As Exception
-            RetGoodItem(IPsList)
+            e.Item = RetGoodItem(IPsList)
         End Try
     End Sub
 
@@ -76,14 +76,15 @@ Public Class CitypayUA
                 If Startarr.Length = 4 And Endarr.Length = 4 Then
                     For i1 As Integer = Startarr(0) To Endarr(0)
                         Dim i1max As Integer = Endarr(1)
+                        If i1 <> Endarr(0) Then i1max = 255
                         For i2 As Integer = Startarr(1) To i1max
                             Dim i2max As Integer = Endarr(2)
-                            ' Inner octets run to 255 except on the last value of the outer octet,
-                            ' where the end address bounds them.
-                            If i2 <> Endarr(1) Then i2max = 255
+                            ' Inner octets run to 255 except when all outer octets are at their end
+                            ' values, where the end address bounds them.
+                            If i1 <> Endarr(0) Or i2 <> Endarr(1) Then i2max = 255
                             For i3 As Integer = Startarr(2) To i2max
                                 Dim i3max As Integer = Endarr(3)
-                                If i3 <> Endarr(2) Then i3max = 255
+                                If i1 <> Endarr(0) Or i2 <> Endarr(1) Or i3 <> Endarr(2) Then i3max = 255
                                 For i4 As Integer = Startarr(3) To i3max
                                     Dim ipaddr As String = ""
                                     ipaddr = CStr(i1) & "." & CStr(i2) & "." & CStr(i3) & "." & CStr(i4)
@@ -91,16 +92,17 @@ Public Class CitypayUA
                                     ' ranges add no duplicates.
                                     If MyParams.City24AllowedIP.IndexOf(ipaddr) < 0 Then MyParams.City24AllowedIP.Add(ipaddr)
                                 Next
-                                Startarr(3) = "1"
+                                Startarr(3) = "0"
                             Next
-                            Startarr(2) = "1"
+                            Startarr(2) = "0"
                         Next
-                        Startarr(1) = "1"
+                        Startarr(1) = "0"
                     Next
                 End If
                 IPsList.VirtualListSize = MyParams.City24AllowedIP.Count
                 IPsList.Refresh()
             End If
+            frm.Dispose()
         Catch ex As Exception
             ErrorToLog(ex, "", False, False)
         End Try
@@ -124,7 +126,7 @@ Public Class CitypayUA
                 MyParams.City24AllowedIP(IPsList.SelectedIndices(0)) = ipfrm.IpText.Text
             End If
             For i As Integer = MyParams.City24AllowedIP.Count - 1 To 0 Step -1
-                If CDbl(MyParams.City24AllowedIP(i)) <= 6 Then MyParams.City24AllowedIP.RemoveAt(i)
+                If Len(MyParams.City24AllowedIP(i)) <= 6 Then MyParams.City24AllowedIP.RemoveAt(i)
             Next
             IPsList.VirtualListSize = MyParams.City24AllowedIP.Count
             IPsList.Refresh()
