@@ -64,7 +64,7 @@ Public Class Citypay_Prefences
             Dim vis As Boolean = Not (IPsList.SelectedIndices.Count = 0)
             ToolStripButton8.Enabled = vis
             ToolStripButton9.Enabled = vis
-            ToolStripMenuItem6.Enabled = vis
+            ToolStripMenuItem8.Enabled = vis
             ToolStripMenuItem7.Enabled = vis
         Catch ex As Exception
         End Try
@@ -83,7 +83,7 @@ Public Class Citypay_Prefences
             lvi = New ListViewItem(MyParams.CitypayAllowedIP.Item(e.ItemIndex))
             e.Item = lvi
         Catch ex As Exception
-            RetGoodItem(IPsList)
+            e.Item = RetGoodItem(IPsList)
         End Try
     End Sub
 
@@ -92,7 +92,7 @@ Public Class Citypay_Prefences
 
     Private Sub ToolStripButton7_Click(sender As Object, e As EventArgs) Handles ToolStripButton7.Click
         Try
-            Dim IPPicker As New IP3 With {.NoFillIPRange = True}
+            Using IPPicker As New IP3 With {.NoFillIPRange = True}
             If IPPicker.ShowDialog = Windows.Forms.DialogResult.OK Then
                 ' Each address field is split into octets; the range is only expanded when both
                 ' fields give exactly four parts.
@@ -101,14 +101,15 @@ Public Class Citypay_Prefences
                 If IP1.Length = 4 And IP2.Length = 4 Then
                     For i = CInt(IP1(0)) To CInt(IP2(0))
                         Dim jMax As Integer = CInt(IP2(1))
+                        If i <> CInt(IP2(0)) Then jMax = 255
                         For j = CInt(IP1(1)) To jMax
                             Dim kMax As Integer = CInt(IP2(2))
-                            ' The inner octet runs to 255 except on the last value of the outer
-                            ' octet, where it stops at the end address.
-                            If j <> CDbl(IP2(1)) Then kMax = 255
+                            ' The inner octet runs to 255 except when all outer octets are at
+                            ' their end values, where it stops at the end address.
+                            If i <> CInt(IP2(0)) Or j <> CDbl(IP2(1)) Then kMax = 255
                             For k = CInt(IP1(2)) To kMax
                                 Dim lMax = CInt(IP2(3))
-                                If k <> CDbl(IP2(2)) Then lMax = 255
+                                If i <> CInt(IP2(0)) Or j <> CDbl(IP2(1)) Or k <> CDbl(IP2(2)) Then lMax = 255
                                 For l = CInt(IP1(3)) To lMax
                                     Dim CurIP = ""
                                     CurIP = CStr(i & "." & j & "." & k & "." & l)
@@ -116,11 +117,11 @@ Public Class Citypay_Prefences
                                     ' ranges add no duplicates.
                                     If MyParams.CitypayAllowedIP.IndexOf(CurIP) < 0 Then MyParams.CitypayAllowedIP.Add(CurIP)
                                 Next
-                                IP1(3) = "1"
+                                IP1(3) = "0"
                             Next
-                            IP1(2) = "1"
+                            IP1(2) = "0"
                         Next
-                        IP1(1) = "1"
+                        IP1(1) = "0"
                     Next
                 End If
 
@@ -128,6 +129,7 @@ Public Class Citypay_Prefences
                 IPsList.VirtualListSize = MyParams.CitypayAllowedIP.Count
                 IPsList.Refresh()
             End If
+            End Using
             
         Catch ex As Exception
             ErrorToLog(ex, "", False, False)
