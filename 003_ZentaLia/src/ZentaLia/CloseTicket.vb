@@ -11,6 +11,14 @@ Friend Class CloseTicket
     Friend WithEvents Timer1 As New Timer
     Friend NewUsr As User
 
+    Private Sub CloseTicket_FormClosed(ByVal sender As Object, ByVal e As FormClosedEventArgs) Handles Me.FormClosed
+        Timer1.Stop()
+    End Sub
+
+    Private Sub CloseTicket_Disposed(ByVal sender As Object, ByVal e As EventArgs) Handles Me.Disposed
+        Timer1.Dispose()
+    End Sub
+
     Private Sub CloseTicket_Activated(ByVal sender As Object, ByVal e As EventArgs) Handles Me.Activated
         Me.Enabled = Not Locked
         If NewUsr.PersonalInfo.UserFiles.Count > 0 Then
@@ -53,15 +61,19 @@ Friend Class CloseTicket
 
         Dim lvi As ListViewItem
         Dim i As Integer
+        Dim FailText As String = ""
+        Dim NotClosed As Boolean = False
         For i = SelectedItems.Length - 1 To 0 Step -1
-            Err.Description = ""
+            Err.Clear()
             lvi = BackLink.Items(SelectedItems(i))
             Dim USR As User = FindUSRindexFromShortGUID(CLng(If(IsNumeric(lvi.SubItems(1).Tag), lvi.SubItems(1).Tag, -1)), 0, Nothing)
             If Err.Description.Length = 0 Then
                 Dim TComm As String = If(ManyUsersPanel.Visible, "", " ticketcomment = '" & Comment.Text.Replace("\", "\\").Replace("'", "\'") & "', ")
                 Dim TComm2 As String = If(ManyUsersPanel2.Visible, "", " ticketcomment2 = '" & Comment2.Text.Replace("\", "\\").Replace("'", "\'") & "', ")
                 SQLobj.ExecuteSQL("UPDATE tickets SET " & TComm & TComm2 & " ticketstatus = " & If(CheckBox1.Checked, 1, 0) & ", closedate = '" & Now.ToString("yyyy-MM-dd HH:mm:ss") & "' WHERE id = " & lvi.Tag & ";", False)
+                If SQLobj.SQL_Status <> "ОК" Then NotClosed = True : FailText = SQLobj.SQL_Status
             End If
+            If Err.Number <> 0 Then NotClosed = True : FailText = Err.Description : Err.Clear()
             If CheckBox2.Checked Then
                 If SMS_Trigger.Checked And SMStext.Text.Trim.Length > 0 Then
                     If TelPanel.Visible = False Then
@@ -81,7 +93,7 @@ numdone:
                     End If
                 End If
                 If Mail_Trigger.Checked Then
-                    If USR.PersonalInfo.Mail.Length > 0 Then
+                    If Not IsNothing(USR) AndAlso USR.PersonalInfo.Mail.Length > 0 Then
                         Dim TMM As New Mail(USR.PersonalInfo.Mail, SMStext.Text, USR)
                         TMM.Subject = MyParams.SMSInformer.SMSSenderName
                         TMM.Yell = False
@@ -89,7 +101,7 @@ numdone:
                         th.Start()
                     End If
                 End If
-                If Agent_Trigger.Checked Then
+                If Agent_Trigger.Checked AndAlso Not IsNothing(USR) Then
                     Dim NewMSGID As Long
                     Dim RTB As New RichTextBox
                     RTB.Text = SMStext.Text
@@ -99,10 +111,12 @@ numdone:
                     RTB = Nothing
                 End If
             End If
+            If Err.Number <> 0 Then FailText = Err.Description
         Next
 
         SQLobj.ConnectionClose()
-        Me.DialogResult = DialogResult.OK
+        If FailText.Length > 0 Then MsgBox(FailText, MsgBoxStyle.Exclamation)
+        Me.DialogResult = If(NotClosed, DialogResult.Abort, DialogResult.OK)
         Me.Close()
     End Sub
 
