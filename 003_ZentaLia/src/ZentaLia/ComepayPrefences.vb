@@ -71,7 +71,7 @@ Public Class ComepayPrefences
 
             ToolStripButton8.Enabled = boo
             ToolStripButton9.Enabled = boo
-            ToolStripMenuItem6.Enabled = boo
+            ToolStripMenuItem8.Enabled = boo
             ToolStripMenuItem7.Enabled = boo
         Catch ex As Exception
         End Try
@@ -88,7 +88,7 @@ Public Class ComepayPrefences
             Dim item = New ListViewItem(MyParams.ComepayAllowedIP(e.ItemIndex))
             e.Item = item
         Catch ex As Exception
-            RetGoodItem(IPsList)
+            e.Item = RetGoodItem(IPsList)
         End Try
     End Sub
 
@@ -105,12 +105,14 @@ Public Class ComepayPrefences
                 ' still resized and refreshed.
                 If startIp2.Length = 4 And endIp2.Length = 4 Then
                     For i4 As Integer = CInt(startIp2(0)) To CInt(endIp2(0))
-                        For i3 As Integer = CInt(startIp2(1)) To CInt(endIp2(1))
+                        Dim ie3 As Integer = endIp2(1)
+                        If i4 <> endIp2(0) Then ie3 = 255
+                        For i3 As Integer = CInt(startIp2(1)) To ie3
                             Dim ie2 As Integer = endIp2(2)
-                            If i3 <> endIp2(1) Then ie2 = 255
+                            If i4 <> endIp2(0) Or i3 <> endIp2(1) Then ie2 = 255
                             For i2 As Integer = CInt(startIp2(2)) To ie2
                                 Dim ie1 As Integer = endIp2(3)
-                                If i2 <> endIp2(2) Then ie1 = 255
+                                If i4 <> endIp2(0) Or i3 <> endIp2(1) Or i2 <> endIp2(2) Then ie1 = 255
                                 For i1 As Integer = CInt(startIp2(3)) To ie1
                                     Dim outVal As String = ""
                                     outVal = i4 & "." & i3 & "." & i2 & "." & i1
@@ -118,13 +120,11 @@ Public Class ComepayPrefences
                                     ' ranges add no duplicates.
                                     If MyParams.ComepayAllowedIP.IndexOf(outVal) < 0 Then MyParams.ComepayAllowedIP.Add(outVal)
                                 Next i1
-                                ' Later passes of the inner loop start at 1, so .0 addresses are
-                                ' added only in the first block.
-                                startIp2(3) = "1"
+                                startIp2(3) = "0"
                             Next i2
-                            startIp2(2) = "1"
+                            startIp2(2) = "0"
                         Next i3
-                        startIp2(1) = "1"
+                        startIp2(1) = "0"
                     Next i4
                 End If
                 ' RetrieveVirtualItem indexes ComepayAllowedIP directly, so VirtualListSize must
@@ -132,6 +132,7 @@ Public Class ComepayPrefences
                 IPsList.VirtualListSize = MyParams.ComepayAllowedIP.Count
                 IPsList.Refresh()
             End If
+            Ip3.Dispose()
         Catch ex As Exception
             ErrorToLog(ex, "", False, False)
         End Try
