@@ -19,12 +19,14 @@ Class ConfigBallance
         Try
             BackLink.UseOutBalance = UseOutBalance.Checked
             BackLink.CheckAliveOnBallance = CheckAliveOnBallance.Checked
-            ' CInt throws on empty or non-numeric text. The error is only logged, PingHosts is not
-            ' copied, and the dialog still closes with OK.
-            BackLink.MaxPing = CInt(MaxPing.Text)
+            ' CInt throws on empty or non-numeric text. The error is logged and the dialog stays
+            ' open so the value can be corrected.
             BackLink.PingHosts = PingHosts.Text
+            BackLink.MaxPing = CInt(MaxPing.Text)
         Catch ex As Exception
             ErrorToLog(ex, "", False, False)
+            Me.DialogResult = Windows.Forms.DialogResult.None
+            Exit Sub
         End Try
         Me.DialogResult = Windows.Forms.DialogResult.OK
         Me.Close()
@@ -170,6 +172,10 @@ Class ConfigBallance
         Timer2.Enabled = True
     End Sub
 
+    Private Sub ConfigBallance_VisibleChanged(sender As Object, e As System.EventArgs) Handles Me.VisibleChanged
+        Timer2.Enabled = Me.Visible
+    End Sub
+
 #End Region
 #Region "CTRL+Enter"
     Friend WithEvents Timer2 As New Timer
@@ -246,18 +252,18 @@ Class ConfigBallance
 
 
         ' 18 px per item plus 28, capped at 600, for example 10 items give 208 px. The menu is
-        ' then kept inside the primary screen's working area.
+        ' then kept inside the working area of the screen that shows this dialog.
         Dim MenuSize As New Point(itmleft, FRMMenuDPC.Items.Count * 18 + 28)
-        Dim CurScreen As Screen = Screen.PrimaryScreen
+        Dim CurScreen As Screen = Screen.FromControl(Me)
         If MenuSize.Y > 600 Then MenuSize.Y = 600
-        If Position.X + MenuSize.X > CurScreen.WorkingArea.Width Then
-            Position.X = CurScreen.WorkingArea.Width - MenuSize.X
+        If Position.X + MenuSize.X > CurScreen.WorkingArea.Right Then
+            Position.X = CurScreen.WorkingArea.Right - MenuSize.X
         End If
         If Position.X < CurScreen.WorkingArea.X Then
             Position.X = CurScreen.WorkingArea.X
         End If
-        If Position.Y + MenuSize.Y > CurScreen.WorkingArea.Height Then
-            Position.Y = CurScreen.WorkingArea.Height - MenuSize.Y
+        If Position.Y + MenuSize.Y > CurScreen.WorkingArea.Bottom Then
+            Position.Y = CurScreen.WorkingArea.Bottom - MenuSize.Y
         End If
         FRMMenuDPC.Size = MenuSize
         FRMMenuDPC.Location = Position
