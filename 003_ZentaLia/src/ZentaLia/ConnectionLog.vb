@@ -28,10 +28,10 @@ Public Class ConnectionLog
     Sub FillList()
         On Error Resume Next
 
-        ' When the previous index array held over 999999 entries, it is rebuilt as a reversed
+        ' When the loaded log holds over 999999 rows, the index array is rebuilt as a reversed
         ' identity (3 rows give 2,1,0), header clicks are disabled and no sort runs.
-        If ConnectionIndixes.Length > 999999 Then
-            ReDim ConnectionIndixes(ConnectionIndixes.Length - 1)
+        If ConnectionList.VirtualListSize > 999999 Then
+            ReDim ConnectionIndixes(ConnectionList.VirtualListSize - 1)
             For i = 0 To ConnectionIndixes.Length - 1
                 ConnectionIndixes(ConnectionIndixes.Length - i - 1) = i
             Next
@@ -202,7 +202,7 @@ Public Class ConnectionLog
                         New System.Windows.Forms.ListViewItem(LinkedUsers(e.ItemIndex).Autorize.Client, 0))
             e.Item.Tag = If(Not AllClients.Checked, LinkedUsers(e.ItemIndex), Nothing)
         Catch ex As Exception
-            RetGoodItem(UsrList2)
+            e.Item = RetGoodItem(UsrList2)
         End Try
     End Sub
     Private Sub UsrList2_RightToLeftChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles UsrList2.RightToLeftChanged
@@ -281,6 +281,7 @@ cont1:
                 ' ahead of the time condition.
                 SearchStr.Append((If(First = True, " or ", "")) & " `user_name` = " & LinkedUsers(j).Autorize.ShortGUID) : First = True
             Next
+            If Not First Then SearchStr.Append("0")
             SearchStr.Append(") and ")
 
         End If
