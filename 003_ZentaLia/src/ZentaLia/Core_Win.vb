@@ -157,8 +157,9 @@ Module Core_Win
     Friend Sub UpdateIconInMikroAgent(IconFile As String, AgentFile As String)
         Try
             If IO.File.Exists(IconFile) Then
-                Dim IconOriginal As Image = Image.FromFile(MyParams.AgentResources(1))
-                IconInjector.InjectIcon(AgentFile, MyParams.AgentResources(1))
+                Dim IconOriginal As Image = Image.FromFile(IconFile)
+                IconOriginal.Dispose()
+                IconInjector.InjectIcon(AgentFile, IconFile)
             End If
         Catch ex As Exception
             ErrorToLog(ex, "", True)
@@ -176,7 +177,7 @@ Module Core_Win
             End If
 
             If Not IsNothing(W32ex) Then
-                ErrNumber = "[Err №" & W32ex.ErrorCode & "] "
+                ErrNumber = "[Err №" & W32ex.NativeErrorCode & "] "
             End If
         Catch
         End Try
@@ -285,6 +286,18 @@ Module Core_Win
             ' backslash.
             UpdateEXE = UpdateEXE.Replace("\\", "\")
             Try
+                ' Matches by process name only, so any process called Update is ended, wherever it
+                ' runs from.
+                For Each Proc In Process.GetProcessesByName("Update")
+                    Try
+                        Proc.Kill()
+                        Proc.WaitForExit()
+                    Catch ex As Exception
+                    End Try
+                Next
+            Catch ex As Exception
+            End Try
+            Try
                 Try
                     If IO.File.Exists(UpdateEXE) Then Kill(UpdateEXE)
                 Catch
@@ -303,20 +316,13 @@ Module Core_Win
                 FilePut(7, My.Resources.Update)
                 FileClose(7)
             Catch ex As Exception
+                Try
+                    FileClose(7)
+                Catch
+                End Try
             End Try
             Dim UpdateFTPParams As String = ConfPath & "\UpdateFiles\Update\"
             UpdateFTPParams = UpdateFTPParams.Replace("\\", "\")
-            Try
-                ' Matches by process name only, so any process called Update is ended, wherever it
-                ' runs from.
-                For Each Proc In Process.GetProcessesByName("Update")
-                    Try
-                        Proc.Kill()
-                    Catch ex As Exception
-                    End Try
-                Next
-            Catch ex As Exception
-            End Try
             Select Case Act
                 Case 0 'release
                     If IO.File.Exists(UpdateEXE) Then
@@ -368,7 +374,9 @@ Module Core_Win
     End Sub
 
     Friend Function ReverseIPLookup(ByVal ipAddress As String) As String
-        Return DnsGetPtrRecord(ipAddress & ".in-addr.arpa")
+        Dim Octets() As String = ipAddress.Split("."c)
+        Array.Reverse(Octets)
+        Return DnsGetPtrRecord(String.Join(".", Octets) & ".in-addr.arpa")
     End Function
 
     ''' <summary>
@@ -435,7 +443,7 @@ Module Core_Win
             Dim MacAddr As Byte() = New Byte(6) {}
             Dim MacAddrLen As Integer = MacAddr.Length
 
-            SendARP(inet_addr(ipAddress), 0, MacAddr, MacAddrLen)
+            If SendARP(inet_addr(ipAddress), 0, MacAddr, MacAddrLen) <> 0 Then MacAddrLen = 0
             Dim GetMACS = BitConverter.ToString(MacAddr, 0, MacAddrLen).Replace("-", ":")
             If GetMACS.Length > 0 Then
                 Return GetMACS
@@ -567,11 +575,22 @@ Module Core_Win
 
     ''' <summary>
     ''' Writes the embedded script server when the file is missing or its length differs from the
-    ''' resource; a same-length file is kept. Every running process with that name is then ended,
+    ''' resource; a same-length file is kept. Every running process with that name is first ended,
     ''' and none is started here.
     ''' </summary>
     Friend Sub UnpackScriptServer()
         Dim Path As String = ConfPath & "\Plugins\EldaTor_ScriptServer.exe"
+        Try
+            Dim PList_SSrv1 As Process() = Process.GetProcessesByName("EldaTor_ScriptServer")
+            For Each PItem In PList_SSrv1
+                Try
+                    PItem.Kill()
+                    PItem.WaitForExit()
+                Catch ex As Exception
+                End Try
+            Next
+        Catch ex As Exception
+        End Try
         Try
             If Not IO.Directory.Exists(ConfPath & "\") Then
                 MkDir(ConfPath & "\")
@@ -600,18 +619,12 @@ Unpack_FW:
             FileClose(7)
         Catch ex As Exception
             WriteToStartLog(ex)
+            Try
+                FileClose(7)
+            Catch
+            End Try
         End Try
 Skip_UnpackFW:
-        Try
-            Dim PList_SSrv1 As Process() = Process.GetProcessesByName("EldaTor_ScriptServer")
-            For Each PItem In PList_SSrv1
-                Try
-                    PItem.Kill()
-                Catch ex As Exception
-                End Try
-            Next
-        Catch ex As Exception
-        End Try
     End Sub
 
     ''' <summary>
@@ -887,7 +900,7 @@ ReSyncSRV_LoopRestart:
                                 Dim GrpIND1 = FindTISyncGroupIndex(TIUSR.Group)
                                 Dim TRF = FindTarifIndex(TIUSR.Group)
                                 If GrpIND1 >= 0 Then
-                                    TRF.TIGroup = True
+                                    If Not IsNothing(TRF) Then TRF.TIGroup = True
                                 Else
                                     ' An unknown group joins the sync list. A tariff of that name
                                     ' is created only for a non-empty name, and both indexes are
