@@ -55,6 +55,7 @@ Class CreateCards
     End Sub
     Private Sub CreateCards_Activated(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Activated, Me.Shown
         Enabled = Not Locked
+        Timer1.Enabled = True
         On Error Resume Next
         ' Starts with the first cash option when none is chosen yet.
         If CashNameCombo.SelectedIndex = -1 Then CashNameCombo.SelectedIndex = 0
@@ -97,8 +98,9 @@ Class CreateCards
         InputCore.CheckInt(sender, True, -32000, 1)
     End Sub
 
-    Private Sub CreateCards_Layout(sender As Object, e As System.Windows.Forms.LayoutEventArgs) Handles Me.Layout
-        ' Runs on every layout pass, so these boxes are reloaded from the saved config each time.
+    Private Sub CreateCards_VisibleChanged(sender As Object, e As System.EventArgs) Handles Me.VisibleChanged
+        ' These boxes are loaded from the saved config each time the dialog is shown.
+        If Not Visible Then Return
         Try
             LoginLen.Text = MyParams.CardsConfig.CardLoginLenghts
             PassLen.Text = MyParams.CardsConfig.CardPasswordLenghts
@@ -117,6 +119,10 @@ Class CreateCards
         ' at once.
         GlobalEnterDown = False
         Timer1.Enabled = True
+    End Sub
+
+    Private Sub CreateCards_FormClosed(sender As Object, e As System.Windows.Forms.FormClosedEventArgs) Handles Me.FormClosed
+        Timer1.Enabled = False
     End Sub
 
     Private Sub CreateCards_Shown(sender As Object, e As System.EventArgs) Handles Me.Shown
