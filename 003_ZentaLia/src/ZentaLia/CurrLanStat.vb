@@ -15,8 +15,9 @@ Friend Class CurrLanStat
     ''' fails, it stays False and LanAct is unchanged.
     ''' </summary>
     Friend Sub LAN_ACTIVITY()
+        Dim MTik_Local As MikroTik = Nothing
         Try
-            Dim MTik_Local As MikroTik = New MikroTik(MyConnection.GUID)
+            MTik_Local = New MikroTik(MyConnection.GUID)
             If Not IsNothing(MTik_Local.ConnectToMikroTik(False)) Then
                 If Not MTik_Local.Login(MyConnection.Login, MyConnection.Pass) Then
                     MTik_Local.Close()
@@ -35,8 +36,15 @@ Friend Class CurrLanStat
             MTik_Local.TemporaryNoWriteAPIlogs = False
             LanAct = MTik_Local.ReadToEnd
             Ended = True
+            MTik_Local.Close()
         Catch ex As Exception
             ErrorToLog(ex)
+            If Not IsNothing(MTik_Local) Then
+                Try
+                    MTik_Local.Close()
+                Catch
+                End Try
+            End If
         End Try
     End Sub
 End Class
