@@ -80,9 +80,9 @@ Partial Class DBExport
                     If IsNothing(currentUSER) Then
                         Dim paysystem As String = ""
                         '-----------Неизвестная машина-----------------------
-                        Dim paymentsumm2 As Single = CSng(x1(u)(1))
                         Dim paymentcomment1 As String = ""
                         x1(u)(1) = CSng(x1(u)(1).ToString.Replace(BadDecimalSeparator, GoodDecimalSeparator))
+                        Dim paymentsumm2 As Single = CSng(x1(u)(1))
                         GetPaymentIDandFinalAmount(UserComment, paymentsumm2, paymentcomment1, paysystem, DayFeeBefore)
                         ' A payment that matches no account is stored in unknown_payments, with
                         ' the raw account value as its comment.
@@ -449,7 +449,7 @@ Partial Class DBExport
                                         If ConsoleText(2) = "true" Then
                                             CutDaysTill1970 = True
                                         End If
-                                        If ConsoleText(5) = "true" Then
+                                        If ConsoleText.Length > 5 AndAlso ConsoleText(5) = "true" Then
                                             dontSendSMS = True
                                         End If
                                     End If
@@ -502,17 +502,18 @@ Partial Class DBExport
                               "VALUES ('" & currentUSER.Autorize.MoneyAccountOrShortGUID & "','" & DateToUNIXtime2(DateTime.Now) & "', '" & cashforadd2 & "','" & Core_Base.EscapeString(MyParams.CurrencyName) & "','" & Core_Base.EscapeString(Core_Base.Strings(323)) & "','0','" & Core_Base.EscapeString(currentUSER.Autorize.ShortGUID) & "',21, '', 0, '0','',0);", True)
                                 End If
 
-                                ' When a cashier is found, paymentcomment is overwritten with 41.
-                                ' That value, not the cashier GUID, then reaches the actionsubid
+                                ' When a cashier is found, the receipt lookup uses type 41, while
+                                ' paymentcomment keeps the cashier GUID for the actionsubid
                                 ' column of the moneys record below.
                                 Try
                                     If MyParams.UseBusinessRU Then
+                                        Dim pay_type_source As String = paymentcomment
                                         If Not IsNothing(CashierInfo) Then
-                                            paymentcomment = CStr(41)
+                                            pay_type_source = CStr(41)
                                         End If
 
                                         Dim pay_type_number As PaymentTypeID = PaymentTypeID.Unknown
-                                        If IsNumeric(paymentcomment) Then pay_type_number = CType(paymentcomment, PaymentTypeID)
+                                        If IsNumeric(pay_type_source) Then pay_type_number = CType(pay_type_source, PaymentTypeID)
                                         ' The receipt path runs only when the value is above -1. A
                                         ' non-numeric paymentcomment keeps Unknown.
                                         If pay_type_number > -1 Then
@@ -565,12 +566,13 @@ exitbusinessru:
                                 ' issue a receipt.
                                 Try
                                     If MyParams.UseInitPRO Then
+                                        Dim pay_type_source As String = paymentcomment
                                         If Not IsNothing(CashierInfo) Then
-                                            paymentcomment = CStr(41)
+                                            pay_type_source = CStr(41)
                                         End If
 
                                         Dim pay_type_number As PaymentTypeID = PaymentTypeID.Unknown
-                                        If IsNumeric(paymentcomment) Then pay_type_number = CType(paymentcomment, PaymentTypeID)
+                                        If IsNumeric(pay_type_source) Then pay_type_number = CType(pay_type_source, PaymentTypeID)
                                         If pay_type_number > -1 Then
                                             Dim curTariff = FindIndexCore.FindPaymentByGUID(currentUSER.Billing.Group.LinkedInitPRO)
                                             If Not IsNothing(curTariff) Then
@@ -690,7 +692,7 @@ nextpayment:
                                 currentUSER.Billing.LastCashAdd = Date.Now
 
                                 Dim internalcomment As String = ""
-                                Dim pay_type_string As String = ""
+                                Dim pay_type_string As String = CStr(99)
                                 Dim pay_komis As String = ""
                                 If UserComment.Contains("chaiser") Then
                                     internalcomment = Core_Base.Strings(825)
