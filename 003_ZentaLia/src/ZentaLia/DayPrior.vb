@@ -112,11 +112,19 @@ Friend Class DayPrior
     End Sub
     Friend WithEvents Timer1 As New System.Windows.Forms.Timer
 
+    Private Sub DayPrior_VisibleChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.VisibleChanged
+        Timer1.Enabled = Me.Visible
+    End Sub
+
+    Private Sub DayPrior_Disposed(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Disposed
+        Timer1.Dispose()
+    End Sub
+
     Private Sub Timer1_Tick(ByVal sender As Object, ByVal e As System.EventArgs) Handles Timer1.Tick
         On Error Resume Next
 
-        ' Timer1 is not in the components container, so it can still tick after the form is
-        ' disposed. Reading Handle then would fail.
+        ' Timer1 is not in the components container, so guard against a tick arriving after the
+        ' form is disposed. Reading Handle then would fail.
         If Me.IsDisposed Then Exit Sub
 
         ' Ctrl+Enter only confirms while this dialog is the foreground window, so keys pressed in
