@@ -8,13 +8,13 @@ Friend Class DbgFrm
     Friend MyVar
 
     ''' <summary>
-    ''' Only an array changes the row count, taken from the upper bound of dimension 1. Any other
+    ''' Only an array changes the row count, one more than the upper bound of dimension 1. Any other
     ''' value still replaces MyVar but keeps the previous count.
     ''' </summary>
     Friend Sub SetVariable(ByVal _MyVar)
         ArrayList.BeginUpdate()
         If IsArray(_MyVar) Then
-            ArrayList.VirtualListSize = UBound(_MyVar, 1)
+            ArrayList.VirtualListSize = UBound(_MyVar, 1) + 1
         End If
         MyVar = _MyVar
         ArrayList.EndUpdate()
