@@ -71,6 +71,7 @@ Friend Class DenyFRM
     Private Sub DenyFRM_Activated(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Activated
         ' While Locked is set, the whole dialog is disabled each time it is activated.
         Me.Enabled = Not Locked
+        If Not Timer1.Enabled Then Timer1.Enabled = True
     End Sub
 
     Private Sub DenyFRM_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
@@ -114,6 +115,14 @@ Friend Class DenyFRM
         On Error Resume Next
         ' Clears any Enter press left from before the dialog opened, so it cannot confirm at once.
         Timer1.Interval = 10 : GlobalEnterDown = False : Timer1.Enabled = True
+    End Sub
+
+    Private Sub DenyFRM_FormClosed(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosedEventArgs) Handles Me.FormClosed
+        Timer1.Enabled = False
+    End Sub
+
+    Private Sub DenyFRM_Disposed(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Disposed
+        Timer1.Dispose()
     End Sub
 
     Friend Sub New()
