@@ -50,15 +50,18 @@ Class Diagnose
 
 
                     Dim lgns As New List(Of String)
+                    Dim lgnPos As New List(Of Integer)
                     lgns.Add(UsersArray(y).Autorize.Login) 'add main lgn 4 processing
+                    lgnPos.Add(0)
                     For n = 1 To UsersArray(y).Autorize.IP_MAC.Count - 1
                         If UsersArray(y).Autorize.IP_MAC(n).AdditionalCrendential.Login.Length >= 3 Then
                             lgns.Add(UsersArray(y).Autorize.IP_MAC(n).AdditionalCrendential.Login)
+                            lgnPos.Add(n)
                         End If
                     Next
 
-                    ' Index 0 stands for the main login; higher values are used as positions in
-                    ' IP_MAC.
+                    ' Index 0 stands for the main login; higher values are mapped through lgnPos
+                    ' to positions in IP_MAC.
                     Dim index As Integer = 0
                     For Each lgn In lgns
                         Dim usrz As User = FindIndexCore.FindUSRindex5(lgn, MTikObjects, False, 0, -1)
@@ -73,9 +76,9 @@ OtherUser:              ' проукзывае на другого юзера - 
                             changedlogin = GetRandomString(6, MyParams.CharsToLogin)
                             UsersArray(y).Autorize.Login = changedlogin
                         Else
-                            curlogin = UsersArray(y).Autorize.IP_MAC(index).AdditionalCrendential.Login
+                            curlogin = UsersArray(y).Autorize.IP_MAC(lgnPos(index)).AdditionalCrendential.Login
                             changedlogin = GetRandomString(MyParams.LoginLenght, MyParams.CharsToLogin)
-                            UsersArray(y).Autorize.IP_MAC(index).AdditionalCrendential.Login = changedlogin
+                            UsersArray(y).Autorize.IP_MAC(lgnPos(index)).AdditionalCrendential.Login = changedlogin
                         End If
 
                         WriteToLog2("[" & MTikObjects.MyConnection.IP & ":" & MTikObjects.MyConnection.Port & "] - " & Strings(151) & " '" & curlogin & "' " & Strings(152) & " '" & changedlogin & "'")
@@ -177,18 +180,23 @@ NextLogin:
                                 curusr.Autorize.IP_MAC.RemoveAt(ipm) ' такой адрес уже занят
                                 ' Keeps at least one entry after a removal.
                                 If curusr.Autorize.IP_MAC.Count = 0 Then curusr.Autorize.IP_MAC.Add(New Settings.IP_MAC_Info("", "", 0, "", 0, curusr))
+                                Exit For
                             ElseIf IsNothing(usrZ2) = False Then ''два элемента одного Юзера
+                                Dim ipmGone As Boolean = False
                                 For ipm2 = usrZ2.Autorize.IP_MAC.Count - 1 To 0 Step -1
                                     For ipm22 = usrZ2.Autorize.IP_MAC.Count - 1 To 0 Step -1
-                                        If ipm2 <> ipm22 Then
+                                        If ipm2 <> ipm22 AndAlso ipm2 = ipm Then
                                             If usrZ2.Autorize.IP_MAC(ipm2).IP = usrZ2.Autorize.IP_MAC(ipm22).IP Then
                                                 If usrZ2.Autorize.IP_MAC(ipm2).IP.Length > 6 Then
                                                     curusr.Autorize.IP_MAC.RemoveAt(ipm)
+                                                    ipmGone = True
+                                                    Exit For
                                                 End If
                                             End If
                                         End If
                                     Next
                                 Next
+                                If ipmGone Then Exit For
                             End If
                         Next
                         ' BreakSyncOneTime2 aborts the whole pass at label 100. Resetting it means
