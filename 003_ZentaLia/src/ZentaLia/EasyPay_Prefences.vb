@@ -44,7 +44,7 @@ Public Partial Class EasyPay_Prefences
             Dim ENA As Boolean = IPsList.SelectedIndices.Count <> 0
             ToolStripButton8.Enabled = ENA
             ToolStripButton9.Enabled = ENA
-            ToolStripMenuItem6.Enabled = ENA
+            ToolStripMenuItem8.Enabled = ENA
             ToolStripMenuItem7.Enabled = ENA
         Catch ex As Exception
         End Try
@@ -76,12 +76,14 @@ Public Partial Class EasyPay_Prefences
                 Dim ipS2() As String = Split(AddIP.IpText2.Text.Trim(" "), ".")
                 If IPs.Length = 4 And ipS2.Length = 4 Then
                     For o As Integer = IPs(0) To ipS2(0)
-                        For n As Integer = IPs(1) To ipS2(1)
+                        Dim endz0 As Integer = ipS2(1)
+                        If o <> ipS2(0) Then endz0 = 255
+                        For n As Integer = IPs(1) To endz0
                             Dim endz1 As Integer = ipS2(2)
-                            If n <> ipS2(1) Then endz1 = 255
+                            If n <> ipS2(1) Or o <> ipS2(0) Then endz1 = 255
                             For m As Integer = IPs(2) To endz1
                                 Dim endz2 As Integer = ipS2(3)
-                                If m <> ipS2(2) Then endz2 = 255
+                                If m <> ipS2(2) Or n <> ipS2(1) Or o <> ipS2(0) Then endz2 = 255
                                 For i As Integer = IPs(3) To endz2
                                     Dim r As String = ""
                                     r = CStr(o) & "." & CStr(n) & "." & CStr(m) & "." & CStr(i)
@@ -90,13 +92,13 @@ Public Partial Class EasyPay_Prefences
                                     ' ranges add no duplicates.
                                     If MyParams.EasyPayAllowedIP.IndexOf(r) < 0 Then MyParams.EasyPayAllowedIP.Add(r)
                                 Next
-                                ' After the first pass, the inner octets restart at 1 rather than
+                                ' After the first pass, the inner octets restart at 0 rather than
                                 ' at the start address's value.
-                                IPs(3) = "1"
+                                IPs(3) = "0"
                             Next
-                            IPs(2) = "1"
+                            IPs(2) = "0"
                         Next
-                        IPs(1) = "1"
+                        IPs(1) = "0"
                     Next
                 End If
                 ' In virtual mode the list shows only VirtualListSize rows, so it must follow the
@@ -104,6 +106,7 @@ Public Partial Class EasyPay_Prefences
                 IPsList.VirtualListSize = MyParams.EasyPayAllowedIP.Count
                 IPsList.Refresh()
             End If
+            AddIP.Dispose()
         Catch ex As Exception
             ErrorToLog(ex)
         End Try
