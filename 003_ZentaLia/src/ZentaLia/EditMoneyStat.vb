@@ -36,6 +36,11 @@ Class EditMoneyStat
     Private Sub EditMoneyStat_Activated(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Activated
         ' The dialog takes no input while Locked is set.
         Me.Enabled = Not Locked
+        Timer1.Enabled = True
+    End Sub
+
+    Private Sub EditMoneyStat_FormClosed(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosedEventArgs) Handles Me.FormClosed
+        Timer1.Stop()
     End Sub
 
     ''' <summary>
@@ -137,7 +142,7 @@ Class EditMoneyStat
             summa = CStr(InputBox(Strings(448) & ":")).Replace(BadDecimalSeparator, GoodDecimalSeparator)
             If IsNumeric(summa) AndAlso IsNumeric(Me.Summ.Text.Replace(BadDecimalSeparator, GoodDecimalSeparator)) Then
 
-                Me.Summ.Text = CStr(CSng(Me.Summ.Text.Replace(BadDecimalSeparator, GoodDecimalSeparator)) + CSng(summa))
+                Me.Summ.Text = CStr(CDec(Me.Summ.Text.Replace(BadDecimalSeparator, GoodDecimalSeparator)) + CDec(summa))
             End If
         Catch ex As Exception
             ErrorToLog(ex)
