@@ -305,7 +305,7 @@ Friend Class EmailPayLog
             Dim MS As New MsgConfirm
 
             Dim tmp As ListViewItem = EmailsList.Items.Item(EmailsList.SelectedIndices(0))
-            MS.RichTextBox1.Text = tmp.SubItems(1).Text
+            MS.RichTextBox1.Text = tmp.SubItems(If(SMS_Log, 2, 1)).Text
             MS.OKButton.Text = Strings(1191)
             MS.RichTextBox1.ReadOnly = True
             MS.RichTextBox1.ShortcutsEnabled = True
@@ -361,11 +361,14 @@ Friend Class EmailPayLog
                     If Not SQLObj.isConnected Then
                         ToolStripButton3.Enabled = True
                         Cursor = Cursors.Default
+                        BeginWork.Close()
+                        BeginWork.Dispose()
                         MsgBox(Strings(770), MsgBoxStyle.Exclamation)
                         Exit Sub
                     End If
                 End If
                 EmailsList.BeginUpdate()
+                Try
                 ' The selected indices are copied before any query runs. Reading Items(Index) in
                 ' virtual mode calls RetrieveVirtualItem, which supplies the Tag.
                 Dim Arr(EmailsList.SelectedIndices.Count - 1) As Integer
@@ -406,9 +409,11 @@ Friend Class EmailPayLog
                 ' The list is reloaded so deleted rows disappear.
                 ToolStripButton3_Click(Me, Nothing)
                 EmailsList.Refresh()
-                EmailsList.EndUpdate()
-                BeginWork.Close()
-                BeginWork.Dispose()
+                Finally
+                    EmailsList.EndUpdate()
+                    BeginWork.Close()
+                    BeginWork.Dispose()
+                End Try
                 BeginWork = Nothing
             End If
         Catch ex As Exception
