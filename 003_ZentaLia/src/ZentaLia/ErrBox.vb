@@ -41,14 +41,14 @@ Class ErrBox
     Private Sub Button2_Click(sender As Object, e As EventArgs) Handles Button2.Click
         Try
             Dim mail As String = InputBox(Core.Strings(532))
-            Dim wc As New System.Net.WebClient
+            Using wc As New System.Net.WebClient
             Dim result As String = ""
             Dim finfo = New System.IO.FileInfo(Application.ExecutablePath)
             With wc
 
                 ' An empty address, including the empty string InputBox returns on Cancel, is sent
                 ' as "REPORT", so the report still goes out.
-                result = .DownloadString("http://bugreports.example/addbug.php?bugtext=Version: " + Application.ProductVersion.ToString() + CStr(0) + " (" + Core.Strings(533) + CStr(finfo.LastWriteTime) + ")" + vbNewLine + ErrText.Text + vbNewLine + FullErrText.Text + "&mail=" + If(mail.Length = 0, "REPORT", mail))
+                result = .DownloadString("http://bugreports.example/addbug.php?bugtext=" + System.Uri.EscapeDataString("Version: " + Application.ProductVersion.ToString() + CStr(0) + " (" + Core.Strings(533) + CStr(finfo.LastWriteTime) + ")" + vbNewLine + ErrText.Text + vbNewLine + FullErrText.Text) + "&mail=" + System.Uri.EscapeDataString(If(mail.Length = 0, "REPORT", mail)))
                 If Not (Core.QUIET_START) Then
                     If result.Length > 0 Then
                         MsgBox(result, MsgBoxStyle.Information)
@@ -57,6 +57,7 @@ Class ErrBox
                 ' Closes only after the request returns; on an exception the dialog stays open.
                 Me.Close()
             End With
+            End Using
         Catch ex As Exception
             If Not (Core.QUIET_START) Then
                 Core.MsgBox3(ex)
