@@ -433,7 +433,7 @@ PortFeeAdded:
                                     If OnlyReturnComment Then Return String.Format(Strings(formatIndex), mn) &
                                         If(CurScheduledPay.Comment.Trim.Length > 0, " (" & CurScheduledPay.Comment & ")", "")
 
-                                    comment = String.Format(EscapeString(Strings(formatIndex)), mn) &
+                                    comment = String.Format(EscapeString(Strings(formatIndex)), EscapeString(mn)) &
                                         If(CurScheduledPay.Comment.Trim.Length > 0, " (" & EscapeString(CurScheduledPay.Comment) & ")", "")
                                 End If
 
