@@ -35,14 +35,16 @@ Partial Class FeeMonitor
                     Dim PrevSVCDate As Date = Now
                     Dim PeriodStartDate As Date = Now
                     If SVC.PayAfterDay2 = Settings.CustomServiceInfo.ServicePaymentType.WithFee Then
-                        ' In this branch PeriodStartDate stays Now, so DD equals the days
-                        ' remaining and the share below comes to 1 whenever DD is positive.
+                        ' In this branch PeriodStartDate is the previous fee date, or Now when
+                        ' no fee date has been set yet for a monthly or creation-date tariff.
                         PrevSVCDate = Usr.Billing.FeeDate.Date
                         If IsNothing(TIND) Then TIND = Usr.Billing.Tarif
                         ' Nothing here is Date.MinValue, meaning no fee date has been set yet.
                         If PrevSVCDate = Nothing And (TIND.DayOrMonthCost = Settings.TarifInfo.TariffPaymentType.Everymonth Or
                             TIND.DayOrMonthCost = Settings.TarifInfo.TariffPaymentType.FromCreationDate) Then
                             PeriodStartDate = Now
+                        Else
+                            PeriodStartDate = PrevSVCDate
                         End If
                     Else
                         PrevSVCDate = GetPrevServiceFeeDateFromDate(Usr, SVC, Now, False)
