@@ -98,6 +98,8 @@ Module FillSaveCore
             Loop
         Catch ex As Exception
             ErrorToLog(ex, "", False, True)
+        Finally
+            TAS.Dispose()
         End Try
     End Sub
     Friend Sub EditTimeSpan(TimeList As ListView, Optional ByVal A As Boolean = False)
@@ -184,6 +186,8 @@ Module FillSaveCore
             Loop
         Catch ex As Exception
             ErrorToLog(ex, "", False, True)
+        Finally
+            TAS.Dispose()
         End Try
     End Sub
     ''' <summary>
