@@ -35,7 +35,9 @@ Namespace ZentaLia
 
                 ' AcceptTcpClient blocks this thread until a client connects. One greeting is then
                 ' sent and Go returns.
-                Send(Tlister.AcceptTcpClient, "I'm your brother!")
+                Dim Client As Net.Sockets.TcpClient = Tlister.AcceptTcpClient
+                Send(Client, "I'm your brother!")
+                Client.Close()
 
             End If
 
