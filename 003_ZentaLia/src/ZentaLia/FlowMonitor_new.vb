@@ -41,9 +41,13 @@ Namespace ZentaLia
             MyFlowMonitorCore.FillIPRange()
           End If
 
-          MyFlowMonitorCore.ProcessPacket(data)
-          ' The next receive is started only after a packet is processed without error, so an
-          ' exception logged below ends this listener's receive loop.
+          Try
+            MyFlowMonitorCore.ProcessPacket(data)
+          Catch ex As Exception
+            Core_Base.ErrorToLog(ex, "", False, False, False)
+          End Try
+          ' The next receive is started even when a packet fails to process, so one such
+          ' packet does not end this listener's receive loop.
           UDP.BeginReceive(New AsyncCallback(AddressOf Me.ReceiveCallback), Me)
         Catch e As Exception
           Core_Base.ErrorToLog(e, "", False, False, False)
