@@ -65,7 +65,7 @@ Namespace ZentaLia
 
                     ElseIf UseNoFilter And FilterListNo.Count > 0 Then
 
-                        If Core.CheckIpFromFilter(FiltersIntListYes, FlowDATA(i).IP) Then Continue For
+                        If Core.CheckIpFromFilter(FiltersIntListNo, FlowDATA(i).IP) Then Continue For
 
                     End If
 
