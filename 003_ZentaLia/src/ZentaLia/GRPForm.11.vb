@@ -8,9 +8,10 @@ Partial Class GRPForm
     ''' rather than raised to the caller.
     ''' </summary>
     Private Sub ToolStripButton20_Click_1(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ToolStripButton20.Click
+        Dim FT As AddTurboOrCredit = Nothing
         Try
 
-            Dim FT As New AddTurboOrCredit
+            FT = New AddTurboOrCredit
             FT.Text = Strings(499 + 8)
             FT.Tag = 0
             FT.NameText.Tag = ""
@@ -288,6 +289,8 @@ Partial Class GRPForm
 
         Catch ex As Exception
             ErrorToLog(ex, "", False, True)
+        Finally
+            If FT IsNot Nothing Then FT.Dispose()
         End Try
     End Sub
 
