@@ -9,12 +9,13 @@ Partial Friend Class GRPForm
     ''' writes the values back and flags the matching set for resending.
     ''' </summary>
     Private Sub ToolStripButton21_Click_1(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ToolStripButton21.Click
+        Dim editForm As AddTurboOrCredit = Nothing
         Try
             ' Only the first selected item is edited, and nothing happens when no item is
             ' selected.
             If ServicesList.SelectedIndices.Count = 0 Then Exit Sub
 
-            Dim editForm As New AddTurboOrCredit
+            editForm = New AddTurboOrCredit
 
             Dim i As Integer
             Dim LI As ListViewItem = ServicesList.Items(ServicesList.SelectedIndices(0))
@@ -270,6 +271,7 @@ Partial Friend Class GRPForm
 
                         editForm.OnCommands5.Text = ri.OnCommands
                         editForm.OffCommands5.Text = ri.OffCommands
+                    Else : Exit Sub
                     End If
 
                 Case 5
@@ -643,6 +645,8 @@ Partial Friend Class GRPForm
             ErrorToLog(ex, "", False, True)
 
 
+        Finally
+            If Not IsNothing(editForm) Then editForm.Dispose()
         End Try
     End Sub
 
