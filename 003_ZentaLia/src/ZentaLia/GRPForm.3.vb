@@ -417,8 +417,10 @@ Partial Friend Class GRPForm
                 If IDX >= 0 Then
                     Try
                         If MyParams.SMSCards(IDX).CardType = SMScard.smspilot_ru Then
-                            Dim WB As New WebClient
-                            Dim RET As Object = WB.DownloadString("http://smspilot.ru/api.php?balance=sms&apikey=" & Crets.Tag)
+                            Dim RET As Object
+                            Using WB As New WebClient
+                                RET = WB.DownloadString("http://smspilot.ru/api.php?balance=sms&apikey=" & Crets.Tag)
+                            End Using
                             ' A reply that is not a number marks the card as not alive with
                             ' balance 0.
                             If Not CheckNumeric(CStr(RET)) Then
