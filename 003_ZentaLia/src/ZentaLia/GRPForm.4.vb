@@ -53,9 +53,9 @@ Partial Friend Class GRPForm
                 Dim Raz As Int32 = FindIndexCore.FindSMSCardIndex(.Items(.SelectedIndices(i)).Text, "")
                 If Raz >= 0 Then
                     If Core.MyParams.SMSCards(Raz).Active = True Then
-                        ' The active flag is handed to the card at index 0 before the active card
-                        ' is removed.
-                        Core.MyParams.SMSCards(0).Active = True
+                        ' The active flag is handed to the card that will be at index 0 once the
+                        ' active card is removed.
+                        Core.MyParams.SMSCards(If(Raz = 0, 1, 0)).Active = True
                     End If
                     Core.MyParams.SMSCards.RemoveAt(Raz)
                 End If
