@@ -185,11 +185,11 @@ Partial Friend Class GRPForm
                         ' hour with nothing added.
                         If findhour = True Then NextRun = NextRun.AddHours(hours)
                     Else
-                        ' If a flagged hour is found at or after the current hour, the hour count
-                        ' is not added. The time becomes the truncated hour plus Period plus
+                        ' If a later hour is flagged, the hour count is added. If the current hour
+                        ' itself is flagged, the time becomes the truncated hour plus Period plus
                         ' LastRun's minute: at 14:37 with Period 60 and LastRun minute 15 this
                         ' gives 15:15.
-                        NextRun = NextRun.AddMinutes(sch.Sheduler.Period).AddMinutes(sch.LastRun.Minute)
+                        If hours > 0 Then NextRun = NextRun.AddHours(hours) Else NextRun = NextRun.AddMinutes(sch.Sheduler.Period).AddMinutes(sch.LastRun.Minute)
                     End If
                 End If
                 ' The date is turned into text in the current culture's format. With the scheduler
