@@ -130,7 +130,7 @@ Partial Friend Class GRPForm
                     ' A pass happens only if the last selected row is not already the bottom row,
                     ' so the whole block stops at the end and no single row moves past it.
                     If TarifsList.Items(TarifsList.SelectedIndices(TarifsList.SelectedIndices.Count - 1)).Index < TarifsList.Items.Count - 1 Then
-                        For i = 0 To TarifsList.SelectedIndices.Count - 1
+                        For i = TarifsList.SelectedIndices.Count - 1 To 0 Step -1
                             ' Archived tariffs are never moved.
                             If MyParams.Tarifs(TarifsList.SelectedIndices(i)).Archive Then Continue For
                             BufIndex = TarifsList.SelectedIndices(i)
