@@ -295,7 +295,7 @@ Partial Friend Class GRPForm
                     ' The data is swapped in MyParams and the selection is moved with it. The same
                     ' entries stay selected, and the next step's edge check sees their new
                     ' positions.
-                    For j = 0 To GroupsList.SelectedIndices.Count - 1
+                    For j = GroupsList.SelectedIndices.Count - 1 To 0 Step -1
                         idx = GroupsList.SelectedIndices(j)
                         tmp_info = MyParams.Groups.Item(idx + 1)
                         MyParams.Groups.Item(idx + 1) = MyParams.Groups.Item(idx)
@@ -346,7 +346,7 @@ Partial Friend Class GRPForm
             For i = 0 To Directional
                 If i = Directional Then Exit For
                 If ScriptsList.Items(ScriptsList.SelectedIndices(ScriptsList.SelectedIndices.Count - 1)).Index < ScriptsList.Items.Count - 1 Then
-                    For j = 0 To ScriptsList.SelectedIndices.Count - 1
+                    For j = ScriptsList.SelectedIndices.Count - 1 To 0 Step -1
                         idx = ScriptsList.SelectedIndices(j)
                         tmp_info = MyParams.ScriptsList.Item(idx + 1)
                         MyParams.ScriptsList.Item(idx + 1) = MyParams.ScriptsList.Item(idx)
@@ -391,7 +391,7 @@ Partial Friend Class GRPForm
             For i = 0 To Directional
                 If i = Directional Then Exit For
                 If DenyList.Items(DenyList.SelectedIndices(DenyList.SelectedIndices.Count - 1)).Index < DenyList.Items.Count - 1 Then
-                    For j = 0 To DenyList.SelectedIndices.Count - 1
+                    For j = DenyList.SelectedIndices.Count - 1 To 0 Step -1
                         idx = DenyList.SelectedIndices(j)
                         tmp_info = MyParams.DenyList.Item(idx + 1)
                         MyParams.DenyList.Item(idx + 1) = MyParams.DenyList.Item(idx)
