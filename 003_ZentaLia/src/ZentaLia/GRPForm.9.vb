@@ -17,7 +17,7 @@ Partial Friend Class GRPForm
                 For g As Integer = 0 To Directional
                     If g = Directional Then Exit For
                     If LansList.Items(LansList.SelectedIndices(LansList.SelectedIndices.Count - 1)).Index < LansList.Items.Count - 1 Then
-                        For Q = 0 To LansList.SelectedIndices.Count - 1
+                        For Q = LansList.SelectedIndices.Count - 1 To 0 Step -1
                             I = LansList.SelectedIndices(Q)
                             ' The entry is swapped with its neighbour, and the selection follows
                             ' it, so the item stays selected after the move.
@@ -372,7 +372,7 @@ Partial Friend Class GRPForm
                     ' The bound is ClientServices.Count - 1, so a service never swaps into the
                     ' turbo, delayed-pay or reserving rows that follow it.
                     If ServicesList.Items(ServicesList.SelectedIndices(ServicesList.SelectedIndices.Count - 1)).Index < MyParams.ClientServices.Count - 1 Then
-                        For Q = 0 To ServicesList.SelectedIndices.Count - 1
+                        For Q = ServicesList.SelectedIndices.Count - 1 To 0 Step -1
                             I = ServicesList.SelectedIndices(Q)
                             T = MyParams.ClientServices(I + 1)
                             MyParams.ClientServices(I + 1) = MyParams.ClientServices(I)
