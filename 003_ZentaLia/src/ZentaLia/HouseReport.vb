@@ -231,16 +231,16 @@ nxti:
             Dim KVTMPar() As String = AddressComponents(3).ToArray
             Dim KVTPARINT(KVTMPar.Length - 1) As Integer
             For i = 0 To KVTMPar.Length - 1
-                If IsNumeric(KVTMPar(i)) Then
-                    KVTPARINT(i) = CInt(KVTMPar(i))
+                If IsNumeric(Split(KVTMPar(i), "||")(0)) Then
+                    KVTPARINT(i) = CInt(Split(KVTMPar(i), "||")(0))
                 Else
                     Array.Sort(KVTMPar)
                     KvartiraItems.AddRange(KVTMPar)
                     GoTo nxtk
                 End If
             Next i
-            Array.Sort(KVTPARINT)
-            For Each CCC As Integer In KVTPARINT
+            Array.Sort(KVTPARINT, KVTMPar)
+            For Each CCC As String In KVTMPar
                 KvartiraItems.Add(CCC)
             Next
 nxtk:
@@ -409,7 +409,7 @@ nxtk:
             Dim s As String = If(User.PersonalInfo.Address.Length > User.PersonalInfo.Address2.Length, User.PersonalInfo.Address, User.PersonalInfo.Address2)
             Dim win1251Bytes As Byte() = win1251Enc.GetBytes(s)
             Dim utf8Bytes As Byte() = System.Text.Encoding.Convert(win1251Enc, Utf8Enc, win1251Bytes)
-            adr = win1251Enc.GetString(utf8Bytes)
+            adr = win1251Enc.GetString(utf8Bytes).Replace("&", "%26").Replace("#", "%23")
 
             ' Trailing slashes are trimmed so joining with "/map/..." gives a single slash.
             .AdrNavigate = MyParams.PaySite.TrimEnd("/"c)
@@ -431,7 +431,7 @@ nxtk:
             Dim win1251Enc As System.Text.Encoding = System.Text.Encoding.GetEncoding("windows-1251")
             Dim win1251Bytes As Byte() = win1251Enc.GetBytes(CurCity & ", " & CurStreet & ", " & CurHome)
             Dim utf8Bytes As Byte() = System.Text.Encoding.Convert(win1251Enc, Utf8Enc, win1251Bytes)
-            adr = win1251Enc.GetString(utf8Bytes)
+            adr = win1251Enc.GetString(utf8Bytes).Replace("&", "%26").Replace("#", "%23")
 
             .AdrNavigate = MyParams.PaySite.TrimEnd("/"c)
             .Usr = "/map/index.php?addr=" & adr
