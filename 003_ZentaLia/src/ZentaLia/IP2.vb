@@ -107,6 +107,10 @@ Friend Class IP2
         Timer1.Enabled = True
     End Sub
 
+    Private Sub IP2_VisibleChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.VisibleChanged
+        Timer1.Enabled = Me.Visible
+    End Sub
+
     Private Sub IpText2_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles IpText2.KeyPress
         Core.CheckMyIP(sender, e)
     End Sub
