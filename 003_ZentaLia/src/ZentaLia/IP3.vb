@@ -55,6 +55,8 @@ Public Class IP3
                 MsgBox(Strings(312), MsgBoxStyle.Exclamation)
                 IpText2.SelectAll()
                 IpText2.Focus()
+                ' An empty end is filled in below.
+                If IpText2.Text.Length > 0 Then e.Cancel = True
             End If
             Dim ip1 As Long = ConvertIPtoINT2(IpText.Text)
             Dim ip2 As Long
@@ -97,6 +99,15 @@ Public Class IP3
         Timer1.Interval = 10
         GlobalEnterDown = False
         Timer1.Enabled = True
+    End Sub
+
+    Private Sub IP3_VisibleChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.VisibleChanged
+        Timer1.Enabled = Me.Visible
+    End Sub
+
+    Private Sub IP3_Disposed(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Disposed
+        Timer1.Stop()
+        Timer1.Dispose()
     End Sub
 
     Private Sub Timer1_Tick(ByVal sender As Object, ByVal e As System.EventArgs) Handles Timer1.Tick
