@@ -18,8 +18,8 @@ Class IPLog
 
         ' Above 999999 rows no sort is built. Rows are shown in reverse query order, and header
         ' clicks are turned off.
-        If IP_Indixes.Length > 999999 Then
-            ReDim IP_Indixes(IP_Indixes.Length - 1)
+        If IPList.VirtualListSize > 999999 Then
+            ReDim IP_Indixes(IPList.VirtualListSize - 1)
             For i As Integer = 0 To IP_Indixes.Length - 1
                 IP_Indixes(IP_Indixes.Length - i - 1) = i
             Next
@@ -214,7 +214,7 @@ Class IPLog
             End If
             e.Item.Tag = If(Not AllClients.Checked, LinkedUsers(e.ItemIndex), Nothing)
         Catch ex As Exception
-            RetGoodItem(UsrList2)
+            e.Item = RetGoodItem(UsrList2)
         End Try
 
 
@@ -528,9 +528,9 @@ SkipConnect:
             DragStartedY = 9999
             Btn1Down = False
             If DragOverList And (UsrList2.SelectedIndices.Count > 0) Then
-                ' Expects MouseMove to have saved the arrow cursor, which it does whenever a drag
-                ' starts with a selection.
-                SetSystemCursor(SavedCursor.Handle, OCR_NORMAL)
+                ' MouseMove saves the arrow cursor when a drag starts with a selection, but may
+                ' already have restored it and cleared SavedCursor.
+                If Not IsNothing(SavedCursor) Then SetSystemCursor(SavedCursor.Handle, OCR_NORMAL)
                 SavedCursor = Nothing
                 УдалитьИзОтчётаToolStripMenuItem_Click(Me, Nothing)
             End If
