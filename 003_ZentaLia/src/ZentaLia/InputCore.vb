@@ -29,7 +29,7 @@ Partial Module InputCore
         Try
             If Num.Contains(BadDecimalSeparator) Then Num = Num.Replace(BadDecimalSeparator, GoodDecimalSeparator)
             If Not IsNumeric(Num) Then Return Bad_Data_Color
-            If (MaxVal > -32000 And CSng(Num) > MaxVal) Or (MinVal < 32000 And CInt(Num) < MinVal) Then Return Bad_Data_Color
+            If (MaxVal > -32000 And CSng(Num) > MaxVal) Or (MinVal < 32000 And CSng(Num) < MinVal) Then Return Bad_Data_Color
             If Positive And CSng(Num) < 0 Then Return Bad_Data_Color
         Catch ex As Exception
             ErrorToLog(ex)
