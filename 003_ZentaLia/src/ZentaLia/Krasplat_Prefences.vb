@@ -20,6 +20,10 @@ Public Class Krasplat_Prefences
         Timer1.Enabled = True
     End Sub
 
+    Private Sub Krasplat_Prefences_FormClosed(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosedEventArgs) Handles Me.FormClosed
+        Timer1.Stop()
+    End Sub
+
     Friend WithEvents Timer1 As System.Windows.Forms.Timer = New System.Windows.Forms.Timer()
     Private Sub Timer1_Tick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Timer1.Tick
         On Error Resume Next
@@ -46,6 +50,7 @@ Public Class Krasplat_Prefences
 
     Private Sub Krasplat_Prefences_Activated(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Activated
         Me.Enabled = Not Locked
+        Timer1.Enabled = True
         EnableDoubleBuffer(Me.IPsList)
     End Sub
 
@@ -59,7 +64,7 @@ Public Class Krasplat_Prefences
             Dim myCheck = Not (IPsList.SelectedIndices.Count = 0)
             ToolStripButton8.Enabled = myCheck
             ToolStripButton9.Enabled = myCheck
-            ToolStripMenuItem6.Enabled = myCheck
+            ToolStripMenuItem8.Enabled = myCheck
             ToolStripMenuItem7.Enabled = myCheck
         Catch ex As Exception
 
@@ -82,7 +87,7 @@ Public Class Krasplat_Prefences
     Private Sub ToolStripButton7_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ToolStripButton7.Click
         Try
 
-            Dim FormIP3 As New IP3
+            Using FormIP3 As New IP3
             FormIP3.NoFillIPRange = True
 
             If FormIP3.ShowDialog() = Windows.Forms.DialogResult.OK Then
@@ -96,14 +101,15 @@ Public Class Krasplat_Prefences
                 If myIPstr.Length = 4 And myIPstr2.Length = 4 Then
                     For myIPsrc1 As Integer = myIPstr(0) To myIPstr2(0)
                         Dim MaxV2 As Integer = myIPstr2(1)
+                        If myIPsrc1 <> myIPstr2(0) Then MaxV2 = 255
                         For myIPsrc2 As Integer = myIPstr(1) To MaxV2
                             Dim MaxV3 As Integer = myIPstr2(2)
                             ' Until this octet reaches the end address's value, the next octet
                             ' runs up to 255.
-                            If myIPsrc2 <> myIPstr2(1) Then MaxV3 = 255
+                            If myIPsrc2 <> myIPstr2(1) Or myIPsrc1 <> myIPstr2(0) Then MaxV3 = 255
                             For myIPsrc3 As Integer = myIPstr(2) To MaxV3
                                 Dim MaxV4 As Integer = myIPstr2(3)
-                                If myIPsrc3 <> myIPstr2(2) Then MaxV4 = 255
+                                If myIPsrc3 <> myIPstr2(2) Or myIPsrc2 <> myIPstr2(1) Or myIPsrc1 <> myIPstr2(0) Then MaxV4 = 255
                                 For myIPsrc4 As Integer = myIPstr(3) To MaxV4
                                     Dim MyIP As String = ""
 
@@ -114,19 +120,18 @@ Public Class Krasplat_Prefences
                                         MyParams.KrasplatAllowedIP.Add(MyIP)
                                     End If
                                 Next
-                                ' Every pass after the first starts this octet at 1, so an address
-                                ' ending in 0 comes only from the start address itself.
-                                myIPstr(3) = "1"
+                                myIPstr(3) = "0"
                             Next
-                            myIPstr(2) = "1"
+                            myIPstr(2) = "0"
                         Next
-                        myIPstr(1) = "1"
+                        myIPstr(1) = "0"
                     Next
                 End If
 
                 IPsList.VirtualListSize = MyParams.KrasplatAllowedIP.Count
                 IPsList.Refresh()
             End If
+            End Using
 
         Catch ex As Exception
             ErrorToLog(ex, "", False, False)
