@@ -94,10 +94,10 @@ Partial Class LanFRM
                 ResolveHost_Tread.Start()
                 BackLink.VirtualListSize = MyParams.LansList.Count
                 BackLink.Refresh()
+                Dim P As String = "EDIT_LAN_LIST=" & NameText.Text & "||" & NameText.Tag & "||" & _
+                    LansList.Text & "||" & MyParams.LansList.Item(ItenIndex).GUID
+                MyParams.ActionStack.Add(P)
             End If
-            Dim P As String = "EDIT_LAN_LIST=" & NameText.Text & "||" & NameText.Tag & "||" & _
-                LansList.Text & "||" & MyParams.LansList.Item(ItenIndex).GUID
-            MyParams.ActionStack.Add(P)
             If Not IsNothing(SVCc) Then SVCc.NeeedToResend_Lans = True
             DialogResult = Windows.Forms.DialogResult.OK : Me.Close()
         End If
