@@ -201,7 +201,7 @@ Friend Class LineLoad
                         End With
 
                         With MenuButtons.Items
-                            .Add(HeaderButton)
+                            .Add(HeaderButton2)
                             .Add(HeaderButton)
                         End With
 
@@ -382,7 +382,7 @@ Friend Class LineLoad
             Application.DoEvents()
             Dim xt As String = ""
             xt = CDate((MyData.AddHours(Mzoom.Value))).ToString
-            PrevHour = If(PrevHour <> -1, Mzoom.Value, Now.Hour)
+            PrevHour = Mzoom.Value
             ToolTip1.SetToolTip(Mzoom, xt)
             ToolTip1.IsBalloon = False
             ToolTip1.Show(xt, Mzoom, New Point(Mzoom.Width \ 4, 20), 1500)
@@ -455,9 +455,10 @@ Friend Class LineLoad
         If Mhour.Checked Then
             NoRedraw = True
             Mzoom.Minimum = 0
-            Mzoom.Maximum = 23
             Dim z As Integer = Mzoom.Value
             Mzoom.Value = If(PrevHour <> -1, PrevHour, Now.Hour)
+            ' Set after the value, so a day above 23 is not clamped into PrevHour.
+            Mzoom.Maximum = 23
             If Not MyParams.SaveSpeeds Then
                 MsgBox(Strings(417), vbInformation)
                 Dim qq As New MyConfig()
@@ -491,7 +492,7 @@ Friend Class LineLoad
             End If
         End If
         If Not MyParams.SaveSpeeds Then
-            Exit Sub
+            GoTo 777
         End If
 
         Me.Cursor = Cursors.WaitCursor
@@ -524,7 +525,7 @@ Friend Class LineLoad
         End If
 
         If Mhour.Checked Then
-            Mzoom.Maximum = 24
+            Mzoom.Maximum = 23
             Mzoom.Minimum = 0
             ProgressBox.Visible = True
             Application.DoEvents()
@@ -553,7 +554,7 @@ Friend Class LineLoad
             ' Only the first row seen for each minute is used; rows45 marks minutes already
             ' filled, so rowsY1 and rowsY2 hold at most one speed per minute, indexed 0 to 59 by
             ' the row's minute.
-            For j As Integer = 0 To 59
+            For j As Integer = 0 To temp.Count - 1
                 ' On a break the curves stay cleared and only the redraw at 666 runs.
                 If BreakCreationGraph Then
                     BreakCreationGraph = False
@@ -638,13 +639,13 @@ Friend Class LineLoad
             If IsNothing(temp) Then
                 GoTo 777
             End If
-            For j As Integer = 0 To 23
+            For j As Integer = 0 To temp.Count - 1
                 If BreakCreationGraph Then
                     BreakCreationGraph = False
                     GoTo 667
                 End If
                 Dim xx As Date = temp.Item(j)(3)
-                Dim yy As Integer = xx.Minute
+                Dim yy As Integer = xx.Hour
                 If Not rows45(yy) Then
                     rows45(yy) = True
                     Dim BytesIn As Single = CSng(temp.Item(j)(1).ToString.Replace(BadDecimalSeparator, GoodDecimalSeparator))
@@ -675,7 +676,7 @@ Friend Class LineLoad
                     End If
                 End If
             Next
-            For i As Integer = 0 To 59
+            For i As Integer = 0 To 23
                 myPane.CurveList(0).AddPoint(i, rowsY1(i))
                 myPane.CurveList(1).AddPoint(i, rowsY2(i))
             Next
