@@ -317,14 +317,15 @@ Friend Class LiqPayPrefences
                     ' Catch below.
                     For i = CInt(begin(0)) To CInt(endof(0))
                         Dim MyEndOf2 As Integer = CInt(endof(1))
+                        If i <> CInt(endof(0)) Then MyEndOf2 = 255
                         For ii = CInt(begin(1)) To MyEndOf2
                             Dim MyEndOf3 As Integer = CInt(endof(2))
                             ' Every octet run except the one matching the end octet runs up to
                             ' 255.
-                            If ii <> endof(1) Then MyEndOf3 = 255
+                            If i <> CInt(endof(0)) Or ii <> CInt(endof(1)) Then MyEndOf3 = 255
                             For iii = CInt(begin(2)) To MyEndOf3
                                 Dim MyEndOf4 As Integer = CInt(endof(3))
-                                If iii <> endof(2) Then MyEndOf4 = 255
+                                If i <> CInt(endof(0)) Or ii <> CInt(endof(1)) Or iii <> CInt(endof(2)) Then MyEndOf4 = 255
                                 For iiii = CInt(begin(3)) To MyEndOf4
                                     Dim IP As String = ""
 
@@ -349,6 +350,9 @@ Friend Class LiqPayPrefences
                 IPsList.VirtualListSize = MyParams.LiqPayAllowedIP.Count
                 IPsList.Refresh()
             End If
+
+            IP3F.Dispose()
+            IP3F = Nothing
         Catch ex As Exception
             ErrorToLog(ex, "", False, False)
         End Try
