@@ -37,6 +37,7 @@ Class MT_Base
                 Else
                     ReFillMikroTiks(0, TikActionInfo.Edit)
                 End If
+            Next
                 If MT_Objs.Count > 0 And NeedWait Then
                     Dim fInitAllMT_Objs As Boolean = False
                     Dim fRefreshTime As Boolean = False
@@ -44,7 +45,6 @@ Class MT_Base
                     If fInitAllMT_Objs Then ReFillMikroTiks(0, TikActionInfo.Edit)
                     If fRefreshTime Then MainWaitTime = Now
                 End If
-            Next
             LastEndCycle = Now
         Catch ex As Exception
 
