@@ -23,6 +23,7 @@ Friend Class MailConfig
 
     Private Sub MailConfig_Activated(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Activated
         Enabled = Not Locked
+        Timer1.Enabled = True
     End Sub
 
     Private Sub MailConfig_Shown(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Shown
@@ -169,6 +170,14 @@ Friend Class MailConfig
 
         End If
      
+    End Sub
+
+    Private Sub MailConfig_FormClosed(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosedEventArgs) Handles Me.FormClosed
+        Timer1.Enabled = False
+    End Sub
+
+    Private Sub MailConfig_Disposed(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Disposed
+        Timer1.Dispose()
     End Sub
 
     Private Sub ComboBox1_TextChanged(sender As Object, e As EventArgs) Handles ComboBox1.TextChanged
