@@ -9,6 +9,7 @@ Namespace OpenPop.Pop3
     ''' A POP3 mailbox session.
     ''' </summary>
     Public Class Pop3Client
+        Implements IDisposable
 
         Private ReadOnly Client As New MailKit.Net.Pop3.Pop3Client
 
@@ -59,7 +60,7 @@ Namespace OpenPop.Pop3
             Client.Disconnect(True)
         End Sub
 
-        Public Sub Dispose()
+        Public Sub Dispose() Implements IDisposable.Dispose
             Client.Dispose()
         End Sub
 

@@ -187,7 +187,7 @@ Public Class MailPay_Prefences
         End If
     End Sub
     Private Sub EmailParamsList_KeyUp(sender As Object, e As KeyEventArgs) Handles EmailParamsList.KeyUp
-        If e.KeyCode = Keys.A Then CtrlDown = False
+        If e.KeyCode = Keys.ControlKey Then CtrlDown = False
     End Sub
 
     Private Sub Button3_Click(sender As Object, e As EventArgs) Handles Button3.Click
@@ -199,7 +199,7 @@ Public Class MailPay_Prefences
         Dim EmailPaymentPOP3_Srv_ As String = EmailPaymentPOP3_Srv.Text
         Dim EmailPaymentPOP3_SSL_ As Boolean = EmailPaymentPOP3_SSL.Checked
         Try
-            Dim client = New OpenPop.Pop3.Pop3Client()
+            Using client As New OpenPop.Pop3.Pop3Client()
             client.Connect(EmailPaymentPOP3_Srv_, EmailPaymentPOP3_Port_, EmailPaymentPOP3_SSL_)
             client.Authenticate(EmailPaymentPOP3_Login_, EmailPaymentPOP3_Pass_)
             ' A failed login throws from Authenticate and lands in the Catch, so only connection
@@ -209,6 +209,7 @@ Public Class MailPay_Prefences
             Else
                 MsgBox(Core.Strings(611), MsgBoxStyle.Exclamation)
             End If
+            End Using
         Catch ex As Exception
             Dim t As String = ""
             ' The Yandex hint is appended for servers containing yandex.ru or ya.ru, matched
