@@ -1361,7 +1361,7 @@ SyncDone:
                         Dim FoundGroupIND As Long = FindTISyncGroupIndex(CurTiUser.Group)
                         Dim TrfInd As Settings.TarifInfo = FindTarifIndex(CurTiUser.Group)
                         If FoundGroupIND >= 0 Then
-                            TrfInd.TIGroup = True
+                            If Not IsNothing(TrfInd) Then TrfInd.TIGroup = True
                         Else
                             If MyParams.TIConnectionInfo.SyncAllGroups Then
                                 MyParams.TIConnectionInfo.GroupsToSync.Add(CurTiUser.Group)
