@@ -40,7 +40,7 @@ Public Class NonStop_Prefences
             Dim HasItems As Boolean = IPsList.SelectedIndices.Count <> 0
             Me.ToolStripButton8.Enabled = HasItems
             Me.ToolStripButton9.Enabled = HasItems
-            Me.ToolStripMenuItem6.Enabled = HasItems
+            Me.ToolStripMenuItem8.Enabled = HasItems
             Me.ToolStripMenuItem7.Enabled = HasItems
         Catch ex As Exception
 
@@ -56,7 +56,7 @@ Public Class NonStop_Prefences
             Dim lst As New ListViewItem(Core.MyParams.NonStopAllowedIP(e.ItemIndex))
             e.Item = lst
         Catch ex As Exception
-            Call Core.RetGoodItem(Me.IPsList)
+            e.Item = Core.RetGoodItem(Me.IPsList)
         End Try
     End Sub
     Private Sub ToolStripButton7_Click(ByVal sender As Object, ByVal e As EventArgs) Handles ToolStripButton7.Click 'add IP
@@ -69,12 +69,14 @@ Public Class NonStop_Prefences
                 Dim ips2() As String = Split(f.IpText2.Text.Trim(" "), ".")
                 If ips.Length = 4 And ips2.Length = 4 Then
                     For c1 As Integer = ips(0) To ips2(0) 'цикл перебора всей добавляемой подсети
-                        For c2 As Integer = ips(1) To ips2(1)
+                        Dim d1 As Integer = ips2(1)
+                        If c1 <> ips2(0) Then d1 = 255
+                        For c2 As Integer = ips(1) To d1
                             Dim d2 As Integer = ips2(2)
-                            If c2 <> ips2(1) Then d2 = 255
+                            If c1 <> ips2(0) Or c2 <> ips2(1) Then d2 = 255
                             For c3 As Integer = ips(2) To d2
                                 Dim d3 As Integer = ips2(3)
-                                If c3 <> ips2(2) Then d3 = 255
+                                If c1 <> ips2(0) Or c2 <> ips2(1) Or c3 <> ips2(2) Then d3 = 255
                                 For c4 As Integer = ips(3) To d3
                                     Dim ipa As String = "" ' проверяем нет ли дубликатов в настройках
                                     ipa = c1 & "." & c2 & "." & c3 & "." & c4
@@ -82,16 +84,17 @@ Public Class NonStop_Prefences
                                         Call Core.MyParams.NonStopAllowedIP.Add(ipa)
                                     End If
                                 Next
-                                ips(3) = "1"
+                                ips(3) = "0"
                             Next
-                            ips(2) = "1"
+                            ips(2) = "0"
                         Next
-                        ips(1) = "1"
+                        ips(1) = "0"
                     Next
                 End If
                 Me.IPsList.VirtualListSize = Core.MyParams.NonStopAllowedIP.Count
                 Me.IPsList.Refresh()
             End If
+            f.Dispose()
         Catch ex As Exception
             Call Core.ErrorToLog(ex, "", False, False)
         End Try
