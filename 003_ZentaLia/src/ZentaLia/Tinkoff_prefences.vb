@@ -59,7 +59,7 @@ Friend Class Tinkoff_prefences
             Dim b As Boolean = (IPsList.SelectedIndices.Count <> 0)
             ToolStripButton8.Enabled = b
             ToolStripButton9.Enabled = b
-            ToolStripMenuItem6.Enabled = b
+            ToolStripMenuItem8.Enabled = b
             ToolStripMenuItem7.Enabled = b
         Catch ex As Exception
 
@@ -77,7 +77,7 @@ Friend Class Tinkoff_prefences
             Dim lst As New ListViewItem(MyParams.TinkoffAllowedIP.Item(e.ItemIndex))
             e.Item = lst
         Catch ex As Exception
-            RetGoodItem(IPsList)
+            e.Item = RetGoodItem(IPsList)
         End Try
     End Sub
 
@@ -95,12 +95,13 @@ Friend Class Tinkoff_prefences
                 If RangeStart.Length = 4 And RangeStop.Length = 4 Then
                     For i As Integer = RangeStart(0) To RangeStop(0)
                         Dim cStop As Integer = RangeStop(1)
+                        If i <> RangeStop(0) Then cStop = 255
                         For ii As Integer = RangeStart(1) To cStop
                             Dim iStop As Integer = RangeStop(2)
-                            If ii <> RangeStop(1) Then iStop = 255
+                            If i <> RangeStop(0) Or ii <> RangeStop(1) Then iStop = 255
                             For iii As Integer = RangeStart(2) To iStop
                                 Dim jStop As Integer = RangeStop(3)
-                                If iii <> RangeStop(2) Then jStop = 255
+                                If i <> RangeStop(0) Or ii <> RangeStop(1) Or iii <> RangeStop(2) Then jStop = 255
                                 For jjj As Integer = RangeStart(3) To jStop
                                     Dim text_ As String = ""
                                     text_ = i & "." & ii & "." & iii & "." & jjj
@@ -111,11 +112,11 @@ Friend Class Tinkoff_prefences
                                         MyParams.TinkoffAllowedIP.Add(text_)
                                     End If
                                 Next
-                                RangeStart(3) = "1"
+                                RangeStart(3) = "0"
                             Next
-                            RangeStart(2) = "1"
+                            RangeStart(2) = "0"
                         Next
-                        RangeStart(1) = "1"
+                        RangeStart(1) = "0"
                     Next
                 End If
                 ' The list is virtual, so its size must be kept equal to TinkoffAllowedIP.Count
@@ -123,6 +124,7 @@ Friend Class Tinkoff_prefences
                 IPsList.VirtualListSize = MyParams.TinkoffAllowedIP.Count
                 IPsList.Refresh()
             End If
+            IP.Dispose()
         Catch ex As Exception
             ErrorToLog(ex, "", False, False)
         End Try
