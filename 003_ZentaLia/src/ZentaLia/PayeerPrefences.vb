@@ -81,7 +81,7 @@ Friend Class PayeerPrefences
       Dim v As Boolean = (IPsList.SelectedIndices.Count <> 0)
       ToolStripButton8.Enabled = v
       ToolStripButton9.Enabled = v
-      ToolStripMenuItem6.Enabled = v
+      ToolStripMenuItem8.Enabled = v
       ToolStripMenuItem7.Enabled = v
     Catch ex As Exception
     End Try
@@ -96,7 +96,7 @@ Friend Class PayeerPrefences
       Dim lvt As New ListViewItem(AllowedIP(e.ItemIndex))
       e.Item = lvt
     Catch ex As Exception
-      RetGoodItem(IPsList)
+      e.Item = RetGoodItem(IPsList)
     End Try
   End Sub
   Private Sub ToolStripButton7_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ToolStripButton7.Click
@@ -114,14 +114,15 @@ Friend Class PayeerPrefences
         If sp.Length = 4 And sp2.Length = 4 Then
           For IP1 As Integer = CInt(sp(0)) To CInt(sp2(0))
             Dim IP2End As Integer = CInt(sp2(1))
+            If IP1 <> sp2(0) Then IP2End = 255
             For IP2 As Integer = CInt(sp(1)) To IP2End
               Dim IP3End As Integer = CInt(sp2(2))
-              If IP2 <> sp2(1) Then
+              If IP1 <> sp2(0) Or IP2 <> sp2(1) Then
                 IP3End = 255
               End If
               For IP3 As Integer = CInt(sp(2)) To IP3End
                 Dim IP4End = CInt(sp2(3))
-                If IP3 <> sp2(2) Then
+                If IP1 <> sp2(0) Or IP2 <> sp2(1) Or IP3 <> sp2(2) Then
                   IP4End = 255
                 End If
                 For IP4 As Integer = CInt(sp(3)) To IP4End
@@ -133,18 +134,17 @@ Friend Class PayeerPrefences
                     AllowedIP.Add(IP)
                   End If
                 Next
-                ' After the first pass the lower bounds restart at 1, not 0, so .0 addresses are
-                ' added only when the start address has them.
-                sp(3) = "1"
+                sp(3) = "0"
               Next
-              sp(2) = "1"
+              sp(2) = "0"
             Next
-            sp(1) = "1"
+            sp(1) = "0"
           Next
         End If
         IPsList.VirtualListSize = AllowedIP.Count
         IPsList.Refresh()
       End If
+      dl.Dispose()
     Catch ex As Exception
       ErrorToLog(ex, "", False, False)
     End Try
@@ -164,7 +164,7 @@ Friend Class PayeerPrefences
         AllowedIP(IPsList.SelectedIndices(0)) = da.IpText.Text
       End If
       For i = AllowedIP.Count - 1 To 0 Step -1
-        If AllowedIP(i) <= 6 Then
+        If Len(AllowedIP(i)) <= 6 Then
           AllowedIP.RemoveAt(i)
         End If
       Next
