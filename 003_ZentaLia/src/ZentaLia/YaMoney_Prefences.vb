@@ -98,7 +98,7 @@ Public Class YaMoney_Prefences
             Dim sel As Boolean = IPsList.SelectedIndices.Count <> 0
             ToolStripButton8.Enabled = sel
             ToolStripButton9.Enabled = sel
-            ToolStripMenuItem6.Enabled = sel
+            ToolStripMenuItem8.Enabled = sel
             ToolStripMenuItem7.Enabled = sel
 
         Catch ex As Exception
@@ -118,7 +118,7 @@ Public Class YaMoney_Prefences
             e.Item = lvi
 
         Catch ex As Exception
-            Call Core.RetGoodItem(IPsList)
+            e.Item = Core.RetGoodItem(IPsList)
 
         End Try
     End Sub
@@ -139,20 +139,21 @@ Public Class YaMoney_Prefences
                     For i As Integer = CInt(start_value(0)) To CInt(end_value(0))
 
                         Dim k2 As Integer = CInt(end_value(1))
+                        If i <> end_value(0) Then k2 = 255
 
                         For k As Integer = CInt(start_value(1)) To k2
 
                             Dim k3 As Integer = CInt(end_value(2))
-                            ' The third octet runs up to 255 unless this is the last second-octet
-                            ' value. Only then does the typed end value limit it.
-                            If k <> end_value(1) Then k3 = 255
+                            ' The third octet runs up to 255 unless the first and second octets are
+                            ' at their end values. Only then does the typed end value limit it.
+                            If i <> end_value(0) Or k <> end_value(1) Then k3 = 255
 
                             For l As Integer = CInt(start_value(2)) To k3
 
                                 Dim l2 As Integer = CInt(end_value(3))
-                                ' The last octet runs up to 255 unless this is the final
-                                ' third-octet value, where the typed end value limits it.
-                                If l <> end_value(2) Then l2 = 255
+                                ' The last octet runs up to 255 unless all earlier octets are at
+                                ' their end values, where the typed end value limits it.
+                                If i <> end_value(0) Or k <> end_value(1) Or l <> end_value(2) Then l2 = 255
 
                                 For l3 As Integer = CInt(start_value(3)) To l2
                                     Dim ip As String = ""
@@ -160,13 +161,11 @@ Public Class YaMoney_Prefences
                                     If Core.MyParams.YandexAllowedIP.IndexOf(ip) < 0 Then _
                                     Core.MyParams.YandexAllowedIP.Add(ip)
                                 Next
-                                ' Once the first partial block is done, each later block of the
-                                ' last octet starts at 1 instead of the typed start value.
-                                start_value(3) = "1"
+                                start_value(3) = "0"
                             Next
-                            start_value(2) = "1"
+                            start_value(2) = "0"
                         Next
-                        start_value(1) = "1"
+                        start_value(1) = "0"
                     Next
 
                 End If
@@ -174,6 +173,7 @@ Public Class YaMoney_Prefences
                 IPsList.VirtualListSize = Core.MyParams.YandexAllowedIP.Count
                 IPsList.Refresh()
             End If
+            ipc.Dispose()
 
         Catch ex As Exception
             Call Core.ErrorToLog(ex, "", False, False)
@@ -196,7 +196,7 @@ Public Class YaMoney_Prefences
             Core.MyParams.YandexAllowedIP(IPsList.SelectedIndices(0)) = ipc.IpText.Text
 
             For i As Integer = Core.MyParams.YandexAllowedIP.Count - 1 To 0 Step -1
-                If CDbl(Core.MyParams.YandexAllowedIP(i)) <= 6 Then _
+                If Len(Core.MyParams.YandexAllowedIP(i)) <= 6 Then _
                 Core.MyParams.YandexAllowedIP.RemoveAt(i)
             Next
             IPsList.VirtualListSize = Core.MyParams.YandexAllowedIP.Count
