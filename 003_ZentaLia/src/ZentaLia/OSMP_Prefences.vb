@@ -35,7 +35,7 @@ Public Class OSMP_Prefences
             Dim eb As Boolean = Not (IPsList.SelectedIndices.Count = 0)
             ToolStripButton8.Enabled = eb
             ToolStripButton9.Enabled = eb
-            ToolStripMenuItem6.Enabled = eb
+            ToolStripMenuItem8.Enabled = eb
             ToolStripMenuItem7.Enabled = eb
         Catch ex As Exception
 
@@ -57,7 +57,7 @@ Public Class OSMP_Prefences
 
 
         Catch ex As Exception
-            RetGoodItem(IPsList)
+            e.Item = RetGoodItem(IPsList)
         End Try
     End Sub
 
@@ -73,16 +73,18 @@ Public Class OSMP_Prefences
                 If dip.Length = 4 And dip2.Length = 4 Then
 
                     For i As Integer = dip(0) To dip2(0)
-                        For j As Integer = dip(1) To dip2(1)
+                        Dim top2 As Integer = dip2(1)
+                        If i <> dip2(0) Then top2 = 255
+                        For j As Integer = dip(1) To top2
                             Dim top3 As Integer = dip2(2)
                             ' Only the block that ends the range stops at the end address's octet;
                             ' every earlier block runs to 255.
-                            If j <> dip2(1) Then top3 = 255
+                            If i <> dip2(0) Or j <> dip2(1) Then top3 = 255
 
                             For z As Integer = dip(2) To top3
                                 Dim top4 As Integer = dip2(3)
 
-                                If z <> dip2(2) Then top4 = 255
+                                If i <> dip2(0) Or j <> dip2(1) Or z <> dip2(2) Then top4 = 255
                                 For f As Integer = dip(3) To top4
                                     Dim ips As String = ""
 
@@ -97,14 +99,11 @@ Public Class OSMP_Prefences
 
                                     End If
                                 Next
-                                ' For bounds are read once on loop entry, so this reset only
-                                ' affects the next pass: after the first block, the last octet
-                                ' starts at 1, not 0.
-                                dip(3) = "1"
+                                dip(3) = "0"
                             Next
-                            dip(2) = "1"
+                            dip(2) = "0"
                         Next
-                        dip(1) = "1"
+                        dip(1) = "0"
                     Next
 
 
@@ -114,6 +113,7 @@ Public Class OSMP_Prefences
                 IPsList.Refresh()
 
             End If
+            rip.Dispose()
 
         Catch ex As Exception
             ErrorToLog(ex, "", False, False)
