@@ -24,7 +24,7 @@ Public Class SberPrefences
             Dim onlyOne As Boolean = IPsList.SelectedIndices.Count <> 0
             Me.ToolStripButton8.Enabled = onlyOne
             Me.ToolStripButton9.Enabled = onlyOne
-            Me.ToolStripMenuItem6.Enabled = onlyOne
+            Me.ToolStripMenuItem8.Enabled = onlyOne
             Me.ToolStripMenuItem7.Enabled = onlyOne
         Catch ex As Exception
         End Try
@@ -44,7 +44,7 @@ Public Class SberPrefences
             e.Item = ss
             ss = Nothing
         Catch ex As Exception
-            Core.RetGoodItem(Me.IPsList)
+            e.Item = Core.RetGoodItem(Me.IPsList)
         End Try
     End Sub
 
@@ -70,16 +70,18 @@ Public Class SberPrefences
                     Dim ip_4_int As Integer
                     For ip_1 = CInt(ipA(0)) To CInt(ipB(0))
                         ip_2_int = CInt(ipB(1))
+                        If ip_1 <> CDbl(ipB(0)) Then ip_2_int = 255
                         For ip_2 = CInt(ipA(1)) To ip_2_int
                             ip_3_int = CInt(ipB(2))
-                            ' The third part runs up to 255 while the second part is short of its
-                            ' end value. Only at the end value is it limited by the upper address.
-                            If ip_2 <> CDbl(ipB(1)) Then
+                            ' The third part runs up to 255 while the first or second part is short
+                            ' of its end value. Only at the end values is it limited by the upper
+                            ' address.
+                            If ip_1 <> CDbl(ipB(0)) Or ip_2 <> CDbl(ipB(1)) Then
                                 ip_3_int = 255
                             End If
                             For ip_3 = CInt(ipA(2)) To ip_3_int
                                 ip_4_int = CInt(ipB(3))
-                                If ip_3 <> CDbl(ipB(2)) Then
+                                If ip_1 <> CDbl(ipB(0)) Or ip_2 <> CDbl(ipB(1)) Or ip_3 <> CDbl(ipB(2)) Then
                                     ip_4_int = 255
                                 End If
                                 For ip_4 = CInt(ipA(3)) To ip_4_int
@@ -91,19 +93,17 @@ Public Class SberPrefences
                                         Core.MyParams.SberAllowedIP.Add(ipAddr)
                                     End If
                                 Next
-                                ' The start bound is read again each time the inner loop begins.
-                                ' Every block after the first therefore starts at 1, not at the
-                                ' lower address.
-                                ipA(3) = "1"
+                                ipA(3) = "0"
                             Next
-                            ipA(2) = "1"
+                            ipA(2) = "0"
                         Next
-                        ipA(1) = "1"
+                        ipA(1) = "0"
                     Next
                 End If
                 Me.IPsList.VirtualListSize = Core.MyParams.SberAllowedIP.Count
                 Me.IPsList.Refresh()
             End If
+            elemform.Dispose()
         Catch ex As Exception
             Core.ErrorToLog(ex, "", False, False)
         End Try
