@@ -30,7 +30,7 @@ Public Class Privat24_Prefences
             Dim Enab = IPsList.SelectedIndices.Count <> 0
             ToolStripButton8.Enabled = Enab
             ToolStripButton9.Enabled = Enab
-            ToolStripMenuItem6.Enabled = Enab
+            ToolStripMenuItem8.Enabled = Enab
             ToolStripMenuItem7.Enabled = Enab
         Catch ex As Exception
 
@@ -50,7 +50,7 @@ Public Class Privat24_Prefences
             Dim aItem As New ListViewItem(MyParams.Privat24AllowedIP(e.ItemIndex))
             e.Item = aItem
         Catch ex As Exception
-            Core.RetGoodItem(IPsList)
+            e.Item = Core.RetGoodItem(IPsList)
         End Try
     End Sub
 
@@ -66,14 +66,15 @@ Public Class Privat24_Prefences
                 If arr.Length = 4 And arr2.Length = 4 Then
                     For i As Integer = CInt(arr(0)) To CInt(arr2(0))
                         Dim ipart2f As Integer = CInt(arr2(1))
+                        If i <> CDbl(arr2(0)) Then ipart2f = 255
                         For ipart2 As Integer = CInt(arr(1)) To ipart2f
                             Dim ipart3f As Integer = CInt(arr2(2))
-                            If ipart2 <> CDbl(arr2(1)) Then
+                            If i <> CDbl(arr2(0)) Or ipart2 <> CDbl(arr2(1)) Then
                                 ipart3f = 255
                             End If
                             For ipart3 As Integer = CInt(arr(2)) To ipart3f
                                 Dim ipart4f As Integer = CInt(arr2(3))
-                                If ipart3 <> CDbl(arr2(2)) Then
+                                If i <> CDbl(arr2(0)) Or ipart2 <> CDbl(arr2(1)) Or ipart3 <> CDbl(arr2(2)) Then
                                     ipart4f = 255
                                 End If
                                 For ipart4 As Integer = CInt(arr(3)) To ipart4f
@@ -85,13 +86,11 @@ Public Class Privat24_Prefences
                                         MyParams.Privat24AllowedIP.Add(NewIPText)
                                     End If
                                 Next
-                                ' After the first pass, later blocks start at .1, not at the start
-                                ' address's octet.
-                                arr(3) = "1"
+                                arr(3) = "0"
                             Next
-                            arr(2) = "1"
+                            arr(2) = "0"
                         Next
-                        arr(1) = "1"
+                        arr(1) = "0"
                     Next
                 End If
                 ' In virtual mode the list view holds no items, so its size must follow
@@ -99,6 +98,7 @@ Public Class Privat24_Prefences
                 IPsList.VirtualListSize = MyParams.Privat24AllowedIP.Count
                 IPsList.Refresh()
             End If
+            NewIP.Dispose()
 
         Catch ex As Exception
             Core.ErrorToLog(ex, "", False, False)
