@@ -78,7 +78,7 @@ Public Class OnpayPrefences
             Dim selectedSms As Boolean = If(IPsList.SelectedIndices.Count = 0, False, True)
             ToolStripButton8.Enabled = selectedSms
             ToolStripButton9.Enabled = selectedSms
-            ToolStripMenuItem6.Enabled = selectedSms
+            ToolStripMenuItem8.Enabled = selectedSms
             ToolStripMenuItem7.Enabled = selectedSms
         Catch ex As Exception
         End Try
@@ -93,7 +93,7 @@ Public Class OnpayPrefences
             Dim NewLVI As New ListViewItem(MyParams.OnpayAllowedIP(e.ItemIndex))
             e.Item = NewLVI
         Catch ex As Exception
-            RetGoodItem(IPsList)
+            e.Item = RetGoodItem(IPsList)
         End Try
     End Sub
     Private Sub ToolStripButton7_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ToolStripButton7.Click
@@ -109,16 +109,17 @@ Public Class OnpayPrefences
                 If arrIP.Length = 4 And arrIP2.Length = 4 Then
                     For A As Integer = arrIP(0) To arrIP2(0)
                         Dim mipf As Integer = CInt(arrIP2(1))
+                        If A <> arrIP2(0) Then mipf = 255
                         Dim mips As Integer = CInt(arrIP(1))
                         For B As Integer = mips To mipf
                             Dim mipff As Integer = CInt(arrIP2(2))
-                            ' A second octet below the end value lets the third octet run up to
-                            ' 255. The same rule applies one level down at the next check.
-                            If B <> arrIP2(1) Then mipff = 255
+                            ' A first or second octet below its end value lets the third octet run
+                            ' up to 255. The same rule applies one level down at the next check.
+                            If A <> arrIP2(0) Or B <> arrIP2(1) Then mipff = 255
                             Dim mipss As Integer = CInt(arrIP(2))
                             For C As Integer = mipss To mipff
                                 Dim mipfff As Integer = CInt(arrIP2(3))
-                                If C <> arrIP2(2) Then mipfff = 255
+                                If A <> arrIP2(0) Or B <> arrIP2(1) Or C <> arrIP2(2) Then mipfff = 255
                                 Dim mipsss As Integer = CInt(arrIP(3))
                                 For D As Integer = mipsss To mipfff
                                     Dim curIP As String = ""
@@ -135,11 +136,11 @@ Public Class OnpayPrefences
                                         MyParams.OnpayAllowedIP.Add(curIP)
                                     End If
                                 Next D
-                                arrIP(3) = "1"
+                                arrIP(3) = "0"
                             Next C
-                            arrIP(2) = "1"
+                            arrIP(2) = "0"
                         Next B
-                        arrIP(1) = "1"
+                        arrIP(1) = "0"
                     Next A
                 End If
                 ' VirtualListSize must follow OnpayAllowedIP.Count after every change, because
@@ -147,6 +148,7 @@ Public Class OnpayPrefences
                 IPsList.VirtualListSize = MyParams.OnpayAllowedIP.Count
                 IPsList.Refresh()
             End If
+            View.Dispose()
         Catch ex As Exception
             ErrorToLog(ex, "", False, False)
         End Try
