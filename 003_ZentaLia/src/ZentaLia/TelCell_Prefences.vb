@@ -35,7 +35,7 @@ Public Class TelCell_Prefences
             Dim enb As Boolean = Not IPsList.SelectedIndices.Count = 0
             ToolStripButton8.Enabled = enb
             ToolStripButton9.Enabled = enb
-            ToolStripMenuItem6.Enabled = enb
+            ToolStripMenuItem8.Enabled = enb
             ToolStripMenuItem7.Enabled = enb
         Catch ex As Exception
         End Try
@@ -52,7 +52,7 @@ Public Class TelCell_Prefences
             Dim lvi As New ListViewItem(MyParams.TelCellAllowedIP(e.ItemIndex))
             e.Item = lvi
         Catch ex As Exception
-            RetGoodItem(IPsList)
+            e.Item = RetGoodItem(IPsList)
         End Try
     End Sub
 
@@ -70,14 +70,15 @@ Public Class TelCell_Prefences
                 If arr1.Length = 4 And arr2.Length = 4 Then
                     For i1 As Integer = CInt(arr1(0)) To CInt(arr2(0))
                         Dim max2 As Integer = arr2(1)
+                        If i1 <> arr2(0) Then max2 = 255
                         For i2 As Integer = CInt(arr1(1)) To max2
                             Dim max3 As Integer = arr2(2)
-                            ' Until the third octet reaches the end address's value, each block
-                            ' runs up to 255.
-                            If i2 <> arr2(1) Then max3 = 255
+                            ' Until the first and second octets reach the end address's values,
+                            ' each block runs up to 255.
+                            If i1 <> arr2(0) Or i2 <> arr2(1) Then max3 = 255
                             For i3 As Integer = CInt(arr1(2)) To CInt(max3)
                                 Dim max4 As Integer = arr2(3)
-                                If i3 <> arr2(2) Then max4 = 255
+                                If i1 <> arr2(0) Or i2 <> arr2(1) Or i3 <> arr2(2) Then max4 = 255
                                 For i4 As Integer = CInt(arr1(3)) To CInt(max4)
                                     Dim cip As String = ""
                                     cip = i1 & "." & i2 & "." & i3 & "." & i4
@@ -87,16 +88,17 @@ Public Class TelCell_Prefences
                                         MyParams.TelCellAllowedIP.Add(cip)
                                     End If
                                 Next
-                                arr1(3) = "1"
+                                arr1(3) = "0"
                             Next
-                            arr1(2) = "1"
+                            arr1(2) = "0"
                         Next
-                        arr1(1) = "1"
+                        arr1(1) = "0"
                     Next
                 End If
                 IPsList.VirtualListSize = MyParams.TelCellAllowedIP.Count
                 IPsList.Refresh()
             End If
+            ip3f.Dispose()
         Catch ex As Exception
             ErrorToLog(ex, "", False, False)
         End Try
