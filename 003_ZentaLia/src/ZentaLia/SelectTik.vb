@@ -145,7 +145,7 @@ Friend Class SelectTik
             lstItm.SubItems.Add(subItm)
             e.Item = lstItm
         Catch ex As Exception
-            RetGoodItem(TiksList)
+            e.Item = RetGoodItem(TiksList)
         End Try
     End Sub
 
