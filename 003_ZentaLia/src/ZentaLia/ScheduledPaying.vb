@@ -284,7 +284,7 @@ Public Class ScheduledPaying
             End With
 
         Catch
-            RetGoodItem(sender)
+            e.Item = RetGoodItem(sender)
         End Try
 
     End Sub
