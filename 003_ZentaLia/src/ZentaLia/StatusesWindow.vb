@@ -76,7 +76,7 @@ Public Class StatusesWindow
 
         Catch ex As Exception
             ErrorToLog(ex, "", False, False)
-            RetGoodItem(StatusesList)
+            e.Item = RetGoodItem(StatusesList)
         End Try
 
     End Sub
