@@ -91,4 +91,27 @@ Public Class ConsoleSettingsOTests
         End Try
     End Sub
 
+    ''' <summary>
+    ''' Citypay's allowed addresses: a range added in the address window that crosses a second
+    ''' octet lists every address from its start to its end.
+    ''' </summary>
+    <Fact>
+    Public Sub CitypayRangeAcrossAnOctetListsEveryAddress()
+        OnWindowThread(Sub()
+                           Core.MyParams.CitypayAllowedIP.Clear()
+                           Dim F = SettingsWindow(MainWindow())
+                           Assert.True(Dialog(Of Citypay_Prefences)(Sub() Press(F.Button30),
+                                                                   Sub(W)
+                                                                       Dialog(Of IP3)(Sub() W.ToolStripButton7.PerformClick(),
+                                                                                      Sub(R)
+                                                                                          R.IpText.Text = "10.0.255.254"
+                                                                                          R.IpText2.Text = "10.1.0.1"
+                                                                                          R.Button1.PerformClick()
+                                                                                      End Sub)
+                                                                       W.Button1.PerformClick()
+                                                                   End Sub))
+                           Assert.Equal({"10.0.255.254", "10.0.255.255", "10.1.0.0", "10.1.0.1"}, Core.MyParams.CitypayAllowedIP)
+                       End Sub)
+    End Sub
+
 End Class
