@@ -17,16 +17,16 @@ Class MT_Base
                         ' returns True, the flag stays set for the rest of the pass.
                         IsActionNeed = IsActionNeed Or MT.Mikro.Go()
                         Dim connection As Settings.Connection = MT.MyConnection
-                        If IsActionNeed Then
-                            Dim ReInit As Boolean = False
-                            Dim GoodTime As Boolean = False
-                            Wait(MyBeginCycle, ReInit, GoodTime)
-                            If GoodTime Then MyBeginCycle = Now
-                        End If
                     Catch ex As Exception
                         ErrorToLog(ex, "", True, False, False)
                     End Try
                 Next
+                If IsActionNeed Then
+                    Dim ReInit As Boolean = False
+                    Dim GoodTime As Boolean = False
+                    Wait(MyBeginCycle, ReInit, GoodTime)
+                    If GoodTime Then MyBeginCycle = Now
+                End If
                 LastEndCycle = Now
             Catch ex As Exception
                 ErrorToLog(ex, "", True, False, False)
