@@ -21,11 +21,12 @@ Class MacRetr
     ''' before the failure, possibly empty.
     ''' </summary>
     Public Sub Go()
+        Dim MK As MikroTik = Nothing
         Try
             If IsNothing(MyConnection) Then Exit Sub
 
             If CheckIPCorrect(IP) Then
-                Dim MK = New MikroTik(MyConnection.GUID)
+                MK = New MikroTik(MyConnection.GUID)
                 MK.ParentGUID = MyConnection.GUID
                 If Not IsNothing(MK.ConnectToMikroTik(True)) Then
                     If Not MK.Login(MyConnection.Login, MyConnection.Pass, True, False) Then
@@ -202,9 +203,9 @@ Class MacRetr
 
                         Next
 
-                        ' Last resort: the PPP caller-id counts as a MAC only if it has 12
-                        ' characters once colons are removed. For example, "AA:BB:CC:DD:EE:FF"
-                        ' becomes 12 characters. MAC keeps the form with colons.
+                        ' Last resort: the PPP caller-id counts as a MAC only if it has 12 hex
+                        ' digits once colons are removed. For example, "AA:BB:CC:DD:EE:FF"
+                        ' becomes 12 digits. MAC keeps the form with colons.
                         If MAC.Length = 0 Then
 
                             'В MicroTik/Ppp/active
@@ -219,8 +220,9 @@ Class MacRetr
                                 Dim ReCallerID = (lstrik.Item(0).CallerID).Replace(":", "")
                                 If ReCallerID.Trim.Length = 12 Then
                                     Dim V As Long = 0
-                                    Long.TryParse(ReCallerID, Globalization.NumberStyles.HexNumber, Nothing, V)
-                                    MAC = lstrik.Item(0).CallerID
+                                    If Long.TryParse(ReCallerID, Globalization.NumberStyles.HexNumber, Nothing, V) Then
+                                        MAC = lstrik.Item(0).CallerID
+                                    End If
                                 End If
                             End If
 
@@ -235,6 +237,12 @@ Class MacRetr
             End If
         Catch ex As Exception
             ErrorToLog(ex, "", False, False, False)
+        Finally
+            Try
+                If Not IsNothing(MK) AndAlso MK.Connected Then MK.Close()
+            Catch ex2 As Exception
+                ErrorToLog(ex2, "", False, False, False)
+            End Try
         End Try
 
     End Sub
