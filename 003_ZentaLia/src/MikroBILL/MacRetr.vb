@@ -201,6 +201,7 @@ Class MacRetr
                     End If
                 End If
                 MyMikroTik.TemporaryNoWriteAPIlogs = False
+                If MyMikroTik.Connected Then MyMikroTik.Close()
             Else
                 WriteToLog("Bad addres: " & IP & NewLineConst & GetStackTrace(), False)
             End If
