@@ -180,7 +180,7 @@ Public Class SmsPay_Prefences
     End Sub
 
     Private Sub EmailParamsList_KeyUp(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles SmsParamsList.KeyUp
-        If e.KeyCode = Keys.A Then CtrlDown = False
+        If e.KeyCode = Keys.ControlKey Then CtrlDown = False
     End Sub
 
     Private Sub Button3_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button3.Click
