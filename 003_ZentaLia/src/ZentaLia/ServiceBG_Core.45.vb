@@ -191,7 +191,7 @@ Partial Module ServiceBG_Core
                                         ByVal WBG As Waiter_BG,
                                         ByVal MyCommand() As String)
         Try
-            Dim pop3Client As New OpenPop.Pop3.Pop3Client
+            Using pop3Client As New OpenPop.Pop3.Pop3Client
             Dim EM As String = MyCommand(2)
             Dim Pass As String = MyCommand(3)
             Dim Port As Integer = MyCommand(4)
@@ -204,6 +204,7 @@ Partial Module ServiceBG_Core
             Else
                 WBG.Send(ConnectedTerminal, ZB_BAD & MyCommand(1) & ZB, True)
             End If
+            End Using
         Catch EX As Exception
             WBG.Send(ConnectedTerminal, ZB_BAD & MyCommand(1) & ZB & EX.Message, True)
         End Try
