@@ -29,6 +29,7 @@ Friend Class Skat_BG
                     End If
 
                     If IsNothing(Skat_SSH) OrElse Skat_SSH.IsConnected = False Then
+                        If Not IsNothing(Skat_SSH) Then Skat_SSH.Dispose()
                         Skat_SSH = New SshClient(MyParams.SkatSSH_IP, MyParams.SkatSSH_Port, MyParams.SkatSSH_Login, MyParams.SkatSSH_Pass)
 
                         _PrevIP = MyParams.SkatSSH_IP
@@ -93,6 +94,7 @@ Friend Class Skat_BG
                         ' afterwards.
                         WriteToLog("[dbg] Execute SKAT command: " & MyParams.Skat_Stack_Commands(0) & " in stack " & MyParams.Skat_Stack_Commands.Count, False)
                         WriteToLog("[dbg] SKAT result: " & Res.Result, False)
+                        If Res.Error.Length > 0 Then WriteToLog("[dbg] SKAT error: " & Res.Error, False)
                     End If
 
                     ' The command leaves the queue only after RunCommand returns, so one that
