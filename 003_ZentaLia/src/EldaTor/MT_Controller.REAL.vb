@@ -423,9 +423,8 @@ Partial Class MT_Controller
                                         If IPRange.StartIP.Length > 6 And IPRange.StopIP.Length > 6 Then
                                             If UserIndex < 0 Then
                                                 If IsNothing(UserAtIP) Then
-                                                    ' The comparisons are strict, so the range ends IP1
-                                                    ' and IP2 themselves never trigger auto-creation.
-                                                    If ActiveIP > IPRange.IP1 And ActiveIP < IPRange.IP2 Then
+                                                    ' The range ends IP1 and IP2 are part of the range.
+                                                    If ActiveIP >= IPRange.IP1 And ActiveIP <= IPRange.IP2 Then
                                                         ' Hold-off in seconds around
                                                         ' NoProcessDHCPLease30seconds. It is 90 by default.
                                                         ' When RefreshTime / 750 > 75 (RefreshTime above
@@ -477,7 +476,7 @@ Partial Class MT_Controller
                                                                 u.Billing.SetTarif(t.Name)
                                                                 AddInitServicesForClient(u)
                                                                 ' Groups with AutoAdd and AddOnlyOnCreate apply when
-                                                                ' the IP lies strictly inside one of their ranges
+                                                                ' the IP lies inside one of their ranges, ends included,
                                                                 ' and the group is linked to this router or to none.
                                                                 ' Each match calls SetGroup, so the last matching
                                                                 ' group is the one set.
@@ -487,7 +486,7 @@ Partial Class MT_Controller
                                                                             For Each IPRange2 In g.AutoAddRanges
                                                                                 If g.AddOnlyOnCreate Then
                                                                                     If IPRange2.StartIP.Length > 6 And IPRange2.StopIP.Length > 6 Then
-                                                                                        If ActiveIP > IPRange2.IP1 And ActiveIP < IPRange2.IP2 Then
+                                                                                        If ActiveIP >= IPRange2.IP1 And ActiveIP <= IPRange2.IP2 Then
                                                                                             If g.LinkedTiks.IndexOf(CurTikGUID) > -1 Or g.LinkedTiks.Count = 0 Then
                                                                                                 u.Billing.SetGroup(g.Name)
                                                                                             End If
