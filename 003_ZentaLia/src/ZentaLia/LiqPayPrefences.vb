@@ -42,6 +42,7 @@ Friend Class LiqPayPrefences
 
         Curr.Text = MyParams.CurrencyName
         EnableDoubleBuffer(IPsList)
+        Timer1.Enabled = True
     End Sub
 
     Private Sub LiqPayPrefences_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
@@ -52,6 +53,10 @@ Friend Class LiqPayPrefences
         GlobalEnterDown = False
         Me.Timer1.Enabled = True
 
+    End Sub
+
+    Private Sub LiqPayPrefences_FormClosed(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosedEventArgs) Handles Me.FormClosed
+        Timer1.Stop()
     End Sub
     Private Sub OnlinePayComm_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles OnlinePayComm.KeyPress
         CheckMyInt(sender, e)
@@ -283,7 +288,7 @@ Friend Class LiqPayPrefences
             Dim vl As Boolean = IPsList.SelectedIndices.Count <> 0
             ToolStripButton8.Enabled = vl
             ToolStripButton9.Enabled = vl
-            ToolStripMenuItem6.Enabled = vl
+            ToolStripMenuItem8.Enabled = vl
             ToolStripMenuItem7.Enabled = vl
         Catch ex As Exception
 
@@ -298,7 +303,7 @@ Friend Class LiqPayPrefences
             Dim LI As New ListViewItem(MyParams.LiqPayAllowedIP.Item(e.ItemIndex))
             e.Item = LI
         Catch ex As Exception
-            RetGoodItem(IPsList)
+            e.Item = RetGoodItem(IPsList)
         End Try
     End Sub
 
@@ -337,13 +342,13 @@ Friend Class LiqPayPrefences
                                         MyParams.LiqPayAllowedIP.Add(IP)
                                     End If
                                 Next
-                                ' After the first pass, each later run of a lower octet starts at
-                                ' 1, not at the value typed.
-                                begin(3) = "1"
+                                ' After the first pass, each later run of an octet starts at 0, not
+                                ' at the value typed.
+                                begin(3) = "0"
                             Next
-                            begin(2) = "1"
+                            begin(2) = "0"
                         Next
-                        begin(1) = "1"
+                        begin(1) = "0"
                     Next
                 End If
 
@@ -489,7 +494,7 @@ Friend Class LiqPayPrefences
             Dim vl As Boolean = IPsList.SelectedIndices.Count <> 0
             ToolStripButton8.Enabled = vl
             ToolStripButton9.Enabled = vl
-            ToolStripMenuItem6.Enabled = vl
+            ToolStripMenuItem8.Enabled = vl
             ToolStripMenuItem7.Enabled = vl
         Catch ex As Exception
 
