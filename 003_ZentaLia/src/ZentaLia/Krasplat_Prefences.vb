@@ -80,7 +80,7 @@ Public Class Krasplat_Prefences
             Dim lvi As New ListViewItem(MyParams.KrasplatAllowedIP.Item(e.ItemIndex))
             e.Item = lvi
         Catch ex As Exception
-            Call RetGoodItem(IPsList)
+            e.Item = RetGoodItem(IPsList)
         End Try
     End Sub
 
