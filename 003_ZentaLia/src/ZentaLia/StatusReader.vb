@@ -119,8 +119,8 @@ Namespace ZentaLia
                 End If
                 Dim BlockTarifInfo As Settings.TarifInfo
 
-                ' Only the first linked connect param with AfterPayGetOutFromBlockTariff set is
-                ' considered. Every branch after a link is found leaves the loop.
+                ' The scan stops at the first linked connect param with AfterPayGetOutFromBlockTariff
+                ' set whose block tariff the user is on, or that has no block tariff.
                 For ParamIndex As Integer = MyParams.ConnectParams.Count - 1 To 0 Step -1
                     If MyParams.ConnectParams(ParamIndex).AfterPayGetOutFromBlockTariff Then
                         If CurrUser.Billing.LinkedToTik2(ParamIndex, False) Then
@@ -147,8 +147,8 @@ Namespace ZentaLia
                                             End If
                                         End If
                                     End If
+                                    Exit For
                                 End If
-                                Exit For
                             Else
                                 Exit For
                             End If
