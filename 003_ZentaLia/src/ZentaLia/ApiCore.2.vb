@@ -53,7 +53,7 @@ Partial Module ApiCore
     End Function
     Friend Function API_ResetChangeTarifDate(Params() As String) As Boolean
         If Not IsNothing(Params) Then
-            If Params.Length > 1 Then
+            If Params.Length > 0 Then
                 For i = 0 To Params.Length - 1
                     Dim cUser = FindUSRindex2(Params(i).Trim(CChar(" ")).Trim(CChar("""")), Nothing, False)
                     If Not IsNothing(cUser) Then
