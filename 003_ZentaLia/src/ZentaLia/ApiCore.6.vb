@@ -128,7 +128,7 @@ Partial Module ApiCore
     Friend Function API_PUSH(Params() As String, SE As ScriptEngine) As String
         Try
             If Not IsNothing(Params) Then
-                If Params.Length > 0 Then
+                If Params.Length > 1 Then
                     Dim Ind As VariablesInfo = GetVariable(Params(0).Trim(" "), SE)
                     If Not IsNothing(Ind) Then
                         ' This grows the array by one and stores Params(1) in the new last slot.
