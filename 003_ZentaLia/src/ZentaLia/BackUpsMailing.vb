@@ -175,7 +175,7 @@ Class BackupsMailing
                 End If
                 Dim FTPpath As String = ""
                 If DIR.Length > 0 Then
-                    FTPpath = MyParams.Backup_FTP_Path.Replace(DIR, "")
+                    FTPpath = Mid(MyParams.Backup_FTP_Path, 1, 6 + SlashPos - 1)
                 Else
                     FTPpath = MyParams.Backup_FTP_Path
                 End If
