@@ -237,7 +237,7 @@ Class BackupsMailing
                 If FirstSlash > 0 Then Path_ = Mid(ftpPath, FirstSlash + 1).Trim.TrimEnd("/")
                 Dim FTPworkPath As String = ""
                 If Path_.Length > 0 Then
-                    FTPworkPath = MyParams.Backup_FTP_Path.Replace(Path_, "")
+                    FTPworkPath = Mid(MyParams.Backup_FTP_Path, 1, 6 + FirstSlash - 1)
                 Else
                     FTPworkPath = MyParams.Backup_FTP_Path
                 End If
