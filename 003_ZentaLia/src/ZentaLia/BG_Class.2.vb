@@ -140,6 +140,7 @@ Partial Class BG_Class
                         ' SFTP file names below resolve against the current remote directory.
                         ' Moving a CheckHash line into another group would check the wrong file.
                         MyClient.ChangeDirectory(SFTP_Path)
+                        SFTP_Path = MyClient.WorkingDirectory
 
                         CheckHash(MyClient, WorkFolder, "index.php", MyParams.HASH_index)
                         CheckHash(MyClient, WorkFolder, "tinkoff2.php", MyParams.HASH_tinkoff2)
