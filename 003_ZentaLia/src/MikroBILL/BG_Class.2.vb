@@ -124,6 +124,7 @@ Partial Class BG_Class
                         ' Each group must follow the ChangeDirectory for its own folder, and every
                         ' folder is built from tmpSFTP_End_Path, not from the folder before it.
                         sftp.ChangeDirectory(tmpSFTP_End_Path)
+                        tmpSFTP_End_Path = sftp.WorkingDirectory
                         CheckHash(sftp, fullTmpTempPath, "index.php", MyParams.HASH_index)
                         CheckHash(sftp, fullTmpTempPath, "tinkoff2.php", MyParams.HASH_tinkoff2)
                         CheckHash(sftp, fullTmpTempPath, "gorod74_pay.php", MyParams.HASH_gorod74_pay)
