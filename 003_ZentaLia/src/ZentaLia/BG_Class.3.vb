@@ -30,9 +30,9 @@ Partial Class BG_Class
                             tm.OK_URL = sparams(3)
                             tm.Cancel_URL = sparams(4)
                             tm.AddPersonalID = sparams(5)
-                            tm.OnlyForAdmins = sparams(6)
-                            tm.OK_Text = sparams(7)
-                            tm.Cancel_Text = sparams(8)
+                            If sparams.Length > 6 Then tm.OnlyForAdmins = sparams(6)
+                            If sparams.Length > 7 Then tm.OK_Text = sparams(7)
+                            If sparams.Length > 8 Then tm.Cancel_Text = sparams(8)
                         End If
                     End If
                 Catch ex As Exception
@@ -313,9 +313,9 @@ Partial Class BG_Class
                         Try
                             ret = PreparePath(ConfPath & "\WinACME\cert")
                             If Not IO.Directory.Exists(ret) Then MkDir(ret)
-                            IO.File.Copy(c1, ret & "/" & cDOMAIN & "-chain-only.pem")
-                            IO.File.Copy(c2, ret & "/" & cDOMAIN & "-crt.pem")
-                            IO.File.Copy(c3, ret & "/" & cDOMAIN & "-key.pem")
+                            IO.File.Copy(c1, ret & "/" & cDOMAIN & "-chain-only.pem", True)
+                            IO.File.Copy(c2, ret & "/" & cDOMAIN & "-crt.pem", True)
+                            IO.File.Copy(c3, ret & "/" & cDOMAIN & "-key.pem", True)
                         Catch ex As Exception
                             ErrorToLog(ex, "", False, False, False)
                         End Try
