@@ -14,6 +14,7 @@ Partial Class BG_Class
             If (LastPingTime - Now).TotalSeconds > 0 Then LastPingTime = Date.MinValue
 
             If (Now - LastPingTime).TotalMinutes > 5 Then
+                LastPingTime = Now
                 Dim LastPingStateSet As Boolean = False
 
                 Try
@@ -173,7 +174,8 @@ Partial Class BG_Class
                 ' Lines of 8 characters or fewer are skipped, which drops blank lines and trailing
                 ' fragments.
                 If line.Length > 8 Then
-                    ParseADsHosts.Add(line.Split(" "c, ControlChars.Tab)(1).TrimEnd(vbCr))
+                    Dim Parts As String() = line.Split(New Char() {" "c, ControlChars.Tab, ControlChars.Cr}, StringSplitOptions.RemoveEmptyEntries)
+                    If Parts.Length > 1 Then ParseADsHosts.Add(Parts(1).TrimEnd(vbCr))
                 End If
             Next
             xWebClient.Dispose()
