@@ -185,9 +185,8 @@ Partial Friend Class BG_Class
                 ' removes blanks and short comment leftovers.
                 If Not nItem.StartsWith("#") Then
                     If nItem.Length > 8 Then
-                        ' A line over 8 characters with no space or tab throws here, which ends parsing.
-                        ' The hosts collected before it are still returned.
-                        Result.Add(nItem.Split(" "c, ControlChars.Tab)(1).TrimEnd(vbCr))
+                        Dim Parts As String() = nItem.Split(New Char() {" "c, ControlChars.Tab, ControlChars.Cr}, StringSplitOptions.RemoveEmptyEntries)
+                        If Parts.Length > 1 Then Result.Add(Parts(1).TrimEnd(vbCr))
                     End If
                 End If
             Next
