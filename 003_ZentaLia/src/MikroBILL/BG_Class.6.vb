@@ -385,6 +385,7 @@ Partial Class BG_Class
                     RootIDs.Add(SubscriptionID)
 
                     ProcessTV24hChannels(R, RootServices, ServicesAdded, CSV_SQL_TV24hloadtask, CSV_SQL_TV24hloadtask_Channels, -1)
+                End If
 
                     For Each Rc In R("available")
                         Dim SubscriptionID2 As Integer = Rc("id")
@@ -412,7 +413,6 @@ Partial Class BG_Class
                             End If
                         End If
                     Next
-                End If
             Next
 
             Dim RootChannels As New StringBuilder
