@@ -152,4 +152,23 @@ Public Class ScriptAndDelayedTests
         End Try
     End Sub
 
+    ''' <summary>
+    ''' ResetChangeTarifDate clears the planned tariff change of the one client it is given.
+    ''' </summary>
+    <Fact>
+    Public Sub ResetChangeTarifDateClearsTheDateOfASingleClient()
+        Dim U As New User
+        U.Autorize.Login = "change24"
+        U.Billing.NextTarifChangeDate = New Date(2031, 1, 1)
+        Core.UsersArray.Add(U)
+        Try
+            Dim SE = Run(0, "VAR done", "done = ResetChangeTarifDate(""change24"")")
+            Assert.False(SE.IsEror, SE.ErrorMesage)
+            Assert.Equal("True", SE.FindVariable("done").Value)
+            Assert.Equal(Nothing, U.Billing.NextTarifChangeDate)
+        Finally
+            Core.UsersArray.Remove(U)
+        End Try
+    End Sub
+
 End Class
