@@ -477,7 +477,7 @@ L4:
                                     ' GetoutAfterPeriod the first stays Date.MaxValue, so a
                                     ' planned disable date on its own never ends the service; it
                                     ' can only postpone a trial end.
-                                    If (TestPeriodOut - SuspendApayDeb).TotalSeconds < 0 Then TestPeriodOut = SuspendApayDeb
+                                    If SuspendApayDeb <> Date.MaxValue AndAlso (TestPeriodOut - SuspendApayDeb).TotalSeconds < 0 Then TestPeriodOut = SuspendApayDeb
                                     If (Now - TestPeriodOut).TotalSeconds > 0 Then
                                         Core_Base.ProcessServiceDisable(CST, U, False, False, Core_Base.InitiatorType.Auto, 0, True, False, False, False)
                                         Core_Base.WriteToLog(String.Format(Core_Base.Strings(819), CST.Name, U.Autorize.Client), False)
