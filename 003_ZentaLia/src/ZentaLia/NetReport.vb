@@ -834,7 +834,7 @@ Star:
 
                         MenuButtons.Items.Add(HeaderButton)
 
-                        MenuButtons.Items.Add(HeaderButton)
+                        MenuButtons.Items.Add(HeaderButton2)
 
 
                         AddHandler HeaderButton.Click, AddressOf TopMostButton_Click
