@@ -965,7 +965,7 @@ CurveExists2:
                     If MenuButtons.Items.Count = 0 Then
                         MenuButtons.ToolTip.SetToolTip(HeaderButton, Strings(363))
                         MenuButtons.Items.Add(HeaderButton)
-                        MenuButtons.Items.Add(HeaderButton)
+                        MenuButtons.Items.Add(HeaderButton2)
                         AddHandler HeaderButton.Click, AddressOf TopMostButton_Click
                         AddHandler HeaderButton.MouseDown, AddressOf TopMostButton_MouseDown
                         AddHandler HeaderButton.MouseUp, AddressOf TopMostButton_MouseUp
