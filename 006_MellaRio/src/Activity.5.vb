@@ -317,6 +317,7 @@ Partial Friend Class Activity
                     AppID.ActiveSheet.Range("A" & CStr(FirstDigit - x) & ":G" & CStr(FirstDigit - 1)).value = ArrValues
                     x = 0
                 Catch ex As Exception
+                    MsgBox(Strings(355), MsgBoxStyle.Exclamation)
                 End Try
             End If
 
