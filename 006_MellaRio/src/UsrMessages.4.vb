@@ -299,6 +299,7 @@ Partial Class UsrMessages
                     xlApp.ActiveSheet.Range("A" & Schetchik - CurrentItemInArray & ":" & AlphArray(MsgsList.Columns.Count - 1) & Schetchik - 1).value = COUNT
                     CurrentItemInArray = 0
                 Catch ex As Exception
+                    MsgBox(Strings(355), MsgBoxStyle.Exclamation)
                 End Try
             End If
             CreateExcelBorder(xlApp, Schetchik - 1, MsgsList.Columns.Count, False)
