@@ -553,7 +553,7 @@ Star:
                     xlobj.ActiveSheet.Range("A" & (RowPosition - Pos) & ":D" & (RowPosition - 1)).value = ArrVal
                     Pos = 0
                 Catch ex As Exception
-
+                    MsgBox(Strings(355), MsgBoxStyle.Exclamation)
                 End Try
             End If
             xlobj.ActiveSheet.Cells(1, 5) = Text
