@@ -589,14 +589,14 @@ Partial Module Core
                     If sender.ManyUsers = True Then
                         If CBool(sender.ManyUsersLims.Tag) = True Then
 
-                            DL_MonthLimText = UsersArray(IND).MonthTrafLimits.MaxMonthTraffic
-                            DL_Rx = UsersArray(IND).MonthTrafLimits.StepRx
-                            DL_Tx = UsersArray(IND).MonthTrafLimits.StepTx
-                            DL_Priority = UsersArray(IND).MonthTrafLimits.StepPriority
-                            DL_MinRx = UsersArray(IND).MonthTrafLimits.MinStepedRx
-                            DL_MinTx = UsersArray(IND).MonthTrafLimits.MinStepedTx
-                            DL_MinPriority = UsersArray(IND).MonthTrafLimits.MinStepedPriority
-                            DL_BlockOnZero = UsersArray(IND).MonthTrafLimits.BlockOnZero
+                            DL_MonthLimText = UsersArray(IND).DayTrafLimits.MaxDayTraffic
+                            DL_Rx = UsersArray(IND).DayTrafLimits.StepRx
+                            DL_Tx = UsersArray(IND).DayTrafLimits.StepTx
+                            DL_Priority = UsersArray(IND).DayTrafLimits.StepPriority
+                            DL_MinRx = UsersArray(IND).DayTrafLimits.MinStepedRx
+                            DL_MinTx = UsersArray(IND).DayTrafLimits.MinStepedTx
+                            DL_MinPriority = UsersArray(IND).DayTrafLimits.MinStepedPriority
+                            DL_BlockOnZero = UsersArray(IND).DayTrafLimits.BlockOnZero
                         End If
                     End If
 
