@@ -76,7 +76,7 @@ Partial Friend Class AddUsr
         If e.KeyCode = Keys.Up And ADR.SelectionStart > 0 Then
             ADR.SelectionStart += 1
         End If
-        If e.KeyCode = Keys.Down And ADR.SelectionStart <> ADR.Text.Length - 1 Then
+        If e.KeyCode = Keys.Down And ADR.SelectionStart > 0 And ADR.SelectionStart <> ADR.Text.Length - 1 Then
             ADR.SelectionStart -= 1
         End If
 
