@@ -22,7 +22,7 @@ Partial Friend Class AddUsr
     Private Sub ADR2_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles ADR2.KeyDown
         ' Any error from the caret moves below is ignored.
         On Error Resume Next
-        If e.KeyCode = Keys.ControlKey Or e.KeyCode = Keys.Shift Then
+        If e.KeyCode = Keys.ControlKey Or e.KeyCode = Keys.ShiftKey Then
             CtrlDown = True
         End If
         ' A single-line box moves the caret one step on Up and Down. As for ADR, these lines shift
@@ -34,7 +34,7 @@ Partial Friend Class AddUsr
 
 
     Private Sub ADR2_KeyUp(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles ADR2.KeyUp
-        If e.KeyCode = Keys.ControlKey Or e.KeyCode = Keys.Shift Then
+        If e.KeyCode = Keys.ControlKey Or e.KeyCode = Keys.ShiftKey Then
             CtrlDown = False
             Exit Sub
         End If
