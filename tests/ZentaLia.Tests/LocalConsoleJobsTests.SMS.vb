@@ -56,6 +56,26 @@ Partial Public Class LocalConsoleJobsTests
     End Sub
 
     ''' <summary>
+    ''' SMS (G): the first card added in the card window of the lists window is the active one.
+    ''' </summary>
+    <Fact>
+    Public Sub FirstSmsCardAddedIsActive()
+        WithMainWindow(
+            Sub(F)
+                F.SMSкартыToolStripMenuItem.PerformClick()
+                Dim Lists = Opened(Of GRPForm)()
+                Answer(Of AddSMSCard)(Sub(C)
+                                          C.CardType.SelectedIndex = 6
+                                          C.NameText.Text = "Gateway"
+                                          C.LoginText.Text = "http://127.0.0.1:9/send?to=#TEL#&text=#MSG#"
+                                          C.Button1.PerformClick()
+                                      End Sub)
+                Lists.ToolStripMenuItem3.PerformClick()
+                Assert.True(Core.MyParams.SMSCards.Single.Active)
+            End Sub)
+    End Sub
+
+    ''' <summary>
     ''' The SMS schedule (G) of the main menu: two messages queued for two clients in the message
     ''' window, the first one's text changed, the
     ''' second sent at once, then removed.
