@@ -253,11 +253,16 @@ WrongUserFoundDHCPhtug:
                                                     End If
                                                 End If
                                             Next
-                                            Dim tmp As New StringBuilder
                                             If MyRos.Dynamic And MyRos.ID.Length > 0 Then
-                                                tmp.Append(ReturnWithLen("/ip/dhcp-server/lease/make-static"))
-                                                tmp.Append(ReturnWithLen("=numbers=" & MyRos.ID) & Chr(0))
-                                                DelayedCommandsToTik.Add(tmp)
+                                                Dim tmpCMD1 As New List(Of String)
+                                                tmpCMD1.Add("/ip/dhcp-server/lease/make-static")
+                                                tmpCMD1.Add("=numbers=" & MyRos.ID)
+                                                MyTik.Send3(tmpCMD1)
+                                                MyTik.ReadToEnd()
+                                                If MyTik.Connected = False Then
+                                                    Core_Base.WriteToLog("[dbg] Connection lost to '" & MyTik.ConnectID & "'." & Environment.NewLine & JsonConversionExtensions.GetStackTrace)
+                                                    Exit Sub
+                                                End If
                                             End If
                                             Dim tmpCMD As New List(Of String)
                                             tmpCMD.Add("/ip/dhcp-server/lease/set")
