@@ -80,8 +80,8 @@ Partial Friend Class SyncStates
                                 Core_Base.WriteToLog("[dbg] Connection lost to '" & MT.ConnectID & "'." & System.Environment.NewLine & JsonConversionExtensions.GetStackTrace(), False)
                                 Exit Sub
                             End If
-                            ' Appended here and cleared at the end of this action, so the next
-                            ' action starts with an empty list.
+                            ' Cleared before filling it here and again at the end of this action.
+                            QueueRAW_Global.Clear()
                             QueueRAW_Global.AddRange(readA)
                             ProcessQueueTree(MT, conn, MT_Cntrls)
                             Check_SFQ_and_PFIFO_types(conn, MT, tmp_UsersArray)
