@@ -172,8 +172,8 @@ Partial Friend Class SyncStates
             Try
                 ' Two entries count as duplicates when address2 and ListUP_IntHash both match.
                 ' Both branches of the comment-hash test apply the same list check, so the comment
-                ' never decides. The entry at i12 is removed from the router and from TemList.
-                ' ReadAdrLists keeps every entry it already collected.
+                ' never decides. The entry at i12 is removed from the router, from TemList and
+                ' from ReadAdrLists.
                 For i11 = TemList.Count - 1 To 0 Step -1
                     Dim tmpMTRI = TemList(i11)
                     ' Entries whose address2 is 0 are never compared or removed.
@@ -198,6 +198,7 @@ Partial Friend Class SyncStates
                                     End If
 
 
+                                    ReadAdrLists.Remove(tmpMTRI2)
                                     TemList.RemoveAt(i12)
                                 End If
                             End If
