@@ -1573,7 +1573,7 @@ SKIP_LINETARIFCHECK:
                         Dim PD_find = ConvertIPtoINT(CurrentLine)
 
                         If PD_find <> 0 Then
-                            If All_Users_IPs.Count > PD_Contrr Then
+                            If Tarift_Credit_Users_Comments.Count > PD_Contrr Then
 
                                 Try
                                     If PD_Contrr < Tarift_Credit_Users_Comments.Count Then
