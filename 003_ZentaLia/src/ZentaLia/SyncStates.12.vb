@@ -91,10 +91,14 @@ Partial Class SyncStates
                                 CU = FindUserFromIP3withRanger(AddressLists(alIndex).address, GetStartIndex(AddressLists(alIndex).Comment)(0), False, -1, TMP_MB_IP_Info, UsersOnThisTik, -1)
                             End If
                             If Not IsNothing(CU) Then
-                                ' If the owner is no longer on promised pay, only the IP's stored
-                                ' ID is cleared and no command is queued for this entry.
+                                ' If the owner is no longer on promised pay, the IP's stored ID is
+                                ' cleared and the entry is removed on the router.
                                 If Not IsPromisedPay(CU, 0, False, False) Then
                                     TMP_MB_IP_Info.SetDelayedPayAdrListID("", MyConnection.GUID)
+                                    Dim StrBuilder1 As New Text.StringBuilder
+                                    StrBuilder1.Append(ReturnWithLen("/ip/firewall/address-list/remove"))
+                                    StrBuilder1.Append(ReturnWithLen("=numbers=" + AddressLists(alIndex).ID) + vbNullChar)
+                                    DelayedCommands.Add(StrBuilder1)
                                     Continue For
                                 Else
                                     TMP_MB_IP_Info.SetDelayedPayAdrListID(AddressLists(alIndex).ID, MyConnection.GUID)
@@ -128,7 +132,7 @@ Partial Class SyncStates
         Catch ex As Exception
             ErrorToLog(ex, "", False, False, False)
         End Try
-        ' This runs even after a logged exception. Nothing in this method adds to DelayedCommands.
+        ' This runs even after a logged exception.
         ProcessDelayed(DelayedCommands)
     End Sub
     ''' <summary>
@@ -163,6 +167,7 @@ Partial Class SyncStates
                             Dim my_ind As Integer = CurrentUser.Ind
                             If my_ind <= -1 Then Exit Try
                             Dim TurboFound(CurrentUser.Autorize.IP_MAC.Count - 1) As Boolean
+                            If Not IsNothing(AdrListsHandle(my_ind)) Then
                             For Each AddListIndex As Integer In AdrListsHandle(my_ind)
                                 Try
                                     If AddressLists(AddListIndex).MTRI_Type = AdrListType.TurboAdrListID Then
@@ -198,6 +203,7 @@ Partial Class SyncStates
                                 End Try
 
                             Next
+                            End If
                             For ind As Integer = CurrentUser.Autorize.IP_MAC.Count - 1 To 0 Step -1
                                 Try
                                     Dim tmpIP_Info As Settings.IP_MAC_Info = CurrentUser.Autorize.IP_MAC(ind)
