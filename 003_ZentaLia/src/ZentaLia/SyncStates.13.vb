@@ -179,6 +179,7 @@ Partial Friend Class SyncStates
                 Try
                     'check if data which exist in mikrotik is correct
                     For i = HotSpotR.Count - 1 To 0 Step -1
+                        Try
                         Dim HotSpotRec As MTRI = HotSpotR(i)
                         ' Element 1 picks the lookup. A value of -1 sends the record to the
                         ' name-hash lookup, which runs only for comments containing "(Mikro";
@@ -262,10 +263,12 @@ AccProblem:
                             ADelayedActions.Add(DelayedAction)
                             Continue For
                         End If
+                        Catch ex As Exception
+                            ' An exception here skips only this record.
+                            ErrorToLog(ex, "", False, False, False)
+                        End Try
                     Next i
                 Catch ex As Exception
-                    ' An exception here stops the scan of the remaining records. The add pass
-                    ' below still runs with only the marks set so far.
                     ErrorToLog(ex, "", False, False, False)
                 End Try
                 Dim User As User
