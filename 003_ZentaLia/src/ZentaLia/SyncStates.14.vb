@@ -38,7 +38,7 @@ Namespace ZentaLia
                 ' server with dst-address=!Server_IP.
                 Dim MustInvert As Boolean = Not ((ConvertIPtoINT2("10.0.0.0") <= DstAddressInt And DstAddressInt <= ConvertIPtoINT2("10.255.255.255")) _
                                 Or (ConvertIPtoINT2("172.16.0.0") <= DstAddressInt And DstAddressInt <= ConvertIPtoINT2("172.31.255.255")) _
-                                Or (ConvertIPtoINT2("192.168..0.0") <= DstAddressInt And DstAddressInt <= ConvertIPtoINT2("192.168.255.255")) _
+                                Or (ConvertIPtoINT2("192.168.0.0") <= DstAddressInt And DstAddressInt <= ConvertIPtoINT2("192.168.255.255")) _
                                 Or (ConvertIPtoINT2("100.64.0.0") <= DstAddressInt And DstAddressInt <= ConvertIPtoINT2("100.127.255.255")))
 
                 MyTik.TemporaryNoWriteAPIlogs = True
@@ -506,7 +506,7 @@ nextroutes:
                             ' Mode 0 checks the IP and mode 1 the MAC of the first IP_MAC entry.
                             ' Modes 2 and 3 check only presence.
                             If Finded.Billing.Tarif.CallerIDMode = 0 Then
-                                If CurMT.CallerID <> activepeer3.IP Then
+                                If CurMT.CallerID <> activepeer3.RealIP Then
                                     PPPmessed = True
                                     PPPzmiana2 = True
                                     GoTo dalej22111
