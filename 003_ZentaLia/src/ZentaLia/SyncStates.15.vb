@@ -363,7 +363,7 @@ recheck:
             'Add rules
             For I As Integer = 0 To Finded.Length - 1
                 If Not Finded(I).Finded Then
-                    If FW.Count > I Then
+                    If FW.Count > I + InsertRuleAfter Then
                         Dim DstID As String = "*0"
                         If FW.Count > I + InsertRuleAfter Then
                             DstID = FW(I + InsertRuleAfter).ID
@@ -375,9 +375,9 @@ recheck:
                         Dim ID = CreateFWRule(MyDeny(I), Nothing, DstID, "", MyTik)
                         Dim MyF As New MTRI
                         MyF.ID = ID
-                        FW.Insert(I, MyF)
+                        FW.Insert(I + InsertRuleAfter, MyF)
                         For F As Integer = 0 To Finded.Length - 1
-                            If Finded(F).Pos >= I Then Finded(F).Pos += 1
+                            If Finded(F).Pos >= I + InsertRuleAfter Then Finded(F).Pos += 1
                         Next
                     Else
                         Dim ID = CreateFWRule(MyDeny(I), Nothing, "", "", MyTik)
