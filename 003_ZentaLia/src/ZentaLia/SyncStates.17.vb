@@ -406,10 +406,10 @@ NextCheck:
             ' The setting is read from Back_MT_Controller.Parent.MyConnection, not from the
             ' MyConnection passed in.
             If Back_MT_Controller.Parent.MyConnection.CreateNATrules = False Then Exit Sub
-            ' Only values 7 to 14 characters long are kept. Anything shorter or longer is replaced
+            ' Only values 7 to 15 characters long are kept. Anything shorter or longer is replaced
             ' by GetMyFirstIP().
-            If MyParams.WEB_CapIP.Length < 7 Or MyParams.WEB_CapIP.Length >= 15 Then MyParams.WEB_CapIP = GetMyFirstIP()
-            If MyParams.WEB_CapIP2.Length < 7 Or MyParams.WEB_CapIP2.Length >= 15 Then MyParams.WEB_CapIP2 = GetMyFirstIP()
+            If MyParams.WEB_CapIP.Length < 7 Or MyParams.WEB_CapIP.Length > 15 Then MyParams.WEB_CapIP = GetMyFirstIP()
+            If MyParams.WEB_CapIP2.Length < 7 Or MyParams.WEB_CapIP2.Length > 15 Then MyParams.WEB_CapIP2 = GetMyFirstIP()
             Dim MyNAT As New List(Of NAT_Rule_Info)
             If MyParams.UseAccidentMode And MyParams.UseAccidentSpeed And MyParams.AccidentSpeedType = Settings.AccidentSpeedTypeInfo.NoAccess Then
                 ' Unless this connection is linked to active accident mode, the Accident rule is
