@@ -128,6 +128,7 @@ Partial Class SyncStates
                             If BadHosts_list.LinkedToTik.IndexOf(MyConnection.GUID) > -1 Or BadHosts_list.LinkedToTik.IndexOf(12211221122112) > -1 Then
                                 Dim MikroTik As New MikroTik(MyConnection.GUID)
                                 MikroTik.ParentGUID = MyConnection.GUID
+                                Try
                                 Dim Proxy_ As Net.Sockets.TcpClient = MikroTik.ConnectToMikroTik
                                 If IsNothing(Proxy_) = False Then
                                     If MikroTik.Login(MyConnection.Login, MyConnection.Pass) Then
@@ -175,11 +176,15 @@ Partial Class SyncStates
                                         lastAddress = ""
                                     End If
                                 End If
+                                Finally
+                                    If MikroTik.Connected Then MikroTik.Close()
+                                End Try
                             Else
                                 ' The list is not linked to this router, so its static BadHosts
                                 ' entries are removed in batches.
                                 Dim MikroTik As New MikroTik(MyConnection.GUID)
                                 MikroTik.ParentGUID = MyConnection.GUID
+                                Try
                                 Dim Proxy_ As Net.Sockets.TcpClient = MikroTik.ConnectToMikroTik
                                 If IsNothing(Proxy_) = False Then
                                     If MikroTik.Login(MyConnection.Login, MyConnection.Pass) Then
@@ -247,6 +252,9 @@ Partial Class SyncStates
                                         lastAddress = ""
                                     End If
                                 End If
+                                Finally
+                                    If MikroTik.Connected Then MikroTik.Close()
+                                End Try
                             End If
                         End If
                     End If
