@@ -348,6 +348,7 @@ Partial Class SyncStates
                                 If PosInCurrent < 0 Then
                                     MyTik.Send("/routing/table/remove", False)
                                     MyTik.Send("=.id=" & NextRoutingRule.ID, True)
+                                    MyTik.ReadToEnd(False, 0, False, False)
                                 Else
                                     Finded_Rules(PosInCurrent) = True
                                 End If
@@ -520,7 +521,7 @@ ForceChange:
                 ' now at I1 + LastOtherMangle, or at the end when that index is past the list.
                 For I1 As Integer = 0 To Founded_Rules.Length - 1
                     If Founded_Rules(I1).Finded = False Then
-                        If CurentMikroTik_Mangle.Count > I1 Then
+                        If CurentMikroTik_Mangle.Count > I1 + LastOtherMangle Then
                             Dim PosID As String = "*0"
                             If CurentMikroTik_Mangle.Count > I1 + LastOtherMangle Then
                                 PosID = CurentMikroTik_Mangle.Item(I1 + LastOtherMangle).ID
@@ -534,9 +535,9 @@ ForceChange:
                             End If
                             Dim NewRule As New MTRI
                             NewRule.ID = NewID
-                            CurentMikroTik_Mangle.Insert(I1, NewRule)
+                            CurentMikroTik_Mangle.Insert(I1 + LastOtherMangle, NewRule)
                             For I6 As Integer = 0 To Founded_Rules.Length - 1
-                                If Founded_Rules(I6).Pos >= I1 Then
+                                If Founded_Rules(I6).Pos >= I1 + LastOtherMangle Then
                                     Founded_Rules(I6).Pos += 1
                                 End If
                             Next
