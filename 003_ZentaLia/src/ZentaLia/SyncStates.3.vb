@@ -209,12 +209,10 @@ Partial Class SyncStates
                             Dim tmpList As New List(Of String)
                             tmpList.Add("/queue/type/set")
                             tmpList.Add("=numbers=" & it.ID)
-                            tmpList.Add("=pcq-limit=" & PCQ_UP_limit)
-                            tmpList.Add("=pcq-total-limit=" & PFIFO_limit)
                             Dim tmp As Long = BytesForSeconds_TX * 0.9
                             If tmp > UInt32.MaxValue Then tmp = UInt32.MaxValue
-                            tmpList.Add("=pcq-rate=" & tmp)
-                            tmpList.Add("=kind=pcq")
+                            tmpList.Add("=cake-bandwidth=" & tmp)
+                            tmpList.Add("=kind=cake")
                             MyTik.Send3(tmpList)
                             Dim Ret = MyTik.ReadToEnd
                             If Not MyTik.Connected Then
@@ -225,16 +223,14 @@ Partial Class SyncStates
                     End If
                     If it.Name = "MikroBILL_CAKE_DOWN" Then
                         CAKE_DOWN_IS_OK = True
-                        If it.Kind <> "cake" Or it.CakeBandwidth <> Int(BytesForSeconds_TX * 0.0009) Then
+                        If it.Kind <> "cake" Or it.CakeBandwidth <> Int(BytesForSeconds_RX * 0.0009) Then
                             Dim tmpList As New List(Of String)
                             tmpList.Add("/queue/type/set")
                             tmpList.Add("=numbers=" & it.ID)
-                            tmpList.Add("=pcq-limit=" & PCQ_UP_limit)
-                            tmpList.Add("=pcq-total-limit=" & PFIFO_limit)
-                            Dim tmp As Long = BytesForSeconds_TX * 0.9
+                            Dim tmp As Long = BytesForSeconds_RX * 0.9
                             If tmp > UInt32.MaxValue Then tmp = UInt32.MaxValue
-                            tmpList.Add("=pcq-rate=" & tmp)
-                            tmpList.Add("=kind=pcq")
+                            tmpList.Add("=cake-bandwidth=" & tmp)
+                            tmpList.Add("=kind=cake")
                             MyTik.Send3(tmpList)
                             Dim Ret = MyTik.ReadToEnd
                             If Not MyTik.Connected Then
@@ -510,6 +506,7 @@ Partial Class SyncStates
                         Dim StrBuildCommand As New System.Text.StringBuilder
                         StrBuildCommand.Append(ReturnWithLen("/queue/tree/remove"))
                         StrBuildCommand.Append(ReturnWithLen("=numbers=" & it.ID) & Chr(0))
+                        DelayedList.Add(StrBuildCommand)
                     End If
                 Next
             Catch ex As Exception
