@@ -324,10 +324,8 @@ Partial Class SyncStates
                         End If
                     End If
 
-                    ' The queue and the compared value here carry no "|GUID" suffix, so a set is
-                    ' sent whenever the router holds a different queue value.
-                    Dim DownNameOffCheck = "MikroBILL_Tarif_BLOCKED_DOWN_" & GrpID & "_" & CurTarif.NameToMangle
-                    Dim DownNameOff = "MikroBILL_Tarif_BLOCKED_DOWN_" & CurTarif.NameToMangle
+                    Dim DownNameOffCheck = "MikroBILL_Tarif_BLOCKED_DOWN_" & GrpID & "_" & CurTarif.NameToMangle & "|" & CurTarif.GUID
+                    Dim DownNameOff = "MikroBILL_Tarif_BLOCKED_DOWN_" & CurTarif.NameToMangle & "|" & CurTarif.GUID
                     Dim DownPacketMarkBlocked = "MikroBILL_Group_" & GrpName & "_Tarif_OFF_DOWN_" & CurTarif.NameToMangle
 
                     ' As with blocked upload, the add depends on the tariff flag but the edit does
