@@ -206,8 +206,10 @@ Partial Class SyncStates
                                 If MyConnection.InterfacesList.IndexOf(SELECTED_USER.Autorize.InterfaseName) > -1 Then
                                     For zr = ARPList.Count - 1 To 0 Step -1
                                         If ARPList(zr).address2 = item.IP_INT Or ARPList(zr).MAC2 = item.MAC_INT Then
-                                            Dim DA_X_REMOVE As New DelayedAction2(Nothing, item, DelayedAction2.DelayedActionID.ARPrecordID, Nothing, DelayedAction2.ActionType.Remove, False, "")
-                                            AddToActionStack(DA_X_REMOVE, Me.Back_MT_Controller.Parent)
+                                            Dim DA_X As New System.Text.StringBuilder
+                                            DA_X.Append(Core_Base.ReturnWithLen("/ip/arp/remove"))
+                                            DA_X.Append(Core_Base.ReturnWithLen("=numbers=" & ARPList(zr).ID) & vbNullChar)
+                                            DelayedActions.Add(DA_X)
                                         End If
                                     Next
                                     Dim DA_X_READD As New DelayedAction2(Nothing, item, DelayedAction2.DelayedActionID.ARPrecordID, Nothing, DelayedAction2.ActionType.Remove, False, "")
