@@ -67,13 +67,16 @@ Partial Class SyncStates
                 If NewLan_tmp.Length > 2 Then
                     Dim mFlags As New LAN_LIST_INFO_CLASS
                     mFlags.LI = NewLan_tmp
-                    mFlags.LI_Hash_Int = CULng(NewLan_tmp.GetHashCode)
+                    mFlags.LI_Hash_Int = CULng(NewLan_tmp.GetHashCode And &HFFFFFFFFL)
                     mFlags.IsHostA = IsHost(NewLan_tmp)
                     LanLinks_tmp_Sorted.Add(mFlags)
                 End If
             Next
 
             Dim STime As Date = Now
+            ' An empty old list name falls back to the new name; with both empty nothing is
+            ' queued.
+            If String.IsNullOrEmpty(Params(1)) And Not String.IsNullOrEmpty(Params(0)) Then Params(1) = Params(0)
             Dim Params1_Hash_Int As Integer = Params(1).ToUpper.GetHashCode
             Dim isListNameChanger As Boolean = (Params(0) <> Params(1))
 
@@ -81,9 +84,6 @@ Partial Class SyncStates
             Dim NEW_MT_RI_List_tmp_Hashes As New List(Of ULong)
             Dim NEW_MT_RI_List_tmp_CommentHashes As New List(Of Integer)
 
-            ' An empty old list name falls back to the new name; with both empty nothing is
-            ' queued.
-            If String.IsNullOrEmpty(Params(1)) And Not String.IsNullOrEmpty(Params(0)) Then Params(1) = Params(0)
             If String.IsNullOrEmpty(Params(1)) Then
                 Return
             End If
@@ -239,7 +239,7 @@ Partial Class SyncStates
                                 Next
                             End If
                         Next
-                        RemoveIDsList.Add(listRow.ID)
+                        If Not RemoveIDsList.Contains(listRow.ID) Then RemoveIDsList.Add(listRow.ID)
                         NEW_MT_RI_List_tmp.RemoveAt(aI)
                         Continue For
                     End If
