@@ -172,10 +172,9 @@ Partial Friend Class UpdateDBWorker
                                 ' one quoted identifier.
                                 Dim rez As String = SQLobj.ReadSQLQuery("SHOW CREATE TABLE `" & get_data.Item(i)(0).ToString.Replace("`", "``") & "`", False)(0)(1)
                                 If Not IsNothing(rez) Then
-                                    ' This is a substring test on the lowercased DDL, so any
-                                    ' column, index or comment containing "host" counts as already
-                                    ' upgraded and the table is skipped.
-                                    If Not rez.ToLower.Contains("host") Then
+                                    ' The lowercased DDL is searched for the quoted column name
+                                    ' `host`; a table that has it is skipped.
+                                    If Not rez.ToLower.Contains("`host`") Then
                                         Try
                                             ' AFTER `acc_index` needs that column to exist. Any
                                             ' failure here is swallowed, so one table that cannot
@@ -201,7 +200,7 @@ Partial Friend Class UpdateDBWorker
                                     If get_data1.Item(i)(0).ToString.Contains("trafflow2") Then
                                         Dim rez As String = msSQL.ReadSQLQuery("SHOW CREATE TABLE `" & get_data1.Item(i)(0).ToString.Replace("`", "``") & "`", False)(0)(1)
                                         If Not IsNothing(rez) Then
-                                            If Not rez.ToLower.Contains("host") Then
+                                            If Not rez.ToLower.Contains("`host`") Then
                                                 Try
                                                     msSQL.ExecuteSQL("ALTER TABLE `" & get_data1.Item(i)(0).ToString.Replace("`", "``") & "` ADD COLUMN `host` tinytext CHARACTER SET utf8 COLLATE utf8_general_ci NULL AFTER `acc_index`;", False)
                                                 Catch : End Try
