@@ -64,9 +64,9 @@ top1:
                                 ' the full CREATE statement.
                                 Dim ret_value1 As String = CStr(SQLobj.ReadSQLQuery("SHOW CREATE TABLE `" & ret_value(i)(0) & "`", False)(0)(1))
                                 If IsNothing(ret_value1) = False Then
-                                    ' This is a substring test on the whole definition, so any
-                                    ' column, key or comment containing "host" skips the ALTER.
-                                    If ret_value1.ToLower.Contains("host") = False Then
+                                    ' The definition is searched for the quoted column name
+                                    ' `host`; a table that has it skips the ALTER.
+                                    If ret_value1.ToLower.Contains("`host`") = False Then
                                         ' Each table has its own Try, so a failed ALTER on one
                                         ' trafflow2 table does not stop the rest.
                                         Try
@@ -278,9 +278,9 @@ top1:
                     ' name even after t888 is recomputed.
                     sqls(sqls.Length - 4) = MoneyTableCreateQuery.Replace("`moneys`", moneys_new)
                     ' The SELECT has no column list, so its order must match
-                    ' MoneyTableCreateQuery. The base UTC offset (no daylight saving) is added in
-                    ' whole hours: for UTC+3 that is 3 * 3600 = 10800 seconds.
-                    sqls(sqls.Length - 3) = "INSERT " & moneys_new & " SELECT `user_name`,  (UNIX_TIMESTAMP(`moneytime`) + " & ttz.BaseUtcOffset.Hours * 3600 & "), `cash`, `cash_name`, `value1`, `actball`, `client_login`, `uid`, `actionid`, `actionsubid`, `corrected`, `basevalue`, `actionsubsubid`, `moneytype` FROM `moneys`;"
+                    ' MoneyTableCreateQuery. The full base UTC offset (no daylight saving) is added
+                    ' in seconds: for UTC+3 that is 10800, for UTC+05:30 19800.
+                    sqls(sqls.Length - 3) = "INSERT " & moneys_new & " SELECT `user_name`,  (UNIX_TIMESTAMP(`moneytime`) + " & CLng(ttz.BaseUtcOffset.TotalSeconds) & "), `cash`, `cash_name`, `value1`, `actball`, `client_login`, `uid`, `actionid`, `actionsubid`, `corrected`, `basevalue`, `actionsubsubid`, `moneytype` FROM `moneys`;"
                     ' Between this DROP and the RENAME there is no `moneys` table. If the RENAME
                     ' does not run, the data exists only in moneys_new.
                     sqls(sqls.Length - 2) = "DROP TABLE `moneys`;"
