@@ -494,10 +494,9 @@ lblUpd:
                                 ' statement; column 0 is the table name.
                                 Dim ct As String = SqlObj.ReadSQLQuery("SHOW CREATE TABLE `" & dt(i)(0) & "`", False)(0)(1)
                                 If Not IsNothing(ct) Then
-                                    ' The test looks for "host" anywhere in the lowercased CREATE
-                                    ' statement, not only among column names. Any match there, in
-                                    ' a column, key or comment, skips the ALTER.
-                                    If Not ct.ToLower.Contains("host") Then
+                                    ' The lowercased CREATE statement is searched for the quoted
+                                    ' column name `host`; a table that has it skips the ALTER.
+                                    If Not ct.ToLower.Contains("`host`") Then
                                         ' The column goes after `acc_index`. A table without that
                                         ' column raises an error, and this Try drops it, so the
                                         ' loop moves on to the next table.
@@ -525,7 +524,7 @@ lblUpd:
                                     If dt2(i)(0).ToString.Contains("trafflow2") Then
                                         Dim ct As String = sql2.ReadSQLQuery("SHOW CREATE TABLE `" & dt2(i)(0) & "`", False)(0)(1)
                                         If Not IsNothing(ct) Then
-                                            If Not ct.ToLower.Contains("host") Then
+                                            If Not ct.ToLower.Contains("`host`") Then
                                                 Try
                                                     sql2.ExecuteSQL("ALTER TABLE `" & dt2(i)(0) & "` ADD COLUMN `host` tinytext CHARACTER SET utf8 COLLATE utf8_general_ci NULL AFTER `acc_index`;", False)
                                                 Catch ex As Exception
