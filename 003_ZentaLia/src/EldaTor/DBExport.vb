@@ -501,11 +501,9 @@ Upd:        If DB_VER = 146 Then
                                 ' statement as text.
                                 Dim crt As String = SqlObj.ReadSQLQuery("SHOW CREATE TABLE `" & tns(tni)(0) & "`", False)(0)(1)
                                 If Not IsNothing(crt) Then
-                                    ' This is a case-insensitive substring test on the whole
-                                    ' definition. Any occurrence of "host", even inside another
-                                    ' column name or a comment, counts as present and skips the
-                                    ' ALTER.
-                                    If Not crt.ToLower.Contains("host") Then
+                                    ' The definition is searched, case-insensitively, for the
+                                    ' quoted column name `host`; if present, the ALTER is skipped.
+                                    If Not crt.ToLower.Contains("`host`") Then
                                         Try
                                             ' The new column is placed after `acc_index`. Any
                                             ' exception raised by this call is ignored, and the
@@ -533,7 +531,7 @@ Upd:        If DB_VER = 146 Then
                                     If tns2(tni)(0).ToString.Contains("trafflow2") Then
                                         Dim crt As String = sql2.ReadSQLQuery("SHOW CREATE TABLE `" & tns2(tni)(0) & "`", False)(0)(1)
                                         If Not IsNothing(crt) Then
-                                            If Not crt.ToLower.Contains("host") Then
+                                            If Not crt.ToLower.Contains("`host`") Then
                                                 Try
                                                     sql2.ExecuteSQL("ALTER TABLE `" & tns2(tni)(0) & "` ADD COLUMN `host` tinytext CHARACTER SET utf8 COLLATE utf8_general_ci NULL AFTER `acc_index`;", False)
                                                 Catch ex As Exception
