@@ -30,10 +30,10 @@ Partial Class UpdateDBWorker
             SQLobj.ExecuteSQL("ALTER TABLE `stat` ADD COLUMN `webauth` tinyint(1) NULL DEFAULT 0 AFTER `paytime`;", False)
             SQLobj.ExecuteSQL("ALTER TABLE `stat` ADD COLUMN `can_reserving` tinyint(1) NULL DEFAULT 0 AFTER `webauth`;", False)
             SQLobj.ExecuteSQL("ALTER TABLE `tickets` ADD COLUMN `working_address` text NULL AFTER `closedate`;", False)
-            For c = 0 To MyParams.CashiersList.Count - 1
+            For Each c In Enumerable.Range(0, MyParams.CashiersList.Count).OrderBy(Function(k) (MyParams.CashiersList(k).CashierLogin & "").Length)
                 ' Rows are matched by the start of value1, and the login is escaped for quotes
                 ' only. A login that is a prefix of another login also matches that cashier's
-                ' rows, and the cashier later in the list wins.
+                ' rows, so shorter logins run first and the longer login sets the final value.
                 SQLobj.ExecuteSQL("UPDATE `moneys` SET `actionsubid`= '" & MyParams.CashiersList(c).GUID & "' WHERE value1 LIKE '" & Strings(825) & " " & SqlValue(MyParams.CashiersList(c).CashierLogin) & "%';", False)
             Next
         Catch ex As Exception
@@ -70,11 +70,21 @@ Partial Class UpdateDBWorker
             Else
                 SQLobj.ExecuteSQL("CREATE TABLE `login_first`(`user_id` bigint(18) NOT NULL, PRIMARY KEY (`user_id`)) ENGINE=MyISAM;", False)
                 If Not IsNothing(MyParams.OldCashiers) Then
+                    ' Each OldCashiers row maps an old id in column 0 to a new one in column 1.
+                    ' All rows apply in one statement, so each payment is remapped at most once.
+                    ' Nothing is remapped when the list is Nothing.
+                    Dim sCase As New System.Text.StringBuilder
+                    Dim sIn As New System.Text.StringBuilder
+                    Dim vals As New List(Of Object)
                     For Each Row In MyParams.OldCashiers
-                        ' Each OldCashiers row maps an old id in column 0 to a new one in column
-                        ' 1. Nothing is remapped when the list is Nothing.
-                        SQLobj.ExecuteSQL("UPDATE `moneys` SET `actionsubid`='" & SqlValue(Row(1)) & "' WHERE `actionsubid`='" & SqlValue(Row(0)) & "';", False)
+                        sCase.Append(" WHEN @p" & vals.Count & " THEN @p" & (vals.Count + 1))
+                        If sIn.Length > 0 Then sIn.Append(",")
+                        sIn.Append("@p" & vals.Count)
+                        vals.Add(Row(0) & "") : vals.Add(Row(1) & "")
                     Next
+                    If sIn.Length > 0 Then
+                        SQLobj.ExecuteSQLparams("UPDATE `moneys` SET `actionsubid`=CASE `actionsubid`" & sCase.ToString & " END WHERE `actionsubid` IN (" & sIn.ToString & ");", False, vals.ToArray)
+                    End If
                 End If
             End If
         Catch ex As Exception
