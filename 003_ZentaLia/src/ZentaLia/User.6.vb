@@ -225,9 +225,9 @@ Partial Class User
                         If IsNothing(srcS) Then
                             Dim dstS As Settings.CustomServiceInfo = FindIndexCore.FindServiceIndexFromGUID(ID)
                             If Not IsNothing(dstS) Then
-                                If dstS.BlockWithClient = True And Stage = 0 Then
+                                If dstS.BlockWithClient = False And Stage = 0 Then
                                     Core_Base.ProcessServiceEnable(dstS, Parent, , , , , , , NoWaitCash)
-                                ElseIf dstS.BlockWithClient = False And Stage = 1 Then
+                                ElseIf dstS.BlockWithClient = True And Stage = 1 Then
                                     Core_Base.ProcessServiceEnable(dstS, Parent, , , , , True, , NoWaitCash)
                                 End If
                             End If
@@ -287,7 +287,7 @@ Partial Class User
                         If TIND.LinkedOnScriptGUID > 999 And TIND.UseScript Then
                             Dim SCI As ScriptInfo = FindIndexCore.FindScriptFromGUID2(TIND.LinkedOnScriptGUID)
                             If Not IsNothing(SCI) Then
-                                Core_Base.RunScript(SCI, Parent, Settings.ScritStackObjectType.Tarif, Tarif.GUID)
+                                Core_Base.RunScript(SCI, Parent, Settings.ScritStackObjectType.Tarif, TIND.GUID)
                             End If
                         End If
                     End If
