@@ -204,7 +204,7 @@ Exception2:
                     ' The charge uses the destination plan's ChangeTarifCost, because Tarif was
                     ' already reassigned above. A cost of 50 gives Money -= 50 and PMNT$ "-50".
                     Money -= Tarif.ChangeTarifCost
-                    PMNT$ = -CDbl(Tarif.ChangeTarifCost.ToString.Replace(",", "."))
+                    PMNT$ = (-Tarif.ChangeTarifCost).ToString(Global.System.Globalization.CultureInfo.InvariantCulture)
                 End If
                 WaitNewCash(Parent)
                 ' A moneys row is written even when nothing is charged, with PMNT$ still "0". Each
