@@ -1586,7 +1586,7 @@ L4567:
                             If IP.Length > 6 Then WEB_IP_Filter_Objects.Add("  $WEB_IP_Filter[] = '" & EscapeString(IP) & "';")
                         Next
 
-                        If WEB_IP_Filter_Objects.Count > 3 Then
+                        If WEB_IP_Filter_Objects.Count > 0 Then
                             ISWEBIPFilter.AppendLine(Join(WEB_IP_Filter_Objects.ToArray, Environment.NewLine))
                         End If
 
@@ -1603,7 +1603,7 @@ L4567:
                                         "      if (strpos($IP, '/')===false){" & vbCrLf &
                                         vbTab & vbTab & "if (trim($CurIP)==$LocalIP){$AccessGranted = true; break 2;}" & vbCrLf &
                                         vbTab & "  } else {" & vbCrLf &
-                                        "        if (ipCIDRCheck2($CurIP, $LocalIP)){$AccessGranted = true; break 2;}" & vbCrLf &
+                                        "        if (ipCIDRCheck2($LocalIP, $IP)){$AccessGranted = true; break 2;}" & vbCrLf &
                                         "      }" & vbCrLf &
                                         "    }" & vbCrLf &
                                         "  }" & vbCrLf & vbCrLf &
@@ -2034,7 +2034,7 @@ L4567:
                                     ' The cashier plugin file is uploaded to the kassa subfolder
                                     ' below; the root plugin and robots uploads each swallow their
                                     ' own errors.
-                                    FTPC.Upload(PathTMP.TrimEnd("/"), fold_sftp & "/config.php", True)
+                                    FTPC.Upload(PathTMP.TrimEnd("/"), fold_sftp & "/config.php", MyParams.WEB_FTP_PassiveMode)
                                     Try
                                         If IO.File.Exists(PhpTmp0) Then FTPC.Upload(PhpTmp0.TrimEnd("/"), fold_sftp & "/plugin_init.php", MyParams.WEB_FTP_PassiveMode)
                                     Catch ex As Exception
@@ -2290,7 +2290,7 @@ L4567:
                         ' Leaves the retry loop after any mode finishes without an exception.
                         Exit Do
                     Catch ex As Exception
-                        MyParams.SaveWEBConfError = False
+                        MyParams.SaveWEBConfError = True
                         ' Keeps the exception text for the caller in MyError.
                         MyError = ex.Message
                         ErrorToLog(ex, "", True, False, False)
