@@ -59,4 +59,35 @@ Public Class ConsoleUpdateDBNTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub TheStepOf2010KeepsTheStoredParameters()
+        Core.CheckMySQLSchema(Core.GetNewSQLConnection())
+        Dim Before As String = DbVer()
+        Try
+            Using C As New MySqlConnection(Db)
+                C.Open()
+                Using Q As New MySqlCommand("INSERT INTO `workparams` (`param_name`, `param_value`) VALUES ('TEST_KEPT', 'kept') ON DUPLICATE KEY UPDATE `param_value` = 'kept'", C)
+                    Q.ExecuteNonQuery()
+                End Using
+            End Using
+            Dim W As New UpdateDBWorker With {.StartVer = "2.0.10"}
+            W.Go()
+            Using C As New MySqlConnection(Db)
+                C.Open()
+                Using Q As New MySqlCommand("SELECT `param_value` FROM `workparams` WHERE `param_name` = 'TEST_KEPT'", C)
+                    Assert.Equal("kept", CStr(Q.ExecuteScalar()))
+                End Using
+            End Using
+            Assert.Equal("315", DbVer())
+        Finally
+            Using C As New MySqlConnection(Db)
+                C.Open()
+                Using Q As New MySqlCommand("DELETE FROM `workparams` WHERE `param_name` IN ('TEST_KEPT', 'DB_VER'); INSERT INTO `workparams` (`param_name`, `param_value`) SELECT 'DB_VER', @v FROM DUAL WHERE @v IS NOT NULL", C)
+                    Q.Parameters.AddWithValue("@v", Before)
+                    Q.ExecuteNonQuery()
+                End Using
+            End Using
+        End Try
+    End Sub
+
 End Class
