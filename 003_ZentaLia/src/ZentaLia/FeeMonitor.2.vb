@@ -171,10 +171,10 @@ skipCreditCheck:
                                                 sps.RemoveAt(i11)
                                                 ' Index taken on the shortened list, so the item
                                                 ' lands second-to-last again. With 5 entries:
-                                                ' removing one leaves 4, inserting at 2 gives index
+                                                ' removing one leaves 4, inserting at 3 gives index
                                                 ' 3 of 5. Clamped to 0 so a one-entry list still
                                                 ' accepts it.
-                                                Dim leftidx As Integer = sps.Count - 2
+                                                Dim leftidx As Integer = sps.Count - 1
                                                 If leftidx < 0 Then leftidx = 0
                                                 sps.Insert(leftidx, itemcp)
                                             End If
