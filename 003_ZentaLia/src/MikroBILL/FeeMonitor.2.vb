@@ -171,7 +171,7 @@ L1:
                                     If KI <> Awght.Count - 2 Then
                                         Dim ninOneA = Awght(KI)
                                         Awght.RemoveAt(KI)
-                                        Dim kmo As Integer = Awght.Count - 2
+                                        Dim kmo As Integer = Awght.Count - 1
                                         If kmo < 0 Then kmo = 0
                                         Awght.Insert(kmo, ninOneA)
                                     End If
