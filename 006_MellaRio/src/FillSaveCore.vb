@@ -298,6 +298,8 @@ LBL_TAS:
 
         Catch ex As Exception
             ErrorToLog(ex, , , True)
+        Finally
+            TAS.Dispose()
         End Try
 
     End Sub
@@ -448,6 +450,8 @@ M0:
             EnableDoubleBuffer(TimeList)
         Catch ex As Exception
             ErrorToLog(ex, , , True)
+        Finally
+            TAS.Dispose()
         End Try
 
     End Sub
