@@ -623,7 +623,7 @@ Class FlowMonitor
         End Try
         ' Center is still -1 after the linear scan found nothing, and this turns that last range
         ' into an insert position. Example: a final range of 4 to 5 gives Center 4 and an insert
-        ' at 5. A list with one entry always gives 1.
+        ' at 5. A list with one entry gives 0 or 1 by comparing with its key.
         If Center < 0 Then
             Dim LastMinuteFlowFirstUNIQ As Long = 0
             Dim LastMinuteFlowLastUNIQ As Long = 99999999999999999
@@ -645,7 +645,7 @@ Class FlowMonitor
                             End If
                         End If
                     Else
-                        Center = 1
+                        Center = If(Not IsNothing(LastMinuteFlow2(0)) AndAlso DstFlowUNIQ < LastMinuteFlow2(0).FlowUNIQ, 0, 1)
                     End If
                 Else
                     Center = 0
