@@ -678,7 +678,7 @@ Namespace ZentaLia
             End Try
             ' This runs only when the narrow-range branch missed. It picks the insertion point: 0
             ' before the first key, Count after the last key, otherwise the middle of the range
-            ' plus one. An empty list gives 0 and a single entry gives 1.
+            ' plus one. An empty list gives 0 and a single entry 0 or 1 by its key.
             If CurCenter < 0 Then
                 Dim SUBL_UNIQ_MIN As Long = 0
                 Dim SUBL_UNIQ_MAX As Long = 99999999999999999
@@ -703,7 +703,7 @@ Namespace ZentaLia
                                 End If
                             End If
                         Else
-                            CurCenter = 1
+                            CurCenter = If(Not IsNothing(LastMinuteFlow2(0)) AndAlso DstFlowUNIQ < LastMinuteFlow2(0).FlowUNIQ, 0, 1)
                         End If
                     Else
                         CurCenter = 0
