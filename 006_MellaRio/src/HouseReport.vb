@@ -240,8 +240,8 @@ Class HouseReport
                 Dim INTarray(0 To Tarray.Length - 1) As Integer
                 Dim Ffound As Boolean = False
                 For j = 0 To Tarray.Length - 1
-                    If IsNumeric(Tarray(j)) Then
-                        INTarray(j) = CInt(Tarray(j))
+                    If IsNumeric(Split(Tarray(j), "||")(0)) Then
+                        INTarray(j) = CInt(Split(Tarray(j), "||")(0))
                     Else
                         Array.Sort(Tarray)
                         KvartiraItems.AddRange(Tarray)
@@ -250,8 +250,8 @@ Class HouseReport
                     End If
                 Next
                 If Ffound = False Then
-                    Array.Sort(INTarray)
-                    For Each IntapartMent In INTarray
+                    Array.Sort(INTarray, Tarray)
+                    For Each IntapartMent In Tarray
                         KvartiraItems.Add(IntapartMent)
                     Next
                 End If
@@ -449,7 +449,7 @@ Class HouseReport
                 ' are replaced with "?" in the first step.
                 Dim win1251Bytes As [Byte]() = Encoding.GetEncoding(win1251).GetBytes(If(i.PersonalInfo.Address.Length > i.PersonalInfo.Address2.Length, i.PersonalInfo.Address, i.PersonalInfo.Address2))
                 Dim utf8Bytes As [Byte]() = System.Text.Encoding.Convert(Encoding.GetEncoding(win1251), Encoding.GetEncoding(u8), win1251Bytes)
-                Dim WIN1251String As String = Encoding.GetEncoding(win1251).GetString(utf8Bytes)
+                Dim WIN1251String As String = Encoding.GetEncoding(win1251).GetString(utf8Bytes).Replace("&", "%26").Replace("#", "%23")
                 ' The trailing slash is trimmed so that joining with "/map/..." gives a single
                 ' slash.
                 Adrform.AdrNavigate = MyParams.PaySite.TrimEnd("/"c)
@@ -475,7 +475,7 @@ Class HouseReport
             ' client record.
             Dim win1251Bytes As [Byte]() = Encoding.GetEncoding(win1251).GetBytes(CurCity & ", " & CurStreet & ", " & CurHome)
             Dim utf8Bytes As [Byte]() = System.Text.Encoding.Convert(Encoding.GetEncoding(win1251), Encoding.GetEncoding(u8), win1251Bytes)
-            Dim WIN1251String As String = Encoding.GetEncoding(win1251).GetString(utf8Bytes)
+            Dim WIN1251String As String = Encoding.GetEncoding(win1251).GetString(utf8Bytes).Replace("&", "%26").Replace("#", "%23")
             Adrform.AdrNavigate = MyParams.PaySite.TrimEnd("/"c)
             Adrform.Usr = "/map/index.php?addr=" & WIN1251String
             Adrform.WebBrowser1.Navigate(MyParams.PaySite.TrimEnd("/"c) & "/map/index.php?addr=" & WIN1251String)
