@@ -145,4 +145,22 @@ Public Class NetFlowActivityTests
         End Try
     End Sub
 
+    ''' <summary>
+    ''' Needs the local MariaDB (README). The two flows of a new install's client Orderov
+    ''' 10.0.0.23, sent in one packet, are collected in key order, as the flow search needs.
+    ''' </summary>
+    <Fact>
+    Public Sub CollectedFlowsStayInKeyOrder()
+        Dim Saved As String = StartSTests.PutConfigAside()
+        Try
+            Dim Port = NewInstallWithFlowClient("Order", "Orderov", "10.0.0.23")
+            SendFlows("10.0.0.23", Port)
+            Dim IP = Core.UsersArray.Single(Function(U) U.Autorize.Client = "Orderov").Autorize.IP_MAC(0)
+            Assert.True(ConsoleWindows24.PumpUntil(Function() IP.LastMinuteFlow2.Count = 2, 10), "the flows were not collected")
+            Assert.True(IP.LastMinuteFlow2(0).FlowUNIQ < IP.LastMinuteFlow2(1).FlowUNIQ, IP.LastMinuteFlow2(0).FlowUNIQ & " before " & IP.LastMinuteFlow2(1).FlowUNIQ)
+        Finally
+            EndFlowClient(Saved)
+        End Try
+    End Sub
+
 End Class
