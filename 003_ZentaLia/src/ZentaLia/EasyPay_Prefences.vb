@@ -60,7 +60,7 @@ Public Partial Class EasyPay_Prefences
             Dim lvi As New ListViewItem(MyParams.EasyPayAllowedIP(e.ItemIndex))
             e.Item = lvi
         Catch ex As Exception
-            RetGoodItem(IPsList)
+            e.Item = RetGoodItem(IPsList)
         End Try
 
     End Sub
