@@ -144,49 +144,7 @@ Partial Module ServiceBG_Core
                                         End If
                                     Next
 
-                                    ' Provider entries are matched on the service GUID text with
-                                    ' its first six characters dropped. A GUID shorter than six
-                                    ' characters makes Substring raise, after the database rows
-                                    ' and subscriptions are already gone.
-                                    If CurService.ServiceType = CustomServiceInfo.ServiceTypeInfo.ProstoTV Then
-                                        ' Walking backwards keeps the remaining indexes valid
-                                        ' while removing, so every matching entry goes, not just
-                                        ' the first.
-                                        For i = MyParams.ProstoBase.Count - 1 To 0 Step -1
-                                            Dim CurProsto = MyParams.ProstoBase(i)
-                                            If CurProsto.ID.ToString = CurService.GUID.ToString.Substring(6) Then
-                                                MyParams.ProstoBase.Remove(CurProsto)
-                                            End If
-                                        Next
-                                    ElseIf CurService.ServiceType = CustomServiceInfo.ServiceTypeInfo.TrinitY Then
-                                        For i = MyParams.TrinitYBase.Count - 1 To 0 Step -1
-                                            Dim CurTrinitYtmp = MyParams.TrinitYBase(i)
-                                            If CurTrinitYtmp.ID.ToString = CurService.GUID.ToString.Substring(6) Then
-                                                MyParams.TrinitYBase.Remove(CurTrinitYtmp)
-                                            End If
-                                        Next
-                                    ElseIf CurService.ServiceType = CustomServiceInfo.ServiceTypeInfo.SweetTV Then
-                                        For i = MyParams.SweetYBase.Count - 1 To 0 Step -1
-                                            Dim CurSweetYTmp = MyParams.SweetYBase(i)
-                                            If CurSweetYTmp.ID.ToString = CurService.GUID.ToString.Substring(6) Then
-                                                MyParams.SweetYBase.Remove(CurSweetYTmp)
-                                            End If
-                                        Next
-                                    ElseIf CurService.ServiceType = CustomServiceInfo.ServiceTypeInfo.IPTVPORTAL Then
-                                        For i = MyParams.IPTVPORTAL_Base.Count - 1 To 0 Step -1
-                                            Dim CurIPTVPORTAL_Tmp = MyParams.IPTVPORTAL_Base(i)
-                                            If CurIPTVPORTAL_Tmp.ID.ToString = CurService.GUID.ToString.Substring(6) Then
-                                                MyParams.IPTVPORTAL_Base.Remove(CurIPTVPORTAL_Tmp)
-                                            End If
-                                        Next
-                                    ElseIf CurService.ServiceType = CustomServiceInfo.ServiceTypeInfo.Wink Then
-                                        For i = MyParams.Wink_Base.Count - 1 To 0 Step -1
-                                            Dim CurWink_Tmp = MyParams.Wink_Base(i)
-                                            If CurWink_Tmp.ID.ToString = CurService.GUID.ToString.Substring(6) Then
-                                                MyParams.Wink_Base.Remove(CurWink_Tmp)
-                                            End If
-                                        Next
-                                    End If
+                                    RemoveTVBaseItems(CurService)
                                 End If
                             Next
                         Else
@@ -207,42 +165,7 @@ Partial Module ServiceBG_Core
                                     End If
                                 Next
 
-                                If CurService.ServiceType = CustomServiceInfo.ServiceTypeInfo.ProstoTV Then
-                                    For i = MyParams.ProstoBase.Count - 1 To 0 Step -1
-                                        Dim CurProsto = MyParams.ProstoBase(i)
-                                        If CurProsto.ID.ToString = CurService.GUID.ToString.Substring(6) Then
-                                            MyParams.ProstoBase.Remove(CurProsto)
-                                        End If
-                                    Next
-                                ElseIf CurService.ServiceType = CustomServiceInfo.ServiceTypeInfo.TrinitY Then
-                                    For i = MyParams.TrinitYBase.Count - 1 To 0 Step -1
-                                        Dim CurTrinitYtmp = MyParams.TrinitYBase(i)
-                                        If CurTrinitYtmp.ID.ToString = CurService.GUID.ToString.Substring(6) Then
-                                            MyParams.TrinitYBase.Remove(CurTrinitYtmp)
-                                        End If
-                                    Next
-                                ElseIf CurService.ServiceType = CustomServiceInfo.ServiceTypeInfo.SweetTV Then
-                                    For i = MyParams.SweetYBase.Count - 1 To 0 Step -1
-                                        Dim CurSweetYTmp = MyParams.SweetYBase(i)
-                                        If CurSweetYTmp.ID.ToString = CurService.GUID.ToString.Substring(6) Then
-                                            MyParams.SweetYBase.Remove(CurSweetYTmp)
-                                        End If
-                                    Next
-                                ElseIf CurService.ServiceType = CustomServiceInfo.ServiceTypeInfo.IPTVPORTAL Then
-                                    For i = MyParams.IPTVPORTAL_Base.Count - 1 To 0 Step -1
-                                        Dim CurIPTVPORTAL_Tmp = MyParams.IPTVPORTAL_Base(i)
-                                        If CurIPTVPORTAL_Tmp.ID.ToString = CurService.GUID.ToString.Substring(6) Then
-                                            MyParams.IPTVPORTAL_Base.Remove(CurIPTVPORTAL_Tmp)
-                                        End If
-                                    Next
-                                ElseIf CurService.ServiceType = CustomServiceInfo.ServiceTypeInfo.Wink Then
-                                    For i = MyParams.Wink_Base.Count - 1 To 0 Step -1
-                                        Dim CurWink_Tmp = MyParams.Wink_Base(i)
-                                        If CurWink_Tmp.ID.ToString = CurService.GUID.ToString.Substring(6) Then
-                                            MyParams.Wink_Base.Remove(CurWink_Tmp)
-                                        End If
-                                    Next
-                                End If
+                                RemoveTVBaseItems(CurService)
 
                                 SBG.Send(ConnectedTerminal, "WAITER", {MyCommand(1), True})
                             Else
@@ -291,6 +214,55 @@ Partial Module ServiceBG_Core
                 SBG.Send(ConnectedTerminal, "WAITER_BAD", {MyCommand(1), ex.Message & NewLineConst & ex.StackTrace})
             End If
         End Try
+    End Sub
+
+    ''' <summary>
+    ''' Drops the TV-provider base records of a removed service.
+    ''' </summary>
+    Private Sub RemoveTVBaseItems(CurService As CustomServiceInfo)
+        ' Provider entries are matched on the service GUID text with
+        ' its first six characters dropped. A GUID shorter than six
+        ' characters makes Substring raise, after the database rows
+        ' and subscriptions are already gone.
+        If CurService.ServiceType = CustomServiceInfo.ServiceTypeInfo.ProstoTV Then
+            ' Walking backwards keeps the remaining indexes valid
+            ' while removing, so every matching entry goes, not just
+            ' the first.
+            For i = MyParams.ProstoBase.Count - 1 To 0 Step -1
+                Dim CurProsto = MyParams.ProstoBase(i)
+                If CurProsto.ID.ToString = CurService.GUID.ToString.Substring(6) Then
+                    MyParams.ProstoBase.Remove(CurProsto)
+                End If
+            Next
+        ElseIf CurService.ServiceType = CustomServiceInfo.ServiceTypeInfo.TrinitY Then
+            For i = MyParams.TrinitYBase.Count - 1 To 0 Step -1
+                Dim CurTrinitYtmp = MyParams.TrinitYBase(i)
+                If CurTrinitYtmp.ID.ToString = CurService.GUID.ToString.Substring(6) Then
+                    MyParams.TrinitYBase.Remove(CurTrinitYtmp)
+                End If
+            Next
+        ElseIf CurService.ServiceType = CustomServiceInfo.ServiceTypeInfo.SweetTV Then
+            For i = MyParams.SweetYBase.Count - 1 To 0 Step -1
+                Dim CurSweetYTmp = MyParams.SweetYBase(i)
+                If CurSweetYTmp.ID.ToString = CurService.GUID.ToString.Substring(6) Then
+                    MyParams.SweetYBase.Remove(CurSweetYTmp)
+                End If
+            Next
+        ElseIf CurService.ServiceType = CustomServiceInfo.ServiceTypeInfo.IPTVPORTAL Then
+            For i = MyParams.IPTVPORTAL_Base.Count - 1 To 0 Step -1
+                Dim CurIPTVPORTAL_Tmp = MyParams.IPTVPORTAL_Base(i)
+                If CurIPTVPORTAL_Tmp.ID.ToString = CurService.GUID.ToString.Substring(6) Then
+                    MyParams.IPTVPORTAL_Base.Remove(CurIPTVPORTAL_Tmp)
+                End If
+            Next
+        ElseIf CurService.ServiceType = CustomServiceInfo.ServiceTypeInfo.Wink Then
+            For i = MyParams.Wink_Base.Count - 1 To 0 Step -1
+                Dim CurWink_Tmp = MyParams.Wink_Base(i)
+                If CurWink_Tmp.ID.ToString = CurService.GUID.ToString.Substring(6) Then
+                    MyParams.Wink_Base.Remove(CurWink_Tmp)
+                End If
+            Next
+        End If
     End Sub
 
 End Module
