@@ -197,22 +197,7 @@ Namespace ZentaLia
                                         NewService.GUID = OldGUID
                                     End If
 
-                                    NeedToResend_Services = True
-                                    NewService.NeedToSync = True
-
-                                    Dim ResultList = New List(Of String)
-
-                                    Dim ExecParams = New List(Of Object)
-                                    Dim ExecCmds = New List(Of Integer)
-
-                                    ' Statements from both builders are queued as one space-joined
-                                    ' string. Nothing is queued when they produce none.
-                                    Dim ind As Integer = MyParams.ClientServices.IndexOf(NewService)
-                                    If ind > -1 Then
-                                        NW.MakeServiceString(ind, ExecParams, ExecCmds, ResultList, True)
-                                        NW.MakeServiceString2(NewService, ResultList, False)
-                                        If ResultList.Count > 0 Then AddToSQLStack(Join(ResultList.ToArray, " "), False, "-1", Settings.PaymentTypeID.BusinessRU, Nothing, False)
-                                    End If
+                                    SaveServiceToDB(NewService)
 
                                 End If
                             End If
@@ -418,19 +403,7 @@ Namespace ZentaLia
                                 ' Raised for every found service whatever the code, including one
                                 ' answered with "Unknown parameter!".
                                 NeedToResend_Cashiers = True
-                                NeedToResend_Services = True
-                                ServiceObject.NeedToSync = True
-
-                                Dim ResultList = New List(Of String)
-                                Dim ExecParams = New List(Of Object)
-                                Dim ExecCmds = New List(Of Integer)
-
-                                Dim ind As Integer = MyParams.ClientServices.IndexOf(ServiceObject)
-                                If ind > -1 Then
-                                    NW.MakeServiceString(ind, ExecParams, ExecCmds, ResultList, True)
-                                    NW.MakeServiceString2(ServiceObject, ResultList, False)
-                                    If ResultList.Count > 0 Then AddToSQLStack(Join(ResultList.ToArray, " "), False, "-1", Settings.PaymentTypeID.BusinessRU, Nothing, False)
-                                End If
+                                SaveServiceToDB(ServiceObject)
                             Else
                                 SBG.Send(ConnectedTerminal, "WAITER_BAD", New String() {MyCommand(1), "Service not found!"})
                             End If
@@ -449,6 +422,28 @@ Namespace ZentaLia
                     SBG.Send(ConnectedTerminal, "WAITER_BAD", New String() {MyCommand(1), ex.Message & NewLineConst & ex.StackTrace})
                 End If
             End Try
+        End Sub
+
+        ''' <summary>
+        ''' Marks the service for resending and queues its save to the database.
+        ''' </summary>
+        Private Sub SaveServiceToDB(Service As Settings.CustomServiceInfo)
+            NeedToResend_Services = True
+            Service.NeedToSync = True
+
+            Dim ResultList = New List(Of String)
+
+            Dim ExecParams = New List(Of Object)
+            Dim ExecCmds = New List(Of Integer)
+
+            ' Statements from both builders are queued as one space-joined
+            ' string. Nothing is queued when they produce none.
+            Dim ind As Integer = MyParams.ClientServices.IndexOf(Service)
+            If ind > -1 Then
+                NW.MakeServiceString(ind, ExecParams, ExecCmds, ResultList, True)
+                NW.MakeServiceString2(Service, ResultList, False)
+                If ResultList.Count > 0 Then AddToSQLStack(Join(ResultList.ToArray, " "), False, "-1", Settings.PaymentTypeID.BusinessRU, Nothing, False)
+            End If
         End Sub
 
     End Module
