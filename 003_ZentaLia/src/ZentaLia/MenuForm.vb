@@ -20,7 +20,7 @@ Friend Class MenuForm
     Private Sub MenuForm_Activated(sender As Object, e As System.EventArgs) Handles Me.Activated, Me.Shown
         ' The virtual list size must match the item count, or rows past the count are never
         ' requested. Shown too: a window manager may not activate the borderless menu (Mono).
-        MenuList.VirtualListSize = Items.Count
+        If Items.Count > 30 And SearchText.Text.Length > 0 Then MenuList.VirtualListSize = Items2.Count Else MenuList.VirtualListSize = Items.Count
     End Sub
 
     Private Sub MenuForm_Layout(sender As Object, e As System.Windows.Forms.LayoutEventArgs) Handles Me.Layout
@@ -114,6 +114,7 @@ Friend Class MenuForm
             p.Y = s.WorkingArea.Height - sz.Y
         End If
         Me.Size = sz
+        Me.Location = p
     End Sub
     ''' <summary>
     ''' Ctrl state is tracked across KeyDown and KeyUp so that A alone does nothing.
