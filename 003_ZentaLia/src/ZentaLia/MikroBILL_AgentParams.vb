@@ -26,6 +26,8 @@ Partial Class MikroBILL_AgentParams
         BlockedAgentCanConnectPPP.Checked = MyParams.BlockedAgentCanConnectPPP
         AgentWithoutCrendentials.Checked = MyParams.AgentWithoutCrendentials
         AgentCreatePPP.Checked = MyParams.AgentCreatePPP
+        AgentCheck_CheckedChanged(AgentCheck, System.EventArgs.Empty)
+        AgentCreatePPP_CheckedChanged(AgentCreatePPP, System.EventArgs.Empty)
     End Sub
 
     Private Sub AgentCheck_CheckedChanged(sender As System.Object, e As System.EventArgs) Handles AgentCheck.CheckedChanged
@@ -37,8 +39,9 @@ Partial Class MikroBILL_AgentParams
     End Sub
 
     Private Sub Button3_Click(sender As System.Object, e As System.EventArgs) Handles Button3.Click
-        Dim AC As New AgentConfig
-        AC.ShowDialog()
+        Using AC As New AgentConfig
+            AC.ShowDialog()
+        End Using
     End Sub
 
     Sub New()
