@@ -121,6 +121,7 @@ setStrings:
 
     Private Sub MikroBILL_InterfaceConfig_Activated(ByVal sender As Object, ByVal e As EventArgs) Handles Me.Activated
         Me.Enabled = Not Locked
+        Timer1.Enabled = True
     End Sub
 
     Private Sub MikroBILL_InterfaceConfig_Shown(ByVal sender As Object, ByVal e As EventArgs) Handles MyBase.Shown
@@ -170,7 +171,7 @@ setStrings:
             Try
                 ' A missing key returns Nothing, which CStr turns into an empty string, so the
                 ' first item is selected.
-                xLng = CStr(My.Computer.Registry.GetValue("HKEY_LOCAL_MACHINE\SOFTWARE\MikroBILL", "Language", False))
+                xLng = CStr(My.Computer.Registry.GetValue("HKEY_LOCAL_MACHINE\SOFTWARE\MikroBILL", "Language", ""))
             Catch exError As Exception
 
             End Try
@@ -265,8 +266,7 @@ setStrings:
         If BillPass.Checked Then
             BillPassText.Text = ""
             BillPassText2.Text = ""
-            ' Checking the box clears the stored hash until Button1 saves a new one.
-            MyParams.BillPassword = ""
+            ' Checking the box keeps the stored hash until Button1 saves a new one.
             BillPassChanged = False
         End If
     End Sub
@@ -291,6 +291,14 @@ setStrings:
             End If
         End If
 
+    End Sub
+
+    Private Sub MikroBILL_InterfaceConfig_FormClosed(ByVal sender As Object, ByVal e As FormClosedEventArgs) Handles Me.FormClosed
+        Timer1.Stop()
+    End Sub
+
+    Private Sub MikroBILL_InterfaceConfig_Disposed(ByVal sender As Object, ByVal e As EventArgs) Handles Me.Disposed
+        Timer1.Dispose()
     End Sub
 #End Region
 
