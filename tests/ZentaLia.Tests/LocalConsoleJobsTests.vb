@@ -567,6 +567,44 @@ Partial Public Class LocalConsoleJobsTests
     End Sub
 
     ''' <summary>
+    ''' The two clients and their cash payments: client1's of 100 five minutes ago, client2's of
+    ''' Cash at that time.
+    ''' </summary>
+    Private Shared Sub AddClientsAndPayments(At As Date, Cash As Integer)
+        Sql("DELETE FROM `moneys`")
+        AddClients()
+        For Each P In {(Core.UsersArray(0), Now.AddMinutes(-5), 100), (Core.UsersArray(1), At, Cash)}
+            Sql("INSERT INTO `moneys` (`user_name`,`moneytime`,`cash`,`cash_name`,`value1`,`actball`,`client_login`,`actionid`,`actionsubid`,`corrected`,`basevalue`,`actionsubsubid`,`moneytype`) VALUES (" &
+                P.Item1.Autorize.ShortGUID & "," & Core.DateToUNIXtime2(P.Item2) & "," & P.Item3 & ",'RUB','cash'," & P.Item3 & ",'" & P.Item1.Autorize.ShortGUID & "',1,'0',0," & P.Item3 & ",'',0)")
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' The payments window's payment rows as client=sum.
+    ''' </summary>
+    Private Shared Function PaymentRows(Pays As MoneyBilling) As String()
+        Return Enumerable.Range(0, Pays.BillingList.VirtualListSize).Select(Function(i) Pays.BillingList.Items(i)).Where(Function(I) I.SubItems.Count > 2 AndAlso IsDate(I.Text)).Select(Function(I) I.SubItems(1).Text & "=" & I.SubItems(2).Text).ToArray
+    End Function
+
+    ''' <summary>
+    ''' Payments (E): only replenishments, with the cards filter, keep the period: the month lists
+    ''' this month's payment, not the one of two years ago.
+    ''' </summary>
+    <Fact>
+    Public Sub OnlyReplenishmentsKeepThePeriod()
+        AddClientsAndPayments(Now.AddYears(-2), 300)
+        WithMainWindow(
+            Sub(F)
+                F.PaymentsMenu.PerformClick()
+                Dim Pays = Opened(Of MoneyBilling)()
+                GetType(MoneyBilling).GetField("OnlyReplenishment", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).SetValue(Pays, True)
+                Pays.ShowCards.Checked = True
+                Pays.ЗаМесяцToolStripMenuItem.PerformClick()
+                Assert.Equal({"client1=100"}, PaymentRows(Pays))
+            End Sub)
+    End Sub
+
+    ''' <summary>
     ''' Reports (L): the connection log and the address log of the main menu for the two clients
     ''' selected in the list, on two rows of each that their sessions and addresses left in the
     ''' tables.

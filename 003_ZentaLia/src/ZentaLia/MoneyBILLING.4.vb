@@ -357,14 +357,14 @@ Partial Public Class MoneyBilling
                         orWs = True
                     End If
                 Next
-                If ShowChangeTarif Then
-                    ActionFilter.Append((If(orWs, " or ", "")) & " (`actionid` = '13')")
-                    orWs = True
-                End If
-
                 ' Closes the bracket opened for the payment-system group.
                 If OrWas Then
                     ActionFilter.Append(") ")
+                End If
+
+                If ShowChangeTarif Then
+                    ActionFilter.Append((If(orWs, " or ", "")) & " (`actionid` = '13')")
+                    orWs = True
                 End If
 
                 ' This term is added only when no payment-system group was opened.
@@ -399,6 +399,7 @@ Partial Public Class MoneyBilling
                         ActionFilter.Append("(`actionid` = 1 and `actionsubid` = '" & KassirsList.Item(i) & "') or ")
                     Next
                     ActionFilter.Append("(`actionid` = 1 and `actionsubid` = '" & KassirsList.Item(KassirsList.Count - 1) & "')" & If(FromMikroBILL, " or (`actionid` = 0) ", "") & ") ")
+                    orWs = True
                 ElseIf FromMikroBILL Then
                     ActionFilter.Append((If(orWs, " or ", "") & "(`actionid` = 0) "))
                     orWs = True
@@ -407,6 +408,7 @@ Partial Public Class MoneyBilling
                 If ShowTurbo Then
                     ActionFilter.Append((If(orWs, " or ", "")))
                     ActionFilter.Append("(`actionid` = '14') ")
+                    orWs = True
                 End If
 
                 If ShowPromisedPay Then
@@ -414,17 +416,17 @@ Partial Public Class MoneyBilling
                     ActionFilter.Append("(`actionid` = '8' or `actionid` = '15' or `actionid` = '16') ")
                 End If
 
+                If OnlyReplenishment Then
+                    If orWs Then
+                        ActionFilter.Append(" or (`cash`>0)")
+                    End If
+                End If
+
                 ' The filter is bracketed and joined with AND to the client and time conditions.
                 ' With no filter option set, every action type in the range is returned.
                 If ActionFilter.Length > 0 Then
                     TotalQuery.Append(" and ")
                     TotalQuery.Append("(" & ActionFilter.ToString & ")")
-                End If
-
-                If OnlyReplenishment Then
-                    If orWs Then
-                        TotalQuery.Append(" or (`cash`>0)")
-                    End If
                 End If
 
                 ' This is a second BeginUpdate; the extra EndUpdate calls at the end balance it.
