@@ -17,7 +17,7 @@ Partial Public Class MoneyBilling
 
     ''' <summary>
     ''' Lets the operator pick the start date of the period and then recalculates the list. Any
-    ''' exception here, including one from the recalculation, is swallowed without notice.
+    ''' exception here, including one from the recalculation, is shown to the operator.
     ''' </summary>
     Private Sub ToolStripButton1_Click(sender As Object, e As EventArgs) Handles ToolStripButton1.Click
         Try
@@ -38,7 +38,7 @@ Partial Public Class MoneyBilling
             ' dates. It receives Nothing as its event argument, so that handler must not read e.
             ToolStripButton3_Click(Me, Nothing)
         Catch ex As Exception
-
+            System.Windows.Forms.MessageBox.Show(ex.Message)
         End Try
     End Sub
 
@@ -58,7 +58,7 @@ Partial Public Class MoneyBilling
             End If
             ToolStripButton3_Click(Me, Nothing)
         Catch ex As Exception
-
+            System.Windows.Forms.MessageBox.Show(ex.Message)
         End Try
     End Sub
 End Class
