@@ -587,6 +587,28 @@ Partial Public Class LocalConsoleJobsTests
     End Function
 
     ''' <summary>
+    ''' Payments (E): the client menu's payments item on one client opens his window: his row in its
+    ''' client list and his payment, not the other client's.
+    ''' </summary>
+    <Fact>
+    Public Sub PaymentsWindowOfOneClientListsHimAlone()
+        AddClientsAndPayments(Now.AddMinutes(-4), 100)
+        WithMainWindow(
+            Sub(F)
+                F.ProcessColumns()
+                F.FillUsersList()
+                F.UsersList.SelectedIndices.Add(1)
+                Dim Name As String = Core.UsersArray(CInt(F.UsersList.Items(1).Tag)).Autorize.Client
+                F.PaymentsMenu.PerformClick()
+                Dim Pays = Opened(Of MoneyBilling)()
+                Assert.True(MyConfigTests.PumpUntil(Function() Pays.UsrList2.VirtualListSize > 0), "no client listed")
+                Pays.ЗаМесяцToolStripMenuItem.PerformClick()
+                Assert.Equal({Name}, Enumerable.Range(0, Pays.UsrList2.VirtualListSize).Select(Function(i) Pays.UsrList2.Items(i).Text).ToArray)
+                Assert.Equal({Name & "=100"}, PaymentRows(Pays))
+            End Sub)
+    End Sub
+
+    ''' <summary>
     ''' Payments (E): only replenishments, with the cards filter, keep the period: the month lists
     ''' this month's payment, not the one of two years ago.
     ''' </summary>

@@ -21,6 +21,8 @@ Partial Public Class MoneyBilling
         EnableDoubleBuffer(UsrList2)
         EnableDoubleBuffer(BillingList)
         Application.DoEvents()
+        ' Leaving the box unticked raises no CheckedChanged, so the client list is sized here.
+        AllClients_CheckedChanged(AllClients, EventArgs.Empty)
         ' With no clients listed, the report switches to all clients before loading.
         If UsrList2.VirtualListSize > 0 Then
             ToolStripButton3_Click(Me, Nothing)
@@ -168,7 +170,10 @@ CaptionSet:
                         ' The dialog is shown again until the amount is numeric. An empty amount
                         ' counts as 0, and Cancel leaves without changes.
                         Do
-                            If AllModalWnd.ShowDialog <> Windows.Forms.DialogResult.OK Then Exit Sub
+                            If AllModalWnd.ShowDialog <> Windows.Forms.DialogResult.OK Then
+                                AllModalWnd.Dispose()
+                                Exit Sub
+                            End If
 
                             If AllModalWnd.Summ.Text.ToString.Length = 0 Then
                                 AllModalWnd.Summ.Text = 0
@@ -247,6 +252,8 @@ sQlok:
                 If SQLobj2.isConnected = False Then
                     ToolStripButton3.Enabled = True
                     Cursor = Cursors.Default
+                    AllModalWnd.Close()
+                    AllModalWnd.Dispose()
                     MsgBox(Strings(770), MsgBoxStyle.Exclamation)
                     Exit Sub
                 End If
@@ -526,7 +533,7 @@ sQlok:
 
     Private Sub AllClients_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles AllClients.CheckedChanged
         ' In all-clients mode the list has exactly one row. Otherwise the size is never negative.
-        UsrList2.VirtualListSize = If(AllClients.Checked, 1, If(ClientsList.Count - 1 >= 0, ClientsList.Count - 1, 0))
+        UsrList2.VirtualListSize = If(AllClients.Checked, 1, ClientsList.Count)
         UsrList2.Refresh()
         MakeCap()
     End Sub
