@@ -344,7 +344,7 @@ Partial Public Class MoneyBilling
             ' Shows the dialog again until the sum is numeric. Cancel leaves through Exit Try,
             ' which still resets the cursor. An empty sum counts as 0.
             Do
-                If (frm.ShowDialog() <> Windows.Forms.DialogResult.OK) Then Exit Try
+                If (frm.ShowDialog() <> Windows.Forms.DialogResult.OK) Then frm.Dispose() : Exit Try
                 If (frm.Summ.Text.Length = 0) Then frm.Summ.Text = 0
                 If (frm.Summ.Tag.ToString.Length = 0) Then frm.Tag.Text = 0
                 If Not IsNumeric(frm.Summ.Tag) Then frm.Summ.Tag = "0"
@@ -355,7 +355,7 @@ Partial Public Class MoneyBilling
             ' not resolved are skipped later, so fewer payments may be written.
             Dim abs As Integer = UsrList2.VirtualListSize
             If AllClients.Checked Then abs = Core.UsersArray.Count
-            If MsgBoxResult.Ok <> MsgBox(String.Format(Strings(458), abs), MsgBoxStyle.OkCancel) Then Exit Sub
+            If MsgBoxResult.Ok <> MsgBox(String.Format(Strings(458), abs), MsgBoxStyle.OkCancel) Then frm.Dispose() : Exit Sub
             Cursor = Cursors.WaitCursor
             Application.DoEvents()
             Dim perfCounter As Date = Now()
@@ -480,7 +480,7 @@ Partial Public Class MoneyBilling
         frm.Items(26).Checked = ShowChangeTarif
         frm.Items(27).Checked = ShowServices
         frm.Items(28).Checked = Planned
-        For index As Integer = lastIndex + 1 To lastIndex + 1 + plugList.Count
+        For index As Integer = lastIndex + 1 To lastIndex + plugList.Count
             frm.Items(index).Checked = PluginsFilter(index - lastIndex - 1)
             frm.Items(index).ImageIndex = pLastIndex + index - lastIndex - 1
         Next
