@@ -87,8 +87,10 @@ Friend Class MoneyOrDays
             If SelectedUsers.Count > 1 Then
                 If sender.checked Then
                     BackPanel.BackColor = Color.LemonChiffon
+                    BalVal.Text = "∞ " & Strings(322)
+                Else
+                    BalVal.Text = "..."
                 End If
-                BalVal.Text = "∞ " & Strings(322)
             Else
                 If sender.checked Then
                     BackPanel.BackColor = Color.LemonChiffon
@@ -159,7 +161,7 @@ Friend Class MoneyOrDays
 		End If
         PrintReceiptCheck.Checked = MyParams.LastPrintReceipt
 
-        NoShowCommentButton = True
+        NoShowCommentButton = (CommentText.Text <> MyParams.DefComment)
         CommentText.Text = MyParams.DefComment
         CommentText.ReadOnly = False
 	End Sub
@@ -296,7 +298,7 @@ Friend Class MoneyOrDays
 
             ' CSng follows the current culture, so the separator is swapped first.
             Dim Ball As Single = CSng(AddBall.Text.Replace(BadDecimalSeparator, GoodDecimalSeparator))
-            If DaysToMoney.Checked Then
+            If DayBox.Checked And DaysToMoney.Checked Then
                 ' In days-to-money mode the receipt shows money, not days. For example, 30 days at
                 ' a day cost of 5.5 prints 165.
                 Dim Cost As Single = GetDayCost(SelectedUsers2(0), False, True)
@@ -358,6 +360,7 @@ Friend Class MoneyOrDays
 			' Quotes become "*", so O'Neil is stored as O*Neil.
 			Comment = x.CommentText.Text.Replace("'", "*").Replace("""", "*")
 		End If
+		x.Dispose()
 	End Sub
 	
     Private Sub MoneyPanel_Paint(sender As Object, e As PaintEventArgs) Handles MoneyPanel.Paint
