@@ -18,8 +18,11 @@ Class MoneyRates
       End Try
 
       Dim Ans As String = ""
-      Ans = _MyWebClient.DownloadMyString("https://www.liqpay.ua/exchanges/exchanges.cgi", 10000)
-      _MyWebClient.Dispose()
+      Try
+        Ans = _MyWebClient.DownloadMyString("https://www.liqpay.ua/exchanges/exchanges.cgi", 10000)
+      Finally
+        _MyWebClient.Dispose()
+      End Try
       _MyWebClient = Nothing
 
       Dim XMLMessage As New Xml.XmlDocument
