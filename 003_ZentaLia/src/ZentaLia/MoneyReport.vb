@@ -132,7 +132,7 @@ Friend Class MoneyReport
             ' This is the first day of the month ReportSize months back. Taken on the 17th with
             ' ReportSize 3, it goes back 3 months and then 16 days, which lands on day 1.
             Dim StartDate As Date = CDate(Today).AddMonths(-Int(ReportSize.Text))
-            StartDate = StartDate.AddDays(-Today.Day + 1)
+            StartDate = StartDate.AddDays(-StartDate.Day + 1)
 
             Dim Client_string As New Text.StringBuilder()
 
@@ -206,7 +206,7 @@ Friend Class MoneyReport
             ' Iters, or Nothing, ends the loop.
             Do
                 LineMoneys = WaitBGsql(New SQL_BG(SQLobj,
-                             MySQLString & "LIMIT " & Start_Pos & ", " & Iters), False, Me, MyProgress)
+                             MySQLString & " ORDER BY `uid` LIMIT " & Start_Pos & ", " & Iters), False, Me, MyProgress)
 
                 Start_Pos += Iters
 
@@ -296,8 +296,9 @@ Friend Class MoneyReport
 
             ' The chart data is sorted by total in ascending order. Outgoing totals are negated
             ' first, so both charts order clients by the size of their amounts.
-            Dim SortData As SortArr() = New SortArr(DataArr_Result.Length - 1) {}
-            Dim SortData2 As SortArr() = New SortArr(DataArr_Result.Length - 1) {}
+            Dim SortData As SortArr() = New SortArr(ReportItems.Count - 2) {}
+            Dim SortData2 As SortArr() = New SortArr(ReportItems.Count - 2) {}
+            ReDim DataArr_Result(SortData.Length - 1), DataArr_Name(SortData.Length - 1), DataArr_Result2(SortData.Length - 1), DataArr_Name2(SortData.Length - 1)
 
             For X As Integer = 0 To SortData.Length - 1
                 SortData(X) = New SortArr
@@ -314,7 +315,7 @@ Friend Class MoneyReport
             Array.Sort(SortData2, Function(a As SortArr, b As SortArr) Decimal.Compare(a.val_int, b.val_int))
 
 
-            For Y As Integer = 0 To Users_Count - 1
+            For Y As Integer = 0 To SortData.Length - 1
                 Dim IndX As Integer = SortData(Y).id
                 Dim IndX2 As Integer = SortData2(Y).id
 
@@ -370,12 +371,12 @@ Friend Class MoneyReport
             Dim nowitem As New ListViewItem(User.Autorize.Client, 0)
 
             Dim NewItems(ResultList.Columns.Count - 1) As ListViewItem.ListViewSubItem
-            Dim nowTotal As Single = 0
+            Dim nowTotal As Decimal = 0
 
             For Y As Integer = 1 To ResultList.Columns.Count - 2
                 ' Month values are shown rounded to 2 decimals, away from zero.
                 NewItems(Y - 1) = New ListViewItem.ListViewSubItem(nowitem, CStr(Math.Round(Res(X, Y - 1), 2, MidpointRounding.AwayFromZero)))
-                nowTotal += CSng(Res(X, Y - 1))
+                nowTotal += Res(X, Y - 1)
 
             Next
 
@@ -634,6 +635,7 @@ Friend Class MoneyReport
         DirectionSort = -DirectionSort
         EnableDoubleBuffer(ResultList)
         FillList(ColSort, DirectionSort, ReportIndixies, ReportItems)
+        ResultList.Invalidate()
     End Sub
 
     Private Sub ResultList_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles ResultList.KeyDown
@@ -927,6 +929,7 @@ LastEstimate:
         DirectionSort2 = -DirectionSort2
         EnableDoubleBuffer(ResultList2)
         FillList(ColSort2, DirectionSort2, ReportIndixies2, ReportItems2)
+        ResultList2.Invalidate()
 
     End Sub
 
