@@ -96,6 +96,15 @@ Friend Class MonthLims
 
     Private Sub MonthLims_Activated(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Activated
         Me.Enabled = Not Locked
+        Timer1.Enabled = True
+    End Sub
+
+    Private Sub MonthLims_FormClosed(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosedEventArgs) Handles Me.FormClosed
+        Timer1.Enabled = False
+    End Sub
+
+    Private Sub MonthLims_Disposed(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Disposed
+        Timer1.Dispose()
     End Sub
 
     Private Sub MonthLims_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
@@ -137,8 +146,7 @@ Friend Class MonthLims
 
         On Error Resume Next
 
-        ' Timer1 is not in components, so it is not disposed with the form and can still tick
-        ' after the form is gone.
+        ' Timer1 is not in components, so it is disposed separately when the form is disposed.
         If Me.IsDisposed Then Exit Sub
 
         ' Ctrl+Enter is acted on only while this dialog is the foreground window. The Enter flag
