@@ -42,6 +42,7 @@ Public Class MsgConfirm
     End Sub
 
     Private Sub MsgConfirm_Activated(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Activated
+        Timer1.Start()
         ' While Locked is set, the dialog is disabled each time it activates.
         If Locked Then
             Me.Enabled = False
@@ -53,6 +54,14 @@ Public Class MsgConfirm
     Private Sub MsgConfirm_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Timer1.Interval = 10
         Timer1.Enabled = True
+    End Sub
+
+    Private Sub MsgConfirm_FormClosed(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosedEventArgs) Handles MyBase.FormClosed
+        Timer1.Stop()
+    End Sub
+
+    Private Sub MsgConfirm_Disposed(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Disposed
+        Timer1.Dispose()
     End Sub
 
     Private Sub MsgConfirm_Shown(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Shown
