@@ -17,40 +17,43 @@ Friend Class MsgToAgent
 
     Private Sub ToolStripButton1_Click(sender As Object, e As EventArgs) Handles ToolStripButton1.Click
 
+        If MsgRich.SelectionFont Is Nothing Then Exit Sub
         If Not MsgRich.SelectionFont.Bold Then
-            ' New Font(font, style) replaces the whole style. Turning bold on drops italic,
-            ' underline and strikeout, and turning it off resets the text to Regular. The three
-            ' handlers below work the same way.
-            MsgRich.SelectionFont = New Font(MsgRich.SelectionFont, FontStyle.Bold)
+            ' New Font(font, style) replaces the whole style, so the current style is passed with
+            ' only the bold flag changed. The three handlers below work the same way.
+            MsgRich.SelectionFont = New Font(MsgRich.SelectionFont, MsgRich.SelectionFont.Style Or FontStyle.Bold)
         Else
-            MsgRich.SelectionFont = New Font(MsgRich.SelectionFont, FontStyle.Regular)
+            MsgRich.SelectionFont = New Font(MsgRich.SelectionFont, MsgRich.SelectionFont.Style And Not FontStyle.Bold)
         End If
     End Sub
 
     Private Sub ToolStripButton2_Click(sender As Object, e As EventArgs) Handles ToolStripButton2.Click
 
+        If MsgRich.SelectionFont Is Nothing Then Exit Sub
         If Not MsgRich.SelectionFont.Italic Then
-            MsgRich.SelectionFont = New Font(MsgRich.SelectionFont, FontStyle.Italic)
+            MsgRich.SelectionFont = New Font(MsgRich.SelectionFont, MsgRich.SelectionFont.Style Or FontStyle.Italic)
         Else
-            MsgRich.SelectionFont = New Font(MsgRich.SelectionFont, FontStyle.Regular)
+            MsgRich.SelectionFont = New Font(MsgRich.SelectionFont, MsgRich.SelectionFont.Style And Not FontStyle.Italic)
         End If
     End Sub
 
     Private Sub ToolStripButton3_Click(sender As Object, e As EventArgs) Handles ToolStripButton3.Click
 
+        If MsgRich.SelectionFont Is Nothing Then Exit Sub
         If Not MsgRich.SelectionFont.Underline Then
-            MsgRich.SelectionFont = New Font(MsgRich.SelectionFont, FontStyle.Underline)
+            MsgRich.SelectionFont = New Font(MsgRich.SelectionFont, MsgRich.SelectionFont.Style Or FontStyle.Underline)
         Else
-            MsgRich.SelectionFont = New Font(MsgRich.SelectionFont, FontStyle.Regular)
+            MsgRich.SelectionFont = New Font(MsgRich.SelectionFont, MsgRich.SelectionFont.Style And Not FontStyle.Underline)
         End If
     End Sub
 
     Private Sub ToolStripButton8_Click(sender As Object, e As EventArgs) Handles ToolStripButton8.Click
 
+        If MsgRich.SelectionFont Is Nothing Then Exit Sub
         If Not MsgRich.SelectionFont.Strikeout Then
-            MsgRich.SelectionFont = New Font(MsgRich.SelectionFont, FontStyle.Strikeout)
+            MsgRich.SelectionFont = New Font(MsgRich.SelectionFont, MsgRich.SelectionFont.Style Or FontStyle.Strikeout)
         Else
-            MsgRich.SelectionFont = New Font(MsgRich.SelectionFont, FontStyle.Regular)
+            MsgRich.SelectionFont = New Font(MsgRich.SelectionFont, MsgRich.SelectionFont.Style And Not FontStyle.Strikeout)
         End If
     End Sub
 
@@ -290,6 +293,7 @@ Friend Class MsgToAgent
 
 
         e.Graphics.DrawString(MyFonts.Item(e.Index), SFnt, Brushes.Black, New RectangleF(e.Bounds.X, e.Bounds.Y, e.Bounds.Width, e.Bounds.Height))
+        SFnt.Dispose()
 
         e.DrawFocusRectangle()
     End Sub
@@ -298,6 +302,7 @@ Friend Class MsgToAgent
         On Error Resume Next
         ' The closed box shows the chosen name in its own face.
         FontsBOX.Font = New Font(FontsBOX.SelectedItem.ToString, FontsBOX.Font.Size)
+        If SyncingBoxes Then Exit Sub
         ' Only the family and size are set, so any bold, italic, underline or strikeout on the
         ' selection is dropped.
         MsgRich.SelectionFont = New Font(FontsBOX.Text, Fsize.Text.Replace(BadDecimalSeparator, GoodDecimalSeparator))
@@ -308,6 +313,7 @@ Friend Class MsgToAgent
     End Sub
     Private MyFonts As New List(Of String)
     Dim PrevTextPos As Integer = 0
+    Dim SyncingBoxes As Boolean
     Private Sub Timer1_Tick(sender As Object, e As EventArgs) Handles Timer1.Tick
         On Error Resume Next
         Dim CurrTextPos As Integer = MsgRich.SelectionStart
@@ -316,8 +322,10 @@ Friend Class MsgToAgent
             ' Both boxes are refreshed only when the caret moves, so a size typed into Fsize is
             ' not overwritten while the caret stays put. Setting FontsBOX.Text selects the
             ' matching item and so can run FontsBOX_SelectedIndexChanged.
+            SyncingBoxes = True
             Fsize.Text = MsgRich.SelectionFont.Size
             FontsBOX.Text = MsgRich.SelectionFont.Name
+            SyncingBoxes = False
         End If
     End Sub
 
