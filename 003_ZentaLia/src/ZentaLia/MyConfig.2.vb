@@ -24,9 +24,10 @@ Partial Class MyConfig
             If sender.checked Then
                 My.Computer.Registry.SetValue("HKEY_CURRENT_USER\SOFTWARE\Microsoft\Windows\CurrentVersion\Run\", "EldaTor", My.Application.Info.DirectoryPath & "\Update\EldaTor_Loader.exe")
             Else
-                Dim rkApp As Microsoft.Win32.RegistryKey = My.Computer.Registry.CurrentUser.OpenSubKey( _
+                Using rkApp As Microsoft.Win32.RegistryKey = My.Computer.Registry.CurrentUser.OpenSubKey( _
                         "SOFTWARE\Microsoft\Windows\CurrentVersion\Run", True)
-                rkApp.DeleteValue("EldaTor")
+                    rkApp.DeleteValue("EldaTor")
+                End Using
             End If
         Catch ex As Exception
             ErrorToLog(ex, "", False, False)
@@ -88,6 +89,7 @@ Partial Class MyConfig
     Private Sub Button3_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button3.Click
         ' This is set before the attempt, so it is true even when the test fails.
         SQL_CONNECT_TESTED = True
+        Dim MyTempSQL As SQL = Nothing
         Try
             Try
                 ' Or evaluates every comparison. Any exception in this block is swallowed, and the
@@ -115,7 +117,7 @@ Partial Class MyConfig
             MyParams.MySQL_Login = MySQL_Login.Text
             MyParams.MySQL_Pass = MySQL_Pass.Text
             MyParams.BillParams.UseWEB = True
-            Dim MyTempSQL As New SQL("", False, True, False, False, False, False, False)
+            MyTempSQL = New SQL("", False, True, False, False, False, False, False)
             If MyTempSQL.isConnected Then
                 Make_Create_DB_Array(True)
                 MyTempSQL.NoWriteErrorsG = True
@@ -174,6 +176,8 @@ Partial Class MyConfig
         Catch ex As Exception
             ErrorToLog(ex, "", False, False)
             MsgBox(ex.Message, MsgBoxStyle.Exclamation)
+        Finally
+            If MyTempSQL IsNot Nothing AndAlso MyTempSQL.isConnected Then MyTempSQL.ConnectionClose()
         End Try
     End Sub
 
@@ -285,9 +289,9 @@ Partial Class MyConfig
         ' & binds looser than +, so the suffix is Revision + 1. For example, revision 2 shows as
         ' "_R3", and revision 0 adds no suffix.
         If My.Application.Info.Version.Revision > 0 Then m = "_R" & My.Application.Info.Version.Revision + 1
-        ' Only whole hours of the UTC offset are added. An offset of +5:30 shifts the timestamp by
-        ' 5 hours.
-        Me.LabelVersion.Text = Strings(26) & My.Application.Info.Version.Major & "." & My.Application.Info.Version.Minor & "." & My.Application.Info.Version.Build & m & MyParams.Suffix & " (" & Strings(533) & " " & RetrieveLinkerTimestampUTC(Application.ExecutablePath).AddHours(TimeZone.CurrentTimeZone.GetUtcOffset(Now).Hours) & ")"
+        ' The full UTC offset is added. An offset of +5:30 shifts the timestamp by
+        ' 5 hours 30 minutes.
+        Me.LabelVersion.Text = Strings(26) & My.Application.Info.Version.Major & "." & My.Application.Info.Version.Minor & "." & My.Application.Info.Version.Build & m & MyParams.Suffix & " (" & Strings(533) & " " & RetrieveLinkerTimestampUTC(Application.ExecutablePath).Add(TimeZone.CurrentTimeZone.GetUtcOffset(Now)) & ")"
         Me.LabelCopyright.Text = My.Application.Info.Copyright
         Me.LabelCompanyName.Text = My.Application.Info.CompanyName
         Me.TextBoxDescription.Text = My.Application.Info.Description & vbNewLine & vbNewLine & If(TestMode, Strings(27), "")
@@ -461,6 +465,7 @@ Partial Class MyConfig
             ' and nothing is saved.
             If (MyParams.WEB_CapPort2.ToString() = wNew.PortText.Text.Trim()) Then
                 MsgBox(String.Format(Strings(1023), MyParams.WEB_CapPort2), MsgBoxStyle.Exclamation)
+                wNew.Dispose()
                 Exit Sub
             Else
                 For i As Integer = 0 To MyParams.ConnectParams.Count - 1
