@@ -108,7 +108,7 @@ Partial Class MyConfig
             p.Start()
         Catch ex As Exception
             ErrorToLog(ex, "", False, False)
-            MsgBox(ex)
+            MsgBox(ex.Message)
         End Try
     End Sub
 
@@ -210,6 +210,7 @@ Partial Class MyConfig
             ' anything is stored, so the IP is not saved either.
             If MyParams.WEB_CapPort.ToString = f.PortText.Text.Trim() Then
                 MsgBox(String.Format(Strings(1024), MyParams.WEB_CapPort), MsgBoxStyle.Exclamation)
+                f.Dispose()
                 Return
             End If
 
