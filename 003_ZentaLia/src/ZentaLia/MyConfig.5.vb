@@ -7,7 +7,7 @@ Partial Class MyConfig
     ''' </summary>
     Private Sub Button41_Click(sender As System.Object, e As System.EventArgs) Handles Button41.Click
         Try
-            Dim frm As New SmsPay_Prefences()
+            Using frm As New SmsPay_Prefences()
             With MyParams
                 frm.OnlinePayComm.Text = .OnlinePayComm_SMS
                 frm.PORT.Text = .SmsPayment_Port
@@ -62,6 +62,7 @@ Partial Class MyConfig
                     BG_SMS_Read.LastSMSRead = Date.MinValue
                 End If
             End If
+            End Using
         Catch ex As Exception
             ErrorToLog(ex, "", False, False)
         End Try
@@ -124,7 +125,7 @@ Partial Class MyConfig
 
     Private Sub Button44_Click(sender As System.Object, e As System.EventArgs) Handles Button44.Click
         Try
-            Dim frm As New Smotreshka_Prefences
+            Using frm As New Smotreshka_Prefences
 
             With MyParams
                 frm.TV_URL.Text = .SmotreshkaURL
@@ -175,6 +176,7 @@ Partial Class MyConfig
                 MyParams.SmotreshkaLoginOption = SmotreshkaLoginOption
 
             End If
+            End Using
         Catch ex As Exception
             ErrorToLog(ex, "", False, False)
         End Try
