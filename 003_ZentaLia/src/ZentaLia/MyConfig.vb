@@ -38,23 +38,23 @@ Partial Class MyConfig
                 MainFRM.MoneysWindows(i).SQLobj.ConnectionClose()
                 MainFRM.MoneysWindows(i).SQLobj = Nothing
             Next
-            For i = 0 To MainFRM.MoneysWindows.Count - 1
+            For i = 0 To ActivityWindows.Count - 1
                 ActivityWindows(i).SQLObj.ConnectionClose()
                 ActivityWindows(i).SQLObj = Nothing
                 ActivityWindows(i).SQLObj2.ConnectionClose()
                 ActivityWindows(i).SQLObj2 = Nothing
             Next
-            For i = 0 To MainFRM.MoneysWindows.Count - 1
+            For i = 0 To MainFRM.SpeedsWindows.Count - 1
                 MainFRM.SpeedsWindows(i).SQLobj.ConnectionClose()
                 MainFRM.SpeedsWindows(i).SQLobj = Nothing
             Next
-            For i = 0 To MainFRM.MoneysWindows.Count - 1
+            For i = 0 To MainFRM.TicketsWindows.Count - 1
                 MainFRM.TicketsWindows(i).SQLobj1.ConnectionClose()
                 MainFRM.TicketsWindows(i).SQLobj1 = Nothing
                 MainFRM.TicketsWindows(i).SQLobj2.ConnectionClose()
                 MainFRM.TicketsWindows(i).SQLobj2 = Nothing
             Next
-            For i = 0 To MainFRM.MoneysWindows.Count - 1
+            For i = 0 To MainFRM.CardsWindows.Count - 1
                 MainFRM.CardsWindows(i).SQLobj.ConnectionClose()
                 MainFRM.CardsWindows(i).SQLobj = Nothing
             Next
