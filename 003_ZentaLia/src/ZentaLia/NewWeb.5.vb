@@ -171,6 +171,7 @@ Partial Class NewWeb
 
             End With
         Catch ex As Exception
+            MyConnection.NeedToSync = True
             ErrorToLog(ex, "", False, False, False)
         End Try
     End Sub
