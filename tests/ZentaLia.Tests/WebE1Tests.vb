@@ -40,6 +40,22 @@ Public Class WebE1Tests
         Assert.Equal("10.1.0.20", CStr(J("IPrangeItems")(0)("LastIP")))
     End Sub
 
+    ''' <summary>
+    ''' A tariff's RADIUS attribute whose value holds a backslash (a domain user) is stored as JSON
+    ''' that reads back the same value.
+    ''' </summary>
+    <Fact>
+    Public Sub TariffRecordKeepsABackslashOfARadiusValue()
+        Dim T As New Settings.TarifInfo("Radius 1", 0, "1", Settings.TarifInfo.TariffPaymentType.Everyday, False, 0, False, 0)
+        T.RADIUS_Attributes.Add(New Settings.RADIUS_Attribute_Info(1234567, "User-Name", "CORP\users"))
+        Dim SQL_A As New List(Of String)
+        Call New NewWeb().MakeTarifString2(T, SQL_A)
+        Dim Start As Integer = SQL_A(0).IndexOf(",0,'") + 4
+        ' The string literal's escapes undone as MySQL reads them.
+        Dim JsonText As String = Text.RegularExpressions.Regex.Replace(SQL_A(0).Substring(Start, SQL_A(0).IndexOf("', '')", Start) - Start), "\\(.)", "$1")
+        Assert.Equal("CORP\users", CStr(JObject.Parse(JsonText).SelectToken("$..RADattr[0].Value")))
+    End Sub
+
     <Fact>
     Public Sub FreeAddressesAreCountedInTheGivenPoolOnly()
         AddPool(7310000011, "10.2.0.254", "10.2.1.1")

@@ -117,7 +117,7 @@ Partial Class NewWeb
 
                 'Модификаторы
                 For Each g In .RADIUS_Attributes 'для работы с RADIUS
-                    sbcontrol.Append("{""Name"":""" & g.Name.Replace("\", "\\").Replace("""", "\\""").Replace("'", "\'") & """,""Value"":""" & g.Value.Replace("\", "\\").Replace("""", "\\""").Replace("'", "\'") & """,""id"":""" & CType(g.GUID, String) & """},")
+                    sbcontrol.Append("{""Name"":""" & EncodeJSON(g.Name).Replace("\", "\\").Replace("'", "\'") & """,""Value"":""" & EncodeJSON(g.Value).Replace("\", "\\").Replace("'", "\'") & """,""id"":""" & CType(g.GUID, String) & """},")
                 Next
 
                 NewJSON.Append("""RADIUS_AttributesOBJ"":{")
