@@ -154,11 +154,11 @@ Partial Class NewWeb
                     ' Rows are cached only after a successful batch, so rows that failed differ
                     ' from the cache and are queued again next time.
                     If SQLobj.SQL_Status = "ОК" Then
-                        For x = p_start To k - 1
+                        For x = p_start To Math.Min(k, SQL_A.Count - 1)
                             MyParams.CashiersList(U_I(x)).SQL_allstat_list_Data = SQL_O(x)
                         Next
                     End If
-                    p_start = k
+                    p_start = k + 1
                 Next
 
                 SQL_A.Clear()
