@@ -32,6 +32,14 @@ Public Class PersonalFeeAndCredit
         ValueSize.Focus()
     End Sub
 
+    Private Sub PersonalFeeAndCredit_FormClosed(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosedEventArgs) Handles MyBase.FormClosed
+        Timer1.Stop()
+    End Sub
+
+    Private Sub PersonalFeeAndCredit_Disposed(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Disposed
+        Timer1.Dispose()
+    End Sub
+
     Private Sub ValueSize_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles ValueSize.KeyPress
         CheckMyInt(sender, e)
     End Sub
@@ -126,7 +134,7 @@ Public Class PersonalFeeAndCredit
 
     Private Sub Button10_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles SelectDate.Click
         Try
-            Dim f As New CelendarFRM
+            Using f As New CelendarFRM
 
             f.ShowTime = False
             If IsDate(DisableDate.Text) Then
@@ -140,6 +148,7 @@ Public Class PersonalFeeAndCredit
                 DisableDate.Text = f.MonthCalendar1.SelectionRange.Start
 
             End If
+            End Using
         Catch ex As Exception
 
         End Try
