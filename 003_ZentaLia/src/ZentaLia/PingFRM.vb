@@ -49,6 +49,7 @@ Friend Class PingFRM
                 ' the session.
                 If Not TIK.Connected Then GoTo 2
                 'а то мало ли успели закрыть
+                Try
                 Dim StrBuffer As System.Text.StringBuilder = New Text.StringBuilder
                 ' Nine single-packet pings about 111 ms apart, with the UI kept responsive between
                 ' them.
@@ -97,6 +98,9 @@ Friend Class PingFRM
                     PingText.SelectionLength = 0
                     PingText.ScrollToCaret()
                 Next
+                Finally
+                    TIK.Close()
+                End Try
                 ' With AllTime checked, the timer reruns this whole method after each batch,
                 ' giving continuous pinging.
                 If AllTime.Checked Then Timer1.Enabled = True
