@@ -34,6 +34,7 @@ Friend Class Ping_BG
             If U.Autorize.IP_MAC(0).IP.Length < 1 Then
             ElseIf IsNothing(M) = False Then
                 Dim MM As MikroTik = New MikroTik(M.GUID) With {.ParentGUID = M.GUID}
+                Try
                 If IsNothing(MM.ConnectToMikroTik(False)) = False Then
                     ' A failed login closes the session, so Connected is false and the router's
                     ' error text is kept.
@@ -74,8 +75,10 @@ Friend Class Ping_BG
                         Next
                     Next
                     Result = Content.ToString
-                    If MM.Connected Then MM.Close()
                 End If
+                Finally
+                    If MM.Connected Then MM.Close()
+                End Try
             Else
                 ' Result gets the no-router text, but the stored row still falls back to the
                 ' connection error.
