@@ -48,9 +48,13 @@ Public Class PluginsForm
                                             piType = Plugin.PluginTypes.KassaPlugin
                                     End Select
                                 Case "ID"
-                                    ' A non-numeric ID throws, and the outer handler ends the
-                                    ' scan, so later folders are not listed.
-                                    piID = CInt(spstr(1))
+                                    ' A non-numeric ID is logged and the ID keeps its previous
+                                    ' value, so the scan goes on.
+                                    Try
+                                        piID = CInt(spstr(1))
+                                    Catch ex As Exception
+                                        ErrorToLog(ex, "", False, False)
+                                    End Try
                                 Case "COMMENT"
                                     piComment = spstr(1)
                                 Case "PHP_COMMAND"
@@ -58,7 +62,9 @@ Public Class PluginsForm
                                 Case "ICON"
                                     If File.Exists(plugfold & "\" & spstr(1)) Then
                                         Try
-                                            piScr = CType(Image.FromFile(plugfold & "\" & spstr(1)), Bitmap)
+                                            Using fileImg As Image = Image.FromFile(plugfold & "\" & spstr(1))
+                                                piScr = New Bitmap(fileImg)
+                                            End Using
                                         Catch ex As Exception
                                             ErrorToLog(ex, "", False, False)
                                         End Try
