@@ -152,4 +152,30 @@ Public Class ConsoleBackupsNTests
         End Try
     End Sub
 
+    ''' <summary>
+    ''' The database part of a backup archive (a table's dump) restored from the restore window:
+    ''' the dump's row is in its table again.
+    ''' </summary>
+    <Fact>
+    Public Sub DatabaseRestoredFromTheBackup()
+        With Core.MyParams
+            .MySQLSrv = "127.0.0.1" : .MySQL_Port = 3306 : .MySQL_DB_Name = "billing" : .MySQL_Login = "billing" : .MySQL_Pass = "billing" : .UseMySQL = True
+        End With
+        Dim Db = Core.GetNewSQLConnection()
+        Core.CheckMySQLSchema(Db)
+        Db.ExecuteSQL("DELETE FROM `sms_templates`;", False)
+        Using Z As New Ionic.Zip.ZipFile
+            Z.AddEntry("sms_templates_1.1.2026.sql", "# MikroBILL v.1.0.0" & vbLf &
+                       "CREATE TABLE `sms_templates` (`id` int UNSIGNED NOT NULL AUTO_INCREMENT, `sms_text` mediumtext NOT NULL, PRIMARY KEY (`id`));" & vbLf &
+                       "INSERT INTO `sms_templates` SET `id` = 1, `sms_text` = 'restore24';")
+            Z.Save(Path.Combine(Dir, "Backup", Today.ToString("dd.MM.yyyy") & ".zip"))
+        End Using
+        Try
+            Restore(False, True, False)
+            Assert.Contains("restore24", LocalConsoleJobsTests.Column("SELECT `sms_text` FROM `sms_templates`"))
+        Finally
+            RestartTests.StopServer()
+        End Try
+    End Sub
+
 End Class

@@ -116,6 +116,7 @@ Friend Class RestoreChoise
                     For Each MonthItem As ZipEntry In MonthZip
                         If EntryStaysInFolder(IO.Path.GetDirectoryName(File_Name), MonthItem.FileName) Then
                             MonthItem.Extract(IO.Path.GetDirectoryName(File_Name), ExtractExistingFileAction.OverwriteSilently)
+                            If IO.Path.GetExtension(MonthItem.FileName).ToLower() = ".sql" Then DB_Files.Add(MonthItem.FileName)
                         End If
                     Next
                     MonthZip.Dispose()
@@ -158,7 +159,8 @@ Friend Class RestoreChoise
             Dim min_db_version_string As String = "" & My.Application.Info.Version.Major & _
                                                  "." & My.Application.Info.Version.Minor & _
                                                  "." & My.Application.Info.Version.Build
-            For Each Item As String In DB_Files
+            For Each EntryName As String In DB_Files
+                Dim Item As String = RestorePathOnly & EntryName
                 If Not IO.File.Exists(Item) Then Continue For
                 Dim DB2Restore As New List(Of String)
                 DB2Restore.AddRange(IO.File.ReadAllLines(Item, System.Text.Encoding.UTF8))
