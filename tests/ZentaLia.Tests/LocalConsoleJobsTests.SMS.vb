@@ -130,4 +130,26 @@ Partial Public Class LocalConsoleJobsTests
             End Sub)
     End Sub
 
+    ''' <summary>
+    ''' The SMS schedule's queue sent by the SMS worker's passes: a message for a client whose agent
+    ''' is connected (the settings send no SMS then) goes to his agent; a message for a number of no
+    ''' client, queued after it, does not.
+    ''' </summary>
+    <Fact>
+    Public Sub QueuedSmsForANumberDoesNotGoToThePreviousClientsAgent()
+        AddClients()
+        Dim Client = Core.UsersArray(0)
+        Client.ActiveState.ConnectedAgent_ = True : Client.Billing.Connected_ = True
+        Core.MyParams.SMSInformer.NoSMSifAgent = True
+        Core.QueueSMS(New Settings.SMS_SEND_INFO(0, "Pay", Client, 0, "0", True, Now, True, -1, False))
+        Core.QueueSMS(New Settings.SMS_SEND_INFO(0, "Hello", Nothing, 0, "+79990000009", True, Now, True, -1, False))
+        Dim Worker As New SMSMonitor
+        GetType(SMSMonitor).GetField("SMSObj", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).SetValue(Worker, New SMS With {.NoShowWindow = True})
+        For Pass = 1 To 2
+            GetType(SMSMonitor).GetMethod("ProcessSMSstack", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(Worker, Nothing)
+        Next
+        Assert.Empty(Core.MyParams.SMS_Stack)
+        Assert.EndsWith("Pay", Assert.Single(Client.ActiveState.MSGtoSend))
+    End Sub
+
 End Class

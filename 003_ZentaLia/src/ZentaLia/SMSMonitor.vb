@@ -361,6 +361,7 @@ goon:
                             End If
                         End If
 
+                        SMSObj.Usr = Nothing
                         SMSObj.SMSText = si.Text
 
                         If Not si.FreeSMS Then
@@ -372,6 +373,8 @@ goon:
 
                                     If si.Tel.Length < 5 Then
                                         SMSObj.ToAbonent = usr.PersonalInfo.MobileTel
+                                    Else
+                                        SMSObj.ToAbonent = si.Tel
                                     End If
                                 End If
                             End If
