@@ -152,4 +152,28 @@ Partial Public Class LocalConsoleJobsTests
         Assert.EndsWith("Pay", Assert.Single(Client.ActiveState.MSGtoSend))
     End Sub
 
+    ''' <summary>
+    ''' The SMS schedule (G) with three messages for a client, queued in the order of their times:
+    ''' the two earliest removed at once; the latest stays.
+    ''' </summary>
+    <Fact>
+    Public Sub SmsScheduleRemovesTheSelectedMessages()
+        AddClients()
+        For N = 1 To 3
+            Core.QueueSMS(New Settings.SMS_SEND_INFO(0, "Pay " & N, Core.UsersArray(0), 0, "0", True, Now.AddHours(N), False, -1, False))
+        Next
+        WithMainWindow(
+            Sub(F)
+                F.ПланировщикРассылкиToolStripMenuItem.PerformClick()
+                Dim Plan = Opened(Of SMS_Sheduler)()
+                Plan.FillList()
+                For Each M In {"Pay 1", "Pay 2"}
+                    Plan.SMSsList.SelectedIndices.Add(Enumerable.Range(0, 3).Single(Function(i) Plan.SMSsList.Items(i).SubItems(2).Text = M))
+                Next
+                Answer(Of Form)(Sub(Ask) Ask.DialogResult = DialogResult.Yes)
+                Plan.ToolStripButton3.PerformClick()
+                Assert.Equal({"Pay 3"}, Core.MyParams.SMS_Stack.Select(Function(S) S.Text).ToArray)
+            End Sub)
+    End Sub
+
 End Class

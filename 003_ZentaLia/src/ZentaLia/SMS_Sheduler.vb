@@ -11,6 +11,7 @@ Friend Class SMS_Sheduler
         ' form is disabled while Locked is set.
         Call FillList()
         Me.Enabled = Not Locked
+        Timer1.Enabled = True
     End Sub
 
     Private Sub SMS_Sheduler_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
@@ -181,7 +182,7 @@ Friend Class SMS_Sheduler
 
     Private Sub ToolStripButton1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ToolStripButton1.Click
         Try
-            Dim frmAdd As New AddSMS
+            Using frmAdd As New AddSMS
             frmAdd.Text = Strings(977)
             If SMSsList.SelectedIndices.Count > 0 Then frmAdd.UserName = SMSsList.Items(SMSsList.SelectedIndices(0)).SubItems(1).Text
             frmAdd.SetTime(Now)
@@ -233,6 +234,7 @@ forUsr:
                 End If
                 Call FillList()
             End If
+            End Using
         Catch ex As Exception
             Call ErrorToLog(ex, "", False, True)
         End Try
@@ -259,7 +261,7 @@ forUsr:
 
     Private Sub ToolStripButton2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ToolStripButton2.Click
         Try
-            Dim frmAdd As New AddSMS
+            Using frmAdd As New AddSMS
             frmAdd.Text = Strings(978)
             If SMSsList.SelectedIndices.Count = 0 Then Exit Sub
             Dim ind As Integer = -1
@@ -316,6 +318,7 @@ forUsr:
                 End If
                 Call FillList()
             End If
+            End Using
         Catch ex As Exception
             Call ErrorToLog(ex, "", False, True)
         End Try
@@ -334,9 +337,13 @@ forUsr:
         Dim SelItems(SMSsList.SelectedIndices.Count - 1) As Integer
         SMSsList.SelectedIndices.CopyTo(SelItems, 0)
         SMSsList.BeginUpdate()
+        Dim Inds(SelItems.Length - 1) As Integer
         For i As Integer = SelItems.Length - 1 To 0 Step -1
-            Dim ind As Integer = CInt(SMSsList.Items().Item(SelItems(i)).Tag)
-            MyParams.SMS_Stack.Remove(MyParams.SMS_Stack(ind))
+            Inds(i) = CInt(SMSsList.Items().Item(SelItems(i)).Tag)
+        Next
+        Array.Sort(Inds)
+        For i As Integer = Inds.Length - 1 To 0 Step -1
+            MyParams.SMS_Stack.Remove(MyParams.SMS_Stack(Inds(i)))
         Next
         Call FillList()
         SMSsList.EndUpdate()
@@ -367,6 +374,13 @@ forUsr:
     End Sub
 
     Friend WithEvents Timer1 As New Timer
+    Private Sub SMS_Sheduler_FormClosed(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosedEventArgs) Handles Me.FormClosed
+        Timer1.Stop()
+    End Sub
+
+    Private Sub SMS_Sheduler_Disposed(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Disposed
+        Timer1.Dispose()
+    End Sub
     Private Sub Timer1_Tick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Timer1.Tick
         On Error Resume Next
         If Me.IsDisposed Then Exit Sub
