@@ -72,7 +72,7 @@ Partial Class SMS_ToArchivePrefs
         'FRMHelpButton
         '
         Me.FRMHelpButton.Cursor = System.Windows.Forms.Cursors.Hand
-        Me.FRMHelpButton.DialogResult = System.Windows.Forms.DialogResult.Cancel
+        Me.FRMHelpButton.DialogResult = System.Windows.Forms.DialogResult.None
         resources.ApplyResources(Me.FRMHelpButton, "FRMHelpButton")
         Me.FRMHelpButton.Image = My.Resources.Resources.mail_forward
         Me.FRMHelpButton.Name = "FRMHelpButton"
