@@ -15,6 +15,11 @@ Public Class SMS_ToArchivePrefs
 
   Private Sub SMS_ToArchivePrefs_Activated(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Activated
     Enabled = Not Core.Locked
+    Timer1.Enabled = True
+  End Sub
+
+  Private Sub SMS_ToArchivePrefs_FormClosed(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosedEventArgs) Handles Me.FormClosed
+    Timer1.Enabled = False
   End Sub
 
   Private Sub SMS_ToArchivePrefs_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
