@@ -164,6 +164,11 @@ Class SQL_BG2
 
                         If SQLText.Length > 0 Then
                             SQLObj.ExecuteSQL(SQLText.ToString, False)
+                            If SQLObj.SQL_Status.Length > 5 Then
+                                For fi = CInt(SQLObj.LastInsertID - PrevInsertID + 1) To SQLList.Count - 1
+                                    SQLObj.ExecuteSQL(SQLList(fi), False)
+                                Next
+                            End If
                             PrevInsertID = SQLObj.LastInsertID
                         End If
 
@@ -308,6 +313,11 @@ Class SQL_BG2
 
                         If SQLText.Length > 0 Then
                             SQLObj.ExecuteSQL(SQLText.ToString, False)
+                            If SQLObj.SQL_Status.Length > 5 Then
+                                For fi = CInt(SQLObj.LastInsertID - PrevInsertID + 1) To SQLList.Count - 1
+                                    SQLObj.ExecuteSQL(SQLList(fi), False)
+                                Next
+                            End If
                             PrevInsertID = SQLObj.LastInsertID
                         End If
 
@@ -671,6 +681,7 @@ Class SQL_BG2
                         ' batch's last insert.
                         If IsNothing(r.ReceiptObj) = False Then
                             If DoNotBreakLoop1 = False Then SQLObj.ExecuteSQL(r.SQLText, False)
+                            DoNotBreakLoop1 = True
                             If SQLObj.LastInsertID > -1 And SQLObj.SQL_Status.Length < 5 Then
                                 Dim CashValue As String = ""
                                 ' Cash is rounded as Decimal, which rounds half to even (12.345
