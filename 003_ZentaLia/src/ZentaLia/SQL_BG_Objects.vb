@@ -22,7 +22,7 @@ Namespace ZentaLia
             SQL_A.Add(SQL_)
         End Sub
         ''' <summary>
-        ''' Opens its own connection when run, and closes it again after a read.
+        ''' Opens its own connection when run, and closes it again afterwards.
         ''' </summary>
         Sub New(ByVal SQL_A_ As List(Of String))
             SQL_A.AddRange(SQL_A_)
@@ -38,6 +38,9 @@ Namespace ZentaLia
                 For Each SQL_ As String In SQL_A
                     SQLobj.ExecuteSQL(SQL_)
                 Next
+                If NeedToCloseConnection Then
+                    SQLobj.ConnectionClose()
+                End If
             End If
         End Sub
         Friend Sub ReadSQL()
@@ -49,7 +52,9 @@ Namespace ZentaLia
             If Not SQLobj.ConnectionError And SQLobj.isConnected Then
                 Dim StartReadingSQL As Date = Now
                 For Each SQL_ As String In SQL_A
-                    ReadedData.Add(SQLobj.ReadSQLQuery(SQL_))
+                    Dim Result As Object = Nothing
+                    Result = SQLobj.ReadSQLQuery(SQL_)
+                    ReadedData.Add(Result)
                 Next
                 ' ReadDone is set on both branches, so a caller polling it also stops waiting when
                 ' the connection fails.
