@@ -356,6 +356,9 @@ Partial Class SaveLoadCore2
                                 End If
                             End If
                         End If
+                        If OneTimeService Then
+                            .PayAfterDay2 = Settings.CustomServiceInfo.ServicePaymentType.OneTime
+                        End If
                     ElseIf CFG_VER < 24 Then
                         ' Configs 22–23 used numbering with one fewer value from 3 upward, so
                         ' stored values above 2 move up by one. For example, 3 becomes 4.
