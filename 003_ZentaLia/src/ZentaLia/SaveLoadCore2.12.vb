@@ -53,9 +53,8 @@ Partial Class SaveLoadCore2
             If Not IsNothing(USR_Node.Attributes("PersonalInfo")) Then tPersonalInfo = USR_Node.Attributes("PersonalInfo").Value
             If Not IsNothing(USR_Node.Attributes("TimeBillingData")) Then tTimeBillingData = USR_Node.Attributes("TimeBillingData").Value
             Dim tUser As User = SLC.CreateUserFromString(tActiveState, tBilling, tMonthTrafLimits, tDayTrafLimits, tPersonalInfo, tTimeBillingData, CStr(Ver), NoAddUsrToTarifArray, CFG_VER)
-            If Ver >= 10 Then
-                ' There is no presence check here. If CryptoPass is missing while Ver >= 10, the
-                ' exception is caught and Nothing is returned.
+            If Ver >= 10 AndAlso Not IsNothing(USR_Node.Attributes("CryptoPass")) Then
+                ' Without CryptoPass, the password set by CreateUserFromString is kept.
                 tUser.Autorize.Pass = Crp.Decrypt(USR_Node.Attributes("CryptoPass").Value)
             End If
             ' Configurations older than version 5 always load with MinusOnPrevPay off, whatever
