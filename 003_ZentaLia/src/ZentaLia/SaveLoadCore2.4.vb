@@ -543,13 +543,13 @@ Partial Class SaveLoadCore2
             Dim SaveAtTariffChange As Boolean = False
 
             If Not IsNothing(Discounts_Node.Attributes("DiscountStepSize")) Then
-                TStepSize = Discounts_Node.Attributes("DiscountStepSize").Value
+                TStepSize = Discounts_Node.Attributes("DiscountStepSize").Value.Replace(BadDecimalSeparator, GoodDecimalSeparator)
             End If
             If Not IsNothing(Discounts_Node.Attributes("DiscountMinSize")) Then
                 ' The XML attribute is named DiscountMinSize and its value is stored in
                 ' DiscountMaxSize. Files are read by this attribute name, so renaming it would
                 ' stop existing values from loading.
-                TMaxSize = Discounts_Node.Attributes("DiscountMinSize").Value
+                TMaxSize = Discounts_Node.Attributes("DiscountMinSize").Value.Replace(BadDecimalSeparator, GoodDecimalSeparator)
             End If
             If Not IsNothing(Discounts_Node.Attributes("DiscountType")) Then
                 TType = Discounts_Node.Attributes("DiscountType").Value
