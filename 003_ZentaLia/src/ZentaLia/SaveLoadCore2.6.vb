@@ -109,7 +109,7 @@ Partial Class SaveLoadCore2
             ' so SecondName becomes "" and the other two keep their attribute values.
             If CFG_VER < 74 Then 'после пересмотра организационной структуры
                 Dim FIO As String = ""
-                If Not IsNothing(Master_Node.Attributes("FIO")) Then FIO = Crp.Decrypt(Master_Node.Attributes("FIO").Value, False).Replace("  ", "")
+                If Not IsNothing(Master_Node.Attributes("FIO")) Then FIO = Crp.Decrypt(Master_Node.Attributes("FIO").Value, False).Replace("  ", " ")
                 Dim FIOs = FIO.Split(CChar(" "))
                 MasterSecondName = FIOs(0)
                 If FIOs.Length > 1 Then MasterName = FIOs(1)
