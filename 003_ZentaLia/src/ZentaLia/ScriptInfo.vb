@@ -82,9 +82,9 @@ Class ScriptInfo
     Name = Name_
     Text = Text_
     LastRun = LastRun_
+    GUID = GUID_
     RunsCount = RunsCount_
     Sheduler.Enabled = Enabled_
-    GUID = GUID_
 
     End Sub
 
