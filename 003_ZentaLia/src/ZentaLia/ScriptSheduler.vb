@@ -50,16 +50,16 @@ Friend Class ScriptSheduler
             For I As Integer = 0 To 23
 
                 If TimeArray(I) Then
-                    g.FillRectangle(New SolidBrush(Color.Lime), New Rectangle(I * BLOCK_SIZE + 1, Text_WIDTH + 1, BLOCK_SIZE - 2, BLOCK_SIZE - 2))
+                    g.FillRectangle(Brushes.Lime, New Rectangle(I * BLOCK_SIZE + 1, Text_WIDTH + 1, BLOCK_SIZE - 2, BLOCK_SIZE - 2))
                 Else
-                    g.FillRectangle(New SolidBrush(Color.LightGray), New Rectangle(I * BLOCK_SIZE + 1, Text_WIDTH + 1, BLOCK_SIZE - 2, BLOCK_SIZE - 2))
+                    g.FillRectangle(Brushes.LightGray, New Rectangle(I * BLOCK_SIZE + 1, Text_WIDTH + 1, BLOCK_SIZE - 2, BLOCK_SIZE - 2))
                 End If
-                g.DrawRectangle(New Pen(Color.Black), New Rectangle(I * BLOCK_SIZE, Text_WIDTH, BLOCK_SIZE, BLOCK_SIZE))
+                g.DrawRectangle(Pens.Black, New Rectangle(I * BLOCK_SIZE, Text_WIDTH, BLOCK_SIZE, BLOCK_SIZE))
                 ' Pads to two digits: hour 5 shows "05".
                 Dim tk As String = I
                 If I < 10 Then tk = "0" & tk
 
-                g.DrawString(tk, F, New SolidBrush(Color.Black), I * BLOCK_SIZE + BLOCK_SIZE \ 7, Text_WIDTH + 3, New StringFormat(StringFormatFlags.LineLimit))
+                g.DrawString(tk, F, Brushes.Black, I * BLOCK_SIZE + BLOCK_SIZE \ 7, Text_WIDTH + 3, LineLimitFormat)
             Next
             TimeGrid.Refresh()
         Catch ex As Exception
@@ -74,16 +74,16 @@ Friend Class ScriptSheduler
             For I As Integer = 0 To 30
 
                 If TimeArray2(I) Then
-                    g2.FillRectangle(New SolidBrush(Color.Lime), New Rectangle(I * BLOCK_SIZE + 1, Text_WIDTH + 1, BLOCK_SIZE - 2, BLOCK_SIZE - 2))
+                    g2.FillRectangle(Brushes.Lime, New Rectangle(I * BLOCK_SIZE + 1, Text_WIDTH + 1, BLOCK_SIZE - 2, BLOCK_SIZE - 2))
                 Else
-                    g2.FillRectangle(New SolidBrush(Color.LightGray), New Rectangle(I * BLOCK_SIZE + 1, Text_WIDTH + 1, BLOCK_SIZE - 2, BLOCK_SIZE - 2))
+                    g2.FillRectangle(Brushes.LightGray, New Rectangle(I * BLOCK_SIZE + 1, Text_WIDTH + 1, BLOCK_SIZE - 2, BLOCK_SIZE - 2))
                 End If
-                g2.DrawRectangle(New Pen(Color.Black), New Rectangle(I * BLOCK_SIZE, Text_WIDTH, BLOCK_SIZE, BLOCK_SIZE))
+                g2.DrawRectangle(Pens.Black, New Rectangle(I * BLOCK_SIZE, Text_WIDTH, BLOCK_SIZE, BLOCK_SIZE))
                 ' Labels are one-based, so index 0 shows "01".
                 Dim tk As String = I + 1
                 If I + 1 < 10 Then tk = "0" & tk
 
-                g2.DrawString(tk, F, New SolidBrush(Color.Black), I * BLOCK_SIZE + BLOCK_SIZE \ 7, Text_WIDTH + 3, New StringFormat(StringFormatFlags.LineLimit))
+                g2.DrawString(tk, F, Brushes.Black, I * BLOCK_SIZE + BLOCK_SIZE \ 7, Text_WIDTH + 3, LineLimitFormat)
             Next
             TimeGrid2.Refresh()
         Catch ex As Exception
@@ -182,15 +182,15 @@ Friend Class ScriptSheduler
 
     Private Sub Button1_Click_2(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button1.Click
         On Error Resume Next
-        ' The grids are stored before the interval check, so the early return below leaves them
-        ' already written.
-        BackLink.Days = TimeArray2
-        BackLink.Hours = TimeArray
+        ' The grids are stored after the interval check, so the early return below leaves them
+        ' unwritten.
 
         ' Empty text, or text left in Bad_Data_Color by CheckInt, blocks saving.
         If IntervalText.Text.Length = 0 Or IntervalText.ForeColor.ToArgb = Bad_Data_Color.ToArgb Then
             MsgBox(Strings(491), MsgBoxStyle.Exclamation) : IntervalText.Focus() : Return
         End If
+        BackLink.Days = TimeArray2
+        BackLink.Hours = TimeArray
         ' The interval is stored with GoodDecimalSeparator in place of BadDecimalSeparator.
         BackLink.Period = IntervalText.Text.Replace(BadDecimalSeparator, GoodDecimalSeparator)
         BackLink.Enabled = OnOff.Checked
@@ -223,7 +223,16 @@ Friend Class ScriptSheduler
 
     End Sub
     Dim F As New Font("Microsoft Sans Serif", 9, FontStyle.Bold)
+    Dim LineLimitFormat As New StringFormat(StringFormatFlags.LineLimit)
     Friend WithEvents Timer1 As New System.Windows.Forms.Timer
+
+    Private Sub ScriptSheduler_VisibleChanged(ByVal sender As Object, ByVal e As EventArgs) Handles MyBase.VisibleChanged
+        Timer1.Enabled = Visible
+    End Sub
+
+    Private Sub ScriptSheduler_Disposed(ByVal sender As Object, ByVal e As EventArgs) Handles MyBase.Disposed
+        Timer1.Dispose()
+    End Sub
 
     Private Sub Timer1_Tick(ByVal sender As Object, ByVal e As EventArgs) Handles Timer1.Tick
         On Error Resume Next
