@@ -3,6 +3,15 @@ Public Class SelectTarif
 
     Private Sub SelectTarif_Activated(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Activated
         Me.Enabled = Not Locked
+        Timer1.Enabled = True
+    End Sub
+
+    Private Sub SelectTarif_FormClosed(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosedEventArgs) Handles Me.FormClosed
+        Timer1.Stop()
+    End Sub
+
+    Private Sub SelectTarif_Disposed(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Disposed
+        Timer1.Dispose()
     End Sub
 
 
