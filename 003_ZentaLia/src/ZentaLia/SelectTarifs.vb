@@ -23,7 +23,7 @@ Public Class SelectTarifs
         TarifsList.BeginUpdate()
         TarifsList.Items.Clear()
         ' Archived tariffs are held back so they are added after all active ones, greyed and bold.
-        Dim ArchTarif As ListViewItem = Nothing
+        Dim ArchTarifs As New System.Collections.Generic.List(Of ListViewItem)
 
         For Each Tarif As ZentaLia.Settings.TarifInfo In MyParams.Tarifs
             Dim Item As New ListViewItem(Tarif.Name)
@@ -33,16 +33,16 @@ Public Class SelectTarifs
             If Not Tarif.Archive Then
                 TarifsList.Items.Add(Item)
             Else
-                ArchTarif = Item
+                ArchTarifs.Add(Item)
             End If
         Next
 
-        If Not IsNothing(ArchTarif) Then
+        For Each ArchTarif As ListViewItem In ArchTarifs
             ArchTarif.BackColor = Color.LightGray
             ArchTarif.Font = New Font(ArchTarif.Font, FontStyle.Bold)
             ArchTarif.ImageIndex = 1
             TarifsList.Items.Add(ArchTarif)
-        End If
+        Next
         TarifsList.EndUpdate()
     End Sub
 
