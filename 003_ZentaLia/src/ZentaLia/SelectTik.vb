@@ -44,6 +44,7 @@ Friend Class SelectTik
 
         ' The count is refreshed on every activation, so routers added meanwhile appear.
         FillTiks()
+        Timer1.Enabled = True
 
     End Sub
 
@@ -165,6 +166,10 @@ Friend Class SelectTik
         ' This clears any Enter flag left from before the dialog opened.
         GlobalEnterDown = False
         Timer1.Enabled = True
+    End Sub
+
+    Private Sub SelectTik_FormClosed(ByVal sender As Object, ByVal e As FormClosedEventArgs) Handles Me.FormClosed
+        Timer1.Enabled = False
     End Sub
 
     Friend WithEvents Timer1 As New Timer
