@@ -369,6 +369,10 @@ ExitLoop:
 PingSQL:
         SQLobj = Core.GetNewSQLConnection(False, MyProgress)
         If Not SQLobj.isConnected Then
+            SellList.EndUpdate()
+            SeriesList.EndUpdate()
+            ToolStripButton2.Enabled = True
+            ToolStripButton5.Enabled = True
             MsgBox(Core.Strings(770), vbExclamation)
             Exit Sub
         End If
