@@ -15,6 +15,7 @@ Partial Class ServiceBG
             If Not IsNothing(valJS) Then
                 If Not valJS.ContainsKey("value") Then
                     SendToPHP(PHPterminl, MakePHPanswer("Value not set!", Join(Path.ToArray, ".").TrimEnd("."), PHP_State.Value_Not_Set))
+                    Exit Sub
                 End If
             End If
             Path.AddRange({"", "", "", "", "", "", ""})
@@ -54,13 +55,15 @@ Partial Class ServiceBG
                                 For i2 As Integer = usrlist.Count - 1 To 0 Step -1
                                     Dim finduser As User = usrlist(i2)
                                     If ChashierINFO.LinkedObjects.IndexOf(finduser.Billing.Tarif.GUID) >= 0 Or ChashierINFO.LinkedObjects.IndexOf(finduser.Billing.Group.GUID) >= 0 Then
+                                        Dim matched As Boolean = False
                                         For i3 As Integer = finduser.Autorize.IP_MAC.Count - 1 To 0 Step -1
                                             Dim ipmac As IP_MAC_Info = finduser.Autorize.IP_MAC(i3)
                                             If ipmac.IP.Contains(valJS2) Or ipmac.MAC.ToUpper.Contains(valJS2) Or ipmac.AdditionalCrendential.LoginUP.Contains(valJS2) Then
-                                                Answer.Append(finduser.Autorize.ShortGUID & ",")
+                                                matched = True
+                                                Exit For
                                             End If
                                         Next
-                                        If finduser.Autorize.ClientUP.Contains(valJS2) Or finduser.Autorize.LoginUP.Contains(valJS2) Or finduser.PersonalInfo.FIO_UP.Contains(valJS2) Or finduser.PersonalInfo.Mail.ToUpper.Contains(valJS2) Or finduser.PersonalInfo.MobileTel.Contains(valJS2) Or
+                                        If matched Or finduser.Autorize.ClientUP.Contains(valJS2) Or finduser.Autorize.LoginUP.Contains(valJS2) Or finduser.PersonalInfo.FIO_UP.Contains(valJS2) Or finduser.PersonalInfo.Mail.ToUpper.Contains(valJS2) Or finduser.PersonalInfo.MobileTel.Contains(valJS2) Or
                                                finduser.Billing.Tarif.NameUP.Contains(valJS2) Or finduser.Billing.Group.NameUP.Contains(valJS2) Or finduser.PersonalInfo.Contract.Contains(valJS2) Or finduser.PersonalInfo.Address_UP.Contains(valJS2) Or finduser.PersonalInfo.Address2_UP.Contains(valJS2) Or
                                                finduser.PersonalInfo.Comments.ToUpper.Contains(valJS2) Or finduser.PersonalInfo.Comments2.ToUpper.Contains(valJS2) Or finduser.PersonalInfo.Comments3.ToUpper.Contains(valJS2) Or finduser.PersonalInfo.Comments4.ToUpper.Contains(valJS2) Or finduser.PersonalInfo.Company.ToUpper.Contains(valJS2) Or finduser.PersonalInfo.Principal.ToUpper.Contains(valJS2) Or
                                                finduser.PersonalInfo.LegalAddress.ToUpper.Contains(valJS2) Or finduser.PersonalInfo.MailingAddress.ToUpper.Contains(valJS2) Or finduser.PersonalInfo.BillingAddress.ToUpper.Contains(valJS2) Or finduser.PersonalInfo.LS.Contains(valJS2) Or finduser.PersonalInfo.RS.Contains(valJS2) Or finduser.PersonalInfo.INN.Contains(valJS2) Then
@@ -79,7 +82,7 @@ Partial Class ServiceBG
                                     End If
                                 Next
 
-                                If Answer.Length > 3 Then Answer = Answer.Remove(Answer.Length - 1, 1)
+                                If Answer.Length > 1 Then Answer = Answer.Remove(Answer.Length - 1, 1)
                                 Answer.Append("]")
                                 SendToPHP(PHPterminl, MakePHPanswer(Answer.ToString, Join(Path.ToArray, ".").TrimEnd("."), PHP_State.GoodAction))
                                 usrlist.Clear()
@@ -501,9 +504,10 @@ Partial Class ServiceBG
                                     For Each conn As Connection In tkList
                                         For i2 As Integer = conn.InterfaceBallance.Count - 1 To 0 Step -1
                                             Dim findIFACE As InterfaceBallanceInfo = conn.InterfaceBallance(i2)
-                                            If result(1).ToString.Length = 0 Or findIFACE.InterfaceNameUP = result(1) Then Answer.Append(findIFACE.GUID)
+                                            If result(1).ToString.Length = 0 Or findIFACE.InterfaceNameUP = result(1) Then Answer.Append(findIFACE.GUID & ",")
                                         Next
                                     Next
+                                    If Answer.Length > 1 Then Answer.Length -= 1
                                     Answer.Append("]")
                                     SendToPHP(PHPterminl, MakePHPanswer(Answer.ToString, Join(Path.ToArray, ".").TrimEnd("."), PHP_State.GoodAction))
                                 End If
@@ -655,7 +659,7 @@ Partial Class ServiceBG
                                 If Not IsNothing(findUSR) Or IsNumeric(Mobile.Trim.TrimStart("+")) Then
                                     If MyParams.Activation.NoProblem Then
                                         If IsTranslit Then Message = Translit(Message)
-                                        Dim SCINFO As New SMS_SEND_INFO(0, Message, findUSR, -1, If(IsNothing(findUSR), Mobile, ""), True, DateSet, IsFlash, -1, MyParams.SMSOnlyToMessangers, False)
+                                        Dim SCINFO As New SMS_SEND_INFO(0, Message, findUSR, -1, If(IsNothing(findUSR), Mobile, ""), True, DateSet, IsFlash, -1, IsToMessangers, False)
                                         MyParams.SMS_Stack.Add(SCINFO)
                                         SendToPHP(PHPterminl, MakePHPanswer("OK", Join(Path.ToArray, ".").TrimEnd("."), PHP_State.GoodAction))
                                     Else
@@ -730,7 +734,7 @@ notfoundTariff:
                                         If IsNothing(Value) Then
                                             SendToPHP(PHPterminl, MakePHPanswer(GRPinfo.Name, Join(Path.ToArray, ".").TrimEnd("."), PHP_State.GoodAction))
                                         Else
-                                            If chashierINFO.CheckPermission(CashierPermission.ProcessTarifs) Then
+                                            If chashierINFO.CheckPermission(CashierPermission.ProcessGroups) Then
                                                 SendToPHP(PHPterminl, MakePHPanswer("OK", Join(Path.ToArray, ".").TrimEnd("."), PHP_State.GoodAction))
                                                 WriteActionLog(InitiatorAction.GroupEdit, InitiatorType.CashierAPI, chashierINFO.GUID, GRPinfo.GUID, 0, Value("value"), GRPinfo.Name, "")
                                                 GRPinfo.Name = Value("value")
@@ -1303,7 +1307,7 @@ r:
 
                 Case "GETTOPONYMS"
                     If (maxLevel - 1) > minLevel Then GoTo EX
-                    If IsNumeric(Value("value")) Then
+                    If Not IsNothing(Value) AndAlso IsNumeric(Value("value")) Then
                         ReadToponyms(, False)
                         Dim answer As New StringBuilder
                         Dim lvLEVEL As Integer = Value("value")
