@@ -90,7 +90,8 @@ Partial Class ServiceBG
                 ' A bound of Len - 1 gives exactly Len bytes. For example, a length of 32 makes
                 ' indexes 0 to 31.
                 Dim btReceived(Len - 1) As Byte
-                br.Read(btReceived, 0, Len)
+                btReceived = br.ReadBytes(CInt(Len))
+                If btReceived.Length < Len Then Throw New EndOfStreamException()
                 ' The data is decrypted with no padding, so the plaintext can end with zero bytes.
                 ' They are trimmed before the bytes are turned into text.
                 btReceived = CrpPHP.DecryptBinary2(btReceived, PaddingMode.None)
@@ -159,6 +160,7 @@ Partial Class ServiceBG
                     btRec = New Byte(35000) {}
                     NS.Flush()
                     Dim l2 = NS.Read(btRec, 0, btRec.Length - 1)
+                    If l2 = 0 Then Throw New EndOfStreamException()
                     ReDim Preserve btRec(l2 - 1)
                     i += l2
                     ResultBuilder.Append(GetStringFromBytes(btRec, Aborted))
