@@ -274,8 +274,9 @@ Partial Class ServiceBG
             End Try
 
 
+            Dim cl As TcpClient = Nothing
             Try
-                Dim cl As TcpClient = listen.EndAcceptTcpClient(ar)
+                cl = listen.EndAcceptTcpClient(ar)
 
                 Dim PHPTi As New ConnectedPHPTerminalInfo(cl, CLng(GetRandomString(15, {0, 1, 2, 3, 4, 5, 6, 7, 8, 9})))
                 Dim tReader As New BinaryReader(cl.GetStream())
@@ -374,6 +375,8 @@ Partial Class ServiceBG
 
                             Catch ex As Exception
                                 ErrorToLog(ex)
+                                SendPHPerror(PHPTi, PHP_State.Deny_ip_or_host, "", IP)
+                                Exit Sub
                             End Try
 
                         End If
@@ -404,6 +407,12 @@ finish:
                 SendToPHP(PHPTi, "", True)
             Catch ex As Exception
                 ErrorToLog(ex, , True)
+                If Not IsNothing(cl) Then
+                    Try
+                        cl.Close()
+                    Catch
+                    End Try
+                End If
             End Try
         Catch ex As Exception
             ErrorToLog(ex, , True)
