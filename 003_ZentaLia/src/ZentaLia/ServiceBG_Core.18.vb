@@ -10,7 +10,7 @@ Partial Module ServiceBG_Core
     Friend Sub Service_GET_FIRST_FREE_IP(ConnectedTerminal As ConnectedTerminalInfo, SBG As ServiceBG, MyCommand() As String, CIND As CashierInfo)
         Try
             If MyCommand.Length > 1 Then
-                If CIND.CheckPermission(CashierPermission.EditClient) Or CIND.CheckPermission(CashierPermission.CreateClient) Then
+                If Not IsNothing(CIND) AndAlso (CIND.CheckPermission(CashierPermission.EditClient) Or CIND.CheckPermission(CashierPermission.CreateClient)) Then
                     ' A non-numeric second part ends the command with no reply. Either of the two
                     ' permissions is enough to start the lookup.
                     If IsNumeric(MyCommand(1)) Then
