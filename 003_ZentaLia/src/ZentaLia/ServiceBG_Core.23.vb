@@ -407,7 +407,7 @@ Partial Module ServiceBG_Core
                                 Case Else
                                     SBG.Send(ConnectedTerminal, "WAITER_BAD", {MyCommand(1), "Unknown parameter!"}, False)
                             End Select
-                            NeedToResend_Cashiers = True
+                            NeedToResend_Services = True
                         Else
                             SBG.Send(ConnectedTerminal, "WAITER_BAD", {MyCommand(1), "Service not found!"}, False)
                         End If
