@@ -195,6 +195,23 @@ Public Class DispatcherTests
         Assert.Equal(50.0F, U2.Billing.Money)
     End Sub
 
+    ''' <summary>
+    ''' An administrator's console sets the archive parameters with the archived clients'
+    ''' addresses to be freed: the server keeps that setting.
+    ''' </summary>
+    <Fact>
+    Public Sub ArchiveParamsKeepTheNewFreeArchiveIP()
+        SyncLock Core.MyParams.CashiersList
+            Core.MyParams.CashiersList.RemoveAll(Function(C) C.GUID = 74906)
+            Core.MyParams.CashiersList.Add(New Settings.CashierInfo("cashier74906", "pass", String.Join("||", Enumerable.Repeat("True", 40)), New List(Of String), "", 74906, "", "", New List(Of ULong), New List(Of ULong), 0, 0, Nothing))
+        End SyncLock
+        Dim T = LoggedOnTerminal(74906, Settings.ConnectedTerminalInfo.ConnectionTypeInfo.MikroREMOTE)
+        Core.MyParams.FreeArchiveIP = False
+        Dim SBG As New ServiceBG
+        SBG.ProcessCommand2({"SET_ARCHIVE_PARAMS", "30", "False", "False", "True"}, T)
+        Assert.True(Core.MyParams.FreeArchiveIP)
+    End Sub
+
     <Fact>
     Public Sub DeviceCheckWithoutLicenceLeavesTheInstallUnlicensed()
         Dim P As New Settings With {.Activation = New Activation}

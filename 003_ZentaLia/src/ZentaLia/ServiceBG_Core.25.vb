@@ -35,7 +35,6 @@ Partial Module ServiceBG_Core
                                 WriteActionLog(InitiatorAction.ScriptRemove, InitiatorType.CashierAPI, CIND.GUID, MyParams.ScriptsList(ScriptInd).GUID, 0, MyParams.ScriptsList(ScriptInd).Name, "", "")
                                 MyParams.ScriptsList.RemoveAt(ScriptInd)
                             End If
-                            SBG.Send(ConnectedTerminal, "WAITER", {MyCommand(1), True}, False)
                         End If
                         NeedToResend_Scripts = True
                     End If
@@ -330,6 +329,7 @@ Partial Module ServiceBG_Core
                     ' The DHCP refill starts on its own thread only when the sent value differs
                     ' from the current FreeArchiveIP.
                     If Not MyParams.FreeArchiveIP = MyCommand(4) Then
+                        MyParams.FreeArchiveIP = MyCommand(4)
                         Dim cth As New BG_FILL_DHCP()
                         Dim th1 As New Threading.Thread(AddressOf cth.Go)
                         th1.Start()
