@@ -182,7 +182,7 @@ Partial Module ServiceBG_Core
             If MyCommand.Length > 1 Then
                 If Not IsNothing(CIND) Then
                     If CIND.CheckPermission(CashierPermission.EditClient) Then
-                        For indx = 1 To MyCommand.Length - 1
+                        For indx = 1 To MyCommand.Length - If(ConnectedTerminal.ConnectionType = Settings.ConnectedTerminalInfo.ConnectionTypeInfo.API_Engine, 2, 1)
                             ' Non-numeric arguments are skipped without a reply.
                             If IsNumeric(MyCommand(indx)) Then
                                 Dim USR As User
@@ -232,7 +232,7 @@ Partial Module ServiceBG_Core
             If MyCommand.Length > 1 Then
                 If Not IsNothing(CIND) Then
                     If CIND.CheckPermission(CashierPermission.EditClient) Then
-                        For indx = 1 To MyCommand.Length - 1
+                        For indx = 1 To MyCommand.Length - If(ConnectedTerminal.ConnectionType = Settings.ConnectedTerminalInfo.ConnectionTypeInfo.API_Engine, 2, 1)
                             Dim USR As User
                             ' Removed clients are searched first, then active ones, so an active
                             ' client can also be deleted for good.
@@ -346,7 +346,7 @@ Partial Module ServiceBG_Core
                                 ' and -1 means no such account.
                                 Dim indx = FindAccIndex2(USR, CInt(MyCommand(3)))
                                 If indx > -1 Then
-                                    WriteActionLog(InitiatorAction.ClientEdited, InitiatorType.Cashier, CIND.GUID, USR.Autorize.ShortGUID, USR.Autorize.IP_MAC(indx).Acc_index, USR.Autorize.IP_MAC(indx).IP)
+                                    WriteActionLog(InitiatorAction.ClientEdited, InitiatorType.CashierAPI, CIND.GUID, USR.Autorize.ShortGUID, USR.Autorize.IP_MAC(indx).Acc_index, USR.Autorize.IP_MAC(indx).IP)
                                     ' The entry is disposed before RemoveAt, while it can still be
                                     ' reached through the list.
                                     USR.Autorize.IP_MAC(indx).Dispose()
