@@ -167,4 +167,19 @@ Public Class HandlersE2Tests
         End Try
     End Sub
 
+    ''' <summary>
+    ''' The same time interval given to a client twice through the API is kept once.
+    ''' </summary>
+    <Fact>
+    Public Sub TimeIntervalAddedTwiceThroughTheApiIsKeptOnce()
+        Dim U As New User(False)
+        Dim T = ApiWithClient(74908, U)
+        Dim SBG As New ServiceBG
+        For Each Id In {"4", "5"}
+            SBG.ProcessCommand2({"SET_SPEED_AND_TIME_INTERVAL", Id, CStr(U.Autorize.ShortGUID), "0", "6", "10", "15", "1000", "1000", "8", "day"}, T)
+        Next
+        Assert.Contains("WAITER" & CH1 & "5" & CH1 & "True", Queued(T))
+        Assert.Single(U.Billing.TimeBilling.TimeBillingData, Function(D) D.StartsWith("10:00  --  15:00||"))
+    End Sub
+
 End Class

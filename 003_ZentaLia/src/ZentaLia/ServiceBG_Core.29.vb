@@ -30,11 +30,11 @@ Partial Module ServiceBG_Core
                                                 Dim tm1 As Integer = hh11
                                                 Dim tm2 As Integer = hh22
 
-                                                If hh11 > hhh And hh11 < hh2 Then
+                                                If hh11 >= hhh And hh11 <= hh2 Then
                                                     tm1 = hh2 + 1
                                                     Update = True
                                                 End If
-                                                If hh22 > hhh And hh22 < hh2 Then
+                                                If hh22 >= hhh And hh22 <= hh2 Then
                                                     tm2 = hhh - 1
                                                     Update = True
                                                 End If
@@ -254,10 +254,21 @@ CalmlyComplete:
                                     Dim FindedMaster As Settings.MasterInfo = FindIndexCore.FindMasterFromGUID(FindedCashier.MasterGUID)
                                     If Not IsNothing(FindedMaster) Then
                                         FindedMaster.CreateLinkedCashier = False
+                                        NeedToResend_Masters = True
                                     End If
                                 End If
+
+                                If FindedCashier.NetMasterGUID > 0 Then
+                                    Dim FindedMaster As Settings.NetActivityMasterInfo = FindIndexCore.FindNetworkActivityMasterFromGUID(FindedCashier.NetMasterGUID)
+                                    If Not IsNothing(FindedMaster) Then
+                                        MyParams.NetActivityMasters.Remove(FindedMaster)
+                                        NeedToResend_NetActivityMasters = True
+                                    End If
+                                End If
+                                SBG.Send(ConnectedTerminal, "WAITER", {MyCommand(1), True}, False)
+                            Else
+                                SBG.Send(ConnectedTerminal, "WAITER_BAD", {MyCommand(1), "Cashier not found!"}, False)
                             End If
-                            SBG.Send(ConnectedTerminal, "WAITER", {MyCommand(1), True}, False)
                         End If
                     Else
                         If ConnectedTerminal.ConnectionType = Settings.ConnectedTerminalInfo.ConnectionTypeInfo.API_Engine Then SBG.Send(ConnectedTerminal, "WAITER_BAD", {MyCommand(1), String.Format(Strings(1125), CIND.CashierLogin)}, False)
@@ -387,7 +398,7 @@ CalmlyComplete:
                                         Dim MT As MikroTikObjects = MyParams.MTikObjects(Ii2)
                                         Dim FoundedConnection As Settings.Connection = MT.MyConnection
                                         If Not IsNothing(FoundedConnection) Then
-                                            If MyParams.LansList(FindIndex).LinkedToTik.IndexOf(FoundedConnection.GUID) > -1 Then
+                                            If MyParams.LansList(FindIndex).LinkedToTik(f).Equals(FoundedConnection.GUID) Then
                                                 MT.ActionStack.Add(CMD)
                                             End If
                                         End If
