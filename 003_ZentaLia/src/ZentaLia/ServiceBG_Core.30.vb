@@ -241,12 +241,11 @@ Partial Module ServiceBG_Core
                                     MyCommand(4) = MyCommand(4).Trim
                                     For a = MyParams.ConnectParams.Count - 1 To 0 Step -1
                                         Dim M As Settings.Connection = MyParams.ConnectParams(a)
-                                        ' The same M.Port is appended on both sides, so this
-                                        ' matches any other connection with the new IP, whatever
-                                        ' its port.
-                                        If M.IP & ":" & M.Port = MyCommand(4) & ":" & M.Port Then
+                                        ' This is a clash only if another connection has the new
+                                        ' IP together with this connection's current port.
+                                        If M.IP & ":" & M.Port = MyCommand(4) & ":" & TCI.Port Then
                                             If M.GUID <> TCI.GUID Then
-                                                SBG.Send(ConnectedTerminal, "WAITER_BAD", {MyCommand(1), String.Format("MikroTik connection with IP '{0}' already exist!", MyCommand(4) & ":" & M.Port)})
+                                                SBG.Send(ConnectedTerminal, "WAITER_BAD", {MyCommand(1), String.Format("MikroTik connection with IP '{0}' already exist!", MyCommand(4) & ":" & TCI.Port)})
                                                 ' Exit Sub inside the Try skips the resend flag and
                                                 ' CheckFlowThreads, because nothing was changed.
                                                 Exit Sub
@@ -282,7 +281,7 @@ Partial Module ServiceBG_Core
                                 Case 5
                                     TCI.Comment = MyCommand(4)
                                     SBG.Send(ConnectedTerminal, "WAITER", {MyCommand(1), True})
-                                Case 5
+                                Case 6
                                     TCI.ConnectionName = MyCommand(4)
                                     SBG.Send(ConnectedTerminal, "WAITER", {MyCommand(1), True})
                                 Case Else
