@@ -11,7 +11,7 @@ Partial Module ServiceBG_Core
                         Select Case Int(MyCommand(3))
                             Case = 0                       'set tariff
                                 Dim indxTariff = FindTarifIndexFromGUID(MyCommand(4))
-                                Dim LI = CIND.LinkedObjects.IndexOf(indxTariff.GUID)
+                                Dim LI = If(IsNothing(indxTariff), -1, CIND.LinkedObjects.IndexOf(indxTariff.GUID))
                                 If LI < 0 Then indxTariff = Nothing
                                 If IsNothing(indxTariff) = False Then
                                     If UG_Indx.Billing.Tarif.GUID <> indxTariff.GUID Then
@@ -24,7 +24,7 @@ Partial Module ServiceBG_Core
                                 End If
                             Case = 1                        'set next tariff
                                 Dim indxTariff = FindTarifIndexFromGUID(MyCommand(5))
-                                Dim LI = CIND.LinkedObjects.IndexOf(indxTariff.GUID)
+                                Dim LI = If(IsNothing(indxTariff), -1, CIND.LinkedObjects.IndexOf(indxTariff.GUID))
                                 If LI < 0 Then indxTariff = Nothing
                                 If IsNothing(indxTariff) = False Then
                                     UG_Indx.Billing.NextTarif = indxTariff.GUID
@@ -42,7 +42,7 @@ Partial Module ServiceBG_Core
                                 UG_Indx.Billing.NextTarifChangeDate = dt
                             Case = 3                        'set group
                                 Dim indxGroup = FindGroupIndexFromGUID(CLng(MyCommand(4)))
-                                Dim LI = CIND.LinkedObjects.IndexOf(indxGroup.GUID)
+                                Dim LI = If(IsNothing(indxGroup), -1, CIND.LinkedObjects.IndexOf(indxGroup.GUID))
                                 If LI < 0 Then indxGroup = Nothing
                                 If IsNothing(indxGroup) = False Then
                                     UG_Indx.Billing.SetGroup(indxGroup.Name, False, False, True)
