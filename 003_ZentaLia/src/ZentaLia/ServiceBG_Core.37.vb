@@ -17,7 +17,7 @@ Partial Module ServiceBG_Core
                     Dim IFaceIndex = FindIndexCore.FindInterfaceFromGUID(ClientBD, CLng(MyCommand(3)))
                     If IsNothing(IFaceIndex) = False Then
                         Dim TIP_Activation As Long = CLng(MyCommand(4))
-                        Core_Base.WriteActionLog(Core_Base.InitiatorAction.MikroTikEdit, Core_Base.InitiatorType.CashierAPI, CIND.GUID, ClientBD.GUID, 0, ClientBD.IP & ":" & ClientBD.Port.ToString)
+                        Core_Base.WriteActionLog(Core_Base.InitiatorAction.MikroTikEdit, Core_Base.InitiatorType.CashierAPI, If(IsNothing(CIND), 0, CIND.GUID), ClientBD.GUID, 0, ClientBD.IP & ":" & ClientBD.Port.ToString)
                         If Int(MyCommand(5)) = 6 Then
                             Dim From As Integer = MyCommand(6)
                             Dim Till As Integer = MyCommand(7)
@@ -32,11 +32,11 @@ Partial Module ServiceBG_Core
                                     Dim m_chake As Boolean = False
                                     Dim tmpFromI2 As Integer = tmpFromI
                                     Dim tmpTillI2 As Integer = tmpTillI
-                                    If tmpFromI > From And tmpFromI < Till Then
+                                    If tmpFromI >= From And tmpFromI <= Till Then
                                         tmpFromI2 = Till + 1
                                         m_chake = True
                                     End If
-                                    If tmpTillI > From And tmpTillI < Till Then
+                                    If tmpTillI >= From And tmpTillI <= Till Then
                                         tmpTillI2 = From - 1
                                         m_chake = True
                                     End If
@@ -139,6 +139,7 @@ dsrt2:
                                 End If
                             Next
                             SBG.Send(ConnectedTerminal, "WAITER_BAD", New String() {MyCommand(1), "Time interval not found!"})
+                            Exit Sub
 dsrt:
                         End If
 
