@@ -270,8 +270,8 @@ CC:
                     .CardsConfig.CardWidth = MyCommand(3)
                     .CardsConfig.CardHeight = MyCommand(4)
 
-                    ' Errors in the unpack step are caught here and dropped, so the settings
-                    ' assigned above stay in place and the terminal gets no WAITER_BAD for them.
+                    ' Errors in the unpack step are logged and answered with WAITER_BAD here, while
+                    ' the settings assigned above stay in place.
                     Try
                         Dim output As New MemoryStream(BASE64ToByteArray(MyCommand(5)))
                         output.Flush()
@@ -311,6 +311,8 @@ CC:
                         End Using
 
                     Catch ex As Exception
+                        ErrorToLog(ex, "", False, False, False)
+                        SBG.Send(ConnectedTerminal, "WAITER_BAD", {MyCommand(1), False}, False)
                     End Try
                 End With
             Catch ex As Exception
