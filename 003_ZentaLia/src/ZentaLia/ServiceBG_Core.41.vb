@@ -159,7 +159,7 @@ Partial Module ServiceBG_Core
                             ErrorMSG = result.Item("error")("msg")
                         End If
                         If status <> "ok" Then
-                            WriteToLog("Read OmegaTV devices error: " & errorstr, False)
+                            WriteToLog("Read OmegaTV devices error: " & ErrorMSG, False)
                             SendToActionHub("omegatv", "ADD_OMEGA_DEVICES",
                             "URL: " & url & Core_Base.NewLineConst &
                             "Arg: " & c1 & Core_Base.NewLineConst &
