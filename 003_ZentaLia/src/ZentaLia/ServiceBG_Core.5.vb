@@ -352,8 +352,8 @@ Partial Module ServiceBG_Core
                             .MySQL_Pass_NetFlow = MyCommand(4)
                             .MySQL_DB_Name_NetFlow = MyCommand(5)
                             .UseOhterMySQL_NetFlow = CBool(MyCommand(6))
-                            .FlowCollectorTime = CInt(MyCommand(7))
-                            .CleanStatTime = CInt(MyCommand(8))
+                            .FlowCollectorTime = CInt(MyCommand(8))
+                            .CleanStatTime = CInt(MyCommand(7))
                             .AutoResolveHostsInFlow = CBool(MyCommand(9))
                             .MySQL_SSL_NetFlow = CBool(MyCommand(10))
                             Try
@@ -394,7 +394,7 @@ Partial Module ServiceBG_Core
         Catch ex As Exception
             ErrorToLog(ex)
             ' A failure here still answers WAITER_BAD, unlike the SET handlers, which only log.
-            SBG.Send(ConnectedTerminal, "WAITER_BAD", {MyCommand(1), True})
+            SBG.Send(ConnectedTerminal, "WAITER_BAD", {MyCommand(1), False})
         End Try
     End Sub
 
