@@ -24,7 +24,9 @@ Public Class Smotreshka_Prefences
 
             NewEPGUri = "http://" & TV_URL.Text.ToLower.Replace(".lfstrm.tv", "").TrimEnd("/"c).Replace("http://", "") & ".lfstrm.tv/v2/subscriptions"
 
-            JSONResult = BG_Worker.ProcessJSON(wc.DownloadString(NewEPGUri))
+            Using wc
+                JSONResult = BG_Worker.ProcessJSON(wc.DownloadString(NewEPGUri))
+            End Using
 
             ' A result of one or no item is treated as no packages.
             If JSONResult.Count > 1 Then
