@@ -48,11 +48,11 @@ Namespace ZentaLia
                                     Dim StartIPi As Long = 0
 
                                     If SIParr.Length >= 4 Then
-                                        StartIPi = CDbl(SIParr(0)) * 16581375 + CDbl(SIParr(1)) * 65025 + CDbl(SIParr(2)) * 255 + CDbl(SIParr(3))
+                                        StartIPi = CDbl(SIParr(0)) * 16777216 + CDbl(SIParr(1)) * 65536 + CDbl(SIParr(2)) * 256 + CDbl(SIParr(3))
                                         SIParr = Split(IPRange.StopIP, ".")
                                         Dim StopIPi As Long = 0
                                         If SIParr.Length >= 4 Then
-                                            StopIPi = CDbl(SIParr(0)) * 16581375 + CDbl(SIParr(1)) * 65025 + CDbl(SIParr(2)) * 255 + CDbl(SIParr(3))
+                                            StopIPi = CDbl(SIParr(0)) * 16777216 + CDbl(SIParr(1)) * 65536 + CDbl(SIParr(2)) * 256 + CDbl(SIParr(3))
 
                                             Dim CUIP As String() = Split(CurrIP, ".")
                                             Dim CIPNum As Long = 0
@@ -61,9 +61,9 @@ Namespace ZentaLia
                                             ' address with fewer than four parts matches nothing.
                                             If CUIP.Length < 4 Then Continue For
                                             If IsNumeric(CUIP(3)) Then
-                                                CIPNum = CDbl(CUIP(0)) * 16581375 + CDbl(CUIP(1)) * 65025 + CDbl(CUIP(2)) * 255 + CDbl(CUIP(3))
+                                                CIPNum = CDbl(CUIP(0)) * 16777216 + CDbl(CUIP(1)) * 65536 + CDbl(CUIP(2)) * 256 + CDbl(CUIP(3))
 
-                                                If CIPNum > StartIPi And CIPNum < StopIPi Then
+                                                If CIPNum >= StartIPi And CIPNum <= StopIPi Then
                                                     UsersArray(CurrUserNum).Billing.Group = GroupObj
                                                 End If
                                             End If
