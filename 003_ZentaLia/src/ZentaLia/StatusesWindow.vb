@@ -21,7 +21,7 @@ Public Class StatusesWindow
 
     Private Sub StatusesWindow_FormClosing(ByVal sender As System.Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
         If Me.DialogResult = DialogResult.OK Then
-            If SelectMode = True Then
+            If SelectMode = True AndAlso StatusesList.SelectedIndices.Count > 0 Then
                 ' Tag carries the GUID of the first selected status out of the dialog.
                 Dim a As ListViewItem = StatusesList.Items(StatusesList.SelectedIndices(0))
                 Me.Tag = a.Tag
