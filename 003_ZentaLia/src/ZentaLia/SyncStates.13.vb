@@ -41,9 +41,10 @@ Partial Friend Class SyncStates
 
                 '######### CHANGE HOTSPOT LOGIN PAGE ########
                 Try
-                    ' Both a hotspot IP and the redirect option are required. An exception in this
-                    ' block is logged, and the user sync below still runs.
-                    If MyConnection.HotSpotIP.Length > 0 And MyConnection.UseHotSpotRedirect Then
+                    ' A hotspot IP is required. With the redirect option off, the redirect line is
+                    ' written commented out. An exception in this block is logged, and the user
+                    ' sync below still runs.
+                    If MyConnection.HotSpotIP.Length > 0 Then
                         MyTik.TemporaryNoWriteAPIlogs = True
                         MyTik.Send("/file/print", False)
                         MyTik.Send("=.proplist=.id", False)
@@ -86,7 +87,7 @@ Partial Friend Class SyncStates
                                         ' HTTP_Back goes through EscapeString because it lands
                                         ' inside a double-quoted script string.
                                         HotSpotContents &= NewLineConst & ("<script type=""text/javascript"">" & vbLf & _
-                                                                                "  window.location.href=""#URL#""; // MikroBILL REDIRECT" & vbLf & _
+                                                                                If(MyConnection.UseHotSpotRedirect, "", "//") & "  window.location.href=""#URL#""; // MikroBILL REDIRECT" & vbLf & _
                                                                             "</script>").Replace("#URL#", EscapeString(MyParams.HTTP_Back))
                                         MyTik.Send("/file/set", False)
                                         MyTik.Send("=numbers=" & HotSpotLoginHTML_ID, False)
