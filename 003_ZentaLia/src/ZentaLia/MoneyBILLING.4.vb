@@ -444,7 +444,7 @@ Partial Public Class MoneyBilling
                     ' Records are read in pages of 100000 rows with LIMIT offset, count, and the
                     ' offset grows by the page size on each pass. A range holding an exact
                     ' multiple of 100000 rows costs one more query, which returns an empty page.
-                    Dim MyTransaction As List(Of Object()) = Core.WaitBGsql(New SQL_BG(SQLobj, TotalQuery.ToString & "LIMIT " & ofsetForNetCats & ", " & (100000).ToString), False, Me, MyProgress)
+                    Dim MyTransaction As List(Of Object()) = Core.WaitBGsql(New SQL_BG(SQLobj, TotalQuery.ToString & " ORDER BY `uid` LIMIT " & ofsetForNetCats & ", " & (100000).ToString), False, Me, MyProgress)
                     ofsetForNetCats += 100000
 
                     If (Not IsNothing(MyTransaction)) Then
