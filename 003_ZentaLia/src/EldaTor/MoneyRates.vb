@@ -22,8 +22,11 @@ Class MoneyRates
             End Try
             xmlstring = ""
             wc.Encoding = System.Text.Encoding.GetEncoding(1251)
-            xmlstring = wc.DownloadMyString("https://www.cbr.ru/scripts/XML_daily.asp", 10000)
-            wc.Dispose()
+            Try
+                xmlstring = wc.DownloadMyString("https://www.cbr.ru/scripts/XML_daily.asp", 10000)
+            Finally
+                wc.Dispose()
+            End Try
             wc = Nothing
             Dim doc As New Xml.XmlDocument 'содержимое файла-ответа в переменную xml
             doc.LoadXml(xmlstring)
