@@ -42,6 +42,7 @@ Friend Class NetReport
 
     Private Sub NetReport_FormClosing(sender As Object, e As FormClosingEventArgs) Handles MyBase.FormClosing
         StopAll = True
+        If MyTimer IsNot Nothing Then MyTimer.Dispose()
     End Sub
 
     Private Sub NetReport_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
@@ -232,10 +233,9 @@ Friend Class NetReport
 
         Dt = Now
         ' Takes the top Size2 IPs by traffic from the end of the ascending sort. With 500 IPs and
-        ' Size2 = 10, X runs from 499 down to 490, giving 10 rows. With 11 IPs and Size2 = 10 the
-        ' condition is false and all 11 are listed. A size of 0 gives no rows once there are two
-        ' or more IPs, and a negative size gives none at all.
-        For X = DATA.Length - 1 To If(DATA.Length - 1 > Size2, DATA.Length - Size2, 0) Step -1
+        ' Size2 = 10, X runs from 499 down to 490, giving 10 rows. With 11 IPs and Size2 = 10, X
+        ' runs from 10 down to 1, again 10 rows. A size of 0 or below gives no rows.
+        For X = DATA.Length - 1 To If(DATA.Length > Size2, DATA.Length - Size2, 0) Step -1
             Dim ID As Integer = CInt(DATA(X).id)
             ' The address is kept as an integer. GetBytes returns its bytes low byte first on
             ' little-endian Windows, and IPAddress reads them in that order, so the low byte
@@ -281,7 +281,7 @@ Friend Class NetReport
 
         Dim ShortList2 As New List(Of Decimal)
         ' Same bound as the traffic ranking, but it uses Size1 and orders by record count.
-        For X = DATA.Length - 1 To If(DATA.Length - 1 > Size1, DATA.Length - Size1, 0) Step -1
+        For X = DATA.Length - 1 To If(DATA.Length > Size1, DATA.Length - Size1, 0) Step -1
             Dim ID As Integer = CInt(DATA(X).id)
             Dim IPP As String = New IPAddress(BitConverter.GetBytes(CInt(FindMax(ID).MyValue))).ToString
             Dim SV1 As New ListViewItem
@@ -341,7 +341,12 @@ Friend Class NetReport
             ids += 1
         Next
 
-        FillGraphBar(zg3, BCI.ToArray, GetRNDColor(2), Strings(477), 1048576, If(BackLink.AllClients, CH3, CH2), Me, "")
+        If Not BackLink.AllClients Then
+            For X = 0 To CH3.Length - 1
+                CH3(X) = CH2(CInt(UserTraf2(UsersTraf.Length - 1 - X).id))
+            Next
+        End If
+        FillGraphBar(zg3, BCI.ToArray, GetRNDColor(2), Strings(477), 1048576, CH3, Me, "")
 ' Reached both after a full build and from the memory abort. Either way it restores Button1 and
 ' stops the dot animation.
 Star:
@@ -459,12 +464,13 @@ Star:
         Dim VV(ResultList.SelectedIndices.Count - 1) As Integer
         ResultList.SelectedIndices.CopyTo(VV, 0)
         Dim cultures As CultureInfo = Nothing
+        Dim F As ProgressForm = Nothing
 
         Try
             Dim Pos As Integer
             Dim RowPosition As Integer
             Dim I As Long
-            Dim F As New ProgressForm
+            F = New ProgressForm
             BreakCreation = False
             F.ShowMe(Strings(347), Me)
 
@@ -571,6 +577,11 @@ Star:
             Cursor = Cursors.Default
 
         Catch ex As Exception
+            If F IsNot Nothing Then
+                F.Close()
+                F.Dispose()
+            End If
+            Cursor = Cursors.Default
             ErrorToLog(ex, "", False, True)
         End Try
         ' Excel is made visible even when the export failed, so a started instance is not left
