@@ -55,8 +55,9 @@ Class NewBadHost
 
         Dim BadEventFilePath As String = BadHostPath & "request.xml"
         Try
-          ' The old request is removed so that a stale file is never sent with a new signature.
+          ' The old request and signature are removed so that a stale file is never sent with a new one.
           If System.IO.File.Exists(BadEventFilePath) Then System.IO.File.Delete(BadEventFilePath)
+          If System.IO.File.Exists(BadEventFilePath & ".sign") Then System.IO.File.Delete(BadEventFilePath & ".sign")
         Catch ex As Exception
         End Try
         ' A request in Static\ takes precedence over a generated one. It must be paired with a
