@@ -48,9 +48,10 @@ Friend Class NewGoodHost
                 NowReadNewGoodHosts = True
                 Dim RequestXMLFile As String = GoodHostDirectory + "request.xml"
                 Try
-                    ' The old request is removed so the existence check before sending reflects
-                    ' only this run.
+                    ' The old request and signature are removed so the existence checks before
+                    ' sending reflect only this run.
                     If IO.File.Exists(RequestXMLFile) Then IO.File.Delete(RequestXMLFile)
+                    If IO.File.Exists(RequestXMLFile + ".sign") Then IO.File.Delete(RequestXMLFile + ".sign")
                 Catch ex As Exception
                 End Try
                 ' A hand-placed Static\request.xml is copied in place of a generated request.
