@@ -201,7 +201,7 @@ Partial Class NewWeb
                             End If
                         Next
                     End If
-                    cashiers.Clear()
+                    If Not IsNothing(cashiers) Then cashiers.Clear()
                     cashiers = Nothing
                 End If
 
@@ -279,7 +279,7 @@ Partial Class NewWeb
                     ' Success is an exact match on the status text the SQL object sets. Any other
                     ' value sends the batch down the one-by-one path.
                     If SQLobj.SQL_Status = "ОК" Then
-                        For J As Integer = TrueI To I - 1
+                        For J As Integer = TrueI To Math.Min(REAL_I, SQLquery.Count - 1)
                             ' After a batch succeeds, each user in it gets the IndexData value
                             ' that was prepared with that user's statement.
                             ExporteUsersObjList(J).ActiveState._SQL_users_Data = IndexData(J)
@@ -293,12 +293,12 @@ Partial Class NewWeb
                             End If
                             SQLobj.ExecuteSQL(SQLquery(REAL_I), False)
                             If SQLobj.SQL_Status = "ОК" Then
-                                ExporteUsersObjList(J).ActiveState._SQL_users_Data = IndexData(J)
+                                ExporteUsersObjList(REAL_I).ActiveState._SQL_users_Data = IndexData(REAL_I)
                             End If
                         Next
                     End If
                     I = REAL_I
-                    TrueI = I
+                    TrueI = I + 1
                 Next
                 SB.Length = 0
                 SB = Nothing
