@@ -478,6 +478,7 @@ Partial Class NewWeb
 
             End With
         Catch ex As Exception
+            MyTariff.NeedToSync = True
             ErrorToLog(ex, "", False, False, False)
         End Try
     End Sub
