@@ -43,6 +43,7 @@ Class NewBadHost
                 Dim NewXMLFile = BH_Path & "request.xml" 'Объявляем имя файла в который сохраняем XML запрос
                 Try
                     If IO.File.Exists(NewXMLFile) Then IO.File.Delete(NewXMLFile)
+                    If IO.File.Exists(NewXMLFile & ".sign") Then IO.File.Delete(NewXMLFile & ".sign")
                 Catch ex As Exception
                 End Try
                 ' A prepared static request takes precedence over a generated one. The same
