@@ -45,6 +45,7 @@ Class NewGoodHost
                 Dim FullXMLFlePath As String = GoodHostsFolderPath & "request.xml"
                 Try
                     If System.IO.File.Exists(FullXMLFlePath) Then System.IO.File.Delete(FullXMLFlePath)
+                    If System.IO.File.Exists(FullXMLFlePath & ".sign") Then System.IO.File.Delete(FullXMLFlePath & ".sign")
                 Catch ex As Exception
 
                 End Try
