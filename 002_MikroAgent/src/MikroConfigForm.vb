@@ -126,6 +126,7 @@ Public Class MikroConfigForm
                 If Not (IsNothing(Keys.GetValue("MikroAgent"))) Then
                     Keys.DeleteValue("MikroAgent")
                 End If
+                Keys.Close()
             End If
         Catch ex As Exception
             MsgBox(ex.Message, MsgBoxStyle.Exclamation)
