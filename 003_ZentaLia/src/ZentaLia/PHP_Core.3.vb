@@ -52,6 +52,7 @@ Pass_I:
                     If IsNumeric(Value("value")) Then
                         If CIND.CheckPermission(CashierPermission.EditClient) Then
                             Dim TP As Integer = Value("value")
+                            If TP >= 2 And TP <= 8 Then Usr.Autorize.HotSpot = False
                             Select Case TP
                                 Case 0
                                     Usr.Autorize.DialInName = ""
@@ -87,13 +88,13 @@ Pass_I:
                                 Case Else
                                     SBG.SendPHPerror(PHPterminl, ServiceBG.PHP_State.Other, String.Join(".", Path.ToArray()).TrimEnd("."), "Bad auth type!")
                             End Select
+                            If TP >= 0 And TP <= 8 Then WriteActionLog(InitiatorAction.ClientEdited, InitiatorType.CashierAPI, CIND.GUID, Usr.Autorize.ShortGUID, 0, Usr.Autorize.Client)
                         Else
                             SBG.SendPHPerror(PHPterminl, ServiceBG.PHP_State.Permissoins, String.Join(".", Path.ToArray()).TrimEnd("."), CIND.CashierLogin)
                         End If
                     Else
                         SBG.SendPHPerror(PHPterminl, ServiceBG.PHP_State.Bad_Number, String.Join(".", Path.ToArray()).TrimEnd("."))
                     End If
-                    WriteActionLog(InitiatorAction.ClientEdited, InitiatorType.CashierAPI, CIND.GUID, Usr.Autorize.ShortGUID, 0, Usr.Autorize.Client)
                 End If
             Case "ADDACCOUNT"
                 If BasePathLevel - 1 > CMD_Level Then GoTo Incorrect_Path
@@ -309,6 +310,10 @@ cont_ch_ip:
                                                     GoTo cont_ch_MAC
                                                 End If
                                                 If Value("value").ToString.Length > 0 Then
+                                                    If MAC = IPMAC.MAC_INT Then
+                                                        SBG.SendToPHP(PHPterminl, SBG.MakePHPanswer("OK", String.Join(".", Path.ToArray()).TrimEnd("."), ServiceBG.PHP_State.GoodAction))
+                                                        GoTo cont_ch_MAC
+                                                    End If
                                                     Dim SearchUs As New List(Of User)
                                                     SearchUs = FindIndexCore.FindUsersFromMAC(MAC)
                                                     If SearchUs.Count > 0 Then
