@@ -126,6 +126,21 @@ Partial Module Core
     End Function
 
     ''' <summary>
+    ''' Removes a row's entry (its Tag: the index in the stored lists) from each stored list and
+    ''' moves the later rows' Tags one up. A row without a Tag (added since the load) removes nothing.
+    ''' </summary>
+    Friend Sub RemoveStoredRow(Rows As List(Of ListViewItem), Row As ListViewItem, ParamArray Stored() As List(Of String))
+        If Not TypeOf Row.Tag Is Integer Then Exit Sub
+        Dim Index As Integer = Row.Tag
+        For Each L In Stored
+            L.RemoveAt(Index)
+        Next
+        For Each R In Rows
+            If TypeOf R.Tag Is Integer AndAlso R.Tag > Index Then R.Tag -= 1
+        Next
+    End Sub
+
+    ''' <summary>
     ''' Shows an error with its stack.
     ''' </summary>
     Friend Sub MsgBox3(ex As Exception)

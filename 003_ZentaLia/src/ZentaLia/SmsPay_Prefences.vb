@@ -29,6 +29,7 @@ Public Class SmsPay_Prefences
                     ' Empty parameters are not shown, so Cnt can be smaller than the stored count.
                     If MyParams.SmsPaymentParams(I).Length > 0 Then
                         Dim lvi As New ListViewItem(MyParams.SmsPaymentParams(I))
+                        lvi.Tag = I
                         ' The replace and remove lists are read at the same index; if either is
                         ' shorter, the exception skips only this row and Cnt is not raised.
                         lvi.SubItems.AddRange(New ListViewItem.ListViewSubItem() {New System.Windows.Forms.ListViewItem.ListViewSubItem(lvi, MyParams.SmsPaymentReplacedChars(I)), New System.Windows.Forms.ListViewItem.ListViewSubItem(lvi, MyParams.SmsPaymentRemovedChars(I))})
@@ -104,6 +105,7 @@ Public Class SmsPay_Prefences
             ' place.
             Item = New ListViewItem(F.ParamText.Text)
             Item.SubItems.AddRange(New ListViewItem.ListViewSubItem() {New System.Windows.Forms.ListViewItem.ListViewSubItem(Item, F.ReplaceText.Text), New System.Windows.Forms.ListViewItem.ListViewSubItem(Item, F.RemoveText.Text)})
+            Item.Tag = ParamsList(Index).Tag
             ParamsList(Index) = Item
             SmsParamsList.VirtualListSize = ParamsList.Count
             SmsParamsList.Refresh()
@@ -124,9 +126,7 @@ Public Class SmsPay_Prefences
                 Try
                     ' A failure in the MyParams lists is swallowed so the row still leaves
                     ' ParamsList and the view stays in step.
-                    MyParams.SmsPaymentParams.RemoveAt(NumsRemoved(I))
-                    MyParams.SmsPaymentReplacedChars.RemoveAt(NumsRemoved(I))
-                    MyParams.SmsPaymentRemovedChars.RemoveAt(NumsRemoved(I))
+                    RemoveStoredRow(ParamsList, ParamsList(NumsRemoved(I)), MyParams.SmsPaymentParams, MyParams.SmsPaymentReplacedChars, MyParams.SmsPaymentRemovedChars)
                 Catch ex As Exception
                 End Try
                 ParamsList.RemoveAt(NumsRemoved(I))
@@ -184,11 +184,12 @@ Public Class SmsPay_Prefences
     End Sub
 
     Private Sub Button3_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button3.Click
+        Dim Port As System.IO.Ports.SerialPort = Nothing
         Try
             Cursor = Cursors.WaitCursor
             ' Lets the wait cursor paint before the port open and the read block the UI thread.
             Application.DoEvents()
-            Dim Port As New System.IO.Ports.SerialPort
+            Port = New System.IO.Ports.SerialPort
             With Port
                 .PortName = Me.PORT.Text
                 ' The test always uses 9600 baud, 8 data bits, no parity, one stop bit and RTS
@@ -207,6 +208,7 @@ Public Class SmsPay_Prefences
             With Port
                 If .IsOpen Then
                     .WriteTimeout = 2000
+                    .ReadTimeout = 2000
 
                     .Write("AT" & vbCrLf)
                     ' Gives the modem time to answer before the buffered bytes are read.
@@ -238,6 +240,7 @@ Public Class SmsPay_Prefences
                 End If
             End With
         Catch ex As Exception
+            If Port IsNot Nothing Then Port.Dispose()
             ErrorToLog(ex, "", False, False)
             MsgBox(ex.Message, MsgBoxStyle.Exclamation)
         End Try
