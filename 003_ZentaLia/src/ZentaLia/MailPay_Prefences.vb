@@ -26,6 +26,7 @@ Public Class MailPay_Prefences
                 Try
                     If MyParams.EmailPaymentParams(j).Length > 0 Then
                         lvitem = New ListViewItem(MyParams.EmailPaymentParams(j))
+                        lvitem.Tag = j
                         ' The three MyParams lists are parallel and indexed by j. If one is
                         ' shorter, the exception is logged and that row is skipped.
                         lvitem.SubItems.AddRange(New ListViewItem.ListViewSubItem() {New ListViewItem.ListViewSubItem(lvitem, MyParams.EmailPaymentReplacedChars(j)), New ListViewItem.ListViewSubItem(lvitem, MyParams.EmailPaymentRemovedChars(j))})
@@ -111,6 +112,7 @@ Public Class MailPay_Prefences
             lvitem.SubItems.AddRange(New ListViewItem.ListViewSubItem() {New ListViewItem.ListViewSubItem(lvitem, ParamForm.ReplaceText.Text), New ListViewItem.ListViewSubItem(lvitem, ParamForm.RemoveText.Text)})
             ' The edited row replaces the one at the same index, so its position in the list stays
             ' the same.
+            lvitem.Tag = ParamsList(i).Tag
             ParamsList(i) = lvitem
             EmailParamsList.VirtualListSize = ParamsList.Count
             EmailParamsList.Refresh()
@@ -133,9 +135,7 @@ Public Class MailPay_Prefences
                     Try
                         ' The same index is removed from all three MyParams lists to keep them
                         ' parallel. A failure here does not stop the ParamsList removal below.
-                        MyParams.EmailPaymentParams.RemoveAt(ItemIndex(i))
-                        MyParams.EmailPaymentReplacedChars.RemoveAt(ItemIndex(i))
-                        MyParams.EmailPaymentRemovedChars.RemoveAt(ItemIndex(i))
+                        RemoveStoredRow(ParamsList, ParamsList(ItemIndex(i)), MyParams.EmailPaymentParams, MyParams.EmailPaymentReplacedChars, MyParams.EmailPaymentRemovedChars)
                     Catch ex As Exception
                     End Try
                     ParamsList.RemoveAt(ItemIndex(i))
