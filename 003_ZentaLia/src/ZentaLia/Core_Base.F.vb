@@ -403,7 +403,7 @@ Partial Module Core
                                     Case "WEBPLUGIN" : PiType = Plugin.PluginTypes.WebPlugin
                                     Case "KASSAPLUGIN" : PiType = Plugin.PluginTypes.KassaPlugin
                                 End Select
-                            Case "ID" : PiID = CInt(SpStr(1))
+                            Case "ID" : Try : PiID = CInt(SpStr(1)) : Catch ex As Exception : ErrorToLog(ex, "", False, False) : End Try
                             Case "COMMENT" : PiComment = SpStr(1)
                             Case "PHP_COMMAND" : PiPHParg = SpStr(1)
                             Case "ICON"
