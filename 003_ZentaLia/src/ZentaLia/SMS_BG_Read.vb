@@ -187,7 +187,7 @@ Namespace ZentaLia
                                                             Coding_start += 2
                                                             Dim Len_buff2 As String = Mid(SMS_spl(1), Coding_start, 2)
                                                             Dim Len_ofRemedData As Integer = If(Len_buff2 = "00", 2, 4)
-                                                            MSG_DATA = Mid(SMS_spl(1), Coding_start + 2, Len_ofRemedData)
+                                                            MSG_DATA = Mid(SMS_spl(1), Coding_start + 4, Len_ofRemedData)
 
                                                             Dim allRemedData As String = Mid(SMS_spl(1), Coding_start, 8 + Len_ofRemedData)
                                                             MSG_IDELEMENTID = Mid(allRemedData, allRemedData.Length - 3, 2)
@@ -241,7 +241,7 @@ NextSMS:
                                 Dim SMS_Info_ As New List(Of Object)
                                 For i = SMS_Info.Count - 1 To 0 Step -1
                                     For j = SMS_Info_.Count - 1 To 0 Step -1
-                                        If CType(SMS_Info_(j)(0), SMS_INFO).SMS_Ref = SMS_Info(i).SMS_Ref Then
+                                        If CType(SMS_Info_(j)(0), SMS_INFO).SMS_Ref = SMS_Info(i).SMS_Ref AndAlso SMS_Info(i).SMS_Ref.Length > 0 AndAlso CType(SMS_Info_(j)(0), SMS_INFO).Sender = SMS_Info(i).Sender Then
                                             If Math.Abs((CType(SMS_Info_(j)(0), SMS_INFO).SmsTime - SMS_Info(i).SmsTime).TotalSeconds) <= 1 Then
                                                 CType(SMS_Info_(j), List(Of SMS_INFO)).Add(SMS_Info(i))
                                                 GoTo NextP
@@ -310,7 +310,7 @@ NextP:
                                 Next
                                 Array.Sort(SortList_, Function(a As SortArr, b As SortArr) Decimal.Compare(a.val_int, b.val_int))
                                 For i = SortList_.Length - 1 To 0 Step -1
-                                    .Write("AT+CMGD=" & SortList_(i).val_int)
+                                    .Write("AT+CMGD=" & SortList_(i).val_int & Environment.NewLine) : Thread.Sleep(999)
                                 Next
                             End If
                         End With
