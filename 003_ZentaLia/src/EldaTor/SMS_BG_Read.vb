@@ -627,7 +627,7 @@ Retry:
                                                     pos += 2 '05
                                                     Dim SecondPrefix As String = Mid(Dims(1), pos, 2)
                                                     Dim ValidityPeriodPosEnd As Integer = If(SecondPrefix = "00", 2, 4)
-                                                    FinalText = Mid(Dims(1), pos + 2, ValidityPeriodPosEnd)
+                                                    FinalText = Mid(Dims(1), pos + 4, ValidityPeriodPosEnd)
 
 
                                                     Dim UDLAndUD As String = Mid(Dims(1), pos, 8 + ValidityPeriodPosEnd)
@@ -707,7 +707,7 @@ _FindNextSMS:
                             Dim isf As Boolean = False
                             For i = ni To 0 Step -1
                                 Dim l_1 As SMS_INFO = LoCor(i)(0)
-                                If l_1.SMS_Ref = LoCor3(ui).SMS_Ref Then
+                                If l_1.SMS_Ref = LoCor3(ui).SMS_Ref AndAlso l_1.SMS_Ref.Length > 0 AndAlso l_1.Sender = LoCor3(ui).Sender Then
                                     Dim tss As Double = Math.Abs((l_1.SmsTime - LoCor3(ui).SmsTime).TotalSeconds)
                                     If tss <= 1 Then
                                         CType(LoCor(i), List(Of SMS_INFO)).Add(LoCor3(ui))
