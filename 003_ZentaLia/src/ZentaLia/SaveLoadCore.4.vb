@@ -179,11 +179,11 @@ Partial Class SaveLoadCore
                 Dim AddDataStr As New StringBuilder
                 ' Starts at index 1, so the first binding's additional login and password are not
                 ' written in this field. Each entry is Login**EncryptedPass and ends with "/|\".
-                For i As Integer = 1 To USR.Autorize.IP_MAC.Count - 1
+                For i As Integer = 1 To IP_MAC_Copy.Count - 1
                     Try
                         ' "|" in the ciphertext is replaced with "#VP#" so an encrypted password
                         ' cannot form the "||" record separator or the "/|\" entry terminator.
-                        AddDataStr.Append(USR.Autorize.IP_MAC(i).AdditionalCrendential.Login & "**" & Crp.Encrypt(USR.Autorize.IP_MAC(i).AdditionalCrendential.Pass, False).Replace("|", "#VP#") & "/|\")
+                        AddDataStr.Append(IP_MAC_Copy(i).AdditionalCrendential.Login & "**" & Crp.Encrypt(IP_MAC_Copy(i).AdditionalCrendential.Pass, False).Replace("|", "#VP#") & "/|\")
                     Catch ex As Exception
                         ErrorToLog(ex, "", False, False, False)
                     End Try
@@ -192,11 +192,11 @@ Partial Class SaveLoadCore
                 StrToWr.Append(delim)
 
                 AddDataStr = New StringBuilder
-                Dim PPPcount As Integer = USR.Autorize.IP_MAC.Count - 1
+                Dim PPPcount As Integer = IP_MAC_Copy.Count - 1
                 For i As Integer = 0 To PPPcount
                     Try
                         ' Separators go only between items, so n PPP addresses give n-1 "~".
-                        AddDataStr.Append(USR.Autorize.IP_MAC(i).PPP_IP & If(i < PPPcount, "~", ""))
+                        AddDataStr.Append(IP_MAC_Copy(i).PPP_IP & If(i < PPPcount, "~", ""))
                     Catch ex As Exception
                         ErrorToLog(ex, "", False, False, False)
                     End Try
