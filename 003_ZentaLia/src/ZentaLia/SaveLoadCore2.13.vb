@@ -157,12 +157,12 @@ Partial Class SaveLoadCore
                 Dim CurMACstr As New Text.StringBuilder()
                 ' Starts at index 1, so only the entries after the first contribute
                 ' login**password records, each closed by '/|\'.
-                For i As Integer = 1 To USR.Autorize.IP_MAC.Count - 1
+                For i As Integer = 1 To IPandMacList.Count - 1
                     Try
                         ' Any '|' in the ciphertext becomes #VP# so it cannot be read as part of
                         ' the '||' separator. The whole record is concatenated before Append, so
                         ' an entry that throws is logged and leaves no partial record.
-                        CurMACstr.Append(CStr(USR.Autorize.IP_MAC(i).AdditionalCrendential.Login & "**" & Crp.Encrypt(USR.Autorize.IP_MAC(i).AdditionalCrendential.Pass, False).Replace("|", "#VP#") & "/|\"))
+                        CurMACstr.Append(CStr(IPandMacList(i).AdditionalCrendential.Login & "**" & Crp.Encrypt(IPandMacList(i).AdditionalCrendential.Pass, False).Replace("|", "#VP#") & "/|\"))
                     Catch ex As Exception
                         Core_Base.ErrorToLog(ex)
                     End Try
@@ -173,10 +173,10 @@ Partial Class SaveLoadCore
                 CurMACstr = New Text.StringBuilder()
                 ' PPP addresses for every entry, including the first, are joined with '~' and have
                 ' no trailing separator.
-                Dim lastMacIndex As Integer = USR.Autorize.IP_MAC.Count - 1
+                Dim lastMacIndex As Integer = IPandMacList.Count - 1
                 For i As Integer = 0 To lastMacIndex
                     Try
-                        CurMACstr.Append(CStr(USR.Autorize.IP_MAC(i).PPP_IP + If(i < lastMacIndex, "~", "")))
+                        CurMACstr.Append(CStr(IPandMacList(i).PPP_IP + If(i < lastMacIndex, "~", "")))
                     Catch ex As Exception
                         Core_Base.ErrorToLog(ex)
                     End Try
