@@ -104,8 +104,7 @@ Partial Class SaveLoadCore
                 Dim Use_IP_MAC_Info As New List(Of Settings.IP_MAC_Info)
 
                 ' Takes a snapshot under the lock so the per-address lists below all see the same
-                ' entries. Later loops in this method read USR.Autorize.IP_MAC directly, outside
-                ' this lock.
+                ' entries.
                 SyncLock USR.Autorize.IP_MAC
                     Use_IP_MAC_Info.AddRange(USR.Autorize.IP_MAC)
                 End SyncLock
@@ -226,9 +225,9 @@ Partial Class SaveLoadCore
 
                 ' Extra credentials are written only for address entries from index 1 on. Entry 0
                 ' has no slot here, and an empty list or a single entry writes an empty field.
-                For i = 1 To USR.Autorize.IP_MAC.Count - 1      '60
+                For i = 1 To Use_IP_MAC_Info.Count - 1      '60
                     Try
-                        Dim USR_IP_MAC_i_AC As Settings.AddCred_Info = USR.Autorize.IP_MAC(i).AdditionalCrendential
+                        Dim USR_IP_MAC_i_AC As Settings.AddCred_Info = Use_IP_MAC_Info(i).AdditionalCrendential
 
                         ' The encrypted password has "|" replaced by "#VP#" so it can never form
                         ' the "||" field separator. Each entry is "login**password/|\".
@@ -248,12 +247,12 @@ Partial Class SaveLoadCore
 
                 ' PPP addresses are "~"-joined with no trailing separator, one per address entry,
                 ' in list order.
-                Dim Until2 As Integer = USR.Autorize.IP_MAC.Count - 1
+                Dim Until2 As Integer = Use_IP_MAC_Info.Count - 1
 
                 For i = 0 To Until2    '61 для каждой заданной маки свой IP (для ручного аккаунтинга)
 
                     Try
-                        Dim USR_IP_MAC_i As Settings.IP_MAC_Info = USR.Autorize.IP_MAC(i)
+                        Dim USR_IP_MAC_i As Settings.IP_MAC_Info = Use_IP_MAC_Info(i)
 
                         StrCreds.Append(USR_IP_MAC_i.PPP_IP & If(i < Until2, "~", ""))
 
