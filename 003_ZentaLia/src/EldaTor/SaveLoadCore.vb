@@ -168,11 +168,11 @@ l1:
                 ' Starts at index 1, so the first IP/MAC entry never contributes extra
                 ' credentials. Login and password are separated by "**", and each pair ends with
                 ' "/|\".
-                For ix = 1 To USR.Autorize.IP_MAC.Count - 1
+                For ix = 1 To IP_MAC_List.Count - 1
                     Try
                         ' Any "|" in the encrypted password is replaced with "#VP#", so it cannot
                         ' form the "||" field separator.
-                        AdditionalLoginsStr.Append(USR.Autorize.IP_MAC(ix).AdditionalCrendential.Login & "**" & Crp.Encrypt(USR.Autorize.IP_MAC(ix).AdditionalCrendential.Pass).Replace("|", "#VP#") & "/|\")
+                        AdditionalLoginsStr.Append(IP_MAC_List(ix).AdditionalCrendential.Login & "**" & Crp.Encrypt(IP_MAC_List(ix).AdditionalCrendential.Pass).Replace("|", "#VP#") & "/|\")
                     Catch ex As Exception
                         Core_Base.ErrorToLog(ex)
                     End Try
@@ -181,12 +181,12 @@ l1:
                 USRstring.Append(sspp)
 
                 AdditionalLoginsStr = New System.Text.StringBuilder
-                Dim isx = USR.Autorize.IP_MAC.Count - 1
+                Dim isx = IP_MAC_List.Count - 1
                 ' PPP addresses are joined with "~", with no trailing separator. An entry that
                 ' throws is logged and skipped.
                 For ix = 0 To isx
                     Try
-                        AdditionalLoginsStr.Append(USR.Autorize.IP_MAC(ix).PPP_IP & If(ix < isx, "~", ""))
+                        AdditionalLoginsStr.Append(IP_MAC_List(ix).PPP_IP & If(ix < isx, "~", ""))
                     Catch ex As Exception
                         Core_Base.ErrorToLog(ex)
                     End Try
