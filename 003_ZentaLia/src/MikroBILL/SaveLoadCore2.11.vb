@@ -295,7 +295,6 @@ Partial Class SaveLoadCore2
                         ' A repeating service without DisableAfterNpays gets PaysLimit 0.
                         If Not DisableAfterNpays Then srv.PaysLimit = 0
                     End If
-                    ' Every path below assigns PayAfterDay2 again.
                     If UsePayNds Then
                         srv.PayAfterDay2 = CustomServiceInfo.ServicePaymentType.Everyday
                     Else
@@ -324,6 +323,7 @@ Partial Class SaveLoadCore2
                             End If
                         End If
                     End If
+                    If OneTimeService Then srv.PayAfterDay2 = CustomServiceInfo.ServicePaymentType.OneTime
                 ElseIf CFG_VER < 24 Then
                     ' Configs 22 and 23 only: stored values above 2 move up by one, so 3 becomes
                     ' 4. Values 0 to 2 are unchanged.
