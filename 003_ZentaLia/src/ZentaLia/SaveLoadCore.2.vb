@@ -499,7 +499,7 @@ Creating_default_tariffs:
                             If Not IsNothing(TelnetNodes) Then
                                 For Each xnode As XmlNode In TelnetNodes
                                     Try
-                                        Dim TelnetItem As Settings.TelnetConnectionInfo = SLC2.GetTelnetFromXML(xnode, False, Prg_ver)
+                                        Dim TelnetItem As Settings.TelnetConnectionInfo = SLC2.GetTelnetFromXML(xnode, IsImport, Prg_ver)
                                         If Not IsNothing(TelnetItem) Then
                                             If IsImport Then
                                                 ' On import an item already found in the list is

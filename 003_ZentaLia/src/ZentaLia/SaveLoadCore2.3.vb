@@ -203,7 +203,7 @@ Partial Class SaveLoadCore2
 
                 If Not IsNothing(SLC.OldTelnetConnections) Then
 
-                    If Not IsNumeric(TelnetGUID) Then
+                    If IsImport AndAlso Not IsNothing(FindTelnetIndexFromGUID2(TelnetGUID)) Then
                         Dim newTelnetGUID As Long = CLng(GetRandomString(14, 0, 1, 2, 3, 4, 5, 6, 7, 8, 9))
                         SLC.OldTelnetConnections.Add({TelnetGUID, newTelnetGUID})
                         TelnetGUID = newTelnetGUID
