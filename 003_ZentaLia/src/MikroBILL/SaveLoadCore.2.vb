@@ -512,7 +512,7 @@ adminFound:
                             If Not IsNothing(tikconns) Then
                                 For Each tikcon As XmlNode In tikconns
                                     Try
-                                        Dim tmpTC As TelnetConnectionInfo = SLC2.GetTelnetFromXML(tikcon, False, cfgVer)
+                                        Dim tmpTC As TelnetConnectionInfo = SLC2.GetTelnetFromXML(tikcon, IsImport, cfgVer)
                                         If Not IsNothing(tmpTC) Then
                                             If IsImport Then
                                                 If .MyTelnetConnections.IndexOf(tmpTC) > -1 Then
