@@ -231,10 +231,8 @@ Partial Friend Class SaveLoadCore2
             Dim UseDayDiscount As Boolean = True
             Dim SaveDiscountAtTariffChange As Boolean = False
 
-            ' These values are converted without the separator replacement used elsewhere, so they
-            ' follow the current culture's decimal separator.
-            If Not IsNothing(Discounts_Node.Attributes("DiscountStepSize")) Then DiscountStepSize = Discounts_Node.Attributes("DiscountStepSize").Value
-            If Not IsNothing(Discounts_Node.Attributes("DiscountMinSize")) Then DiscountMinSize = Discounts_Node.Attributes("DiscountMinSize").Value
+            If Not IsNothing(Discounts_Node.Attributes("DiscountStepSize")) Then DiscountStepSize = Discounts_Node.Attributes("DiscountStepSize").Value.Replace(BadDecimalSeparator, GoodDecimalSeparator)
+            If Not IsNothing(Discounts_Node.Attributes("DiscountMinSize")) Then DiscountMinSize = Discounts_Node.Attributes("DiscountMinSize").Value.Replace(BadDecimalSeparator, GoodDecimalSeparator)
             If Not IsNothing(Discounts_Node.Attributes("DiscountType")) Then DiscountType = Discounts_Node.Attributes("DiscountType").Value
             If Not IsNothing(Discounts_Node.Attributes("UseDayDiscount")) Then UseDayDiscount = Discounts_Node.Attributes("UseDayDiscount").Value
             If Not IsNothing(Discounts_Node.Attributes("SaveDiscountAtTariffChange")) Then SaveDiscountAtTariffChange = Discounts_Node.Attributes("SaveDiscountAtTariffChange").Value
