@@ -97,7 +97,7 @@ Partial Friend Class SaveLoadCore2
             ' read above.
             If CFG_VER < 74 Then
                 Dim FIO As String = ""
-                If Not IsNothing(Master_Node.Attributes("FIO")) Then FIO = Crp.Decrypt(Master_Node.Attributes("FIO").Value, False).Replace("  ", "")
+                If Not IsNothing(Master_Node.Attributes("FIO")) Then FIO = Crp.Decrypt(Master_Node.Attributes("FIO").Value, False).Replace("  ", " ")
                 Dim FIOarr() = FIO.Split(" "c)
                 SecondName = FIOarr(0)
                 If FIOarr.Length > 1 Then Name = FIOarr(1)
