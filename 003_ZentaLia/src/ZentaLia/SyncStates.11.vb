@@ -36,7 +36,7 @@ Partial Class SyncStates
             If FindUserFromIP2I(ConvertIPtoINT(MyParams.WEB_CapIP), MyConnection, 0, False) < 0 Then SystemIPAdrLStarus(0) = True
         End If
         '--------------------2 - If Web IP2 Exists Check
-        If (MyParams.WEB_CapIP2.Length > 6 And MyParams.WEB_CapIP.Length < 16) Then
+        If (MyParams.WEB_CapIP2.Length > 6 And MyParams.WEB_CapIP2.Length < 16) Then
             ' The second and third addresses are added only when they are not already in
             ' SystemIPs, so one address never gives two server entries.
             If FindUserFromIP2I(ConvertIPtoINT(MyParams.WEB_CapIP2), MyConnection, 0, False) < 0 And SystemIPs.IndexOf(MyParams.WEB_CapIP2) < 0 Then
@@ -605,13 +605,13 @@ SKIP_WEB_IP2_ALLUSERS:
                                 ' even when the interface is missing.
                                 If LocalUser.Billing.Group.InfineteAdrList = True Then GoTo LocalUserContinueLoop
                                 ' The interface is cleared, and each IP that still has a balance
-                                ' ID on this connection gets an action queued.
+                                ' ID on this connection gets a removal queued.
                                 LocalUser.Billing.LanFromBallance = ""
                                 For IPLIST = LocalUser.Autorize.IP_MAC.Count - 1 To 0 Step -1
                                     Dim IndividIP As Settings.IP_MAC_Info = LocalUser.Autorize.IP_MAC(IPLIST)
                                     Dim ProbableAdressListDelete As String = IndividIP.GetLanBallanceID(MyConnection.GUID)
                                     If Not String.IsNullOrEmpty(ProbableAdressListDelete) Then
-                                        Dim DelayedInfo As DelayedAction2 = New DelayedAction2(Nothing, IndividIP, DelayedAction2.DelayedActionID.BalanceAdrListID, Nothing, DelayedAction2.ActionType.Add, False, "")
+                                        Dim DelayedInfo As DelayedAction2 = New DelayedAction2(Nothing, IndividIP, DelayedAction2.DelayedActionID.BalanceAdrListID, Nothing, DelayedAction2.ActionType.Remove, False, "")
                                         AddToActionStack(DelayedInfo, Back_MT_Controller.Parent)
                                     End If
                                 Next
@@ -1149,10 +1149,13 @@ SKIP_LINE1:
                             Try
                                 ' An IP that already has a tariff-on entry is dropped from the
                                 ' pending list. Whatever is left there after this pass gets an Add
-                                ' queued further down. List.Remove removes only the first equal
-                                ' string.
-                                All_Users_IPs.Remove(CurrentLine.address)
-                                All_Users_Comments.Remove(CurrentLine.Comment)
+                                ' queued further down. Only the first equal address is removed,
+                                ' together with the comment at the same position.
+                                Dim PD_PendPos = All_Users_IPs.IndexOf(CurrentLine.address)
+                                If PD_PendPos > -1 Then
+                                    All_Users_IPs.RemoveAt(PD_PendPos)
+                                    All_Users_Comments.RemoveAt(PD_PendPos)
+                                End If
                             Catch ex As Exception
                                 ErrorToLog(ex, "#16", True, False, False)
                             End Try
@@ -1248,8 +1251,11 @@ SKIP_LINEDOUBLE:
                             End If
                             ' The same bookkeeping for the tariff-off list: IPs whose entry exists
                             ' are taken out of the pending tariff-off pairs.
-                            Tarift_Off_Users_IPs.Remove(CurrentLine.address)
-                            Tarift_Off_Users_Comments.Remove(CurrentLine.Comment)
+                            Dim PD_OffPos = Tarift_Off_Users_IPs.IndexOf(CurrentLine.address)
+                            If PD_OffPos > -1 Then
+                                Tarift_Off_Users_IPs.RemoveAt(PD_OffPos)
+                                Tarift_Off_Users_Comments.RemoveAt(PD_OffPos)
+                            End If
                         End If
 
                     Catch ex As Exception
@@ -1289,9 +1295,11 @@ SKIP_LINEDOUBLEDROP:
 
                             ' The credit tariff name is read from the comment between the first
                             ' "__" and the last "\". For "x__Basic\client|5": aa = 2, bb = 9,
-                            ' length (9 - 2) - 2 = 5, giving "Basic". If either marker is missing
-                            ' or nothing lies between them, the name stays empty.
+                            ' length (9 - 2) - 2 = 5, giving "Basic". Without "__" the name runs
+                            ' from the start. If "\" is missing or nothing lies before it, the
+                            ' name stays empty.
                             Dim aa As Integer = InStr(CurrentLine.Comment, "__")
+                            If aa = 0 Then aa = -1
                             Dim bb As Integer = InStrRev(CurrentLine.Comment, "\")
                             Dim LocalTarifName_1 As String = ""
                             If ((bb - aa) - 2) > 0 Then
@@ -1302,7 +1310,7 @@ SKIP_LINEDOUBLEDROP:
 
                             If Not IsNothing(User_A) And Not IsNothing(TariffInfo) And Not IsNothing(User_B) Then
                                 Dim LocIND = User_A.Ind
-                                If LocIND < 0 Then GoTo SKIP_LINE
+                                If LocIND < 0 Then Continue For
 
                                 User_B.SetCreditUsersTariffAdrListID(CurrentLine.ID, MyConnection.GUID)
 
@@ -1342,12 +1350,15 @@ SKIP_LINEDOUBLEDROP:
 
                             Else
 SKIPUSERADDRESSLISTCREDIT:
-                                User_B.SetCreditUsersTariffAdrListID("", MyConnection.GUID)
+                                If Not IsNothing(User_B) Then User_B.SetCreditUsersTariffAdrListID("", MyConnection.GUID)
                                 DropAllDropedIPs.Add(CurrentLine.ID)
                             End If
 
-                            Tarift_Off_Users_IPs.Remove(CurrentLine.address)
-                            Tarift_Off_Users_Comments.Remove(CurrentLine.Comment)
+                            Dim PD_CreditPos = Tarift_Credit_Users_IPs.IndexOf(CurrentLine.address)
+                            If PD_CreditPos > -1 Then
+                                Tarift_Credit_Users_IPs.RemoveAt(PD_CreditPos)
+                                Tarift_Credit_Users_Comments.RemoveAt(PD_CreditPos)
+                            End If
                         End If
 
                     Catch ex As Exception
@@ -1447,8 +1458,11 @@ SKIP_LINE:
                                 End Try
                             End If
                             Try
-                                All_Users_IPs.Remove(CurrentLine.address)
-                                All_Users_Comments.Remove(CurrentLine.Comment)
+                                Dim PD_PendPos = All_Users_IPs.IndexOf(CurrentLine.address)
+                                If PD_PendPos > -1 Then
+                                    All_Users_IPs.RemoveAt(PD_PendPos)
+                                    All_Users_Comments.RemoveAt(PD_PendPos)
+                                End If
                             Catch ex As Exception
                                 ErrorToLog(ex, "#7", True, False, False)
                             End Try
@@ -1585,7 +1599,7 @@ SKIP_LINETARIFCHECK:
 
                                 End Try
                             Else
-                                Continue For
+                                GoTo Skip_Line_End888
                             End If
                         Else
                             Try
