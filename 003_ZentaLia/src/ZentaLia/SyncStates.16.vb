@@ -116,6 +116,7 @@ DoSet:
     Protected Function CreateFWRule(ByVal DenyRule As Settings.DenyListInfo, ByVal M As MTRI, Optional ByVal POS As String = "*0",
                                     Optional ByVal SetToID As String = "", Optional ByVal MyTik As MikroTik = Nothing) As String
         Try
+            If IsNothing(MyTik) Then MyTik = Back_MT_Controller.Parent.MTik
             Dim SC As New List(Of String)
             ' A rule with this GUID becomes a fixed rule. Only its Name and GUID2 are taken from
             ' DenyRule. It is always added, never set, even when SetToID is given.
