@@ -263,7 +263,9 @@ Partial Class SyncStates
                 ErrorToLog(ex)
             Finally
                 Try
-                    BadHostsNowLoadToTiks.Remove(MyConnection.GUID)
+                    SyncLock BadHostsNowLoadToTiks
+                        BadHostsNowLoadToTiks.Remove(MyConnection.GUID)
+                    End SyncLock
                 Catch
 
                 End Try
