@@ -81,6 +81,32 @@ Public Class ConsoleScriptsQTests
     End Sub
 
     ''' <summary>
+    ''' A stored script's schedule, an hour clicked in its grid, OK refused for the empty period
+    ''' and then cancelled: the script's hours stay as they were.
+    ''' </summary>
+    <Fact>
+    Public Sub CancelledScheduleLeavesTheScriptsHours()
+        Core.MyParams.ScriptsList.Add(New ScriptInfo("hourly", "VAR h = 1", 60, Date.MinValue, 0, False, 7524000002, New Boolean(30) {}, New Boolean(23) {}))
+        OnWindowThread(Sub()
+                           Dim G = ListsWindow(MainWindow())
+                           FormEventsTests.Activate(G)
+                           G.ScriptsList.SelectedIndices.Add(0)
+                           Assert.True(Dialog(Of AddScript)(Sub() G.ToolStripMenuItem14.PerformClick(),
+                                                            Sub(W)
+                                                                Assert.True(Dialog(Of ScriptSheduler)(Sub() W.ShedulerScripter.PerformClick(),
+                                                                                                      Sub(S)
+                                                                                                          Mouse(S, "TimeGrid_MouseDown", 5 * 24 + 5, MouseButtons.Left)
+                                                                                                          S.IntervalText.Text = ""
+                                                                                                          Assert.Equal("Strings(491)", MessageShown(Sub() S.Button1.PerformClick()))
+                                                                                                          S.Button2.PerformClick()
+                                                                                                      End Sub))
+                                                                W.CButton.PerformClick()
+                                                            End Sub))
+                       End Sub)
+        Assert.False(Core.MyParams.ScriptsList.Single.Sheduler.Hours(5))
+    End Sub
+
+    ''' <summary>
     ''' A trigger on a tariff's edit, made in the triggers window with a script; the tariff's edit
     ''' queues the script and the monitor runs it.
     ''' </summary>

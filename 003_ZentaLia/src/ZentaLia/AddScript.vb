@@ -633,7 +633,7 @@ Partial Class AddScript
             ' An edited script starts the dialog from its stored schedule. Changes are copied back
             ' only on OK and only when the script is still found.
             SS.BackLink = If(Ind > -1, MyParams.ScriptsList(Ind).Sheduler, New ScriptInfo.SheduleParams(New Boolean(30) {}, New Boolean(23) {}, 60))
-            SS.TimeArray2 = SS.BackLink.Days : SS.TimeArray = SS.BackLink.Hours
+            SS.TimeArray2 = SS.BackLink.Days.Clone : SS.TimeArray = SS.BackLink.Hours.Clone
             SS.IntervalText.Text = CType(SS.BackLink.Period, String)
             SS.OnOff.Checked = MyParams.ScriptsList(Ind).Sheduler.Enabled
         Else
