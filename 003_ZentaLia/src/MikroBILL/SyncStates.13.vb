@@ -1253,10 +1253,14 @@ rimlast:
                                 End Try
                             End If
                             Try
-                                ' Striking the address and comment from list0/list1 marks them as
-                                ' present. Remove takes out only the first equal string.
-                                list0.Remove(Dam.address)
-                                list1.Remove(Dam.Comment)
+                                ' Striking the address and the comment at its position from
+                                ' list0/list1 marks them as present. Only the first equal address
+                                ' is taken out.
+                                Dim PendPos = list0.IndexOf(Dam.address)
+                                If PendPos > -1 Then
+                                    list0.RemoveAt(PendPos)
+                                    list1.RemoveAt(PendPos)
+                                End If
                             Catch ex As Exception
                                 ErrorToLog(ex, "#16", True, False, False)
                             End Try
@@ -1355,8 +1359,11 @@ rimlast:
                                 If Not IsNothing(mkj) Then mkj.SetTarifOffUsersAdrListID("", MyConnection.GUID)
                             End If
 
-                            list2.Remove(Dam.address)
-                            list3.Remove(Dam.Comment)
+                            Dim OffPos = list2.IndexOf(Dam.address)
+                            If OffPos > -1 Then
+                                list2.RemoveAt(OffPos)
+                                list3.RemoveAt(OffPos)
+                            End If
                         End If
                     Catch ex As Exception
                         ErrorToLog(ex, "#14", False, False, False)
@@ -1397,10 +1404,11 @@ rimlast:
 
                             ' The tariff name is the text between the first "__" and the last
                             ' backslash. Example: "ab__Basic\c1|7" has "__" at 3 and "\" at 10, so
-                            ' Mid from 5 for 5 characters gives "Basic". If the last backslash
-                            ' lies less than three positions after the start of "__", the name
-                            ' stays empty.
+                            ' Mid from 5 for 5 characters gives "Basic". Without "__" the name
+                            ' runs from the start. If the last backslash lies less than three
+                            ' positions after the start of "__", the name stays empty.
                             Dim ZZZ As Integer = InStr(Dam.Comment, "__") '/bzzz_Tarif_Name/?IP1  
+                            If ZZZ = 0 Then ZZZ = -1
                             Dim ZZ As Integer = InStrRev(Dam.Comment, "\") '/bzzz_Tarif_Name/?IP1  ~~  ?IP1
                             Dim chTarifNAme = ""
                             If ZZ - ZZZ - 2 > 0 Then
@@ -1467,10 +1475,13 @@ tarcredomwe:
                                 If Not IsNothing(mkj) Then mkj.SetCreditUsersTariffAdrListID("", MyConnection.GUID)
                                 list_AD_delLans.Add(Dam.ID)
                             End If
-                            ' Credit entries strike their address and comment from list2/list3,
-                            ' the TariffOff candidates.
-                            list2.Remove(Dam.address)
-                            list3.Remove(Dam.Comment)
+                            ' Credit entries strike their address and the comment at its
+                            ' position from list3_1/list3_2, the credit candidates.
+                            Dim CreditPos = list3_1.IndexOf(Dam.address)
+                            If CreditPos > -1 Then
+                                list3_1.RemoveAt(CreditPos)
+                                list3_2.RemoveAt(CreditPos)
+                            End If
                         End If
                     Catch ex As Exception
                         ErrorToLog(ex, "#13", False, False, False)
@@ -1578,8 +1589,11 @@ tar0online:
                             End If
 
                             Try
-                                list0.Remove(Dam.address)
-                                list1.Remove(Dam.Comment)
+                                Dim PendPos = list0.IndexOf(Dam.address)
+                                If PendPos > -1 Then
+                                    list0.RemoveAt(PendPos)
+                                    list1.RemoveAt(PendPos)
+                                End If
                             Catch ex As Exception
                                 ErrorToLog(ex, "#7", True, False, False)
                             End Try
