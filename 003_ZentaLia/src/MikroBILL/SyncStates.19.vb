@@ -378,7 +378,9 @@ Partial Class SyncStates
                     ' This runs on every exit, including the Exit Sub paths on a lost connection,
                     ' so a failed load never leaves the GUID blocking later calls. Errors from the
                     ' removal are ignored.
-                    Core_Base.BadHostsNowLoadToTiks.Remove(MyConnection.GUID)
+                    SyncLock Core_Base.BadHostsNowLoadToTiks
+                        Core_Base.BadHostsNowLoadToTiks.Remove(MyConnection.GUID)
+                    End SyncLock
                 Catch ex2 As Exception
                 End Try
             End Try
