@@ -125,6 +125,7 @@ Public Sub CheckFWRule(ByVal M As MTRI, ByVal MyDeny As DenyListInfo, ByVal MyTi
     ''' </summary>
     Protected Function CreateFWRule(ByVal DenyRule As DenyListInfo, ByVal M As MTRI, Optional ByVal POS As String = "*0", Optional ByVal SetToID As String = "", Optional ByVal MyTik As MikroTik = Nothing) As String
         Try
+            If IsNothing(MyTik) Then MyTik = Back_MT_Controller.Parent.MTik
             Dim A As New List(Of String)
             Dim RuleIsDisabled As String
             Dim TargetAction As String
@@ -147,8 +148,7 @@ Public Sub CheckFWRule(ByVal M As MTRI, ByVal MyDeny As DenyListInfo, ByVal MyTi
                 ' when GUID2 is empty.
                 A.Add("=comment=EldaTor_" & If(String.IsNullOrEmpty(DenyRule.Name), "", DenyRule.Name & "_") & DenyRule.GUID2)
                 Dim ret = ""
-                ' With no MyTik, the shared Back_MT_Controller.Parent.MTik connection is used. The
-                ' unset calls further down use MyTik only.
+                ' With no MyTik, the shared Back_MT_Controller.Parent.MTik connection is used.
                 If Not IsNothing(MyTik) Then
                     MyTik.Send3(A)
                     Dim RET2 = MyTik.ReadToEnd(True, 0L, False, False)
