@@ -556,16 +556,22 @@ Partial Friend Class ServiceBG
 
                     ResultOK = If(Not IsNothing(cmStack.CMD), Send2(RemoteTerminal, cmStack.CMD, Nothing, True), Send4(RemoteTerminal, cmStack.byteCMD))
 
-                    If ResultOK Then
-                        RemoteTerminal.CMD_Stack.RemoveAt(0)
-                    Else
-                        ' A failed send discards every command queued for this terminal, not only
-                        ' the one at the head.
-                        RemoteTerminal.CMD_Stack.Clear()
-                    End If
+                    ' The queue is changed under the lock Send takes; the send above runs
+                    ' outside it.
+                    SyncLock RemoteTerminal.CMD_Stack
+                        If ResultOK Then
+                            RemoteTerminal.CMD_Stack.RemoveAt(0)
+                        Else
+                            ' A failed send discards every command queued for this terminal, not
+                            ' only the one at the head.
+                            RemoteTerminal.CMD_Stack.Clear()
+                        End If
+                    End SyncLock
 
                 Else
-                    RemoteTerminal.CMD_Stack.RemoveAt(0)
+                    SyncLock RemoteTerminal.CMD_Stack
+                        RemoteTerminal.CMD_Stack.RemoveAt(0)
+                    End SyncLock
                 End If
                 ' Set whenever the queue held anything, whether or not the send succeeded.
                 FullStack = True
@@ -603,7 +609,7 @@ Partial Friend Class ServiceBG
                                 ' 2, giving [A,B,X,C,D]. If B is 1024 characters or longer and X
                                 ' does not start with "WAITER", X lands at index 1, giving
                                 ' [A,X,B,C,D].
-                                Dim iPos As Integer = If((ConnectedAgent.CMD_Stack(1).CMD.Length < 1024) Or Cmd.StartsWith("WAITER"), 2, 1)
+                                Dim iPos As Integer = If((IsNothing(ConnectedAgent.CMD_Stack(1).CMD) OrElse ConnectedAgent.CMD_Stack(1).CMD.Length < 1024) Or Cmd.StartsWith("WAITER"), 2, 1)
                                 Try
                                     ' If the insert throws, the command is appended instead so it
                                     ' is not lost.
