@@ -17,7 +17,7 @@ Partial Module ServiceBG_Core
                         ' ends up in the Catch.
                         xmlSourceDocument.LoadXml(MyCommand(1))
                         Dim TMP_FLD As Settings.Fields = SLC2.GetFieldsFromXML(xmlSourceDocument.FirstChild)
-                        If Not IsNothing(xmlSourceDocument) Then
+                        If Not IsNothing(TMP_FLD) Then
                             ' The lookup and the append run under the same lock, so two terminals
                             ' sending the same new GUID cannot both pass the check and add it
                             ' twice. This holds only while other code also locks FieldsList.
