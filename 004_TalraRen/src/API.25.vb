@@ -130,13 +130,12 @@ Partial Public Class API
 
     ''' <summary>
     ''' The server answers a change of a queued SMS with the SMS's record. A time goes as
-    ''' DateToBinary, a client as his GUID; the flag "only to messengers" is read from the field
-    ''' after the value, so the value goes twice.
+    ''' DateToBinary, a client as his GUID.
     ''' </summary>
     Friend Function SetSMSSchedulerParam(SMS As SMSscheduler, Param As SMS_SchedulerParams, Value As Object) As Boolean
         If TypeOf Value Is Date Then Value = DateToBinary(Value)
         If TypeOf Value Is Client Then Value = CType(Value, Client)._GUID
-        Dim Answer = SendCommand("EDIT_SMS", SMS._GUID, Param, Value, Value)
+        Dim Answer = SendCommand("EDIT_SMS", SMS._GUID, Param, Value)
         Return TypeOf Answer Is String AndAlso CStr(Answer).StartsWith("<")
     End Function
 

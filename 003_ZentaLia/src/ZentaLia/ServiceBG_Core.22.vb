@@ -148,7 +148,7 @@ Partial Module ServiceBG_Core
                             Case 4
                                 smsitem.Tel = MyCommand(4)
                             Case 5
-                                smsitem.OnlyToMessangers = MyCommand(5)
+                                smsitem.OnlyToMessangers = MyCommand(4)
                         End Select
                         SBG.Send(ConnectedTerminal, "WAITER", {MyCommand(1), SLC3.Get_SMS_STACK_XMLstring(smsitem)})
                     Else
