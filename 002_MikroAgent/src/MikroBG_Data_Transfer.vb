@@ -130,6 +130,7 @@ Public Class MikroBG_Data_Transfer
                     ReDim Mes(35000)
                     Tstream.Flush()
                     Dim Prg As Integer = Tstream.Read(Mes, 0, 35000)
+                    If Prg = 0 Then Throw New IO.EndOfStreamException()
                     ReDim Preserve Mes(0 To Prg - 1)
                     FLength += Prg
                     sb.Append(GetStringFromBytes(Mes, FirstByte))
