@@ -196,6 +196,28 @@ Public Class DispatcherTests
     End Sub
 
     ''' <summary>
+    ''' A console past the handshake closes its connection in the middle of a message: the read
+    ''' ends and the server drops the connection.
+    ''' </summary>
+    <Fact>
+    Public Sub ReadEndsWhenTheTerminalClosesInTheMiddleOfAMessage()
+        Dim L As New TcpListener(IPAddress.Loopback, 0)
+        L.Start()
+        Dim Client As New TcpClient("127.0.0.1", CType(L.LocalEndpoint, IPEndPoint).Port)
+        Dim T As New Settings.ConnectedTerminalInfo(L.AcceptTcpClient(), 12) With {.HandShake = True}
+        L.Stop()
+        Client.GetStream.Write({65, 66, 67}, 0, 3)
+        Client.Close()
+        Thread.Sleep(200)
+        Dim SBG As New ServiceBG
+        Dim Processed As Boolean
+        Dim R As New Thread(Sub() SBG.Read(T, Processed)) With {.IsBackground = True}
+        R.Start()
+        Assert.True(R.Join(5000))
+        Assert.Null(T.Tclient)
+    End Sub
+
+    ''' <summary>
     ''' An administrator's console sets the archive parameters with the archived clients'
     ''' addresses to be freed: the server keeps that setting.
     ''' </summary>

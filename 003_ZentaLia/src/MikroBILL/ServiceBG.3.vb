@@ -25,7 +25,9 @@ Partial Class ServiceBG
                         Dim nextLen As Integer = 0
                         Dim a4b(3) As Byte
                         Do While nextLen < 4
-                            nextLen += Agent2Stream.Read(a4b, nextLen, 4 - nextLen)
+                            Dim got As Integer = Agent2Stream.Read(a4b, nextLen, 4 - nextLen)
+                            If got = 0 Then Throw New EndOfStreamException()
+                            nextLen += got
                         Loop
                         Dim toRead As Integer = BitConverter.ToInt32(a4b, 0)
                         If toRead < 0 Or toRead > ConnectedTerminal.MaxPacketLen Then
@@ -87,6 +89,7 @@ Partial Class ServiceBG
                     Do While ending = False And ConnectedTerminal.HandShake
                         b = New Byte(35000) {}
                         Dim l As Integer = Agent2Stream.Read(b, 0, b.Length - 1)
+                        If l = 0 Then Throw New EndOfStreamException()
                         ReDim Preserve b(l - 1)
                         a += l
                         _Sb.Append(GetStringFromBytes(b, ending))
