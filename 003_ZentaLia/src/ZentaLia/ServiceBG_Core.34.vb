@@ -167,7 +167,7 @@ Namespace ZentaLia
 
                                             If Not MyParams.Groups(I).GUID = FindedGroupX.GUID Then
                                                 If MyParams.Groups(I).NameUP = NameUP Then
-                                                    SBG.Send(ConnectedTerminal, "WAITER_BAD", {MyCommand(1), "Group with name {0} already exist!"}, False)
+                                                    SBG.Send(ConnectedTerminal, "WAITER_BAD", {MyCommand(1), String.Format("Group with name {0} already exist!", MyCommand(5))}, False)
                                                     ' Jumping past the success reply guarantees the
                                                     ' terminal gets exactly one reply.
                                                     GoTo NameExistsCTRL
@@ -471,7 +471,7 @@ QueueTypeCTRL:
                                         FindedGroupX.UserManagerProfile = CStr(MyCommand(5))
                                         SBG.Send(ConnectedTerminal, "WAITER", {MyCommand(1), True}, False)
 
-                                    Case 29
+                                    Case 30
                                         FindedGroupX.UserManagerChangeUserState = CBool(MyCommand(5))
                                         SBG.Send(ConnectedTerminal, "WAITER", {MyCommand(1), True}, False)
 
