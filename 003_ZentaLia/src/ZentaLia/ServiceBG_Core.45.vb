@@ -338,7 +338,7 @@ Partial Module ServiceBG_Core
             Dim res As String = ""
             Dim MUsr As User = FindUSRindexFromShortGUID(MyCommand(1))
             If Not IsNothing(MUsr) Then
-                If MyCommand.Length < 2 Then
+                If MyCommand.Length < 3 Then
                     MUsr.Billing.SmotreshkaUserID = ""
                     MUsr.Billing.SmotreshkaLogin = ""
                     MUsr.Billing.SmotreshkaPass = ""
@@ -377,8 +377,8 @@ Partial Module ServiceBG_Core
                                 res = POSTWebRequest(ApiURL, JSON_String)
                                 If MyParams.Smotreshka_Logs Then WriteToLog("[Dbg] Smotreshka.TV [In]: " & res)
                             Catch ex3 As Exception
-                                ErrorToLog(ex, , True)
-                                SendToActionHub("smotreshka_tv", Reflection.MethodInfo.GetCurrentMethod.Name, "URL: " & ApiURL & NewLineConst & "Arg: " & JSON_String & NewLineConst & "Ret: " & ex2.Message & NewLineConst & "Usr: " & MUsr.Autorize.Login)
+                                ErrorToLog(ex3, , True)
+                                SendToActionHub("smotreshka_tv", Reflection.MethodInfo.GetCurrentMethod.Name, "URL: " & ApiURL & NewLineConst & "Arg: " & JSON_String & NewLineConst & "Ret: " & ex3.Message & NewLineConst & "Usr: " & MUsr.Autorize.Login)
                             End Try
                         End Try
                     End Try
