@@ -36,6 +36,15 @@ Public Class HandlersE2Tests
         End SyncLock
     End Function
 
+    ''' <summary>
+    ''' An API terminal of the administrator cashier GUID, with client U in the clients' list.
+    ''' </summary>
+    Private Shared Function ApiWithClient(GUID As Long, U As User) As Settings.ConnectedTerminalInfo
+        LoggedConsole(GUID, True)
+        Core.UsersArray.Add(U)
+        Return RestartTests.ApiTerminal(Core.MyParams.CashiersList.Single(Function(X) X.GUID = GUID))
+    End Function
+
     <Fact>
     Public Sub ParamsRequestIsAnsweredWithTheFieldsAndTheTag()
         Dim T = LoggedConsole(74901, True)
@@ -165,6 +174,20 @@ Public Class HandlersE2Tests
             Core.MyParams.MTikObjects.Clear()
             Core.MyParams.MTikObjects.AddRange(PrevObjs)
         End Try
+    End Sub
+
+    ''' <summary>
+    ''' An API terminal sets the personal fee of a client's service: the fee is the value sent.
+    ''' </summary>
+    <Fact>
+    Public Sub ServiceFeeSetThroughTheApiIsTheValueSent()
+        Dim U As New User(False)
+        U.Billing.CurServices.Add(New CurServiceInfo(U, 7490701, Now, "", 0, Now, "", Date.MaxValue))
+        Dim T = ApiWithClient(74907, U)
+        Dim SBG As New ServiceBG
+        SBG.ProcessCommand2({"SET_SERVICE_HANDLER_DATA", "3", CStr(U.Autorize.ShortGUID), "7490701", "0", "150"}, T)
+        Assert.Contains("WAITER" & CH1 & "3" & CH1 & "True", Queued(T))
+        Assert.Equal(150D, U.Billing.CurServices(0).PersonalFee)
     End Sub
 
     ''' <summary>

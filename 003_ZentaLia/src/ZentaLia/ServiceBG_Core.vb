@@ -181,7 +181,7 @@ Partial Module ServiceBG_Core
                     Dim NewUSR As User = FindUSRindexFromShortGUID(CLng(MyCommand(2)), 0, Nothing, -1)
 
                     MyCommand(3) = MyCommand(3).Replace(BadDecimalSeparator, GoodDecimalSeparator)
-                    If IsNumeric(MyCommand(3)) And Not IsNothing(OldUSR) And Not IsNothing(NewUSR) Then SendMoney(OldUSR, NewUSR, CSng(MyCommand(3)))
+                    If IsNumeric(MyCommand(3)) And Not IsNothing(OldUSR) And Not IsNothing(NewUSR) And CIND.CheckPermission(CashierPermission.ChangeBallance) Then SendMoney(OldUSR, NewUSR, CSng(MyCommand(3)))
 
                 Catch ex As Exception
                     ErrorToLog(ex, "", False, False, False)
@@ -223,15 +223,15 @@ Partial Module ServiceBG_Core
                             WriteActionLog(InitiatorAction.ClientEdited, InitiatorType.CashierAPI, CIND.GUID, newUser.Autorize.ShortGUID, 0, newUser.Autorize.Client, "", "")
                             Select Case Int(MyCommand(4))
                                 Case 0 'PersonalFee
-                                    cs.PersonalFee = CSng(MyCommand(4).Replace(BadDecimalSeparator, GoodDecimalSeparator))
+                                    cs.PersonalFee = CSng(MyCommand(5).Replace(BadDecimalSeparator, GoodDecimalSeparator))
                                 Case 1 'PersonalFeeAlgoritm
-                                    cs.PersonalFeeAlgoritm = CInt(MyCommand(4))
+                                    cs.PersonalFeeAlgoritm = CInt(MyCommand(5))
                                 Case 2 'PersonalFeePlaneDisable
-                                    cs.PersonalFeePlaneDisable = CBool(MyCommand(4))
+                                    cs.PersonalFeePlaneDisable = CBool(MyCommand(5))
                                 Case 3 'PersonalFeeDisableTime
-                                    cs.PersonalFeeDisableTime = DateFromBinary(CLng(MyCommand(4)))
+                                    cs.PersonalFeeDisableTime = DateFromBinary(CLng(MyCommand(5)))
                                 Case 4 'PersonalFeeDisableAtTariffChanged
-                                    cs.PersonalFeeDisableAtTariffChanged = CBool(MyCommand(4))
+                                    cs.PersonalFeeDisableAtTariffChanged = CBool(MyCommand(5))
                                 Case Else
                                     SBG.Send(ConnectedTerminal, "WAITER_BAD", {MyCommand(1), "Unknown property!"}, False)
                                     Exit Sub
