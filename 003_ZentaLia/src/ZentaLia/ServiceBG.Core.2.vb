@@ -55,15 +55,15 @@ Partial Module ServiceBG_Core
                                                 Dim NewStartHour As Integer = TimeBillingStart
                                                 Dim NewEndHour As Integer = TimeBillingEnd
 
-                                                ' Comparisons are strict, so an existing bound equal
-                                                ' to the new start or end is not moved. Example:
+                                                ' An existing bound equal to the new start or end
+                                                ' counts as inside and is moved too. Example:
                                                 ' existing 08:00 -- 18:00 with new 10..20 has its
                                                 ' end moved to 09:00 and is kept.
-                                                If TimeBillingStart > SrartHour And TimeBillingStart < EndHour Then
+                                                If TimeBillingStart >= SrartHour And TimeBillingStart <= EndHour Then
                                                     NewStartHour = EndHour + 1
                                                     ChangedValue = True
                                                 End If
-                                                If TimeBillingEnd > SrartHour And TimeBillingEnd < EndHour Then
+                                                If TimeBillingEnd >= SrartHour And TimeBillingEnd <= EndHour Then
                                                     NewEndHour = SrartHour - 1
                                                     ChangedValue = True
                                                 End If
@@ -260,11 +260,11 @@ CanselEdit:
                                             Dim NewStartHour As Integer = TimeBillingStart
                                             Dim NewEndHour As Integer = TimeBillingEnd
 
-                                            If TimeBillingStart > SrartHour And TimeBillingStart < EndHour Then
+                                            If TimeBillingStart >= SrartHour And TimeBillingStart <= EndHour Then
                                                 NewStartHour = EndHour + 1
                                                 ChangedValue = True
                                             End If
-                                            If TimeBillingEnd > SrartHour And TimeBillingEnd < EndHour Then
+                                            If TimeBillingEnd >= SrartHour And TimeBillingEnd <= EndHour Then
                                                 NewEndHour = SrartHour - 1
                                                 ChangedValue = True
                                             End If
