@@ -194,6 +194,7 @@ EndEdit:
                                     Next
                                     ' Reached only when no entry carries the requested id.
                                     SBG.Send(ConnectedTerminal, "WAITER_BAD", {MyCommand(1), "Time interval not found!"})
+                                    Exit Sub
 TimeIntervalsFinded:
                                 End If
 
@@ -360,6 +361,7 @@ EndEdit:
                                         End If
                                     Next
                                     SBG.Send(ConnectedTerminal, "WAITER_BAD", {MyCommand(1), "Time interval not found!"})
+                                    Exit Sub
 TimeIntervalsFinded:
                                 End If
 
