@@ -1256,11 +1256,7 @@ rimlast:
                                 ' Striking the address and the comment at its position from
                                 ' list0/list1 marks them as present. Only the first equal address
                                 ' is taken out.
-                                Dim PendPos = list0.IndexOf(Dam.address)
-                                If PendPos > -1 Then
-                                    list0.RemoveAt(PendPos)
-                                    list1.RemoveAt(PendPos)
-                                End If
+                                StrikePending(list0, list1, Dam.address)
                             Catch ex As Exception
                                 ErrorToLog(ex, "#16", True, False, False)
                             End Try
@@ -1359,11 +1355,7 @@ rimlast:
                                 If Not IsNothing(mkj) Then mkj.SetTarifOffUsersAdrListID("", MyConnection.GUID)
                             End If
 
-                            Dim OffPos = list2.IndexOf(Dam.address)
-                            If OffPos > -1 Then
-                                list2.RemoveAt(OffPos)
-                                list3.RemoveAt(OffPos)
-                            End If
+                            StrikePending(list2, list3, Dam.address)
                         End If
                     Catch ex As Exception
                         ErrorToLog(ex, "#14", False, False, False)
@@ -1477,11 +1469,7 @@ tarcredomwe:
                             End If
                             ' Credit entries strike their address and the comment at its
                             ' position from list3_1/list3_2, the credit candidates.
-                            Dim CreditPos = list3_1.IndexOf(Dam.address)
-                            If CreditPos > -1 Then
-                                list3_1.RemoveAt(CreditPos)
-                                list3_2.RemoveAt(CreditPos)
-                            End If
+                            StrikePending(list3_1, list3_2, Dam.address)
                         End If
                     Catch ex As Exception
                         ErrorToLog(ex, "#13", False, False, False)
@@ -1589,11 +1577,7 @@ tar0online:
                             End If
 
                             Try
-                                Dim PendPos = list0.IndexOf(Dam.address)
-                                If PendPos > -1 Then
-                                    list0.RemoveAt(PendPos)
-                                    list1.RemoveAt(PendPos)
-                                End If
+                                StrikePending(list0, list1, Dam.address)
                             Catch ex As Exception
                                 ErrorToLog(ex, "#7", True, False, False)
                             End Try

@@ -1,6 +1,18 @@
 Namespace ZentaLia
 Partial Class SyncStates
     ''' <summary>
+    ''' Strikes an address found on the router from a pending pair of lists (addresses and their
+    ''' comments, kept in step): the first equal address and the comment at its position go.
+    ''' </summary>
+    Private Shared Sub StrikePending(IPs As List(Of String), Comments As List(Of String), Address As String)
+        Dim Pos = IPs.IndexOf(Address)
+        If Pos > -1 Then
+            IPs.RemoveAt(Pos)
+            Comments.RemoveAt(Pos)
+        End If
+    End Sub
+
+    ''' <summary>
     ''' Brings the router's address-list entries in AddressLists in line with billing state. Direct
     ''' edits are built into AList and sent at the end; other changes are queued as delayed actions.
     ''' The first pass maps each user's Ind to the indexes of their entries in AdrListsHandle. The
@@ -1151,11 +1163,7 @@ SKIP_LINE1:
                                 ' pending list. Whatever is left there after this pass gets an Add
                                 ' queued further down. Only the first equal address is removed,
                                 ' together with the comment at the same position.
-                                Dim PD_PendPos = All_Users_IPs.IndexOf(CurrentLine.address)
-                                If PD_PendPos > -1 Then
-                                    All_Users_IPs.RemoveAt(PD_PendPos)
-                                    All_Users_Comments.RemoveAt(PD_PendPos)
-                                End If
+                                StrikePending(All_Users_IPs, All_Users_Comments, CurrentLine.address)
                             Catch ex As Exception
                                 ErrorToLog(ex, "#16", True, False, False)
                             End Try
@@ -1251,11 +1259,7 @@ SKIP_LINEDOUBLE:
                             End If
                             ' The same bookkeeping for the tariff-off list: IPs whose entry exists
                             ' are taken out of the pending tariff-off pairs.
-                            Dim PD_OffPos = Tarift_Off_Users_IPs.IndexOf(CurrentLine.address)
-                            If PD_OffPos > -1 Then
-                                Tarift_Off_Users_IPs.RemoveAt(PD_OffPos)
-                                Tarift_Off_Users_Comments.RemoveAt(PD_OffPos)
-                            End If
+                            StrikePending(Tarift_Off_Users_IPs, Tarift_Off_Users_Comments, CurrentLine.address)
                         End If
 
                     Catch ex As Exception
@@ -1354,11 +1358,7 @@ SKIPUSERADDRESSLISTCREDIT:
                                 DropAllDropedIPs.Add(CurrentLine.ID)
                             End If
 
-                            Dim PD_CreditPos = Tarift_Credit_Users_IPs.IndexOf(CurrentLine.address)
-                            If PD_CreditPos > -1 Then
-                                Tarift_Credit_Users_IPs.RemoveAt(PD_CreditPos)
-                                Tarift_Credit_Users_Comments.RemoveAt(PD_CreditPos)
-                            End If
+                            StrikePending(Tarift_Credit_Users_IPs, Tarift_Credit_Users_Comments, CurrentLine.address)
                         End If
 
                     Catch ex As Exception
@@ -1458,11 +1458,7 @@ SKIP_LINE:
                                 End Try
                             End If
                             Try
-                                Dim PD_PendPos = All_Users_IPs.IndexOf(CurrentLine.address)
-                                If PD_PendPos > -1 Then
-                                    All_Users_IPs.RemoveAt(PD_PendPos)
-                                    All_Users_Comments.RemoveAt(PD_PendPos)
-                                End If
+                                StrikePending(All_Users_IPs, All_Users_Comments, CurrentLine.address)
                             Catch ex As Exception
                                 ErrorToLog(ex, "#7", True, False, False)
                             End Try
