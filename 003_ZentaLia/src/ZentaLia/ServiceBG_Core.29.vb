@@ -183,6 +183,28 @@ CalmlyComplete:
         End Try
     End Sub
 
+    ''' <summary>
+    ''' Releases the masters linked to a removed cashier: a master no longer creates a linked
+    ''' cashier, and a network-activity master goes with him.
+    ''' </summary>
+    Private Sub ReleaseCashierMasters(FindedCashier As Settings.CashierInfo)
+        If FindedCashier.MasterGUID > 0 Then
+            Dim FindedMaster As Settings.MasterInfo = FindIndexCore.FindMasterFromGUID(FindedCashier.MasterGUID)
+            If Not IsNothing(FindedMaster) Then
+                FindedMaster.CreateLinkedCashier = False
+                NeedToResend_Masters = True
+            End If
+        End If
+
+        If FindedCashier.NetMasterGUID > 0 Then
+            Dim FindedMaster As Settings.NetActivityMasterInfo = FindIndexCore.FindNetworkActivityMasterFromGUID(FindedCashier.NetMasterGUID)
+            If Not IsNothing(FindedMaster) Then
+                MyParams.NetActivityMasters.Remove(FindedMaster)
+                NeedToResend_NetActivityMasters = True
+            End If
+        End If
+    End Sub
+
     Friend Sub Service_REMOVE_CASHIER(ByVal ConnectedTerminal As Settings.ConnectedTerminalInfo, ByVal SBG As ServiceBG, ByVal MyCommand() As String, ByVal CIND As Settings.CashierInfo)
         Try
             If MyCommand.Length > 1 Then
@@ -211,21 +233,7 @@ CalmlyComplete:
 
                                 AddToSQLStack("DELETE FROM `cashiers` WHERE `guid` = '" & FindedCashier.GUID & "';" & NewLineConst, False, "-1", Settings.PaymentTypeID.BusinessRU, Nothing, False)
 
-                                If FindedCashier.MasterGUID > 0 Then
-                                    Dim FindedMaster As Settings.MasterInfo = FindIndexCore.FindMasterFromGUID(FindedCashier.MasterGUID)
-                                    If Not IsNothing(FindedMaster) Then
-                                        FindedMaster.CreateLinkedCashier = False
-                                        NeedToResend_Masters = True
-                                    End If
-                                End If
-
-                                If FindedCashier.NetMasterGUID > 0 Then
-                                    Dim FindedMaster As Settings.NetActivityMasterInfo = FindIndexCore.FindNetworkActivityMasterFromGUID(FindedCashier.NetMasterGUID)
-                                    If Not IsNothing(FindedMaster) Then
-                                        MyParams.NetActivityMasters.Remove(FindedMaster)
-                                        NeedToResend_NetActivityMasters = True
-                                    End If
-                                End If
+                                ReleaseCashierMasters(FindedCashier)
                             End If
                         Else
                             Dim FindedCashier As Settings.CashierInfo = FindIndexCore.FindCashierIndexFromGUID(MyCommand(2))
@@ -250,21 +258,7 @@ CalmlyComplete:
 
                                 CheckAdminCashiers()
 
-                                If FindedCashier.MasterGUID > 0 Then
-                                    Dim FindedMaster As Settings.MasterInfo = FindIndexCore.FindMasterFromGUID(FindedCashier.MasterGUID)
-                                    If Not IsNothing(FindedMaster) Then
-                                        FindedMaster.CreateLinkedCashier = False
-                                        NeedToResend_Masters = True
-                                    End If
-                                End If
-
-                                If FindedCashier.NetMasterGUID > 0 Then
-                                    Dim FindedMaster As Settings.NetActivityMasterInfo = FindIndexCore.FindNetworkActivityMasterFromGUID(FindedCashier.NetMasterGUID)
-                                    If Not IsNothing(FindedMaster) Then
-                                        MyParams.NetActivityMasters.Remove(FindedMaster)
-                                        NeedToResend_NetActivityMasters = True
-                                    End If
-                                End If
+                                ReleaseCashierMasters(FindedCashier)
                                 SBG.Send(ConnectedTerminal, "WAITER", {MyCommand(1), True}, False)
                             Else
                                 SBG.Send(ConnectedTerminal, "WAITER_BAD", {MyCommand(1), "Cashier not found!"}, False)
