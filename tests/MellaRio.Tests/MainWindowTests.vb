@@ -204,6 +204,7 @@ Public Class MainWindowTests
     ''' </summary>
     <Fact>
     Public Sub LostPaymentsButtonListsTheUnidentifiedPayments()
+        ClientCardTests.EnsureTables("unknown_payments")
         Using C As New MySqlConnector.MySqlConnection("Server=127.0.0.1;Port=3306;Database=billing;User ID=billing;Password=billing")
             C.Open()
             Call New MySqlConnector.MySqlCommand("DELETE FROM `unknown_payments`; INSERT INTO `unknown_payments` (`moneytime`, `cash`, `pay_type`, `comment`) VALUES (1797330000, 150, 3, 'acc 100500'), (1797411900, 275.5, 3, 'acc 777');", C).ExecuteNonQuery()

@@ -11,15 +11,23 @@ Friend Module WindowAnswers
     ''' Answers the next dialog that opens over the window thread (a window the handler shows
     ''' modally, or a message box when TypeName is "MessageBoxForm"): Act runs on it from a timer
     ''' of the window thread while the dialog waits. Returns what was seen, for the asserts.
+    ''' A modal dialog opened over another modal one is answered once the window manager has made
+    ''' it the active window (till then Mono's Close ignores it), or after 5 s.
     ''' </summary>
     Friend Function Answer(Of T As Form)(Act As Action(Of T), Optional TypeName As String = Nothing) As List(Of T)
         Dim Seen As New List(Of T)
         Dim Known As New HashSet(Of Form)(Application.OpenForms.Cast(Of Form))
         Dim Tm As New Timer With {.Interval = 100}
+        Dim Inactive As Integer
         Waiting.Add(Tm)
         AddHandler Tm.Tick, Sub()
                                 Dim W As T = Application.OpenForms.OfType(Of T).FirstOrDefault(Function(X) X.Visible And Not Known.Contains(X) And (TypeName Is Nothing OrElse X.GetType.Name = TypeName))
                                 If IsNothing(W) Then Exit Sub
+                                Dim Front As Form = Form.ActiveForm
+                                If W.Modal AndAlso Front IsNot Nothing AndAlso Front IsNot W AndAlso Front.Modal AndAlso Inactive < 50 Then
+                                    Inactive += 1
+                                    Exit Sub
+                                End If
                                 Tm.Stop()
                                 Seen.Add(W)
                                 Act(W)

@@ -401,7 +401,7 @@ Public Class ConsoleStartTests
                 Assert.Equal({False, False}, Scrolls)
                 Assert.False(Moved)
                 Assert.True(Ticked)
-                Assert.True(MyConfigTests.PumpUntil(Function() IO.File.Exists(Out), 10))
+                Assert.True(MyConfigTests.PumpUntil(Function() IO.File.Exists(Out) AndAlso New IO.FileInfo(Out).Length > 0, 10))
                 Assert.Equal("Bov", IO.File.ReadAllText(Out))
                 Dim Modal As Collections.Stack = GetType(Form).Assembly.GetType("System.Windows.Forms.XplatUIX11").GetField("ModalWindows", BindingFlags.NonPublic Or BindingFlags.Static).GetValue(Nothing)
                 Assert.Equal(0, Modal.Count)
