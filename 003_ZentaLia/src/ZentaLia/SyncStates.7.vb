@@ -12,6 +12,7 @@ Partial Class SyncStates
     ''' </summary>
     Public Sub ProcessDHCP(MyTik As MikroTik, MyConnection As Settings.Connection, tmp_UsersArray As List(Of User))
         Dim DelayedCommandsToTik As New List(Of StringBuilder)
+        Dim LeaseAddressRand As New Random
         Try
             If Core_Base.NO_READ_DHCP_LEASE Then Exit Sub
             If MyConnection.ReadIPFromDHCP = False Then Exit Sub
@@ -88,7 +89,7 @@ Partial Class SyncStates
                             If mk_user_index_and_ip_indexLEASE_MAC = mk_user_index_and_ip_indexLEASE_IP Then GoTo WrongUserFoundDHCPhtug
 Iff5400:
                             LeaseToRemoveFromTik.Add(MyRos) ' Добавляем в список на вырезание
-                            Dim rand As New Random
+                            Dim rand As Random = LeaseAddressRand
 
                             ' A dynamic lease is made static before its address is set, so the set
                             ' acts on a stored record.
@@ -124,7 +125,7 @@ Iff5400:
                                 Dim chk_this_DHCP = mtrData(ik)
                                 If Not IsNothing(FindIPIndex(GetUserFromMAC, chk_this_DHCP.address2, False, "", -1, Nothing, False)) Or Not IsNothing(FindIPIndex(eUserIP, chk_this_DHCP.address2, False, "", -1, Nothing, False)) Or Not IsNothing(FindMACIndex(GetUserFromMAC, chk_this_DHCP.MAC_address2, -1)) Or Not IsNothing(FindMACIndex(eUserIP, chk_this_DHCP.MAC_address2, -1)) Then
                                     LeaseToRemoveFromTik.Add(chk_this_DHCP)
-                                    Dim rand7 As New Random
+                                    Dim rand7 As Random = LeaseAddressRand
                                     If chk_this_DHCP.Dynamic And chk_this_DHCP.ID.Length > 0 Then
                                         tmpCMD.Clear()
                                         tmpCMD.Add("/ip/dhcp-server/lease/make-static")
@@ -190,7 +191,7 @@ WrongUserFoundDHCPhtug:
                                 ' not, before being moved.
                                 If WrongUserFoundDHCP < 0 Then
                                     LeaseToRemoveFromTik.Add(MyRos)
-                                    Dim rand7 As New Random
+                                    Dim rand7 As Random = LeaseAddressRand
                                     Dim tmpCMD1 As New List(Of String)
                                     Dim Null As List(Of String)
                                     If MyRos.ID.Length > 0 Then
