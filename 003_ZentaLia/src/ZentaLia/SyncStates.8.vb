@@ -16,6 +16,10 @@ Partial Friend Class SyncStates
         Dim conn = Back_MT_Controller.Parent.MyConnection
         Dim MT_Cntrls As MikroTikObjects = Back_MT_Controller.Parent
         Dim InterfacesLoaded As Boolean = False
+        Dim DhcpLoaded As Boolean = False
+        Dim ProfilesLoaded As Boolean = False
+        Dim SecretsLoaded As Boolean = False
+        Dim FirewallLoaded As Boolean = False
 
         Dim IntefaceList As New List(Of String)
         Dim Interfaces As New List(Of MTRI)
@@ -142,6 +146,7 @@ Partial Friend Class SyncStates
                                     Core_Base.WriteToLog("[dbg] Connection lost to '" & MT.ConnectID & "'." & System.Environment.NewLine & JsonConversionExtensions.GetStackTrace(), False)
                                     Exit Sub
                                 End If
+                                If IsNothing(OnlyAdrLists) Then OnlyAdrLists = New List(Of MTRI)
                                 RefAdrLists(MT_Cntrls, MT, OnlyAdrLists, conn)
                                 ProcessAdrLists(MT_Cntrls, MT, OnlyAdrLists, conn, tmp_UsersArray)
                                 OnlyAdrLists.Clear()
@@ -154,6 +159,7 @@ Partial Friend Class SyncStates
                                     Core_Base.WriteToLog("[dbg] Connection lost to '" & MT.ConnectID & "'." & System.Environment.NewLine & JsonConversionExtensions.GetStackTrace(), False)
                                     Exit Sub
                                 End If
+                                If IsNothing(OnlyAdrLists) Then OnlyAdrLists = New List(Of MTRI)
                                 RefAdrLists(MT_Cntrls, MT, OnlyAdrLists, conn)
                                 OnlyAdrLists.Clear()
                                 OnlyAdrLists = Nothing
@@ -229,7 +235,7 @@ Partial Friend Class SyncStates
             ' initialiser. Skipped locals keep their defaults, so tmpReadARPFromList is False and
             ' the ARP read is skipped. Lists read before the resume point also stay empty. For
             ' example, resuming at 3 leaves dhcpList and ppprofileList empty, so the DHCP server
-            ' and PPP profile lists are rebuilt empty. It also leaves InterfacesLoaded False,
+            ' and PPP profile lists keep their previous contents. It also leaves InterfacesLoaded False,
             ' which skips interface maintenance and ProcessLanBallance.
             If Not MT.Connected Then
                 SyncStarted = False
@@ -371,6 +377,7 @@ Interfaces:
                     Exit Sub
                 End If
             End If
+            DhcpLoaded = True
 DHCP:
             If OnlyActionList.Count = 0 Then HandOnState = 2
             If Not MT.Connected Then
@@ -418,6 +425,7 @@ DHCP:
                 Back_MT_Controller.Parent.NeedToSync = False
                 Exit Sub
             End If
+            ProfilesLoaded = True
 PPPprofiles:
             If OnlyActionList.Count = 0 Then HandOnState = 3
             If Not MT.Connected Then
@@ -454,6 +462,7 @@ PPPprofiles:
                     Exit Sub
                 End If
             End If
+            SecretsLoaded = True
 PPPSecrets:
             If OnlyActionList.Count = 0 Then HandOnState = 4
             If Not MT.Connected Then
@@ -490,6 +499,7 @@ PPPSecrets:
                     Back_MT_Controller.Parent.NeedToSync = False
                     Exit Sub
                 End If
+                FirewallLoaded = True
             End If
 FirewallFiltersRole:
             If OnlyActionList.Count = 0 Then HandOnState = 5
@@ -732,8 +742,6 @@ SkipAllThGood:
                                     conn.InterfaceBallance(iff).InterfaceName = tmpIntefacelist(ipf)
                                 End If
                                 If DisabledList.IndexOf(tmpIntefacelist(ipf)) = -1 Then GoTo NextIFF
-                            Else
-                                If DisabledList.IndexOf(tmpIntefacelist(ipf)) = -1 Then GoTo NextIFF
                             End If
                         Next
                         If conn.InterfaceBallance(iff).IsVisible Then SomeChanged = True
@@ -814,7 +822,7 @@ InterfaceBallances:
 
             CheckHotSpot(MT, conn)
 
-            If conn.ReadIPFromDHCP Then
+            If conn.ReadIPFromDHCP And DhcpLoaded Then
                 Try
                     ' DHCP_Servers and DHCP_Servers_UP are filled in step, so the same index names
                     ' the same server. Entries without a name go into neither list.
@@ -867,10 +875,12 @@ LanList:
                     For Each mtr In MTstackF.GetMTRI(PollstmpAllEl, Nothing)
                         conn.Pools.Add(mtr.Name)
                     Next
-                    conn.PPPprofiles.Clear()
-                    conn.PPPprofilesWithPool.Clear()
-                    PPPprofiles.Clear()
-                    If Not IsNothing(ppprofileList) Then
+                    If ProfilesLoaded Then
+                        conn.PPPprofiles.Clear()
+                        conn.PPPprofilesWithPool.Clear()
+                        PPPprofiles.Clear()
+                    End If
+                    If ProfilesLoaded AndAlso Not IsNothing(ppprofileList) Then
                         For Each Profiles In ppprofileList
                             Try
                                 Dim mainParams = MTstackF.FindParams(Profiles, Nothing)
@@ -919,9 +929,9 @@ PPP:
                 Exit Sub
             End If
 
-            ' pppSecretList is empty here when ProcessPPP2 is off or when the call resumed past
-            ' the secrets read.
-            CheckAllPPP(pppSecretList, conn, tmp_UsersArray)
+            ' pppSecretList is empty here when ProcessPPP2 is off. A call that resumed past the
+            ' secrets read skips the check.
+            If SecretsLoaded Then CheckAllPPP(pppSecretList, conn, tmp_UsersArray)
 
             conn.NowCleanPPPGateway = False
 NAT:
@@ -934,8 +944,8 @@ NAT:
                 Exit Sub
             End If
             ProcessNAT(MT, conn)
-            ' FirewallList is parsed here, not where it is read. A resume at 13 skips this and
-            ' passes the initial empty list, as does Quick mode, where the filters are never read.
+            ' FirewallList is parsed here, not where it is read. A resume past the filter read, or
+            ' Quick mode, where the filters are never read, skips the firewall processing.
             FirewallRules = MTstackF.GetMTRI(FirewallList, Back_MT_Controller.Parent)
 FirewallFiltersWorker:
             If OnlyActionList.Count = 0 Then HandOnState = 13
@@ -947,7 +957,7 @@ FirewallFiltersWorker:
                 Exit Sub
             End If
 
-            ProcessFireWall(FirewallRules, MT, conn)
+            If FirewallLoaded Then ProcessFireWall(FirewallRules, MT, conn)
 ProcessPools:
             If OnlyActionList.Count = 0 Then HandOnState = 14
             If Not MT.Connected Then
@@ -1076,10 +1086,9 @@ ProcessDHCP:
                     Dim eUser As User = FindIndexCore.FindUSRindex2(HotSX.User, conn, False)
                     If Not IsNothing(eUser) Then
                         eUser.ActiveState.SetHotSpotActiveUserID(HotSX.ID, conn.GUID)
-                        If conn.ReadHotspot Then
+                        If conn.ReadHotspot AndAlso eUser.Autorize.IP_MAC.Count > 0 Then
                             ' This overwrites the first IP_MAC entry. A user with no entries
-                            ' throws, and the catch below aborts the whole cycle with the sync
-                            ' flags reset.
+                            ' is left as it is.
                             eUser.Autorize.IP_MAC.Item(0).IP = HotSX.address
                             eUser.Autorize.IP_MAC.Item(0).MAC = HotSX.MAC
                         End If
@@ -1351,7 +1360,7 @@ LoadUserManagerProfiles:
                                             End If
                                             Dim golset As String = ACl.GetUserManagerID(MT.ParentConnection.GUID)
                                             If golset.Length > 0 Then
-                                                SetUserManagerRule(ACl, golset)
+                                                MT_Cntrls.DelayedActions.Add(SetUserManagerRule(ACl, golset))
                                             Else
                                                 MT_Cntrls.DelayedActions.Add(SetUserManagerRule(ACl, ""))
                                             End If
@@ -1380,7 +1389,7 @@ NeedEnable:
                             If tmpA.IndexOf(ACl) < 0 Then ACl.SetUserManagerID("", MT.ParentConnection.GUID)
                             Dim Id As String = ""
                             Id = ACl.GetUserManagerID(MT.ParentConnection.GUID)
-                            If String.IsNullOrEmpty(Id) And uss2.Autorize.IP_MAC(0).IP.Length > 6 And Not uss2.Autorize.IP_MAC(0).IP.Contains("/") Then
+                            If String.IsNullOrEmpty(Id) And ACl.IP.Length > 6 And Not ACl.IP.Contains("/") Then
                                 MT_Cntrls.DelayedActions.Add(SetUserManagerRule(ACl, ""))
                             End If
                         Next
