@@ -265,7 +265,7 @@ Partial Friend Class SyncStates
                     ' and (3) is the GUID for the LAN lookup. Because the walk is backwards, the
                     ' last queued row for a list name is applied, and earlier rows for the same
                     ' name are dropped.
-                    If AcceptList.IndexOf(Back_MT_Controller.LansListToEdit(i1)(0)) > -1 Then
+                    If Not IsNothing(Back_MT_Controller.LansListToEdit(i1)) AndAlso AcceptList.IndexOf(Back_MT_Controller.LansListToEdit(i1)(0)) > -1 Then
                     ElseIf Not IsNothing(Back_MT_Controller.LansListToEdit) Then
                         If Not IsNothing(Back_MT_Controller.LansListToEdit(i1)) Then
                             Dim Lans = FindIndexCore.FindLanIndexFromGUID(Back_MT_Controller.LansListToEdit(i1)(3))
@@ -458,10 +458,10 @@ Partial Friend Class SyncStates
                     Return
                 End If
 
-                ' An empty reply leaves EnableSrv True, so the enable command is queued even when
-                ' no user needs the protocol. With a reply, the command is queued only when the
+                ' An empty reply queues the enable command only when a user needs the protocol.
+                ' With a reply, the command is queued only when the
                 ' protocol is needed and the server is disabled. Servers are never disabled here.
-                Dim EnableSrv As Boolean = True
+                Dim EnableSrv As Boolean = pptp
                 If read.Count > 0 Then
                     Dim MTRI As MTRI = FindParams(read(0), Nothing)
 
@@ -492,7 +492,7 @@ Partial Friend Class SyncStates
                 End If
 
 
-                EnableSrv = True
+                EnableSrv = sstp
                 If read.Count > 0 Then
                     Dim MTRI As MTRI = FindParams(read(0), Nothing)
 
@@ -524,7 +524,7 @@ Partial Friend Class SyncStates
                 End If
 
 
-                EnableSrv = True
+                EnableSrv = l2tp
                 If read.Count > 0 Then
                     Dim MTRI As MTRI = FindParams(read(0), Nothing)
 
