@@ -1364,9 +1364,9 @@ SyncDone:
                             If Not IsNothing(TrfInd) Then TrfInd.TIGroup = True
                         Else
                             If MyParams.TIConnectionInfo.SyncAllGroups Then
-                                MyParams.TIConnectionInfo.GroupsToSync.Add(CurTiUser.Group)
                                 Dim TFRNew As Settings.TarifInfo
                                 If CurTiUser.Group.Length > 0 Then
+                                    MyParams.TIConnectionInfo.GroupsToSync.Add(CurTiUser.Group)
                                     TFRNew = New Settings.TarifInfo(CurTiUser.Group, 0, 0, Settings.TarifInfo.TariffPaymentType.Everyday, False, 0, False, 0D)
                                     WriteActionLog(InitiatorAction.TariffAdd, InitiatorType.Auto,
                                                    0, TFRNew.GUID, 0,
@@ -1596,11 +1596,13 @@ REGUIDSYNCTI:
                             Return TrafficInspectorConnected
                         End If
                     Else
+                        ErrorToLog(ex, "", False, False, False)
                         SRV = TrafInspSRV
                         TrafficInspectorConnected = False
                         Return False
                     End If
                 Catch ex2 As Exception
+                    ErrorToLog(ex2, "", False, False, False)
                 End Try
             End Try
             Return False

@@ -902,12 +902,12 @@ ReSyncSRV_LoopRestart:
                                 If GrpIND1 >= 0 Then
                                     If Not IsNothing(TRF) Then TRF.TIGroup = True
                                 Else
-                                    ' An unknown group joins the sync list. A tariff of that name
-                                    ' is created only for a non-empty name, and both indexes are
+                                    ' An unknown group with a non-empty name joins the sync list
+                                    ' and gets a tariff of that name, and both indexes are
                                     ' looked up again so the checks below see it.
                                     If MyParams.TIConnectionInfo.SyncAllGroups Then
-                                        MyParams.TIConnectionInfo.GroupsToSync.Add(TIUSR.Group)
                                         If TIUSR.Group.Length > 0 Then
+                                            MyParams.TIConnectionInfo.GroupsToSync.Add(TIUSR.Group)
                                             Dim NewTarif = New Settings.TarifInfo(TIUSR.Group, 0, 0, Settings.TarifInfo.TariffPaymentType.Everyday, False, 0, False, 0D)
                                             WriteActionLog(InitiatorAction.TariffAdd, InitiatorType.Auto, 0, NewTarif.GUID,, NewTarif.Name)
                                             MyParams.Tarifs.Add(NewTarif)
@@ -1200,11 +1200,13 @@ ReSyncSRV_LoopRestart:
                         SRV = TrafInspSRV
                         Return TrafficInspectorConnected
                     Else
+                        ErrorToLog(ex, "", False, False, False)
                         SRV = TrafInspSRV
                         TrafficInspectorConnected = False
                         Return False
                     End If
-                Catch
+                Catch ex2 As Exception
+                    ErrorToLog(ex2, "", False, False, False)
                 End Try
             End Try
             Return False

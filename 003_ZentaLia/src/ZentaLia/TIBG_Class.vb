@@ -183,11 +183,11 @@ MainLoopEnd:
                         Dim TarObj = FindTarifIndex(us.Group, False, Nothing)
 
                         If SyncGruoIndex >= 0 Then
-                            TarObj.TIGroup = True
+                            If Not IsNothing(TarObj) Then TarObj.TIGroup = True
                         Else
                             If MyParams.TIConnectionInfo.SyncAllGroups Then
-                                MyParams.TIConnectionInfo.GroupsToSync.Add(us.Group)
                                 If us.Group.Length > 0 Then
+                                    MyParams.TIConnectionInfo.GroupsToSync.Add(us.Group)
                                     Dim SaveLoader As New SaveLoadCore3
                                     ' The new tariff is created with zero prices and daily
                                     ' payment, and is flagged to be synced afterwards.
@@ -494,12 +494,13 @@ MainLoopEnd:
                     End If
                 End If
 
+                ErrorToLog(ex, "", False, False, False)
                 SRV = TrafInspSRV
                 TrafficInspectorConnected = False
                 Return False
 
-            Catch
-
+            Catch ex2 As Exception
+                ErrorToLog(ex2, "", False, False, False)
             End Try
         End Try
         Return False
