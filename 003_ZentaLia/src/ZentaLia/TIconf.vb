@@ -6,11 +6,15 @@ Friend Class TIconf
         Enabled = Not Core.Locked
     End Sub
 
+    Private LayoutDone As Boolean
+
     ''' <summary>
-    ''' Layout can fire more than once, and each time the fields are set back to the stored
-    ''' settings.
+    ''' Layout can fire more than once, but the fields are set from the stored settings only the
+    ''' first time.
     ''' </summary>
     Private Sub TIconf_Layout(ByVal sender As System.Object, ByVal e As System.Windows.Forms.LayoutEventArgs) Handles Me.Layout
+        If LayoutDone Then Exit Sub
+        LayoutDone = True
         TISrvText.Text = Core.MyParams.TIConnectionInfo.TIIP
         TISrvLogin.Text = Core.MyParams.TIConnectionInfo.TILogin
         TISrvPass.Text = Core.MyParams.TIConnectionInfo.TIPass
