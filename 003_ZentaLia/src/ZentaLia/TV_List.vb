@@ -48,9 +48,10 @@ Public Class TV_List
                     End If
                 Next
             Next
-            TVTree.EndUpdate()
         Catch ex As Exception
             ErrorToLog(ex, "", False, False)
+        Finally
+            TVTree.EndUpdate()
         End Try
     End Sub
 
