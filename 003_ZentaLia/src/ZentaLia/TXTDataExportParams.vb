@@ -238,7 +238,7 @@ NextItem:
 
     Private Sub ToolStripMenuItem2_Click(ByVal sender As Object, ByVal e As EventArgs) Handles ToolStripMenuItem2.Click
         For B As Integer = 0 To ColumnsData.Count - 1 Step 1
-            ColumnsData(B).Checked = False
+            ColumnsData(B).Checked = ColumnsData(B).Checked AndAlso (ColumnsData(B).ColumnID = 7 OrElse ColumnsData(B).ColumnID = 21)
         Next
 
         ColumnsList.Refresh()
