@@ -16,8 +16,8 @@ Class TelnetWorker
     Private MyConnectionPort As Integer = -1
     Friend TelnetAnswers As New List(Of String)
     ''' <summary>
-    ''' A connection removed from MyParams.MyTelnetConnections gets its Telnet session closed and
-    ''' dropped. Otherwise the session is checked and the queue is processed.
+    ''' A connection removed from MyParams.MyTelnetConnections gets its Telnet or SSH session closed
+    ''' and dropped. Otherwise the session is checked and the queue is processed.
     ''' </summary>
     Sub ReinitConnections()
         Try
@@ -33,6 +33,12 @@ Class TelnetWorker
                         MyTelnet.Close()
                     End If
                     MyTelnet = Nothing
+                Else
+                    If IsNothing(MySSH) = False Then
+                        MySSH.Disconnect()
+                        MySSH.Dispose()
+                    End If
+                    MySSH = Nothing
                 End If
             End If
         Catch ex As Exception
@@ -89,7 +95,7 @@ connect_:
             End If
             Exit Try
 check_:
-            MyTelnetConnection.Connected = False
+            MyTelnetConnection.Connected = MyTelnet.IsConnected
             If MyTelnet.IsConnected = False Then
                 MyTelnet = Nothing
                 GoTo connect_
@@ -98,6 +104,7 @@ check_:
             ' empty queue the old session stays.
             If MyConnectionIP <> MyTelnetConnection.IP Or MyConnectionPort <> MyTelnetConnection.Port Then
                 If MyTelnetConnection.IP.Length > 0 And MyTelnetConnection.Enabled = True And ActionStack.Count > 0 Then
+                    MyTelnet.Close()
                     GoTo connect_
                 End If
             End If
@@ -135,6 +142,8 @@ check_:
                 MyTelnetConnection.Connected = True
                 If MyConnectionIP <> MyTelnetConnection.IP Or MyConnectionPort <> MyTelnetConnection.Port Then
                     If MyTelnetConnection.IP.Length > 0 And MyTelnetConnection.Enabled = True And ActionStack.Count > 0 Then
+                        MySSH.Disconnect()
+                        MySSH.Dispose()
                         GoTo connect_
                     End If
                 End If
