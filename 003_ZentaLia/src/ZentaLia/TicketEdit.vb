@@ -70,7 +70,7 @@ Class TicketEdit
                     Dim TmpUser As User = Nothing
                     TmpUser = FindIndexCore.FindUSRindex(Me.ClientsBOX.Text, False, -1, False)
                     If Not IsNothing(TmpUser) Then
-                        ti.SMSText = TmpUser.Autorize.Client
+                        ti.SMSText = TmpUser.Autorize.Client & vbNewLine
                         If Core.MyParams.SMS_To_Master_FIO And TmpUser.PersonalInfo.FIO2.Length > 0 Then
                             AddInfo &= TmpUser.PersonalInfo.FIO2 & vbNewLine
                         End If
@@ -153,6 +153,10 @@ Class TicketEdit
         ' This is rechecked on every activation, so the form stays disabled while Core.Locked is
         ' set.
         Me.Enabled = Not Core.Locked
+        If Not Timer1.Enabled Then
+            Core.GlobalEnterDown = False
+            Timer1.Enabled = True
+        End If
         If NewUsr.PersonalInfo.UserFiles.Count > 0 Then
             Me.FilesAndObjects.Text = "   " & Core.Strings(1237) & " (" & NewUsr.PersonalInfo.UserFiles.Count & ")"
             Me.FilesAndObjects.BackColor = Color.FromKnownColor(KnownColor.Info)
@@ -169,6 +173,10 @@ Class TicketEdit
         Timer1.Interval = 10
         Core.GlobalEnterDown = False
         Timer1.Enabled = True
+    End Sub
+
+    Private Sub TicketEdit_FormClosed(sender As Object, e As FormClosedEventArgs) Handles Me.FormClosed
+        Timer1.Enabled = False
     End Sub
 
     Private Sub TicketEdit_Shown(sender As Object, e As EventArgs) Handles Me.Shown
@@ -242,7 +250,7 @@ Class TicketEdit
     End Sub
     Private Sub ClientsBOX_KeyUp(sender As Object, e As KeyEventArgs) Handles ClientsBOX.KeyUp
         ' Arrow, Home, End, Enter and Escape keys do not restart the refill timer.
-        If e.KeyCode <> Keys.Down And e.KeyCode <> Keys.Up And e.KeyCode <> Keys.Shift And e.KeyCode <> Keys.ControlKey _
+        If e.KeyCode <> Keys.Down And e.KeyCode <> Keys.Up And e.KeyCode <> Keys.ShiftKey And e.KeyCode <> Keys.ControlKey _
         And e.KeyCode <> Keys.Enter And e.KeyCode <> Keys.Escape And e.KeyCode <> Keys.Home And e.KeyCode <> Keys.End _
         And e.KeyCode <> Keys.Left And e.KeyCode <> Keys.Right Then
             ' PrevText is set only in Shown, so this compares against the client name the dialog
@@ -378,6 +386,7 @@ Class TicketEdit
         TmpFrm.UserName = Me.ClientsBOX.Text
         TmpFrm.Text &= " - " & TmpFrm.UserName
         TmpFrm.ShowDialog()
+        TmpFrm.Dispose()
     End Sub
 
 #End Region
