@@ -49,6 +49,8 @@ Public Class TicketsAlert
     Private Sub TicketsAlert_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
         TicketAlertShown = False
         NeedToInformAboutTickets = False
+        MyTimer.Stop()
+        MyTimer.Dispose()
     End Sub
 
     Private Sub TicketsAlert_Load(sender As Object, e As System.EventArgs) Handles Me.Load
