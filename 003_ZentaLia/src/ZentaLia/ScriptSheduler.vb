@@ -110,6 +110,7 @@ Friend Class ScriptSheduler
     End Sub
     Private Sub TimeGrid_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles TimeGrid.MouseDown
         ' A click without movement still toggles the cell under the pointer.
+        PrevMB1 = False
         TimeGrid_MouseMove(sender, e)
     End Sub
     Private Sub TimeGrid2_Paint(ByVal sender As Object, ByVal e As PaintEventArgs) Handles TimeGrid2.Paint
@@ -117,6 +118,7 @@ Friend Class ScriptSheduler
         e.Graphics.DrawImage(bm2, 0, 0)
     End Sub
     Private Sub TimeGrid2_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles TimeGrid2.MouseDown
+        PrevMB1 = False
         TimeGrid2_MouseMove(sender, e)
     End Sub
 

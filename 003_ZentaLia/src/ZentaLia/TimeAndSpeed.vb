@@ -17,18 +17,20 @@ Class TimeAndSpeed
             For myint = 0 To 23
                 ' Row 1 wins over row 0: a flagged hour is red whether or not it is selected.
                 If TimeArray(1, myint) = True Then
-                    g.FillRectangle(New SolidBrush(Color.Red), New Rectangle(myint * BLOCK_SIZE + 1, Text_WIDTH + 1, BLOCK_SIZE - 2, BLOCK_SIZE - 2))
+                    g.FillRectangle(Brushes.Red, New Rectangle(myint * BLOCK_SIZE + 1, Text_WIDTH + 1, BLOCK_SIZE - 2, BLOCK_SIZE - 2))
                 ElseIf TimeArray(0, myint) = True Then
-                    g.FillRectangle(New SolidBrush(Color.Lime), New Rectangle(myint * BLOCK_SIZE + 1, Text_WIDTH + 1, BLOCK_SIZE - 2, BLOCK_SIZE - 2))
+                    g.FillRectangle(Brushes.Lime, New Rectangle(myint * BLOCK_SIZE + 1, Text_WIDTH + 1, BLOCK_SIZE - 2, BLOCK_SIZE - 2))
                 Else
-                    g.FillRectangle(New SolidBrush(Color.LightGray), New Rectangle(myint * BLOCK_SIZE + 1, Text_WIDTH + 1, BLOCK_SIZE - 2, BLOCK_SIZE - 2))
+                    g.FillRectangle(Brushes.LightGray, New Rectangle(myint * BLOCK_SIZE + 1, Text_WIDTH + 1, BLOCK_SIZE - 2, BLOCK_SIZE - 2))
                 End If
 
-                g.DrawRectangle(New Pen(Color.Black), New Rectangle(myint * BLOCK_SIZE, Text_WIDTH, BLOCK_SIZE, BLOCK_SIZE))
+                g.DrawRectangle(Pens.Black, New Rectangle(myint * BLOCK_SIZE, Text_WIDTH, BLOCK_SIZE, BLOCK_SIZE))
                 sText = myint
                 ' Pads single digits, e.g. 7 becomes "07".
                 If myint < 10 Then sText = "0" + sText
-                g.DrawString(sText, F, New SolidBrush(Color.Black), (myint * BLOCK_SIZE + BLOCK_SIZE \ 7), Text_WIDTH + 3, New StringFormat(StringFormatFlags.LineLimit))
+                Using sf As New StringFormat(StringFormatFlags.LineLimit)
+                    g.DrawString(sText, F, Brushes.Black, (myint * BLOCK_SIZE + BLOCK_SIZE \ 7), Text_WIDTH + 3, sf)
+                End Using
             Next
             TimeGrid.Refresh()
 
@@ -96,6 +98,7 @@ Class TimeAndSpeed
 
     Private Sub TimeGrid_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles TimeGrid.MouseDown
         ' A plain click goes through the same path, so one click toggles a single hour.
+        PrevMB1 = False
         TimeGrid_MouseMove(sender, e)
     End Sub
 
@@ -180,6 +183,14 @@ Class TimeAndSpeed
             GlobalEnterDown = False
             Button1_Click(Me, Nothing)
         End If
+    End Sub
+
+    Private Sub TimeAndSpeed_FormClosed(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosedEventArgs) Handles MyBase.FormClosed
+        Timer1.Enabled = False
+    End Sub
+
+    Private Sub TimeAndSpeed_Disposed(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Disposed
+        Timer1.Dispose()
     End Sub
 
 
