@@ -24,9 +24,14 @@ Friend Class TimeTrafficCost
     Private Sub TimeTrafficCost_Activated(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Activated
         ' Checked on every activation, so the form is disabled whenever Core is locked.
         Enabled = Not Core.Locked
+        Timer1.Enabled = True
     End Sub
 
     Private Sub TimeTrafficCost_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
+    End Sub
+
+    Private Sub TimeTrafficCost_FormClosed(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosedEventArgs) Handles Me.FormClosed
+        Timer1.Enabled = False
     End Sub
 
     Private Sub TimeTrafficCost_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
