@@ -19,12 +19,18 @@ Class UpdInfo
     Private Sub UpdInfo_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
         ' Runs on every close path: accept, cancel or title-bar close.
         UpdShown = False
+        Timer1.Enabled = False
     End Sub
 
     Private Sub UpdInfo_Shown(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Shown
         On Error Resume Next
         UpdText.SelectionLength = 0
+        Timer1.Enabled = True
 
+    End Sub
+
+    Private Sub UpdInfo_Disposed(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Disposed
+        Timer1.Dispose()
     End Sub
 
     Public Sub New()
