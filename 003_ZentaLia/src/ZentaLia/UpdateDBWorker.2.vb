@@ -21,10 +21,9 @@ Partial Friend Class UpdateDBWorker
                 End If
             Else
                 If Not SQLobj.isConnected Then SQLobj = New SQL("", False, False, False, True, False, False, False, True, False, 0)
-                ' DB_VER is written first, before any schema change. If a later statement fails,
-                ' the row still reads 300.
-                Dim CMDQueue As String() = {"INSERT INTO `workparams` (`param_name`, `param_value`) VALUES ('DB_VER', '" & 300 & "') ON DUPLICATE KEY UPDATE `param_name` = 'DB_VER', `param_value` = '" & 300 & "';",
-                                            "CREATE TABLE IF NOT EXISTS `operations_2click` (`id` int(11) NOT NULL AUTO_INCREMENT, `sum` decimal(18,2) NULL DEFAULT 0.00, `operation_id` varchar(64) CHARACTER SET utf8 COLLATE utf8_general_ci NULL DEFAULT '', `status` text CHARACTER SET utf8 COLLATE utf8_general_ci NULL, `actiondate` datetime NULL DEFAULT '2000-01-01 00:00:00', PRIMARY KEY (`id`)) ENGINE = MyISAM DEFAULT CHARACTER SET=utf8 COLLATE=utf8_general_ci AUTO_INCREMENT = 1;",
+                ' DB_VER is written last, after every schema change has been tried, so a stop or a
+                ' lost connection before the end of the queue leaves the row as it was.
+                Dim CMDQueue As String() = {"CREATE TABLE IF NOT EXISTS `operations_2click` (`id` int(11) NOT NULL AUTO_INCREMENT, `sum` decimal(18,2) NULL DEFAULT 0.00, `operation_id` varchar(64) CHARACTER SET utf8 COLLATE utf8_general_ci NULL DEFAULT '', `status` text CHARACTER SET utf8 COLLATE utf8_general_ci NULL, `actiondate` datetime NULL DEFAULT '2000-01-01 00:00:00', PRIMARY KEY (`id`)) ENGINE = MyISAM DEFAULT CHARACTER SET=utf8 COLLATE=utf8_general_ci AUTO_INCREMENT = 1;",
                                             "CREATE TABLE IF NOT EXISTS  `operations_sistema` (`id` int(11) NOT NULL AUTO_INCREMENT, `contract` varchar(100) CHARACTER SET utf8 COLLATE utf8_general_ci NOT NULL, `sum` varchar(10) CHARACTER SET utf8 COLLATE utf8_general_ci NOT NULL, `operation_id` varchar(255) CHARACTER SET utf8 COLLATE utf8_general_ci NOT NULL, `date` datetime(0) NOT NULL, PRIMARY KEY (`id`) USING BTREE, UNIQUE INDEX `operationid`(`operation_id`) USING BTREE) ENGINE = MyISAM AUTO_INCREMENT = 0 CHARACTER SET = utf8 COLLATE = utf8_general_ci ROW_FORMAT = Dynamic;",
                                             "ALTER TABLE `search_tags` ADD COLUMN `money_account_guid` bigint(20) NOT NULL AFTER `days_to_stop2`, ADD COLUMN `money_account_name` tinytext CHARACTER SET utf8 COLLATE utf8_general_ci NOT NULL AFTER `money_account_guid`;",
                                             "CREATE TABLE IF NOT EXISTS `money_accounts` (`id` bigint(20) NOT NULL, `name` tinytext CHARACTER SET utf8 COLLATE utf8_general_ci NULL, PRIMARY KEY (`id`)) ENGINE = MyISAM;",
@@ -44,7 +43,8 @@ Partial Friend Class UpdateDBWorker
                                             "CREATE TABLE IF NOT EXISTS `receipts` (`id` bigint(20) UNSIGNED NOT NULL, `moneytime` int(10) NOT NULL, `usr` bigint(20) NOT NULL, `cash` float(18, 2) NOT NULL, `vat` float(5, 2) NOT NULL, PRIMARY KEY (`id`)) ENGINE = MyISAM;",
                                             "ALTER TABLE `receipts` MODIFY COLUMN `moneytime` bigint(13) NOT NULL AFTER `id`;",
                                             "ALTER TABLE `moneys` MODIFY COLUMN `moneytime` bigint(13) UNSIGNED NOT NULL DEFAULT 0 AFTER `user_name`;",
-                                            "UPDATE `moneys` SET `moneytime` = `moneytime` * 1000 WHERE `moneytime` < 99999999999;"}
+                                            "UPDATE `moneys` SET `moneytime` = `moneytime` * 1000 WHERE `moneytime` < 99999999999;",
+                                            "INSERT INTO `workparams` (`param_name`, `param_value`) VALUES ('DB_VER', '" & 300 & "') ON DUPLICATE KEY UPDATE `param_name` = 'DB_VER', `param_value` = '" & 300 & "';"}
 
                 WinDoEvents()
                 For Each SQLcmd As String In CMDQueue
