@@ -137,7 +137,7 @@ Partial Class UpdateDBWorker
             'меняем структуру таблицы trafofday с varchar на float
             SQLobj.ExecuteSQL("DROP TABLE IF EXISTS `trafofday_new`;", False)
             ' The DROP just above lets a rerun start from an empty copy. The key on user_name and
-            ' day makes a second source row for the same user and day fail its INSERT.
+            ' day makes a second source row for the same user and day skip its INSERT.
             SQLobj.ExecuteSQL("CREATE TABLE `trafofday_new` (`user_name` bigint(18) NOT NULL DEFAULT 0, `day` INT not null DEFAULT 0, `traf_in` float(18,2) UNSIGNED NOT NULL DEFAULT 0, `traf_out` float(18,2) UNSIGNED NOT NULL DEFAULT 0, PRIMARY KEY (`user_name`, `day`)) ENGINE = MyISAM DEFAULT CHARACTER SET=cp1251 COLLATE=cp1251_general_ci CHECKSUM = 0;", False)
 
             Dim updtrafsql = SQLobj.ReadSQLQuery("SELECT * FROM `trafofday`;", False)
@@ -160,7 +160,7 @@ Partial Class UpdateDBWorker
                                 Dim traf_down As String = "0"
                                 traf_up = aresult2(0).Replace(",", ".")
                                 traf_down = aresult2(1).Replace(",", ".")
-                                updatetrafQueries.Add("INSERT INTO `trafofday_new` VALUES (" & CStr(updtrafsql(i)(0)) & ",'" & DateToUNIXtime(dt) & "'," & traf_up & "," & traf_down & ");")
+                                updatetrafQueries.Add("INSERT IGNORE INTO `trafofday_new` VALUES (" & CStr(updtrafsql(i)(0)) & ",'" & DateToUNIXtime(dt) & "'," & traf_up & "," & traf_down & ");")
                             End If
                         End If
                     End If
@@ -188,14 +188,13 @@ Partial Class UpdateDBWorker
                     sb2.Length = 0
                     BBb = cntr2
                 Next
-            End If
 
-            ' These run whether or not any row was copied. With no readable rows, trafofday
-            ' becomes the empty new table and the data stays in trafofday_old. If trafofday_old
-            ' already exists, MySQL rejects the first rename, and the second then fails because
-            ' trafofday still exists.
-            SQLobj.ExecuteSQL("RENAME TABLE `trafofday` TO `trafofday_old`;", False)
-            SQLobj.ExecuteSQL("RENAME TABLE `trafofday_new` TO `trafofday`;", False)
+                ' These run only when trafofday was read; otherwise trafofday stays as it was.
+                ' If trafofday_old already exists, MySQL rejects the first rename, and the second
+                ' then fails because trafofday still exists.
+                SQLobj.ExecuteSQL("RENAME TABLE `trafofday` TO `trafofday_old`;", False)
+                SQLobj.ExecuteSQL("RENAME TABLE `trafofday_new` TO `trafofday`;", False)
+            End If
 
 
         Catch ex As Exception
@@ -371,7 +370,7 @@ Partial Class UpdateDBWorker
 
             ''пересоздаем таблицу cards
             SQLobj.ExecuteSQL("DROP TABLE IF EXISTS `cards_new`;", False)
-            ' The unique key on cardlogin makes a duplicate login in the old table fail its
+            ' The unique key on cardlogin makes a duplicate login in the old table skip its
             ' INSERT.
             SQLobj.ExecuteSQL("CREATE TABLE `cards_new` (`cardlogin` TEXT(255), `cardpassword` TEXT(255), `cardpar` float(18,2), `activatedate` datetime default NULL, `createdate` datetime default NULL, `moneytype` int(2), `activator` TEXT(255), `params` mediumtext, `cardno` BIGINT(18), `cardpar2` float(18,2), `isenabled` INT(1), `selling_point` bigint(20) NULL DEFAULT 0, `series` bigint(20) DEFAULT 0, unique(cardlogin(255))) ENGINE=MyISAM DEFAULT CHARACTER SET=cp1251 COLLATE=cp1251_general_ci;", False)
 
@@ -405,9 +404,9 @@ Partial Class UpdateDBWorker
                     End If
                     ' The INSERT lists no columns, so the old cards table must have exactly the 13
                     ' columns of cards_new in the same order. Index 12 exists only because series
-                    ' was added above. Columns 8, 10, 11 and 12 go in unquoted and must already
-                    ' hold numeric text; only cardpar2 falls back to 0 when empty.
-                    updateuserQueries.Add("INSERT INTO `cards_new` VALUES ('" & EscapeString(CStr(updausersql(i)(0))) & "','" & EscapeString(CStr(updausersql(i)(1))) & "','" & updausersql(i)(2).ToString.Replace(",", ".") & "'," & If(activationdate = Nothing, "NULL", "'" & activationdate.ToString("yyyy-MM-dd HH:mm:ss") & "'") & ",'" & CDate(updausersql(i)(4)).ToString("yyyy-MM-dd HH:mm:ss") & "'," & moneytypeInt & ",'" & EscapeString(CStr(updausersql(i)(6))) & "','" & EscapeString(CStr(updausersql(i)(7))) & "', " & CStr(updausersql(i)(8)) & "," & If(CStr(updausersql(i)(9)).Length > 0, CStr(updausersql(i)(9)).Replace(",", "."), "0") & "," & CStr(updausersql(i)(10)) & "," & CStr(updausersql(i)(11)) & "," & CStr(updausersql(i)(12)) & ");")
+                    ' was added above. Columns 8 to 12 go in quoted, and a non-numeric value there
+                    ' is stored as 0; only cardpar2 falls back to 0 when empty.
+                    updateuserQueries.Add("INSERT IGNORE INTO `cards_new` VALUES ('" & EscapeString(CStr(updausersql(i)(0))) & "','" & EscapeString(CStr(updausersql(i)(1))) & "','" & updausersql(i)(2).ToString.Replace(",", ".") & "'," & If(activationdate = Nothing, "NULL", "'" & activationdate.ToString("yyyy-MM-dd HH:mm:ss") & "'") & ",'" & CDate(updausersql(i)(4)).ToString("yyyy-MM-dd HH:mm:ss") & "'," & moneytypeInt & ",'" & EscapeString(CStr(updausersql(i)(6))) & "','" & EscapeString(CStr(updausersql(i)(7))) & "', '" & EscapeString(CStr(updausersql(i)(8))) & "','" & EscapeString(If(CStr(updausersql(i)(9)).Length > 0, CStr(updausersql(i)(9)).Replace(",", "."), "0")) & "','" & EscapeString(CStr(updausersql(i)(10))) & "','" & EscapeString(CStr(updausersql(i)(11))) & "','" & EscapeString(CStr(updausersql(i)(12))) & "');")
                 Next
                 'вносим актуальные данные из старой базы в новую............
                 Dim BB_countP As Integer = MyParams.MAX_QUERY_SIZE \ 3
@@ -430,12 +429,12 @@ Partial Class UpdateDBWorker
                     BBb = cntr
                 Next
 
-            End If
+                ' Same as the traffic rebuild: these run only when cards was read, and they fail
+                ' if cards_old already exists.
+                SQLobj.ExecuteSQL("RENAME TABLE `cards` TO `cards_old`;", False)
+                SQLobj.ExecuteSQL("RENAME TABLE `cards_new` TO `cards`;", False)
 
-            ' Same as the traffic rebuild: these run even when nothing was copied, and they fail
-            ' if cards_old already exists.
-            SQLobj.ExecuteSQL("RENAME TABLE `cards` TO `cards_old`;", False)
-            SQLobj.ExecuteSQL("RENAME TABLE `cards_new` TO `cards`;", False)
+            End If
 
             ' This runs on the rebuilt cards table, after the renames.
             SQLobj.ExecuteSQL("UPDATE `cards` set `activatedate`=NOW() WHERE `activatedate`='0-0-0';", False)
