@@ -297,9 +297,9 @@ Partial Friend Class UpdateDBWorker
                     SQLobj.ExecuteSQL("UPDATE `tickets` SET `ticketmaster` = 0 WHERE `id` = " & row(0) & ";", False)
                 End If
             Next
-            ' Empty values are set to 0 before the MODIFY, because the new bigint NOT NULL column
-            ' accepts no empty text.
-            SQLobj.ExecuteSQL("UPDATE `tickets` SET `ticketmaster` = 0 WHERE LENGTH(`ticketmaster`) = 0;", False)
+            ' Empty and NULL values are set to 0 before the MODIFY, because the new bigint NOT NULL
+            ' column accepts no empty text.
+            SQLobj.ExecuteSQL("UPDATE `tickets` SET `ticketmaster` = 0 WHERE `ticketmaster` IS NULL OR LENGTH(`ticketmaster`) = 0;", False)
             SQLobj.ExecuteSQL("ALTER TABLE `tickets` MODIFY COLUMN `ticketmaster` bigint(18) NOT NULL DEFAULT 0 AFTER `ticketcomment`;", False)
         Catch ex As Exception
             ErrorToLog(ex, "", True, False, False)
