@@ -32,7 +32,7 @@ Partial Friend Class UpdateDBWorker
 				If Not SQLobj.isConnected Then
 					' The alert text is a tag and a message joined by Chr(1).
 					CMDtoAdd = New Settings.ConnectedTerminalInfo.ActionCommand("ALERT_BAD" & Chr(1) & Strings(770), Settings.ConnectedTerminalInfo.ActionCommand.ActionTypeInfo.Alert, -1)
-					If Not IsNothing(CMDtoAdd) Then Parent.CMD_Stack.Add(CMDtoAdd)
+					If Not IsNothing(CMDtoAdd) Then If Not IsNothing(Parent) Then Parent.CMD_Stack.Add(CMDtoAdd)
 					' Exit Sub leaves before GlobalStopDB is reset, because there is no Finally
 					' block. The reset at the end runs only after the steps finish or an exception
 					' is logged.
