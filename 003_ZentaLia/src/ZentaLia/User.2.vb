@@ -93,7 +93,7 @@ Partial Class User
             Set(value As Date)
                 Try
                     If value = Date.MaxValue Then
-                        If value <> Date.MaxValue Then
+                        If _RemovedDate <> Date.MaxValue Then
                             Tarif.UsersFromTarif.Add(Parent)
                             Group.UsersFromGroup.Add(Parent)
                         End If
