@@ -77,7 +77,11 @@ Partial Class User
                                         If limit > value And oldMoney >= limit Then
                                             If trig.LinkedObjects.IndexOf(12211221122112) > -1 Or trig.LinkedObjects.IndexOf(usr.Billing.Tarif.GUID) > -1 Or trig.LinkedObjects.IndexOf(usr.Billing.Group.GUID) > -1 Then
                                                 Dim stackItem As New Settings.TriggerStackInfo(Core_Base.MyParams.Triggers(i).GUID, usr, Settings.ScritStackObjectType.Other, 0, Nothing, Nothing)
-                                                If Not IsNothing(stackItem) Then Core_Base.MyParams.TriggerStack.Add(stackItem)
+                                                If Not IsNothing(stackItem) Then
+                                                    SyncLock Core_Base.MyParams.TriggerStack
+                                                        Core_Base.MyParams.TriggerStack.Add(stackItem)
+                                                    End SyncLock
+                                                End If
                                             End If
                                         End If
                                     End If
@@ -343,6 +347,7 @@ Partial Class User
                         End If
 
                         Dim addBalanceTrigger As Boolean = True
+                        SyncLock Core_Base.MyParams.TriggerStack
                         Try
                             ' Money now returns the new value. The balance trigger is queued at
                             ' most once per user: an entry with the same ShortGUID and ID already
@@ -365,6 +370,7 @@ Partial Class User
                             Dim balanceTrigger As New Settings.TriggerStackInfo(123456789, usr, Settings.ScritStackObjectType.Other, 0, Nothing, Nothing)
                             If Not IsNothing(balanceTrigger) Then Core_Base.MyParams.TriggerStack.Add(balanceTrigger)
                         End If
+                        End SyncLock
 
                         If Not NoUpdateInRemote Then
                             ' Web and remote copies are refreshed only for changes of at least 1.
