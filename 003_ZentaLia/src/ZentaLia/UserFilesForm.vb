@@ -205,8 +205,8 @@ Public Class UserFilesForm
             If FilesList.SelectedIndices.Count = 0 Then Exit Sub
             Dim I As ListViewItem = FilesList.Items.Item(FilesList.SelectedIndices.Item(0))
 
-            ' Each open uses a new connection. If it fails, the whole form closes.
-            SQLObj = GetNewSQLConnection(False, Nothing)
+            ' An existing connected SQLObj is reused. If a new connection fails, the whole form closes.
+            If IsNothing(SQLObj) OrElse Not SQLObj.isConnected Then SQLObj = GetNewSQLConnection(False, Nothing)
             If Not SQLObj.isConnected Then
                 MsgBox(Strings.Item(770), vbExclamation)
                 Me.Close()
@@ -417,6 +417,8 @@ SQLok:
                 FillList()
                 FilesList.VirtualListSize = Usr.PersonalInfo.UserFiles.Count
                 FilesList.EndUpdate()
+                ' Activated rebuilds the icons so each one matches its file's new position.
+                UserFilesForm_Activated(Me, Nothing)
                 FilesList.Refresh()
             End If
         Catch ex As Exception
