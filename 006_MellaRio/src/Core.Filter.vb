@@ -89,7 +89,10 @@ Partial Module Core
                 ETemp = ETemp.Replace(ReplacerArray(i)(0), ReplacerArray(i)(1))
             Next
             ETemp = ETemp.Replace("Ё", "Е")
-            For i As Integer = 0 To ReplacerArray.Length - 1
+            ' Back from Cyrillic the full stop goes first and the last pair ("/.") is left out, so
+            ' the "." made from "Ю" stays a full stop.
+            ETemp2 = ETemp2.Replace(".", "/")
+            For i As Integer = 0 To ReplacerArray.Length - 2
                 ETemp2 = ETemp2.Replace(ReplacerArray(i)(1), ReplacerArray(i)(0))
             Next
             ETemp2 = ETemp2.Replace("Ё", "Е")

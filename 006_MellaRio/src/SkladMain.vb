@@ -27,8 +27,10 @@ Partial Friend Class SkladMain
             If UseTextFilter Then
                 FilterStrings(0) = SearchBOX2.Text.ToUpper
                 Dim RusEng() As String = ReplacerArray
-                FilterStrings(1) = FilterStrings(0)
-                For i = 0 To RusEng.Length - 1
+                ' The full stop goes first and the last pair ("/.") is left out, so the "." made
+                ' from "Ю" stays a full stop.
+                FilterStrings(1) = FilterStrings(0).Replace(".", "/")
+                For i = 0 To RusEng.Length - 2
                     FilterStrings(1) = FilterStrings(1).Replace(RusEng(i)(1), RusEng(i)(0))
                 Next
                 FilterStrings(2) = FilterStrings(0)

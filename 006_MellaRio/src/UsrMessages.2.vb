@@ -47,7 +47,7 @@ Partial Friend Class UsrMessages
                 Ruserach = Ruserach.Replace(engArr(i)(0), engArr(i)(1))
             Next
 
-            For i As Integer = 0 To engArr.Length - 1
+            For i As Integer = engArr.Length - 1 To 0 Step -1
                 Eserach = Eserach.Replace(engArr(i)(1), engArr(i)(0))
             Next
         End If

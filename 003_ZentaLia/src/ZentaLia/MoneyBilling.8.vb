@@ -73,8 +73,8 @@ Partial Public Class MoneyBilling
         st2 = st.ToUpper
         ' Each trans entry pairs a Latin key with the Cyrillic letter on the same key. Replacing
         ' index 1 with index 0 retypes Cyrillic input as if the layout had been Latin. Entries
-        ' apply in order, so a later entry also rewrites characters produced by an earlier one.
-        For ch = 0 To trans.Length - 1
+        ' apply from the last, so "/." runs before ".Ю" and a typed "Ю" ends as ".".
+        For ch = trans.Length - 1 To 0 Step -1
             st2 = st2.Replace(trans(ch)(1), trans(ch)(0))
         Next
         LikeTest = "a" Like ("*" & st2 & "*")
