@@ -82,6 +82,7 @@ Partial Friend Class UsrMessages
 
             ToolStripButton1.Enabled = True
         Catch ex As Exception
+            ToolStripButton1.Enabled = True
             ErrorToLog(ex, "", False, False)
             MsgBox3(ex)
         End Try
@@ -188,24 +189,24 @@ Partial Friend Class UsrMessages
                         NewUsrStr = AssocUsr2.Autorize.Client
                     End If
 
-                    SQLobj2.ExecuteSQL("UPDATE tickets SET " & CMNT & CMNT22 & " tickettext = '" & If(EditTickFrm.TicketText.Enabled, EditTickFrm.TicketText.Text.Replace("\", "\\").Replace("'", "\'"), CurItem.SubItems(6).Text.Replace("\", "\\").Replace("'", "\'")) & "', " & " tickettype = " & EditTickFrm.Theme.SelectedIndex & ", ticketmaster = '" & If(EditTickFrm.Master.ForeColor = Color.Black, EditTickFrm.Master.Text.Replace("\", "\\").Replace("'", "\'"), CurItem.SubItems(4).Text.Replace("\", "\\").Replace("'", "\'")) & "', " & " user_name = '" & UsrSGUID & "', working_address = '" & EditTickFrm.Address.Text.Replace("\", "\\").Replace("'", "\'") & "', filename = '" & GenerateBASE64_2(GetFilesStr(TTT.PersonalInfo.UserFiles)) & "' WHERE id = " & CurItem.Tag & ";", False)
+                    SQLobj2.ExecuteSQL("UPDATE tickets SET " & CMNT & CMNT22 & " tickettext = '" & If(EditTickFrm.TicketText.Enabled, EditTickFrm.TicketText.Text.Replace("\", "\\").Replace("'", "\'"), CurItem.SubItems(6).Text.Replace("\", "\\").Replace("'", "\'")) & "', " & If(EditTickFrm.Theme.ForeColor = Color.Black, " tickettype = " & EditTickFrm.Theme.SelectedIndex & ", ", "") & " ticketmaster = '" & If(EditTickFrm.Master.ForeColor = Color.Black, EditTickFrm.Master.Text.Replace("\", "\\").Replace("'", "\'"), CurItem.SubItems(4).Text.Replace("\", "\\").Replace("'", "\'")) & "', " & " user_name = '" & UsrSGUID & "', working_address = '" & EditTickFrm.Address.Text.Replace("\", "\\").Replace("'", "\'") & "'" & If(HaveToMark.Length = 1, ", filename = '" & GenerateBASE64_2(GetFilesStr(TTT.PersonalInfo.UserFiles)) & "'", "") & " WHERE id = " & CurItem.Tag & ";", False)
 
                     If MyParams.TicketsToEmail AndAlso MyParams.MailInfo.SrvAcc.Length > 3 Then
-                        If Not IsNothing(AssocUsr) Then
+                        If Not IsNothing(AssocUsr2) Then
 
                             Dim Emails() As String = Split(MyParams.EmailsToTickets, ",")
 
                             For Each emailss In Emails
                                 If emailss.Length > 0 AndAlso emailss.Contains("@") Then
                                     Dim BODY As String = ""
-                                    Dim Address As String = If(EditTickFrm.Address.Text.Trim.Length > 0, EditTickFrm.Address.Text, AssocUsr.PersonalInfo.Address)
+                                    Dim Address As String = If(EditTickFrm.Address.Text.Trim.Length > 0, EditTickFrm.Address.Text, AssocUsr2.PersonalInfo.Address)
 
                                     If EditTickFrm.Theme.Text.Length > 0 Then BODY &= Strings(856) & " " & EditTickFrm.Theme.Text & vbCrLf
                                     If EditTickFrm.Master.Text.Length > 0 Then BODY &= Strings(857) & " " & EditTickFrm.Master.Text & vbCrLf
-                                    If AssocUsr.PersonalInfo.FIO2.Length > 0 Then BODY &= Strings(709) & ": " & AssocUsr.PersonalInfo.FIO2 & vbCrLf
-                                    If AssocUsr.PersonalInfo.MobileTel.Length > 0 Then BODY &= Strings(270) & " " & AssocUsr.PersonalInfo.MobileTel & vbCrLf
-                                    If AssocUsr.PersonalInfo.Mail.Length > 0 Then BODY &= Strings(813) & " " & AssocUsr.PersonalInfo.Mail & vbCrLf
-                                    If AssocUsr.PersonalInfo.ICQ.Length > 0 Then BODY &= Strings(814) & " " & AssocUsr.PersonalInfo.ICQ & vbCrLf
+                                    If AssocUsr2.PersonalInfo.FIO2.Length > 0 Then BODY &= Strings(709) & ": " & AssocUsr2.PersonalInfo.FIO2 & vbCrLf
+                                    If AssocUsr2.PersonalInfo.MobileTel.Length > 0 Then BODY &= Strings(270) & " " & AssocUsr2.PersonalInfo.MobileTel & vbCrLf
+                                    If AssocUsr2.PersonalInfo.Mail.Length > 0 Then BODY &= Strings(813) & " " & AssocUsr2.PersonalInfo.Mail & vbCrLf
+                                    If AssocUsr2.PersonalInfo.ICQ.Length > 0 Then BODY &= Strings(814) & " " & AssocUsr2.PersonalInfo.ICQ & vbCrLf
                                     If Address.Length > 0 Then BODY &= Strings(815) & " " & Address & vbCrLf
 
 
@@ -213,7 +214,7 @@ Partial Friend Class UsrMessages
                                     If EditTickFrm.Comment2.Text.Length > 0 Then BODY &= Strings(522) & ": " & EditTickFrm.Comment2.Text
                                     If EditTickFrm.Comment.Text.Length > 0 Then BODY &= Strings(1104) & ": " & EditTickFrm.Comment.Text
 
-                                    Dim NewMail As New Mail(emailss, Strings(855) & " " & AssocUsr.Autorize.Client & vbCrLf & BODY, AssocUsr)
+                                    Dim NewMail As New Mail(emailss, Strings(855) & " " & AssocUsr2.Autorize.Client & vbCrLf & BODY, AssocUsr2)
                                     NewMail.Subject = "EldaTor. " & Strings(1090) & " " & SelectedItem.SubItems(0).Text
                                     Dim ThreadOBJ As New Threading.Thread(AddressOf NewMail.SendMail)
                                     ThreadOBJ.Start()
@@ -250,17 +251,17 @@ Partial Friend Class UsrMessages
                     If EditTickFrm.Master.Text <> CStr(EditTickFrm.Master.Tag) And MyParams.AutoEmailToMaster Then
                         Dim IndxOfMaster As Integer = FindMasterIndex(EditTickFrm.Master.Text)
                         If IndxOfMaster > -1 Then
-                            If Not IsNothing(AssocUsr) Then
-                                Dim Address As String = If(EditTickFrm.Address.Text.Trim.Length > 0, EditTickFrm.Address.Text, AssocUsr.PersonalInfo.Address)
+                            If Not IsNothing(AssocUsr2) Then
+                                Dim Address As String = If(EditTickFrm.Address.Text.Trim.Length > 0, EditTickFrm.Address.Text, AssocUsr2.PersonalInfo.Address)
                                 Dim BODY As String = ""
                                 If EditTickFrm.Theme.Text.Length > 0 Then BODY &= Strings(856) & " " & EditTickFrm.Theme.Text & vbCrLf
-                                If AssocUsr.PersonalInfo.FIO2.Length > 0 Then BODY &= Strings(709) & ": " & AssocUsr.PersonalInfo.FIO2 & vbCrLf
-                                If AssocUsr.PersonalInfo.MobileTel.Length > 0 Then BODY &= Strings(270) & " " & AssocUsr.PersonalInfo.MobileTel & vbCrLf
-                                If AssocUsr.PersonalInfo.Mail.Length > 0 Then BODY &= Strings(813) & " " & AssocUsr.PersonalInfo.Mail & vbCrLf
-                                If AssocUsr.PersonalInfo.ICQ.Length > 0 Then BODY &= Strings(814) & " " & AssocUsr.PersonalInfo.ICQ & vbCrLf
+                                If AssocUsr2.PersonalInfo.FIO2.Length > 0 Then BODY &= Strings(709) & ": " & AssocUsr2.PersonalInfo.FIO2 & vbCrLf
+                                If AssocUsr2.PersonalInfo.MobileTel.Length > 0 Then BODY &= Strings(270) & " " & AssocUsr2.PersonalInfo.MobileTel & vbCrLf
+                                If AssocUsr2.PersonalInfo.Mail.Length > 0 Then BODY &= Strings(813) & " " & AssocUsr2.PersonalInfo.Mail & vbCrLf
+                                If AssocUsr2.PersonalInfo.ICQ.Length > 0 Then BODY &= Strings(814) & " " & AssocUsr2.PersonalInfo.ICQ & vbCrLf
                                 If Address.Length > 0 Then BODY &= Strings(815) & " " & Address & vbCrLf
                                 If EditTickFrm.Comment2.Text.Length > 0 Then BODY &= Strings(522) & ": " & EditTickFrm.Comment2.Text
-                                Dim Mail As New Mail(MyParams.TicketsMasters.Item(IndxOfMaster).Email, Strings(855) & " " & AssocUsr.Autorize.Client & vbCrLf & BODY, AssocUsr)
+                                Dim Mail As New Mail(MyParams.TicketsMasters.Item(IndxOfMaster).Email, Strings(855) & " " & AssocUsr2.Autorize.Client & vbCrLf & BODY, AssocUsr2)
                                 Mail.Subject = "EldaTor. " & Strings(816) & " " & SelectedItem.SubItems(0).Text
                                 Mail.SendMail()
                             Else
@@ -269,7 +270,7 @@ Partial Friend Class UsrMessages
                                 If EditTickFrm.Address.Text.Length > 0 Then BODY &= Strings(815) & " " & EditTickFrm.Address.Text & vbCrLf
                                 If EditTickFrm.Comment2.Text.Length > 0 Then BODY &= Strings(522) & ": " & EditTickFrm.Comment2.Text
 
-                                Dim Mail As New Mail(MyParams.TicketsMasters.Item(IndxOfMaster).Email, EditTickFrm.Theme.Text & vbCrLf & EditTickFrm.Comment2.Text, Nothing)
+                                Dim Mail As New Mail(MyParams.TicketsMasters.Item(IndxOfMaster).Email, BODY, Nothing)
                                 Mail.Subject = "EldaTor. " & Strings(816) & " " & SelectedItem.SubItems(0).Text
                                 Mail.SendMail()
                             End If
@@ -291,7 +292,7 @@ Partial Friend Class UsrMessages
         Dim Index As Integer = 0
         Dim SelectedRowList As New List(Of ListViewItem)
         For Each STR As String In DataToAdd
-            If Usr.IndexOf(UsersArray(STR).Autorize.Client) < 0 Then
+            If Usr.IndexOf(STR) < 0 Then
                 Usr.Add(STR)
                 UsersFilter.Add(UsersArray(STR).Autorize.ShortGUID)
                 AllClients = False
