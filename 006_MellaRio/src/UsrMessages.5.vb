@@ -452,6 +452,7 @@ Partial Friend Class UsrMessages
     End Sub
 
     Private Sub УдалитьToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles УдалитьToolStripMenuItem.Click
+        Dim delForm As ProgressForm = Nothing
         Try
             If MsgBox(Strings(193), MsgBoxStyle.OkCancel) = MsgBoxResult.Ok Then
                 If IsNothing(SQLobj2) OrElse Not SQLobj2.isConnected Then
@@ -467,7 +468,7 @@ Partial Friend Class UsrMessages
 
                 Dim sqllist As List(Of String) = New List(Of String)
 
-                Dim delForm = New ProgressForm
+                delForm = New ProgressForm
                 ' NowClosing is cleared before the progress form appears. The loop below stops
                 ' when it becomes True while DoEvents runs.
                 NowClosing = False
@@ -522,6 +523,8 @@ Partial Friend Class UsrMessages
                 Cursor = Cursors.Default
             End If
         Catch ex As Exception
+            If Not IsNothing(delForm) Then delForm.Close() : delForm.Dispose()
+            Cursor = Cursors.Default
             ErrorToLog(ex, "", False, False)
             MsgBox3(ex)
         End Try
