@@ -392,10 +392,11 @@ Partial Class UsrMessages
         MasterIndex = FindMasterIndex(NextCli.SubItems(4).Text)
 
         If MasterIndex < 0 Then
+            AddSmsFRM.Dispose()
             Exit Sub
         End If
 
-        If MyParams.TicketsMasters(MasterIndex).Tel.Length < 3 Then Exit Sub
+        If MyParams.TicketsMasters(MasterIndex).Tel.Length < 3 Then AddSmsFRM.Dispose() : Exit Sub
 
         AddSmsFRM.ClientsBOX.Text = MyParams.TicketsMasters(MasterIndex).Tel
         AddSmsFRM.ManyUsersPanel.Visible = True
@@ -404,6 +405,7 @@ Partial Class UsrMessages
 
         ' Under Resume Next, Err holds only the most recent error, which is logged once here.
         If Err.Description.Length > 0 Then ErrorToLog(Err.GetException, "", False, False)
+        AddSmsFRM.Dispose()
     End Sub
 
 
