@@ -27,7 +27,7 @@ Namespace ZentaLia
                             NewCol.Tag = MyParams.TicketColumns(VibCurInd).ColumnID
                             'Проверяем индекс вывода относительно списка колонок
                             If MyParams.TicketColumns(VibCurInd).DisplayIndex < MsgsList.Columns.Count Then
-                                NewCol.DisplayIndex = MsgsList.Columns.Count
+                                NewCol.DisplayIndex = MyParams.TicketColumns(VibCurInd).DisplayIndex
                                 ' The settings entry is rewritten to the position actually given.
                                 MyParams.TicketColumns(VibCurInd).DisplayIndex = NewCol.DisplayIndex
                             Else

@@ -240,7 +240,7 @@ gotolable:
                         ch = BillingList.Columns.Add(MyParams.MoneyColumns.Item(i).ColumnName, MyParams.MoneyColumns.Item(i).Text)
                         ch.Tag = CObj(MyParams.MoneyColumns.Item(i).ColumnID)
                         If MyParams.MoneyColumns.Item(i).DisplayIndex < BillingList.Columns.Count Then
-                            ch.DisplayIndex = BillingList.Columns.Count
+                            ch.DisplayIndex = MyParams.MoneyColumns.Item(i).DisplayIndex
                             MyParams.MoneyColumns.Item(i).DisplayIndex = ch.DisplayIndex
                         Else
                             ch.DisplayIndex = BillingList.Columns.Count - 1
