@@ -128,11 +128,11 @@ Class WEBPersonalizeCopy
 
                     Dim Ftp As New FTPclient(MyFTPFolder, MyParams.WEB_FTP_Login, MyParams.WEB_FTP_Pass)
 
-                    ' Any error text from the constructor abandons the run. Exit Sub returns
-                    ' before the KillFilder cleanup and before Clobal_stop_timer is cleared.
+                    ' Any error text from the constructor abandons the run. Exit Select still
+                    ' reaches the KillFilder cleanup and the clearing of Clobal_stop_timer.
                     If Ftp.ErrText.Length > 1 Then
                         WriteToLog(Ftp.ErrText, False)
-                        Exit Sub
+                        Exit Select
                     End If
 
                     Dim FolderCreated As New List(Of String)
