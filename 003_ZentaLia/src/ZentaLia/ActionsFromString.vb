@@ -185,7 +185,7 @@ Public Class HTML_BG_Saver
             'Замена имени Ftp на то, что в паролях
             Dim RightWeb As String = ""
             If Add0.Length > 0 Then
-                RightWeb = Core.MyParams.WEBFolder.Replace(Add0, "")
+                RightWeb = Core.MyParams.WEBFolder.Remove(Core.MyParams.WEBFolder.LastIndexOf(Add0), Add0.Length)
             Else
                 RightWeb = Core.MyParams.WEBFolder
             End If
@@ -287,7 +287,7 @@ Public Class HTML_BG_Reader
                 'Замена имени Ftp на то, что в паролях
                 Dim RightWeb As String = ""
                 If Add0.Length > 0 Then
-                    RightWeb = Core.MyParams.WEBFolder.Replace(Add0, "")
+                    RightWeb = Core.MyParams.WEBFolder.Remove(Core.MyParams.WEBFolder.LastIndexOf(Add0), Add0.Length)
                 Else
                     RightWeb = Core.MyParams.WEBFolder
                 End If

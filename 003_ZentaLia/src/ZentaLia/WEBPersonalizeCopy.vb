@@ -118,8 +118,9 @@ Class WEBPersonalizeCopy
 
                     Dim MyFTPFolder As String = ""
                     If Site.Length > 0 Then
-                        ' Guarded because String.Replace throws when the string to find is empty.
-                        MyFTPFolder = MyParams.WEBFolder.Replace(Site, "")
+                        ' Guarded because an empty folder name has nothing to remove. Only the last
+                        ' occurrence, the folder itself, is removed, so the host name stays whole.
+                        MyFTPFolder = MyParams.WEBFolder.Remove(MyParams.WEBFolder.LastIndexOf(Site), Site.Length)
                     Else
                         MyFTPFolder = MyParams.WEBFolder
                     End If

@@ -27,7 +27,7 @@ Class WEB_Uploader
             WriteToLog("Uploading FTP WEB from '" & BILL_DIR & "\web\' to '" & st & "'", False)
             Dim host As String = ""
             If st.Length > 0 Then
-                host = WEB_PATH.Replace(st, "")
+                host = WEB_PATH.Remove(WEB_PATH.LastIndexOf(st), st.Length)
             Else
                 host = WEB_PATH
             End If
