@@ -3,7 +3,7 @@ Namespace ZentaLia
 Partial Class WaitForExit
 
     ''' <summary>
-    ''' Fires every 100 ms on a thread-pool thread from construction on, hence the Invoke.
+    ''' Fires every 100 ms on a thread-pool thread from construction until the form closes, hence the Invoke.
     ''' </summary>
     Dim MyTimer As New Threading.Timer(AddressOf MyTimer_Tick, New AutoResetEvent(False), 100, 100)
     Private Sub MyTimer_Tick(ByVal stateInfo As Object)
@@ -23,6 +23,18 @@ Partial Class WaitForExit
         InitializeComponent()
 
         ' Add any initialization after the InitializeComponent() call.
+    End Sub
+
+    Private Sub WaitForExit_Shown(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Shown
+        MyTimer.Change(100, 100)
+    End Sub
+
+    Private Sub WaitForExit_FormClosed(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.FormClosed
+        MyTimer.Change(Timeout.Infinite, Timeout.Infinite)
+    End Sub
+
+    Private Sub WaitForExit_Disposed(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Disposed
+        MyTimer.Dispose()
     End Sub
 
     Private Sub PictureBox2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles PictureBox2.Click
