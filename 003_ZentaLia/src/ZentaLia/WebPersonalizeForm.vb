@@ -106,18 +106,18 @@ Public Class WebPersonalizeForm
         On Error Resume Next
         EnableDoubleBuffer(ClearObject)
         ' Tags are set before the images load because FromFile reads the path from the tag.
-        ' Image.FromFile keeps the file open while the image is in use.
+        ' Each image is shown as an in-memory copy, so the file is not kept open.
         LogonImg.tag = MyParams.WebPersonalize.LogonImg
         MainImg.tag = MyParams.WebPersonalize.MainImg
         favicon.tag = MyParams.WebPersonalize.Favicon
         If IO.File.Exists(MyParams.WebPersonalize.LogonImg) Then
-            LogonImg.Image = Drawing.Image.FromFile(LogonImg.tag)
+            LogonImg.Image = LoadImageCopy(CStr(LogonImg.tag))
         End If
         If IO.File.Exists(MyParams.WebPersonalize.MainImg) Then
-            MainImg.Image = Drawing.Image.FromFile(MainImg.tag)
+            MainImg.Image = LoadImageCopy(CStr(MainImg.tag))
         End If
         If IO.File.Exists(MyParams.WebPersonalize.Favicon) Then
-            favicon.Image = Drawing.Image.FromFile(favicon.tag)
+            favicon.Image = LoadImageCopy(CStr(favicon.tag))
         End If
 
         StaticPages.tag = MyParams.WebPersonalize.StaticPages
@@ -136,6 +136,12 @@ Public Class WebPersonalizeForm
         PortalName.Text = MyParams.PortalName
         WEB_Basement.Text = MyParams.WEB_Basement
     End Sub
+
+    Private Shared Function LoadImageCopy(ByVal path As String) As Drawing.Image
+        Using img As Drawing.Image = Drawing.Image.FromFile(path)
+            Return New Bitmap(img)
+        End Using
+    End Function
 
     Private Sub Button1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button1.Click
         LoadPicture(MainImg, "")
@@ -156,7 +162,7 @@ Public Class WebPersonalizeForm
         If myPath.Length = 0 Then Return True
         ' A rejected file clears the tag, image and text together, so nothing from the program's
         ' own web folder can be saved.
-        If (My.Application.Info.DirectoryPath & "\web").Replace("\\", "\") = myPath Then
+        If String.Equals((My.Application.Info.DirectoryPath & "\web").Replace("\\", "\"), myPath, StringComparison.OrdinalIgnoreCase) Then
             Obj.tag = ""
             Obj.image = Nothing
             Obj.text = ""
@@ -267,7 +273,7 @@ Public Class WebPersonalizeForm
         myPath = Obj.tag
         ' Button8_Click always ends the folder in "\", so both folders here get a trailing "\"
         ' before comparing.
-        If (My.Application.Info.DirectoryPath & "\web").Replace("\\", "\") & "\" = myPath Then
+        If String.Equals((My.Application.Info.DirectoryPath & "\web").Replace("\\", "\") & "\", CStr(myPath), StringComparison.OrdinalIgnoreCase) Then
             Obj.tag = ""
             Obj.image = Nothing
             Obj.text = ""
