@@ -65,18 +65,19 @@ Partial Class AddIP
                 'обработка
                 For i As Integer = ips(0) To ips2(0)
                     Dim lastiP_2 As Integer = ips2(1)
+                    If i <> ips2(0) Then lastiP_2 = 255
                     For i2 As Integer = ips(1) To lastiP_2
                         Dim LastIP_3 As Integer = ips2(2)
                         ' The third octet may only run to the end address's value in the last
                         ' second-octet block. Every earlier block runs to 255.
-                        If i2 <> ips2(1) Then
+                        If i <> ips2(0) Or i2 <> ips2(1) Then
                             LastIP_3 = 255
                         End If
                         For i3 As Integer = ips(2) To LastIP_3
                             Dim LastIP_4 As Integer = ips2(3)
                             ' The same rule applies one level down: only the final third-octet
                             ' block stops at the end address's last octet.
-                            If i3 <> ips2(2) Then
+                            If i <> ips2(0) Or i2 <> ips2(1) Or i3 <> ips2(2) Then
                                 LastIP_4 = 255
                             End If
                             For i4 As Integer = ips(3) To LastIP_4
@@ -105,13 +106,13 @@ Partial Class AddIP
                                     GoTo c
                                 End If
                             Next
-                            ' After the first pass, inner octets restart from 2, not from the
+                            ' After the first pass, inner octets restart from 0, not from the
                             ' start address's value.
-                            ips(3) = "2"
+                            ips(3) = "0"
                         Next
-                        ips(2) = "2"
+                        ips(2) = "0"
                     Next
-                    ips(1) = "2"
+                    ips(1) = "0"
                 Next
             Else
                 'одиночное добавление
@@ -119,6 +120,7 @@ Partial Class AddIP
                 AddintionalMAC.Add(IP.MacText.Text)
                 AddintionalComments.Add(IP.CommentText.Text)
                 AddintionalCreationDate.Add(Now)
+                AddintionalLastactivityDate.Add(Nothing)
                 AdditionalGUIDs.Add(0)
                 If Me.BackLink.SelectedUsers.Count > 0 Then
                     Me.Acc_Indixes.Add(Me.BackLink.SelectedUsers(0).Autorize.AccsMAX)
@@ -142,14 +144,23 @@ c:
     End Sub
     Private Sub CheckIPandMAC()
         For i As Integer = AddintionalIP.Count - 1 To 0 Step -1
-            For i2 As Integer = AddintionalIP.Count - 1 To 0 Step -1
+            For i2 As Integer = AddintionalIP.Count - 1 To i + 1 Step -1
 
                 ' Two entries clash if they have the same IP, or the same non-empty MAC. Empty
                 ' MACs never count as duplicates.
                 If (AddintionalIP(i) = AddintionalIP(i2) Or _
                 (AddintionalMAC(i) = AddintionalMAC(i2) And AddintionalMAC(i).Length > 0)) And i <> i2 Then
-                    AddintionalIP.RemoveAt(i2)
-                    AddintionalMAC.RemoveAt(i2)
+                    ' The later entry is kept: the earlier one is removed from every list.
+                    AddintionalIP.RemoveAt(i)
+                    AddintionalMAC.RemoveAt(i)
+                    AddintionalComments.RemoveAt(i)
+                    If i < AddintionalLogins.Count Then AddintionalLogins.RemoveAt(i)
+                    If i < AddintionalPasss.Count Then AddintionalPasss.RemoveAt(i)
+                    AddintionalCreationDate.RemoveAt(i)
+                    AddintionalLastactivityDate.RemoveAt(i)
+                    AdditionalGUIDs.RemoveAt(i)
+                    Acc_Indixes.RemoveAt(i)
+                    Exit For
                 End If
             Next
         Next
@@ -168,9 +179,9 @@ c:
         ' once.
         GlobalEnterDown = False
         Timer1.Enabled = True
-        ' In the 5-column layout, column 2 holds the IP, so the default sort uses it as the key.
+        ' In the 5-column layout, column 0 holds the IP, so the default sort uses it as the key.
         If Me.IPList.Columns.Count = 5 Then
-            ColSort = 2
+            ColSort = 0
         End If
     End Sub
     Private Sub IPList_ColumnClick(ByVal sender As Object, ByVal e As System.Windows.Forms.ColumnClickEventArgs) Handles IPList.ColumnClick
@@ -260,11 +271,15 @@ c:
             ' With nothing selected, this declares an empty array and nothing is removed.
             Dim array(IPList.SelectedIndices.Count - 1) As Integer
             IPList.SelectedIndices.CopyTo(array, 0)
+            For i As Integer = 0 To array.Length - 1
+                array(i) = AccIndixes(array(i))
+            Next
+            System.Array.Sort(array)
             IPList.BeginUpdate()
             For i As Integer = array.Length - 1 To 0 Step -1
-                ' Selected rows are display positions. Each one is mapped through AccIndixes
-                ' before removing from the lists.
-                Dim index As Integer = AccIndixes(array(i))
+                ' Selected rows are display positions. Each one was mapped through AccIndixes
+                ' and sorted before removing from the lists.
+                Dim index As Integer = array(i)
                 AddintionalIP.RemoveAt(index)
                 AddintionalMAC.RemoveAt(index)
                 AddintionalMAC2.RemoveAt(index)
@@ -372,7 +387,7 @@ c:
                     If Not IsNothing(TF) Then ToUser.Billing.Tarif = TF
                     Dim GI As Settings.GroupInfo = FindGroupIndex(BackLink.GroupsBOX.Text)
                     If Not IsNothing(GI) Then ToUser.Billing.Group = GI
-                    AddintionalMAC(IPList.SelectedIndices(i)) = GetMac(AddintionalIP(IPList.SelectedIndices(i)), ToUser, True, Nothing)
+                    AddintionalMAC(AccIndixes(IPList.SelectedIndices(i))) = GetMac(AddintionalIP(AccIndixes(IPList.SelectedIndices(i))), ToUser, True, Nothing)
                 Next
             End If
         Catch ex As Exception
@@ -409,8 +424,8 @@ c:
         ' With no entries this declares an empty array, and AccIndixes ends up empty.
         Dim items(AddintionalIP.Count - 1) As SortArr
         Dim TypeSort As String = ""
-        ' The 3-column layout is IP, MAC, comment. The 5-column layout is login, password, IP,
-        ' MAC, comment. Column numbers here must follow that order.
+        ' The 3-column layout is IP, MAC, comment. The 5-column layout is IP, MAC, comment,
+        ' login, password. Column numbers here must follow that order.
         If IPList.Columns.Count = 3 Then
             Select Case ColSort
                 Case 0
@@ -424,13 +439,13 @@ c:
         Else
             Select Case ColSort
                 Case 0
-                    TypeSort = "STR"
+                    TypeSort = "INT"
                 Case 1
-                    TypeSort = "STR"
+                    TypeSort = "INT"
                 Case 2
-                    TypeSort = "INT"
+                    TypeSort = "STR"
                 Case 3
-                    TypeSort = "INT"
+                    TypeSort = "STR"
                 Case 4
                     TypeSort = "STR"
             End Select
@@ -453,15 +468,15 @@ c:
             Else
                 Select Case ColSort
                     Case 0
-                        items(i).val_str = AddintionalLogins(i)
-                    Case 1
-                        items(i).val_str = AddintionalPasss(i)
-                    Case 2
                         items(i).val_int = ConvertIPtoINT2(AddintionalIP(i))
-                    Case 3
+                    Case 1
                         items(i).val_int = MACtoLong(AddintionalMAC(i))
-                    Case 4
+                    Case 2
                         items(i).val_str = AddintionalComments(i)
+                    Case 3
+                        items(i).val_str = AddintionalLogins(i)
+                    Case 4
+                        items(i).val_str = AddintionalPasss(i)
 
                 End Select
             End If
