@@ -78,7 +78,7 @@ Partial Public Class API
             Next
             ' Field 66 is negated before being passed.
             NewUser.Status = New Client.StatusInfo(CBool(ttTEMP(3)), CBool(ttTEMP(98)), NewUser, ttTEMP(6), Not CBool(ttTEMP(66)),
-                                                   CInt(_In), CInt(_Out), CInt(ttTEMP(68)), CInt(ttTEMP(69)), CBool(ttTEMP(171)))
+                                                   _In, _Out, CInt(ttTEMP(68)), CInt(ttTEMP(69)), CBool(ttTEMP(171)))
             Dim ConS As New List(Of Client.BillingInfo.ConnectedServiceInfo)
             Dim lCon = Strings.Split(ttTEMP(65), "/\")
             For Each _temp In lCon
@@ -258,9 +258,7 @@ Partial Public Class API
                                             hLue = CInt(yyyValue(1))
                                         Case FieldTypeInfo.GPS_Coords, FieldTypeInfo.IP_Address, FieldTypeInfo.MAC_Address
                                             hLue = yyyValue(1)
-                                        Case FieldTypeInfo.File
-                                            hLue = CSng(yyyValue(1).Replace(Core.BadDecimalSeparator, Core.GoodDecimalSeparator))
-                                        Case FieldTypeInfo.Stock, FieldTypeInfo.Traffic
+                                        Case FieldTypeInfo.Stock, FieldTypeInfo.Traffic, FieldTypeInfo.File
                                             ' A Stock value has the form name||id||amount. The
                                             ' id and amount are taken only when there are
                                             ' exactly 3 parts and both are numeric; otherwise

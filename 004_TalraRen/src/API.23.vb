@@ -36,8 +36,8 @@ Partial Public Class API
             Friend _BlockReason As BlockReasonType = BlockReasonType.NoBlock
             Friend _DelayedFeeBlockReason As DelayedFeeBlockReasonType = DelayedFeeBlockReasonType.Allowed
             Private _HostName As String = ""
-            Private _CurrentSpeedIn As Integer
-            Private _CurrentSpeedOut As Integer
+            Private _CurrentSpeedIn As Long
+            Private _CurrentSpeedOut As Long
             Private _CurrentSpeedLimitIn As Integer
             Private _CurrentSpeedLimitOut As Integer
 
@@ -208,14 +208,14 @@ Partial Public Class API
                     Return ret
                 End Get
             End Property
-            Public ReadOnly Property CurrentSpeedIn() As Integer
+            Public ReadOnly Property CurrentSpeedIn() As Long
                 Get
                     Parent.CheckRefresh()
                     Return _CurrentSpeedIn
                 End Get
             End Property
 
-            Public ReadOnly Property CurrentSpeedOut() As Integer
+            Public ReadOnly Property CurrentSpeedOut() As Long
                 Get
                     Parent.CheckRefresh()
                     Return _CurrentSpeedOut
@@ -276,12 +276,12 @@ Partial Public Class API
             End Property
 
             ''' <summary>
-            ''' The parameters are positional, and several share a type: four Integers for speeds
-            ''' and limits, and several Booleans. Swapping two of them compiles without warning.
+            ''' The parameters are positional, and several share a type: two Longs for speeds, two Integers
+            ''' for limits, and several Booleans. Swapping two of them compiles without warning.
             ''' BlockReason, DelayedFeeBlockReason and RecomendedPay are not among them.
             ''' </summary>
-            Friend Sub New(ByVal IsConnected_ As Boolean, ByVal isWebAutorized_ As Boolean, ByVal Parent_ As Client, ByVal HostName_ As String, ByVal Blocked_ As Boolean, ByVal CurrentSpeedIn_ As Integer, _
-                ByVal CurrentSpeedOut_ As Integer, ByVal CurrentSpeedLimitIn_ As Integer, ByVal CurrentSpeedLimitOut_ As Integer, ByVal IsTemporaryAccess_ As Boolean)
+            Friend Sub New(ByVal IsConnected_ As Boolean, ByVal isWebAutorized_ As Boolean, ByVal Parent_ As Client, ByVal HostName_ As String, ByVal Blocked_ As Boolean, ByVal CurrentSpeedIn_ As Long, _
+                ByVal CurrentSpeedOut_ As Long, ByVal CurrentSpeedLimitIn_ As Integer, ByVal CurrentSpeedLimitOut_ As Integer, ByVal IsTemporaryAccess_ As Boolean)
                 _IsWebAutorized = isWebAutorized_
                 _IsConnected = IsConnected_
                 Parent = Parent_
