@@ -224,7 +224,7 @@ Partial Public Class API
             End If
 
             If ParamLogin.Length > 105 Then
-                NoPayAtLastDays = CSng(ParamLogin(105))
+                NoPayAtLastDays = CSng(ParamLogin(105).Replace(BadDecimalSeparator, GoodDecimalSeparator))
             End If
 
             ' Field 4 holds the tariff's numeric identifier. The tariff is created before its
@@ -309,7 +309,7 @@ Partial Public Class API
             Dim MonthTraf As Tariff.BillingInfo.MonthLimitsInfo = New Tariff.BillingInfo.MonthLimitsInfo(Nothing, NewTarif, 0, 0, 0, 0, 0, 0, False, False)
             If Not IsNothing(SessionlimitsStr) Then
                 ' If this check fails, the all-zero MonthTraf built above is kept.
-                If SessionlimitsStr.Length > 9 Then
+                If SessionlimitsStr.Length > 10 Then
                     ' Parts are passed out of their stored order (0,5,6,4,2,3,1,10,9). Match them
                     ' to the constructor parameters by position, not by index.
                     MonthTraf = New Tariff.BillingInfo.MonthLimitsInfo(SessionlimitsStr(0).Replace(BadDecimalSeparator, GoodDecimalSeparator), NewTarif, SessionlimitsStr(5), SessionlimitsStr(6), SessionlimitsStr(4).Replace(BadDecimalSeparator, GoodDecimalSeparator), SessionlimitsStr(2), SessionlimitsStr(3), SessionlimitsStr(1), SessionlimitsStr(10), SessionlimitsStr(9))
@@ -320,7 +320,7 @@ Partial Public Class API
             Dim DayTraf As Tariff.BillingInfo.DayLimitsInfo = New Tariff.BillingInfo.DayLimitsInfo(Nothing, NewTarif, 0, 0, 0, 0, 0, 0, False)
             If Not IsNothing(SessionlimitsStr) Then
                 ' If this check fails, the all-zero DayTraf built above is kept.
-                If SessionlimitsStr.Length > 5 Then
+                If SessionlimitsStr.Length > 9 Then
                     DayTraf = New Tariff.BillingInfo.DayLimitsInfo(SessionlimitsStr(0).Replace(BadDecimalSeparator, GoodDecimalSeparator), NewTarif, SessionlimitsStr(5), SessionlimitsStr(6), SessionlimitsStr(4).Replace(BadDecimalSeparator, GoodDecimalSeparator), SessionlimitsStr(2), SessionlimitsStr(3), SessionlimitsStr(1), SessionlimitsStr(9))
                 End If
             End If
