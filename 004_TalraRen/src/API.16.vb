@@ -141,7 +141,7 @@ Partial Public Class API
         ''' refresh time and reloads that parent.
         ''' </summary>
         Private Sub CheckRefresh()
-            If Me.API_Parent.AutoUpdate = True Then
+            If IsNothing(Me.API_Parent) = False AndAlso Me.API_Parent.AutoUpdate = True Then
                 Dim LastRefresh As DateTime
 
                 If TypeOf Me._Parent Is Tariff Then
@@ -239,12 +239,13 @@ Partial Public Class API
 
                 For FirstSplitPart1 As Short = FirstSplit(0) To EndSplit(0)
                     Dim p1End As Byte = EndSplit(1)
+                    If FirstSplitPart1 <> EndIPval(0) Then p1End = 255
                     For FirstSplitPart2 As Short = FirstSplit(1) To p1End
                         Dim p2End As Byte = EndSplit(2)
-                        If FirstSplitPart2 <> EndIPval(1) Then p2End = 255
+                        If FirstSplitPart1 <> EndIPval(0) Or FirstSplitPart2 <> EndIPval(1) Then p2End = 255
                         For FirstSplitPart3 As Short = FirstSplit(2) To p2End
                             Dim p3End As Byte = EndSplit(3)
-                            If FirstSplitPart3 <> EndIPval(2) Then p3End = 255
+                            If FirstSplitPart1 <> EndIPval(0) Or FirstSplitPart2 <> EndIPval(1) Or FirstSplitPart3 <> EndIPval(2) Then p3End = 255
                             For FirstSplitPart4 As Short = FirstSplit(3) To p3End
                                 ' Fourth octets 0 and 1 are skipped in every block the range
                                 ' crosses, not only the first one, so each block gives up two
