@@ -225,6 +225,7 @@ Partial Public Class API
                 _PayIfActive = PayIfActive_
                 _MinTrafficForSubscriptionFee = MinTrafficForSubscriptionFee_
                 _PartialFee = PartialFee_
+                _PayIfStoped = PayIfStoped_
                 _TariffFeeDay = TariffFeeDay_
                 _BlockIfNoMoneyToFee = BlockIfNoMoneyToFee_
                 _AfterLeaveTariffRecalculateBalance = AfterLeaveTariffRecalculateBalance_
@@ -384,13 +385,14 @@ Partial Public Class API
                 If Core.CheckIP(FirstIP, False) = False Then Throw New Exception("Bad first IP!")
                 If Core.CheckIP(LastIP, False) = False Then Throw New Exception("Bad last IP!")
                 If Core.CheckIP(FirstIP, False) = True And Core.CheckIP(LastIP, False) = True Then
-                    If Core.ConvertIPtoLong(FirstIP) >= Core.ConvertIPtoLong(LastIP) Then Throw New Exception("First IP cannot be greater than last IP!")
+                    If Core.ConvertIPtoLong(FirstIP) > Core.ConvertIPtoLong(LastIP) Then Throw New Exception("First IP cannot be greater than last IP!")
                 End If
 
                 Dim R As Long = _Parent.API_Parent.SetTariffData(_Parent._GUID, TariffClassInfo.Automatization, TariffAutomatizationSetDataInfo.Add_AutoAddRanges, FirstIP & "||" & LastIP)
                 ' A reply above 10000 is taken as the new range's GUID, and only then is the
                 ' tariff reloaded so that AutoAddRanges includes the range.
                 If R > 10000 Then _Parent.API_Parent.RefreshMe(_Parent, False)
+                If R <= 10000 Then Return Nothing
 
                 ' The reply value becomes the range's GUID, and RemoveAutoAddClientsRange later
                 ' identifies the range by it.
