@@ -454,6 +454,7 @@ Partial Public Class API
                 _LocalInterface = LocalInterface_
                 _BallancingInterface = BallancingInterface_
                 _Parent = Parent_
+                _Information = Information_
             End Sub
         End Class
 
