@@ -103,15 +103,18 @@ Partial Public Class API
                 If FirstIPcorect = False Then Throw New Exception("Bad first IP!")
                 If LastIPcorect = False Then Throw New Exception("Bad last IP!")
                 If FirstIPcorect = True And LastIPcorect = True Then
-                    If ConvertIPtoLong(FirstIP) >= ConvertIPtoLong(LastIP) Then Throw New Exception("First IP cannot be greater than last IP!")
+                    If ConvertIPtoLong(FirstIP) > ConvertIPtoLong(LastIP) Then Throw New Exception("First IP cannot be greater than last IP!")
                 End If
 
                 ' Both ends go in one string joined by LimiterForAddCommads. Here SetGroupData's
                 ' result is used as the new range's id, not as a success flag.
                 Dim _GUID = _Parent.API_Parent.SetGroupData(_Parent._GUID, GroupClassInfo.Automatization, GroupAutomatizationSetDataInfo.Add_AutoAddRanges, FirstIP & LimiterForAddCommads & LastIP)
-                ' The group is refreshed only when the returned id is above DefLimit.
+                ' The group is refreshed only when the returned id is above DefLimit; any other
+                ' reply is a refused range, and no range is returned.
                 If _GUID > DefLimit Then
                     _Parent.API_Parent.RefreshMe(_Parent)
+                Else
+                    Return Nothing
                 End If
                 Return New IPRange(FirstIP, LastIP, _GUID, _Parent, _Parent.API_Parent)
             End Function
