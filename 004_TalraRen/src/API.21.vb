@@ -764,10 +764,10 @@ Partial Public Class API
         End Function
 
         Public Function Remove() As Boolean
-            ' Dispose runs whatever RemoveClient returns, so after Remove the object is cleared
-            ' even when the server call reported failure.
+            ' Dispose runs only when RemoveClient reports success, so a failed server call leaves
+            ' the object intact.
             Remove = API_Parent.RemoveClient(_GUID)
-            Me.Dispose() 'Удаляем ссылки       
+            If Remove Then Me.Dispose() 'Удаляем ссылки       
         End Function
 
         Public Function Delete() As Boolean
@@ -825,7 +825,7 @@ Partial Public Class API
                                    Optional ByVal Password As String = "", Optional ByVal Comment As String = "") As Boolean
                 ' Only the server's answer decides whether a local entry is created. On False,
                 ' nothing is added and False is returned.
-                Dim AddAcc As Boolean = Parent.API_Parent.AddAccount(Parent._GUID, IP, MAC, Login, Password, "")
+                Dim AddAcc As Boolean = Parent.API_Parent.AddAccount(Parent._GUID, IP, MAC, Login, Password, Comment)
                 If AddAcc Then
                     ' The index argument is evaluated before the Add, so the new entry's index
                     ' equals the previous account count. With two accounts already present, the

@@ -199,7 +199,7 @@ Partial Public Class API
             If IP.Length = 0 And MAC.Length = 0 And Login.Length = 0 And Password.Length = 0 Then Throw New Exception("Please input IP or MAC or Login or Password!")
             Dim sb As New Text.StringBuilder
             Dim RequestID As Long = GetRandomString(16, 0, 1, 2, 3, 4, 5, 6, 7, 8, 9)
-            AddArgsToString(sb, RequestID, ClientGUID, IP, MAC, Login, Password)
+            AddArgsToString(sb, RequestID, ClientGUID, IP, MAC, Login, Password, Comment)
             SVC_Connector.Send("ADD_AUTORIZATION_ACCOUNT" & ChrW(1) & sb.ToString, Nothing)
             Return GetWaiter(RequestID, False, False, False)(2)
         Catch ex As Exception

@@ -208,7 +208,7 @@ Partial Module FindIndexCore
     End Function
 
     ''' <summary>
-    ''' No match returns 0, the same value as a match on the first account.
+    ''' No match returns -1.
     ''' </summary>
     Friend Function FindAccIndex2(USR As User, Acc As Integer) As Integer
         Try
@@ -220,7 +220,7 @@ Partial Module FindIndexCore
         Catch ex As Exception
             ErrorToLog(ex, "", False, False, False)
         End Try
-        Return 0
+        Return -1
     End Function
 
     Friend Function FindIPIndex(Usr As User, IP As Integer,
