@@ -303,6 +303,7 @@ Partial Public Class API
         Friend _AllowedIP As String = ""
         Public Property AllowedIP As String
             Get
+                CheckRefresh()
                 Return _AllowedIP
             End Get
             Set(value As String)
@@ -321,25 +322,25 @@ Partial Public Class API
                 Return _LinkedTariffs.AsReadOnly
             End Get
             Set(value As ObjectModel.ReadOnlyCollection(Of Tariff))
-                ' Both lists are cleared before the loop, so value must not be Nothing. A null
-                ' collection throws after the cached links are already gone.
-                _LinkedTariffsArr.Clear()
-                _LinkedTariffs.Clear()
+                ' The new links are collected into local lists first, so value must not be Nothing.
+                ' The cached links are replaced only after the server accepts the write.
+                Dim arr As New List(Of Long)
+                Dim lst As New List(Of Tariff)
                 Dim l As New StringBuilder
                 For Each m As Tariff In value
-                    If m._GUID = _GUID Then Continue For
-                    ' _LinkedTariffsArr holds the GUIDs of _LinkedTariffs in the same order, and
+                    ' arr holds the GUIDs of lst in the same order, and
                     ' this array is what is sent to the server.
-                    _LinkedTariffsArr.Add(m._GUID)
-                    _LinkedTariffs.Add(m)
+                    arr.Add(m._GUID)
+                    lst.Add(m)
                     AddArgsToString(l, m._GUID)
                 Next
-                Dim v As Boolean = API_Parent.SetCashierData(_GUID, CashierParamsInfo.LinkedTariffs, _LinkedTariffsArr)
+                Dim v As Boolean = API_Parent.SetCashierData(_GUID, CashierParamsInfo.LinkedTariffs, arr)
                 If v Then
                     CheckRefresh()
-                Else
                     _LinkedTariffsArr.Clear()
+                    _LinkedTariffsArr.AddRange(arr)
                     _LinkedTariffs.Clear()
+                    _LinkedTariffs.AddRange(lst)
                 End If
             End Set
         End Property
@@ -361,8 +362,8 @@ Partial Public Class API
                 Dim v As Boolean = API_Parent.SetCashierData(_GUID, CashierParamsInfo.LinkedGroups, value)
                 If v Then
                     CheckRefresh()
-                Else
                     _LinkedGroups.Clear()
+                    _LinkedGroups.AddRange(value)
                 End If
             End Set
         End Property
