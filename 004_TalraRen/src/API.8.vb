@@ -9,9 +9,9 @@ Partial Public Class API
             ' The request ID is 16 random decimal digits parsed into a Long. At most 19 digits
             ' fit, so it cannot overflow. GetWaiter uses it to match the reply to this request.
             Dim RequestID As Long = GetRandomString(16, 0, 1, 2, 3, 4, 5, 6, 7, 8, 9)
-            ' Every type except AddInterval changes one field of an existing interval, identified
-            ' by TimeInterval._GUID.
-            If SpeedAndTimeIntervalType <> SpeedAndTimeIntervalType.AddInterval Then
+            ' Every type except AddInterval and RemoveInterval changes one field of an existing
+            ' interval, identified by TimeInterval._GUID.
+            If SpeedAndTimeIntervalType <> SpeedAndTimeIntervalType.AddInterval And SpeedAndTimeIntervalType <> SpeedAndTimeIntervalType.RemoveInterval Then
                 If SpeedAndTimeIntervalType = SpeedAndTimeIntervalType.StartHour Or SpeedAndTimeIntervalType = SpeedAndTimeIntervalType.EndHour Then
                     ' Int only truncates for the range checks; the untouched Value is what gets
                     ' sent. For example, 23.7 passes as 23, but 23.7 goes to the service.
