@@ -72,6 +72,10 @@ Public Class CustomMSG
                 Dim aTimer As Timer = New Timer()
                 aTimer.Interval = 1000
                 AddHandler aTimer.Tick, Sub(a, b) aTimer_Tick()
+                AddHandler Me.FormClosed, Sub(a, b)
+                                              aTimer.Stop()
+                                              aTimer.Dispose()
+                                          End Sub
                 aTimer.Enabled = True
             End If
         Catch ex As Exception
