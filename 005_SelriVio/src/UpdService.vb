@@ -56,6 +56,8 @@ Friend Class UpdService
                 g.DrawString(WatermarkStr, fnt, Brushes.White, 0, 0) 'Draw the text.
                 g.ResetTransform() ' сбрасываем трансформацию
             End If
+            fnt.Dispose()
+            g.Dispose()
             PictureBox1.Image = bmp
         Catch ex As Exception
 
