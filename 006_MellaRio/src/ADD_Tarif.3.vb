@@ -103,8 +103,9 @@ Partial Friend Class ADD_Tarif
 
 
                 ' Tag(0) is the service GUID, Tag(1) picks the event (0 to 3) and Tag(2) picks the
-                ' first list when 0, else the second. Items whose GUID matches no service are
-                ' skipped.
+                ' first list when 0, else the second; leaving the tariff the other way round (its
+                ' second list holds the services turned on, the "+" rows). Items whose GUID
+                ' matches no service are skipped.
                 For Each lvi As ListViewItem In ServicesList.Items
                     Dim add As CustomServiceInfo = FindServiceIndexFromGUID(lvi.Tag(0))
                     If IsNothing(add) = False Then
@@ -305,7 +306,7 @@ Partial Friend Class ADD_Tarif
 
             End Try
 
-            NewTariff.UseFriendlyAccess = UseFriendlyAccess.Checked
+            If FriendlyBOX.Text.Length > 0 Then NewTariff.UseFriendlyAccess = UseFriendlyAccess.Checked Else NewTariff.UseFriendlyAccess = False
             Dim FindFriendly As CustomServiceInfo = FindServiceIndex(FriendlyBOX.Text)
             If IsNothing(FindFriendly) = False Then NewTariff.LinkedFriendlyAccess = FindFriendly.GUID Else NewTariff.LinkedFriendlyAccess = -1
 
