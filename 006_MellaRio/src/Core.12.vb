@@ -337,8 +337,8 @@ Partial Module Core
                         End If
                     ElseIf MainFRM.CondOr.Checked Then
                         Return False
-                    Else
-                        Return GoodConds = CountConds
+                    ElseIf GoodConds = CountConds Then
+                        Return False
                     End If
                 ElseIf MainFRM.CondOr.Checked Then
                     '===== ИЛИ
@@ -448,8 +448,10 @@ Partial Module Core
                 End If
 1:
                 ' Asterisks typed by the operator are dropped so that Contains does not look for
-                ' them literally. When OnlyAlternativeSearch is set, the text is kept as it is.
-                If OnlyAlternativeSearch = False Then FilterUsers = FilterUsers.Trim("*")
+                ' them literally. When OnlyAlternativeSearch is set, the text is kept as it is,
+                ' apart from the asterisks added at label 2.
+                If OnlyAlternativeSearch = False Or IsWilds Then FilterUsers = FilterUsers.Trim("*")
+                If IsWilds Then CurFilterUsers = CurFilterUsers.Trim("*")
 
                 ' CountVar must advance exactly once per variant on every path, so that
                 ' AlternateSearch(CountVar) and FromVariant stay in line with FilterVariant. The
@@ -562,7 +564,7 @@ Partial Module Core
                         Return True
                     End If
 
-                    Dim SearchingArr As String() = FilterUsers.Replace("Ё", "Е").Replace("-", " ").Substring(1, FilterUsers.Length - 2).Split(New Char() {" "c, ","c}, StringSplitOptions.RemoveEmptyEntries)
+                    Dim SearchingArr As String() = FilterUsers.Replace("Ё", "Е").Replace("-", " ").Split(New Char() {" "c, ","c}, StringSplitOptions.RemoveEmptyEntries)
                     If SearchingArr.Length > 1 Then
                         Dim s0 As String = Join(USR.PersonalInfo.Address.ToUpper.Split(New Char() {" "c, ","c}, StringSplitOptions.RemoveEmptyEntries), " ") & " "
                         Dim FindCount = 0
