@@ -90,11 +90,15 @@ Partial Module Core
         If FilePath.Length < 4 Then Return ""
 
         Dim FS As New FileStream(FilePath, FileMode.Open, FileAccess.Read, FileShare.Read)
-        Dim BinR As New BinaryReader(FS)
-        ' Zero-length files give an empty array. Files of 2 GB or more overflow CInt.
-        Dim reslt(CInt(FS.Length) - 1) As Byte
-        BinR.Read(reslt, 0, reslt.Length)
-        FS.Close()
+        Dim reslt() As Byte = Nothing
+        Try
+            Dim BinR As New BinaryReader(FS)
+            ' Zero-length files give an empty array. Files of 2 GB or more overflow CInt.
+            ReDim reslt(CInt(FS.Length) - 1)
+            BinR.Read(reslt, 0, reslt.Length)
+        Finally
+            FS.Close()
+        End Try
 
         Dim StrB As New StringBuilder(reslt.Length)
         For Each b As Byte In reslt
