@@ -89,21 +89,23 @@ Partial Module Core
 			' stop; a Byte counter would overflow there.
 			For a As Short = StartIPSpl(0) To EndIPSpl(0)
 				Dim ThByte As Byte = EndIPSpl(1)
+				If a <> EndIP_Byte(0) Then ThByte = 255
 
 				For b As Short = StartIPSpl(1) To ThByte
 					Dim ThByte2 As Byte = EndIPSpl(2)
-					If b <> EndIP_Byte(1) Then ThByte2 = 255
+					If b <> EndIP_Byte(1) Or a <> EndIP_Byte(0) Then ThByte2 = 255
 
 					For C As Short = StartIPSpl(2) To ThByte2
 						Dim ThByte3 As Byte = EndIPSpl(3)
-						If C <> EndIP_Byte(2) Then ThByte3 = 255
+						If C <> EndIP_Byte(2) Or b <> EndIP_Byte(1) Or a <> EndIP_Byte(0) Then ThByte3 = 255
 
 						For d As Short = StartIPSpl(3) To ThByte3
 							DHCP_POOL.Add(New DHCP(a & "." & b & "." & C & "." & d, d = 0 Or d = 1 Or d = 255, Pool.GUID, {a, b, C, d}))
-							' lvl is left at 4 by the check loop and then counts added addresses.
-							' Past the limit, the pool GUID goes into VeryLongPools and the range
-							' stops, keeping the entries already added.
-							If lvl > 655536 Then
+							' lvl is left at 4 by the check loop and then counts added addresses,
+							' so lvl - 3 is the number added. Past the limit, the pool GUID goes
+							' into VeryLongPools and the range stops, keeping the entries already
+							' added.
+							If lvl - 3 > 65536 Then
 								MyParams.VeryLongPools.Add(Pool.GUID)
 								Core.WriteToLog("Пул адресов не может быть более 65536 IP длинной!")
 								Exit Sub
