@@ -62,11 +62,16 @@ Partial Module Core
                     ' back.
                     ClientsBOX.Text = CurFilter
                     ClientsBOX.SelectionLength = 0
-                    ClientsBOX.SelectionStart = If(CurrentSelectPos = 0, CurFilter.Length, CurFilter.Length)
+                    ClientsBOX.SelectionStart = If(CurrentSelectPos = 0, CurFilter.Length, CurrentSelectPos)
                 End If
             End If
             LockWindowUpdate(0)
         Catch ex As Exception
+            ' The unlock can fail as well; the fill's error is the one logged.
+            Try
+                LockWindowUpdate(0)
+            Catch ex2 As Exception
+            End Try
             ErrorToLog(ex, "", False, False)
         End Try
     End Sub
@@ -116,6 +121,7 @@ Partial Module Core
         Try
             ' The bind succeeds only if the port is free on all local addresses.
             Dim NewPrt As New TcpClient(New IPEndPoint(IPAddress.Parse("0.0.0.0"), Port))
+            NewPrt.Close()
             Return True
         Catch ex As Exception
             Return False
