@@ -227,8 +227,11 @@ Partial Module Core
                 Else
                     ' The next fee falls in the following month. For 10 April with fee day 5 this
                     ' is -10 + 30 + 5 = 25 days ahead, giving 5 May. The day was clamped against
-                    ' the current month, so with fee day 31 in April the result is 30 May.
-                    NextFeeDate = Today.AddDays(-Today.Day + Date.DaysInMonth(Today.Year, Today.Month) + CurTariffDate)
+                    ' the current month, so with fee day 31 in April the result is 30 May. It is
+                    ' also kept within the following month, so fee day 31 in January gives the
+                    ' last day of February.
+                    Dim NextMonth As Date = Today.AddMonths(1)
+                    NextFeeDate = Today.AddDays(-Today.Day + Date.DaysInMonth(Today.Year, Today.Month) + Math.Min(CurTariffDate, Date.DaysInMonth(NextMonth.Year, NextMonth.Month)))
                     NextFeeDate = NextFeeDate.AddSeconds(Usr.Billing.FeeDivSecs)
                     Return NextFeeDate
                 End If
@@ -512,7 +515,7 @@ Continue_1:
             For u1 As Integer = 1 To Item.SubItems.Count - 2
                 SB.Append(Item.SubItems(u1).Text.Replace(MyParams.ExportDataSerarationChar, "#SEP#") & MyParams.ExportDataSerarationChar)
             Next
-            If Item.SubItems.Count > 0 Then SB.Append(Item.SubItems(Item.SubItems.Count - 1).Text)
+            If Item.SubItems.Count > 0 Then SB.Append(Item.SubItems(Item.SubItems.Count - 1).Text.Replace(MyParams.ExportDataSerarationChar, "#SEP#"))
             SB.AppendLine("")
             ' This keeps the window responsive during long exports, but lets other UI events run
             ' in the middle of the loop.
