@@ -23,17 +23,21 @@ Partial Module Core
                 ' ContentLength has to be set before the request stream is opened on the next
                 ' line.
                 .ContentLength = postBytes.Length
-                .GetRequestStream().Write(postBytes, 0, postBytes.Length)
+                Using reqStream As Stream = .GetRequestStream()
+                    reqStream.Write(postBytes, 0, postBytes.Length)
+                End Using
             End With
             ' Временное хранение HTTP-ответа
-            Dim objhttpwebresponse As HttpWebResponse = CType(request.GetResponse(), HttpWebResponse)
-            ' Временное хранилище потока
-            Dim objstreamreader As IO.StreamReader = New StreamReader(objhttpwebresponse.GetResponseStream(), Encoding.GetEncoding(1251))
-            ' Временное хранение полученных символов
-            Dim mess As String = ""
-            mess = objstreamreader.ReadToEnd()
-            If IsNothing(mess) Then mess = ""
-            Return mess
+            Using objhttpwebresponse As HttpWebResponse = CType(request.GetResponse(), HttpWebResponse)
+                ' Временное хранилище потока
+                Using objstreamreader As IO.StreamReader = New StreamReader(objhttpwebresponse.GetResponseStream(), Encoding.GetEncoding(1251))
+                    ' Временное хранение полученных символов
+                    Dim mess As String = ""
+                    mess = objstreamreader.ReadToEnd()
+                    If IsNothing(mess) Then mess = ""
+                    Return mess
+                End Using
+            End Using
         Catch ex As Exception
             ErrorToLog(ex, "", False, False)
         End Try
@@ -176,12 +180,13 @@ Partial Module Core
         Dim StartT = [DateTime].Now
         Dim func_time As Single
         Dim func_state As String
+        Dim SQLwasNothing As Boolean = False
         Try
             ' Stock is loaded once, and a reload happens only when Forced is set.
             If Not MyParams.StockInitialized Or Forced Then
                 ' This remembers whether the caller gave no connection, so a connection set up
                 ' here is closed at the end and a caller's connection is left open.
-                Dim SQLwasNothing = IsNothing(SQLobj)
+                SQLwasNothing = IsNothing(SQLobj)
                 If CheckDB(SQLobj, NowClosing) Then
                     Dim StockTypesRes As Object = Nothing
                     Dim StockFieldsRes As Object = Nothing
@@ -207,6 +212,7 @@ Partial Module Core
                             FieldsInfo.Add(New Settings.Fields(StockFieldsRes(i)(0), StockFieldsRes(i)(1), CType(CInt(StockFieldsRes(i)(2)), FieldTypeInfo), Split(StockFieldsRes(i)(3), "||")))
                         Next
                     End If
+                    If Not IsNothing(StockTypesRes) Then
                     For i2 As Integer = 0 To StockTypesRes.Count - 1
 
                         Dim fields As New List(Of Settings.Fields)
@@ -241,6 +247,7 @@ Partial Module Core
                         Dim TypeRec = New Settings.StockTypeInfo(StockTypesRes(i2)(0), StockTypesRes(i2)(1), StockTypesRes(i2)(2), StockTypesRes(i2)(5), StockTypesRes(i2)(6), TypeIcon, fields)
                         MyParams.StockTypes.Add(TypeRec)
                     Next
+                    End If
                     func_time = ([DateTime].Now - StartT).TotalSeconds
 
                     If Not IsNothing(StockItemsRes) Then
@@ -300,7 +307,7 @@ Partial Module Core
                                         Catch ex As Exception
                                         End Try
                                     Next
-                                    Dim allbal As Decimal = StockRec.BaseBalance
+                                    Dim allbal As Decimal = If(StockRec.StockType.Countable AndAlso StockRec.BaseBalance > 1, 1D, StockRec.BaseBalance)
                                     For Each l In StockRec.LinkedTo
                                         Dim ltype = l.LinkedToType
 
@@ -402,6 +409,13 @@ Partial Module Core
             func_state = ""
         Catch ex As Exception
             ErrorToLog(ex, "", True, False)
+        Finally
+            If SQLwasNothing AndAlso Not IsNothing(SQLobj) Then
+                Try
+                    SQLobj.ConnectionClose()
+                Catch ex As Exception
+                End Try
+            End If
         End Try
 
         ' True comes back even after a logged exception. Only a failed CheckDB returns False.
