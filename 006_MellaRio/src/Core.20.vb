@@ -21,7 +21,7 @@ Partial Module Core
 			For Each P As KeyValuePair(Of String, String) In NewParams
 				' Only keys that IsNumeric accepts are written, and every value is written as a
 				' JSON string, e.g. {"1":"a","2":"b"}.
-				If IsNumeric(P.Key) Then JSB.Append("""" & P.Key & """:""" & P.Value.Replace("""", "\""") & """,")
+				If IsNumeric(P.Key) Then JSB.Append("""" & P.Key & """:""" & P.Value.Replace("\", "\\").Replace("""", "\""") & """,")
 			Next
 			' With no numeric keys this returns "{}".
 			Return "{" & JSB.ToString.TrimEnd(","c) & "}"
@@ -118,8 +118,9 @@ Partial Module Core
 								Linebuff.Append("INSERT INTO `" & Tablename & "` SET ")
 								Linebuff2.Length = 0
 								For j As Integer = 0 To SQLobj.Columns.Count - 1
-									' Every value is quoted, numbers included.
+									' Every value except NULL is quoted, numbers included.
 									Dim qV As String = "'"
+									If IsDBNull(SQLRow(j)) OrElse SQLRow(j) Is Nothing Then Linebuff2.Append("`" & SQLobj.Columns(j) & "` = NULL,") : Continue For
 									If TypeOf (SQLRow(j)) Is DateTime Then
 										SQLRow(j) = CDate(SQLRow(j)).ToString("yyyy-MM-dd HH:mm:ss")
 									ElseIf TypeOf (SQLRow(j)) Is Boolean Then
