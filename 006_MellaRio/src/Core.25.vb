@@ -197,8 +197,6 @@ Partial Module Core
                             newIP.AdditionalCrendential.Pass = passa(i2)
                         End If
 
-                        newIP.AdditionalCrendential.Login = logina(i2)
-                        newIP.AdditionalCrendential.Pass = passa(i2)
                         newIP.CreationDate = datea(i2)
                         newIP.IsWhiteIP = IsWhitea(i2)
                         newIP.CallerID = callerIDsa(i2)
@@ -660,7 +658,7 @@ Partial Module Core
                     End If
 
                     If IsNumeric(PersInfo_.ContractWithoutPreffix) Then
-                        SVC_Connector.CMD_Stack.Add("ADD_TEMP_CONTRACT" & ChrW(1) & sender.DOG.Text)
+                        SVC_Connector.CMD_Stack.Add("ADD_TEMP_CONTRACT" & ChrW(1) & PersInfo_.ContractWithoutPreffix)
 
                         sender.PrevContract = PersInfo_.ContractWithoutPreffix
                     End If
@@ -832,7 +830,7 @@ Partial Module Core
                                                             End If
                                                             'Clear link
 
-                                                            AddToSQLStack("UPDATE `stock` SET `balance`= `balance` - 1, `linked_to`='' WHERE `id` = " & CLng(fav1.FieldValue(1)) & ";", True)
+                                                            AddToSQLStack("UPDATE `stock` SET `balance`=1, `linked_to`='' WHERE `id` = " & CLng(fav1.FieldValue(1)) & ";", True)
                                                             WriteToLog("[dbg] Clear stock item link! " & System.Environment.StackTrace)
                                                         Catch ex As Exception
                                                             ErrorToLog(ex, "", False, False)
@@ -1090,8 +1088,8 @@ AddField:
 
                                                     For Each subItem2 As Settings.StockItemInfo.LinkedInfo In subItem.LinkedTo
 
-                                                        If subItem2.LinkedField <> fav2.GUID Or subItem2.LinkedTo <> U.Autorize.ShortGUID Then
-                                                            newLink.Append(0 & "|" & U.Autorize.ShortGUID & "|" & fav2.FieldGUID & "|" & fav2.FieldValue(2) & "/")
+                                                        If subItem2.LinkedField <> fav2.FieldGUID Or subItem2.LinkedTo <> U.Autorize.ShortGUID Then
+                                                            newLink.Append(CInt(subItem2.LinkedToType) & "|" & subItem2.LinkedTo & "|" & subItem2.LinkedField & "|" & subItem2.Count & "/")
                                                         End If
                                                     Next
 
@@ -1157,8 +1155,9 @@ AddField:
             End If
         Catch ex As Exception
 
-            ' Any failure is logged and U is returned as far as it was built.
+            ' Any failure is logged and the action is broken off through BreakAction.
             ErrorToLog(ex, "", False, False)
+            sender.BreakAction = True
         End Try
         Return U
     End Function
