@@ -236,7 +236,7 @@ Partial Module Core
                         ' A MAC is looked up only when the IP field already holds a value.
                         If IPfieldValue.Length > 0 Then
 
-                            Dim MAC As String = GetMac(sender.FieldValueBox.Text, New User, True)
+                            Dim MAC As String = GetMac(IPfieldValue, New User, True)
                             If IsNothing(MAC) Then MAC = ""
                             sender.SetFieldDate.Enabled = True
                             If MAC.Length > 6 Then
@@ -250,6 +250,7 @@ Partial Module Core
                         End If
 
                     End If
+                    sender.SetFieldDate.Enabled = True
 
                 Case FieldTypeInfo.Stock
                     sender.SetFieldDate.Enabled = False
@@ -261,6 +262,8 @@ Partial Module Core
                     If IsArray(sender.LastField.ParentArray) Then sender.LastType = FindIndexCore.FindStockType(CLng(sender.LastField.ParentArray(0)), -1)
                     If IsNothing(sender.LastType) Then
                         GetYesOrNo("Object not found!", "", MsgBoxStyle.Exclamation, 3, False, DialogResult.OK)
+                        StockWin.Dispose()
+                        sender.SetFieldDate.Enabled = True
                         Exit Sub
                     End If
                     StockWin.StockType = sender.LastType
@@ -404,13 +407,16 @@ Partial Module Core
                                 If CheckDB(sender.SQLobj, sender.NowClosing) Then
                                     Dim filename As String = Send.FilesToAdd(0)
                                     If File.Exists(filename) Then
-                                        Dim imagefile As New FileStream(filename, FileMode.Open, FileAccess.Read, FileShare.ReadWrite)
-                                        Dim q As Long = imagefile.Length
-                                        ' An empty file gives Dim imagedata(-1), a zero-length
-                                        ' array. Files of 2 GB or more overflow CInt.
-                                        Dim imagedata(CInt(imagefile.Length - 1)) As Byte
-                                        imagefile.Read(imagedata, 0, CInt(q))
-                                        imagefile.Close()
+                                        Dim q As Long
+                                        Dim imagedata() As Byte
+                                        Using imagefile As New FileStream(filename, FileMode.Open, FileAccess.Read, FileShare.ReadWrite)
+                                            q = imagefile.Length
+                                            ' An empty file gives ReDim imagedata(-1), a zero-length
+                                            ' array. Files of 2 GB or more overflow CInt.
+                                            ReDim imagedata(CInt(imagefile.Length - 1))
+                                            imagefile.Read(imagedata, 0, CInt(q))
+                                            imagefile.Close()
+                                        End Using
 
                                         Dim Confirmed As Boolean = True
                                         ' Replacing an existing file needs confirmation. The old
@@ -454,9 +460,9 @@ Partial Module Core
                                 End If
 
                             End If
-                            Send.Dispose()
-                            Send = Nothing
                         End If
+                        Send.Dispose()
+                        Send = Nothing
                     Catch ex As Exception
                         ErrorToLog(ex, "", True, False)
                         GetYesOrNo(ex.Message, "", MsgBoxStyle.Exclamation, -1, False, DialogResult.OK)
