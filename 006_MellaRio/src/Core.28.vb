@@ -95,6 +95,7 @@ Partial Module Core
                                         End If
                                     Else
                                         User = FindIndexCore.FindUSRindexFromShortGUID(ShortGUID, -1, False, False)
+                                        If Not IsNothing(User) Then GoTo UserFound
                                     End If
 
                                     User = New User
@@ -133,6 +134,7 @@ Partial Module Core
                                     ErrorToLog(ex, "", False, False)
                                 End Try
                             End If
+UserFound:
                             If Not IsNothing(User) Then
                                 ' The whole update runs under the user's lock.
                                 SyncLock User
@@ -223,7 +225,7 @@ Partial Module Core
                                                 ' elements leave the stored uptime unchanged.
                                                 Dim L() As String = data(3).Split("*")
                                                 For i2 As Integer = .Autorize.IP_MAC.Count - 1 To 0 Step -1
-                                                    If IsNumeric(L(i2)) Then
+                                                    If L.Length > i2 AndAlso IsNumeric(L(i2)) Then
                                                         Dim delta = (DateFromBinary(L(i2)) - .Autorize.IP_MAC(.Autorize.IP_MAC.Count - 1 - i2).PPP_Uptime).Ticks
                                                         .Autorize.IP_MAC(.Autorize.IP_MAC.Count - 1 - i2).PPP_Uptime = DateFromBinary(L(i2))
                                                     End If
@@ -263,7 +265,7 @@ Partial Module Core
                                                                         If IsNothing(.PersonalInfo.Fields(i3).SpeedField) Then
                                                                             firstSpeedTraffic = New Settings.SpeedFieldInfo(DateFromBinary(Dat(0)), DateFromBinary(Dat(1)), Dat(2), Dat(3), Dat(4), Dat(5))
                                                                         Else
-
+                                                                            firstSpeedTraffic = .PersonalInfo.Fields(i3).SpeedField
                                                                             .PersonalInfo.Fields(i3).SpeedField.RxDate = DateFromBinary(Dat(0))
                                                                             .PersonalInfo.Fields(i3).SpeedField.TxDate = DateFromBinary(Dat(1))
                                                                             .PersonalInfo.Fields(i3).SpeedField.RxTraf = Dat(2)
@@ -384,11 +386,9 @@ Skip3:
                                             ' line runs.
                                             .Billing.FriendlyAccessEndTime = Now.AddSeconds(data(5))
 
-                                            ' Exit Sub leaves the whole method, not only this
-                                            ' record. After one short-format record finishes, the
-                                            ' remaining records in the loop are not processed and
-                                            ' LastCreatedUserTime is not updated.
-                                            Exit Sub
+                                            ' Continue For ends this record here; the full-format
+                                            ' part below is not run for a short-format record.
+                                            Continue For
                                         End If
 
                                         ' From here each group of full-format fields has its own
@@ -758,7 +758,7 @@ Skip3:
                                                     ' planned size and locked.
                                                     If item2.Length > 4 Then
                                                         Dim GUID As Integer = item2(3)
-                                                        Dim ComparePlsVal As Boolean = item2(5)
+                                                        Dim ComparePlsVal As Boolean = If(item2.Length > 5, CBool(item2(5)), False)
                                                         For i2 As Integer = .Billing.ScheduledPaying.Count - 1 To 0 Step -1
                                                             Try
                                                                 Dim Schpaying = .Billing.ScheduledPaying(i2)
@@ -1026,7 +1026,7 @@ Skip2:
                                                                     If IsNothing(.PersonalInfo.Fields(i2).SpeedField) Then
                                                                         firstSpeedTraffic = New Settings.SpeedFieldInfo(DateFromBinary(Dat(0)), DateFromBinary(Dat(1)), Dat(2), Dat(3), Dat(4), Dat(5))
                                                                     Else
-
+                                                                        firstSpeedTraffic = .PersonalInfo.Fields(i2).SpeedField
                                                                         .PersonalInfo.Fields(i2).SpeedField.RxDate = DateFromBinary(Dat(0))
                                                                         .PersonalInfo.Fields(i2).SpeedField.TxDate = DateFromBinary(Dat(1))
                                                                         .PersonalInfo.Fields(i2).SpeedField.RxTraf = Dat(2)
@@ -1262,7 +1262,7 @@ Skip4:
                                             .DayTrafLimits.MinStepedTx = data(217)
                                             .DayTrafLimits.MinStepedPriority = data(218).Replace(BadDecimalSeparator, GoodDecimalSeparator)
                                             .DayTrafLimits.BlockOnZero = data(219)
-                                            .MonthTrafLimits.TrafLimActive = data(220)
+                                            .DayTrafLimits.TrafLimActive = data(220)
                                             .Billing.RealDelayedPayPrevStart = DateFromBinary(data(221))
                                         Catch ex As Exception
                                             ErrorToLog(ex, "", True, False)
@@ -1378,11 +1378,11 @@ servStartPlanner2(3).Replace(BadDecimalSeparator, GoodDecimalSeparator), servSta
                                             Dim PkgCnt As Integer = 7
                                             For Each item In Split(data(258), "**")
                                                 If IsNumeric(item) Then
-                                                    ' Grows the array by one element. The array never
+                                                    ' Grows the array up to this position. The array never
                                                     ' shrinks, so components beyond the received count
                                                     ' keep their old values.
                                                     If Not .PersonalInfo.AddressComponents.Length > PkgCnt Then
-                                                        ReDim Preserve .PersonalInfo.AddressComponents(.PersonalInfo.AddressComponents.Length)
+                                                        ReDim Preserve .PersonalInfo.AddressComponents(PkgCnt)
                                                     End If
                                                     .PersonalInfo.AddressComponents(PkgCnt) = item
                                                 End If
@@ -1441,8 +1441,7 @@ servStartPlanner2(3).Replace(BadDecimalSeparator, GoodDecimalSeparator), servSta
                     End Try
 Skip:
                 Next
-                ' Reached only when the loop completes; a short-format record exits before this
-                ' point.
+                ' Reached when the loop completes.
                 LastCreatedUserTime = Now
                 NewUpdCode = ""
 

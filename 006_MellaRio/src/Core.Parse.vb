@@ -1320,7 +1320,7 @@ Ex2:
                                     ADUser.DayTrafLimits.MinStepedTx = CLng(Vals(217))
                                     ADUser.DayTrafLimits.MinStepedPriority = CSng(Vals(218).Replace(BadDecimalSeparator, GoodDecimalSeparator))
                                     ADUser.DayTrafLimits.BlockOnZero = CBool(Vals(219))
-                                    ADUser.MonthTrafLimits.TrafLimActive = CBool(Vals(220))
+                                    ADUser.DayTrafLimits.TrafLimActive = CBool(Vals(220))
                                     ADUser.Billing.RealDelayedPayPrevStart = DateFromBinary(Vals(221))
                                 Catch ex As Exception
                                     ErrorToLog(ex, "", True, False)
@@ -1431,9 +1431,8 @@ Ex2:
                                     For Each Str0 In Split(Vals(258), "**")
                                         If IsNumeric(Str0) Then
                                             If Not ADUser.PersonalInfo.AddressComponents.Length > FESZ Then
-                                                ' ReDim Preserve to the current Length adds exactly
-                                                ' one element.
-                                                ReDim Preserve ADUser.PersonalInfo.AddressComponents(ADUser.PersonalInfo.AddressComponents.Length)
+                                                ' ReDim Preserve grows the array up to this slot.
+                                                ReDim Preserve ADUser.PersonalInfo.AddressComponents(FESZ)
                                             End If
                                             ADUser.PersonalInfo.AddressComponents(FESZ) = Str0
                                         End If
