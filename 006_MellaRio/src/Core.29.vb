@@ -148,7 +148,9 @@ Partial Module Core
         ' : icoIndex
         Public dwAttributes As UInt32
         ' SFGAO_ flags
+        <Runtime.InteropServices.MarshalAs(Runtime.InteropServices.UnmanagedType.ByValTStr, SizeConst:=260)>
         Public szDisplayName As String
+        <Runtime.InteropServices.MarshalAs(Runtime.InteropServices.UnmanagedType.ByValTStr, SizeConst:=80)>
         Public szTypeName As String
     End Structure
 
