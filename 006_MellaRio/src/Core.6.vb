@@ -12,10 +12,11 @@ Partial Module Core
     ''' rethrown.
     ''' </summary>
     Public Sub EditMikroTik(MF As Object, Optional SmallVersion As Boolean = False)
+        Dim OneTikSelect As AddTik = Nothing
         Try
             ' Returns before any dialog is built when nothing is selected.
             If MF.TiksList.SelectedIndices.Count = 0 Then Return
-            Dim OneTikSelect = New AddTik With {.SmallVersion = SmallVersion}
+            OneTikSelect = New AddTik With {.SmallVersion = SmallVersion}
             OneTikSelect.TarifsList.Tag = 1
             OneTikSelect.Text = Strings(192)
             OneTikSelect.Tag = MF.TiksList.SelectedIndices(0)
@@ -62,7 +63,7 @@ Partial Module Core
             For tc = 0 To MyParams.Tarifs.Count - 1
                 If Not MyParams.Tarifs(tc).Archive Then
                     OneTikSelect.TarifsBOX.Items.Add(MyParams.Tarifs(tc).Name)
-                    If MyParams.Tarifs(tc).GUID = Curtik.BlockTarifGUID Then OneTikSelect.TarifsBOX.SelectedIndex = tc + 1
+                    If MyParams.Tarifs(tc).GUID = Curtik.BlockTarifGUID Then OneTikSelect.TarifsBOX.SelectedIndex = OneTikSelect.TarifsBOX.Items.Count - 1
                 End If
             Next
 
@@ -88,9 +89,9 @@ Partial Module Core
             OneTikSelect.ReadARPFromList = Curtik.ReadARPFromList
             OneTikSelect.WriteMACtoHotSpot = Curtik.WriteMACtoHotSpot
             OneTikSelect.UseNetFlow.Checked = Curtik.UseNetFlow
-            OneTikSelect.NetFlow10Mode.SelectedIndex = Int(Curtik.NetFlow10Mode)
+            OneTikSelect.NetFlow10Mode.SelectedIndex = If(Curtik.NetFlow10Mode, 1, 0)
             OneTikSelect.NetFlowStatMode = Curtik.NetFlowStatMode
-            OneTikSelect.CleanNetFlowTime = MyParams.ConnectParams(0).CleanStatTime
+            OneTikSelect.CleanNetFlowTime = Curtik.CleanStatTime
             ' The checkbox is the inverse of NoCreateNetFlowTarget: checked means the target is
             ' created. The save mirrors this.
             OneTikSelect.NoCreateNetFlowTarget.Checked = Not Curtik.NoCreateNetFlowTarget
@@ -353,6 +354,8 @@ Partial Module Core
             OneTikSelect = Nothing
         Catch ex As Exception
             ErrorToLog(ex, "", False, False)
+        Finally
+            If OneTikSelect IsNot Nothing Then OneTikSelect.Dispose()
         End Try
     End Sub
 
