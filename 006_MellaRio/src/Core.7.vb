@@ -289,7 +289,7 @@ Partial Module Core
             Dim s As String() = IP.Split(".")
             If s.Length = 4 Then
                 If IsNumeric(s(0)) And IsNumeric(s(1)) And IsNumeric(s(2)) And IsNumeric(s(3)) Then
-                    ret = CLng(s(0)) * 16581375 + CLng(s(1)) * 65025 + CLng(s(2)) * 255 + CLng(s(3).Split("/")(0))
+                    ret = CLng(s(0)) * 16777216 + CLng(s(1)) * 65536 + CLng(s(2)) * 256 + CLng(s(3).Split("/")(0))
 
                     Return ret
                 Else
@@ -344,8 +344,7 @@ Partial Module Core
             End If
         Next
 
-        Dim a() As Byte = System.Text.Encoding.Convert(cp1251, utf8, temp)
-        Dim res As String = utf8.GetString(a)
+        Dim res As String = utf8.GetString(temp)
 
         Return res
     End Function

@@ -654,10 +654,10 @@ Partial Module Core
                         If MyParams.LansList(FilterIndx).IpRanges(I).HostAddresses3.IndexOf(IP) > -1 Then Return True
                     Else
                         Dim A() As Byte = BitConverter.GetBytes(IP)
-                        ' Bytes come in BitConverter's machine order and are weighted by 255, not
-                        ' 256. IP1 and IP2 must be built the same way. Example: bytes 1,2,3,4 give
-                        ' 1*16581375 + 2*65025 + 3*255 + 4 = 16712194.
-                        Dim Ln As Long = CLng(A(0)) * 255 * 255 * 255 + CLng(A(1)) * 255 * 255 + CLng(A(2)) * 255 + CLng(A(3))
+                        ' Bytes come in BitConverter's machine order and are weighted by 256. IP1
+                        ' and IP2 must be built the same way. Example: bytes 1,2,3,4 give
+                        ' 1*16777216 + 2*65536 + 3*256 + 4 = 16909060.
+                        Dim Ln As Long = CLng(A(0)) * 256 * 256 * 256 + CLng(A(1)) * 256 * 256 + CLng(A(2)) * 256 + CLng(A(3))
                         If MyParams.LansList(FilterIndx).IpRanges(I).IP1 <= Ln And MyParams.LansList(FilterIndx).IpRanges(I).IP2 >= Ln Then Return True
                     End If
                 Next

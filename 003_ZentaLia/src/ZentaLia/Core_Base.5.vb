@@ -187,7 +187,7 @@ Partial Module Core
     End Function
 
     ''' <summary>
-    ''' A number that orders addresses: a*16581375 + b*65025 + c*255 + d; a prefix length is
+    ''' A number that orders addresses: a*16777216 + b*65536 + c*256 + d; a prefix length is
     ''' ignored; 0 for anything else.
     ''' </summary>
     Friend Function ConvertIPtoINT2(IP As String) As Long
@@ -197,7 +197,7 @@ Partial Module Core
             If S.Length <> 4 Then Return 0
             S(3) = S(3).Split("/")(0)
             If IsNumeric(S(0)) And IsNumeric(S(1)) And IsNumeric(S(2)) And IsNumeric(S(3)) Then
-                Return CLng(S(0)) * 16581375 + CLng(S(1)) * 65025 + CLng(S(2)) * 255 + CLng(S(3))
+                Return CLng(S(0)) * 16777216 + CLng(S(1)) * 65536 + CLng(S(2)) * 256 + CLng(S(3))
             End If
         Catch ex As Exception
             ErrorToLog(ex, "", False, False, False)

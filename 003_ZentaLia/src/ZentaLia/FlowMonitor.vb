@@ -10,12 +10,12 @@ Class FlowMonitor
     Friend Property Parent As MikroTikObjects
     Friend Property Reconnect As Boolean = False
     ''' <summary>
-    ''' These are 255³, 255² and 255. They fold four address bytes into one Long at 217 and 223. For
-    ''' example, 10, 0, 0, 1 gives 10 × 16581375 + 1 = 165813751.
+    ''' These are 256³, 256² and 256. They fold four address bytes into one Long at 217 and 223. For
+    ''' example, 10, 0, 0, 1 gives 10 × 16777216 + 1 = 167772161.
     ''' </summary>
-    Private Octet0 As Long = 16581375
-    Private Octet1 As Long = 65025
-    Private Octet2 As Long = 255
+    Private Octet0 As Long = 16777216
+    Private Octet1 As Long = 65536
+    Private Octet2 As Long = 256
     Private LastReCreateConnectionToDB As Date = Date.MinValue
     Friend LastPacketReseaved As Date = Date.MinValue
     Public udpClient As UdpClient
