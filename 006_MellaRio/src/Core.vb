@@ -353,7 +353,7 @@ Partial Module Core
 #Region "SetThreadExecutionState"
 
     ''' <remarks>Prevent Windows shutdown by monitor, or put into sleep.</remarks>
-    <System.Runtime.InteropServices.DllImportAttribute("kernel32.dll", EntryPoint:="SetThreadExecutionState", ExactSpelling:=True, CharSet:=Runtime.InteropServices.CharSet.Unicode)> Friend Function SetThreadExecutionState(<System.Runtime.InteropServices.In()> <System.Runtime.InteropServices.Out()> ByRef esFlags As Integer) As Boolean
+    <System.Runtime.InteropServices.DllImportAttribute("kernel32.dll", EntryPoint:="SetThreadExecutionState", ExactSpelling:=True, CharSet:=Runtime.InteropServices.CharSet.Unicode)> Friend Function SetThreadExecutionState(ByVal esFlags As Integer) As Boolean
     End Function
 #End Region
 
