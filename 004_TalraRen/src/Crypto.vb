@@ -57,7 +57,7 @@ Class Crypto
 
             FindError = False
             Dim RijndaelCipher As New RijndaelManaged()
-            Dim encoder As System.Text.Encoding = System.Text.Encoding.GetEncoding(Console.OutputEncoding.CodePage)
+            Dim encoder As System.Text.Encoding = System.Text.Encoding.GetEncoding("windows-1251")
             Dim bytIn() As Byte
             If ReplaceChars Then
                 bytIn = encoder.GetBytes(txtCrypt.Replace("/*/", "||").Replace("/*\", "|"))
@@ -70,7 +70,8 @@ Class Crypto
             Dim Streamreader As New StreamReader(csDecryptStream)
             Dim txtDecrypt As String = ""
 
-            txtDecrypt = Streamreader.ReadLine()
+            txtDecrypt = Streamreader.ReadToEnd()
+            If txtDecrypt.EndsWith(vbLf) Then txtDecrypt = txtDecrypt.Substring(0, txtDecrypt.Length - If(txtDecrypt.EndsWith(vbCrLf), 2, 1))
             Streamreader.Close()
             csDecryptStream.Close()
             Return txtDecrypt

@@ -63,7 +63,7 @@ Class Crypto
         Try
             FindError = False
             Dim EncryptionAlgorithm_ As New RijndaelManaged, _rijndaelDecrypt As ICryptoTransform, _buf As Byte()
-            Dim e As System.Text.Encoding = Text.Encoding.GetEncoding(Console.OutputEncoding.CodePage)
+            Dim e As System.Text.Encoding = Text.Encoding.GetEncoding("windows-1251")
 
             If NoReplaceChars Then
                 _buf = e.GetBytes(txtCrypt)
@@ -78,7 +78,8 @@ Class Crypto
             Dim sr As New IO.StreamReader(cs, New System.Text.UTF8Encoding(False))
             Dim rezult As String = ""
 
-            rezult = sr.ReadLine()
+            rezult = sr.ReadToEnd()
+            If rezult.EndsWith(vbLf) Then rezult = rezult.Substring(0, rezult.Length - If(rezult.EndsWith(vbCrLf), 2, 1))
             sr.Close()
             cs.Close()
             Return rezult
@@ -143,7 +144,7 @@ Class Crypto
             FindError = False
             Dim EncryptionAlgorithm_ As New RijndaelManaged, _rijndaelDecrypt As ICryptoTransform
 
-            EncryptionAlgorithm_.Padding = PaddingMode.PKCS7
+            EncryptionAlgorithm_.Padding = CType(Padding, PaddingMode)
             DecryptStream.Flush()
 
             _rijndaelDecrypt = EncryptionAlgorithm_.CreateDecryptor(Key, IV)
@@ -166,7 +167,7 @@ Class Crypto
             FindError = False
             Dim EncryptionAlgorithm_ As New RijndaelManaged, _rijndaelDecrypt As ICryptoTransform
 
-            EncryptionAlgorithm_.Padding = PaddingMode.None
+            EncryptionAlgorithm_.Padding = PaddingMode.PKCS7
             Dim mem As New MemoryStream
 
             _rijndaelDecrypt = EncryptionAlgorithm_.CreateDecryptor(Key, IV)
@@ -182,7 +183,7 @@ Class Crypto
         Catch
             FindError = True
         End Try
-        Return New Byte(0) {}
+        Return New Byte() {}
     End Function
 
     Friend Function EncryptBinary4(MyStr As String) As Byte()

@@ -46,7 +46,7 @@ Friend Module CryptoPadding
         Catch
             Crp.FindError = True
         End Try
-        Return New Byte(0) {}
+        Return New Byte() {}
     End Function
 
 End Module
