@@ -29,8 +29,8 @@ Public Class FlowSorter2_old
                     For i = StartIndex To StopIndex
                         TmpArr(i) = New SortStruct
                         TmpArr(i).id = i
-                        ' Keys join the decimal digits, e.g. UsrGuid 12 and AccIndex 3 give 123.
-                        TmpArr(i).val_int3 = CLng(FlowDATA2(i).UsrGuid.ToString & FlowDATA2(i).AccIndex.ToString)
+                        ' UsrGuid fills the high 32 bits and AccIndex the low 32 bits, e.g. UsrGuid 12 and AccIndex 3 give 12 * 2^32 + 3.
+                        TmpArr(i).val_int3 = (CLng(FlowDATA2(i).UsrGuid) << 32) + CLng(FlowDATA2(i).AccIndex)
                     Next
                 Case 3
                     Dim ipbytes() As Byte

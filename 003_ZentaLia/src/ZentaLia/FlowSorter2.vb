@@ -40,8 +40,8 @@ Namespace ZentaLia
 
                         TmpArr(i3) = New Core.SortStruct
                         TmpArr(i3).id = i3
-                        ' The digits are joined, not added: UsrGuid 12 and AccIndex 3 give 123.
-                        TmpArr(i3).val_int3 = CLng(FlowDATA2(i3).UsrGuid.ToString & FlowDATA2(i3).AccIndex.ToString)
+                        ' UsrGuid fills the high 32 bits and AccIndex the low 32 bits: UsrGuid 12 and AccIndex 3 give 12 * 2^32 + 3.
+                        TmpArr(i3).val_int3 = (CLng(FlowDATA2(i3).UsrGuid) << 32) + CLng(FlowDATA2(i3).AccIndex)
 
                     Next
                 Case 3          ' IP
