@@ -110,8 +110,8 @@ Partial Class GRPForm
                         n.SubItems(4).Text = tmpCST
                     Else
                         ' With zero or several users no per-user lookup is done, so column 4 shows
-                        ' the untouched multiplier of 0.
-                        n.SubItems(4).Text = TrimDigit(tmpMltpl, 2)
+                        ' the default start date "-".
+                        n.SubItems(4).Text = tmpCST
                     End If
                     n.SubItems(2).Text = ProcessMoneyString(DirectCast(SvcN, Settings.CustomServiceInfo).PaySize, False)
                     n.Tag = DirectCast(SvcN, Settings.CustomServiceInfo).GUID
