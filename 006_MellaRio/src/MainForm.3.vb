@@ -172,7 +172,7 @@ Partial Friend Class MainForm
 							Next
 							Try
 								Dim lvi = New ListViewItem("[" + Strings(1100) + "]")
-								lvi.Checked = FilterData.Tarifs.IndexOf(NullGroup.GUID) > -1
+								lvi.Checked = FilterData.Groups.IndexOf(NullGroup.GUID) > -1
 								lvi.ImageIndex = 9
 								lvi.Tag = "group"
 								GetFilterElements.Add(lvi)
