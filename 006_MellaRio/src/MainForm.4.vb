@@ -19,11 +19,13 @@ Partial Friend Class MainForm
                 ' The title and initial values come from the first selected subscriber only. The
                 ' chosen day is then applied to every selected subscriber.
                 Dim LVI As ListViewItem = UsersList.Items(SelectedIndices(0))
-                Dim USR As User = UsersArray(LVI.Tag)
                 Dim USRS As New List(Of User)
                 For cntr As Integer = 0 To SelectedIndices.Length - 1
-                    USRS.Add(UsersArray(UsersList.Items(SelectedIndices(cntr)).Tag))
+                    LVI = UsersList.Items(SelectedIndices(cntr))
+                    If LVI.Tag > -1 Then USRS.Add(UsersArray(LVI.Tag))
                 Next
+                If USRS.Count = 0 Then Return
+                Dim USR As User = USRS(0)
                 Dim PersonalFeeDayOfMonthF As New PersonalFeeDayOfMonthForm
                 PersonalFeeDayOfMonthF.Text &= " - " & USR.Autorize.Client
                 ' A stored day of zero or less means "as in tariff". The text box still needs a
@@ -500,7 +502,7 @@ Partial Friend Class MainForm
             Dim NumsArr As New List(Of Integer)
             NumsArr.AddRange(SelectedIndices)
             For cntr As Integer = 0 To SelectedIndices.Length - 1
-                SMR.Usr.Add(UsersArray(UsersList.Items(SelectedIndices(cntr)).Tag))
+                If UsersList.Items(SelectedIndices(cntr)).Tag > -1 Then SMR.Usr.Add(UsersArray(UsersList.Items(SelectedIndices(cntr)).Tag))
             Next
             ' The report runs on its own thread so the main form stays responsive. The thread is
             ' STA because Windows Forms UI needs a single-threaded apartment.
