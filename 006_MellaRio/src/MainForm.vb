@@ -236,7 +236,7 @@ Partial Friend Class MainForm
     ''' </summary>
     Const LVM_GETITEMRECT As Integer = &H100E
 
-    Const LVM_GETVIEWRECT As Integer = &H1040
+    Const LVM_GETVIEWRECT As Integer = &H1022
 
     ''' <summary>
     ''' This is the Unicode (W) variant, so lParam must point to a UTF-16 string. The result is a
@@ -274,9 +274,9 @@ Partial Friend Class MainForm
     ''' </summary>
     Const LVM_GETCOLUMN As Integer = &H1019
 
-    Const LVM_GETTILEVIEWINFO As Integer = &H103F
+    Const LVM_GETTILEVIEWINFO As Integer = &H10A3
 
-    Const LVM_GETEXTENDEDLISTVIEWSTYLE As Integer = &H1036
+    Const LVM_GETEXTENDEDLISTVIEWSTYLE As Integer = &H1037
 
     ''' <summary>
     ''' LVS_EX_GRIDLINES is a bit inside the extended style mask. Test it with And rather than
