@@ -49,6 +49,7 @@ Partial Public Class MyConfig_new
             frm0.Dispose()
             frm0 = Nothing
         Catch ex As Exception
+            ErrorToLog(ex)
         End Try
     End Sub
 
