@@ -127,46 +127,46 @@ Partial Class SMSConfig
             ' save and load.
             Dim WT As WEB_Template_Info
 
-            ' When no template matches the stored ID, the box is not changed and keeps the text it
-            ' showed before this call.
+            ' When no template matches the stored ID, the box is cleared instead of keeping the
+            ' text it showed before this call.
             WT = FindWEBTemplateByID(LocalSMSInformerTextCash3(Lng))
-            If Not IsNothing(WT) Then SMSAlarmText3.Text = WT.CleanFileName
+            SMSAlarmText3.Text = If(IsNothing(WT), "", WT.CleanFileName)
 
             WT = FindWEBTemplateByID(LocalSMSInformerTextCash3_2(Lng))
-            If Not IsNothing(WT) Then SMSAlarmText3_2.Text = WT.CleanFileName
+            SMSAlarmText3_2.Text = If(IsNothing(WT), "", WT.CleanFileName)
 
             WT = FindWEBTemplateByID(LocalSMSInformerAddCashText3(Lng))
-            If Not IsNothing(WT) Then AddPaySMSText3.Text = WT.CleanFileName
+            AddPaySMSText3.Text = If(IsNothing(WT), "", WT.CleanFileName)
 
             WT = FindWEBTemplateByID(LocalSMSInformerAddCashText3_2(Lng))
-            If Not IsNothing(WT) Then AddPaySMSText3_2.Text = WT.CleanFileName
+            AddPaySMSText3_2.Text = If(IsNothing(WT), "", WT.CleanFileName)
 
             WT = FindWEBTemplateByID(LocalDelayedFeeSMSText3(Lng))
-            If Not IsNothing(WT) Then DelayedFeeSMSText3.Text = WT.CleanFileName
+            DelayedFeeSMSText3.Text = If(IsNothing(WT), "", WT.CleanFileName)
 
             WT = FindWEBTemplateByID(LocalDelayedFeeSMSText3_2(Lng))
-            If Not IsNothing(WT) Then DelayedFeeSMSText3_2.Text = WT.CleanFileName
+            DelayedFeeSMSText3_2.Text = If(IsNothing(WT), "", WT.CleanFileName)
 
             WT = FindWEBTemplateByID(LocalDelayedFeeEndSMSText3(Lng))
-            If Not IsNothing(WT) Then DelayedFeeEndSMSText3.Text = WT.CleanFileName
+            DelayedFeeEndSMSText3.Text = If(IsNothing(WT), "", WT.CleanFileName)
 
             WT = FindWEBTemplateByID(LocalDelayedFeeEndSMSText3_2(Lng))
-            If Not IsNothing(WT) Then DelayedFeeEndSMSText3_2.Text = WT.CleanFileName
+            DelayedFeeEndSMSText3_2.Text = If(IsNothing(WT), "", WT.CleanFileName)
 
             WT = FindWEBTemplateByID(LocalRestorePassEmailText3(Lng))
-            If Not IsNothing(WT) Then RestorePassSMSText3.Text = WT.CleanFileName
+            RestorePassSMSText3.Text = If(IsNothing(WT), "", WT.CleanFileName)
 
             WT = FindWEBTemplateByID(LocalStartClientSMSText3(Lng))
-            If Not IsNothing(WT) Then StartClientSMSText3.Text = WT.CleanFileName
+            StartClientSMSText3.Text = If(IsNothing(WT), "", WT.CleanFileName)
 
             WT = FindWEBTemplateByID(LocalStartClientSMSText3_2(Lng))
-            If Not IsNothing(WT) Then StartClientSMSText3_2.Text = WT.CleanFileName
+            StartClientSMSText3_2.Text = If(IsNothing(WT), "", WT.CleanFileName)
 
             WT = FindWEBTemplateByID(LocalStopClientSMSText3(Lng))
-            If Not IsNothing(WT) Then StopClientSMSText3.Text = WT.CleanFileName
+            StopClientSMSText3.Text = If(IsNothing(WT), "", WT.CleanFileName)
 
             WT = FindWEBTemplateByID(LocalStopClientSMSText3_2(Lng))
-            If Not IsNothing(WT) Then StopClientSMSText3_2.Text = WT.CleanFileName
+            StopClientSMSText3_2.Text = If(IsNothing(WT), "", WT.CleanFileName)
 
 
         Catch ex As Exception
