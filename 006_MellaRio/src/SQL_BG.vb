@@ -60,6 +60,7 @@ Class SQL_BG
                     For Each SQL_ In SQL_A
                         SQLobj.ExecuteSQL(SQL_, False)
                     Next
+                    If NeedToCloseConnection Then SQLobj.ConnectionClose()
                 End If
             End If
         Catch ex As Exception
@@ -92,7 +93,7 @@ Class SQL_BG
                     ReadedData.Add(SQLobj.ReadSQLQuery(SQL_, False))
                 Next
                 ' ReadDone is set on both branches so that callers polling it can stop waiting. An
-                ' exception thrown before this point leaves it False.
+                ' exception thrown before this point sets it in the handler.
                 ReadDone = True
                 ' The last-clean time and the NowCleanFlow reset are recorded only after a
                 ' connected read finishes.
@@ -112,6 +113,14 @@ Class SQL_BG
             End If
         Catch ex As Exception
             Core.ErrorToLog(ex, "", False, False)
+            If NeedToCloseConnection AndAlso Not IsNothing(SQLobj) Then
+                Try
+                    SQLobj.ConnectionClose()
+                Catch ex2 As Exception
+
+                End Try
+            End If
+            ReadDone = True
         End Try
     End Sub
     Friend Sub ReadSQL_Stock()
@@ -148,6 +157,14 @@ Class SQL_BG
             End If
         Catch ex As Exception
             Core.ErrorToLog(ex, "", False, False)
+            If NeedToCloseConnection AndAlso Not IsNothing(SQLobj) Then
+                Try
+                    SQLobj.ConnectionClose()
+                Catch ex2 As Exception
+
+                End Try
+            End If
+            ReadDone = True
         End Try
 
     End Sub
@@ -182,6 +199,14 @@ Class SQL_BG
             End If
         Catch ex As Exception
             Core.ErrorToLog(ex, "", False, False)
+            If NeedToCloseConnection AndAlso Not IsNothing(SQLobj) Then
+                Try
+                    SQLobj.ConnectionClose()
+                Catch ex2 As Exception
+
+                End Try
+            End If
+            ReadDone = True
         End Try
     End Sub
 
@@ -216,6 +241,14 @@ Class SQL_BG
             End If
         Catch ex As Exception
             Core.ErrorToLog(ex, "", False, False)
+            If NeedToCloseConnection AndAlso Not IsNothing(SQLobj) Then
+                Try
+                    SQLobj.ConnectionClose()
+                Catch ex2 As Exception
+
+                End Try
+            End If
+            ReadDone = True
         End Try
     End Sub
 
