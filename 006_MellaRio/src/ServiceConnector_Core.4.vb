@@ -2,32 +2,38 @@ Partial Module ServiceConnector_Core
 
     ''' <summary>
     ''' Applies the gateway's settings from positional fields: index 0 is not read, and 1 to 5 must
-    ''' follow the sender's order. Fields are assigned one by one, so if a later conversion throws,
-    ''' the earlier fields keep their new values and the rest keep their old ones.
+    ''' follow the sender's order. All fields are converted before any is assigned, so if a
+    ''' conversion throws or a field is missing, every setting keeps its old value.
     ''' </summary>
     Friend Sub Service_SET_ONLINE_PAYMENT_OSMP_PARAMS(SBG As ServiceConnector, MyCommand() As String)
         Try
 
+            Dim NewUseQiwi As Boolean = CBool(MyCommand(1))
+            ' CSng parses with the local culture, so the sender's decimal separator is swapped
+            ' for the local one first. Otherwise a value like "2.5" could fail to parse or be
+            ' misread under a culture that uses a comma.
+            Dim NewComm As Single = CSng(MyCommand(2).Replace(BadDecimalSeparator, GoodDecimalSeparator))
+            Dim NewUseFilter As Boolean = CBool(MyCommand(3))
+            Dim NewIPs As String() = Split(MyCommand(4).Trim(";"c), ";")
+            Dim NewProviderID As String = MyCommand(5)
+
             With MyParams
-                .UseQiwi = CBool(MyCommand(1))
-                ' CSng parses with the local culture, so the sender's decimal separator is swapped
-                ' for the local one first. Otherwise a value like "2.5" could fail to parse or be
-                ' misread under a culture that uses a comma.
-                .OnlinePayComm_OSMP_Qiwi = CSng(MyCommand(2).Replace(BadDecimalSeparator, GoodDecimalSeparator))
-                .UseOSMPIPFilter_Qiwi = CBool(MyCommand(3))
+                .UseQiwi = NewUseQiwi
+                .OnlinePayComm_OSMP_Qiwi = NewComm
+                .UseOSMPIPFilter_Qiwi = NewUseFilter
                 ' Clear before AddRange so the list is replaced rather than appended to on every
                 ' command.
                 .OSMPAllowedIP_Qiwi.Clear()
-                .OSMPAllowedIP_Qiwi.AddRange(Split(MyCommand(4).Trim(";"c), ";"))
+                .OSMPAllowedIP_Qiwi.AddRange(NewIPs)
                 ' An empty field still splits into one empty entry. That entry, or a single
                 ' whitespace-only one, is dropped here so an empty field yields an empty list.
                 If .OSMPAllowedIP_Qiwi.Count = 1 Then If .OSMPAllowedIP_Qiwi(0).Trim.Length = 0 Then .OSMPAllowedIP_Qiwi.Clear()
-                .OSMP_Qiwi_ProviderID = MyCommand(5)
+                .OSMP_Qiwi_ProviderID = NewProviderID
             End With
 
         Catch ex As Exception
             ' The exception is logged and not rethrown, so the caller gets no signal that the
-            ' settings were only partly applied.
+            ' settings were not applied.
             ErrorToLog(ex, "", True, False)
         End Try
     End Sub
