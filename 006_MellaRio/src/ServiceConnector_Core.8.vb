@@ -236,7 +236,7 @@ Partial Module ServiceConnector_Core
     Friend Sub Service_NET_ACTIVITY_MASTERS_LIST(ByVal SBG As ServiceConnector, ByVal MyCommand() As String)
         Try
             If MyCommand.Length > 1 Then
-                SyncLock MyParams.TicketsMasters
+                SyncLock MyParams.NetActivityMasters
                     Try
                         Dim _NetActivityMasters As New List(Of Settings.NetActivityMasterInfo)
                         Dim MyXML As New XmlDocument
@@ -280,7 +280,7 @@ Partial Module ServiceConnector_Core
                             ' After the service list is replaced, user figures are recalculated
                             ' through CalcUsersInGroupsAndTarifs, but only when ChangedServiceGUID is set.
                             If ChangedServiceGUID Then
-                                ChangedServiceGUID = True
+                                ChangedServiceGUID = False
                                 CalcUsersInGroupsAndTarifs()
                             End If
                         End SyncLock
@@ -434,7 +434,7 @@ Partial Module ServiceConnector_Core
     Friend Sub Service_SPEEDTEST_LIST(ByVal SBG As ServiceConnector, ByVal MyCommand() As String)
         Try
             If MyCommand.Length > 1 Then
-                SyncLock MyParams.Groups
+                SyncLock MyParams.SpeedTest
                     Try
                         Dim MyXML As New XmlDocument
                         MyXML.LoadXml(MyCommand(1))
