@@ -30,16 +30,17 @@ Friend Class User
 
     Friend Function Clone2() As User
         Try
-            ' Clone reads CopyFiles to decide whether UserFiles are copied. MemberwiseClone runs
-            ' while the flag is True, so the returned copy keeps CopyFiles = True. If Clone
-            ' throws, the original keeps it True as well.
+            ' Clone reads CopyFiles to decide whether UserFiles are copied. The flag is cleared
+            ' on the returned copy, and on the original afterwards even if Clone throws.
             CopyFiles = True
             Dim NewUser As User
             NewUser = CType(Me.Clone(), User)
-            CopyFiles = False
+            NewUser.CopyFiles = False
             Return NewUser
         Catch ex As Exception
             ErrorToLog(ex)
+        Finally
+            CopyFiles = False
         End Try
         ' Nothing is returned when cloning fails; the error is only logged.
         Return Nothing
