@@ -58,6 +58,7 @@ Public Class Form1
                             ' The catch is per process, so one failed kill does not stop the rest.
                             Try
                                 MBprc.Kill()
+                                MBprc.WaitForExit()
                             Catch bk As Exception
 
                             End Try
@@ -66,8 +67,9 @@ Public Class Form1
 
                     End Try
 
-                    ' Kill returns before the process has exited. This pause gives the processes
-                    ' time to release their files before the folder is deleted.
+                    ' Kill returns before the process has exited, so each killed process is waited
+                    ' for above. This pause gives their files time to be released before the folder
+                    ' is deleted.
                     Threading.Thread.Sleep(111)
 
 
