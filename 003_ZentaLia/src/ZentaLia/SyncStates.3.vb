@@ -262,7 +262,8 @@ Partial Class SyncStates
                     Dim tmpList As New List(Of String)
                     tmpList.Add("/queue/type/add")
                     tmpList.Add("=kind=cake")
-                    tmpList.Add("=cake-bandwidth=" & BytesForSeconds_TX * 0.9)
+                    Dim tmp As Long = BytesForSeconds_TX * 0.9
+                    tmpList.Add("=cake-bandwidth=" & tmp)
                     tmpList.Add("=name=MikroBILL_CAKE_UP")
                     MyTik.Send3(tmpList)
                     Dim Ret = MyTik.ReadToEnd
@@ -276,7 +277,8 @@ Partial Class SyncStates
                     Dim tmpList As New List(Of String)
                     tmpList.Add("/queue/type/add")
                     tmpList.Add("=kind=cake")
-                    tmpList.Add("=cake-bandwidth=" & BytesForSeconds_RX * 0.9)
+                    Dim tmp As Long = BytesForSeconds_RX * 0.9
+                    tmpList.Add("=cake-bandwidth=" & tmp)
                     tmpList.Add("=name=MikroBILL_CAKE_DOWN")
                     MyTik.Send3(tmpList)
                     Dim Ret = MyTik.ReadToEnd
