@@ -34,8 +34,8 @@ Partial Class SyncStates
                 ' The loop runs backward so RemoveAt does not shift entries still to be visited.
                 For I As Integer = CurentMikroTik_Mangle.Count - 1 To 0 Step -1
                     Dim NextRule As MTRI = CurentMikroTik_Mangle.Item(I)
-                    ' The tag sends own rules through the duplicate and stale checks. The same
-                    ' value also exempts them from the final sweep at the end.
+                    ' The tag marks own rules. The same value also exempts them from the final
+                    ' sweep at the end.
                     If NextRule.Comment.StartsWith("MikroBILL_") Then NextRule.Tag = 1
                     If Condition_Remove_1 Then
                         If (NextRule.Comment.StartsWith("MikroBILL_") And NextRule.Comment.StartsWith("MikroBILL_LanBallance") = False) Then
@@ -114,13 +114,13 @@ Partial Class SyncStates
                 Dim NeedMangle As New List(Of MangleInfo)
                 Dim NeedLanBallance As New List(Of String)
 
-                ' Each visible WAN interface gets one routing table name and its mark rule. The
-                ' per-item Try keeps one bad entry from stopping the rest. These rules land ahead
-                ' of the chain rules in NeedMangle, and NeedMangle order is router order.
+                ' With out-balance on, each visible WAN interface gets one routing table name and its
+                ' mark rule. The per-item Try keeps one bad entry from stopping the rest. These rules
+                ' land ahead of the chain rules in NeedMangle, and NeedMangle order is router order.
                 For II As Integer = MyConnection.InterfaceBallance.Count - 1 To 0 Step -1
                     Try
                         Dim NextItem As InterfaceBallanceInfo = MyConnection.InterfaceBallance(II)
-                        If NextItem.IsWAN And NextItem.IsVisible Then
+                        If NextItem.IsWAN And NextItem.IsVisible And MyConnection.UseOutBalance Then
                             Dim NextRule As MangleInfo = GetMangleForBallance(NextItem.InterfaceName, GetMangleForBallanceInfo.MarkPacket)
                             ' The table name is kept even when no mark rule comes back, so the
                             ' table is still created.
@@ -369,13 +369,13 @@ Partial Class SyncStates
                     End If
                 End If
 #End Region
-' Duplicate pass: of two tagged rules with the same CommentIntHash, the one at the higher index is
+' Duplicate pass: of two own rules with the same CommentIntHash, the one at the higher index is
 ' removed. The scan restarts after every removal because both indices are stale once the list
 ' shrinks.
 StartDouble:
                 For I1 As Integer = CurentMikroTik_Mangle.Count - 1 To 0 Step -1
-                    ' Only tagged rules go through the duplicate and stale checks.
-                    If CurentMikroTik_Mangle.Item(I1).Tag.Length = 0 Then Continue For
+                    ' Only own rules go through the duplicate and stale checks.
+                    If CurentMikroTik_Mangle.Item(I1).Comment.StartsWith("MikroBILL_") = False Then Continue For
                     For I2 As Integer = CurentMikroTik_Mangle.Count - 1 To 0 Step -1
                         If I1 = I2 Then Continue For
                         If CurentMikroTik_Mangle.Item(I1).CommentIntHash = CurentMikroTik_Mangle.Item(I2).CommentIntHash Then
