@@ -79,6 +79,57 @@ Public Class ConsoleRoutersKTests
     End Sub
 
     ''' <summary>
+    ''' A router of version 7 whose WAN interface carries 1001 kbit/s each way: the cake queue
+    ''' types the sync adds carry a whole number as their bandwidth, as a router takes it.
+    ''' </summary>
+    <Fact>
+    Public Sub CakeQueueTypesAreAddedWithAWholeBandwidth()
+        Dim Api As New RouterOSApi("billing", "tik-secret")
+        Api.Items("/system/resource")(0)("version") = "7.12 (stable)"
+        Api.Item("/interface", "name", "ether1", "type", "ether", "disabled", "false")
+        Dim Port As Integer = Api.Start()
+        Core.MyParams.Kbit_SizeExt = False
+        Core.MyParams.Initialized = True
+        Dim C As Settings.Connection = Nothing
+        Dim Cakes As Func(Of List(Of Dictionary(Of String, String))) = Function()
+                                                                            SyncLock Api.Menus
+                                                                                Return Api.Items("/queue/type").Where(Function(I) I.ContainsKey("name") AndAlso I("name").StartsWith("MikroBILL_CAKE_")).ToList
+                                                                            End SyncLock
+                                                                        End Function
+        Try
+            OnWindowThread(Sub()
+                               Dim F = SettingsWindow(MainWindow())
+                               Assert.True(Dialog(Of AddTik)(Sub() F.ToolStripButton4.PerformClick(),
+                                                             Sub(W)
+                                                                 W.MTSrvText.Text = "127.0.0.1"
+                                                                 W.MTSrvPort.Text = CStr(Port)
+                                                                 W.MTSrvLogin.Text = "billing"
+                                                                 W.MTSrvPass.Text = "tik-secret"
+                                                                 W.OKButton.PerformClick()
+                                                             End Sub))
+                               C = Assert.Single(Core.MyParams.ConnectParams)
+                               Assert.True(PumpUntil(Function() C.InterfaceBallance.Exists(Function(I) I IsNot Nothing AndAlso I.InterfaceName = "ether1") And Cakes().Count = 2, 60), "the router sync made no cake queue types")
+                               Dim Wan = C.InterfaceBallance.Single(Function(I) I IsNot Nothing AndAlso I.InterfaceName = "ether1")
+                               Wan.IsWAN = True
+                               Wan.TopRx = 1001
+                               Wan.TopTx = 1001
+                               SyncLock Api.Menus
+                                   Api.Items("/queue/type").RemoveAll(Function(I) I.ContainsKey("name") AndAlso I("name").StartsWith("MikroBILL_CAKE_"))
+                               End SyncLock
+                               Dim Tik = Core.MyParams.MTikObjects.Single
+                               Assert.True(PumpUntil(Function()
+                                                         If Not Tik.MT_Sync.SyncStarted Then Tik.NeedToSync = True
+                                                         Return Cakes().Count = 2
+                                                     End Function, 60), "the cake queue types were not added again")
+                           End Sub, 150)
+            Assert.All(Cakes(), Sub(I) Assert.Matches("^[0-9]+$", I("cake-bandwidth")))
+        Finally
+            RemoveRouter(C)
+            Api.Stop()
+        End Try
+    End Sub
+
+    ''' <summary>
     ''' The NetFlow settings go back through OK; a router added with NetFlow as the source of its
     ''' clients' traffic gets a listener on its flow port, and a NetFlow v5 packet sent there is
     ''' counted for the client whose address it carries.
