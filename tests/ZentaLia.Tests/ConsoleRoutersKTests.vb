@@ -130,6 +130,50 @@ Public Class ConsoleRoutersKTests
     End Sub
 
     ''' <summary>
+    ''' Queue trees on and out-balance off, with a WAN interface: the sync makes the queue chains
+    ''' in the router's mangle rules and no balance mark rule for the interface.
+    ''' </summary>
+    <Fact>
+    Public Sub NoBalanceRuleIsMadeWithOutBalanceOff()
+        Dim Api As New RouterOSApi("billing", "tik-secret")
+        Api.Item("/interface", "name", "ether1", "type", "ether", "disabled", "false")
+        Dim Port As Integer = Api.Start()
+        Core.MyParams.Initialized = True
+        Dim C As Settings.Connection = Nothing
+        Dim Mangle As Func(Of String()) = Function()
+                                              SyncLock Api.Menus
+                                                  Return Api.Items("/ip/firewall/mangle").Where(Function(I) I.ContainsKey("comment")).Select(Function(I) I("comment")).ToArray
+                                              End SyncLock
+                                          End Function
+        Try
+            OnWindowThread(Sub()
+                               Dim F = SettingsWindow(MainWindow())
+                               Assert.True(Dialog(Of AddTik)(Sub() F.ToolStripButton4.PerformClick(),
+                                                             Sub(W)
+                                                                 W.MTSrvText.Text = "127.0.0.1"
+                                                                 W.MTSrvPort.Text = CStr(Port)
+                                                                 W.MTSrvLogin.Text = "billing"
+                                                                 W.MTSrvPass.Text = "tik-secret"
+                                                                 W.OKButton.PerformClick()
+                                                             End Sub))
+                               C = Assert.Single(Core.MyParams.ConnectParams)
+                               Assert.True(PumpUntil(Function() C.InterfaceBallance.Exists(Function(I) I IsNot Nothing AndAlso I.InterfaceName = "ether1"), 60), "the router's interface was not read")
+                               C.InterfaceBallance.Single(Function(I) I IsNot Nothing AndAlso I.InterfaceName = "ether1").IsWAN = True
+                               C.UseQueueTree = True
+                               Dim Tik = Core.MyParams.MTikObjects.Single
+                               Assert.True(PumpUntil(Function()
+                                                         If Not Tik.MT_Sync.SyncStarted Then Tik.NeedToSync = True
+                                                         Return Mangle().Contains("MikroBILL_UP_DROP")
+                                                     End Function, 60), "the sync made no queue chains")
+                           End Sub, 150)
+            Assert.DoesNotContain(Mangle(), Function(M) M.StartsWith("MikroBILL_LanBallance"))
+        Finally
+            RemoveRouter(C)
+            Api.Stop()
+        End Try
+    End Sub
+
+    ''' <summary>
     ''' The NetFlow settings go back through OK; a router added with NetFlow as the source of its
     ''' clients' traffic gets a listener on its flow port, and a NetFlow v5 packet sent there is
     ''' counted for the client whose address it carries.
