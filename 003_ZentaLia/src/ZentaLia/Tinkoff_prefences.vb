@@ -20,6 +20,10 @@ Friend Class Tinkoff_prefences
         Icon = My.Resources.MyIco_1
     End Sub
 
+    Private Sub Tinkoff_Prefences_FormClosed(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosedEventArgs) Handles Me.FormClosed
+        Timer1.Enabled = False
+    End Sub
+
 
     Friend WithEvents Timer1 As New Timer()
     Private Sub Timer1_Tick(ByVal sender As Object, ByVal e As System.EventArgs) Handles Timer1.Tick
@@ -47,6 +51,7 @@ Friend Class Tinkoff_prefences
     Private Sub Tinkoff_Prefences_Activated(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Activated
         ' While Locked is set, the whole form is disabled.
         Me.Enabled = Not Locked
+        Timer1.Enabled = True
         EnableDoubleBuffer(IPsList)
     End Sub
 
