@@ -132,6 +132,23 @@ Public Class ConsoleImportNTests
     End Sub
 
     ''' <summary>
+    ''' The text export's "uncheck all" leaves column 7 ticked, one of the two columns the
+    ''' window always keeps, and OK saves it.
+    ''' </summary>
+    <Fact>
+    Public Sub UncheckAllKeepsColumn7OfTheTextExport()
+        Core.MyParams.ColumnsToExport = "7*4"
+        OnWindowThread(Sub()
+                           Dim W As New TXTDataExportParams
+                           W.Show()
+                           Assert.True(PumpUntil(Function() W.ColumnsData.Count > 0))
+                           W.ToolStripMenuItem2.PerformClick()
+                           W.OKButton.PerformClick()
+                       End Sub)
+        Assert.Equal("7", Core.MyParams.ColumnsToExport)
+    End Sub
+
+    ''' <summary>
     ''' The text import with the login column (as saved before) and the balance column ticked by a
     ''' click on its box, in a window away from the screen's corner, the lines split by the
     ''' separator typed in the window: each line's client found by the login gets the balance of

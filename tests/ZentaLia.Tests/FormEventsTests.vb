@@ -192,4 +192,26 @@ Public Class FormEventsTests
             End Sub)
     End Sub
 
+    ''' <summary>
+    ''' The time range window's hour grid: a click ticks an hour, and a second click on it, with
+    ''' no move of the mouse between, takes it back.
+    ''' </summary>
+    <Fact>
+    Public Sub SecondClickOnAnHourTakesItBack()
+        OnWindowThread(
+            Sub()
+                Dim F As New TimeAndSpeed With {.TimeArray = New Boolean(1, 23) {}}
+                Try
+                    F.Show()
+                    Dim Down = GetType(TimeAndSpeed).GetMethod("TimeGrid_MouseDown", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+                    Down.Invoke(F, {F.TimeGrid, New MouseEventArgs(MouseButtons.Left, 1, 5 * 24 + 5, 5, 0)})
+                    Assert.True(F.TimeArray(0, 5))
+                    Down.Invoke(F, {F.TimeGrid, New MouseEventArgs(MouseButtons.Left, 1, 5 * 24 + 5, 5, 0)})
+                    Assert.False(F.TimeArray(0, 5))
+                Finally
+                    F.Dispose()
+                End Try
+            End Sub)
+    End Sub
+
 End Class
