@@ -285,6 +285,33 @@ Public Class ConsoleRoutersKTests
     End Sub
 
     ''' <summary>
+    ''' A telnet device's worker logs in for its queued command and, on its next pass with the
+    ''' session still open, runs the next command and still reports the device connected.
+    ''' </summary>
+    <Fact>
+    Public Sub TelnetDeviceStaysConnectedOnTheWorkersNextPass()
+        Dim Port As Integer = FreePort()
+        Dim Telnetd As Process = Process.Start(New ProcessStartInfo("socat", "TCP-LISTEN:" & Port & ",bind=127.0.0.1,reuseaddr,fork EXEC:/usr/sbin/telnetd") With {.UseShellExecute = False})
+        Try
+            Threading.Thread.Sleep(500)
+            Dim D As New Settings.TelnetConnectionInfo("127.0.0.1", Port, "tikdev", "tikdev1", 1, "", True, "switch-1", False, False, 10)
+            Core.MyParams.MyTelnetConnections.Add(D)
+            Dim W As New TelnetWorker(D)
+            W.ActionStack.Add("echo one")
+            W.ReinitConnections()
+            Assert.True(D.Connected)
+            Assert.Empty(W.ActionStack)
+            W.ActionStack.Add("echo two")
+            W.ReinitConnections()
+            Assert.Empty(W.ActionStack)
+            Assert.True(D.Connected)
+            W.MyTelnet.Close()
+        Finally
+            Telnetd.Kill()
+        End Try
+    End Sub
+
+    ''' <summary>
     ''' An SSH device (Debian's sshd on 127.0.0.1, the local account tikdev) driven by a script run
     ''' in the script window: the connection opened with the device's login, a command run on it and
     ''' the first line it answered written to a file.
