@@ -238,4 +238,30 @@ Public Class ApiLibraryTests
         End Try
     End Sub
 
+    ''' <summary>
+    ''' A tariff's auto-add range of one address is taken, as the console's range window makes it.
+    ''' </summary>
+    <Fact>
+    Public Sub AutoAddRangeOfOneAddressIsAdded()
+        Dim Api As New API("127.0.0.1", StartServer(), "api", "pass1")
+        Try
+            Dim R = Api.GetTariffs("Basic").Automatization.AddAutoAddClientsRange("10.0.1.9", "10.0.1.9")
+            Assert.NotNull(R)
+            Assert.Contains(Global.Core.MyParams.Tarifs.First(Function(T) T.Name = "Basic").AutoAddRanges, Function(X) X.GUID = R.GUID)
+        Finally
+            Api.Close()
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' A range made by the public constructor lists every address from its first to its last one,
+    ''' across a first octet (fourth octets 0 and 1 left out).
+    ''' </summary>
+    <Fact>
+    Public Sub RangeAcrossAFirstOctetListsEveryAddress()
+        Dim R As New API.IPRange("10.255.255.250", "11.0.0.5")
+        Assert.Equal({"10.255.255.250", "10.255.255.251", "10.255.255.252", "10.255.255.253", "10.255.255.254", "10.255.255.255",
+                      "11.0.0.2", "11.0.0.3", "11.0.0.4", "11.0.0.5"}, R.IPs.ToArray)
+    End Sub
+
 End Class
