@@ -108,6 +108,34 @@ Partial Public Class LocalConsoleJobsTests
     End Sub
 
     ''' <summary>
+    ''' IP (B): a range typed in the card's address window over the end of a third octet gives every
+    ''' address from its first to its last one, each with its own entry in all the window's lists.
+    ''' </summary>
+    <Fact>
+    Public Sub ARangeOverAThirdOctetIsAddedWhole()
+        WithFirstClientsCard(
+            Sub(F, Card)
+                Dim Added As String() = Nothing
+                Dim Counts As Integer() = Nothing
+                Answer(Of AddIP)(Sub(W)
+                                     Answer(Of IP2)(Sub(I)
+                                                        I.IpText.Text = "10.0.5.254"
+                                                        I.IpText2.Text = "10.0.6.3"
+                                                        I.Button1.PerformClick()
+                                                    End Sub)
+                                     W.ToolStripButton1.PerformClick()
+                                     Added = W.AddintionalIP.ToArray
+                                     Counts = {W.AddintionalMAC.Count, W.AddintionalComments.Count, W.AddintionalCreationDate.Count,
+                                               W.AddintionalLastactivityDate.Count, W.AdditionalGUIDs.Count, W.Acc_Indixes.Count}
+                                     W.Button2.PerformClick()
+                                 End Sub)
+                Card.AddIP.PerformClick()
+                Assert.Equal({"10.0.5.254", "10.0.5.255", "10.0.6.0", "10.0.6.1", "10.0.6.2", "10.0.6.3"}, Added.Skip(Added.Length - 6).ToArray)
+                Assert.All(Counts, Sub(N) Assert.Equal(Added.Length, N))
+            End Sub)
+    End Sub
+
+    ''' <summary>
     ''' Comment (B): the comment of the client's address, from the card's address box menu, in the
     ''' comment window; OK in the card and the server's client holds it, also after its save and
     ''' read; the comment window of the card opened again shows it.
