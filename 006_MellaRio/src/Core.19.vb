@@ -55,6 +55,7 @@ Partial Module Core
                                         Return
                                     End If
 
+                                    Try
                                     Dim Objects As List(Of Object()) = mySQL.ReadSQLQuery("SELECT `object_data`, `file_size`, `object_name` FROM `objects` WHERE `id`=" & MyShortcut.LinkedObject & ";", False)
 
 
@@ -76,12 +77,14 @@ Partial Module Core
                                             End If
                                         End If
                                     End If
+                                    Finally
                                     Try
                                         If Not IsNothing(mySQL) Then
                                             mySQL.ConnectionClose()
                                             mySQL = Nothing
                                         End If
                                     Catch ex As Exception
+                                    End Try
                                     End Try
                                 End If
                             End If
@@ -127,6 +130,7 @@ Partial Module Core
                                 Return
                             End If
                         Catch ex As Exception
+                            Return
                         End Try
                     End If
                 Case FieldTypeInfo.FlagValue
