@@ -23,4 +23,22 @@ Public Class ClientStatesTests
                                        Assert.DoesNotContain(MellaRio.Core.MyParams.LogStack, Function(L) L.Contains("Conversion from string"))
                                    End Sub)
     End Sub
+
+    ''' <summary>
+    ''' A client whose day traffic limit is on and month limit off on the server has them so in
+    ''' the console: the full state record's day flag is the day limits', not the month's.
+    ''' </summary>
+    <Fact>
+    Public Sub DayLimitOnAndMonthLimitOffReachTheConsoleSo()
+        MainWindowTests.WithWindow(Sub(F)
+                                       Dim Ivanov = Global.Core.UsersArray.Single(Function(U) U.Autorize.Client = "Ivanov")
+                                       Ivanov.MonthTrafLimits.TrafLimActive = False
+                                       Ivanov.DayTrafLimits.TrafLimActive = True
+                                       Ivanov.Billing.Money = 123.45D
+                                       Dim Mine = MellaRio.Core.UsersArray.Single(Function(U) U.Autorize.Client = "Ivanov")
+                                       Assert.True(MainLoginTests.WaitFor(Function() Mine.Billing.Money = 123.45D, 20), "the record was not read")
+                                       Assert.True(Mine.DayTrafLimits.TrafLimActive, "the day limit's flag")
+                                       Assert.False(Mine.MonthTrafLimits.TrafLimActive, "the month limit's flag")
+                                   End Sub)
+    End Sub
 End Class
