@@ -29,16 +29,17 @@ Partial Class UsrMessages
     Private Sub MsgsList_RetrieveVirtualItem(ByVal sender As Object, ByVal e As System.Windows.Forms.RetrieveVirtualItemEventArgs) Handles MsgsList.RetrieveVirtualItem
         Try
             ' Rows are requested by display index; TicketsLayoutList maps each display index to a
-            ' position in TicketsList. A request past its end shrinks the virtual size and gets a
-            ' blank item with one sub-item per column.
+            ' position in TicketsList. A request past its end sets the virtual size to the row
+            ' count and gets a blank item with one sub-item per column.
             If e.ItemIndex >= TicketsLayoutList.Count Then
-                MsgsList.VirtualListSize = TicketsLayoutList.Count - 1
+                MsgsList.VirtualListSize = TicketsLayoutList.Count
                 Dim lst6 As New ListViewItem("")
                 For j = 0 To MsgsList.Columns.Count - 1
                     Dim EmptySubItem As New ListViewItem.ListViewSubItem(lst6, " ")
                     lst6.SubItems.Add(EmptySubItem)
                 Next
                 e.Item = lst6
+                Exit Sub
             End If
             ' Each row is an indexed field array: 0 the date/UID, 1 the subscriber ID, 4 the
             ' status flag, 14 the Base64 file list.
@@ -202,9 +203,10 @@ Partial Class UsrMessages
         Dim AlphArray As String = "ABCDEFGHIJKLMNOPQRSTUVWXYZ"
         If MsgBox(Strings(514), MsgBoxStyle.OkCancel) <> MsgBoxResult.Ok Then Exit Sub
         Dim CultureNow As Globalization.CultureInfo = Nothing
+        Dim ProgrFrm As ProgressForm = Nothing
         Try
             Me.Cursor = Cursors.WaitCursor
-            Dim ProgrFrm As New ProgressForm
+            ProgrFrm = New ProgressForm
             BreakCreation = False
             ProgrFrm.ShowMe(Strings(347), Me)
             ProgrFrm.ProgressBar1.Maximum = MsgsList.SelectedIndices.Count
@@ -293,12 +295,14 @@ Partial Class UsrMessages
             Next
             ' Writes the last partial batch. Only the top rows of the buffer fit the smaller
             ' range, so stale rows from earlier batches are not written.
+            Dim LastBatchFailed As Boolean = False
             If CurrentItemInArray > 0 Then
                 Try
                     Schetchik += CurrentItemInArray
                     xlApp.ActiveSheet.Range("A" & Schetchik - CurrentItemInArray & ":" & AlphArray(MsgsList.Columns.Count - 1) & Schetchik - 1).value = COUNT
                     CurrentItemInArray = 0
                 Catch ex As Exception
+                    LastBatchFailed = True
                     MsgBox(Strings(355), MsgBoxStyle.Exclamation)
                 End Try
             End If
@@ -323,8 +327,10 @@ Partial Class UsrMessages
             ProgrFrm.Dispose()
             ProgrFrm = Nothing
             Me.Cursor = Cursors.Default
-            MsgBox(Strings(106), MsgBoxStyle.Information)
+            If Not LastBatchFailed Then MsgBox(Strings(106), MsgBoxStyle.Information)
         Catch ex As Exception
+            If ProgrFrm IsNot Nothing Then ProgrFrm.Close() : ProgrFrm.Dispose()
+            Me.Cursor = Cursors.Default
             ErrorToLog(ex, , , True)
         End Try
         ' Sits outside the main Try, so the culture is restored even when the export fails.
