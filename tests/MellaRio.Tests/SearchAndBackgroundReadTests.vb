@@ -1,0 +1,30 @@
+Imports Xunit
+
+''' <summary>
+''' The client list's search variants (Core.Filter.vb) and the background database read (SQL_BG)
+''' the windows wait on.
+''' </summary>
+Public Class SearchAndBackgroundReadTests
+
+    ''' <summary>
+    ''' "mail.ru" typed with the Cyrillic layout on is also searched as the Latin text it was
+    ''' meant to be, full stop included.
+    ''' </summary>
+    <Fact>
+    Public Sub QueryTypedInTheCyrillicLayoutIsAlsoSearchedAsLatin()
+        Dim Variants As New List(Of String)
+        MellaRio.Core.AddQueryTofilter(Variants, "ЬФШДЮКГ")
+        Assert.Contains("MAIL.RU", Variants)
+    End Sub
+
+    ''' <summary>
+    ''' A read that fails with an exception still ends the wait of the window polling ReadDone.
+    ''' </summary>
+    <Fact>
+    Public Sub FailedReadEndsTheWait()
+        MellaRio.Core.CreateParams()
+        Dim Worker As New MellaRio.SQL_BG(CType(Nothing, MellaRio.ZentaLia.SQL), "SELECT 1;")
+        Worker.ReadSQL()
+        Assert.True(Worker.ReadDone)
+    End Sub
+End Class
