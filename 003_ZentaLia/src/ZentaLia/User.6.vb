@@ -296,9 +296,9 @@ Partial Class User
 
 
                     '' ''отключаем тариф клиенту
-                    If Not TIND.Archive Then
-                        ' Runs whenever the new tariff is not archived, not only when leaving an
-                        ' archived one.
+                    If Not IsNothing(TIND) AndAlso Not TIND.Archive Then
+                        ' Runs whenever a new tariff is given and not archived, not only when
+                        ' leaving an archived one.
                         RefIPAfterArchive()
                     End If
                     ' Leaving an archived tariff sets LastActiveTime2 to now and StopedDate to
