@@ -157,7 +157,7 @@ Partial Friend Class User
                                                                       -1,
                                                                           MyParams.SMSOnlyToMessangers, False, False)
                                         MyParams.SMS_Stack.Add(SMS_info)
-                                        SendHTMLtemplate(Parent, MyParams.SMSInformer.SMS_ToArchiveText3)
+                                        If UseEmail Then SendHTMLtemplate(Parent, MyParams.SMSInformer.SMS_ToArchiveText3)
                                     End If
                                     StartTrigger(Parent,
                                                  TriggerTypeInfo.MovedToArchive, "", False)
@@ -326,13 +326,13 @@ Exception2:
                 End Try
                 DaysInLastMonthWithCurTariff.Clear()
                 If UpdateInRemote Then UpdateUserInREMOTE(Parent, Nothing, -1)
-                AdminsTarifChanged = False
-                NoPayWithSetTarif = False
             Catch ex As Exception
                 ErrorToLog(ex, "", False, False, False)
             End Try
-            ' Reset outside the outer Try, so it runs even when an error was logged.
+            ' Reset outside the outer Try, so they run even when an error was logged.
             NoRemoveFromArchive = False
+            AdminsTarifChanged = False
+            NoPayWithSetTarif = False
 
             ' True only when the plan name actually changed. A request for the current name
             ' returns False at the start.
