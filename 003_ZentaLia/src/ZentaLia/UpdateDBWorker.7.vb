@@ -330,7 +330,7 @@ Partial Class UpdateDBWorker
                     SQLobj.ExecuteSQL("update moneys set uid = md5(100000 + rand()*10000)", False)
                     SQLobj.ExecuteSQL("ALTER TABLE stat MODIFY otherinfo TEXT(65500);", False)
                 Else
-                    SQLobj.ExecuteSQL("update moneys set uid = 100000 + rnd()*10000", False)
+                    SQLobj.ExecuteSQL("update moneys set uid = 100000 + rnd(len(value1 & 'x'))*10000", False)
                 End If
                 SQLobj.ExecuteSQL("UPDATE cards set isenabled = 1 WHERE isenabled is NULL", False)
                 If MyParams.UseMySQL Then
