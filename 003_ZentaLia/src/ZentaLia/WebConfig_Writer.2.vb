@@ -649,7 +649,7 @@ Partial Class WebConfig_Writer
                     SOBJ.AppendLine("  $Gorod74ServiceID = '#VAR#';".Replace("#VAR#", EscapeString(.Gorod74ServiceID)))
                     SOBJ.AppendLine("  $Gorod74_Commission = " & .OnlinePayComm_Krasplat.ToString.Replace(",", ".") & ";")
                     SOBJ.AppendLine("  $Gorod74MinPlat = " & .Gorod74MinPlat.ToString.Replace(",", ".") & ";")
-                    SOBJ.AppendLine("  $Gorod74Title = '" & EscapeString(EscapeString(.Gorod74Title)) & "';")
+                    SOBJ.AppendLine("  $Gorod74Title = '" & EscapeString(.Gorod74Title) & "';")
                     SOBJ.AppendLine("  $UseGorod74StdTitle = " & Int(.UseGorod74StdTitle) & ";")
 
                     Dim Is11 As New StringBuilder
@@ -2021,7 +2021,7 @@ L4567:
                                 End If
                                 Dim ftp = ""
                                 If fold_sftp.Length > 0 Then
-                                    ftp = a.Replace(fold_sftp, "")
+                                    ftp = Mid(a, 1, 6 + ft) & Mid(a, 7 + ft).Replace(fold_sftp, "")
                                 Else
                                     ftp = a
                                 End If
