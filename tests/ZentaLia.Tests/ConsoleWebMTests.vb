@@ -115,6 +115,44 @@ Public Class ConsoleWebMTests
         End Try
     End Sub
 
+    ''' <summary>
+    ''' An FTP folder whose name also stands in the host ("127" in 127.0.0.1): the upload still
+    ''' goes to that host.
+    ''' </summary>
+    <Fact>
+    Public Sub ConfigIsUploadedToAFolderNamedLikePartOfTheHost()
+        Dim Root As String = Path.Combine(Dir, "ftp")
+        Directory.CreateDirectory(Path.Combine(Root, "127"))
+        Dim Port As Integer = FreePort()
+        Dim Conf As String = Path.Combine(Dir, "vsftpd.conf")
+        File.WriteAllLines(Conf, {"listen=YES", "listen_address=127.0.0.1", "listen_port=" & Port, "background=NO",
+                                  "anonymous_enable=YES", "no_anon_password=YES", "anon_root=" & Root, "write_enable=YES",
+                                  "anon_upload_enable=YES", "anon_mkdir_write_enable=YES", "anon_other_write_enable=YES",
+                                  "local_enable=NO", "pasv_enable=YES", "pasv_address=127.0.0.1", "seccomp_sandbox=NO",
+                                  "secure_chroot_dir=/var/run/vsftpd/empty"})
+        Shell("chmod 755 " & Root & " " & Dir, AppWinStyle.Hide, True)
+        Shell("chmod 777 " & Path.Combine(Root, "127"), AppWinStyle.Hide, True)
+        Dim Ftpd As Process = Process.Start("/usr/sbin/vsftpd", Conf)
+        Try
+            Threading.Thread.Sleep(500)
+            OnWindowThread(Sub()
+                               Dim F = SettingsWindow(MainWindow())
+                               F.WEBPath.Text = "ftp://127.0.0.1:" & Port & "/127"
+                               F.FTP.Checked = True
+                               Dialog(Of FTP_Crendetial)(Sub() Click(F, "FTP_Click", F.FTP),
+                                                         Sub(W)
+                                                             W.LoginText.Text = "anonymous"
+                                                             W.PassText.Text = "billing@"
+                                                             W.Button1.PerformClick()
+                                                         End Sub)
+                               MessageShown(Sub() Press(F.Button31))
+                           End Sub)
+            Assert.StartsWith("<?php", File.ReadAllText(Path.Combine(Root, "127", "config.php")))
+        Finally
+            Ftpd.Kill()
+        End Try
+    End Sub
+
     Private Shared Sub Click(F As Form, Handler As String, Sender As Object)
         F.GetType.GetMethod(Handler, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(F, {Sender, EventArgs.Empty})
     End Sub
