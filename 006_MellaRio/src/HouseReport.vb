@@ -134,7 +134,7 @@ Class HouseReport
 
     Private Sub HouseReport_Layout(sender As Object, e As System.Windows.Forms.LayoutEventArgs) Handles Me.Layout
         Try
-            CitysList.Focus()
+            If Not (StreetsList.Focused Or HomesList.Focused Or KvartiraList.Focused) Then CitysList.Focus()
             UsersList_Resize(CitysList, Nothing)
             UsersList_Resize(StreetsList, Nothing)
             UsersList_Resize(HomesList, Nothing)
@@ -510,7 +510,7 @@ Class HouseReport
 
     Private Sub ToolStripButton1_Click(sender As System.Object, e As System.EventArgs) Handles ToolStripButton1.Click
         Try
-            Dim RBOX As New Process
+            Using RBOX As New Process
             ' A site address shorter than 8 characters after trimming counts as unset. The user is
             ' warned and the main form's ToolStripButton1 handler is run instead.
             If MyParams.PaySite.Trim.Length < 8 Then
@@ -521,6 +521,7 @@ Class HouseReport
             ' The URL is given as FileName, so the shell opens it in the default browser.
             RBOX.StartInfo.FileName = MyParams.PaySite.TrimEnd("/"c) & "/map/index2.php"
             RBOX.Start()
+            End Using
         Catch ex As Exception
             ErrorToLog(ex, "", False, False)
             MsgBox(Strings(1408), MsgBoxStyle.Exclamation)

@@ -121,7 +121,7 @@ Friend Class HouseReport
     ''' </summary>
     Private Sub HouseReport_Layout(sender As System.Object, e As System.Windows.Forms.LayoutEventArgs) Handles Me.Layout
         On Error Resume Next
-        CitysList.Focus()
+        If Not (StreetsList.Focused Or HomesList.Focused Or KvartiraList.Focused) Then CitysList.Focus()
         UsersList_Resize(CitysList, Nothing)
         UsersList_Resize(StreetsList, Nothing)
         UsersList_Resize(HomesList, Nothing)
