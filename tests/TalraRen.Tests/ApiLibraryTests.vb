@@ -264,4 +264,21 @@ Public Class ApiLibraryTests
                       "11.0.0.2", "11.0.0.3", "11.0.0.4", "11.0.0.5"}, R.IPs.ToArray)
     End Sub
 
+    ''' <summary>
+    ''' An account added to a client through the API reaches the server with its comment.
+    ''' </summary>
+    <Fact>
+    Public Sub AccountAddedThroughTheApiReachesTheServerWithItsComment()
+        Dim Api As New API("127.0.0.1", StartServer(), "api", "pass1")
+        Try
+            Dim C = Api.AddClient("Petrov", "petrov", "pw2", "10.0.0.7", "", Api.GetTariffs("Basic"))
+            Assert.True(C.Authorize.AddAccount("10.0.0.8", "", "petrov2", "pw3", "second line"))
+            Dim U = Global.Core.UsersArray.First(Function(X) X.Autorize.ShortGUID = C.GUID)
+            Assert.Contains(U.Autorize.IP_MAC, Function(A) A.IP = "10.0.0.8" AndAlso A.Comment = "second line")
+            C.Remove()
+        Finally
+            Api.Close()
+        End Try
+    End Sub
+
 End Class
