@@ -38,6 +38,21 @@ Class SQL_BG
         NeedToCloseConnection = True
     End Sub
 
+    ''' <summary>
+    ''' After a read that threw: its own connection is closed, and ReadDone ends the wait of the
+    ''' window that polls it.
+    ''' </summary>
+    Private Sub EndFailedRead()
+        If NeedToCloseConnection AndAlso Not IsNothing(SQLobj) Then
+            Try
+                SQLobj.ConnectionClose()
+            Catch ex As Exception
+
+            End Try
+        End If
+        ReadDone = True
+    End Sub
+
     Friend Sub ProcessSQL()
         Try
             If NeedToCloseConnection Then
@@ -113,14 +128,7 @@ Class SQL_BG
             End If
         Catch ex As Exception
             Core.ErrorToLog(ex, "", False, False)
-            If NeedToCloseConnection AndAlso Not IsNothing(SQLobj) Then
-                Try
-                    SQLobj.ConnectionClose()
-                Catch ex2 As Exception
-
-                End Try
-            End If
-            ReadDone = True
+            EndFailedRead()
         End Try
     End Sub
     Friend Sub ReadSQL_Stock()
@@ -157,14 +165,7 @@ Class SQL_BG
             End If
         Catch ex As Exception
             Core.ErrorToLog(ex, "", False, False)
-            If NeedToCloseConnection AndAlso Not IsNothing(SQLobj) Then
-                Try
-                    SQLobj.ConnectionClose()
-                Catch ex2 As Exception
-
-                End Try
-            End If
-            ReadDone = True
+            EndFailedRead()
         End Try
 
     End Sub
@@ -199,14 +200,7 @@ Class SQL_BG
             End If
         Catch ex As Exception
             Core.ErrorToLog(ex, "", False, False)
-            If NeedToCloseConnection AndAlso Not IsNothing(SQLobj) Then
-                Try
-                    SQLobj.ConnectionClose()
-                Catch ex2 As Exception
-
-                End Try
-            End If
-            ReadDone = True
+            EndFailedRead()
         End Try
     End Sub
 
@@ -241,14 +235,7 @@ Class SQL_BG
             End If
         Catch ex As Exception
             Core.ErrorToLog(ex, "", False, False)
-            If NeedToCloseConnection AndAlso Not IsNothing(SQLobj) Then
-                Try
-                    SQLobj.ConnectionClose()
-                Catch ex2 As Exception
-
-                End Try
-            End If
-            ReadDone = True
+            EndFailedRead()
         End Try
     End Sub
 
