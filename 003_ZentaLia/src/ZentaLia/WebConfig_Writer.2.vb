@@ -2021,7 +2021,7 @@ L4567:
                                 End If
                                 Dim ftp = ""
                                 If fold_sftp.Length > 0 Then
-                                    ftp = Mid(a, 1, 6 + ft) & Mid(a, 7 + ft).Replace(fold_sftp, "")
+                                    ftp = a.Remove(a.LastIndexOf(fold_sftp), fold_sftp.Length)
                                 Else
                                     ftp = a
                                 End If
