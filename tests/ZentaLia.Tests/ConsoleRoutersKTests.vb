@@ -26,6 +26,23 @@ Public Class ConsoleRoutersKTests
         Core.ReFillMikroTiks(C.GUID, Core.TikActionInfo.Remove)
     End Sub
 
+    ''' <summary>
+    ''' The router on Port (login billing, password tik-secret) added through the settings window's
+    ''' router list; on the window thread.
+    ''' </summary>
+    Private Shared Function AddRouterInSettings(Port As Integer) As Settings.Connection
+        Dim F = SettingsWindow(MainWindow())
+        Assert.True(Dialog(Of AddTik)(Sub() F.ToolStripButton4.PerformClick(),
+                                      Sub(W)
+                                          W.MTSrvText.Text = "127.0.0.1"
+                                          W.MTSrvPort.Text = CStr(Port)
+                                          W.MTSrvLogin.Text = "billing"
+                                          W.MTSrvPass.Text = "tik-secret"
+                                          W.OKButton.PerformClick()
+                                      End Sub))
+        Return Assert.Single(Core.MyParams.ConnectParams)
+    End Function
+
     <Fact>
     Public Sub RouterAddedInTheSettingsIsSynced()
         Dim Api As New RouterOSApi("billing", "tik-secret")
@@ -98,16 +115,7 @@ Public Class ConsoleRoutersKTests
                                                                         End Function
         Try
             OnWindowThread(Sub()
-                               Dim F = SettingsWindow(MainWindow())
-                               Assert.True(Dialog(Of AddTik)(Sub() F.ToolStripButton4.PerformClick(),
-                                                             Sub(W)
-                                                                 W.MTSrvText.Text = "127.0.0.1"
-                                                                 W.MTSrvPort.Text = CStr(Port)
-                                                                 W.MTSrvLogin.Text = "billing"
-                                                                 W.MTSrvPass.Text = "tik-secret"
-                                                                 W.OKButton.PerformClick()
-                                                             End Sub))
-                               C = Assert.Single(Core.MyParams.ConnectParams)
+                               C = AddRouterInSettings(Port)
                                Assert.True(PumpUntil(Function() C.InterfaceBallance.Exists(Function(I) I IsNot Nothing AndAlso I.InterfaceName = "ether1") And Cakes().Count = 2, 60), "the router sync made no cake queue types")
                                Dim Wan = C.InterfaceBallance.Single(Function(I) I IsNot Nothing AndAlso I.InterfaceName = "ether1")
                                Wan.IsWAN = True
@@ -147,16 +155,7 @@ Public Class ConsoleRoutersKTests
                                           End Function
         Try
             OnWindowThread(Sub()
-                               Dim F = SettingsWindow(MainWindow())
-                               Assert.True(Dialog(Of AddTik)(Sub() F.ToolStripButton4.PerformClick(),
-                                                             Sub(W)
-                                                                 W.MTSrvText.Text = "127.0.0.1"
-                                                                 W.MTSrvPort.Text = CStr(Port)
-                                                                 W.MTSrvLogin.Text = "billing"
-                                                                 W.MTSrvPass.Text = "tik-secret"
-                                                                 W.OKButton.PerformClick()
-                                                             End Sub))
-                               C = Assert.Single(Core.MyParams.ConnectParams)
+                               C = AddRouterInSettings(Port)
                                Assert.True(PumpUntil(Function() C.InterfaceBallance.Exists(Function(I) I IsNot Nothing AndAlso I.InterfaceName = "ether1"), 60), "the router's interface was not read")
                                C.InterfaceBallance.Single(Function(I) I IsNot Nothing AndAlso I.InterfaceName = "ether1").IsWAN = True
                                C.UseQueueTree = True
