@@ -202,8 +202,8 @@ Public Class RouterStartTests
                          WithStatePass(Sub()
                                            M.StopBTN.PerformClick()
                                            Assert.True(PumpUntil(Function() Not IsOn(Api, "10.24.0.9") And Not U.Billing.StatusON, 30), "the stopped client is on")
-                                           ' Past the first pass (its changes make no router actions until the next) and the
-                                           ' client's first 5 s (a start in them runs no unblock check).
+                                           ' Past the first pass (from it to the next, a change makes no router action) and
+                                           ' the client's first 5 s (a start in them runs no unblock check).
                                            PumpUntil(Function() Not U.Billing.ChangeStateNoCreateAction And (Now - U.Billing.CreationDate).TotalSeconds > 5, 15)
                                            M.StartBTN.PerformClick()
                                            Assert.True(U.Billing.StatusON, "the started client is not on")
