@@ -15,6 +15,7 @@ Imports ZentaLia.Tests.ConsoleWindows24
 Public Class RouterStartTests
 
     Private Shared ReadOnly Started As FieldInfo = GetType(Core).GetField("CoreStarted", BindingFlags.NonPublic Or BindingFlags.Static)
+    Private Shared ReadOnly FirstRun As FieldInfo = GetType(States_BG).GetField("FirstRun", BindingFlags.NonPublic Or BindingFlags.Instance)
 
     ''' <summary>
     ''' The core's first start, the console's start form and the tariff "home" made in the lists
@@ -200,11 +201,12 @@ Public Class RouterStartTests
                          M.FillUsersList()
                          M.UsersList.SelectedIndices.Add(0)
                          WithStatePass(Sub()
+                                           ' Past the state pass's first run (from it to the next, a change makes no router
+                                           ' action) and the client's first 5 s (a change in them runs no unblock check).
+                                           Dim Pass = Core.BG_Worker.CheckUserStates_BG
+                                           PumpUntil(Function() Not CBool(FirstRun.GetValue(Pass)) And Not U.Billing.ChangeStateNoCreateAction And (Now - U.Billing.CreationDate).TotalSeconds > 5, 30)
                                            M.StopBTN.PerformClick()
                                            Assert.True(PumpUntil(Function() Not IsOn(Api, "10.24.0.9") And Not U.Billing.StatusON, 30), "the stopped client is on")
-                                           ' Past the first pass (from it to the next, a change makes no router action) and
-                                           ' the client's first 5 s (a start in them runs no unblock check).
-                                           PumpUntil(Function() Not U.Billing.ChangeStateNoCreateAction And (Now - U.Billing.CreationDate).TotalSeconds > 5, 15)
                                            M.StartBTN.PerformClick()
                                            Assert.True(U.Billing.StatusON, "the started client is not on")
                                            Assert.True(PumpUntil(Function() IsOn(Api, "10.24.0.9"), 15), "the started client is off at the router")
