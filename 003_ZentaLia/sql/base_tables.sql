@@ -8,60 +8,60 @@
 -- ADD PRIMARY KEY, ADD INDEX).
 --
 -- moneys     payments and charges (the job log of every balance change).
---            Columns: INSERT INTO `moneys` (13 columns) in FeeMonitor.6.vb:271, User.3.vb:53,
---            DBExport.7.vb:626 and 30 more; SELECT ... `uid` ... in MoneyReport.vb:154,
---            MoneyBILLING.4.vb:246, SQL_BG2.vb:403; DELETE ... WHERE uid in MoneyBilling.5.vb:266.
---            Types: UpdateDBWorker.7.vb:90 (user_name), DBExport.5.vb:473 (moneytime, ms since
---            1970), UpdateDBWorker.7.vb:105/101/97 (cash, actball, basevalue),
---            UpdateDBWorker.5.vb:117 and DBExport.5.vb:92 (text columns), UpdateDBWorker.7.vb:195
---            (actionid, corrected, moneytype INT), UpdateDBWorker.4.vb:247 (uid AUTO_INCREMENT key),
---            UpdateDBWorker.4.vb:197 (index ind1).
+--            Columns: INSERT INTO `moneys` (13 columns) in FeeMonitor.MoneyActions.vb:271, User.MoneyAccount.vb:53,
+--            DBExport.ReadKassa.vb:626 and 30 more; SELECT ... `uid` ... in MoneyReport.vb:154,
+--            MoneyBILLING.LoadReport.vb:246, SQL_BG2.vb:403; DELETE ... WHERE uid in MoneyBilling.BillingList.vb:266.
+--            Types: UpdateDBWorker.UpdateFrom153To166.vb:90 (user_name), DBExport.LocalUpdateDB.vb:473 (moneytime, ms since
+--            1970), UpdateDBWorker.UpdateFrom153To166.vb:105/101/97 (cash, actball, basevalue),
+--            UpdateDBWorker.UpdateFrom175To176.vb:117 and DBExport.LocalUpdateDB.vb:92 (text columns), UpdateDBWorker.UpdateFrom153To166.vb:195
+--            (actionid, corrected, moneytype INT), UpdateDBWorker.UpdateFrom177To200.vb:247 (uid AUTO_INCREMENT key),
+--            UpdateDBWorker.UpdateFrom177To200.vb:197 (index ind1).
 --            The code's own CREATE text for this table is the constant
---            Core_Base.MoneyTableCreateQuery (used in UpdateDBWorker.4.vb:279), which is not in
+--            Core_Base.MoneyTableCreateQuery (used in UpdateDBWorker.UpdateFrom177To200.vb:279), which is not in
 --            the repository.
 -- stat       per-client state exported for the web cabinet.
 --            Columns: INSERT INTO `stat` (40 columns) ... ON DUPLICATE KEY UPDATE in
---            NewWeb.3.vb:1612; UPDATE `stat` in User.4.vb:326; DELETE in Masters.vb:168,
+--            NewWeb.MakeUserString.vb:1612; UPDATE `stat` in User.Money.vb:326; DELETE in Masters.vb:168,
 --            NewWeb.vb:119; SELECT `shortguid` in NewWeb.vb:101.
---            Types: UpdateDBWorker.5.vb:117 (text columns), UpdateDBWorker.4.vb:109 (user_name,
---            user_pswd), UpdateDBWorker.7.vb:137 (shortguid, primary key), UpdateDBWorker.8.vb:21-28
---            (isarchived, daystopay INT), UpdateDBWorker.6.vb:363 (paysize),
---            UpdateDBWorker.7.vb:169-171 (reserving, reservingnext, paytime),
---            UpdateDBWorker.7.vb:30-31 (webauth, can_reserving), UpdateDBWorker.6.vb:34 (usrpppip),
---            UpdateDBWorker.5.vb:32 (shortguid2).
+--            Types: UpdateDBWorker.UpdateFrom175To176.vb:117 (text columns), UpdateDBWorker.UpdateFrom177To200.vb:109 (user_name,
+--            user_pswd), UpdateDBWorker.UpdateFrom153To166.vb:137 (shortguid, primary key), UpdateDBWorker.UpdateFrom144To152.vb:21-28
+--            (isarchived, daystopay INT), UpdateDBWorker.UpdateFrom167To174.vb:363 (paysize),
+--            UpdateDBWorker.UpdateFrom153To166.vb:169-171 (reserving, reservingnext, paytime),
+--            UpdateDBWorker.UpdateFrom153To166.vb:30-31 (webauth, can_reserving), UpdateDBWorker.UpdateFrom167To174.vb:34 (usrpppip),
+--            UpdateDBWorker.UpdateFrom175To176.vb:32 (shortguid2).
 -- tarifs     tariffs exported for the web cabinet.
 --            Columns: INSERT INTO `tarifs` (34 columns) ... ON DUPLICATE KEY UPDATE in
---            NewWeb.7.vb:176; SELECT * / DELETE ... WHERE `tarif_guid` in NewWeb.vb:152,162,
---            ServiceBG_Core.45.vb:49.
---            Types: UpdateDBWorker.5.vb:117 (text columns), UpdateDBWorker.7.vb:139 (tarif_guid,
---            primary key), UpdateDBWorker.7.vb:29 (reserving_*), UpdateDBWorker.5.vb:32
---            (usr_interface), UpdateDBWorker.4.vb:197 (reserving_start_at_fee_date, information),
---            DBExport.4.vb:323 (display_index), UpdateDBWorker.3.vb:134 (reserving_can_set_date),
---            DBExport.4.vb:817 (reserving_cost2), DBExport.5.vb:137,530,532,534 (temporary_access_*).
+--            NewWeb.MakeTarifString.vb:176; SELECT * / DELETE ... WHERE `tarif_guid` in NewWeb.vb:152,162,
+--            ServiceBG_Core.WaiterRemoveTarif.vb:49.
+--            Types: UpdateDBWorker.UpdateFrom175To176.vb:117 (text columns), UpdateDBWorker.UpdateFrom153To166.vb:139 (tarif_guid,
+--            primary key), UpdateDBWorker.UpdateFrom153To166.vb:29 (reserving_*), UpdateDBWorker.UpdateFrom175To176.vb:32
+--            (usr_interface), UpdateDBWorker.UpdateFrom177To200.vb:197 (reserving_start_at_fee_date, information),
+--            DBExport.OldUpd.vb:323 (display_index), UpdateDBWorker.UpdateFrom201To203.vb:134 (reserving_can_set_date),
+--            DBExport.OldUpd.vb:817 (reserving_cost2), DBExport.LocalUpdateDB.vb:137,530,532,534 (temporary_access_*).
 -- sms        sent SMS log.
 --            Columns: INSERT INTO `sms` (7 columns) in EldaTor/SMS.vb:420.
---            Types: UpdateDBWorker.5.vb:117 (text columns), UpdateDBWorker.7.vb:51 (user_guid),
---            UpdateDBWorker.6.vb:34 (id, primary key), UpdateDBWorker.4.vb:152 (message_type),
---            DBExport.5.vb:596 (provider_type); smstime takes 'yyyy-MM-dd HH:mm:ss' values and is
---            the one column the text conversion in UpdateDBWorker.5.vb:117 leaves alone: datetime.
+--            Types: UpdateDBWorker.UpdateFrom175To176.vb:117 (text columns), UpdateDBWorker.UpdateFrom153To166.vb:51 (user_guid),
+--            UpdateDBWorker.UpdateFrom167To174.vb:34 (id, primary key), UpdateDBWorker.UpdateFrom177To200.vb:152 (message_type),
+--            DBExport.LocalUpdateDB.vb:596 (provider_type); smstime takes 'yyyy-MM-dd HH:mm:ss' values and is
+--            the one column the text conversion in UpdateDBWorker.UpdateFrom175To176.vb:117 leaves alone: datetime.
 -- allstat    totals per cashier for the web cabinet.
 --            Columns: INSERT INTO `allstat` (10 columns) ... ON DUPLICATE KEY UPDATE in
---            NewWeb.9.vb:267.
---            Types: UpdateDBWorker.5.vb:117; primary key UpdateDBWorker.7.vb:142.
+--            NewWeb.ExportAllstat.vb:267.
+--            Types: UpdateDBWorker.UpdateFrom175To176.vb:117; primary key UpdateDBWorker.UpdateFrom153To166.vb:142.
 -- moneyofday daily charges.
 --            Columns: DELETE FROM moneyofday WHERE user_name = <number> and day = 'yyyy-MM-dd
---            HH:mm:ss' in MoneyBilling.5.vb:284; UPDATE moneyofday SET user_name, client_login in
---            UpdateDBWorker.8.vb:252 (user_name becomes the client's ShortGUID, as in moneys).
---            Types: from those values; client_login as UpdateDBWorker.8.vb:176. money (the fees
+--            HH:mm:ss' in MoneyBilling.BillingList.vb:284; UPDATE moneyofday SET user_name, client_login in
+--            UpdateDBWorker.UpdateFrom144To152.vb:252 (user_name becomes the client's ShortGUID, as in moneys).
+--            Types: from those values; client_login as UpdateDBWorker.UpdateFrom144To152.vb:176. money (the fees
 --            of the day) and traf_money (money spent on traffic that day), one row a client and
---            day: SendMoneyOfDay in Core_Base.G.vb.
+--            day: SendMoneyOfDay in Core_Base.RadiusToponyms.vb.
 --
 -- Left out, with the reason:
 --   addcash, actions, actionslog, billing, operations_krasplat: only the database upgrade steps
---     (UpdateDBWorker.5.vb:117, UpdateDBWorker.8.vb:192-196, UpdateDBWorker.6.vb:82,321) name them;
+--     (UpdateDBWorker.UpdateFrom175To176.vb:117, UpdateDBWorker.UpdateFrom144To152.vb:192-196, UpdateDBWorker.UpdateFrom167To174.vb:82,321) name them;
 --     no job reads or writes them.
 --   users, user_stat, groups_list, tarifs_list, services_list: only deleted from
---     (Masters.vb:170-171, GRPForm.6.vb:299, GRPForm.9.vb:281, GRPFORM.13.vb:33,50), and only when
+--     (Masters.vb:170-171, GRPForm.AddRemoveEdit.vb:299, GRPForm.GroupsAndServices.vb:281, GRPFORM.ServicesMenu.vb:33,50), and only when
 --     WEB_20 is set; nothing sets WEB_20.
 
 CREATE TABLE IF NOT EXISTS `moneys` (

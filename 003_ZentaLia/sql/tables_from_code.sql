@@ -6,12 +6,12 @@
 --   * UpdateDBWorker.Go (UpdateFrom144 ... UpdateFrom209, UpdateFrom2010/2011) runs only from the
 --     UpdateDB form (UpdateDB.vb:50), which nothing opens, and only from the version put in
 --     StartVer;
---   * DBExport.LocalUpdateDB / OldUpd (DB_VER steps 146 ... 299, DBExport.4.vb, DBExport.5.vb)
+--   * DBExport.LocalUpdateDB / OldUpd (DB_VER steps 146 ... 299, DBExport.OldUpd.vb, DBExport.LocalUpdateDB.vb)
 --     run only when `workparams` already holds a DB_VER row below 300 (DBExport.vb:196-206),
---     and `workparams` itself is made only by UpdateFrom2010 (and by MikroBILL/DBExport.2.vb,
+--     and `workparams` itself is made only by UpdateFrom2010 (and by MikroBILL/DBExport.LocalUpdateDB.vb,
 --     which is left out of the build).
 -- A new database is meant to be made from CREATE_DB_Q (006_MellaRio/src/Core.vb:629), which
--- SQL.ProcessError (MikroBILL/SQL_Core.vb:51) and MyConfig (MyConfig.2.vb:120) fill by calling
+-- SQL.ProcessError (MikroBILL/SQL_Core.vb:51) and MyConfig (MyConfig.ServerSetup.vb:120) fill by calling
 -- Make_Create_DB_Array; that method is in no file. This file and base_tables.sql are what it
 -- is to hold.
 --
@@ -21,130 +21,130 @@
 --   1. UpdateFrom144 ... UpdateFrom209 (ZentaLia/UpdateDBWorker*.vb), in version order, the
 --      MySQL branch of each If(MyParams.UseMySQL, ...), DBCharset = utf8;
 --   2. the CREATE TABLE texts and the ADD clauses of the DB_VER steps 146 ... 299
---      (ZentaLia/DBExport.4.vb, DBExport.5.vb), for what step 1 does not make;
+--      (ZentaLia/DBExport.OldUpd.vb, DBExport.LocalUpdateDB.vb), for what step 1 does not make;
 --   3. the ALTERs of `stock` from step 1 again: the code's CREATE text for `stock` in
---      UpdateFrom203 (UpdateDBWorker.3.vb:29) names `creator` twice and fails, so `stock` comes
---      from DB_VER step 212 (DBExport.4.vb:863);
---   4. UpdateFrom2010 and UpdateFrom2011 (MikroBILL/UpdateDBWorker.2.vb, MikroBILL/UpdateDBWorker.vb).
+--      UpdateFrom203 (UpdateDBWorker.UpdateFrom201To203.vb:29) names `creator` twice and fails, so `stock` comes
+--      from DB_VER step 212 (DBExport.OldUpd.vb:863);
+--   4. UpdateFrom2010 and UpdateFrom2011 (MikroBILL/UpdateDBWorker.UpdateFrom2010.vb, MikroBILL/UpdateDBWorker.vb).
 -- `cards` and `trafofday` come from the code's texts for `cards_new` and `trafofday_new`, which
--- the same steps rename (UpdateDBWorker.6.vb:438, :198).
+-- the same steps rename (UpdateDBWorker.UpdateFrom167To174.vb:438, :198).
 -- Left out: statements on the tables of base_tables.sql, the backup copies (*_old_<time>),
 -- the per-month NetFlow tables trafflow2_* (the program makes them itself: FlowWriter.vb:82,
--- SaveLoadCore.2.vb:1481) and the custom field_* columns of `search_tags` (made from the
+-- SaveLoadCore.ReadCFG.vb:1481) and the custom field_* columns of `search_tags` (made from the
 -- program's field list at run time).
 -- Where the code names no ENGINE (the oldest texts), the server's default engine stands.
 --
 -- Where each table comes from (CREATE text, then the ALTER statements that changed it):
--- access_tokens: CREATE ZentaLia/UpdateDBWorker.2.vb:93
--- actions_api: CREATE ZentaLia/UpdateDBWorker.4.vb:109
--- actionslog2: CREATE ZentaLia/UpdateDBWorker.4.vb:25
--- addcash2: CREATE ZentaLia/UpdateDBWorker.6.vb:321; then ALTER ZentaLia/UpdateDBWorker.5.vb:117
--- agent_msgs: CREATE ZentaLia/UpdateDBWorker.6.vb:229; then ALTER ZentaLia/UpdateDBWorker.5.vb:117
--- bookmarks: CREATE ZentaLia/UpdateDBWorker.2.vb:26
--- cards: CREATE ZentaLia/UpdateDBWorker.6.vb:376; renamed ZentaLia/UpdateDBWorker.6.vb:438; then ALTER ZentaLia/UpdateDBWorker.6.vb:275, ZentaLia/UpdateDBWorker.5.vb:117, ZentaLia/UpdateDBWorker.4.vb:197, ZentaLia/UpdateDBWorker.4.vb:109, ZentaLia/UpdateDBWorker.2.vb:141
--- cashiers: CREATE ZentaLia/UpdateDBWorker.4.vb:109; then ALTER ZentaLia/UpdateDBWorker.4.vb:109, ZentaLia/UpdateDBWorker.4.vb:25, ZentaLia/UpdateDBWorker.2.vb:141, MikroBILL/UpdateDBWorker.vb:21
--- contacts: CREATE ZentaLia/UpdateDBWorker.4.vb:25
--- custom_menu: CREATE ZentaLia/UpdateDBWorker.3.vb:134
--- emailpay_log: CREATE ZentaLia/UpdateDBWorker.4.vb:247
--- fields: CREATE ZentaLia/UpdateDBWorker.3.vb:27
--- groups: CREATE ZentaLia/UpdateDBWorker.8.vb:29; then ALTER ZentaLia/UpdateDBWorker.8.vb:30, ZentaLia/UpdateDBWorker.8.vb:31, ZentaLia/UpdateDBWorker.7.vb:138, ZentaLia/UpdateDBWorker.5.vb:117, ZentaLia/UpdateDBWorker.5.vb:32, ZentaLia/UpdateDBWorker.4.vb:197, ZentaLia/UpdateDBWorker.2.vb:93
+-- access_tokens: CREATE ZentaLia/UpdateDBWorker.UpdateFrom204To206.vb:93
+-- actions_api: CREATE ZentaLia/UpdateDBWorker.UpdateFrom177To200.vb:109
+-- actionslog2: CREATE ZentaLia/UpdateDBWorker.UpdateFrom177To200.vb:25
+-- addcash2: CREATE ZentaLia/UpdateDBWorker.UpdateFrom167To174.vb:321; then ALTER ZentaLia/UpdateDBWorker.UpdateFrom175To176.vb:117
+-- agent_msgs: CREATE ZentaLia/UpdateDBWorker.UpdateFrom167To174.vb:229; then ALTER ZentaLia/UpdateDBWorker.UpdateFrom175To176.vb:117
+-- bookmarks: CREATE ZentaLia/UpdateDBWorker.UpdateFrom204To206.vb:26
+-- cards: CREATE ZentaLia/UpdateDBWorker.UpdateFrom167To174.vb:376; renamed ZentaLia/UpdateDBWorker.UpdateFrom167To174.vb:438; then ALTER ZentaLia/UpdateDBWorker.UpdateFrom167To174.vb:275, ZentaLia/UpdateDBWorker.UpdateFrom175To176.vb:117, ZentaLia/UpdateDBWorker.UpdateFrom177To200.vb:197, ZentaLia/UpdateDBWorker.UpdateFrom177To200.vb:109, ZentaLia/UpdateDBWorker.UpdateFrom204To206.vb:141
+-- cashiers: CREATE ZentaLia/UpdateDBWorker.UpdateFrom177To200.vb:109; then ALTER ZentaLia/UpdateDBWorker.UpdateFrom177To200.vb:109, ZentaLia/UpdateDBWorker.UpdateFrom177To200.vb:25, ZentaLia/UpdateDBWorker.UpdateFrom204To206.vb:141, MikroBILL/UpdateDBWorker.vb:21
+-- contacts: CREATE ZentaLia/UpdateDBWorker.UpdateFrom177To200.vb:25
+-- custom_menu: CREATE ZentaLia/UpdateDBWorker.UpdateFrom201To203.vb:134
+-- emailpay_log: CREATE ZentaLia/UpdateDBWorker.UpdateFrom177To200.vb:247
+-- fields: CREATE ZentaLia/UpdateDBWorker.UpdateFrom201To203.vb:27
+-- groups: CREATE ZentaLia/UpdateDBWorker.UpdateFrom144To152.vb:29; then ALTER ZentaLia/UpdateDBWorker.UpdateFrom144To152.vb:30, ZentaLia/UpdateDBWorker.UpdateFrom144To152.vb:31, ZentaLia/UpdateDBWorker.UpdateFrom153To166.vb:138, ZentaLia/UpdateDBWorker.UpdateFrom175To176.vb:117, ZentaLia/UpdateDBWorker.UpdateFrom175To176.vb:32, ZentaLia/UpdateDBWorker.UpdateFrom177To200.vb:197, ZentaLia/UpdateDBWorker.UpdateFrom204To206.vb:93
 -- interfaces: CREATE ZentaLia/UpdateDBWorker.vb:300
--- last_tel_check: CREATE ZentaLia/UpdateDBWorker.3.vb:134
--- last_users: CREATE ZentaLia/UpdateDBWorker.3.vb:134
--- liqpay_params: CREATE ZentaLia/UpdateDBWorker.6.vb:123; then ALTER ZentaLia/UpdateDBWorker.5.vb:117
--- login_first: CREATE ZentaLia/UpdateDBWorker.7.vb:71
--- logons: CREATE ZentaLia/UpdateDBWorker.6.vb:82; then ALTER ZentaLia/UpdateDBWorker.5.vb:32
--- mails: CREATE ZentaLia/UpdateDBWorker.7.vb:50; then ALTER ZentaLia/UpdateDBWorker.6.vb:368, ZentaLia/UpdateDBWorker.6.vb:370, ZentaLia/UpdateDBWorker.6.vb:34, ZentaLia/UpdateDBWorker.5.vb:117
--- money_accounts: CREATE ZentaLia/UpdateDBWorker.2.vb:26
--- news: CREATE ZentaLia/UpdateDBWorker.7.vb:160; then ALTER ZentaLia/UpdateDBWorker.7.vb:161, ZentaLia/UpdateDBWorker.7.vb:162, ZentaLia/UpdateDBWorker.7.vb:163, ZentaLia/UpdateDBWorker.7.vb:164, ZentaLia/UpdateDBWorker.6.vb:34, ZentaLia/UpdateDBWorker.5.vb:117, ZentaLia/UpdateDBWorker.2.vb:141
--- objects: CREATE ZentaLia/UpdateDBWorker.4.vb:197; then ALTER ZentaLia/UpdateDBWorker.4.vb:109, ZentaLia/UpdateDBWorker.2.vb:26
--- omegatv_channels: CREATE ZentaLia/UpdateDBWorker.4.vb:25; then ALTER ZentaLia/UpdateDBWorker.3.vb:134
--- omegatv_subscriptions: CREATE ZentaLia/UpdateDBWorker.4.vb:25; then ALTER ZentaLia/UpdateDBWorker.3.vb:134
--- online_cashiers: CREATE ZentaLia/UpdateDBWorker.3.vb:134
--- onoffline: CREATE ZentaLia/UpdateDBWorker.8.vb:186; then ALTER ZentaLia/UpdateDBWorker.8.vb:199, ZentaLia/UpdateDBWorker.5.vb:117, ZentaLia/UpdateDBWorker.2.vb:141
--- operations: CREATE ZentaLia/UpdateDBWorker.7.vb:327; then ALTER ZentaLia/UpdateDBWorker.6.vb:229, ZentaLia/UpdateDBWorker.3.vb:27, ZentaLia/UpdateDBWorker.2.vb:141, ZentaLia/UpdateDBWorker.vb:343
--- operations_2click: CREATE ZentaLia/UpdateDBWorker.2.vb:26
--- operations_alphabank: CREATE MikroBILL/UpdateDBWorker.2.vb:31
--- operations_businessru: CREATE ZentaLia/UpdateDBWorker.2.vb:141
--- operations_city24: CREATE ZentaLia/UpdateDBWorker.5.vb:32
--- operations_citypay: CREATE ZentaLia/UpdateDBWorker.6.vb:34; then ALTER ZentaLia/UpdateDBWorker.5.vb:117
--- operations_citypaysu: CREATE ZentaLia/UpdateDBWorker.6.vb:34; then ALTER ZentaLia/UpdateDBWorker.5.vb:117
--- operations_ckassa: CREATE ZentaLia/UpdateDBWorker.3.vb:89
--- operations_clickuz: CREATE ZentaLia/UpdateDBWorker.2.vb:93; then ALTER ZentaLia/UpdateDBWorker.2.vb:26
--- operations_compay: CREATE ZentaLia/UpdateDBWorker.7.vb:183; then ALTER ZentaLia/UpdateDBWorker.6.vb:229, ZentaLia/UpdateDBWorker.5.vb:117
--- operations_easypay: CREATE ZentaLia/UpdateDBWorker.5.vb:32
--- operations_easypay_am: CREATE ZentaLia/UpdateDBWorker.4.vb:25; renamed MikroBILL/UpdateDBWorker.vb:21
--- operations_globalmoney: CREATE ZentaLia/UpdateDBWorker.3.vb:27
+-- last_tel_check: CREATE ZentaLia/UpdateDBWorker.UpdateFrom201To203.vb:134
+-- last_users: CREATE ZentaLia/UpdateDBWorker.UpdateFrom201To203.vb:134
+-- liqpay_params: CREATE ZentaLia/UpdateDBWorker.UpdateFrom167To174.vb:123; then ALTER ZentaLia/UpdateDBWorker.UpdateFrom175To176.vb:117
+-- login_first: CREATE ZentaLia/UpdateDBWorker.UpdateFrom153To166.vb:71
+-- logons: CREATE ZentaLia/UpdateDBWorker.UpdateFrom167To174.vb:82; then ALTER ZentaLia/UpdateDBWorker.UpdateFrom175To176.vb:32
+-- mails: CREATE ZentaLia/UpdateDBWorker.UpdateFrom153To166.vb:50; then ALTER ZentaLia/UpdateDBWorker.UpdateFrom167To174.vb:368, ZentaLia/UpdateDBWorker.UpdateFrom167To174.vb:370, ZentaLia/UpdateDBWorker.UpdateFrom167To174.vb:34, ZentaLia/UpdateDBWorker.UpdateFrom175To176.vb:117
+-- money_accounts: CREATE ZentaLia/UpdateDBWorker.UpdateFrom204To206.vb:26
+-- news: CREATE ZentaLia/UpdateDBWorker.UpdateFrom153To166.vb:160; then ALTER ZentaLia/UpdateDBWorker.UpdateFrom153To166.vb:161, ZentaLia/UpdateDBWorker.UpdateFrom153To166.vb:162, ZentaLia/UpdateDBWorker.UpdateFrom153To166.vb:163, ZentaLia/UpdateDBWorker.UpdateFrom153To166.vb:164, ZentaLia/UpdateDBWorker.UpdateFrom167To174.vb:34, ZentaLia/UpdateDBWorker.UpdateFrom175To176.vb:117, ZentaLia/UpdateDBWorker.UpdateFrom204To206.vb:141
+-- objects: CREATE ZentaLia/UpdateDBWorker.UpdateFrom177To200.vb:197; then ALTER ZentaLia/UpdateDBWorker.UpdateFrom177To200.vb:109, ZentaLia/UpdateDBWorker.UpdateFrom204To206.vb:26
+-- omegatv_channels: CREATE ZentaLia/UpdateDBWorker.UpdateFrom177To200.vb:25; then ALTER ZentaLia/UpdateDBWorker.UpdateFrom201To203.vb:134
+-- omegatv_subscriptions: CREATE ZentaLia/UpdateDBWorker.UpdateFrom177To200.vb:25; then ALTER ZentaLia/UpdateDBWorker.UpdateFrom201To203.vb:134
+-- online_cashiers: CREATE ZentaLia/UpdateDBWorker.UpdateFrom201To203.vb:134
+-- onoffline: CREATE ZentaLia/UpdateDBWorker.UpdateFrom144To152.vb:186; then ALTER ZentaLia/UpdateDBWorker.UpdateFrom144To152.vb:199, ZentaLia/UpdateDBWorker.UpdateFrom175To176.vb:117, ZentaLia/UpdateDBWorker.UpdateFrom204To206.vb:141
+-- operations: CREATE ZentaLia/UpdateDBWorker.UpdateFrom153To166.vb:327; then ALTER ZentaLia/UpdateDBWorker.UpdateFrom167To174.vb:229, ZentaLia/UpdateDBWorker.UpdateFrom201To203.vb:27, ZentaLia/UpdateDBWorker.UpdateFrom204To206.vb:141, ZentaLia/UpdateDBWorker.vb:343
+-- operations_2click: CREATE ZentaLia/UpdateDBWorker.UpdateFrom204To206.vb:26
+-- operations_alphabank: CREATE MikroBILL/UpdateDBWorker.UpdateFrom2010.vb:31
+-- operations_businessru: CREATE ZentaLia/UpdateDBWorker.UpdateFrom204To206.vb:141
+-- operations_city24: CREATE ZentaLia/UpdateDBWorker.UpdateFrom175To176.vb:32
+-- operations_citypay: CREATE ZentaLia/UpdateDBWorker.UpdateFrom167To174.vb:34; then ALTER ZentaLia/UpdateDBWorker.UpdateFrom175To176.vb:117
+-- operations_citypaysu: CREATE ZentaLia/UpdateDBWorker.UpdateFrom167To174.vb:34; then ALTER ZentaLia/UpdateDBWorker.UpdateFrom175To176.vb:117
+-- operations_ckassa: CREATE ZentaLia/UpdateDBWorker.UpdateFrom201To203.vb:89
+-- operations_clickuz: CREATE ZentaLia/UpdateDBWorker.UpdateFrom204To206.vb:93; then ALTER ZentaLia/UpdateDBWorker.UpdateFrom204To206.vb:26
+-- operations_compay: CREATE ZentaLia/UpdateDBWorker.UpdateFrom153To166.vb:183; then ALTER ZentaLia/UpdateDBWorker.UpdateFrom167To174.vb:229, ZentaLia/UpdateDBWorker.UpdateFrom175To176.vb:117
+-- operations_easypay: CREATE ZentaLia/UpdateDBWorker.UpdateFrom175To176.vb:32
+-- operations_easypay_am: CREATE ZentaLia/UpdateDBWorker.UpdateFrom177To200.vb:25; renamed MikroBILL/UpdateDBWorker.vb:21
+-- operations_globalmoney: CREATE ZentaLia/UpdateDBWorker.UpdateFrom201To203.vb:27
 -- operations_gorod74: CREATE ZentaLia/UpdateDBWorker.vb:300
--- operations_gosbanklnr: CREATE ZentaLia/UpdateDBWorker.3.vb:27
--- operations_haypost: CREATE ZentaLia/UpdateDBWorker.4.vb:25
--- operations_idram: CREATE MikroBILL/UpdateDBWorker.2.vb:31
--- operations_initpro: CREATE ZentaLia/UpdateDBWorker.2.vb:26
--- operations_ipayua: CREATE ZentaLia/UpdateDBWorker.2.vb:93
--- operations_kaspi: CREATE ZentaLia/UpdateDBWorker.3.vb:134
--- operations_kassa24: CREATE ZentaLia/UpdateDBWorker.3.vb:27
--- operations_kasservice: CREATE ZentaLia/UpdateDBWorker.4.vb:25
--- operations_liqpay: CREATE ZentaLia/UpdateDBWorker.7.vb:271; then ALTER ZentaLia/UpdateDBWorker.7.vb:143, ZentaLia/UpdateDBWorker.6.vb:229, ZentaLia/UpdateDBWorker.5.vb:117
--- operations_lugapay: CREATE ZentaLia/UpdateDBWorker.2.vb:141; then ALTER ZentaLia/UpdateDBWorker.vb:300
--- operations_mobidram: CREATE ZentaLia/UpdateDBWorker.2.vb:93
+-- operations_gosbanklnr: CREATE ZentaLia/UpdateDBWorker.UpdateFrom201To203.vb:27
+-- operations_haypost: CREATE ZentaLia/UpdateDBWorker.UpdateFrom177To200.vb:25
+-- operations_idram: CREATE MikroBILL/UpdateDBWorker.UpdateFrom2010.vb:31
+-- operations_initpro: CREATE ZentaLia/UpdateDBWorker.UpdateFrom204To206.vb:26
+-- operations_ipayua: CREATE ZentaLia/UpdateDBWorker.UpdateFrom204To206.vb:93
+-- operations_kaspi: CREATE ZentaLia/UpdateDBWorker.UpdateFrom201To203.vb:134
+-- operations_kassa24: CREATE ZentaLia/UpdateDBWorker.UpdateFrom201To203.vb:27
+-- operations_kasservice: CREATE ZentaLia/UpdateDBWorker.UpdateFrom177To200.vb:25
+-- operations_liqpay: CREATE ZentaLia/UpdateDBWorker.UpdateFrom153To166.vb:271; then ALTER ZentaLia/UpdateDBWorker.UpdateFrom153To166.vb:143, ZentaLia/UpdateDBWorker.UpdateFrom167To174.vb:229, ZentaLia/UpdateDBWorker.UpdateFrom175To176.vb:117
+-- operations_lugapay: CREATE ZentaLia/UpdateDBWorker.UpdateFrom204To206.vb:141; then ALTER ZentaLia/UpdateDBWorker.vb:300
+-- operations_mobidram: CREATE ZentaLia/UpdateDBWorker.UpdateFrom204To206.vb:93
 -- operations_modulbank: CREATE ZentaLia/UpdateDBWorker.vb:300
--- operations_nonstop: CREATE ZentaLia/UpdateDBWorker.6.vb:82; then ALTER ZentaLia/UpdateDBWorker.5.vb:117
--- operations_osmp: CREATE ZentaLia/DBExport.4.vb:476 (DB_VER step 178)
--- operations_osmp_sbrf: CREATE ZentaLia/UpdateDBWorker.3.vb:27
+-- operations_nonstop: CREATE ZentaLia/UpdateDBWorker.UpdateFrom167To174.vb:82; then ALTER ZentaLia/UpdateDBWorker.UpdateFrom175To176.vb:117
+-- operations_osmp: CREATE ZentaLia/DBExport.OldUpd.vb:476 (DB_VER step 178)
+-- operations_osmp_sbrf: CREATE ZentaLia/UpdateDBWorker.UpdateFrom201To203.vb:27
 -- operations_payanyway: CREATE MikroBILL/UpdateDBWorker.vb:21
 -- operations_payberry: CREATE ZentaLia/UpdateDBWorker.vb:343
--- operations_paycomuz: CREATE ZentaLia/UpdateDBWorker.2.vb:26; then ALTER ZentaLia/UpdateDBWorker.2.vb:26
--- operations_payeer: CREATE ZentaLia/UpdateDBWorker.7.vb:294; then ALTER ZentaLia/UpdateDBWorker.6.vb:229, ZentaLia/UpdateDBWorker.5.vb:117
+-- operations_paycomuz: CREATE ZentaLia/UpdateDBWorker.UpdateFrom204To206.vb:26; then ALTER ZentaLia/UpdateDBWorker.UpdateFrom204To206.vb:26
+-- operations_payeer: CREATE ZentaLia/UpdateDBWorker.UpdateFrom153To166.vb:294; then ALTER ZentaLia/UpdateDBWorker.UpdateFrom167To174.vb:229, ZentaLia/UpdateDBWorker.UpdateFrom175To176.vb:117
 -- operations_payhub: CREATE ZentaLia/UpdateDBWorker.vb:343
 -- operations_paykeeper: CREATE MikroBILL/UpdateDBWorker.vb:21
--- operations_payplug: CREATE ZentaLia/UpdateDBWorker.6.vb:473; then ALTER ZentaLia/UpdateDBWorker.6.vb:229, ZentaLia/UpdateDBWorker.5.vb:117
--- operations_privat: CREATE ZentaLia/UpdateDBWorker.5.vb:32
--- operations_prodamus: CREATE ZentaLia/UpdateDBWorker.3.vb:27; then ALTER ZentaLia/UpdateDBWorker.3.vb:27
--- operations_psbank: CREATE MikroBILL/UpdateDBWorker.2.vb:31
--- operations_psbank2: CREATE MikroBILL/UpdateDBWorker.2.vb:31
--- operations_qiwi: CREATE ZentaLia/UpdateDBWorker.4.vb:247
--- operations_rnkb: CREATE MikroBILL/UpdateDBWorker.2.vb:31
--- operations_robokassa: CREATE ZentaLia/UpdateDBWorker.4.vb:247
--- operations_sberbank: CREATE ZentaLia/UpdateDBWorker.4.vb:25
--- operations_sistema: CREATE ZentaLia/UpdateDBWorker.2.vb:26
--- operations_telcell: CREATE ZentaLia/UpdateDBWorker.5.vb:32
+-- operations_payplug: CREATE ZentaLia/UpdateDBWorker.UpdateFrom167To174.vb:473; then ALTER ZentaLia/UpdateDBWorker.UpdateFrom167To174.vb:229, ZentaLia/UpdateDBWorker.UpdateFrom175To176.vb:117
+-- operations_privat: CREATE ZentaLia/UpdateDBWorker.UpdateFrom175To176.vb:32
+-- operations_prodamus: CREATE ZentaLia/UpdateDBWorker.UpdateFrom201To203.vb:27; then ALTER ZentaLia/UpdateDBWorker.UpdateFrom201To203.vb:27
+-- operations_psbank: CREATE MikroBILL/UpdateDBWorker.UpdateFrom2010.vb:31
+-- operations_psbank2: CREATE MikroBILL/UpdateDBWorker.UpdateFrom2010.vb:31
+-- operations_qiwi: CREATE ZentaLia/UpdateDBWorker.UpdateFrom177To200.vb:247
+-- operations_rnkb: CREATE MikroBILL/UpdateDBWorker.UpdateFrom2010.vb:31
+-- operations_robokassa: CREATE ZentaLia/UpdateDBWorker.UpdateFrom177To200.vb:247
+-- operations_sberbank: CREATE ZentaLia/UpdateDBWorker.UpdateFrom177To200.vb:25
+-- operations_sistema: CREATE ZentaLia/UpdateDBWorker.UpdateFrom204To206.vb:26
+-- operations_telcell: CREATE ZentaLia/UpdateDBWorker.UpdateFrom175To176.vb:32
 -- operations_tinkoff: CREATE ZentaLia/UpdateDBWorker.vb:300
--- operations_vivawallet: CREATE ZentaLia/UpdateDBWorker.2.vb:141; then ALTER ZentaLia/UpdateDBWorker.vb:300
--- operations_yandexkassa: CREATE ZentaLia/UpdateDBWorker.4.vb:25
--- operations_yandexmoney: CREATE ZentaLia/UpdateDBWorker.6.vb:82; then ALTER ZentaLia/UpdateDBWorker.5.vb:117
+-- operations_vivawallet: CREATE ZentaLia/UpdateDBWorker.UpdateFrom204To206.vb:141; then ALTER ZentaLia/UpdateDBWorker.vb:300
+-- operations_yandexkassa: CREATE ZentaLia/UpdateDBWorker.UpdateFrom177To200.vb:25
+-- operations_yandexmoney: CREATE ZentaLia/UpdateDBWorker.UpdateFrom167To174.vb:82; then ALTER ZentaLia/UpdateDBWorker.UpdateFrom175To176.vb:117
 -- payment_accs_logs: CREATE ZentaLia/UpdateDBWorker.vb:343
--- payment_params: CREATE ZentaLia/UpdateDBWorker.3.vb:27
--- receipts: CREATE ZentaLia/UpdateDBWorker.2.vb:26; then ALTER ZentaLia/UpdateDBWorker.2.vb:26
+-- payment_params: CREATE ZentaLia/UpdateDBWorker.UpdateFrom201To203.vb:27
+-- receipts: CREATE ZentaLia/UpdateDBWorker.UpdateFrom204To206.vb:26; then ALTER ZentaLia/UpdateDBWorker.UpdateFrom204To206.vb:26
 -- recently_edited: CREATE ZentaLia/UpdateDBWorker.vb:343
--- refresh_db: CREATE ZentaLia/UpdateDBWorker.4.vb:25
--- refresh_system_db: CREATE ZentaLia/UpdateDBWorker.3.vb:134; then ALTER ZentaLia/UpdateDBWorker.3.vb:134
+-- refresh_db: CREATE ZentaLia/UpdateDBWorker.UpdateFrom177To200.vb:25
+-- refresh_system_db: CREATE ZentaLia/UpdateDBWorker.UpdateFrom201To203.vb:134; then ALTER ZentaLia/UpdateDBWorker.UpdateFrom201To203.vb:134
 -- renamed_strings: CREATE ZentaLia/UpdateDBWorker.vb:343
--- search_tags: CREATE ZentaLia/UpdateDBWorker.2.vb:93; then ALTER ZentaLia/UpdateDBWorker.2.vb:26
--- services: CREATE ZentaLia/UpdateDBWorker.7.vb:361; then ALTER ZentaLia/UpdateDBWorker.7.vb:312, ZentaLia/UpdateDBWorker.7.vb:140, ZentaLia/UpdateDBWorker.7.vb:28, ZentaLia/UpdateDBWorker.6.vb:476, ZentaLia/UpdateDBWorker.6.vb:34, ZentaLia/UpdateDBWorker.5.vb:117, ZentaLia/UpdateDBWorker.4.vb:247, ZentaLia/UpdateDBWorker.4.vb:152, ZentaLia/UpdateDBWorker.4.vb:109, ZentaLia/UpdateDBWorker.2.vb:141
--- smotreshka_channels: CREATE ZentaLia/UpdateDBWorker.4.vb:152; then ALTER ZentaLia/UpdateDBWorker.4.vb:152, ZentaLia/UpdateDBWorker.3.vb:134
--- smotreshka_subscriptions: CREATE ZentaLia/UpdateDBWorker.4.vb:152; then ALTER ZentaLia/UpdateDBWorker.3.vb:134
--- sms_templates: CREATE ZentaLia/UpdateDBWorker.6.vb:478; then ALTER ZentaLia/UpdateDBWorker.5.vb:117
--- smspay_log: CREATE ZentaLia/UpdateDBWorker.4.vb:197; then ALTER ZentaLia/DBExport.4.vb:151 (DB_VER step 154)
--- speedtest: CREATE ZentaLia/UpdateDBWorker.3.vb:27
--- stock: CREATE ZentaLia/DBExport.4.vb:863 (DB_VER step 212); then ALTER ZentaLia/DBExport.5.vb:57 (DB_VER step 223), ZentaLia/UpdateDBWorker.2.vb:141, MikroBILL/UpdateDBWorker.2.vb:57
--- stock_types: CREATE ZentaLia/UpdateDBWorker.3.vb:27; then ALTER ZentaLia/UpdateDBWorker.3.vb:27
--- system_objects: CREATE ZentaLia/UpdateDBWorker.3.vb:134; then ALTER ZentaLia/UpdateDBWorker.3.vb:134, ZentaLia/UpdateDBWorker.3.vb:89
--- telegram_users: CREATE ZentaLia/UpdateDBWorker.2.vb:93; then ALTER ZentaLia/UpdateDBWorker.vb:238
+-- search_tags: CREATE ZentaLia/UpdateDBWorker.UpdateFrom204To206.vb:93; then ALTER ZentaLia/UpdateDBWorker.UpdateFrom204To206.vb:26
+-- services: CREATE ZentaLia/UpdateDBWorker.UpdateFrom153To166.vb:361; then ALTER ZentaLia/UpdateDBWorker.UpdateFrom153To166.vb:312, ZentaLia/UpdateDBWorker.UpdateFrom153To166.vb:140, ZentaLia/UpdateDBWorker.UpdateFrom153To166.vb:28, ZentaLia/UpdateDBWorker.UpdateFrom167To174.vb:476, ZentaLia/UpdateDBWorker.UpdateFrom167To174.vb:34, ZentaLia/UpdateDBWorker.UpdateFrom175To176.vb:117, ZentaLia/UpdateDBWorker.UpdateFrom177To200.vb:247, ZentaLia/UpdateDBWorker.UpdateFrom177To200.vb:152, ZentaLia/UpdateDBWorker.UpdateFrom177To200.vb:109, ZentaLia/UpdateDBWorker.UpdateFrom204To206.vb:141
+-- smotreshka_channels: CREATE ZentaLia/UpdateDBWorker.UpdateFrom177To200.vb:152; then ALTER ZentaLia/UpdateDBWorker.UpdateFrom177To200.vb:152, ZentaLia/UpdateDBWorker.UpdateFrom201To203.vb:134
+-- smotreshka_subscriptions: CREATE ZentaLia/UpdateDBWorker.UpdateFrom177To200.vb:152; then ALTER ZentaLia/UpdateDBWorker.UpdateFrom201To203.vb:134
+-- sms_templates: CREATE ZentaLia/UpdateDBWorker.UpdateFrom167To174.vb:478; then ALTER ZentaLia/UpdateDBWorker.UpdateFrom175To176.vb:117
+-- smspay_log: CREATE ZentaLia/UpdateDBWorker.UpdateFrom177To200.vb:197; then ALTER ZentaLia/DBExport.OldUpd.vb:151 (DB_VER step 154)
+-- speedtest: CREATE ZentaLia/UpdateDBWorker.UpdateFrom201To203.vb:27
+-- stock: CREATE ZentaLia/DBExport.OldUpd.vb:863 (DB_VER step 212); then ALTER ZentaLia/DBExport.LocalUpdateDB.vb:57 (DB_VER step 223), ZentaLia/UpdateDBWorker.UpdateFrom204To206.vb:141, MikroBILL/UpdateDBWorker.UpdateFrom2010.vb:57
+-- stock_types: CREATE ZentaLia/UpdateDBWorker.UpdateFrom201To203.vb:27; then ALTER ZentaLia/UpdateDBWorker.UpdateFrom201To203.vb:27
+-- system_objects: CREATE ZentaLia/UpdateDBWorker.UpdateFrom201To203.vb:134; then ALTER ZentaLia/UpdateDBWorker.UpdateFrom201To203.vb:134, ZentaLia/UpdateDBWorker.UpdateFrom201To203.vb:89
+-- telegram_users: CREATE ZentaLia/UpdateDBWorker.UpdateFrom204To206.vb:93; then ALTER ZentaLia/UpdateDBWorker.vb:238
 -- ticket_types: CREATE MikroBILL/UpdateDBWorker.vb:21
--- tickets: CREATE ZentaLia/UpdateDBWorker.8.vb:77; then ALTER ZentaLia/UpdateDBWorker.8.vb:80, ZentaLia/UpdateDBWorker.8.vb:59, ZentaLia/UpdateDBWorker.8.vb:19, ZentaLia/UpdateDBWorker.8.vb:20, ZentaLia/UpdateDBWorker.7.vb:32, ZentaLia/UpdateDBWorker.6.vb:321, ZentaLia/UpdateDBWorker.6.vb:229, ZentaLia/UpdateDBWorker.5.vb:117, ZentaLia/UpdateDBWorker.4.vb:152, ZentaLia/UpdateDBWorker.2.vb:141, ZentaLia/UpdateDBWorker.vb:300
--- toponyms: CREATE ZentaLia/UpdateDBWorker.3.vb:89; then ALTER ZentaLia/UpdateDBWorker.3.vb:89
--- trafofday: CREATE ZentaLia/UpdateDBWorker.6.vb:141; renamed ZentaLia/UpdateDBWorker.6.vb:198
--- trafstat: CREATE ZentaLia/UpdateDBWorker.8.vb:190; then ALTER ZentaLia/UpdateDBWorker.8.vb:200, ZentaLia/UpdateDBWorker.8.vb:116, ZentaLia/UpdateDBWorker.8.vb:94, ZentaLia/UpdateDBWorker.8.vb:95, ZentaLia/UpdateDBWorker.6.vb:321, ZentaLia/UpdateDBWorker.2.vb:93
--- tv24h_channels: CREATE ZentaLia/UpdateDBWorker.4.vb:25; then ALTER ZentaLia/UpdateDBWorker.3.vb:134
--- tv24h_subscriptions: CREATE ZentaLia/UpdateDBWorker.4.vb:25; then ALTER ZentaLia/UpdateDBWorker.3.vb:134
--- unknown_payments: CREATE ZentaLia/UpdateDBWorker.2.vb:26; then ALTER ZentaLia/UpdateDBWorker.vb:238
--- users_caller_id: CREATE ZentaLia/UpdateDBWorker.2.vb:93
--- users_ip: CREATE ZentaLia/UpdateDBWorker.6.vb:123; then ALTER ZentaLia/UpdateDBWorker.2.vb:93
--- users_list: CREATE ZentaLia/UpdateDBWorker.5.vb:57
--- who_was_active: CREATE ZentaLia/UpdateDBWorker.2.vb:26
--- who_was_enabled: CREATE ZentaLia/UpdateDBWorker.2.vb:26
--- workparams: CREATE MikroBILL/UpdateDBWorker.2.vb:31
--- yandex_params: CREATE ZentaLia/UpdateDBWorker.4.vb:197
+-- tickets: CREATE ZentaLia/UpdateDBWorker.UpdateFrom144To152.vb:77; then ALTER ZentaLia/UpdateDBWorker.UpdateFrom144To152.vb:80, ZentaLia/UpdateDBWorker.UpdateFrom144To152.vb:59, ZentaLia/UpdateDBWorker.UpdateFrom144To152.vb:19, ZentaLia/UpdateDBWorker.UpdateFrom144To152.vb:20, ZentaLia/UpdateDBWorker.UpdateFrom153To166.vb:32, ZentaLia/UpdateDBWorker.UpdateFrom167To174.vb:321, ZentaLia/UpdateDBWorker.UpdateFrom167To174.vb:229, ZentaLia/UpdateDBWorker.UpdateFrom175To176.vb:117, ZentaLia/UpdateDBWorker.UpdateFrom177To200.vb:152, ZentaLia/UpdateDBWorker.UpdateFrom204To206.vb:141, ZentaLia/UpdateDBWorker.vb:300
+-- toponyms: CREATE ZentaLia/UpdateDBWorker.UpdateFrom201To203.vb:89; then ALTER ZentaLia/UpdateDBWorker.UpdateFrom201To203.vb:89
+-- trafofday: CREATE ZentaLia/UpdateDBWorker.UpdateFrom167To174.vb:141; renamed ZentaLia/UpdateDBWorker.UpdateFrom167To174.vb:198
+-- trafstat: CREATE ZentaLia/UpdateDBWorker.UpdateFrom144To152.vb:190; then ALTER ZentaLia/UpdateDBWorker.UpdateFrom144To152.vb:200, ZentaLia/UpdateDBWorker.UpdateFrom144To152.vb:116, ZentaLia/UpdateDBWorker.UpdateFrom144To152.vb:94, ZentaLia/UpdateDBWorker.UpdateFrom144To152.vb:95, ZentaLia/UpdateDBWorker.UpdateFrom167To174.vb:321, ZentaLia/UpdateDBWorker.UpdateFrom204To206.vb:93
+-- tv24h_channels: CREATE ZentaLia/UpdateDBWorker.UpdateFrom177To200.vb:25; then ALTER ZentaLia/UpdateDBWorker.UpdateFrom201To203.vb:134
+-- tv24h_subscriptions: CREATE ZentaLia/UpdateDBWorker.UpdateFrom177To200.vb:25; then ALTER ZentaLia/UpdateDBWorker.UpdateFrom201To203.vb:134
+-- unknown_payments: CREATE ZentaLia/UpdateDBWorker.UpdateFrom204To206.vb:26; then ALTER ZentaLia/UpdateDBWorker.vb:238
+-- users_caller_id: CREATE ZentaLia/UpdateDBWorker.UpdateFrom204To206.vb:93
+-- users_ip: CREATE ZentaLia/UpdateDBWorker.UpdateFrom167To174.vb:123; then ALTER ZentaLia/UpdateDBWorker.UpdateFrom204To206.vb:93
+-- users_list: CREATE ZentaLia/UpdateDBWorker.UpdateFrom175To176.vb:57
+-- who_was_active: CREATE ZentaLia/UpdateDBWorker.UpdateFrom204To206.vb:26
+-- who_was_enabled: CREATE ZentaLia/UpdateDBWorker.UpdateFrom204To206.vb:26
+-- workparams: CREATE MikroBILL/UpdateDBWorker.UpdateFrom2010.vb:31
+-- yandex_params: CREATE ZentaLia/UpdateDBWorker.UpdateFrom177To200.vb:197
 
 CREATE TABLE IF NOT EXISTS `access_tokens` (
   `shortguid` bigint(18) NOT NULL,
@@ -1214,7 +1214,7 @@ CREATE TABLE IF NOT EXISTS `yandex_params` (
 ) ENGINE=MyISAM DEFAULT CHARSET=utf8 COLLATE=utf8_general_ci ROW_FORMAT=DYNAMIC;
 
 -- The schema above is the one the upgrade steps end at (DB_VER 300). This is the code's own
--- statement that records it (DBExport.6.vb:9, UpdateDBWorker.4.vb:247); with it, DBExport.Go0
+-- statement that records it (DBExport.DBVersion.vb:9, UpdateDBWorker.UpdateFrom177To200.vb:247); with it, DBExport.Go0
 -- (DBExport.vb:194-208) finds the version current, runs no upgrade step and clears CheckDBVer.
 -- Recorded only where none is: the file run again (a connection's first missing-table error runs
 -- it) never lowers the version a database update step has recorded.

@@ -1,5 +1,5 @@
 ' The client list's search: the variants of the filter box's text and the match of a client
-' (AcceptFilter, Core.12.vb). Both consoles build this file and Core.12.vb.
+' (AcceptFilter, Core.AcceptFilter.vb). Both consoles build this file and Core.AcceptFilter.vb.
 Partial Module Core
     Friend LastUsers As List(Of Long) 'Последние операторы
 

@@ -1,5 +1,5 @@
 ' The console's reverse lookup of an address, for the host names the activity window shows (the
-' server's own stands in 003's Core_Base.D.vb).
+' server's own stands in 003's Core_Base.RoutersAndLogins.vb).
 Partial Module Core
 
     ''' <summary>

@@ -1,7 +1,7 @@
 Imports System.Threading
 
 ' Names from the server's core that the settings model shared with the server (linked from 003:
-' Settings*, SQL*, SQL_BG2, SaveLoadCore3, TelnetConnections, MikroTikObjects.D) uses. The
+' Settings*, SQL*, SQL_BG2, SaveLoadCore3, TelnetConnections, MikroTikObjects.ConnectState.vb) uses. The
 ' console is a client: it holds no router connections, runs no billing and writes neither the
 ' web cabinet's configuration nor RADIUS. Its settings are never Initialized and its router list
 ' (MyParams.MTikObjects) stays empty, so the model's router work does not run here; the server's

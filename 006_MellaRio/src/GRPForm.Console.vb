@@ -607,7 +607,7 @@ Partial Friend Class GRPForm
 
     ''' <summary>
     ''' The tariffs' add button: a new tariff, as the list's menu adds it (the server's console has
-    ''' its own, GRPFORM.13.vb).
+    ''' its own, GRPFORM.ServicesMenu.vb).
     ''' </summary>
     Private Sub ToolStripButton1_Click(sender As Object, e As EventArgs) Handles ToolStripButton1.Click
         ДобавитьКарточкуToolStripMenuItem_Click(Me, Nothing)

@@ -1,5 +1,5 @@
 ' Members of 003_ZentaLia's menu and filter-order windows that the main window's shared pieces
-' (MainForm.3.vb, MainForm.11.vb) use: both consoles build this file.
+' (MainForm.FilterElements.vb, MainForm.ColumnMenu.vb) use: both consoles build this file.
 Namespace ZentaLia
 
     Partial Friend Class MenuForm

@@ -1,7 +1,7 @@
 Imports MySqlConnector
 
 Namespace ZentaLia
-' The console's part of the database class (SQL, 003_ZentaLia/src/ZentaLia/SQL.A.vb): the stock
+' The console's part of the database class (SQL, 003_ZentaLia/src/ZentaLia/SQL.Queries.vb): the stock
 ' reader and the background reader (SQL_BG) that uses the connection.
 Partial Class SQL
 

@@ -4,8 +4,8 @@ Imports MellaRio.ZentaLia
 
 ''' <summary>
 ''' The console's stock windows (the stock picker of a client's stock field, the stock item window
-''' of the stock list) and its ticket window, driven as their callers (Core.26, SkladMain.EditItem,
-''' Core.27) drive them.
+''' of the stock list) and its ticket window, driven as their callers (Core.AddUsr_SetFieldDate_Click, SkladMain.EditItem,
+''' Core.Addusr_ToolStripButton36_Click) drive them.
 ''' </summary>
 Public Class StockAndTicketWindowsTests
 

@@ -5,7 +5,7 @@ Imports System.Threading
 Partial Module Core
 
     ''' <summary>
-    ''' The limit a cashier or the API sets on a client's day traffic limits (ServiceBG_Core.28).
+    ''' The limit a cashier or the API sets on a client's day traffic limits (ServiceBG_Core.LansTrafficLimit.vb).
     ''' </summary>
     Friend Enum DayLimitTypes
         DayLimit = 0
@@ -20,7 +20,7 @@ Partial Module Core
     End Enum
 
     ''' <summary>
-    ''' The limit a cashier or the API sets on a client's month traffic limits (ServiceBG_Core.28).
+    ''' The limit a cashier or the API sets on a client's month traffic limits (ServiceBG_Core.LansTrafficLimit.vb).
     ''' </summary>
     Friend Enum MonthLimitTypes
         MonthLimit = 0

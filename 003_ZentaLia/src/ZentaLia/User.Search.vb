@@ -1,4 +1,4 @@
-' The names the client list's search (AcceptFilter, 006_MellaRio/src/Core.12.vb, which both consoles
+' The names the client list's search (AcceptFilter, 006_MellaRio/src/Core.AcceptFilter.vb, which both consoles
 ' build) reads of a client's personal data: the console's names of this record's fields, and their
 ' upper-case forms (the console's record keeps them; here they are made when read). The record
 ' has no MAX messenger field.
