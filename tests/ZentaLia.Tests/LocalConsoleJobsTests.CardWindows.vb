@@ -68,7 +68,7 @@ Partial Public Class LocalConsoleJobsTests
     End Function
 
     ''' <summary>
-    ''' IP (B): the card's address window adds a second address with its comment to the first
+    ''' IP: the card's address window adds a second address with its comment to the first
     ''' client (its editor refuses a bad address); OK in the card and the server's client holds
     ''' both, also after its save and read, and after its card is opened and OK'd again.
     ''' </summary>
@@ -108,7 +108,7 @@ Partial Public Class LocalConsoleJobsTests
     End Sub
 
     ''' <summary>
-    ''' IP (B): a range typed in the card's address window over the end of a third octet gives every
+    ''' IP: a range typed in the card's address window over the end of a third octet gives every
     ''' address from its first to its last one, each with its own entry in all the window's lists.
     ''' </summary>
     <Fact>
@@ -136,7 +136,7 @@ Partial Public Class LocalConsoleJobsTests
     End Sub
 
     ''' <summary>
-    ''' Comment (B): the comment of the client's address, from the card's address box menu, in the
+    ''' Comment: the comment of the client's address, from the card's address box menu, in the
     ''' comment window; OK in the card and the server's client holds it, also after its save and
     ''' read; the comment window of the card opened again shows it.
     ''' </summary>
@@ -165,7 +165,7 @@ Partial Public Class LocalConsoleJobsTests
     End Sub
 
     ''' <summary>
-    ''' Files (B): the card's files window (its button is in the card's personal part and shows
+    ''' Files: the card's files window (its button is in the card's personal part and shows
     ''' once the module is unlocked); a file of the test added in the add window (chosen in its
     ''' file dialog) is a row of `objects` and of the list; opened, the file is read back from its
     ''' row and written out (Mono then cannot hand it to the desktop: README); its comment changed

@@ -5,7 +5,7 @@ Imports ZentaLia
 Partial Public Class LocalConsoleJobsTests
 
     ''' <summary>
-    ''' Masters (J): the masters' window of the tickets window of the main window; two masters
+    ''' Masters: the masters' window of the tickets window of the main window; two masters
     ''' added, the second with a client account kept for him; the first one's phone changed, a name
     ''' another master has shown bad and not taken; the second removed with his client.
     ''' </summary>

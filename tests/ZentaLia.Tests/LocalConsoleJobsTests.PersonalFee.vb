@@ -5,7 +5,7 @@ Imports ZentaLia
 Partial Public Class LocalConsoleJobsTests
 
     ''' <summary>
-    ''' Personal fee and credit (B): for client1 chosen in the list, the main window's personal fee
+    ''' Personal fee and credit: for client1 chosen in the list, the main window's personal fee
     ''' and personal credit items open the personal value window; an amount of 3 as the fee and 20
     ''' as the credit reach the server's client, which then owes 3 a day instead of the tariff's
     ''' 10 (the fee monitor's pass) and may go down to the credit of 20.

@@ -18,7 +18,7 @@ Partial Public Class LocalConsoleJobsTests
     End Sub
 
     ''' <summary>
-    ''' Reports (L): today's flow table holds three flows of the two clients selected in the list
+    ''' Reports: today's flow table holds three flows of the two clients selected in the list
     ''' (two of client1 to 10.1.1.1, one of client2 to 10.2.2.2); the activity window of the main
     ''' menu reads them and its report window ranks the addresses by traffic and by flows and
     ''' totals the traffic.

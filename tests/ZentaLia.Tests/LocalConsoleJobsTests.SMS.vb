@@ -5,7 +5,7 @@ Imports ZentaLia
 Partial Public Class LocalConsoleJobsTests
 
     ''' <summary>
-    ''' SMS (G): the lists window of the main menu on its SMS cards; a card of the own-API gateway
+    ''' SMS: the lists window of the main menu on its SMS cards; a card of the own-API gateway
     ''' type whose address is a local HTTP listener of this test (its #TEL# and #MSG# tags), tested
     ''' from the card window with a number (the test SMS reaches the listener), then added.
     ''' </summary>
@@ -56,7 +56,7 @@ Partial Public Class LocalConsoleJobsTests
     End Sub
 
     ''' <summary>
-    ''' SMS (G): the first card added in the card window of the lists window is the active one.
+    ''' SMS: the first card added in the card window of the lists window is the active one.
     ''' </summary>
     <Fact>
     Public Sub FirstSmsCardAddedIsActive()
@@ -76,7 +76,7 @@ Partial Public Class LocalConsoleJobsTests
     End Sub
 
     ''' <summary>
-    ''' The SMS schedule (G) of the main menu: two messages queued for two clients in the message
+    ''' The SMS schedule of the main menu: two messages queued for two clients in the message
     ''' window, the first one's text changed, the
     ''' second sent at once, then removed.
     ''' </summary>
@@ -153,7 +153,7 @@ Partial Public Class LocalConsoleJobsTests
     End Sub
 
     ''' <summary>
-    ''' The SMS schedule (G) with three messages for a client, queued in the order of their times:
+    ''' The SMS schedule with three messages for a client, queued in the order of their times:
     ''' the two earliest removed at once; the latest stays.
     ''' </summary>
     <Fact>

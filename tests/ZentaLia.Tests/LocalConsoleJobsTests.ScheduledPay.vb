@@ -29,7 +29,7 @@ Partial Public Class LocalConsoleJobsTests
     End Sub
 
     ''' <summary>
-    ''' Scheduled payments (B): the planned payments window of the main window for client1 chosen
+    ''' Scheduled payments: the planned payments window of the main window for client1 chosen
     ''' in the list; two payments added in its add window (a day picked in the calendar, a sum, a
     ''' comment; a date typed wrong is refused once); the second one's sum and period changed;
     ''' the first, due yesterday, carried out by the fee monitor's pass (the client's balance and

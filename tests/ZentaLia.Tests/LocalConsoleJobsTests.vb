@@ -116,7 +116,7 @@ Partial Public Class LocalConsoleJobsTests
     End Function
 
     ''' <summary>
-    ''' Clients (A, B): two clients added in the card (AddUsr) the main window's add item opens (a
+    ''' Clients: two clients added in the card (AddUsr) the main window's add item opens (a
     ''' used login refused), listed; one found by the search box and renamed in its card; the
     ''' other removed through the remove item and restored in the removed clients' window.
     ''' </summary>
@@ -180,7 +180,7 @@ Partial Public Class LocalConsoleJobsTests
     End Sub
 
     ''' <summary>
-    ''' Groups, LANs and deny rules (D): the lists window of the main menu on its groups; two
+    ''' Groups, LANs and deny rules: the lists window of the main menu on its groups; two
     ''' groups added in the group window; a LAN in the LAN window; a deny rule from the LAN to a
     ''' tariff in the rule window, once refused while both ends are "all addresses".
     ''' </summary>
@@ -230,7 +230,7 @@ Partial Public Class LocalConsoleJobsTests
     End Sub
 
     ''' <summary>
-    ''' Cards (I): the cards window of the main window; a batch of three cards of 100 made in the
+    ''' Cards: the cards window of the main window; a batch of three cards of 100 made in the
     ''' batch window (a bad count refused first) and listed; a selling point added in the selling
     ''' window and given to two of the cards; one used by an agent, the used and the unused listed.
     ''' </summary>
@@ -286,7 +286,7 @@ Partial Public Class LocalConsoleJobsTests
     End Sub
 
     ''' <summary>
-    ''' Cards (I): two batches of three cards of 100 made in the cards window's batch window as it
+    ''' Cards: two batches of three cards of 100 made in the cards window's batch window as it
     ''' opens (its pay type on the first, its enable tick on) come out of that pay type, enabled,
     ''' and listed; the cards window then closes with its list focused, and the main window stays.
     ''' </summary>
@@ -351,7 +351,7 @@ Partial Public Class LocalConsoleJobsTests
     End Function
 
     ''' <summary>
-    ''' Mail (H): the mail settings of the lists window (its SMS cards page) pointed at a local SMTP
+    ''' Mail: the mail settings of the lists window (its SMS cards page) pointed at a local SMTP
     ''' server; their test mail reaches the account.
     ''' </summary>
     <Fact>
@@ -376,7 +376,7 @@ Partial Public Class LocalConsoleJobsTests
     End Sub
 
     ''' <summary>
-    ''' Mail (H): the mail settings' test mail to a port where nothing listens says its failure in a
+    ''' Mail: the mail settings' test mail to a port where nothing listens says its failure in a
     ''' box.
     ''' </summary>
     <Fact>
@@ -422,7 +422,7 @@ Partial Public Class LocalConsoleJobsTests
     End Sub
 
     ''' <summary>
-    ''' Tickets (J) and a mail to a client (H): the tickets window of the main window; two tickets
+    ''' Tickets and a mail to a client: the tickets window of the main window; two tickets
     ''' made in its new-ticket window and listed; the first one's comment changed in its ticket
     ''' window and the ticket closed in the closing window, which mails the client through the
     ''' mail settings' SMTP server (the closing refused once while no way to tell him is ticked).
@@ -489,7 +489,7 @@ Partial Public Class LocalConsoleJobsTests
     End Sub
 
     ''' <summary>
-    ''' Tickets (J): the tickets item of a client's menu in the main window lists that client's
+    ''' Tickets: the tickets item of a client's menu in the main window lists that client's
     ''' tickets only, of the tickets of two clients.
     ''' </summary>
     <Fact>
@@ -513,7 +513,7 @@ Partial Public Class LocalConsoleJobsTests
     End Sub
 
     ''' <summary>
-    ''' Payments (E): the payments window of the main window over all clients, on three payments
+    ''' Payments: the payments window of the main window over all clients, on three payments
     ''' of two clients (two this month, one two years ago); the month and all-time periods; the
     ''' first payment corrected in the correction window; the window's monthly report opens.
     ''' </summary>
@@ -587,7 +587,7 @@ Partial Public Class LocalConsoleJobsTests
     End Function
 
     ''' <summary>
-    ''' Payments (E): the client menu's payments item on one client opens his window: his row in its
+    ''' Payments: the client menu's payments item on one client opens his window: his row in its
     ''' client list and his payment, not the other client's.
     ''' </summary>
     <Fact>
@@ -609,7 +609,7 @@ Partial Public Class LocalConsoleJobsTests
     End Sub
 
     ''' <summary>
-    ''' Payments (E): only replenishments, with the cards filter, keep the period: the month lists
+    ''' Payments: only replenishments, with the cards filter, keep the period: the month lists
     ''' this month's payment, not the one of two years ago.
     ''' </summary>
     <Fact>
@@ -627,7 +627,7 @@ Partial Public Class LocalConsoleJobsTests
     End Sub
 
     ''' <summary>
-    ''' Reports (L): the connection log and the address log of the main menu for the two clients
+    ''' Reports: the connection log and the address log of the main menu for the two clients
     ''' selected in the list, on two rows of each that their sessions and addresses left in the
     ''' tables.
     ''' </summary>
@@ -654,7 +654,7 @@ Partial Public Class LocalConsoleJobsTests
     End Sub
 
     ''' <summary>
-    ''' Tariffs (C): the lists window of the main menu on its tariffs; two tariffs added in the
+    ''' Tariffs: the lists window of the main menu on its tariffs; two tariffs added in the
     ''' tariff window (a name too short refused), the first with a turbo, a promised payment and
     ''' day and month limits from its limit windows; then its fee changed in the same window.
     ''' </summary>
