@@ -2,7 +2,7 @@ Imports System.IO
 Imports System.Windows.Forms
 Imports Xunit
 Imports ZentaLia
-Imports ZentaLia.Tests.ConsoleWindows24
+Imports ZentaLia.Tests.ConsoleWindows
 
 ''' <summary>
 ''' Backups from the console's settings window (other options): the automatic backup set to a

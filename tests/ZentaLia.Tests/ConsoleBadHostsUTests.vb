@@ -2,7 +2,7 @@ Imports System.IO
 Imports System.Windows.Forms
 Imports Xunit
 Imports ZentaLia
-Imports ZentaLia.Tests.ConsoleWindows24
+Imports ZentaLia.Tests.ConsoleWindows
 
 ''' <summary>
 ''' The blocked-sites register from the console's settings window (RegisterBadHosts): the register

@@ -2,7 +2,7 @@ Imports System.IO
 Imports System.Windows.Forms
 Imports Xunit
 Imports ZentaLia
-Imports ZentaLia.Tests.ConsoleWindows24
+Imports ZentaLia.Tests.ConsoleWindows
 
 ''' <summary>
 ''' Import and export from the main window's import/export menu: the clients to an XML file and

@@ -2,7 +2,7 @@ Imports System.Net
 Imports System.Windows.Forms
 Imports Xunit
 Imports ZentaLia
-Imports ZentaLia.Tests.ConsoleWindows24
+Imports ZentaLia.Tests.ConsoleWindows
 
 ''' <summary>
 ''' Licence and support from the console's settings window: an activation request (ActFRM0 and

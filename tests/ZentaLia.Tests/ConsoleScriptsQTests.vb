@@ -1,7 +1,7 @@
 Imports System.Windows.Forms
 Imports Xunit
 Imports ZentaLia
-Imports ZentaLia.Tests.ConsoleWindows24
+Imports ZentaLia.Tests.ConsoleWindows
 
 ''' <summary>
 ''' Scripts and triggers from the console's lists window (main window → scripts): a script written

@@ -1,7 +1,7 @@
 Imports System.Windows.Forms
 Imports Xunit
 Imports ZentaLia
-Imports ZentaLia.Tests.ConsoleWindows24
+Imports ZentaLia.Tests.ConsoleWindows
 
 ''' <summary>
 ''' The settings beyond the main settings window, opened from it as the console's main window

@@ -332,7 +332,7 @@ Public Class ConsoleStartTests
                 Loop
                 ' The client's row and the total's, this month's column first.
                 Dim Row As ListViewItem = Report.ResultList.Items(0)
-                ConsoleWindows24.CloseOnItsThread(Report)
+                ConsoleWindows.CloseOnItsThread(Report)
                 Assert.Equal({"Ivanov", "100"}, {Row.Text, Row.SubItems(1).Text})
             End Sub)
     End Sub

@@ -1,7 +1,7 @@
 Imports System.Windows.Forms
 Imports Xunit
 Imports ZentaLia
-Imports ZentaLia.Tests.ConsoleWindows24
+Imports ZentaLia.Tests.ConsoleWindows
 
 ''' <summary>
 ''' The TV service from the console's settings window: the Smotreshka settings, and the operator's

@@ -2,7 +2,7 @@ Imports MySqlConnector
 Imports System.Windows.Forms
 Imports Xunit
 Imports ZentaLia
-Imports ZentaLia.Tests.ConsoleWindows24
+Imports ZentaLia.Tests.ConsoleWindows
 
 ''' <summary>
 ''' The database brought to this version's schema from the main window (UpdateDB) on the local

@@ -3,7 +3,7 @@ Imports System.Windows.Forms
 Imports MySqlConnector
 Imports Xunit
 Imports ZentaLia
-Imports ZentaLia.Tests.ConsoleWindows24
+Imports ZentaLia.Tests.ConsoleWindows
 
 ''' <summary>
 ''' The web cabinet's look (WebPersonalizeForm) and news (News, Add_News), and the update check

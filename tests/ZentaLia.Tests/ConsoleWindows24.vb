@@ -7,7 +7,7 @@ Imports ZentaLia
 ''' settings, agents, TV, licence and the blocked-sites register start from it: the window on a
 ''' thread of its own, its menus clicked, and the dialogs they open worked as a user would.
 ''' </summary>
-Friend Class ConsoleWindows24
+Friend Class ConsoleWindows
 
     ''' <summary>
     ''' Runs Body on a window thread of its own (MyConfigTests.OnWindowThread); the windows it

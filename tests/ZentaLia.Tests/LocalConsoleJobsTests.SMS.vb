@@ -11,7 +11,7 @@ Partial Public Class LocalConsoleJobsTests
     ''' </summary>
     <Fact>
     Public Sub SmsCardOfAnHttpGatewaySendsItsTestSmsToTheGateway()
-        Dim Port As Integer = ConsoleWindows24.FreePort()
+        Dim Port As Integer = ConsoleWindows.FreePort()
         Dim Gateway As New Net.HttpListener
         Gateway.Prefixes.Add("http://127.0.0.1:" & Port & "/")
         Gateway.Start()

@@ -382,7 +382,7 @@ Partial Public Class LocalConsoleJobsTests
     <Fact>
     Public Sub MailSettingsTestMailSaysItsFailure()
         WithMainWindow(
-            Sub(F) Assert.Single(SendTestMail(F, ConsoleWindows24.FreePort)))
+            Sub(F) Assert.Single(SendTestMail(F, ConsoleWindows.FreePort)))
     End Sub
 
     ''' <summary>
@@ -561,7 +561,7 @@ Partial Public Class LocalConsoleJobsTests
                 Loop
                 ' Its thread runs the window until it is closed.
                 Assert.True(Report.Visible)
-                ConsoleWindows24.CloseOnItsThread(Report)
+                ConsoleWindows.CloseOnItsThread(Report)
                 Assert.False(Report.Visible)
             End Sub)
     End Sub

@@ -30,13 +30,13 @@ Public Class NetFlowActivityTests
             ' taken as passed.
             Dim Flowov = Core.UsersArray.Single(Function(U) U.Autorize.Client = "Flowov")
             Dim IP = Flowov.Autorize.IP_MAC(0)
-            Assert.True(ConsoleWindows24.PumpUntil(Function() IP.LastMinuteFlow2.Count = 2, 10), "the flows were not collected")
+            Assert.True(ConsoleWindows.PumpUntil(Function() IP.LastMinuteFlow2.Count = 2, 10), "the flows were not collected")
             Flowov.ActiveState.LastFlowMinuteStart = Now.AddMinutes(-1)
             Core.BG_Worker.FlowWriterObj.LastWriteMinuteFlow = Now.AddMinutes(-1)
             Dim Table As String = "trafflow2_" & Today.ToString("yyyy-MM-dd")
-            Assert.True(ConsoleWindows24.PumpUntil(Function() New SQL("", , , , True, , , , True, , 0).ReadSQLQuery("SELECT COUNT(*) FROM `" & Table & "`", False)?(0)(0) = 2, 20), "the flows were not written")
+            Assert.True(ConsoleWindows.PumpUntil(Function() New SQL("", , , , True, , , , True, , 0).ReadSQLQuery("SELECT COUNT(*) FROM `" & Table & "`", False)?(0)(0) = 2, 20), "the flows were not written")
 
-            ConsoleWindows24.OnWindowThread(
+            ConsoleWindows.OnWindowThread(
                 Sub()
                     Dim F As New Activity With {.AllClients = True}
                     ' From yesterday's last hour: a range past midnight reads both days' tables.
@@ -44,7 +44,7 @@ Public Class NetFlowActivityTests
                     F.Show()
                     F.TabControl1.SelectedIndex = 1
                     Assert.Equal(100, F.DataText2.Bounds.Width)
-                    Assert.True(ConsoleWindows24.PumpUntil(Function() F.FlowList.VirtualListSize = 2), "the flows page shows " & F.FlowList.VirtualListSize & " flows")
+                    Assert.True(ConsoleWindows.PumpUntil(Function() F.FlowList.VirtualListSize = 2), "the flows page shows " & F.FlowList.VirtualListSize & " flows")
                     Dim Shown = Enumerable.Range(0, 2).Select(Function(i) String.Join(" ", F.FlowList.Items(i).SubItems.Cast(Of ListViewItem.ListViewSubItem).Select(Function(S) S.Text))).ToList
                     Assert.True(Shown.Exists(Function(S) S.Contains("8.8.8.8:443") And S.Contains("1 500 000")) And Shown.Exists(Function(S) S.Contains("1.1.1.1:443") And S.Contains("700 000")), String.Join(" | ", Shown))
                     F.FilterButton.PerformClick()
@@ -52,7 +52,7 @@ Public Class NetFlowActivityTests
                     Assert.Equal(100, F.IPText.Bounds.Width)
                     F.IPText.Text = "8.8.8.8"
                     GetType(Control).GetMethod("OnKeyDown", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(F.IPText.Control, {New KeyEventArgs(Keys.Enter)})
-                    Assert.True(ConsoleWindows24.PumpUntil(Function() F.FlowList.VirtualListSize = 1, 5), "the IP filter left " & F.FlowList.VirtualListSize & " flows")
+                    Assert.True(ConsoleWindows.PumpUntil(Function() F.FlowList.VirtualListSize = 1, 5), "the IP filter left " & F.FlowList.VirtualListSize & " flows")
                     Assert.Contains("8.8.8.8:443", F.FlowList.Items(0).SubItems(3).Text)
                 End Sub)
         Finally
@@ -126,7 +126,7 @@ Public Class NetFlowActivityTests
                              Core.CheckFlowThreads()
                              Dim Trafov = Core.UsersArray.Single(Function(U) U.Autorize.Client = "Trafov")
                              SendFlows("10.0.0.22", Port)
-                             Assert.True(ConsoleWindows24.PumpUntil(Function() Math.Round(Trafov.Billing.Money, 2) = Expected, 10), "the balance is " & Trafov.Billing.Money)
+                             Assert.True(ConsoleWindows.PumpUntil(Function() Math.Round(Trafov.Billing.Money, 2) = Expected, 10), "the balance is " & Trafov.Billing.Money)
                          End Sub
             Charge(-5.63)
             Dim First = Core.UsersArray.Single(Function(U) U.Autorize.Client = "Trafov").Billing.Money
@@ -156,7 +156,7 @@ Public Class NetFlowActivityTests
             Dim Port = NewInstallWithFlowClient("Order", "Orderov", "10.0.0.23")
             SendFlows("10.0.0.23", Port)
             Dim IP = Core.UsersArray.Single(Function(U) U.Autorize.Client = "Orderov").Autorize.IP_MAC(0)
-            Assert.True(ConsoleWindows24.PumpUntil(Function() IP.LastMinuteFlow2.Count = 2, 10), "the flows were not collected")
+            Assert.True(ConsoleWindows.PumpUntil(Function() IP.LastMinuteFlow2.Count = 2, 10), "the flows were not collected")
             Assert.True(IP.LastMinuteFlow2(0).FlowUNIQ < IP.LastMinuteFlow2(1).FlowUNIQ, IP.LastMinuteFlow2(0).FlowUNIQ & " before " & IP.LastMinuteFlow2(1).FlowUNIQ)
         Finally
             EndFlowClient(Saved)

@@ -2,7 +2,7 @@ Imports System.Reflection
 Imports System.Windows.Forms
 Imports Xunit
 Imports ZentaLia
-Imports ZentaLia.Tests.ConsoleWindows24
+Imports ZentaLia.Tests.ConsoleWindows
 
 ''' <summary>
 ''' A new install's routers from the program's own start: the core's first start on an empty
