@@ -2,7 +2,7 @@ Imports MikroAgent
 
 ''' <summary>
 ''' The agent logged in against a server beside it takes the message the server holds for its client (ZentaLia.Tests'
-''' ConsoleAgentsRTests sends it from the console's main window): it prints "login True" (or False), then "message" and
+''' ConsoleAgentsTests sends it from the console's main window): it prints "login True" (or False), then "message" and
 ''' the text the message window shows. Run by ExitDriver when MIKROAGENT_JOBS is "message".
 ''' </summary>
 Module AgentMessageDriver

@@ -9,7 +9,7 @@ Imports ZentaLia.Tests.ConsoleWindows
 ''' the settings window.
 ''' </summary>
 <Collection("Core state")>
-Public Class ConsoleAgentsRTests
+Public Class ConsoleAgentsTests
 
     Public Sub New()
         Core.CreateParams(False)
@@ -98,7 +98,7 @@ Public Class ConsoleAgentsRTests
             Dim Values As String = IO.Path.Combine(Home, ".mono", "registry", "CurrentUser", "software", "mikroagent", "values.xml")
             IO.Directory.CreateDirectory(IO.Path.GetDirectoryName(Values))
             IO.File.WriteAllText(Values, "<values><value name=""Config"" type=""string"">127.0.0.1||agent24||pass24||0||Internet||Internet||1||0</value></values>")
-            Dim Exe As String = GetType(ConsoleAgentsRTests).Assembly.GetCustomAttributes(Of AssemblyMetadataAttribute)().First(Function(a) a.Key = "MikroAgentTests").Value
+            Dim Exe As String = GetType(ConsoleAgentsTests).Assembly.GetCustomAttributes(Of AssemblyMetadataAttribute)().First(Function(a) a.Key = "MikroAgentTests").Value
             Dim Start As New ProcessStartInfo("mono", """" & Exe & """") With {.UseShellExecute = False, .RedirectStandardOutput = True}
             Start.EnvironmentVariables("HOME") = Home
             Start.EnvironmentVariables("MIKROAGENT_JOBS") = "message"

@@ -10,7 +10,7 @@ Imports ZentaLia.Tests.ConsoleWindows
 ''' (RestoreForm, RestoreChoise).
 ''' </summary>
 <Collection("Core state")>
-Public Class ConsoleBackupsNTests
+Public Class ConsoleBackupsTests
     Implements IDisposable
 
     Private ReadOnly Dir As String = Path.Combine(Path.GetTempPath(), "backups-n-" & Now.Ticks)

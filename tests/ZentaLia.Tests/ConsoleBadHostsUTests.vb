@@ -11,7 +11,7 @@ Imports ZentaLia.Tests.ConsoleWindows
 ''' rule "BadHosts".
 ''' </summary>
 <Collection("Core state")>
-Public Class ConsoleBadHostsUTests
+Public Class ConsoleBadHostsTests
     Implements IDisposable
 
     Private ReadOnly Dir As String = Path.Combine(Path.GetTempPath(), "badhosts-u-" & Now.Ticks)

@@ -10,7 +10,7 @@ Imports ZentaLia.Tests.ConsoleWindows
 ''' columns (TXTDataExportParams).
 ''' </summary>
 <Collection("Core state")>
-Public Class ConsoleImportNTests
+Public Class ConsoleImportTests
     Implements IDisposable
 
     Private ReadOnly FileName As String = Path.Combine(Path.GetTempPath(), "import-n-" & Now.Ticks & ".xml")

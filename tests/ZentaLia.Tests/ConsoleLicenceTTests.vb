@@ -10,7 +10,7 @@ Imports ZentaLia.Tests.ConsoleWindows
 ''' report sent to the report page of the settings (here a listener on 127.0.0.1).
 ''' </summary>
 <Collection("Core state")>
-Public Class ConsoleLicenceTTests
+Public Class ConsoleLicenceTests
 
     Public Sub New()
         Core.CreateParams(False)

@@ -9,7 +9,7 @@ Imports ZentaLia.Tests.ConsoleWindows
 ''' telnet and SSH devices.
 ''' </summary>
 <Collection("Core state")>
-Public Class ConsoleRoutersKTests
+Public Class ConsoleRoutersTests
 
     Public Sub New()
         Core.CreateParams(False)

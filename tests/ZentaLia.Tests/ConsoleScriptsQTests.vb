@@ -9,7 +9,7 @@ Imports ZentaLia.Tests.ConsoleWindows
 ''' trigger made in the triggers window, which its event starts.
 ''' </summary>
 <Collection("Core state")>
-Public Class ConsoleScriptsQTests
+Public Class ConsoleScriptsTests
 
     Public Sub New()
         Core.CreateParams(False)

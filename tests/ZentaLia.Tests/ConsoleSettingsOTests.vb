@@ -8,7 +8,7 @@ Imports ZentaLia.Tests.ConsoleWindows
 ''' shows it: the interface options, the other options (logs, updates), the plugins.
 ''' </summary>
 <Collection("Core state")>
-Public Class ConsoleSettingsOTests
+Public Class ConsoleSettingsTests
 
     Public Sub New()
         Core.CreateParams(False)

@@ -9,7 +9,7 @@ Imports ZentaLia.Tests.ConsoleWindows
 ''' through the HTTP proxy setting.
 ''' </summary>
 <Collection("Core state")>
-Public Class ConsoleTVSTests
+Public Class ConsoleTVTests
 
     Public Sub New()
         Core.CreateParams(False)

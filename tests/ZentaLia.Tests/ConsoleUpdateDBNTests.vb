@@ -10,7 +10,7 @@ Imports ZentaLia.Tests.ConsoleWindows
 ''' the window run.
 ''' </summary>
 <Collection("Core state")>
-Public Class ConsoleUpdateDBNTests
+Public Class ConsoleUpdateDBTests
 
     Private Const Db As String = "Server=127.0.0.1;Port=3306;Database=billing;User ID=billing;Password=billing"
 

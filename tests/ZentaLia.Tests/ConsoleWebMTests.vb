@@ -10,7 +10,7 @@ Imports ZentaLia.Tests.ConsoleWindows
 ''' vsftpd on 127.0.0.1, anonymous upload).
 ''' </summary>
 <Collection("Core state")>
-Public Class ConsoleWebMTests
+Public Class ConsoleWebTests
     Implements IDisposable
 
     Private ReadOnly Dir As String = Path.Combine(Path.GetTempPath(), "web-m-" & Now.Ticks)
