@@ -34,7 +34,7 @@ Public Class AgentCoreTests
         Using P As Process = Process.Start(New ProcessStartInfo("mysql", "-uroot --socket=" & DatabaseSocket & " -e """ & String.Format(Create, DatabaseName) & """") With {.UseShellExecute = False})
             P.WaitForExit()
         End Using
-        Dim Saved As String = StartSTests.PutConfigAside()
+        Dim Saved As String = StartTests.PutConfigAside()
         ' The core starts once in a process and keeps its clients' database connection (RestartTests starts it on
         ' "billing" too): this start is a first one again.
         Dim Started As FieldInfo = GetType(Core).GetField("CoreStarted", BindingFlags.NonPublic Or BindingFlags.Static)
@@ -77,7 +77,7 @@ Public Class AgentCoreTests
             SQL("INSERT INTO `cards` (`cardlogin`,`cardpassword`,`cardpar`,`createdate`,`moneytype`,`activator`,`params`,`cardno`,`cardpar2`,`isenabled`) VALUES ('1001','5555',100,NOW(),'0','','',1,0,1)")
             Directory.CreateDirectory(Conf)
             Dim Doc As New Xml.XmlDocument
-            Doc.Load(Path.Combine(StartSTests.ConfDir, "MikroBILL.xml"))
+            Doc.Load(Path.Combine(StartTests.ConfDir, "MikroBILL.xml"))
             Dim Main = Doc.SelectSingleNode("/MikroBill_config/Program").Attributes("MainSettings")
             Dim Values() As String = Split(Main.Value, "||")
             Values(Array.IndexOf(Settings.MainSettingsNames, "MySQLSrv")) = DatabaseSocket
@@ -89,7 +89,7 @@ Public Class AgentCoreTests
             Started.SetValue(Nothing, False)
             Core.NO_START_BG = False
             Core.SILENT_INSTALL_DICT = Nothing
-            StartSTests.RestoreConfig(Saved)
+            StartTests.RestoreConfig(Saved)
         End Try
     End Sub
 

@@ -6,7 +6,7 @@ Imports ZentaLia
 ''' of a client's traffic counters.
 ''' </summary>
 <Collection("Core state")>
-Public Class BillingBTests
+Public Class BillingTests
 
     ''' <summary>
     ''' Each test starts from the settings and lists the core starts from.

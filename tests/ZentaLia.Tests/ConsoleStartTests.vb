@@ -15,7 +15,7 @@ Public Class ConsoleStartTests
     ''' Body runs on the window thread with the main window Init opened.
     ''' </summary>
     Private Shared Sub WithStartedConsole(Body As Action(Of MainForm), Optional BeforeInit As Action = Nothing)
-        Dim Saved As String = StartSTests.PutConfigAside()
+        Dim Saved As String = StartTests.PutConfigAside()
         Dim Started As FieldInfo = GetType(Core).GetField("CoreStarted", BindingFlags.NonPublic Or BindingFlags.Static)
         Try
             RestartTests.EmptyDatabase()
@@ -46,7 +46,7 @@ Public Class ConsoleStartTests
             RestartTests.StopServer()
             Started.SetValue(Nothing, False)
             Core.NO_START_BG = False
-            StartSTests.RestoreConfig(Saved)
+            StartTests.RestoreConfig(Saved)
         End Try
     End Sub
 

@@ -6,7 +6,7 @@ Imports ZentaLia
 ''' the clients a console has open, and the lists the consoles are sent again after a change.
 ''' </summary>
 <Collection("Core state")>
-Public Class HandlersE2Tests
+Public Class HandlersTests
 
     Private Const CH1 As Char = ChrW(1)
 
@@ -150,7 +150,7 @@ Public Class HandlersE2Tests
             Core.MyParams.ConnectParams.Clear()
             Core.MyParams.MTikObjects.Clear()
             ' Switched off, so no router thread is started for it.
-            Core.MyParams.ConnectParams.Add(RouterDTests.Router(7490600001L))
+            Core.MyParams.ConnectParams.Add(RouterTests.Router(7490600001L))
             Core.ReFillMikroTiks(0, Core.TikActionInfo.Edit)
             LoggedConsole(74906, True)
             Dim T = RestartTests.ApiTerminal(Core.MyParams.CashiersList.Single(Function(X) X.GUID = 74906))

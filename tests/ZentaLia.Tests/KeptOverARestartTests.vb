@@ -61,7 +61,7 @@ Public Class KeptOverARestartTests
     ''' </summary>
     <Fact>
     Public Sub CorrectedPaymentsBalanceIsKeptOverARestartBeforeASave()
-        Dim Saved As String = StartSTests.PutConfigAside()
+        Dim Saved As String = StartTests.PutConfigAside()
         Try
             Dim Sidorov = WithCorrectedPayment("Sidorov", Now)
             Assert.Equal(55.0F, Sidorov.Billing.Money)
@@ -78,7 +78,7 @@ Public Class KeptOverARestartTests
     ''' </summary>
     <Fact>
     Public Sub PaymentAfterACorrectionIsKeptOverRestartsBeforeASave()
-        Dim Saved As String = StartSTests.PutConfigAside()
+        Dim Saved As String = StartTests.PutConfigAside()
         Try
             Dim Kozlov = WithCorrectedPayment("Kozlov", Now.AddMinutes(-1))
             Core.AddCash(Kozlov, 5D, False, False, "")
@@ -99,7 +99,7 @@ Public Class KeptOverARestartTests
     ''' </summary>
     <Fact>
     Public Sub ServiceLinkedFromTheClientMenuIsKeptOverARestartBeforeASave()
-        Dim Saved As String = StartSTests.PutConfigAside()
+        Dim Saved As String = StartTests.PutConfigAside()
         Try
             Dim Servov = NewInstallWithClient("Servov")
             Dim S As New Settings.CustomServiceInfo("ServiceIP", 30, False, 0, 0, True, 50, False, 0, "", "", False, False, 0, 0, New List(Of Long), False)
@@ -132,7 +132,7 @@ Public Class KeptOverARestartTests
     ''' </summary>
     <Fact>
     Public Sub FriendlyAccessStartIsKeptOverARestart()
-        Dim Saved As String = StartSTests.PutConfigAside()
+        Dim Saved As String = StartTests.PutConfigAside()
         Try
             Dim Frendov = NewInstallWithClient("Frendov")
             Frendov.Billing.FriendlyAccessStartLog.Add(Now.AddDays(-1))

@@ -18,7 +18,7 @@ Public Class NetFlowActivityTests
     ''' </summary>
     <Fact>
     Public Sub NewInstallWritesTheFlowsTheActivityWindowShowsAndFilters()
-        Dim Saved As String = StartSTests.PutConfigAside()
+        Dim Saved As String = StartTests.PutConfigAside()
         Dim Writer As Threading.Thread = Nothing
         Try
             Dim Port = NewInstallWithFlowClient("Flows", "Flowov", "10.0.0.21")
@@ -116,7 +116,7 @@ Public Class NetFlowActivityTests
     ''' </summary>
     <Fact>
     Public Sub TrafficChargeIsKeptOverARestart()
-        Dim Saved As String = StartSTests.PutConfigAside()
+        Dim Saved As String = StartTests.PutConfigAside()
         Try
             Dim Port = NewInstallWithFlowClient("TrafT", "Trafov", "10.0.0.22")
             Dim TrafT = Core.MyParams.Tarifs.Single(Function(X) X.Name = "TrafT")
@@ -151,7 +151,7 @@ Public Class NetFlowActivityTests
     ''' </summary>
     <Fact>
     Public Sub CollectedFlowsStayInKeyOrder()
-        Dim Saved As String = StartSTests.PutConfigAside()
+        Dim Saved As String = StartTests.PutConfigAside()
         Try
             Dim Port = NewInstallWithFlowClient("Order", "Orderov", "10.0.0.23")
             SendFlows("10.0.0.23", Port)

@@ -5,7 +5,7 @@ Imports ZentaLia
 ''' Payments the web payment systems leave in `addcash2`, and the branded agent the server builds.
 ''' </summary>
 <Collection("Core state")>
-Public Class PaymentsKTests
+Public Class PaymentsTests
 
     ''' <summary>
     ''' The pay text names the payment system; the moneys record and the receipt services take its

@@ -76,7 +76,7 @@ Public Class RestartTests
         StopServer()
         Core.NO_START_BG = False
         Core.SILENT_INSTALL_DICT = Nothing
-        StartSTests.RestoreConfig(Saved)
+        StartTests.RestoreConfig(Saved)
     End Sub
 
     ''' <summary>
@@ -99,7 +99,7 @@ Public Class RestartTests
     ''' </summary>
     <Fact>
     Public Sub TariffsGroupAndClientsAddedAreThereAfterARestart()
-        Dim Saved As String = StartSTests.PutConfigAside()
+        Dim Saved As String = StartTests.PutConfigAside()
         Try
             NewInstall()
 
@@ -136,7 +136,7 @@ Public Class RestartTests
             ' The save keeps the clients in the database (users_list), not in the file: the read
             ' after the restart takes them from there.
             Dim Conf As New Xml.XmlDocument
-            Conf.Load(Path.Combine(StartSTests.ConfDir, "MikroBILL.xml"))
+            Conf.Load(Path.Combine(StartTests.ConfDir, "MikroBILL.xml"))
             Assert.Equal(0, Conf.SelectNodes("/MikroBill_config/Users/UserItem").Count)
             ' A tariff and a group added after that save, just before the stop.
             SBG.ProcessCommand2({"ADD_TARIFF", "8", "Late", "0", "0", "10240", "10240", "0", "0", "1", "10", "0", "0", "1"}, T)
@@ -212,7 +212,7 @@ Public Class RestartTests
     ''' </summary>
     <Fact>
     Public Sub ClientAddedAfterASaveOfTheClientsInTheFileIsThereAfterARestart()
-        Dim Saved As String = StartSTests.PutConfigAside()
+        Dim Saved As String = StartTests.PutConfigAside()
         Try
             NewInstall()
             Dim SBG As New ServiceBG
@@ -237,17 +237,17 @@ Public Class RestartTests
     ''' </summary>
     <Fact>
     Public Sub AReadWithTheServerRunningLeavesOneServerThatARestartMoves()
-        Dim Saved As String = StartSTests.PutConfigAside()
+        Dim Saved As String = StartTests.PutConfigAside()
         Try
             NewInstall()
-            Dim Port As Integer = StartSTests.FreePort()
+            Dim Port As Integer = StartTests.FreePort()
             Core.MyParams.MikroREMOTE_Port = Port
             Core.SLC.SaveCFG(True)
             Dim First As Threading.Thread = Core.SVC_Connector_Thread
             Core.SLC.ReadCFG()
             Assert.True(First.Join(5000), "the running server did not end")
             Assert.True(MyConfigTests.PumpUntil(Function() Listens(Port)), "the port is not served")
-            Core.MyParams.MikroREMOTE_Port = StartSTests.FreePort()
+            Core.MyParams.MikroREMOTE_Port = StartTests.FreePort()
             Core.RestartMikroREMOTEserver()
             Assert.True(MyConfigTests.PumpUntil(Function() Listens(Core.MyParams.MikroREMOTE_Port)), "the new port is not served")
             Assert.False(Listens(Port), "the old port is still served")
@@ -272,7 +272,7 @@ Public Class RestartTests
     ''' </summary>
     <Fact>
     Public Sub NewInstallsWorkparamsExportEnds()
-        Dim Saved As String = StartSTests.PutConfigAside()
+        Dim Saved As String = StartTests.PutConfigAside()
         Try
             NewInstall()
             Dim DB As New SQL("", , , , True, , , , True, , 0)

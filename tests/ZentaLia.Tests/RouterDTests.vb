@@ -6,7 +6,7 @@ Imports ZentaLia
 ''' limit, the contract a new client gets, and the white addresses of the router sync.
 ''' </summary>
 <Collection("Core state")>
-Public Class RouterDTests
+Public Class RouterTests
 
     ''' <summary>
     ''' Each test starts from the settings and lists the core starts from.

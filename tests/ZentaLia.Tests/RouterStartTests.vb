@@ -25,7 +25,7 @@ Public Class RouterStartTests
     Private Shared Sub FromTheStart(Body As Action(Of MainForm, RouterOSApi, Integer), Optional Limit As Integer = 150, Optional PaidAfterUse As Boolean = False)
         Dim Api As New RouterOSApi("billing", "tik-secret")
         Dim Port As Integer = Api.Start()
-        Dim Saved As String = StartSTests.PutConfigAside()
+        Dim Saved As String = StartTests.PutConfigAside()
         RestartTests.EmptyDatabase()
         Started.SetValue(Nothing, False)
         GetType(Core).GetField("UsersDB", BindingFlags.NonPublic Or BindingFlags.Static).SetValue(Nothing, Nothing)
@@ -61,7 +61,7 @@ Public Class RouterStartTests
             Started.SetValue(Nothing, False)
             Core.NO_START_BG = False
             Core.SILENT_INSTALL_DICT = Nothing
-            StartSTests.RestoreConfig(Saved)
+            StartTests.RestoreConfig(Saved)
         End Try
     End Sub
 
@@ -309,7 +309,7 @@ Public Class RouterStartTests
                              SyncLock Api.Sentences
                                  Api.Sentences.Clear()
                              End SyncLock
-                             P = StartSTests.StartCoreProcess()
+                             P = StartTests.StartCoreProcess()
                              P.StandardInput.Close()
                              Assert.True(PumpUntil(Function()
                                                        SyncLock Api.Sentences
@@ -318,7 +318,7 @@ Public Class RouterStartTests
                                                    End Function, 90), "the restarted server did not ask the router")
                          End Sub)
         Finally
-            StartSTests.StopCoreProcess(P)
+            StartTests.StopCoreProcess(P)
         End Try
     End Sub
 

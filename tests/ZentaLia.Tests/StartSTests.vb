@@ -11,7 +11,7 @@ Imports ZentaLia
 ''' settings it keeps in MikroBILL.xml.
 ''' </summary>
 <Collection("Core state")>
-Public Class StartSTests
+Public Class StartTests
 
     ''' <summary>
     ''' The config folder of the core outside Windows (Core_Unix.GetConfPath).

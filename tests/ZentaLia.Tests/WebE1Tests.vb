@@ -7,7 +7,7 @@ Imports ZentaLia
 ''' of a pool it lists, and a provider's JSON answer read for the TV packages.
 ''' </summary>
 <Collection("Core state")>
-Public Class WebE1Tests
+Public Class WebTests
 
     ''' <summary>
     ''' Each test starts from the settings and lists the core starts from.
