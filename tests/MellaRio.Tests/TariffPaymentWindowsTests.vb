@@ -110,9 +110,9 @@ Public Class TariffPaymentWindowsTests
                          Assert.Equal(0, CloseDialogs(F, Sub() F.OkButtonMain.PerformClick()))
                          Assert.True(WaitFor(Function() Not IsNothing(ServerTariff("Домашний"))), "the server has no new tariff")
                          Dim T = ServerTariff("Домашний")
-                         Assert.Equal(450.0F, CSng(T.DayCost))
-                         Assert.Equal(20480L, CLng(T.TopRx))
-                         Assert.Equal(10240L, CLng(T.TopTx))
+                         Assert.Equal(450.0F, T.DayCost)
+                         Assert.Equal(20480L, T.TopRx)
+                         Assert.Equal(10240L, T.TopTx)
                          ' The window stays open, empty, for the next tariff.
                          Assert.True(F.Visible)
                          Assert.Equal("", F.NameText.Text)
@@ -151,7 +151,7 @@ Public Class TariffPaymentWindowsTests
                          Assert.Equal("300", F.DayCost.Text)
                          F.DayCost.Text = "350"
                          F.OkButtonMain.PerformClick()
-                         Assert.True(WaitFor(Function() CSng(ServerTariff("Базовый").DayCost) = 350), "the server's tariff kept its cost")
+                         Assert.True(WaitFor(Function() ServerTariff("Базовый").DayCost = 350), "the server's tariff kept its cost")
                          Assert.Equal(71000000000001L, ServerTariff("Базовый").GUID)
                          Assert.Equal(1, Global.Core.MyParams.Tarifs.Count)
                          Assert.Equal(DialogResult.OK, F.DialogResult)

@@ -45,7 +45,7 @@ Partial Public Class LocalConsoleJobsTests
         Dim D = Core.MyParams.DelayedPays.Single(Function(X) X.Name = "Plan1")
         Assert.Equal({300.0F, 5.0F, 10.0F}, {D.DelayedFeeAddMoney, D.DelayedFeeLen, D.DelayedFeeCost})
         Dim S = Core.MyParams.ClientServices.Single(Function(X) X.Name = "Plan3")
-        Assert.Equal({50.0F, 30.0F, 16.0F}, {CSng(S.StartCost), CSng(S.PaySize), CSng(S.ServiceFeeDate)})
+        Assert.Equal({50.0F, 30.0F, 16.0F}, {S.StartCost, S.PaySize, CSng(S.ServiceFeeDate)})
         Assert.False(S.PayAfterDay)
     End Sub
 
@@ -87,7 +87,7 @@ Partial Public Class LocalConsoleJobsTests
                 Lists.ToolStripButton20.PerformClick()
             End Sub)
         Dim S = Core.MyParams.ClientServices.Single(Function(X) X.Name = "ServiceIP")
-        Assert.Equal({50.0F, 30.0F, 0.0F}, {CSng(S.StartCost), CSng(S.PaySize), CSng(S.FeeAfterNpays)})
+        Assert.Equal({50.0F, 30.0F, 0.0F}, {S.StartCost, S.PaySize, CSng(S.FeeAfterNpays)})
     End Sub
 
 End Class

@@ -698,7 +698,7 @@ Partial Public Class LocalConsoleJobsTests
                 Lists.ToolStripButton1.PerformClick()
                 Assert.Single(Refused)
                 Dim Fast = Core.MyParams.Tarifs.Single(Function(X) X.Name = "Fast")
-                Assert.Equal(300.0F, CSng(Fast.DayCost))
+                Assert.Equal(300.0F, Fast.DayCost)
                 Assert.Equal(11111111111L, Fast.LinkedTurbo)
                 Assert.Equal(22222222222L, Fast.LinkedDelayedPay)
                 Assert.Equal(1000L, CLng(Fast.DayTrafLimits.MaxDayTraffic))
@@ -713,7 +713,7 @@ Partial Public Class LocalConsoleJobsTests
                                          T.OKButton.PerformClick()
                                      End Sub)
                 Lists.ИзменитьToolStripMenuItem.PerformClick()
-                Assert.Equal(350.0F, CSng(Fast.DayCost))
+                Assert.Equal(350.0F, Fast.DayCost)
             End Sub)
     End Sub
 
