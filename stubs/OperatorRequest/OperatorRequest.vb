@@ -100,7 +100,7 @@ Public Class OperatorRequestService
             Dim Out As New StringBuilder
             Out.Append("<s:Envelope xmlns:s=""" & SoapNs & """><s:Body><" & Op.LocalName & "Response xmlns=""" & Ns & """>")
             For Each A In Answer
-                Out.Append("<" & A.Key & " xmlns="""">" & SecurityElement(A.Value) & "</" & A.Key & ">")
+                Out.Append("<" & A.Key & " xmlns="""">" & EscapeXml(A.Value) & "</" & A.Key & ">")
             Next
             Out.Append("</" & Op.LocalName & "Response></s:Body></s:Envelope>")
             Dim Bytes As Byte() = Encoding.UTF8.GetBytes(Out.ToString)
@@ -146,7 +146,7 @@ Public Class OperatorRequestService
         Return New KeyValuePair(Of String, String)(Name, Value)
     End Function
 
-    Private Shared Function SecurityElement(Text As String) As String
+    Private Shared Function EscapeXml(Text As String) As String
         Return Text.Replace("&", "&amp;").Replace("<", "&lt;").Replace(">", "&gt;")
     End Function
 
