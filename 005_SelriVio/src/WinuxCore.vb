@@ -187,8 +187,7 @@ Friend Class WinuxCore
 
     Friend Function IsIadmin() As Boolean
         Try
-            Dim pr As WindowsPrincipal = New WindowsPrincipal(WindowsIdentity.GetCurrent())
-            Return pr.IsInRole(WindowsBuiltInRole.Administrator)
+            Return New WindowsPrincipal(WindowsIdentity.GetCurrent()).IsInRole(WindowsBuiltInRole.Administrator)
         Catch ex As Exception
             Return False
         End Try
