@@ -235,15 +235,15 @@ Public Class RouterStartTests
     ''' its pass works out each client's state from his on/off flag, dates and balance).
     ''' </summary>
     Private Shared Sub WithStatePass(Body As Action)
-        Dim Loop1 As New Threading.Thread(AddressOf Core.BG_Worker.CheckUserStates_BG.GO) With {.IsBackground = True}
+        Dim StateLoop As New Threading.Thread(AddressOf Core.BG_Worker.CheckUserStates_BG.GO) With {.IsBackground = True}
         ' The pass waits for the database worker's first round (not started here).
         Core.MyParams.DB_To_Money_initialized2 = True
-        Loop1.Start()
+        StateLoop.Start()
         Try
             Body()
         Finally
-            Loop1.Abort()
-            Loop1.Join()
+            StateLoop.Abort()
+            StateLoop.Join()
         End Try
     End Sub
 
