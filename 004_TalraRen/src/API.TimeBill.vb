@@ -66,7 +66,7 @@ Partial Public Class API
             ' Created is stored as a binary Long, and the value is read through DateFromBinary.
             ' Without the attribute the cashier gets the current time.
             If Not IsNothing(CashierObj.Attributes("Created")) Then Created = DateFromBinary(CType(CashierObj.Attributes("Created").Value, Long))
-            If Not IsNothing(CashierObj.Attributes("CashierLogin")) Then Login_ = CType(CashierObj.Attributes("CashierLogin").Value, String)
+            If Not IsNothing(CashierObj.Attributes("CashierLogin")) Then Login_ = CashierObj.Attributes("CashierLogin").Value
             ' Password, name, phone and e-mail are stored encrypted and are decrypted here. The
             ' other attributes are read as they are.
             If Not IsNothing(CashierObj.Attributes("CashierPass")) Then Passwd_ = BILL_Crp.Decrypt(CashierObj.Attributes("CashierPass").Value, True)
@@ -76,14 +76,14 @@ Partial Public Class API
             If Not IsNothing(CashierObj.Attributes("UseMikroREMOTE")) Then UseMikroREMOTE_ = CType(CashierObj.Attributes("UseMikroREMOTE").Value, Boolean)
             If Not IsNothing(CashierObj.Attributes("UseAPI_Engine")) Then UseAPI_Engine_ = CType(CashierObj.Attributes("UseAPI_Engine").Value, Boolean)
             If Not IsNothing(CashierObj.Attributes("Enabled")) Then Enabled = CType(CashierObj.Attributes("Enabled").Value, Boolean)
-            If Not IsNothing(CashierObj.Attributes("Comment")) Then Comment_ = CType(CashierObj.Attributes("Comment").Value, String)
-            If Not IsNothing(CashierObj.Attributes("InitialColumnsParams")) Then InitialColumnsParams = CType(CashierObj.Attributes("InitialColumnsParams").Value, String)
-            If Not IsNothing(CashierObj.Attributes("PersonalParams")) Then PersonalParams = CType(CashierObj.Attributes("PersonalParams").Value, String)
-            If Not IsNothing(CashierObj.Attributes("CashierPrevilegies")) Then Previlegies_ = CType(CashierObj.Attributes("CashierPrevilegies").Value, String)
-            If Not IsNothing(CashierObj.Attributes("CashierGroups")) Then Groups_.AddRange(Split(CType(CashierObj.Attributes("CashierGroups").Value, String), "||"))
+            If Not IsNothing(CashierObj.Attributes("Comment")) Then Comment_ = CashierObj.Attributes("Comment").Value
+            If Not IsNothing(CashierObj.Attributes("InitialColumnsParams")) Then InitialColumnsParams = CashierObj.Attributes("InitialColumnsParams").Value
+            If Not IsNothing(CashierObj.Attributes("PersonalParams")) Then PersonalParams = CashierObj.Attributes("PersonalParams").Value
+            If Not IsNothing(CashierObj.Attributes("CashierPrevilegies")) Then Previlegies_ = CashierObj.Attributes("CashierPrevilegies").Value
+            If Not IsNothing(CashierObj.Attributes("CashierGroups")) Then Groups_.AddRange(Split(CashierObj.Attributes("CashierGroups").Value, "||"))
             If Not IsNothing(CashierObj.Attributes("Access")) Then
                 Try
-                    Dim Params As String() = CType(CashierObj.Attributes("Access").Value, String).Split(","c)
+                    Dim Params As String() = CashierObj.Attributes("Access").Value.Split(","c)
                     For D As Integer = 0 To 6
                         For T As Integer = 0 To 23
                             ' Access is a 7x24 grid stored flat, one day after another, so D * 23
