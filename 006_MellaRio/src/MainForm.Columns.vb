@@ -13,7 +13,7 @@ Partial Class MainForm
             If MyParams.Columns.Item(i).ShowColumn Then
                 If FindColIndex2(UsersList, MyParams.Columns.Item(i).ColumnID) < 0 Then
                     Dim ch As ColumnHeader = UsersList.Columns.Add(MyParams.Columns.Item(i).ColumnName, MyParams.Columns.Item(i).Text, MyParams.Columns.Item(i).Width)
-                    ch.Tag = CObj(MyParams.Columns.Item(i).ColumnID)
+                    ch.Tag = MyParams.Columns.Item(i).ColumnID
                 End If
             End If
         Next
