@@ -144,8 +144,7 @@ Partial Friend Class MainForm
             Dim P As Point = UsersList.PointToClient(New Point(MouseClickX, MouseClickY))
             Dim myHtest As ListViewHitTestInfo = UsersList.HitTest(P.X, P.Y)
             If IsNothing(myHtest) OrElse IsNothing(myHtest.Item) Then Return 0
-            Dim c1 As ColumnHeader = UsersList.Columns(myHtest.Item.SubItems.IndexOf(myHtest.SubItem))
-            Return c1.DisplayIndex
+            Return UsersList.Columns(myHtest.Item.SubItems.IndexOf(myHtest.SubItem)).DisplayIndex
         Catch ex As Exception
             ErrorToLog(ex)
             Return 0
