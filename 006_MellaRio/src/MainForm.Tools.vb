@@ -73,8 +73,7 @@ Partial Friend Class MainForm
     ''' The payments no client was found for (`unknown_payments`): their window.
     ''' </summary>
     Private Sub НеопознанныеПлатежиToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles НеопознанныеПлатежиToolStripMenuItem.Click, LostPayments_777.Click
-        Dim F As New UnknownPayments
-        F.Show()
+        Call New UnknownPayments().Show()
     End Sub
 
     ''' <summary>
