@@ -379,8 +379,7 @@ Partial Friend Class GRPForm
     ''' The log of the messages sent.
     ''' </summary>
     Private Sub СтатусОтправленыхSMSToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles СтатусОтправленыхSMSToolStripMenuItem.Click
-        Dim F As New SMSstat
-        F.Show()
+        Call New SMSstat().Show()
     End Sub
 
     ''' <summary>
