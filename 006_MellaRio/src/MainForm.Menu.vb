@@ -389,12 +389,12 @@ Partial Friend Class MainForm
     ''' </summary>
     Private Function AskPersonalValue(CurAlgoritm As Integer, CurSize As Decimal, ByRef Algoritm As Integer, ByRef Size As Decimal, ByRef UntilDate As Date) As Boolean
         Using F As New PersonalFeeAndCredit
-            F.FromTarif.Checked = CurAlgoritm = 0
-            F.Proz.Checked = CurAlgoritm = 1
-            F.Absolute.Checked = CurAlgoritm = 2
+            F.FromTarif.Checked = CurAlgoritm = User.BillingInfo.PersonalFeeOrCreditAlgoritmType.AsInTariff
+            F.Proz.Checked = CurAlgoritm = User.BillingInfo.PersonalFeeOrCreditAlgoritmType.PercentOf
+            F.Absolute.Checked = CurAlgoritm = User.BillingInfo.PersonalFeeOrCreditAlgoritmType.Absolute
             F.ValueSize.Text = CurSize
             If F.ShowDialog <> DialogResult.OK Then Return False
-            Algoritm = If(F.Proz.Checked, 1, If(F.Absolute.Checked, 2, 0))
+            Algoritm = If(F.Proz.Checked, User.BillingInfo.PersonalFeeOrCreditAlgoritmType.PercentOf, If(F.Absolute.Checked, User.BillingInfo.PersonalFeeOrCreditAlgoritmType.Absolute, User.BillingInfo.PersonalFeeOrCreditAlgoritmType.AsInTariff))
             Size = If(IsNumeric(F.ValueSize.Text), CDec(F.ValueSize.Text), 0)
             UntilDate = If(F.AutoDisable.Checked And IsDate(F.DisableDate.Text), CDate(F.DisableDate.Text), Date.MinValue)
             Return True
