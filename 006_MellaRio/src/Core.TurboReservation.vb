@@ -289,7 +289,7 @@ Partial Module Core
             Dim s As String() = IP.Split(".")
             If s.Length = 4 Then
                 If IsNumeric(s(0)) And IsNumeric(s(1)) And IsNumeric(s(2)) And IsNumeric(s(3)) Then
-                    ret = CLng(s(0)) * 16777216 + CLng(s(1)) * 65536 + CLng(s(2)) * 256 + CLng(s(3).Split("/")(0))
+                    ret = CLng(s(0)) * IP_Octet_0 + CLng(s(1)) * IP_Octet_1 + CLng(s(2)) * 256 + CLng(s(3).Split("/")(0))
 
                     Return ret
                 Else

@@ -3474,7 +3474,7 @@ IN2:
 
 
             For i As Integer = 0 To Cnt - 1
-                Res.Add(LowerLong(0) * 16777216 + LowerLong(1) * 65536 + LowerLong(2) * 256 + LowerLong(3))
+                Res.Add(LowerLong(0) * IP_Octet_0 + LowerLong(1) * IP_Octet_1 + LowerLong(2) * 256 + LowerLong(3))
                 LowerLong(3) -= 1
                 If LowerLong(3) < 0 Then
                     LowerLong(3) = 255
