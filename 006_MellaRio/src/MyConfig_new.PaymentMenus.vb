@@ -150,8 +150,8 @@ Partial Public Class MyConfig_new
     End Sub
 
     ''' <summary>
-    ''' No window or command of the Megafon SIM management is in the repo: the item, which the sync
-    ''' menu enables for administrators, opens nothing.
+    ''' The program has no window or command of the Megafon SIM management: the item, which the
+    ''' sync menu enables for administrators, opens nothing.
     ''' </summary>
     Private Sub УправлениеMegafonSIMToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles УправлениеMegafonSIMToolStripMenuItem.Click
     End Sub
