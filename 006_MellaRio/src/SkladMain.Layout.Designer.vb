@@ -1,5 +1,5 @@
 ''' <summary>
-''' The stock window's layout (the repo holds only its fields): the tool strip with the item
+''' The stock window's layout (SkladMain.Designer.vb declares its fields): the tool strip with the item
 ''' buttons, the search box, the type filter and the activation button; the object list of the
 ''' stock items with its context menu; the bottom strip with the colour legend and the counts.
 ''' </summary>
