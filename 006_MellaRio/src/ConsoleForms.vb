@@ -8,7 +8,7 @@ Friend Class InfoFRM
 End Class
 
 ''' <summary>
-''' The assistant chat window.
+''' The chat window (Core.ChatAI).
 ''' </summary>
 Friend Class ChatMain
     Inherits Form
