@@ -8,85 +8,85 @@ Namespace My.Resources
         ''' <summary>
         ''' The image of that name in the program's resources, or Nothing when it has none.
         ''' </summary>
-        Private Function GetImageH(Name As String) As System.Drawing.Bitmap
+        Private Function GetImage(Name As String) As System.Drawing.Bitmap
             Return TryCast(ResourceManager.GetObject(Name), System.Drawing.Bitmap)
         End Function
 
         Friend ReadOnly Property resend As System.Drawing.Bitmap
             Get
-                Return GetImageH("resend")
+                Return GetImage("resend")
             End Get
         End Property
 
         Friend ReadOnly Property edit9 As System.Drawing.Bitmap
             Get
-                Return GetImageH("edit9")
+                Return GetImage("edit9")
             End Get
         End Property
 
         Friend ReadOnly Property family As System.Drawing.Bitmap
             Get
-                Return GetImageH("family")
+                Return GetImage("family")
             End Get
         End Property
 
         Friend ReadOnly Property calendar_left As System.Drawing.Bitmap
             Get
-                Return GetImageH("calendar_left")
+                Return GetImage("calendar_left")
             End Get
         End Property
 
         Friend ReadOnly Property clock4 As System.Drawing.Bitmap
             Get
-                Return GetImageH("clock4")
+                Return GetImage("clock4")
             End Get
         End Property
 
         Friend ReadOnly Property rus_s As System.Drawing.Bitmap
             Get
-                Return GetImageH("rus_s")
+                Return GetImage("rus_s")
             End Get
         End Property
 
         Friend ReadOnly Property eng_s As System.Drawing.Bitmap
             Get
-                Return GetImageH("eng_s")
+                Return GetImage("eng_s")
             End Get
         End Property
 
         Friend ReadOnly Property ukr_s As System.Drawing.Bitmap
             Get
-                Return GetImageH("ukr_s")
+                Return GetImage("ukr_s")
             End Get
         End Property
 
         Friend ReadOnly Property kaz_s2 As System.Drawing.Bitmap
             Get
-                Return GetImageH("kaz_s2")
+                Return GetImage("kaz_s2")
             End Get
         End Property
 
         Friend ReadOnly Property uz_s2 As System.Drawing.Bitmap
             Get
-                Return GetImageH("uz_s2")
+                Return GetImage("uz_s2")
             End Get
         End Property
 
         Friend ReadOnly Property greek_s As System.Drawing.Bitmap
             Get
-                Return GetImageH("greek_s")
+                Return GetImage("greek_s")
             End Get
         End Property
 
         Friend ReadOnly Property rom_s As System.Drawing.Bitmap
             Get
-                Return GetImageH("rom_s")
+                Return GetImage("rom_s")
             End Get
         End Property
 
         Friend ReadOnly Property hay_s As System.Drawing.Bitmap
             Get
-                Return GetImageH("hay_s")
+                Return GetImage("hay_s")
             End Get
         End Property
 
