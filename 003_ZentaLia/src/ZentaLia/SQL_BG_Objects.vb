@@ -52,9 +52,7 @@ Namespace ZentaLia
             If Not SQLobj.ConnectionError And SQLobj.isConnected Then
                 Dim StartReadingSQL As Date = Now
                 For Each SQL_ As String In SQL_A
-                    Dim Result As Object = Nothing
-                    Result = SQLobj.ReadSQLQuery(SQL_)
-                    ReadedData.Add(Result)
+                    ReadedData.Add(SQLobj.ReadSQLQuery(SQL_))
                 Next
                 ' ReadDone is set on both branches, so a caller polling it also stops waiting when
                 ' the connection fails.
