@@ -273,7 +273,7 @@ Public Class WebPersonalizeForm
         myPath = Obj.tag
         ' Button8_Click always ends the folder in "\", so both folders here get a trailing "\"
         ' before comparing.
-        If String.Equals((My.Application.Info.DirectoryPath & "\web").Replace("\\", "\") & "\", CStr(myPath), StringComparison.OrdinalIgnoreCase) Then
+        If String.Equals((My.Application.Info.DirectoryPath & "\web").Replace("\\", "\") & "\", myPath, StringComparison.OrdinalIgnoreCase) Then
             Obj.tag = ""
             Obj.image = Nothing
             Obj.text = ""
