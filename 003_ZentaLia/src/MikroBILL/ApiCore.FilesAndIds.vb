@@ -281,12 +281,11 @@ Partial Module ApiCore
                 Return Chr(34) & 0 & Chr(34)
             End If
             GetVal(Params(0))
-            ' The variable holds a GroupInfo despite its name.
-            Dim Tarif As GroupInfo = FindGroupIndex(Params(0))
-            If IsNothing(Tarif) = True Then
+            Dim Group As GroupInfo = FindGroupIndex(Params(0))
+            If IsNothing(Group) = True Then
                 Return Chr(34) & 0 & Chr(34)
             End If
-            Return Chr(34) & Tarif.GUID & Chr(34)
+            Return Chr(34) & Group.GUID & Chr(34)
         Catch ex As Exception
             ErrorToLog(ex, "", True, False, False)
             Return Chr(34) & 0 & Chr(34)
