@@ -12,11 +12,10 @@ Partial Friend Class SyncStates
                     Return New MangleInfo("prerouting", "", "", "", "", "", "mark-connection", "=new-connection-mark=MikroBILL_LanBallance_CONNECTION_" & InterfaceName, True, "MikroBILL_LanBallanceConnection_" & InterfaceName, "", InterfaceName, "")
                 Case GetMangleForBallanceInfo.MarkPacket
                     Dim i64Adress As Int64 = ConvertIPtoINT2(MyParams.Server_IP)
-                    ' Despite its name, the flag is True only when the server address lies in none
-                    ' of the listed ranges.
-                    Dim localIP As Boolean = Not ((ConvertIPtoINT2("10.0.0.0") <= i64Adress And i64Adress <= ConvertIPtoINT2("10.255.255.255")) Or (ConvertIPtoINT2("172.16.0.0") <= i64Adress And i64Adress <= ConvertIPtoINT2("172.31.255.255")) Or (ConvertIPtoINT2("192.168.0.0") <= i64Adress And i64Adress <= ConvertIPtoINT2("192.168.255.255")) Or (ConvertIPtoINT2("100.64.0.0") <= i64Adress And i64Adress <= ConvertIPtoINT2("100.127.255.255")))
+                    ' True only when the server address lies in none of the listed ranges.
+                    Dim ServerIPIsPublic As Boolean = Not ((ConvertIPtoINT2("10.0.0.0") <= i64Adress And i64Adress <= ConvertIPtoINT2("10.255.255.255")) Or (ConvertIPtoINT2("172.16.0.0") <= i64Adress And i64Adress <= ConvertIPtoINT2("172.31.255.255")) Or (ConvertIPtoINT2("192.168.0.0") <= i64Adress And i64Adress <= ConvertIPtoINT2("192.168.255.255")) Or (ConvertIPtoINT2("100.64.0.0") <= i64Adress And i64Adress <= ConvertIPtoINT2("100.127.255.255")))
 
-                    Return New MangleInfo("prerouting", "", If(MyParams.Server_IP.Length > 6 And Not localIP, "!" & MyParams.Server_IP, ""), "MikroBill_LanBallance_" & InterfaceName, "", "", "mark-routing", "=new-routing-mark=MikroBILL_LanBallance_MARK_" & InterfaceName, True, "MikroBILL_LanBallance_" & InterfaceName, "", "", "")
+                    Return New MangleInfo("prerouting", "", If(MyParams.Server_IP.Length > 6 And Not ServerIPIsPublic, "!" & MyParams.Server_IP, ""), "MikroBill_LanBallance_" & InterfaceName, "", "", "mark-routing", "=new-routing-mark=MikroBILL_LanBallance_MARK_" & InterfaceName, True, "MikroBILL_LanBallance_" & InterfaceName, "", "", "")
 
             End Select
         Catch ex As Exception
