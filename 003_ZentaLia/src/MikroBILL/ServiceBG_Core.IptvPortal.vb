@@ -49,7 +49,7 @@ Partial Module ServiceBG_Core
                                 End If
                                 WBG.Send(ConnectedTerminal, "WAITER" & ChrW(1) & MyCommand(1), True, Nothing, Nothing)
                             Else
-                                WBG.Send(ConnectedTerminal, "WAITER_BAD" & ChrW(1) & MyCommand(1) & ChrW(1) & CBool(False), True, Nothing, Nothing)
+                                WBG.Send(ConnectedTerminal, "WAITER_BAD" & ChrW(1) & MyCommand(1) & ChrW(1) & False, True, Nothing, Nothing)
                                 SendToActionHub("IPTVPORTAL3", "REMOVE_IPTVPORTAL_DEVICES", Token & NewLineConst & "Usr: " & UsrLogin)
                             End If
                         End If
@@ -57,7 +57,7 @@ Partial Module ServiceBG_Core
                 End If
             End If
         Catch ex As Exception
-            WBG.Send(ConnectedTerminal, "WAITER_BAD" & ChrW(1) & MyCommand(1) & ChrW(1) & CBool(False), False, Nothing, Nothing)
+            WBG.Send(ConnectedTerminal, "WAITER_BAD" & ChrW(1) & MyCommand(1) & ChrW(1) & False, False, Nothing, Nothing)
             ErrorToLog(ex, "", True, False, False)
             SendToActionHub("IPTVPORTAL3", "REMOVE_IPTVPORTAL_DEVICES", "URL: " & MyHost & NewLineConst &
                             "Ret: " & ex.Message & NewLineConst &
@@ -108,13 +108,13 @@ Partial Module ServiceBG_Core
                                 SendToActionHub("IPTVPORTAL3", "GET_IPTVPORTAL_DEVICES", Token & NewLineConst & "Usr: " & UsrLogin)
                             End If
                         Else
-                            WBG.Send(ConnectedTerminal, "WAITER_BAD" & ChrW(1) & MyCommand(1) & ChrW(1) & CBool(False), True, Nothing, Nothing)
+                            WBG.Send(ConnectedTerminal, "WAITER_BAD" & ChrW(1) & MyCommand(1) & ChrW(1) & False, True, Nothing, Nothing)
                             SendToActionHub("IPTVPORTAL3", "GET_IPTVPORTAL_DEVICES", "URL: " & MyHost & NewLineConst &
                                             "Ret: " & ret & NewLineConst &
                                             "Usr: " & UsrLogin)
                         End If
                     Else
-                        WBG.Send(ConnectedTerminal, "WAITER_BAD" & ChrW(1) & MyCommand(1) & ChrW(1) & CBool(False), True, Nothing, Nothing)
+                        WBG.Send(ConnectedTerminal, "WAITER_BAD" & ChrW(1) & MyCommand(1) & ChrW(1) & False, True, Nothing, Nothing)
                         SendToActionHub("IPTVPORTAL3", "GET_IPTVPORTAL_DEVICES", "URL: " & MyHost & NewLineConst &
                                         "Ret: " & ret & NewLineConst &
                                         "Usr: " & UsrLogin)
@@ -122,7 +122,7 @@ Partial Module ServiceBG_Core
                 End If
             End If
         Catch ex As Exception
-            WBG.Send(ConnectedTerminal, "WAITER_BAD" & ChrW(1) & MyCommand(1) & ChrW(1) & CBool(False), True, Nothing, Nothing)
+            WBG.Send(ConnectedTerminal, "WAITER_BAD" & ChrW(1) & MyCommand(1) & ChrW(1) & False, True, Nothing, Nothing)
             ErrorToLog(ex, "", True, False, False)
             SendToActionHub("IPTVPORTAL3", "GET_IPTVPORTAL_DEVICES", "URL: " & MyHost & NewLineConst &
                             "Ret: " & ex.Message & NewLineConst &
@@ -261,7 +261,7 @@ Partial Module ServiceBG_Core
                 WBG.Send(ConnectedTerminal, "WAITER_BAD" & ChrW(1) & MyCommand(1) & ChrW(1) & "Unknown response: " & ret, True, Nothing, Nothing)
             End If
         Catch ex As Exception
-            WBG.Send(ConnectedTerminal, "WAITER_BAD" & ChrW(1) & MyCommand(1) & ChrW(1) & CBool(False), True, Nothing, Nothing)
+            WBG.Send(ConnectedTerminal, "WAITER_BAD" & ChrW(1) & MyCommand(1) & ChrW(1) & False, True, Nothing, Nothing)
             ErrorToLog(ex, "", True, False, False)
             SendToActionHub("IPTVPORTAL3", MyCommand(0), "URL: " & MyHost & NewLineConst &
                             "Ret: " & ret & NewLineConst &
