@@ -11,10 +11,10 @@ Partial Module ServiceBG_Core
                 If CIND.CheckPermission(CashierPermission.Administration) Then
                     Dim Snd As New Text.StringBuilder
                     With MyParams
-                        .UseIPTVPORTAL = CBool(MyCommand(1)) : .IPTVPORTAL_Host = CStr(MyCommand(2))
+                        .UseIPTVPORTAL = CBool(MyCommand(1)) : .IPTVPORTAL_Host = MyCommand(2)
                         .IPTVPORTAL_By_Client = CBool(MyCommand(3)) : .IPTVPORTAL_NeedFIO = CBool(MyCommand(4)) : .IPTVPORTAL_Logs = CBool(MyCommand(5))
                         .IPTVPORTAL_Base.Clear()
-                        Dim Arr() As String = CStr(MyCommand(6)).Split("^"c)
+                        Dim Arr() As String = MyCommand(6).Split("^"c)
                         For Each Line In Arr
                             Dim WT() As String = Line.Split("~"c)
                             If WT.Length > 1 Then
@@ -28,7 +28,7 @@ Partial Module ServiceBG_Core
                         ' Login and password are read from indexes 8 and 9 before the mapping at
                         ' index 7 is processed. If the mapping throws, they stay changed in memory
                         ' but are not saved.
-                        .IPTVPORTAL_Login = CStr(MyCommand(8)) : .IPTVPORTAL_Password = CStr(MyCommand(9))
+                        .IPTVPORTAL_Login = MyCommand(8) : .IPTVPORTAL_Password = MyCommand(9)
                         Dim ArrSRV() As String = MyCommand(7).Split("^"c)
                         For Each LineSRV In ArrSRV
                             Dim MTB() As String = LineSRV.Split("~"c)
@@ -80,9 +80,9 @@ Partial Module ServiceBG_Core
                 If CIND.CheckPermission(CashierPermission.Administration) Then
                     Dim Snd As New Text.StringBuilder
                     With MyParams
-                        .UseWink = CBool(MyCommand(1)) : .Wink_URL = CStr(MyCommand(2))
+                        .UseWink = CBool(MyCommand(1)) : .Wink_URL = MyCommand(2)
                         .Wink_By_Client = CBool(MyCommand(3)) : .Wink_NeedFIO = CBool(MyCommand(4)) : .Wink_Logs = CBool(MyCommand(5)) : .Wink_Base.Clear()
-                        Dim Arr() As String = CStr(MyCommand(6)).Split("^"c)
+                        Dim Arr() As String = MyCommand(6).Split("^"c)
                         For Each Line In Arr
                             Dim WT() As String = Line.Split("~"c)
                             ' Wink IDs are not checked for being numeric here, unlike the service
@@ -92,7 +92,7 @@ Partial Module ServiceBG_Core
                                 If Not IsNothing(MTB) Then MyParams.Wink_Base.Add(MTB)
                             End If
                         Next
-                        .Wink_User = CStr(MyCommand(8)) : .Wink_Pass = CStr(MyCommand(9)) : .Wink_PartnerRegionId = CStr(MyCommand(10)) : .Wink_PartnerID = CStr(MyCommand(11))
+                        .Wink_User = MyCommand(8) : .Wink_Pass = MyCommand(9) : .Wink_PartnerRegionId = MyCommand(10) : .Wink_PartnerID = MyCommand(11)
                         Dim ArrSRV() As String = MyCommand(7).Split("^"c)
                         For Each LineSRV In ArrSRV
                             Dim MTB() As String = LineSRV.Split("~"c)
@@ -165,10 +165,10 @@ Partial Module ServiceBG_Core
                 If CIND.CheckPermission(CashierPermission.Administration) Then
                     Dim Snd As New Text.StringBuilder
                     With MyParams
-                        .UseProstoTV = CBool(MyCommand(1)) : .ProstoTV_Login = CStr(MyCommand(2)) : .ProstoTV_Password = CStr(MyCommand(3))
+                        .UseProstoTV = CBool(MyCommand(1)) : .ProstoTV_Login = MyCommand(2) : .ProstoTV_Password = MyCommand(3)
                         .ProstoTV_By_Client = CBool(MyCommand(4)) : .ProstoTVNeedFIO = CBool(MyCommand(5)) : .Prosto_Logs = CBool(MyCommand(8))
                         MyParams.ProstoBase.Clear()
-                        Dim Arr() As String = CStr(MyCommand(6)).Split("^"c)
+                        Dim Arr() As String = MyCommand(6).Split("^"c)
                         For Each Line In Arr
                             Dim WT() As String = Line.Split("~"c)
                             If WT.Length > 1 Then
@@ -232,7 +232,7 @@ Partial Module ServiceBG_Core
                         ' False and incoming "True" gives True. Sending the same state again sets
                         ' it back to False.
                         MyParams.Refresh_TV24h_Services = Not (.Use24hTV = CBool(MyCommand(1)))
-                        .Use24hTV = CBool(MyCommand(1)) : .TV24h_Token = CStr(MyCommand(2))
+                        .Use24hTV = CBool(MyCommand(1)) : .TV24h_Token = MyCommand(2)
                         .TV24h_By_Client = CBool(MyCommand(3)) : .TV24hNeedFIO = CBool(MyCommand(4)) : .TV24hLoginOption = CInt(MyCommand(5)) : .Logs24hTV = CBool(MyCommand(6))
                         ' The refresh time goes back to Date.MinValue and the stored channel and
                         ' subscription hashes are cleared. This way, values computed under the old
