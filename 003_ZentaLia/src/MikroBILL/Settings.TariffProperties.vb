@@ -491,8 +491,7 @@ Partial Class Settings
             UseFakeLimits = False
             HideTrafficLimits = False
             Priority = 8
-            ' The (-1, -1) bounds create empty two-dimensional arrays rather than Nothing, so
-            ' length checks work on a new plan.
+            ' Empty arrays rather than Nothing, so length checks work on a new plan.
             TimeBilling = New User.TimeBillingInfo(New Single() {}, New Single() {}, New Single() {}, New String() {}, New String() {}, New Boolean() {})
             TimeBilling2 = New User.TimeBillingInfo(New Single() {}, New Single() {}, New Single() {}, New String() {}, New String() {}, New Boolean() {})
             MonthTrafLimits = New User.MonthLimits(0, Nothing, 0, 0, 0.0!, 0, 0, 8, False, 0, 0)
