@@ -41,7 +41,7 @@ Partial Module Core
             If Not MyParams.ActionsLog Then Exit Sub
             If Initiator_type = InitiatorType.NoLog Then Exit Sub
             Dim ObjVal As Long = If(IsNumeric(Obj), CLng(Obj), 0)
-            AddToSQLStack(String.Format("INSERT INTO `actionslog2` (`timeval`,`action`,`initiator_type`,`initiator`,`target`,`object`,`comment`,`comment2`,`comment3`) VALUES ({0},{1},{2},{3},{4},{5},'{6}','{7}','{8}');", DateToUNIXtime(Now), CInt(Action), CInt(Initiator_type), InitiatorGUID, Target, ObjVal, EscapeString(CStr(Client)), EscapeString(CStr(Comment2)), EscapeString(CStr(Comment3))), False)
+            AddToSQLStack(String.Format("INSERT INTO `actionslog2` (`timeval`,`action`,`initiator_type`,`initiator`,`target`,`object`,`comment`,`comment2`,`comment3`) VALUES ({0},{1},{2},{3},{4},{5},'{6}','{7}','{8}');", DateToUNIXtime(Now), CInt(Action), CInt(Initiator_type), InitiatorGUID, Target, ObjVal, EscapeString(Client), EscapeString(Comment2), EscapeString(Comment3)), False)
         Catch ex As Exception
             ErrorToLog(ex, "", False, False, False)
         End Try
