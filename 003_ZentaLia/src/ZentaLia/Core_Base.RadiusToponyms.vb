@@ -40,7 +40,7 @@ Partial Module Core
             Dim Day As Date = Usr.DayTrafLimits.CurDayStart.Date
             If Day = Date.MinValue Then Day = Today
             AddToSQLStack("INSERT INTO `moneyofday` (`user_name`,`day`,`client_login`,`money`,`traf_money`) VALUES (@p0,@p1,@p2,@p3,@p4) ON DUPLICATE KEY UPDATE `client_login` = VALUES(`client_login`), `money` = VALUES(`money`), `traf_money` = VALUES(`traf_money`);",
-                          New Object() {Usr.Autorize.ShortGUID, Day, CStr(Usr.Autorize.Login), Math.Round(Usr.DayTrafLimits.CurDayMoney, 2, MidpointRounding.AwayFromZero), Math.Round(Usr.DayTrafLimits.CurDayFeeMoney, 2, MidpointRounding.AwayFromZero)})
+                          New Object() {Usr.Autorize.ShortGUID, Day, Usr.Autorize.Login, Math.Round(Usr.DayTrafLimits.CurDayMoney, 2, MidpointRounding.AwayFromZero), Math.Round(Usr.DayTrafLimits.CurDayFeeMoney, 2, MidpointRounding.AwayFromZero)})
         Catch ex As Exception
             ErrorToLog(ex, "", False, False, False)
         End Try
@@ -64,8 +64,8 @@ Partial Module Core
     Friend Sub ClearUserInRADIUS(Usr As User)
         Try
             If Not MyParams.UseFreeRADIUS OrElse IsNothing(Usr) Then Exit Sub
-            AddToRADIUSStack("DELETE FROM `radcheck` WHERE `username` = @p0;", CStr(Usr.Autorize.Login))
-            AddToRADIUSStack("DELETE FROM `radreply` WHERE `username` = @p0;", CStr(Usr.Autorize.Login))
+            AddToRADIUSStack("DELETE FROM `radcheck` WHERE `username` = @p0;", Usr.Autorize.Login)
+            AddToRADIUSStack("DELETE FROM `radreply` WHERE `username` = @p0;", Usr.Autorize.Login)
         Catch ex As Exception
             ErrorToLog(ex, "", False, False, False)
         End Try
@@ -82,11 +82,11 @@ Partial Module Core
             SyncLock MyParams.freeRADIUS_Stack_Commands
                 ClearUserInRADIUS(Usr)
                 If Not (Usr.Autorize.DialIn Or MyParams.freeRADIUS_AlwaysPPP) Then Exit Sub
-                Dim Login As String = CStr(Usr.Autorize.Login)
+                Dim Login As String = Usr.Autorize.Login
                 Dim Check As String = "INSERT INTO `radcheck` (`username`,`attribute`,`op`,`value`) VALUES (@p0,@p1,@p2,@p3);"
                 Dim Reply As String = "INSERT INTO `radreply` (`username`,`attribute`,`op`,`value`) VALUES (@p0,@p1,@p2,@p3);"
-                AddToRADIUSStack(Check, Login, "Cleartext-Password", ":=", CStr(Usr.Autorize.Pass))
-                If Usr.Billing.Tarif.UseCallerID And CStr(Usr.ActiveState.CallerID).Length > 0 Then AddToRADIUSStack(Check, Login, "Calling-Station-Id", "==", Usr.ActiveState.CallerID)
+                AddToRADIUSStack(Check, Login, "Cleartext-Password", ":=", Usr.Autorize.Pass)
+                If Usr.Billing.Tarif.UseCallerID And Usr.ActiveState.CallerID.Length > 0 Then AddToRADIUSStack(Check, Login, "Calling-Station-Id", "==", Usr.ActiveState.CallerID)
                 If Not Usr.Billing.StatusON Then AddToRADIUSStack(Check, Login, "Auth-Type", ":=", "Reject")
                 If Usr.Autorize.IP_MAC.Count > 0 AndAlso Usr.Autorize.IP_MAC(0).IsCorrectIP Then AddToRADIUSStack(Reply, Login, "Framed-IP-Address", "=", Usr.Autorize.IP_MAC(0).IP)
                 If Usr.Billing.SetRx > 0 Or Usr.Billing.SetTx > 0 Then AddToRADIUSStack(Reply, Login, "Mikrotik-Rate-Limit", "=", Usr.Billing.SetRx & "k/" & Usr.Billing.SetTx & "k")
@@ -110,8 +110,8 @@ Partial Module Core
             If Not MyParams.UseFreeRADIUS OrElse IsNothing(Usr) Then Exit Sub
             If Not (Usr.Autorize.DialIn Or MyParams.freeRADIUS_AlwaysPPP) Then Exit Sub
             SyncLock MyParams.freeRADIUS_Stack_Commands
-                AddToRADIUSStack("DELETE FROM `radcheck` WHERE `username` = @p0 AND `attribute` = 'Auth-Type';", CStr(Usr.Autorize.Login))
-                If Not Usr.Billing.StatusON Then AddToRADIUSStack("INSERT INTO `radcheck` (`username`,`attribute`,`op`,`value`) VALUES (@p0,'Auth-Type',':=','Reject');", CStr(Usr.Autorize.Login))
+                AddToRADIUSStack("DELETE FROM `radcheck` WHERE `username` = @p0 AND `attribute` = 'Auth-Type';", Usr.Autorize.Login)
+                If Not Usr.Billing.StatusON Then AddToRADIUSStack("INSERT INTO `radcheck` (`username`,`attribute`,`op`,`value`) VALUES (@p0,'Auth-Type',':=','Reject');", Usr.Autorize.Login)
             End SyncLock
         Catch ex As Exception
             ErrorToLog(ex, "", False, False, False)
