@@ -224,7 +224,7 @@ Partial Module Core
             Dim NewBalance As Decimal = Math.Round(Before + PaySize, 2, MidpointRounding.AwayFromZero)
             Dim CashierGUID As Long = If(IsNothing(Cashier), 0, Cashier.GUID)
             AddToSQLStack("INSERT INTO `moneys` (`user_name`,`moneytime`,`cash`,`cash_name`,`value1`,`actball`,`client_login`,`actionid`,`actionsubid`,`corrected`,`basevalue`,`actionsubsubid`,`moneytype`) VALUES (@p0,@p1,@p2,@p3,@p4,@p5,@p6,@p7,@p8,0,@p2,'',0);",
-                          New Object() {CStr(Usr.Autorize.MoneyAccountOrShortGUID), DateToUNIXtime2(Now), Math.Round(PaySize, 2, MidpointRounding.AwayFromZero), CStr(MyParams.CurrencyName), CStr(Comment), NewBalance, CStr(Usr.Autorize.ShortGUID), If(PaymentType < 0, 1, PaymentType), CStr(CashierGUID)}, True, "-1", Settings.PaymentTypeID.BusinessRU, Nothing, False)
+                          New Object() {CStr(Usr.Autorize.MoneyAccountOrShortGUID), DateToUNIXtime2(Now), Math.Round(PaySize, 2, MidpointRounding.AwayFromZero), MyParams.CurrencyName, Comment, NewBalance, CStr(Usr.Autorize.ShortGUID), If(PaymentType < 0, 1, PaymentType), CStr(CashierGUID)}, True, "-1", Settings.PaymentTypeID.BusinessRU, Nothing, False)
             Usr.Billing.NoSendSMSAfterChangeBallance = NoSendSMS
             Usr.Billing.LastChangeMoneyComment = Comment
             If IsPromisedPay(Usr) And PaySize > 0 Then Usr.Billing.PayedAfterDelayedFee += CSng(PaySize)
@@ -265,7 +265,7 @@ Partial Module Core
     Friend Sub ProcessInitialBallance(Usr As User, Tarif As Settings.TarifInfo)
         Try
             If IsNothing(Tarif) Then Exit Sub
-            If Tarif.DefaultBallance <> 0 Then AddCash(Usr, CDec(Tarif.DefaultBallance), False, False, Strings(1425), False, Nothing, True)
+            If Tarif.DefaultBallance <> 0 Then AddCash(Usr, Tarif.DefaultBallance, False, False, Strings(1425), False, Nothing, True)
         Catch ex As Exception
             ErrorToLog(ex)
         End Try
