@@ -10,7 +10,7 @@ Class FlowMonitor
     Friend Property Parent As MikroTikObjects
     Friend Property Reconnect As Boolean = False
     ''' <summary>
-    ''' These are 256³, 256² and 256. They fold four address bytes into one Long at 217 and 223. For
+    ''' These are 256³, 256² and 256. They fold four address bytes into one Long for ProcessFlow. For
     ''' example, 10, 0, 0, 1 gives 10 × 16777216 + 1 = 167772161.
     ''' </summary>
     Private Octet0 As Long = 16777216
