@@ -1,4 +1,0 @@
-Partial Class MyConfig_new
-    Inherits System.Windows.Forms.Form
-
-End Class
