@@ -395,4 +395,23 @@ Public Class ConsoleRoutersTests
         End Try
     End Sub
 
+    ''' <summary>
+    ''' The router window's options come back through their OK as they were shown: a router with
+    ''' the billing's firewall rules keeps them.
+    ''' </summary>
+    <Fact>
+    Public Sub RouterOptionsKeepTheFirewallThroughOK()
+        Dim Kept As Boolean = False
+        OnWindowThread(Sub()
+                           Dim F = SettingsWindow(MainWindow())
+                           Dialog(Of AddTik)(Sub() F.ToolStripButton4.PerformClick(),
+                                             Sub(W)
+                                                 Assert.True(W.UseFirewall)
+                                                 Dialog(Of MikroBILL_Controlled)(Sub() W.Button9.PerformClick(), Sub(O) O.Button1.PerformClick())
+                                                 Kept = W.UseFirewall
+                                                 W.CButton.PerformClick()
+                                             End Sub)
+                       End Sub)
+        Assert.True(Kept)
+    End Sub
 End Class

@@ -310,7 +310,7 @@ Friend Class AddTik
                     CreatePPPserv = .CreatePPPserv.Checked
                     PoolsInMikroTik = .PoolsInMikroTik.Checked
                     SimpleQueuesWithOnlyConnectedUsers = .SimpleQueueOnline.Checked
-                    UseFirewall = CBool(Not .FirewallCheck.Checked)
+                    UseFirewall = .FirewallCheck.Checked
                     ReadIPFromDHCP = .ReadDHCP.Checked
                     ReadARPFromList = .ReadARPLiIst.Checked
                     NoWriteGetway = .NoWriteGetwayCheck.Checked()
