@@ -180,4 +180,16 @@ Public Class FeeCycleTests
         Assert.True(U.Billing.LastUpdateRecomendation > Now.AddMinutes(-1))
     End Sub
 
+    ''' <summary>
+    ''' A tariff paid on a selected day whose day is left unset (0) is paid on the 1st: the previous
+    ''' fee date of 15 March is 1 March, as the next is 1 April.
+    ''' </summary>
+    <Fact>
+    Public Sub UnsetFeeDayIsTheFirstForThePreviousFeeDate()
+        Dim T As New Settings.TarifInfo("Month300", 0, "300", Settings.TarifInfo.TariffPaymentType.AtSelectedDay, False, 0, False, 0) With {.GUID = 0, .TarifFeeDate = 0}
+        Dim U As New User(False)
+        Dim From As New Date(2026, 3, 15, 12, 0, 0)
+        Assert.Equal(New Date(2026, 3, 1), Core.BG_Fee.GetPrevTariffFeeDateFromDate(U, T, From).Date)
+        Assert.Equal(New Date(2026, 4, 1), Core.BG_Fee.GetNextTariffFeeDateFromDate(U, T, From).Date)
+    End Sub
 End Class

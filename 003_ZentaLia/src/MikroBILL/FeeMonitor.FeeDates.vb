@@ -119,6 +119,8 @@ Unknown:
                     If (LastFeeDate - NextFeeDate).TotalSeconds < 1 And Not NoYesterday Then NextFeeDate = NextFeeDate.AddDays(-1)
                     Return NextFeeDate
                 Case Settings.TarifInfo.TariffPaymentType.AtSelectedDay, Settings.TarifInfo.TariffPaymentType.FromCreationDate
+                    ' A fee day of 0 is read as day 1, as for the next fee date.
+                    If MyTariff.TarifFeeDate = 0 Then MyTariff.TarifFeeDate = 1
                     PayDay = If(MyTariff.DayOrMonthCost = Settings.TarifInfo.TariffPaymentType.AtSelectedDay, MyTariff.TarifFeeDate, Usr.Billing.CreationDate.Day)
 
                 Case Settings.TarifInfo.TariffPaymentType.Everymonth

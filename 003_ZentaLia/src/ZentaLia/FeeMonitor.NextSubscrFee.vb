@@ -43,6 +43,8 @@ Partial Class FeeMonitor
                     ' the 0 below.
                     Dim day As Integer = 0
                     If MyTariff.DayOrMonthCost <> Settings.TarifInfo.TariffPaymentType.Everymonth Then
+                        ' A fee day of 0 is treated as the 1st, as for the next fee date.
+                        If MyTariff.TarifFeeDate = 0 Then MyTariff.TarifFeeDate = 1
                         day = If(MyTariff.DayOrMonthCost = Settings.TarifInfo.TariffPaymentType.AtSelectedDay,
                                  MyTariff.TarifFeeDate, Usr.Billing.CreationDate.Day)
                     End If
