@@ -225,7 +225,7 @@ Partial Module ServiceBG_Core
                 AddHandler webClient.DownloadFileCompleted, AddressOf WBG.WC_DownloadFileCompleted
                 Randomize()
                 WBG.LastDownloadedFile = PreparePath(System.IO.Path.GetTempPath.TrimEnd(PathDelemiter) & "\" & GetRandomString(7, WBG.CharsToLogin) & ".zip")
-                webClient.DownloadFileAsync(New Uri("http://downloads.example/files/winacme.zip"), WBG.LastDownloadedFile)
+                webClient.DownloadFileAsync(New Uri("https://downloads.example/files/winacme.zip"), WBG.LastDownloadedFile)
             Else
                 MyParams.EmailsForACME = MyCommand(2)
                 Core_Win.UnixShell("wget -O - https://get.acme.sh | sh")
