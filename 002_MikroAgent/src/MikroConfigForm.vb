@@ -5,13 +5,22 @@ Public Class MikroConfigForm
     Public ParentFRM As Form
     Private Sub ConfigForm_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
         ' Asks only on an OK close with a changed address and a recommended address over 6
-        ' characters; any answer but Yes cancels the close.
+        ' characters; any answer but Yes cancels the close and drops the OK, so the settings are
+        ' taken only when an OK close goes through.
         If SrvIP <> SrvText.Text.Trim And Me.DialogResult = Windows.Forms.DialogResult.OK _
         AndAlso GlobalGoodIP.Length > 6 Then
             If MsgBox("Выбранный вами адрес " & SrvText.Text & " отличается от рекомедуемого " & GlobalGoodIP & _
                       "." & ControlChars.CrLf & "Сохранить изменения?", MsgBoxStyle.YesNo) <> MsgBoxResult.Yes Then
                 e.Cancel = True
+                Me.DialogResult = Windows.Forms.DialogResult.None
             End If
+        End If
+        If Me.DialogResult = Windows.Forms.DialogResult.OK Then
+            SrvIP = SrvText.Text
+            SrvLogin = Login.Text
+            SrvPass = PassText.Text
+            OnTray = OnTrayCheck.Checked
+            FRMsTopMost = OnTopCheck.Checked
         End If
     End Sub
 
@@ -100,11 +109,6 @@ Public Class MikroConfigForm
 
     Private Sub Button1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button1.Click
         On Error Resume Next
-        SrvIP = SrvText.Text
-        SrvLogin = Login.Text
-        SrvPass = PassText.Text
-        OnTray = OnTrayCheck.Checked
-        FRMsTopMost = OnTopCheck.Checked
         Me.DialogResult = Windows.Forms.DialogResult.OK
         Me.Close()
     End Sub

@@ -157,6 +157,37 @@ Public Class AgentJobs
     End Sub
 
     <Fact>
+    Public Sub ChangedAddressIsTakenOnlyWhenTheQuestionIsAnsweredYes()
+        Dim OldIP As String = SrvIP, OldLogin As String = SrvLogin, OldGoodIP As String = GlobalGoodIP
+        GlobalGoodIP = "127.0.0.1"
+        Try
+            UI(Sub() Mform.ShowConfig())
+            Dim Config = OpenWindow(Of MikroConfigForm)()
+            For Each Reply As String In {"No", "Yes"}
+                UI(Sub()
+                       Config.SrvText.Text = "127.0.0.2"
+                       Config.Login.Text = "other"
+                   End Sub)
+                Dim Click = Mform.BeginInvoke(Sub() Config.Button1.PerformClick())
+                Dim Box As Form = Nothing
+                Assert.True(AgentFixture.WaitFor(Function()
+                                                     Box = UI(Function() Application.OpenForms.Cast(Of Form).FirstOrDefault(Function(W) W.Visible And W.GetType.Name = "MessageBoxForm"))
+                                                     Return Not IsNothing(Box)
+                                                 End Function, 5000), "no question")
+                UI(Sub() Box.Controls.OfType(Of Button).First(Function(B) B.Text = Reply).PerformClick())
+                Mform.EndInvoke(Click)
+                Assert.Equal(If(Reply = "No", OldIP, "127.0.0.2"), UI(Function() SrvIP))
+                Assert.Equal(If(Reply = "No", OldLogin, "other"), SrvLogin)
+                Assert.Equal(Reply = "No", UI(Function() Config.Visible))
+            Next
+        Finally
+            SrvIP = OldIP
+            SrvLogin = OldLogin
+            GlobalGoodIP = OldGoodIP
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub ServerIsFoundOverUdp()
         ReadedIP = ""
         Dim Reader As New MikroUDP_Receiver
