@@ -500,7 +500,7 @@ Partial Public Class API
                     Return _PromisedPaymentEnabled
                 End Get
                 Set(ByVal value As Boolean)
-                    Dim OK As Boolean = _Parent.API_Parent.SetTariffData(_Parent._GUID, TariffClassInfo.Services, TariffServicesSetDataInfo.ReservingEnabled, value)
+                    Dim OK As Boolean = _Parent.API_Parent.SetTariffData(_Parent._GUID, TariffClassInfo.Services, TariffServicesSetDataInfo.DelayedFeeEnabled, value)
                     If OK Then
                         _Parent.CheckRefresh()
                         _PromisedPaymentEnabled = value

@@ -194,6 +194,28 @@ Public Class ApiLibraryTests
     End Sub
 
     ''' <summary>
+    ''' The promised-payment flag set through the API is the tariff's promised-payment flag on the
+    ''' server, and leaves its reservation flag as it was.
+    ''' </summary>
+    <Fact>
+    Public Sub PromisedPaymentFlagReachesTheTariffsOwnFlag()
+        Dim Api As New API("127.0.0.1", StartServer(), "api", "pass1")
+        Global.Core.MyParams.Initialized = True
+        Try
+            Dim S = Api.AddService("Promise", API.ServiceTypeInfo.PromisedPayment)
+            Dim Linked = Api.GetTariffs("Basic").LinkedServices
+            Linked.PromisedPayment = S
+            Linked.PromisedPaymentEnabled = True
+            Dim T = Global.Core.MyParams.Tarifs.First(Function(X) X.Name = "Basic")
+            Assert.True(T.DelayedFeeEnabled, "the promised payment was not enabled")
+            Assert.False(T.ReservingEnabled, "the reservation was enabled instead")
+        Finally
+            Global.Core.MyParams.Initialized = False
+            Api.Close()
+        End Try
+    End Sub
+
+    ''' <summary>
     ''' A tariff added through the API goes before the archive tariff, which stays last, as the
     ''' router window takes it (it lists every tariff but the last).
     ''' </summary>
