@@ -38,4 +38,29 @@ Public Class RemovedClientTests
         Assert.Same(U, Assert.Single(G.UsersFromGroup))
     End Sub
 
+    ''' <summary>
+    ''' A removed client restored through the API while an active client has his name (with another
+    ''' login) is refused and stays removed.
+    ''' </summary>
+    <Fact>
+    Public Sub RestoreOfAClientWhoseNameIsTakenIsRefused()
+        Dim Active As New User(False)
+        Active.Autorize.Client = "Petrov"
+        Active.Autorize.Login = "petrov1"
+        Core.UsersArray.Add(Active)
+        Dim Removed As New User(False)
+        Removed.Autorize.Client = "Petrov"
+        Removed.Autorize.Login = "petrov2"
+        Core.RemovedUsers.Add(Removed)
+        Dim Cashier As New Settings.CashierInfo("cashier75241", "pass", String.Join("||", Enumerable.Repeat("True", 120)), New List(Of String), "", 75241, "", "", New List(Of ULong), New List(Of ULong), 0, 0, Nothing)
+        Core.MyParams.CashiersList.Add(Cashier)
+        Dim T = RestartTests.ApiTerminal(Cashier)
+
+        Dim SBG As New ServiceBG
+        SBG.ProcessCommand2({"RESTORE_REMOVED_USER", "9", CStr(Removed.Autorize.ShortGUID)}, T)
+        Assert.Contains("WAITER_BAD" & ChrW(1) & "9" & ChrW(1) & "Client with name 'Petrov' already exist!", T.CMD_Stack.Select(Function(C) C.CMD))
+        Assert.DoesNotContain(Removed, Core.UsersArray)
+        Assert.Contains(Removed, Core.RemovedUsers)
+    End Sub
+
 End Class

@@ -134,7 +134,7 @@ Partial Module ServiceBG_Core
                             Dim USRC As User = Nothing
                             If Not IsNothing(USRInd) Then
                                 USRL = FindIndexCore.FindUSRindex2(USRInd.Autorize.Login) ' пошук стата з іменем та паролем 
-                                If IsNothing(USRInd) Then USRC = FindIndexCore.FindUSRindex(USRInd.Autorize.Client) ' пошук стата з іменем
+                                If IsNothing(USRL) Then USRC = FindIndexCore.FindUSRindex(USRInd.Autorize.Client) ' пошук стата з іменем
 
                                 If IsNothing(USRL) And IsNothing(USRC) Then ' Перевірка на можливість додавання юзера 
                                     USRInd.Billing.LastProcessSubscriptionFee = Now
