@@ -205,4 +205,21 @@ Public Class HandlersTests
         Assert.Single(U.Billing.TimeBilling.TimeBillingData, Function(D) D.StartsWith("10:00  --  15:00||"))
     End Sub
 
+    ''' <summary>
+    ''' A contract that another client already has is refused through the API, with the refusal as
+    ''' the one answer.
+    ''' </summary>
+    <Fact>
+    Public Sub ContractOfAnotherClientIsRefusedWithOneAnswer()
+        Dim Other As New User(False)
+        Other.PersonalInfo.Contract = "123456"
+        Core.UsersArray.Add(Other)
+        Dim U As New User(False)
+        Dim T = ApiWithClient(74909, U)
+        Dim SBG As New ServiceBG
+        SBG.ProcessCommand2({"SET_PERSONAL_INFO", "6", CStr(U.Autorize.ShortGUID), "9", "123456"}, T)
+        Assert.Equal({"WAITER_BAD" & CH1 & "6" & CH1 & "Client with contract '123456' already exist!"}, Queued(T).Where(Function(C) C.StartsWith("WAITER")))
+        Assert.NotEqual("123456", U.PersonalInfo.Contract)
+    End Sub
+
 End Class

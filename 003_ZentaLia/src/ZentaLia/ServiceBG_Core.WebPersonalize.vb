@@ -279,19 +279,18 @@ Partial Module ServiceBG_Core
                                     Case 9
                                         ' The contract must not match any other subscriber's
                                         ' contract without prefix. The subscriber's own record is
-                                        ' excluded. On a match, Quited leaves the contract
-                                        ' unchanged.
+                                        ' excluded. On a match the contract is left unchanged
+                                        ' and the success reply is skipped.
                                         For n = UsersArray.Count - 1 To 0 Step -1
                                             Dim CheckUSR As User = UsersArray(n)
                                             If CheckUSR.Autorize.ShortGUID <> USR.Autorize.ShortGUID Then
                                                 If CheckUSR.PersonalInfo.ContractWithoutPreffix = MyCommand(4) Then
                                                     SBG.Send(ConnectedTerminal, "WAITER_BAD", New String() {MyCommand(1), String.Format("Client with contract '{0}' already exist!", MyCommand(4))})
-                                                    GoTo Quited
+                                                    GoTo SkipSaving
                                                 End If
                                             End If
                                         Next
                                         .Contract = MyCommand(4)
-Quited:
                                     Case 10
                                         .Passport = MyCommand(4)
                                     Case 11
