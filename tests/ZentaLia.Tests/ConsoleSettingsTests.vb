@@ -114,4 +114,33 @@ Public Class ConsoleSettingsTests
                        End Sub)
     End Sub
 
+    ''' <summary>
+    ''' The e-mail and SMS payment readers' windows with their limit field cleared: OK takes the
+    ''' key word and the fields after the limit, and the stored limit stays.
+    ''' </summary>
+    <Fact>
+    Public Sub PaymentReadersTakeTheirSettingsWithTheLimitCleared()
+        OnWindowThread(Sub()
+                           Core.MyParams.EmailPaymentLimit = 20
+                           Core.MyParams.SmsPaymentLimit = 30
+                           Dim F = SettingsWindow(MainWindow())
+                           Assert.True(Dialog(Of MailPay_Prefences)(Sub() Press(F.Button37),
+                                                                   Sub(W)
+                                                                       W.EmailPaymentLimit.Text = ""
+                                                                       W.EmailPaymentKeyWord.Text = "paid"
+                                                                       W.Button1.PerformClick()
+                                                                   End Sub))
+                           Assert.Equal("paid", Core.MyParams.EmailPaymentKeyWord)
+                           Assert.Equal(20, Core.MyParams.EmailPaymentLimit)
+                           Assert.True(Dialog(Of SmsPay_Prefences)(Sub() Press(F.Button41),
+                                                                  Sub(W)
+                                                                      W.SmsPaymentLimit.Text = ""
+                                                                      W.SmsPaymentKeyWord.Text = "paid"
+                                                                      W.Button1.PerformClick()
+                                                                  End Sub))
+                           Assert.Equal("paid", Core.MyParams.SmsPaymentKeyWord)
+                           Assert.Equal(30, Core.MyParams.SmsPaymentLimit)
+                       End Sub)
+    End Sub
+
 End Class

@@ -425,11 +425,11 @@ Partial Class MyConfig
                     .EmailPaymentPOP3_Login = dlg.EmailPaymentPOP3_Login.Text
                     .EmailPaymentDeleteMailAfterRead = dlg.EmailPaymentDeleteMailAfterRead.Checked
                     .EmailPaymentPOP3_Pass = dlg.EmailPaymentPOP3_Pass.Text
-                    ' A non-numeric port is ignored and the previous port stays. The read interval
-                    ' below follows the same rule. The limit is stored without this check.
+                    ' A non-numeric port is ignored and the previous port stays. The limit and the
+                    ' read interval below follow the same rule.
                     If IsNumeric(dlg.EmailPaymentPOP3_Port.Text) Then .EmailPaymentPOP3_Port = dlg.EmailPaymentPOP3_Port.Text
                     .EmailPaymentPOP3_Srv = dlg.EmailPaymentPOP3_Srv.Text
-                    .EmailPaymentLimit = dlg.EmailPaymentLimit.Text
+                    If IsNumeric(dlg.EmailPaymentLimit.Text) Then .EmailPaymentLimit = dlg.EmailPaymentLimit.Text
                     .EmailPaymentPOP3_SSL = dlg.EmailPaymentPOP3_SSL.Checked
 
                     If IsNumeric(dlg.EmailPaymentReadInterval.Text) Then .EmailPaymentReadInterval = dlg.EmailPaymentReadInterval.Text

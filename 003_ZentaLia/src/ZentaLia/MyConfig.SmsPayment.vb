@@ -25,9 +25,9 @@ Partial Class MyConfig
                 With MyParams
                     .SmsPaymentDeleteSmsAfterRead = frm.SmsPaymentDeleteSmsAfterRead.Checked
                     .SmsPayment_Port = frm.PORT.Text
-                    ' CInt throws on a non-numeric limit. The outer Catch then logs it, leaving
-                    ' the two settings above saved and everything below unchanged.
-                    .SmsPaymentLimit = CInt(frm.SmsPaymentLimit.Text)
+                    ' A non-numeric limit (e.g. an empty field) keeps the previous value, as the
+                    ' interval below does.
+                    If IsNumeric(frm.SmsPaymentLimit.Text) Then .SmsPaymentLimit = CInt(frm.SmsPaymentLimit.Text)
                     .SMSPaymentPIN = frm.PinCode.Text
                     ' A non-numeric interval keeps the previous value instead of failing.
                     If IsNumeric(frm.SmsPaymentReadInterval.Text) Then
