@@ -315,6 +315,66 @@ Partial Public Class LocalConsoleJobsTests
     End Sub
 
     ''' <summary>
+    ''' Cards: the cards window's text export of the selected card says the cards were saved when
+    ''' the file is written, and that the writing failed when the file cannot be made (no such
+    ''' file can be made in /proc).
+    ''' </summary>
+    <Fact>
+    Public Sub CardsTextExportSaysWhetherTheFileWasWritten()
+        Sql("DELETE FROM `cards`")
+        WithMainWindow(
+            Sub(F)
+                F.КартыОплатыToolStripMenuItem.PerformClick()
+                Dim Cards = Opened(Of CardsFRM)()
+                Answer(Of CreateCards)(Sub(C)
+                                           C.CardsN.Text = "1"
+                                           C.ParN.Text = "100"
+                                           C.Button1.PerformClick()
+                                       End Sub)
+                Cards.NewCard.PerformClick()
+                Assert.True(MyConfigTests.PumpUntil(Function() Cards.CardsList.VirtualListSize = 1), "the list shows no card")
+                Cards.CardsList.SelectedIndices.Add(0)
+                Dim Said As String = Nothing
+                Dim Text As String = ExportedText(Sub(Name) Said = ExportMessages(Sub() Cards.ToolStripMenuItem5.PerformClick(), Name))
+                Assert.Equal("Strings(402) | Strings(403)", Said)
+                Assert.Contains(Column("SELECT `cardlogin` FROM `cards`").Single, Text)
+                Assert.Equal("Strings(402) | Strings(355)", ExportMessages(Sub() Cards.ToolStripMenuItem5.PerformClick(), "/proc/cards.txt"))
+            End Sub)
+    End Sub
+
+    ''' <summary>
+    ''' Payments: the payments window's text export to a file that cannot be made shows the
+    ''' error alone, not that the payments were saved.
+    ''' </summary>
+    <Fact>
+    Public Sub PaymentsTextExportToAFileThatCannotBeMadeShowsTheErrorAlone()
+        AddClientsAndPayments(Now.AddMinutes(-4), 200)
+        WithMainWindow(
+            Sub(F)
+                F.PaymentsMenu.PerformClick()
+                Dim Pays = Opened(Of MoneyBilling)()
+                Pays.ЗаМесяцToolStripMenuItem.PerformClick()
+                Pays.BillingList.SelectedIndices.Add(Enumerable.Range(0, Pays.BillingList.VirtualListSize).First(Function(i) IsDate(Pays.BillingList.Items(i).Text)))
+                Dim Said As String = ExportMessages(Sub() Pays.ToolStripMenuItem10.PerformClick(), "/proc/payments.txt")
+                Assert.DoesNotContain("Strings(187)", Said)
+                Assert.Contains("payments.txt", Said)
+                Core.MyParams.ErrorsStack.Clear()
+            End Sub)
+    End Sub
+
+    ''' <summary>
+    ''' The message boxes an export started by Export shows (each answered OK), with FileName
+    ''' given in its save dialog.
+    ''' </summary>
+    Private Shared Function ExportMessages(Export As Action, FileName As String) As String
+        Answer(Of Form)(Sub(D)
+                            D.Controls.OfType(Of ComboBox).First(Function(X) X.DropDownStyle = ComboBoxStyle.DropDown).Text = FileName
+                            D.AcceptButton.PerformClick()
+                        End Sub, "DialogForm")
+        Return ConsoleWindows.MessageShown(Export, DialogResult.OK)
+    End Function
+
+    ''' <summary>
     ''' A local SMTP server (Debian's python3-aiosmtpd, .ci/run installs it) on a free port of
     ''' this machine that keeps each mail as a file in the new maildir Box (its "new" folder).
     ''' </summary>

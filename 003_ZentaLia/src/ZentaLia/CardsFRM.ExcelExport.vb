@@ -193,17 +193,22 @@ Partial Friend Class CardsFRM
             Me.Cursor = Cursors.WaitCursor
             Application.DoEvents()
 
-            ' File number 1 is used for the whole write and closed right after.
-            FileOpen(1, SFD.FileName, OpenMode.Output)
-            PrintLine(1, GetSelectedCardsTXT)
-            FileClose(1)
+            ' A free file number is used for the whole write and closed right after. A failed
+            ' step leaves its text in Err.Description, which is read right after the write
+            ' (before the window's lines below run), and the failure is shown at the end.
+            Err.Description = ""
+            Dim FileNo As Integer = FreeFile()
+            FileOpen(FileNo, SFD.FileName, OpenMode.Output)
+            PrintLine(FileNo, GetSelectedCardsTXT)
+            FileClose(FileNo)
+            Dim Failed As Boolean = Err.Description.Length > 0
 
             CardsList.Enabled = True
             ToolStripProgressBar1.Visible = False
             ToolStripButton3.Visible = False
             CardsList.Enabled = True
             Me.Cursor = Cursors.Default
-            MsgBox(Core.Strings(403), MsgBoxStyle.Information)
+            If Failed Then MsgBox(Core.Strings(355), MsgBoxStyle.Exclamation) Else MsgBox(Core.Strings(403), MsgBoxStyle.Information)
         End If
     End Sub
 

@@ -330,6 +330,8 @@ gotolable:
                 FileSystem.FileClose(1)
             End If
         Catch ex As Exception
+            ' The error is shown here, so no saved message follows.
+            tmpMSGBOX = False
             Core.ErrorToLog(ex, "", False, True)
         End Try
         Try
