@@ -145,6 +145,8 @@ Partial Module Core
                 FileClose(1)
             End If
         Catch ex As Exception
+            ' The error is shown here, so no saved message follows.
+            NeedToClose = False
             ErrorToLog(ex, "", False, True)
         End Try
         Try
@@ -152,7 +154,7 @@ Partial Module Core
         Catch ex As Exception
 
         End Try
-        ' This message appears whenever a file name was accepted, even after an error or a cancel.
+        ' This message appears whenever a file name was accepted and no error came, even after a cancel.
         If NeedToClose Then GetYesOrNo(Strings(187), "", MsgBoxStyle.Information, 3, False, Windows.Forms.DialogResult.OK)
         CallByName(MyForm, "Cursor", CallType.Let, Cursors.Default)
     End Sub

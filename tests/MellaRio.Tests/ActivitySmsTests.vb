@@ -169,7 +169,8 @@ Public Class ActivitySmsTests
     ''' <summary>
     ''' Three SMS the server's sender logged (sms), one of them twenty days ago: the remote console's
     ''' log shows the three, the day's period two; one resent is in the server's SMS queue again,
-    ''' one deleted is gone from the log and the table.
+    ''' one deleted is gone from the log and the table; its export to a file that cannot be made
+    ''' shows the error alone.
     ''' </summary>
     <Fact>
     Public Sub SMSLogShowsTheSentMessagesResendsOneAndDeletesOne()
@@ -200,6 +201,23 @@ Public Class ActivitySmsTests
                                AnswerOK(Sub() F.УдалитьЗаписиToolStripMenuItem.PerformClick())
                                Assert.Equal(1, F.SMSlist.VirtualListSize)
                                Assert.Equal(0L, Count("SELECT COUNT(*) FROM `sms` WHERE `smstext` = 'Первое'"))
+                               Dim Shown As New List(Of String)
+                               Answer(Of Form)(Sub(D)
+                                                   D.Controls.OfType(Of ComboBox).First(Function(X) X.DropDownStyle = ComboBoxStyle.DropDown).Text = "/proc/sms.txt"
+                                                   Answer(Of Form)(Sub(M)
+                                                                       Shown.Add("error")
+                                                                       M.DialogResult = DialogResult.OK
+                                                                   End Sub, "ErrBox")
+                                                   Answer(Of Form)(Sub(M)
+                                                                       Shown.Add("saved")
+                                                                       M.DialogResult = DialogResult.OK
+                                                                   End Sub, "Form")
+                                                   D.AcceptButton.PerformClick()
+                                               End Sub, "DialogForm")
+                               F.SMSlist.SelectedIndices.Add(0)
+                               F.ЭкспортВТекстовыйФайлToolStripMenuItem.PerformClick()
+                               StopAnswers()
+                               Assert.Equal({"error"}, Shown)
                            End Using
                        End Sub)
     End Sub
