@@ -201,7 +201,7 @@ Partial Module Core
                     ' 09 and 30 give 09:30 on that date. A non-numeric HH or MM throws and is
                     ' caught at 252.
                     tic_date = NewTicketEditor.MonthCalendar1.SelectionRange.Start.AddHours(CDbl(NewTicketEditor.HH.Text)).AddMinutes(CDbl(NewTicketEditor.MM.Text))
-                    Dim sql_q = "UPDATE `tickets` SET " & ChangedtxtComment & ChangedtxtComment2 & " `tickettext` = '" & EscapeString(Theme) & "' " & etxtUsed & etxtMaster & etxtAddress & ", `user_name` = '" & CStr(ClientGUID) & "', " & "`alerttime` = '" & tic_date.ToString("yyyy-MM-dd HH:mm:ss") & "', `use_alert_time` = " & Int(NewTicketEditor.AlertTime.Checked) & LocalFiles & " WHERE `id` = " & NewTicketEditor.TicketID & ";"
+                    Dim sql_q = "UPDATE `tickets` SET " & ChangedtxtComment & ChangedtxtComment2 & " `tickettext` = '" & EscapeString(Theme) & "' " & etxtUsed & etxtMaster & etxtAddress & ", `user_name` = '" & CStr(ClientGUID) & "', " & "`alerttime` = '" & tic_date.ToString("yyyy-MM-dd HH:mm:ss") & "', `use_alert_time` = " & Int(NewTicketEditor.AlertTime.Checked) & LocalFiles & " WHERE `id` = " & TicketID.Tag(11) & ";"
                     sender.SQLobj.ExecuteSQL(sql_q, False)
                     ' If the connection dropped during the update, the same statement is queued
                     ' for a later retry.

@@ -352,6 +352,42 @@ Public Class ClientCardTests
     End Sub
 
     ''' <summary>
+    ''' Two tickets of the tickets tab edited together: the comment written for all reaches both.
+    ''' </summary>
+    <Fact>
+    Public Sub TicketsEditedTogetherInTheCardAreAllChanged()
+        Logon()
+        Try
+            Dim GUID As Long = AddedClient("Oleg Sokolov", "oleg").Autorize.ShortGUID
+            Using Con As New MySqlConnection(DB)
+                Con.Open()
+                Dim Cmd As New MySqlCommand("INSERT INTO `tickets` (`user_name`,`tickettime`,`tickettext`,`ticketstatus`,`tickettype`,`ticketcomment`,`ticketmaster`,`ticketreaded`,`user_login`,`ticketcreator`,`ticketcomment2`,`working_address`,`filename`) VALUES (@u, NOW(), 'One', 0, 0, '', '0', 0, 'oleg', '557', '', '', ''), (@u, NOW(), 'Two', 0, 0, '', '0', 0, 'oleg', '557', '', '', '');", Con)
+                Cmd.Parameters.AddWithValue("@u", GUID)
+                Cmd.ExecuteNonQuery()
+            End Using
+            Dim Card = OpenCard("oleg")
+            Card.PersonalTabControl.SelectedTab = Card.TabPage5
+            Assert.True(WaitFor(Function() Card.TicketsList.VirtualListSize = 2))
+            Card.TicketsList.SelectedIndices.Add(0)
+            Card.TicketsList.SelectedIndices.Add(1)
+            WindowAnswers.Answer(Of MellaRio.TicketEdit)(Sub(E)
+                                                             E.Button2.PerformClick()
+                                                             E.Comment2.Text = "both done"
+                                                             E.SaveButton.PerformClick()
+                                                         End Sub)
+            MellaRio.Core.Addusr_ToolStripButton36_Click(Card)
+            Using Con As New MySqlConnection(DB)
+                Con.Open()
+                Dim Cmd As New MySqlCommand("SELECT COUNT(*) FROM `tickets` WHERE `user_login` = 'oleg' AND `ticketcomment2` = 'both done';", Con)
+                Assert.Equal(2L, CLng(Cmd.ExecuteScalar()))
+            End Using
+            Card.Dispose()
+        Finally
+            Logoff()
+        End Try
+    End Sub
+
+    ''' <summary>
     ''' A group added in the group window reaches the server; shown again (as the server sends it
     ''' back) and edited, it is changed there.
     ''' </summary>
