@@ -85,6 +85,7 @@ Partial Module Core
             ' skipped.
             For Each R As String In Split(MyParams.EmailsToTickets, ",")
                 If R.Length > 2 Then
+                    SMS_TXT = ""
                     Dim MAil_TO_SEND As Mail = Nothing
                     Dim MailBoxIndex As Long = 0
                     If Not IsNothing(BaseUsr) Then

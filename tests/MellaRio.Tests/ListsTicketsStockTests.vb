@@ -242,6 +242,52 @@ Public Class ListsTicketsStockTests
     End Sub
 
     ''' <summary>
+    ''' A new ticket mailed to the two addresses of the settings (an SMTP sink on loopback): both
+    ''' mails carry the same text.
+    ''' </summary>
+    <Fact>
+    Public Sub NewTicketMailsTheSameTextToEachAddress()
+        Dim Sink As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
+        Sink.Start()
+        Dim Bodies As New Concurrent.ConcurrentQueue(Of String)
+        Dim SinkThread As New Threading.Thread(
+            Sub()
+                For n = 1 To 2
+                    Using Cl = Sink.AcceptTcpClient(), S = Cl.GetStream(), R As New IO.StreamReader(S), W As New IO.StreamWriter(S) With {.AutoFlush = True, .NewLine = vbCrLf}
+                        Dim Data As New Text.StringBuilder, InData As Boolean
+                        W.WriteLine("220 sink")
+                        Do
+                            Dim L = R.ReadLine()
+                            If IsNothing(L) OrElse L.StartsWith("QUIT") Then Exit Do
+                            If InData And L <> "." Then Data.Append(L & vbLf) : Continue Do
+                            W.WriteLine(If(L.StartsWith("DATA"), "354 go", "250 ok"))
+                            InData = L.StartsWith("DATA")
+                        Loop
+                        W.WriteLine("221 bye")
+                        Dim Text = Data.ToString
+                        Bodies.Enqueue(Text.Substring(Text.IndexOf(vbLf & vbLf)))
+                    End Using
+                Next
+            End Sub) With {.IsBackground = True}
+        SinkThread.Start()
+        LoggedOnWithDatabase(
+            Sub(Db)
+                Assert.True(TariffPaymentWindowsTests.WaitFor(Function() MellaRio.Core.UsersArray.Exists(Function(U) U.Autorize.Client = "Ivanov")), "the console has no client")
+                With MellaRio.Core.MyParams
+                    .TicketsToEmail = True
+                    .EmailsToTickets = "one@example.org,two@example.org"
+                    .MailInfo.SrvAdr = "127.0.0.1" : .MailInfo.SrvPort = CStr(CType(Sink.LocalEndpoint, Net.IPEndPoint).Port) : .MailInfo.SrvAcc = "tickets@example.org"
+                End With
+                Dim Mark As String = "Mail-" & Now.Ticks
+                Assert.NotEqual("-1", MellaRio.Core.CreateTicket("Ivanov", Mark, MellaRio.Core.Strings(812), Nothing, "", "", Nothing, "", False, Nothing, False, Nothing, True))
+                Assert.True(SinkThread.Join(30000), "mails: " & Bodies.Count)
+                Db.ExecuteSQL("DELETE FROM `tickets` WHERE `tickettext` = '" & Mark & "';")
+            End Sub)
+        Sink.Stop()
+        Assert.Equal(Bodies.First, Bodies.Last)
+    End Sub
+
+    ''' <summary>
     ''' The seeded stock type and one item of it ("Витая пара"), no other stock.
     ''' </summary>
     Private Shared Sub SeedStock(Db As MellaRio.ZentaLia.SQL)
