@@ -145,9 +145,9 @@ Partial Module Core
                 ' Tag slot layout, which GetCashierFromLVI reads by position: 0 API engine, 1
                 ' personal params (kept), 2 enabled, 3 password, 4 available-from, 5 hashes of
                 ' unchecked elements, 6 previous IDs, 7 access array.
-                LVI.SubItems(0).Tag = New Object() {SetForm.API_EngineCashier.Checked, LVI.SubItems(0).Tag(1), SetForm.OnOff.Checked, SetForm.ChaiserPassword.Text, SetForm.AvailableFrom.Text, TMP_strn.ToString, GUIDsList, SetForm.Access}
+                LVI.SubItems(0).Tag = New Object() {SetForm.API_EngineCashier.Checked, LVI.SubItems(0).Tag(1), SetForm.OnOff.Checked, SetForm.ChaiserPassword.Text, If(IsGroup, SetForm.AvailableFrom2.Text, SetForm.AvailableFrom.Text), TMP_strn.ToString, GUIDsList, SetForm.Access}
 
-                LVI.SubItems(5).Text = SetForm.Comment.Text
+                LVI.SubItems(5).Text = If(IsGroup, SetForm.Comment2.Text, SetForm.Comment.Text)
 
                 Dim LVIcmnts As New StringBuilder
                 Dim GroupsList As New StringBuilder

@@ -120,4 +120,29 @@ Public Class StockAndTicketWindowsTests
         K.Dispose()
     End Sub
 
+    ''' <summary>
+    ''' A cashier group's row edited in the cashier window (group mode) and OK'd takes the group's
+    ''' new name, comment and addresses, which the next edit shows.
+    ''' </summary>
+    <Fact>
+    Public Sub CashierGroupRowKeepsWhatTheGroupPanelGave()
+        MellaRio.Core.CreateParams()
+        MellaRio.Core.InitStrings()
+        MellaRio.Core.SVC_Connector = New MellaRio.ServiceConnector("127.0.0.1", 1, "kassa", "pass1", GetType(MellaRio.ServiceConnector_Core))
+        Dim Cashier As New Settings.CashierInfo("Night", "", String.Join("||", Enumerable.Repeat("False", 44)), New List(Of String), "", 5, "", "", New List(Of ULong), New List(Of ULong), 0, 0, Nothing) With {.Comment = "old", .AvailableFrom = "old"}
+        Dim Row As ListViewItem = MellaRio.Core.GetCashierLVI(Cashier)
+        Dim Group As New Settings.CashierGroupInfo With {.Name = "Night"}
+        WindowAnswers.Answer(Of AddKassir)(Sub(K)
+                                               K.Name2.Text = "Night 2"
+                                               K.Comment2.Text = "night shift"
+                                               K.AvailableFrom2.Text = "10.0.0.0/24"
+                                               K.Button1.PerformClick()
+                                           End Sub)
+        MellaRio.Core.EditCashierFromLVI(Row, Cashier, Nothing, Nothing, True, Group)
+        Assert.Equal("Night 2", Row.Text)
+        Assert.Equal("night shift", Row.SubItems(5).Text)
+        Assert.Equal("10.0.0.0/24", CStr(Row.SubItems(0).Tag(4)))
+        Assert.Equal("night shift", Group.Comment)
+    End Sub
+
 End Class
