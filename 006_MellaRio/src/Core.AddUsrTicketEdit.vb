@@ -390,7 +390,7 @@ Partial Module Core
             Dim nativeError = TryCast(Ex, System.ComponentModel.Win32Exception)
             If IsNothing(nativeError) Then nativeError = TryCast(Ex.InnerException, System.ComponentModel.Win32Exception)
             If Not IsNothing(nativeError) Then
-                ErrNumber = nativeError.ErrorCode
+                ErrNumber = nativeError.NativeErrorCode
             End If
         Catch exc As Exception
         End Try

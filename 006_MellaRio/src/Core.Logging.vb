@@ -91,7 +91,7 @@ Partial Module Core
                 WinErr = TryCast(ex, System.ComponentModel.Win32Exception)
                 If IsNothing(WinErr) Then WinErr = TryCast(ex.InnerException, System.ComponentModel.Win32Exception)
                 If Not IsNothing(WinErr) Then
-                    ErrCode = "[Err №" & CStr(WinErr.ErrorCode) & "] "
+                    ErrCode = "[Err №" & CStr(WinErr.NativeErrorCode) & "] "
                 End If
             Catch : End Try
 

@@ -1,8 +1,8 @@
 Imports Xunit
 
 ''' <summary>
-''' The client list's search variants (Core.Filter.vb) and the background database read (SQL_BG)
-''' the windows wait on.
+''' The client list's search variants (Core.Filter.vb), the background database read (SQL_BG)
+''' the windows wait on, and the number a Win32 error is logged with.
 ''' </summary>
 Public Class SearchAndBackgroundReadTests
 
@@ -26,5 +26,19 @@ Public Class SearchAndBackgroundReadTests
         Dim Worker As New MellaRio.SQL_BG(CType(Nothing, MellaRio.ZentaLia.SQL), "SELECT 1;")
         Worker.ReadSQL()
         Assert.True(Worker.ReadDone)
+    End Sub
+
+    ''' <summary>
+    ''' A Win32 error (5, access denied) keeps its own number, in DetectWinErr and in the error log.
+    ''' </summary>
+    <Fact>
+    Public Sub Win32ErrorKeepsItsOwnNumber()
+        MellaRio.Core.CreateParams()
+        Dim Ex As New ComponentModel.Win32Exception(5)
+        Dim N As Integer = 0
+        MellaRio.Core.DetectWinErr(Ex, N)
+        Assert.Equal(5, N)
+        MellaRio.Core.ErrorToLog(Ex)
+        Assert.StartsWith("[Err №5] ", MellaRio.Core.MyParams.ErrorsStack.Last)
     End Sub
 End Class

@@ -115,6 +115,15 @@ Public Class HandlersTests
         Assert.Equal("first text/|\second text", Msg.Split(CH1)(8))
     End Sub
 
+    ''' <summary>
+    ''' A Win32 error (5, access denied) is logged with its own number.
+    ''' </summary>
+    <Fact>
+    Public Sub Win32ErrorIsLoggedWithItsOwnNumber()
+        Core.ErrorToLog(New ComponentModel.Win32Exception(5))
+        Assert.StartsWith("[Err №5] ", Core.MyParams.ErrorsStack.Last)
+    End Sub
+
     <Fact>
     Public Sub ClientAddressIsBuiltFromItsToponyms()
         Dim Prev = Core.MyParams.Toponyms

@@ -134,7 +134,7 @@ Partial Module Core
             Dim ErrCode As String = ""
             Dim WinErr = TryCast(ex, ComponentModel.Win32Exception)
             If IsNothing(WinErr) Then WinErr = TryCast(ex.InnerException, ComponentModel.Win32Exception)
-            If Not IsNothing(WinErr) Then ErrCode = "[Err №" & CStr(WinErr.ErrorCode) & "] "
+            If Not IsNothing(WinErr) Then ErrCode = "[Err №" & CStr(WinErr.NativeErrorCode) & "] "
             Dim ErrText As String = ErrCode & ex.Message & NewLineConst & ex.StackTrace & If(OtherText.Length > 0, NewLineConst & OtherText, "")
             If Not TMP_NoReport And Not NoWebLog Then
                 SyncLock LastSentErrors
