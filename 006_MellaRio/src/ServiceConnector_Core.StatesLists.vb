@@ -11,10 +11,6 @@ Partial Module ServiceConnector_Core
         Try
             If MyCommand.Length > 1 Then
                 Dim U50Tmp As List(Of Settings.UsersStatusesInfo) = New List(Of Settings.UsersStatusesInfo)
-                ' The list is cleared before parsing, so if LoadXml throws, the outer Catch logs
-                ' it and the list stays empty instead of keeping its old entries.
-                MyParams.UsersStatuses.Clear()
-
                 Dim xmlDoc As XmlDocument = New XmlDocument()
                 xmlDoc.LoadXml(MyCommand(1))
                 Dim xList As XmlNodeList = xmlDoc.SelectNodes("/Statuses/StatusItem")
@@ -317,8 +313,8 @@ Partial Module ServiceConnector_Core
     End Sub
 
     ''' <summary>
-    ''' Unlike the statuses handler, parsing happens inside the lock and before Clear. If the XML
-    ''' fails to load, the exception is logged here and the old Reservings are kept.
+    ''' Unlike the statuses handler, parsing happens inside the lock (before Clear, as there). If
+    ''' the XML fails to load, the exception is logged here and the old Reservings are kept.
     ''' </summary>
     Friend Sub Service_RESERV_LIST(SBG As ServiceConnector, MyCommand() As String)
         Try

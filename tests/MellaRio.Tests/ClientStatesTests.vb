@@ -41,4 +41,17 @@ Public Class ClientStatesTests
                                        Assert.False(Mine.MonthTrafLimits.TrafLimActive, "the month limit's flag")
                                    End Sub)
     End Sub
+
+    ''' <summary>
+    ''' A statuses message that comes cut short leaves the console's client statuses as they were.
+    ''' </summary>
+    <Fact>
+    Public Sub StatusesStayWhenAStatusesMessageComesCutShort()
+        MellaRio.Core.CreateParams()
+        Dim Debtor As New MellaRio.ZentaLia.Settings.UsersStatusesInfo(71000000000021, "Debtor", 0)
+        MellaRio.Core.MyParams.UsersStatuses.Add(Debtor)
+        Dim SBG As New MellaRio.ServiceConnector("127.0.0.1", 1, "kassa", "pass1", GetType(MellaRio.ServiceConnector_Core))
+        MellaRio.ServiceConnector_Core.Service_STATUSES_LIST(SBG, {"STATUSES_LIST", "<Statuses><StatusItem GUID=""71000000000021"""})
+        Assert.Equal({Debtor}, MellaRio.Core.MyParams.UsersStatuses)
+    End Sub
 End Class
