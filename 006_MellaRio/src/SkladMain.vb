@@ -206,7 +206,7 @@ Partial Friend Class SkladMain
 
                             Dim Balance As Decimal = If(CurStockType.Countable, 1, CDec(F.Pcount.Text.Replace(BadDecimalSeparator, GoodDecimalSeparator)))
                             Dim StItemInfo As New Settings.StockItemInfo(CurStockItems(i).GUID, CurStockType, Now, MyCashier.GUID, Balance, CurStockItems(i).BaseBalance, F.FieldsAndValues, Lnkd, ReservedA)
-                            Dim BC As Decimal = CurStockItems(i).Balance - CDec(F.Pcount.Text)
+                            Dim BC As Decimal = CurStockItems(i).Balance - CDec(F.Pcount.Text.Replace(BadDecimalSeparator, GoodDecimalSeparator))
                             If Not IsNothing(StItemInfo) Then
                                 Dim j As String = GetJsonForStockItem(StItemInfo)
 

@@ -381,6 +381,21 @@ Public Class ListsTicketsStockTests
                           Return True
                       End Function)
         End Sub
+
+        ''' <summary>
+        ''' Selects the first row and presses the edit button, the count typed in the item window.
+        ''' </summary>
+        Friend Sub EditFirst(Count As String)
+            List.Items(0).Selected = True
+            Dim Answered = Answering(Sub() Tool("ToolStripButton2").PerformClick(),
+                      Function(D)
+                          If D.GetType.Name <> "Prihod" Then Return False
+                          Find(Of TextBox)(D, "Pcount").Text = Count
+                          Find(Of Button)(D, "OkButtonMain").PerformClick()
+                          Return True
+                      End Function)
+            Assert.True(Answered = 1, "windows answered: " & Answered)
+        End Sub
     End Class
 
     ''' <summary>
@@ -428,6 +443,26 @@ Public Class ListsTicketsStockTests
         LoggedOnWithDatabase(Sub(Db)
                                  Global.Core.InitStrings()
                                  AddFindRemove(New Global.SkladMain, Db)
+                             End Sub)
+    End Sub
+
+    ''' <summary>
+    ''' The seeded cable's count (3 m) edited in the stock window to half a metre, typed with the
+    ''' other decimal separator, is half a metre in the database.
+    ''' </summary>
+    <Fact>
+    Public Sub StockItemsCountTypedWithTheOtherSeparatorIsSaved()
+        LoggedOnWithDatabase(Sub(Db)
+                                 SeedStock(Db)
+                                 Dim F As New MellaRio.SkladMain
+                                 Try
+                                     F.Show()
+                                     Call New StockWindow(F).EditFirst("0" & MellaRio.Core.BadDecimalSeparator & "5")
+                                     Assert.Equal(0.5D, CDec(Db.ReadSQLQuery("SELECT `balance` FROM `stock` WHERE `parent` = " & StockTypeID & ";")(0)(0)))
+                                 Finally
+                                     F.Dispose()
+                                     UnseedStock(Db)
+                                 End Try
                              End Sub)
     End Sub
 
