@@ -198,8 +198,8 @@ Partial Friend Class Activity
             Cursor = Cursors.WaitCursor
             Application.DoEvents()
             Try
-                ' This fails when Excel is not installed. The progress form and the list are
-                ' restored before returning.
+                ' This fails when Excel is not installed. The progress form, the list and the
+                ' processing flag are restored before returning.
                 AppID = CreateObject("Excel.Application")
             Catch ex As Exception
                 Cursor = Cursors.Default
@@ -208,6 +208,7 @@ Partial Friend Class Activity
                 Catch
                 End Try
                 FlowList.Enabled = True
+                Processing2 = False
 
                 Cursor = Cursors.Default
                 MsgBox(Strings(348), MsgBoxStyle.Information)

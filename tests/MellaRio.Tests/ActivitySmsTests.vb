@@ -64,7 +64,8 @@ Public Class ActivitySmsTests
     ''' Today's flow table (as the flow writer makes it) holds three flows of the last minutes, two
     ''' to 10.1.1.1 and one to 10.2.2.2. In each console's activity window (the remote console logged
     ''' on, the server's console beside it) the flows page lists the three; the IP filter 10.2.2.2 leaves one; an address that is no IP is shown bad, its letter
-    ''' refused, and the filter then lets all through again.
+    ''' refused, and the filter then lets all through again; an export with no spreadsheet program
+    ''' here ends at its message, and the page reads the flows again after it.
     ''' </summary>
     <Fact>
     Public Sub ActivityWindowListsTheFlowsAndFiltersThemByIP()
@@ -103,6 +104,12 @@ Public Class ActivitySmsTests
             Assert.True(Letter.Handled)
             Apply.PerformClick()
             Assert.Equal(3, Flows.VirtualListSize)
+            ' The export, with no spreadsheet program here, ends at its message; the page then reads
+            ' the flows again.
+            Flows.SelectedIndices.Add(0)
+            AnswerOK(Sub() CType(Ctl(F, "ToExcel"), ToolStripButton).PerformClick())
+            CType(Ctl(F, "ToolStripButton3"), ToolStripButton).PerformClick()
+            Assert.True(TariffPaymentWindowsTests.WaitFor(Function() Flows.VirtualListSize = 3), "after the export the flows page shows " & Flows.VirtualListSize & " flows")
         Finally
             F.Close()
             F.Dispose()
