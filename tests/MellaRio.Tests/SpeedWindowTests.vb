@@ -30,4 +30,30 @@ Public Class SpeedWindowTests
                                        Assert.True(MainLoginTests.WaitFor(Function() Ivanov.Points.Count > 0 AndAlso Ivanov.Points(Ivanov.Points.Count - 1).Y = 3072, 20), "Ivanov's curve: " & If(Ivanov.Points.Count > 0, Ivanov.Points(Ivanov.Points.Count - 1).Y, -1))
                                    End Sub)
     End Sub
+
+    ''' <summary>
+    ''' The hour view: a day picked in the calendar keeps the hour chosen on the slider (14:00), and
+    ''' the graph's title shows that hour of the picked day.
+    ''' </summary>
+    <Fact>
+    Public Sub DayPickedInTheHourViewKeepsTheChosenHour()
+        MainWindowTests.WithWindow(Sub(F)
+                                       ActivitySmsTests.Databases()
+                                       ActivitySmsTests.Exec("CREATE TABLE IF NOT EXISTS `trafstat` (`user_name` bigint(20) DEFAULT NULL, `in_traf` decimal(20,0) DEFAULT NULL, `out_traf` decimal(20,0) DEFAULT NULL, `traftime` timestamp NULL DEFAULT NULL) ENGINE=InnoDB")
+                                       MellaRio.Core.MyParams.SaveSpeeds = True
+                                       F.SpeedGraphTop.PerformButtonClick()
+                                       Assert.True(MainLoginTests.WaitFor(Function() Application.OpenForms.OfType(Of MellaRio.ZentaLia.Speed).Any(Function(W) W.Visible), 20), "no speed window")
+                                       Dim S = Application.OpenForms.OfType(Of MellaRio.ZentaLia.Speed).First
+                                       S.Mhour.Checked = True
+                                       S.Mzoom.Value = 14
+                                       Dim Day As New Date(Today.Year, Today.Month, 5)
+                                       Answer(Of MellaRio.ZentaLia.CelendarFRM)(Sub(C)
+                                                                                     C.MonthCalendar1.SetDate(Day)
+                                                                                     C.OKButton.PerformClick()
+                                                                                 End Sub)
+                                       S.ChoiseTime.PerformClick()
+                                       Assert.Equal(14, S.Mzoom.Value)
+                                       Assert.Contains(Day.AddHours(14).ToString, S.zg_Rx.GraphPane.Title.Text)
+                                   End Sub)
+    End Sub
 End Class

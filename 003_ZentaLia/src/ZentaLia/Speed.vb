@@ -410,13 +410,14 @@ NotConnected:
         Dim CeszFRM As New CelendarFRM()
         CeszFRM.Text = Strings(493)
         CeszFRM.MonthCalendar1.SetDate(MyData)
-        ' Mzoom.Value is changed before the immediate ReDrawValues, so the change also arms the
-        ' delayed redraw from Timer1.
+        ' Before the immediate ReDrawValues the day view sets Mzoom.Value to the picked day, and the
+        ' hour view keeps its hour and runs the change handler for the picked day; the change also
+        ' arms the delayed redraw from Timer1.
         If CeszFRM.ShowDialog() = System.Windows.Forms.DialogResult.OK Then
             CeszFRM.ShowTime = False
             MyData = CeszFRM.MonthCalendar1.SelectionRange.Start
             If Mday.Checked Then Mzoom.Value = MyData.Day
-            If Mhour.Checked Then Mzoom.Value = MyData.Day
+            If Mhour.Checked Then Mzoom_ValueChanged(Me, Nothing)
             ReDrawValues()
         End If
         CeszFRM.Dispose() : CeszFRM = Nothing
