@@ -65,4 +65,30 @@ Public Class PaymentsTests
         End Try
     End Sub
 
+    ''' <summary>
+    ''' A FISCALIZE of a payment through InitPRO (kind 1) goes to the receipt when InitPRO is on, whatever its
+    ''' log flag, and not when it is off. With no InitPRO server here the receipt is not taken and waits among
+    ''' the lost receipts.
+    ''' </summary>
+    <Fact>
+    Public Sub FiscalizeFollowsTheProviderNotItsLogFlag()
+        Core.CreateParams(False)
+        Core.AddAdminCashier()
+        Dim T = RestartTests.ApiTerminal(Core.MyParams.CashiersList.Single(Function(C) C.CashierLogin = "Admin"))
+        Dim U As New User
+        U.Billing.Tarif = Core.NullTarif
+        U.Billing.Group = Core.NullGroup
+        Core.UsersArray.Add(U)
+        Core.MyParams.Payments.Add(New Settings.PaymentTypeInfo(74400001, "kassa", Settings.PaymentTypeID.InitPRO, New Dictionary(Of String, Object) From {{"InitPROpaymentSystems", "7*9"}}))
+        Dim Fiscalize = Sub() Call New ServiceBG().ProcessCommand2({"FISCALIZE", "1", CStr(U.Autorize.ShortGUID), "100", "9"}, T)
+        Core.MyParams.UseInitPRO = False
+        Core.MyParams.InitPROLogs = True
+        Fiscalize()
+        Assert.Empty(Core.MyParams.LostReceipts)
+        Core.MyParams.UseInitPRO = True
+        Core.MyParams.InitPROLogs = False
+        Fiscalize()
+        Assert.Equal(U, Core.MyParams.LostReceipts.Single.Usr)
+    End Sub
+
 End Class

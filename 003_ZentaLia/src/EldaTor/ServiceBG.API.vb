@@ -124,7 +124,7 @@ Partial Module ServiceBG_Core
                                 Case 1
                                     'INITPRO
                                     Try
-                                        If MyParams.InitPROLogs Then
+                                        If MyParams.UseInitPRO Then
                                             Dim CurrentPayment As PaymentTypeInfo = FindIndexCore.FindPaymentByGUID(LUSR.Billing.Group.LinkedInitPRO)
                                             If Not IsNothing(CurrentPayment) Then
                                                 Try
