@@ -224,4 +224,22 @@ Public Class StartTests
         End Try
     End Sub
 
+    ''' <summary>
+    ''' A configuration from before version 94 whose tariff has friendly access with no service linked (0): reading
+    ''' it and the tariffs after it makes one friendly-access service, and links the tariff to it.
+    ''' </summary>
+    <Fact>
+    Public Sub OldConfigsFriendlyAccessTariffGetsOneService()
+        Core.CreateParams(False)
+        If IsNothing(Core.SLC) Then Core.SLC = New SaveLoadCore
+        If IsNothing(Core.SLC2) Then Core.SLC2 = New SaveLoadCore2
+        Dim Doc As New XmlDocument
+        For Each Name In {"Friends", "Home", "Office"}
+            Doc.LoadXml("<TarifItem TarifName=""" & Name & """ TrafficCost=""0"" TrafficCostOut=""0"" General=""0"" MonthTrafLimits=""0"" DayTrafLimits=""0"" UseFriendlyAccess=""" & Int(Name = "Friends") & """ LinkedFriendlyAccess=""0"" />")
+            Core.MyParams.Tarifs.Add(Core.SLC2.GetTarifFromXML(Doc.DocumentElement, False, 93))
+        Next
+        Dim Service = Core.MyParams.ClientServices.Single(Function(S) S.ServiceType = Settings.CustomServiceInfo.ServiceTypeInfo.FriendlyAccess)
+        Assert.Equal(Service.GUID, Core.MyParams.Tarifs.Single(Function(T) T.UseFriendlyAccess).LinkedFriendlyAccess)
+    End Sub
+
 End Class

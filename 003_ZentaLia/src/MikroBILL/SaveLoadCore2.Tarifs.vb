@@ -989,8 +989,8 @@ Namespace ZentaLia
                     ' One-time migration, run only while MyParams is not yet initialized and only
                     ' for configs before 94. It scans every tariff already in MyParams.Tarifs, not
                     ' the one being read here. For each tariff that uses friendly access but has
-                    ' LinkedFriendlyAccess = 0, it adds a temporary-access client service. A
-                    ' tariff read without the attribute has -1, so it does not match.
+                    ' LinkedFriendlyAccess = 0, it adds a temporary-access client service and links the
+                    ' tariff to it. A tariff read without the attribute has -1, so it does not match.
                     If Not Core_Base.MyParams.Initialized Then
                         If CFG_VER < 94 Then
                             For i = Core_Base.MyParams.Tarifs.Count - 1 To 0 Step -1
@@ -1006,6 +1006,7 @@ Namespace ZentaLia
                                         client_service.FriendlyPeriod = CInt(FriendlyAccessLength)
                                         client_service.FriendlyMaxStartCount = FriendlyAccessMaxStartCount
                                         Core_Base.MyParams.ClientServices.Add(client_service)
+                                        ttarif.LinkedFriendlyAccess = client_service.GUID
                                     End If
                                 End If
                             Next
