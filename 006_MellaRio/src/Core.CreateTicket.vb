@@ -28,7 +28,6 @@ Partial Module Core
             TicketThemes.AddRange(New String() {Strings(812), Strings(1057), Strings(1058)})
 
             BaseUsrLogin = EscapeString(BaseUsrLogin)
-            Prichina = EscapeString(Prichina)
             Dim TicketTypeIndex As Integer = -1
             ' The three built-in themes map to indices 0–2. Custom types are stored as ID + 2, so
             ' a type with ID 1 is saved as 3. An unknown theme is stored as -1.

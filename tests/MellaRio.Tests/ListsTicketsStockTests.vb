@@ -242,6 +242,34 @@ Public Class ListsTicketsStockTests
     End Sub
 
     ''' <summary>
+    ''' A new ticket whose reason holds a quote and a backslash keeps the reason as typed.
+    ''' </summary>
+    <Fact>
+    Public Sub NewTicketKeepsAQuoteAndABackslashOfItsReason()
+        LoggedOnWithDatabase(
+            Sub(Db)
+                Assert.True(TariffPaymentWindowsTests.WaitFor(Function() MellaRio.Core.UsersArray.Exists(Function(U) U.Autorize.Client = "Ivanov")), "the console has no client")
+                Dim Mark As String = "Quote-" & Now.Ticks & " O'Brien \ test"
+                Using F As New MellaRio.UsrMessages
+                    F.Show()
+                    Answering(Sub() F.ToolStripButton5.PerformClick(),
+                              Function(D)
+                                  If TypeOf D IsNot MellaRio.ZentaLia.AddTicketFRM Then Return False
+                                  Dim A = CType(D, MellaRio.ZentaLia.AddTicketFRM)
+                                  A.ClientsBOX.Text = "Ivanov"
+                                  A.prichina.Text = Mark
+                                  A.Button1.PerformClick()
+                                  Return True
+                              End Function)
+                End Using
+                Dim Rows = Db.ReadSQLQuery("SELECT `tickettext` FROM `tickets` WHERE `tickettext` LIKE '" & Mark.Substring(0, Mark.IndexOf(" ")) & "%';")
+                Db.ExecuteSQL("DELETE FROM `tickets` WHERE `tickettext` LIKE '" & Mark.Substring(0, Mark.IndexOf(" ")) & "%';")
+                Assert.Equal(1, Rows.Count)
+                Assert.Equal(Mark, CStr(Rows(0)(0)))
+            End Sub)
+    End Sub
+
+    ''' <summary>
     ''' A new ticket mailed to the two addresses of the settings (an SMTP sink on loopback): both
     ''' mails carry the same text.
     ''' </summary>
