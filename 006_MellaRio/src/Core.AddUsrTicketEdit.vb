@@ -151,7 +151,7 @@ Partial Module Core
                     ' cashier's full name, or the login when the name has 3 or fewer characters,
                     ' then the new text, a blank line and the prior history.
                     If NewTicketEditor.TicketText.Text.Trim.Length > 0 Then
-                        Theme = "[" & Now & "] " & If(MyCashier.CashierFIO.Length > 3, MyCashier.CashierFIO, MyCashier.CashierLogin) & vbNewLine & If(NewTicketEditor.TicketText.Enabled, EscapeString(NewTicketEditor.TicketText.Text) & vbNewLine & vbNewLine & EscapeString(NewAppendText), EscapeString(TicketID.SubItems(3).Text))
+                        Theme = "[" & Now & "] " & If(MyCashier.CashierFIO.Length > 3, MyCashier.CashierFIO, MyCashier.CashierLogin) & vbNewLine & If(NewTicketEditor.TicketText.Enabled, NewTicketEditor.TicketText.Text & vbNewLine & vbNewLine & NewAppendText, TicketID.SubItems(3).Text)
                     Else
                         Theme = NewAppendText
                     End If

@@ -352,7 +352,8 @@ Public Class ClientCardTests
     End Sub
 
     ''' <summary>
-    ''' Two tickets of the tickets tab edited together: the comment written for all reaches both.
+    ''' Two tickets of the tickets tab edited together: the comment written for all reaches both,
+    ''' and the new text (a quote and a backslash in it, kept as typed) goes above each one's own.
     ''' </summary>
     <Fact>
     Public Sub TicketsEditedTogetherInTheCardAreAllChanged()
@@ -373,6 +374,7 @@ Public Class ClientCardTests
             WindowAnswers.Answer(Of MellaRio.TicketEdit)(Sub(E)
                                                              E.Button2.PerformClick()
                                                              E.Comment2.Text = "both done"
+                                                             E.TicketText.Text = "O'Brien \ test"
                                                              E.SaveButton.PerformClick()
                                                          End Sub)
             MellaRio.Core.Addusr_ToolStripButton36_Click(Card)
@@ -380,6 +382,14 @@ Public Class ClientCardTests
                 Con.Open()
                 Dim Cmd As New MySqlCommand("SELECT COUNT(*) FROM `tickets` WHERE `user_login` = 'oleg' AND `ticketcomment2` = 'both done';", Con)
                 Assert.Equal(2L, CLng(Cmd.ExecuteScalar()))
+                Dim Texts As New MySqlCommand("SELECT `tickettext` FROM `tickets` WHERE `user_name` = @u ORDER BY `id`;", Con)
+                Texts.Parameters.AddWithValue("@u", GUID)
+                Using R = Texts.ExecuteReader()
+                    For Each Old In {"One", "Two"}
+                        Assert.True(R.Read())
+                        Assert.EndsWith(vbNewLine & "O'Brien \ test" & vbNewLine & vbNewLine & Old, R.GetString(0))
+                    Next
+                End Using
             End Using
             Card.Dispose()
         Finally
