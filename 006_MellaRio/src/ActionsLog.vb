@@ -87,13 +87,13 @@ Partial Public Class ActionsLog
                 ElseIf FRM.StartInds.IndexOf(action) > -1 Then
                     Tags(2) = 4
                 ElseIf action = 6 Or action = 71 Or action = 117 Then
-                    ' Obj is compared as text. Only "0" gives 3, the value the stop list gives,
-                    ' and any other value gives 4. The cases for 6, 71 and 117 below test the
-                    ' numeric copy obj2 instead.
+                    ' Obj is compared as text. Only "0" gives 4, the value the start list gives,
+                    ' and any other value gives 3, as the cases for 6, 71 and 117 below pick
+                    ' their start and stop texts by the numeric copy obj2.
                     If Parent.Obj = "0" Then
-                        Tags(2) = 3
-                    Else
                         Tags(2) = 4
+                    Else
+                        Tags(2) = 3
                     End If
                 ElseIf action = 45 Then
                     ' Only "0" gives 3 here. The case for 45 below picks its start text only when
