@@ -49,6 +49,41 @@ Public Class ConsoleVerbsTests
     End Sub
 
     ''' <summary>
+    ''' A group edit that changes the DHCP client ID setting: the DHCP record a client of the group
+    ''' has on a router is queued for a change there.
+    ''' </summary>
+    <Fact>
+    Public Sub GroupEditOfTheDhcpClientIdChangesTheClientsDhcpRecord()
+        Dim PrevConn As New List(Of Settings.Connection)(Core.MyParams.ConnectParams)
+        Dim PrevObjs As New List(Of MikroTikObjects)(Core.MyParams.MTikObjects)
+        Try
+            Core.MyParams.ConnectParams.Clear()
+            Core.MyParams.MTikObjects.Clear()
+            Core.MyParams.ConnectParams.Add(RouterTests.Router(7491500001L))
+            Core.ReFillMikroTiks(0, Core.TikActionInfo.Edit)
+            Dim Tik = Core.MyParams.MTikObjects(0)
+            Dim G As New Settings.GroupInfo("North", 12345678901235, "", 0, 0)
+            Core.MyParams.Groups.Add(G)
+            Dim U As New User(False)
+            U.Billing.Group = G
+            Dim IP As New Settings.IP_MAC_Info("10.24.0.9", "00:11:22:33:44:55", Core.ConvertIPtoINT("10.24.0.9"), "", 0, U)
+            U.Autorize.IP_MAC.Add(IP)
+            IP.SetDHCPrecordID("*1", 7491500001L)
+            Core.UsersArray.Add(U)
+            Dim Edited As New Settings.GroupInfo("North", 12345678901235, "", 0, 0) With {.UseClientID = True}
+            Call New ServiceBG().ProcessCommand2({"EDIT_GROUP", Core.SLC3.GetGroupXMLstring(Edited), "1"}, Console())
+            SyncLock Tik.DelayedActions2
+                Assert.Contains(Tik.DelayedActions2, Function(A) A.IP Is IP AndAlso A.Action = Core.DelayedAction2.DelayedActionID.DHCPrecordID)
+            End SyncLock
+        Finally
+            Core.MyParams.ConnectParams.Clear()
+            Core.MyParams.ConnectParams.AddRange(PrevConn)
+            Core.MyParams.MTikObjects.Clear()
+            Core.MyParams.MTikObjects.AddRange(PrevObjs)
+        End Try
+    End Sub
+
+    ''' <summary>
     ''' An activation asked of the server is refused and leaves the licence as it was; an update
     ''' check answers "no newer version" without asking the update server.
     ''' </summary>

@@ -233,7 +233,7 @@ Partial Module ServiceBG_Core
                                                                 If NeedToReconfig(2) = True Then
                                                                     Dim CurrentID As String = ARP_Page.GetDHCPrecordID(MT.MyConnection.GUID)
                                                                     If CurrentID.Length > 0 Then
-                                                                        Dim DA As New DelayedAction2(Nothing, tUSR.Autorize.IP_MAC(k), DelayedAction2.DelayedActionID.UserManager, Nothing, Core_Base.DelayedAction2.ActionType.Change, False)
+                                                                        Dim DA As New DelayedAction2(Nothing, tUSR.Autorize.IP_MAC(k), DelayedAction2.DelayedActionID.DHCPrecordID, Nothing, Core_Base.DelayedAction2.ActionType.Change, False)
                                                                         Core_Base.AddToActionStack(DA, MT)
                                                                     End If
                                                                 End If
