@@ -215,7 +215,7 @@ Partial Module ServiceBG_Core
                                                                 If ModifiedDHCP Then
                                                                     Dim dhcp = var.GetDHCPrecordID(MT.MyConnection.GUID)
                                                                     If dhcp.Length > 0 Then
-                                                                        Dim DA = New DelayedAction2(Nothing, b.Autorize.IP_MAC(k), DelayedAction2.DelayedActionID.UserManager, Nothing, DelayedAction2.ActionType.Change)
+                                                                        Dim DA = New DelayedAction2(Nothing, b.Autorize.IP_MAC(k), DelayedAction2.DelayedActionID.DHCPrecordID, Nothing, DelayedAction2.ActionType.Change)
                                                                         AddToActionStack(DA, MT)
                                                                     End If
                                                                 End If
