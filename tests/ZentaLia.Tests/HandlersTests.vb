@@ -200,6 +200,23 @@ Public Class HandlersTests
     End Sub
 
     ''' <summary>
+    ''' An API terminal sets a group's guaranteed speed: the group takes the value sent, and its
+    ''' switch of the guaranteed speed stays as it was.
+    ''' </summary>
+    <Fact>
+    Public Sub GroupGuaranteedSpeedSetThroughTheApiIsTheValueSent()
+        Dim G As New Settings.GroupInfo("North", 7491001001001, "", 0, 0)
+        Core.MyParams.Groups.Add(G)
+        LoggedConsole(74910, True)
+        Dim T = RestartTests.ApiTerminal(Core.MyParams.CashiersList.Single(Function(X) X.GUID = 74910))
+        Dim SBG As New ServiceBG
+        SBG.ProcessCommand2({"SET_GROUP_DATA", "7", CStr(G.GUID), "1", "9", "12.5"}, T)
+        Assert.Contains("WAITER" & CH1 & "7" & CH1 & "True", Queued(T))
+        Assert.Equal(12.5F, G.AbsoluteSpeedProz)
+        Assert.False(G.AbsoluteSpeed)
+    End Sub
+
+    ''' <summary>
     ''' The same time interval given to a client twice through the API is kept once.
     ''' </summary>
     <Fact>

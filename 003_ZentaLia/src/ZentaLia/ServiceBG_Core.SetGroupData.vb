@@ -336,7 +336,7 @@ IdentifyCTRL21:
                                         SBG.Send(ConnectedTerminal, "WAITER", {MyCommand(1), True}, False)
 
                                     Case 9
-                                        FindedGroupX.AbsoluteSpeed = CBool(MyCommand(5).Replace(BadDecimalSeparator, GoodDecimalSeparator))
+                                        FindedGroupX.AbsoluteSpeedProz = CSng(MyCommand(5).Replace(BadDecimalSeparator, GoodDecimalSeparator))
                                         SBG.Send(ConnectedTerminal, "WAITER", {MyCommand(1), True}, False)
 
                                     Case 10
