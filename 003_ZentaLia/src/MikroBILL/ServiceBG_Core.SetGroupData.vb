@@ -376,7 +376,7 @@ nx2:
                                             SBG.Send(ConnectedTerminal, "WAITER", {MyCommand(1), True})
                                         Case 9
                                             Dim x As String = MyCommand(5).Replace(Core_Base.BadDecimalSeparator, Core_Base.GoodDecimalSeparator)
-                                            mItem.AbsoluteSpeed = CBool(x)
+                                            mItem.AbsoluteSpeedProz = CSng(x)
                                             SBG.Send(ConnectedTerminal, "WAITER", {MyCommand(1), True})
                                         Case 10
                                             mItem.AbsoluteSpeed = CBool(MyCommand(5))
