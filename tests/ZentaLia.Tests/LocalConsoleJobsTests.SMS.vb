@@ -153,6 +153,25 @@ Partial Public Class LocalConsoleJobsTests
     End Sub
 
     ''' <summary>
+    ''' A queued SMS whose text has the TV service's login and password tags, for a client whose
+    ''' agent is connected (the settings send no SMS then): his agent gets his TV login and password.
+    ''' </summary>
+    <Fact>
+    Public Sub QueuedSmsGivesTheClientsTvLoginAndPassword()
+        AddClients()
+        Dim Client = Core.UsersArray(0)
+        Client.Autorize.IP_MAC.Add(New Settings.IP_MAC_Info("10.24.0.8", "", Core.ConvertIPtoINT("10.24.0.8"), "", 0, Client))
+        Client.Billing.SmotreshkaLogin = "tvlogin" : Client.Billing.SmotreshkaPass = "tvpass"
+        Client.ActiveState.ConnectedAgent_ = True : Client.Billing.Connected_ = True
+        Core.MyParams.SMSInformer.NoSMSifAgent = True
+        Core.QueueSMS(New Settings.SMS_SEND_INFO(0, "TV #SMOTRESHKA_LOGIN# #SMOTRESHKA_PASS#", Client, 0, "0", True, Now, True, -1, False))
+        Dim Worker As New SMSMonitor
+        GetType(SMSMonitor).GetField("SMSObj", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).SetValue(Worker, New SMS With {.NoShowWindow = True})
+        GetType(SMSMonitor).GetMethod("ProcessSMSstack", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(Worker, Nothing)
+        Assert.EndsWith("TV tvlogin tvpass", Assert.Single(Client.ActiveState.MSGtoSend))
+    End Sub
+
+    ''' <summary>
     ''' The SMS schedule with three messages for a client, queued in the order of their times:
     ''' the two earliest removed at once; the latest stays.
     ''' </summary>
