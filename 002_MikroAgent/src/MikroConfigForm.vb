@@ -24,8 +24,12 @@ Public Class MikroConfigForm
         End If
     End Sub
 
+    Private SettingsShown As Boolean = False
     Private Sub ConfigForm_Layout(ByVal sender As System.Object, ByVal e As System.Windows.Forms.LayoutEventArgs) Handles Me.Layout
         On Error Resume Next
+        ' Fills the fields at the first layout only; a later one keeps what was typed or found.
+        If SettingsShown Then Exit Sub
+        SettingsShown = True
         ' Only the presence of the value counts; its path is not compared with this executable.
         Dim INQ As String = My.Computer.Registry.GetValue("HKEY_CURRENT_USER\SOFTWARE\Microsoft\Windows\CurrentVersion\Run\", "MikroAgent", Nothing)
         If IsNothing(INQ) Then

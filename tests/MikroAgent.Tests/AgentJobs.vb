@@ -156,6 +156,28 @@ Public Class AgentJobs
         SaveCFG()
     End Sub
 
+    ''' <summary>The login and password typed in the settings window stay there when the window is minimized and restored.</summary>
+    <Fact>
+    Public Sub TypedSettingsStayThroughAMinimizeAndRestore()
+        UI(Sub() Mform.ShowConfig())
+        Dim Config = OpenWindow(Of MikroConfigForm)()
+        Try
+            UI(Sub()
+                   Config.Login.Text = "other"
+                   Config.PassText.Text = "other123"
+                   Config.WindowState = FormWindowState.Minimized
+                   Application.DoEvents()
+                   Config.WindowState = FormWindowState.Normal
+                   Application.DoEvents()
+               End Sub)
+            Assert.Equal("other", UI(Function() Config.Login.Text))
+            Assert.Equal("other123", UI(Function() Config.PassText.Text))
+        Finally
+            UI(Sub() Config.Close())
+        End Try
+        Assert.Equal("demo", SrvLogin)
+    End Sub
+
     <Fact>
     Public Sub ChangedAddressIsTakenOnlyWhenTheQuestionIsAnsweredYes()
         Dim OldIP As String = SrvIP, OldLogin As String = SrvLogin, OldGoodIP As String = GlobalGoodIP
