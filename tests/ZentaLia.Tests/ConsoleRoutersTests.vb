@@ -96,6 +96,33 @@ Public Class ConsoleRoutersTests
     End Sub
 
     ''' <summary>
+    ''' Another router linked to the archive tariff, the last one, which the router window does
+    ''' not list: the window of a new router lists the other tariffs.
+    ''' </summary>
+    <Fact>
+    Public Sub RouterWindowListsTheTariffsWhenAnotherRouterHasTheArchiveTariff()
+        Core.MyParams.Tarifs.Add(New Settings.TarifInfo With {.Name = "home", .GUID = 7524100021})
+        Core.MyParams.Tarifs.Add(New Settings.TarifInfo With {.Name = "archive", .GUID = 7524100022})
+        Dim Other = RouterTests.Router(7524100023)
+        Other.LinkedTarifs.Add(7524100022)
+        Core.MyParams.ConnectParams.Add(Other)
+        Dim Rows As String() = Nothing
+        Try
+            OnWindowThread(Sub()
+                               Dim F = SettingsWindow(MainWindow())
+                               Dialog(Of AddTik)(Sub() F.ToolStripButton4.PerformClick(),
+                                                 Sub(W)
+                                                     Rows = W.TarifsList.Items.Cast(Of ListViewItem).Select(Function(I) I.Text).ToArray
+                                                     W.CButton.PerformClick()
+                                                 End Sub)
+                           End Sub)
+        Finally
+            Core.MyParams.ConnectParams.Remove(Other)
+        End Try
+        Assert.Equal({"home"}, Rows)
+    End Sub
+
+    ''' <summary>
     ''' A router of version 7 whose WAN interface carries 1001 kbit/s each way: the cake queue
     ''' types the sync adds carry a whole number as their bandwidth, as a router takes it.
     ''' </summary>

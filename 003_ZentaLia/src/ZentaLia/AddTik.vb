@@ -229,7 +229,7 @@ Friend Class AddTik
             ' Rows already linked to any other router are greyed but can still be ticked.
             For i As Integer = 0 To MyParams.ConnectParams.Count - 1
                 If i <> TikInd Then
-                    For ix As Integer = 0 To MyParams.Tarifs.Count - 1
+                    For ix As Integer = 0 To MyParams.Tarifs.Count - 2
                         If MyParams.ConnectParams(i).LinkedTarifs.IndexOf(MyParams.Tarifs(ix).GUID) > -1 Then
                             sList(ix).BackColor = Color.LightGray
                         End If
