@@ -56,4 +56,23 @@ Public Class SpeedWindowTests
                                        Assert.Contains(Day.AddHours(14).ToString, S.zg_Rx.GraphPane.Title.Text)
                                    End Sub)
     End Sub
+
+    ''' <summary>
+    ''' With the speeds not kept, the hour view falls back to the live view, whose redraw holds no
+    ''' database connection open.
+    ''' </summary>
+    <Fact>
+    Public Sub HourViewWithoutKeptSpeedsLeavesNoConnectionOpen()
+        MainWindowTests.WithWindow(Sub(F)
+                                       ActivitySmsTests.Databases()
+                                       MellaRio.Core.MyParams.SaveSpeeds = False
+                                       F.SpeedGraphTop.PerformButtonClick()
+                                       Assert.True(MainLoginTests.WaitFor(Function() Application.OpenForms.OfType(Of MellaRio.ZentaLia.Speed).Any(Function(W) W.Visible), 20), "no speed window")
+                                       Dim S = Application.OpenForms.OfType(Of MellaRio.ZentaLia.Speed).First
+                                       Answer(Of Form)(Sub(M) M.Close(), "MessageBoxForm")
+                                       S.Mhour.Checked = True
+                                       Assert.True(S.Mnow.Checked)
+                                       Assert.False(S.SQLobj.isConnected)
+                                   End Sub)
+    End Sub
 End Class

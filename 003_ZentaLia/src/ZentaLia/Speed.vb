@@ -163,7 +163,7 @@ Friend Class Speed
 SQLok:
         GC.Collect(GC.MaxGeneration)
         Dim LastRxVal As Single = -1, LastTxVal As Single = -1, CurRxSpeed As Single = 0, CurTxSpeed As Single = 0
-        If Not MyParams.SaveSpeeds Then Exit Sub
+        If Not MyParams.SaveSpeeds Then GoTo NotConnected
         Cursor = Cursors.WaitCursor
         ChoiseBox.Enabled = False
         Application.DoEvents()
@@ -387,8 +387,8 @@ SQLok:
 
             Next
         End If
-' Reached both after a finished redraw and after a failed query. It closes the connection,
-' restores the cursor, hides the progress box and re-enables the range controls.
+' Reached after a finished redraw, after a failed query and when speeds are not kept. It closes
+' the connection, restores the cursor, hides the progress box and re-enables the range controls.
 NotConnected:
         If SQLobj.isConnected Then
             SQLobj.ConnectionClose()
