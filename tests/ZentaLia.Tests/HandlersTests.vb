@@ -217,7 +217,8 @@ Public Class HandlersTests
     End Sub
 
     ''' <summary>
-    ''' The same time interval given to a client twice through the API is kept once.
+    ''' The same time interval given to a client twice through the API is kept once; one whose
+    ''' start hour is after its end hour is refused and leaves it.
     ''' </summary>
     <Fact>
     Public Sub TimeIntervalAddedTwiceThroughTheApiIsKeptOnce()
@@ -229,6 +230,11 @@ Public Class HandlersTests
         Next
         Assert.Contains("WAITER" & CH1 & "5" & CH1 & "True", Queued(T))
         Assert.Single(U.Billing.TimeBilling.TimeBillingData, Function(D) D.StartsWith("10:00  --  15:00||"))
+
+        SBG.ProcessCommand2({"SET_SPEED_AND_TIME_INTERVAL", "6", CStr(U.Autorize.ShortGUID), "0", "6", "20", "5", "2000", "2000", "8", "night"}, T)
+        Assert.Contains("WAITER_BAD" & CH1 & "6" & CH1 & "Invalid time interval!", Queued(T))
+        Assert.Equal(1, U.Billing.TimeBilling.TimeBillingData.Length)
+        Assert.StartsWith("10:00  --  15:00||", U.Billing.TimeBilling.TimeBillingData(0))
     End Sub
 
     ''' <summary>

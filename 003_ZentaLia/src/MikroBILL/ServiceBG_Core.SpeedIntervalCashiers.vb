@@ -28,6 +28,7 @@ Partial Module ServiceBG_Core
                                 If Int(MyCommand(4)) = 6 Then
                                     Dim FoundedStartTime As Integer = CInt(MyCommand(5))
                                     Dim FoundedEndTime As Integer = CInt(MyCommand(6))
+                                    If FoundedStartTime > FoundedEndTime Then SBG.Send(ConnectedTerminal, "WAITER_BAD", New String() {MyCommand(1), "Invalid time interval!"}) : Exit Sub
                                     Dim IX As Integer = USR.Billing.TimeBilling.TimeBillingData.Length - 1
                                     ' Walks from the end so that removing entry n never shifts the
                                     ' entries still to be visited.
@@ -57,12 +58,11 @@ Partial Module ServiceBG_Core
                                                     ChangedTime = True
                                                 End If
                                                 ' Deletes the entry when trimming leaves it out of
-                                                ' 0..23 or with start after end, when the new
-                                                ' interval fully covers it, or when the requested
-                                                ' start is after the requested end. Example: new
+                                                ' 0..23 or with start after end, or when the new
+                                                ' interval fully covers it. Example: new
                                                 ' 08–20, existing 10–12: start becomes 21, end
                                                 ' becomes 7, start > end, so it is removed.
-                                                If NewDone < 0 Or NewDone > 23 Or NewStart > 23 Or NewStart < 0 Or FoundedStartTime > FoundedEndTime Or (FoundedStartTime < NewStart And FoundedEndTime > NewDone) Or NewStart > NewDone Then 'надо удалить
+                                                If NewDone < 0 Or NewDone > 23 Or NewStart > 23 Or NewStart < 0 Or (FoundedStartTime < NewStart And FoundedEndTime > NewDone) Or NewStart > NewDone Then 'надо удалить
                                                     ' ReDim Preserve allocates a new, shorter array, so
                                                     ' tp still holds the full original. Every entry
                                                     ' except index n is copied back, which drops exactly

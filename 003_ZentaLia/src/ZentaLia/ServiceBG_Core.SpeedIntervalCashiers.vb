@@ -18,6 +18,7 @@ Partial Module ServiceBG_Core
                                 If Int(MyCommand(4)) = 6 Then
                                     Dim hhh As Integer = CInt(MyCommand(5))
                                     Dim hh2 As Integer = CInt(MyCommand(6))
+                                    If hhh > hh2 Then SBG.Send(ConnectedTerminal, "WAITER_BAD", {MyCommand(1), "Invalid time interval!"}, False) : Exit Sub
 
                                     For ii = FindedUser.Billing.TimeBilling.TimeBillingData.Length - 1 To 0 Step -1
                                         Dim Data() As String = Split(FindedUser.Billing.TimeBilling.TimeBillingData(ii), "||")
@@ -39,7 +40,7 @@ Partial Module ServiceBG_Core
                                                     Update = True
                                                 End If
 
-                                                If tm2 < 0 Or tm2 > 23 Or tm1 > 23 Or tm1 < 0 Or hhh > hh2 Or hhh < tm1 And hh2 > tm2 Or tm1 > tm2 Then
+                                                If tm2 < 0 Or tm2 > 23 Or tm1 > 23 Or tm1 < 0 Or hhh < tm1 And hh2 > tm2 Or tm1 > tm2 Then
                                                     Dim tmStr() As String = FindedUser.Billing.TimeBilling.TimeBillingData
                                                     ReDim Preserve FindedUser.Billing.TimeBilling.TimeBillingData(FindedUser.Billing.TimeBilling.TimeBillingData.Length - 2)
                                                     Dim Cntr0 As Integer = 0
