@@ -231,6 +231,33 @@ Public Class RestartTests
     End Sub
 
     ''' <summary>
+    ''' The three-hourly full backup made by a save that would put the clients in the database
+    ''' alone (the file's own three-hourly copy of them was made since) holds the clients, as
+    ''' does the configuration file it copies.
+    ''' </summary>
+    <Fact>
+    Public Sub ThreeHourlyFullBackupHoldsTheClients()
+        Dim Saved As String = StartTests.PutConfigAside()
+        Try
+            NewInstall()
+            Dim U As New User
+            U.Autorize.Login = "backup3h"
+            Core.UsersArray.Add(U)
+            Core.MyParams.LastUsersBackup = Now
+            Core.ForcedUsersBackUpDate = Now.AddHours(-4)
+            Core.SLC.SaveCFG(True)
+            Dim Backup As String = Directory.GetFiles(Path.Combine(Core.ConfPath, "Backup"), "*_Time_*").OrderBy(Function(F) File.GetLastWriteTime(F)).Last
+            For Each F In {Core.MyParams.ConfFile, Backup}
+                Dim Doc As New Xml.XmlDocument
+                Doc.Load(F)
+                Assert.Equal(1, Doc.SelectNodes("//Users/UserItem").Count)
+            Next
+        Finally
+            EndNewInstall(Saved)
+        End Try
+    End Sub
+
+    ''' <summary>
     ''' A read of the configuration while the console/API server runs (a restore's) leaves one
     ''' server: the running one ends and a new one serves the port; a later restart (an import's)
     ''' reaches that one and moves it to the port set since.

@@ -937,7 +937,9 @@ ext_file_save:
             Dim PreSavedXML As Boolean = False
 
             '---------------------------------------------------------
-            If XML_TO_DB = False Or ExtFile.Length > 0 Or NGa9 Or (Now - MyParams.LastUsersBackup).TotalHours > 3 And ExitInitialized = False Then 'write users to XML
+            ' The three-hourly full backup below (ForcedUsersBackUpDate) takes this branch too, so the
+            ' users are in the document before it is ended.
+            If XML_TO_DB = False Or ExtFile.Length > 0 Or NGa9 Or (Now - MyParams.LastUsersBackup).TotalHours > 3 And ExitInitialized = False Or ForceBackUP = False And (ForcedUsersBackUpDate > Now Or (Now - ForcedUsersBackUpDate).TotalHours > 3) Then 'write users to XML
 ' This label is also the target of the jumps at 920 (no database connection) and 1084
 ' (three-hourly full backup). In both cases users are written into the XML instead of, or in
 ' addition to, the database.
@@ -1196,9 +1198,10 @@ write_users_to_xml:
                         RemoveOldBackups()
                         FullBackUp = True
                         ForcedUsersBackUpDate = Now
-                        ' The full backup must contain the users, so control goes back to write
-                        ' them into the XML. ForcedUsersBackUpDate was just set to Now, so this
-                        ' branch is not taken again on the second pass.
+                        ' The full backup must contain the users: the users branch above was
+                        ' taken for it. Only a save that did not take it goes back to write them
+                        ' into the XML. ForcedUsersBackUpDate was just set to Now, so this branch
+                        ' is not taken again on the second pass.
                         If CFG_is_BUSY = False Then GoTo write_users_to_xml
                     End If
                 End If
