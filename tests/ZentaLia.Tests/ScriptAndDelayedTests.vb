@@ -171,4 +171,25 @@ Public Class ScriptAndDelayedTests
         End Try
     End Sub
 
+    ''' <summary>
+    ''' ResetCallerID clears the caller ID bound to the client's address it is given.
+    ''' </summary>
+    <Fact>
+    Public Sub ResetCallerIDClearsTheCallerIDOfTheAddress()
+        Dim U As New User
+        U.Autorize.Login = "caller24"
+        Dim IP As New Settings.IP_MAC_Info("10.24.0.7", "", Core.ConvertIPtoINT("10.24.0.7"), "", 0, U)
+        IP.CallerID = "AA:BB:CC:DD:EE:24"
+        U.Autorize.IP_MAC.Add(IP)
+        Core.UsersArray.Add(U)
+        Try
+            Dim SE = Run(0, "VAR done", "done = ResetCallerID(""caller24"", ""10.24.0.7"")")
+            Assert.False(SE.IsEror, SE.ErrorMesage)
+            Assert.Equal("True", SE.FindVariable("done").Value)
+            Assert.Equal("", IP.CallerID)
+        Finally
+            Core.UsersArray.Remove(U)
+        End Try
+    End Sub
+
 End Class

@@ -633,6 +633,7 @@ Namespace ZentaLia
 						For i As Integer = usr.Autorize.IP_MAC.Count - 1 To 0 Step -1
 							Dim IP_MAC = usr.Autorize.IP_MAC(i)
 							If IP_MAC.IP = IP Then
+								IP_MAC.CallerID = ""
 								WriteActionLog(InitiatorAction.ClientResetCallerID, InitiatorType.Script, SE.GUID, usr.Autorize.ShortGUID, IP_MAC.GUID, usr.Autorize.Client)
 								Call UpdateUserInREMOTE(usr)
 								Return True
