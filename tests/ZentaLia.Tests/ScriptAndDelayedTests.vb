@@ -172,6 +172,32 @@ Public Class ScriptAndDelayedTests
     End Sub
 
     ''' <summary>
+    ''' SetServicePersonalFee keeps the client's entry for the service as the new algorithm asks:
+    ''' "as in service" removes it, a fee for a service without an entry adds one.
+    ''' </summary>
+    <Fact>
+    Public Sub ServicePersonalFeeEntryFollowsTheNewAlgorithm()
+        Dim S As New Settings.CustomServiceInfo("Fee24", 30, False, 0, 0, True, 50, False, 0, "", "", False, False, 0, 0, New List(Of Long), False)
+        Core.MyParams.ClientServices.Add(S)
+        Dim U As New User
+        U.Autorize.Login = "fee24"
+        U.Billing.ServicesWithPersonalFee.Add(New User.BillingInfo.ServicesPersonalFee(S.GUID, 100, CurServiceInfo.PersonalFeeAlgoritmType.Absolute, False, Date.MaxValue))
+        Core.UsersArray.Add(U)
+        Try
+            Dim SE = Run(0, "SetServicePersonalFee(""fee24"", ""Fee24"", 0, 0)")
+            Assert.False(SE.IsEror, SE.ErrorMesage)
+            Assert.Empty(U.Billing.ServicesWithPersonalFee)
+            SE = Run(0, "SetServicePersonalFee(""fee24"", ""Fee24"", 2, 150)")
+            Assert.False(SE.IsEror, SE.ErrorMesage)
+            Dim Entry = Assert.Single(U.Billing.ServicesWithPersonalFee)
+            Assert.Equal(150.0F, Entry.PersonalFee)
+            Assert.Equal(CurServiceInfo.PersonalFeeAlgoritmType.Absolute, Entry.PersonalFeeAlgoritm)
+        Finally
+            Core.UsersArray.Remove(U)
+        End Try
+    End Sub
+
+    ''' <summary>
     ''' ResetCallerID clears the caller ID bound to the client's address it is given.
     ''' </summary>
     <Fact>

@@ -90,8 +90,8 @@ Partial Module ApiCore
                         For i = U.Billing.ServicesWithPersonalFee.Count - 1 To 0 Step -1
                             Dim currSPF As User.BillingInfo.ServicesPersonalFee = U.Billing.ServicesWithPersonalFee(i)
                             If currSPF.DstGUID = SI.GUID Then
-                                ' This tests the new algorithm in PalgId. Only an existing entry is
-                                ' updated or removed; none is added here.
+                                ' This tests the new algorithm in PalgId. A service without an entry
+                                ' gets one after the loop.
                                 If PalgId = CurServiceInfo.PersonalFeeAlgoritmType.AsInService Then
                                     U.Billing.ServicesWithPersonalFee.Remove(currSPF)
                                 Else
@@ -103,6 +103,7 @@ Partial Module ApiCore
                                 Exit For
                             End If
                         Next
+                        If PalgId <> CurServiceInfo.PersonalFeeAlgoritmType.AsInService AndAlso Not U.Billing.ServicesWithPersonalFee.Exists(Function(x) x.DstGUID = SI.GUID) Then U.Billing.ServicesWithPersonalFee.Add(New User.BillingInfo.ServicesPersonalFee(SI.GUID, PFee, PalgId, PlaneDisable, PDisableTime))
                         ' The client's live handler for the service gets the new values as well as
                         ' the stored entry.
                         Dim CS As CurServiceInfo = FindServiceHandlerFromGUID(U, SI.GUID)

@@ -113,10 +113,9 @@ Partial Module ApiCore
                         For i = tmpUSR.Billing.ServicesWithPersonalFee.Count - 1 To 0 Step -1
                             Dim pfee As User.BillingInfo.ServicesPersonalFee = tmpUSR.Billing.ServicesWithPersonalFee(i)
                             If pfee.DstGUID = tmp_svc.GUID Then
-                                ' An entry whose stored algorithm is AsInService is removed rather
-                                ' than updated. The check reads the entry's existing algorithm,
-                                ' before the new value is applied.
-                                If pfee.PersonalFeeAlgoritm = CurServiceInfo.PersonalFeeAlgoritmType.AsInService Then
+                                ' The entry is removed when the new algorithm is AsInService, and
+                                ' updated otherwise.
+                                If PersonalFeeAlgoritm = CurServiceInfo.PersonalFeeAlgoritmType.AsInService Then
                                     tmpUSR.Billing.ServicesWithPersonalFee.Remove(pfee)
                                 Else
                                     pfee.PersonalFee = PersonalFee
@@ -127,6 +126,7 @@ Partial Module ApiCore
                                 Exit For
                             End If
                         Next
+                        If PersonalFeeAlgoritm <> CurServiceInfo.PersonalFeeAlgoritmType.AsInService AndAlso Not tmpUSR.Billing.ServicesWithPersonalFee.Exists(Function(x) x.DstGUID = tmp_svc.GUID) Then tmpUSR.Billing.ServicesWithPersonalFee.Add(New User.BillingInfo.ServicesPersonalFee(tmp_svc.GUID, PersonalFee, PersonalFeeAlgoritm, PersonalFeePlaneDisable, PersonalFeeDisableTime))
                         Dim sub_tmp As CurServiceInfo = FindServiceHandlerFromGUID(tmpUSR, tmp_svc.GUID)
                         If IsNothing(sub_tmp) = False Then
                             sub_tmp.PersonalFeeAlgoritm = PersonalFeeAlgoritm
