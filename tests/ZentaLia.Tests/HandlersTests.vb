@@ -238,6 +238,30 @@ Public Class HandlersTests
     End Sub
 
     ''' <summary>
+    ''' A router interface's time interval whose start hour is after its end hour is refused
+    ''' through the API and leaves the interface's intervals.
+    ''' </summary>
+    <Fact>
+    Public Sub RouterTimeIntervalWithItsStartAfterItsEndIsRefused()
+        Dim PrevConn As New List(Of Settings.Connection)(Core.MyParams.ConnectParams)
+        Try
+            Dim C = RouterTests.Router(7491100001L)
+            Dim I As New InterfaceBallanceInfo("ether2", 0, 0, 0, False, True, New User.TimeBillingInfo({}, {}, {}, {}, {"10:00  --  15:00||1000||1000||8||day||123"}, {}), True, 7491100002L, "", 0, C)
+            C.InterfaceBallance.Add(I)
+            Core.MyParams.ConnectParams.Add(C)
+            LoggedConsole(74911, True)
+            Dim T = RestartTests.ApiTerminal(Core.MyParams.CashiersList.Single(Function(X) X.GUID = 74911))
+            Dim SBG As New ServiceBG
+            SBG.ProcessCommand2({"SET_SPEED_AND_TIME_INTERVAL_FOR_MIKROTIK2", "3", CStr(C.GUID), CStr(I.GUID), "0", "6", "20", "5", "2000", "2000", "8", "night"}, T)
+            Assert.Contains("WAITER_BAD" & CH1 & "3" & CH1 & "Invalid time interval!", Queued(T))
+            Assert.Equal({"10:00  --  15:00||1000||1000||8||day||123"}, I.TimeBilling.TimeBillingData)
+        Finally
+            Core.MyParams.ConnectParams.Clear()
+            Core.MyParams.ConnectParams.AddRange(PrevConn)
+        End Try
+    End Sub
+
+    ''' <summary>
     ''' A contract that another client already has is refused through the API, with the refusal as
     ''' the one answer.
     ''' </summary>

@@ -26,6 +26,7 @@ Partial Module ServiceBG_Core
                                     If Int(MyCommand(5)) = 6 Then
                                         Dim StartHour As Integer = MyCommand(6)
                                         Dim EndHour As Integer = MyCommand(7)
+                                        If StartHour > EndHour Then SBG.Send(ConnectedTerminal, "WAITER_BAD", MyCommand(1), "Invalid time interval!") : Exit Sub
                                         ' Walks backward, so removing entry mj shifts only indexes
                                         ' already visited.
                                         For mj = MyQueue.TimeBilling.TimeBillingData.Length - 1 To 0 Step -1
@@ -53,13 +54,13 @@ Partial Module ServiceBG_Core
                                                     IsChanged = True
                                                 End If
                                                 ' Removes the entry if trimming pushed an hour
-                                                ' outside 0..23, the new range is inverted, the new
-                                                ' range still covers the trimmed entry, or the
-                                                ' trimmed start passes its end. And binds tighter
-                                                ' than Or, so the middle pair is one test. Example:
+                                                ' outside 0..23, the new range still covers the
+                                                ' trimmed entry, or the trimmed start passes its
+                                                ' end. And binds tighter than Or, so the middle
+                                                ' pair is one test. Example:
                                                 ' existing 09–11 with new 08–12 gives 13 and 7, so
                                                 ' it is removed.
-                                                If NewLastHour < 0 Or NewLastHour > 23 Or NewFirstHour > 23 Or NewFirstHour < 0 Or StartHour > EndHour Or StartHour < NewFirstHour And EndHour > NewLastHour Or NewFirstHour > NewLastHour Then
+                                                If NewLastHour < 0 Or NewLastHour > 23 Or NewFirstHour > 23 Or NewFirstHour < 0 Or StartHour < NewFirstHour And EndHour > NewLastHour Or NewFirstHour > NewLastHour Then
                                                     Dim SWszB() As String
                                                     SWszB = MyQueue.TimeBilling.TimeBillingData
                                                     ' ReDim Preserve drops the last slot, not slot mj,

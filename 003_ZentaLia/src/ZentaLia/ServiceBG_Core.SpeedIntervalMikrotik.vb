@@ -21,6 +21,7 @@ Partial Module ServiceBG_Core
                         If Int(MyCommand(5)) = 6 Then
                             Dim From As Integer = MyCommand(6)
                             Dim Till As Integer = MyCommand(7)
+                            If From > Till Then SBG.Send(ConnectedTerminal, "WAITER_BAD", {MyCommand(1), "Invalid time interval!"}, False) : Exit Sub
 
                             For km = IFaceIndex.TimeBilling.TimeBillingData.Length - 1 To 0 Step -1
                                 Dim tmpStrB() As String = Split(IFaceIndex.TimeBilling.TimeBillingData(km), "||")
@@ -40,7 +41,7 @@ Partial Module ServiceBG_Core
                                         tmpTillI2 = From - 1
                                         m_chake = True
                                     End If
-                                    If tmpTillI2 < 0 Or tmpTillI2 > 23 Or tmpFromI2 > 23 Or tmpFromI2 < 0 Or From > Till Or From < tmpFromI2 And Till > tmpTillI2 Or tmpFromI2 > tmpTillI2 Then
+                                    If tmpTillI2 < 0 Or tmpTillI2 > 23 Or tmpFromI2 > 23 Or tmpFromI2 < 0 Or From < tmpFromI2 And Till > tmpTillI2 Or tmpFromI2 > tmpTillI2 Then
                                         Dim tmpData() As String = IFaceIndex.TimeBilling.TimeBillingData
                                         ReDim Preserve IFaceIndex.TimeBilling.TimeBillingData(IFaceIndex.TimeBilling.TimeBillingData.Length - 2)
                                         Dim indxc As Integer = 0
