@@ -249,7 +249,8 @@ Public Class ListsTicketsStockTests
         LoggedOnWithDatabase(
             Sub(Db)
                 Assert.True(TariffPaymentWindowsTests.WaitFor(Function() MellaRio.Core.UsersArray.Exists(Function(U) U.Autorize.Client = "Ivanov")), "the console has no client")
-                Dim Mark As String = "Quote-" & Now.Ticks & " O'Brien \ test"
+                Dim Prefix As String = "Quote-" & Now.Ticks
+                Dim Mark As String = Prefix & " O'Brien \ test"
                 Using F As New MellaRio.UsrMessages
                     F.Show()
                     Answering(Sub() F.ToolStripButton5.PerformClick(),
@@ -262,8 +263,8 @@ Public Class ListsTicketsStockTests
                                   Return True
                               End Function)
                 End Using
-                Dim Rows = Db.ReadSQLQuery("SELECT `tickettext` FROM `tickets` WHERE `tickettext` LIKE '" & Mark.Substring(0, Mark.IndexOf(" ")) & "%';")
-                Db.ExecuteSQL("DELETE FROM `tickets` WHERE `tickettext` LIKE '" & Mark.Substring(0, Mark.IndexOf(" ")) & "%';")
+                Dim Rows = Db.ReadSQLQueryParams("SELECT `tickettext` FROM `tickets` WHERE `tickettext` LIKE @p0;", False, Prefix & "%")
+                Db.ExecuteSQLparams("DELETE FROM `tickets` WHERE `tickettext` LIKE @p0;", False, Prefix & "%")
                 Assert.Equal(1, Rows.Count)
                 Assert.Equal(Mark, CStr(Rows(0)(0)))
             End Sub)
